@@ -1,0 +1,81 @@
+namespace Prinotec
+{
+    using System;
+    using System.Drawing;
+    using System.IO;
+    using System.Text;
+    using Newtonsoft.Json.Linq;
+
+   /// <summary>
+   /// Prinotec Image.
+   /// </summary>
+   public class BritetorImage
+   {
+      /// <summary>
+      /// Image object
+      /// </summary>
+      internal BritetorImage(System.Drawing.Image img)
+      {
+         Image = img;
+      }
+
+      /// <summary>
+      /// Internal image object
+      /// </summary>
+      public System.Drawing.Image Image
+      {
+         get;
+         private set;
+      }
+
+      /// <summary>
+      /// Return binary content of the image
+      /// </summary>
+      public byte[] Bytes
+      {
+         get
+         {
+            using (var stream = new System.IO.MemoryStream())
+            {
+               // Saving in RawFormat gives the bytes back in the image's original encoding, with
+               // no re-encoding to a different format.
+               Image.Save(stream, Image.RawFormat);
+               return stream.ToArray();
+            }
+         }
+      }
+
+      /// <summary>
+      /// Create Image from PNG image data.
+      /// </summary>
+      /// <param name="imgData">Json with image data</param>
+      /// <returns>Image object</returns>
+      public static BritetorImage CreateImage(JToken imgData)
+      {
+         var data = imgData["data"];
+         if (data == null)
+         {
+            throw new Exception("JSON for image must contain \"data\" property.");
+         }
+
+         // The "data" text is turned into bytes as ASCII and decoded as an image as it stands,
+         // with no base64 decoding.
+         using (var ms = new MemoryStream(Encoding.ASCII.GetBytes(data.ToString())))
+         {
+            // The returned image is created from a stream that is disposed when this block ends.
+            // GDI+ images usually need their source stream kept open, so Save and Bytes may fail
+            // later.
+            return new BritetorImage(Image.FromStream(ms));
+         }
+      }
+
+      /// <summary>
+      /// Save Image to file.
+      /// </summary>
+      /// <param name="path">Path to image</param>
+      public void Save(string path)
+      {
+         Image.Save(path);
+      }
+   }
+}

@@ -1,0 +1,17 @@
+using System.Collections;
+using System.Collections.Generic;
+
+namespace Prinotec
+{
+    internal interface IBritetorProxyListable : IEnumerable
+    {
+        string Guid { get; }
+        object this[int index] { get; set; }
+
+        /// <summary>
+        /// Returns the proxies from start to end as a list.
+        /// </summary>
+        List<BritetorProxyObject> this[int start, int end] { get; }
+        int Count { get; }
+    }
+}

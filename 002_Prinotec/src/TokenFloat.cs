@@ -1,0 +1,27 @@
+using Newtonsoft.Json.Linq;
+using System.Dynamic;
+
+namespace Prinotec
+{
+    // We override token types for additional functionality if necessary.
+
+    internal class TokenFloat : TokenBase
+    {
+        public TokenFloat(JToken rawData) : base(rawData) { }
+
+        /// <summary>
+        /// "value" is returned as a float, not as a JToken. This throws if the token has no value
+        /// member or the value cannot be converted to float.
+        /// </summary>
+        public override bool TryGetMember(GetMemberBinder binder, out object result)
+        {
+            // The cost of converting these back to json tokens is more significant than evaluating these strings here
+            if (binder.Name == "value")
+            {
+                result = ((JValue)DynamicMembers["value"]).ToObject<float>();
+                return true;
+            }
+            return base.TryGetMember(binder, out result);
+        }
+    }
+}

@@ -1,0 +1,6 @@
+Imports SYMENIA.GeneralCode
+Imports SYMENIA.SVSFEModels.Materials
+
+Namespace SVSFEModels.Materials.SVHeat
+
+End Namespace

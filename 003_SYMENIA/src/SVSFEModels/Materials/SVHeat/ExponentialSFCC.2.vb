@@ -1,0 +1,3 @@
+Namespace SVSFEModels.Materials.SVHeat
+
+End Namespace

@@ -1,0 +1,456 @@
+Namespace SVSFEModels
+    Partial Public Class SYMENIAFrontEndModelSource
+        Inherits SYMENIADataSource
+
+        Partial Friend NotInheritable Class ra
+            Public cab As dm(Of GeneralDEF.BC_SOLID, GeneralDEF.BC_SOLID, Boolean, Integer, Boolean)
+            Public cac As dm(Of GeneralDEF.BC_SEISMIC, GeneralDEF.BC_SEISMIC, Boolean, Integer, Boolean)
+            Public cad As dh(Of Integer, Integer, Boolean, Boolean, String)
+            Public cag As dn(Of SYMENIA.Model.SolidBoundaryConditionSetList, Integer, Boolean, Boolean, Integer, Integer, GeneralDEF.BC_SOLID, Boolean)
+            Public cah As ea(Of GeneralDEF.BC_SOLID, Integer, Boolean, Boolean, Integer, Integer, Integer, List(Of GeneralDEF.BC_SOLID))
+            Public cai As dn(Of SYMENIA.Model.SeismicBoundaryConditionSetList, Integer, Boolean, Boolean, Integer, Integer, GeneralDEF.BC_SEISMIC, Boolean)
+            Public caj As ea(Of GeneralDEF.BC_SEISMIC, Integer, Boolean, Boolean, Integer, Integer, Integer, List(Of GeneralDEF.BC_SEISMIC))
+            Public cak As dj(Of Integer, Integer, String)
+            Public cal As ec(Of GeneralDEF.BC_FLUX_HEAT_CHEM, Integer, Integer, Integer, GlobalSettings.SYMENIA_SOFTWARE, List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))
+            Public cam As ee(Of GeneralDEF.BC_SOLID, Integer, Integer, Integer, List(Of GeneralDEF.BC_SOLID))
+            Public can As ee(Of GeneralDEF.BC_SEISMIC, Integer, Integer, Integer, List(Of GeneralDEF.BC_SEISMIC))
+            Public cao As dw(Of SYMENIA.Model.BoundaryConditionSetList, SYMENIA.Model.BoundaryConditionSet, Integer, GlobalSettings.SYMENIA_SOFTWARE, List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))
+            Public cap As ed(Of SYMENIA.Model.BoundaryConditionSet, Integer, Integer, Integer, GlobalSettings.SYMENIA_SOFTWARE, List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))
+            Public caq As eb(Of SYMENIA.Model.SolidBoundaryConditionSetList, SYMENIA.Model.SolidBoundaryConditionSet, Boolean, Boolean, Integer, List(Of GeneralDEF.BC_SOLID))
+            Public car As ef(Of SYMENIA.Model.SolidBoundaryConditionSet, Integer, Integer, Integer, List(Of GeneralDEF.BC_SOLID))
+            ''' <summary>
+            ''' Every system-type check, region and surface list, and new index ID in this class
+            ''' comes from this instance, so it must be set before any method runs.
+            ''' </summary>
+            Public cau As SYMENIAFrontEndModelSource
+
+            Friend Sub AddSolidPointBC(bc As GeneralDEF.BC_SOLID, originalPointBCKey As Integer, isSegment As Boolean, isLine As Boolean, segmentParentKey As Integer, segmentKey As Integer, surfaceIndex As Integer, modernBCs As List(Of GeneralDEF.BC_SOLID))
+                Dim matcher As New SYMENIAFrontEndModelSource.rj(Nothing)
+                matcher.cdc = Me
+                matcher.ccy = isSegment
+                matcher.ccz = segmentParentKey
+                matcher.cda = segmentKey
+                matcher.cdb = surfaceIndex
+                Dim matches As IEnumerable(Of GeneralDEF.BC_SOLID) = modernBCs.Where(AddressOf matcher.cdd)
+                ' Where is lazy, so each ElementAtOrDefault(0) below re-runs the predicate. All of
+                ' them act on the same first match only while modernBCs is unchanged.
+                If matches.Count() > 0 Then
+                    ' An existing match only gets a new reference when the parent key differs from
+                    ' the segment key. When they are equal, the match already covers this key and
+                    ' nothing is added.
+                    If segmentParentKey <> segmentKey Then
+                        If cau.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                            If isSegment Then
+                                matches.ElementAtOrDefault(0).AddReferenceSegment2D(segmentKey)
+                            Else
+                                matches.ElementAtOrDefault(0).AddReferencePoint2D(segmentKey)
+                            End If
+                        ElseIf isSegment Then
+                            matches.ElementAtOrDefault(0).AddReferenceSidewall(surfaceIndex, segmentKey)
+                        ElseIf isLine Then
+                            matches.ElementAtOrDefault(0).AddReferenceSegment3D(surfaceIndex, segmentKey)
+                        Else
+                            matches.ElementAtOrDefault(0).AddReferencePoint3D(surfaceIndex, segmentKey)
+                        End If
+                    End If
+                Else
+                    ' New entries take the next index ID as key, then the three direction settings
+                    ' (0, 1, 2) are applied before references are added and the entry is stored.
+                    Dim newBC As GeneralDEF.BC_SOLID = CType(bc.Clone(), GeneralDEF.BC_SOLID)
+                    newBC.Key = cau.GetUniqueIndexID()
+                    newBC.Title = newBC.DisplayName(cau.SystemType, isSegment, isLine) & " / " & cad.Invoke(originalPointBCKey, surfaceIndex, isSegment, isLine)
+                    cab.Invoke(bc, newBC, isSegment, 0, isLine)
+                    cab.Invoke(bc, newBC, isSegment, 1, isLine)
+                    cab.Invoke(bc, newBC, isSegment, 2, isLine)
+                    If cau.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                        ' A 2D segment also gets the parent segment when it differs, so one entry
+                        ' covers both. A 2D point only gets its own key.
+                        If isSegment Then
+                            newBC.AddReferenceSegment2D(segmentKey)
+                            If segmentParentKey <> segmentKey Then
+                                newBC.AddReferenceSegment2D(segmentParentKey)
+                            End If
+                        Else
+                            newBC.AddReferencePoint2D(segmentKey)
+                        End If
+                    ElseIf isSegment Then
+                        newBC.AddReferenceSidewall(surfaceIndex, segmentKey)
+                        If segmentParentKey <> segmentKey Then
+                            newBC.AddReferenceSidewall(surfaceIndex, segmentParentKey)
+                        End If
+                    ElseIf isLine Then
+                        newBC.AddReferenceSegment3D(surfaceIndex, segmentKey)
+                    Else
+                        newBC.AddReferencePoint3D(surfaceIndex, segmentKey)
+                    End If
+                    modernBCs.Add(newBC)
+                End If
+            End Sub
+
+            Friend Sub ConvertSolidPointBC(legacyPointBCs As SYMENIA.Model.SolidBoundaryConditionSetList, pointBC As SYMENIA.Model.SolidBoundaryConditionSet, isSegment As Boolean, isLine As Boolean, surfaceIndex As Integer, modernBCs As List(Of GeneralDEF.BC_SOLID))
+                ' In 2D the caller passes -1, which maps to the first stored condition. In 3D the
+                ' surface index selects the per-surface entry directly, so the list needs an entry
+                ' for every surface index used.
+                Dim solidBC As GeneralDEF.BC_SOLID = pointBC.SolidBoundaryConditions(If(surfaceIndex = -1, 0, surfaceIndex))
+                ' If any of the three directions is Continue, the entry is converted only when cag
+                ' returns True and the settings are not all defaults. Otherwise the default check
+                ' and the usage check below decide.
+                If solidBC(isSegment, 0, isLine) = SVSBCSettings.USER_BC_TYPE.Continue OrElse solidBC(isSegment, 1, isLine) = SVSBCSettings.USER_BC_TYPE.Continue OrElse solidBC(isSegment, 2, isLine) = SVSBCSettings.USER_BC_TYPE.Continue Then
+                    ' Starts at -1 and is passed to cag and then on to cah as the segment parent
+                    ' key.
+                    Dim parentKey As Integer = -1
+                    If cag.Invoke(legacyPointBCs, pointBC.Key, isSegment, isLine, surfaceIndex, parentKey, solidBC) AndAlso Not solidBC.AreAllDefaults(cau.SystemType, isSegment, isLine) Then
+                        cah.Invoke(solidBC, pointBC.Key, isSegment, isLine, parentKey, pointBC.Key, surfaceIndex, modernBCs)
+                    End If
+                ElseIf Not solidBC.AreAllDefaults(cau.SystemType, isSegment, isLine) Then
+                    Dim isUsed As Boolean = False
+                    ' In these system types a point condition is kept only if its key matches a
+                    ' vertex of some region's first polygon. Regions with no polygon are skipped.
+                    ' In all other system types the point counts as used.
+                    If cau.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H OrElse cau.SystemType = 0 Then
+                        For regionIndex As Integer = 0 To cau.RegionInfoList.Count - 1
+                            Dim regionInfo As OneRegion = CType(cau.RegionInfoList(regionIndex), OneRegion)
+                            If regionInfo.PolygonList.Count > 0 Then
+                                Dim polygon As OneRegionPolygon = CType(regionInfo.PolygonList(0), OneRegionPolygon)
+                                ' Only the first half of the vertex array is checked. For example,
+                                ' nVertex = 8 checks indices 0 to 3. With nVertex below 2 the loop
+                                ' does not run, so the point counts as unused.
+                                For vertexIndex As Integer = 0 To polygon.nVertex \ 2 - 1
+                                    If polygon.pVertex(vertexIndex).Key = pointBC.Key Then
+                                        isUsed = True
+                                        Exit For
+                                    End If
+                                Next
+                            End If
+                            If isUsed Then
+                                Exit For
+                            End If
+                        Next
+                    Else
+                        isUsed = True
+                    End If
+                    If isUsed Then
+                        cah.Invoke(solidBC, pointBC.Key, isSegment, isLine, pointBC.Key, pointBC.Key, surfaceIndex, modernBCs)
+                    End If
+                End If
+            End Sub
+
+            Friend Sub AddSeismicPointBC(bc As GeneralDEF.BC_SEISMIC, originalPointBCKey As Integer, isSegment As Boolean, isLine As Boolean, segmentParentKey As Integer, segmentKey As Integer, surfaceIndex As Integer, modernBCs As List(Of GeneralDEF.BC_SEISMIC))
+                Dim matcher As New SYMENIAFrontEndModelSource.rk(Nothing)
+                matcher.cdi = Me
+                matcher.cde = isSegment
+                matcher.cdf = segmentParentKey
+                matcher.cdg = segmentKey
+                matcher.cdh = surfaceIndex
+                Dim matches As IEnumerable(Of GeneralDEF.BC_SEISMIC) = modernBCs.Where(AddressOf matcher.cdj)
+                If matches.Count() > 0 Then
+                    If segmentParentKey <> segmentKey Then
+                        If cau.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                            If isSegment Then
+                                matches.ElementAtOrDefault(0).AddReferenceSegment2D(segmentKey)
+                            Else
+                                matches.ElementAtOrDefault(0).AddReferencePoint2D(segmentKey)
+                            End If
+                        ElseIf isSegment Then
+                            matches.ElementAtOrDefault(0).AddReferenceSidewall(surfaceIndex, segmentKey)
+                        ElseIf isLine Then
+                            matches.ElementAtOrDefault(0).AddReferenceSegment3D(surfaceIndex, segmentKey)
+                        Else
+                            matches.ElementAtOrDefault(0).AddReferencePoint3D(surfaceIndex, segmentKey)
+                        End If
+                    End If
+                Else
+                    Dim newBC As GeneralDEF.BC_SEISMIC = CType(bc.Clone(), GeneralDEF.BC_SEISMIC)
+                    newBC.Key = cau.GetUniqueIndexID()
+                    newBC.Title = newBC.DisplayName(cau.SystemType, isSegment, isLine) & " / " & cad.Invoke(originalPointBCKey, surfaceIndex, isSegment, isLine)
+                    cac.Invoke(bc, newBC, isSegment, 0, isLine)
+                    cac.Invoke(bc, newBC, isSegment, 1, isLine)
+                    cac.Invoke(bc, newBC, isSegment, 2, isLine)
+                    If cau.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                        If isSegment Then
+                            newBC.AddReferenceSegment2D(segmentKey)
+                            If segmentParentKey <> segmentKey Then
+                                newBC.AddReferenceSegment2D(segmentParentKey)
+                            End If
+                        Else
+                            newBC.AddReferencePoint2D(segmentKey)
+                        End If
+                    ElseIf isSegment Then
+                        newBC.AddReferenceSidewall(surfaceIndex, segmentKey)
+                        If segmentParentKey <> segmentKey Then
+                            newBC.AddReferenceSidewall(surfaceIndex, segmentParentKey)
+                        End If
+                    ElseIf isLine Then
+                        newBC.AddReferenceSegment3D(surfaceIndex, segmentKey)
+                    Else
+                        newBC.AddReferencePoint3D(surfaceIndex, segmentKey)
+                    End If
+                    modernBCs.Add(newBC)
+                End If
+            End Sub
+
+            Friend Sub ConvertSeismicPointBC(legacyPointBCs As SYMENIA.Model.SeismicBoundaryConditionSetList, pointBC As SYMENIA.Model.SeismicBoundaryConditionSet, isSegment As Boolean, isLine As Boolean, surfaceIndex As Integer, modernBCs As List(Of GeneralDEF.BC_SEISMIC))
+                Dim seismicBC As GeneralDEF.BC_SEISMIC = pointBC.SeismicBoundaryConditions(If(surfaceIndex = -1, 0, surfaceIndex))
+                If seismicBC(isSegment, 0, isLine) = SVSBCSettings.USER_BC_TYPE.Continue OrElse seismicBC(isSegment, 1, isLine) = SVSBCSettings.USER_BC_TYPE.Continue OrElse seismicBC(isSegment, 2, isLine) = SVSBCSettings.USER_BC_TYPE.Continue Then
+                    Dim parentKey As Integer = -1
+                    ' The seismic default check takes no line flag, unlike the solid one.
+                    If cai.Invoke(legacyPointBCs, pointBC.Key, isSegment, isLine, surfaceIndex, parentKey, seismicBC) AndAlso Not seismicBC.AreAllDefaults(cau.SystemType, isSegment) Then
+                        caj.Invoke(seismicBC, pointBC.Key, isSegment, isLine, parentKey, pointBC.Key, surfaceIndex, modernBCs)
+                    End If
+                ElseIf Not seismicBC.AreAllDefaults(cau.SystemType, isSegment) Then
+                    Dim isUsed As Boolean = False
+                    ' Same vertex-usage rule as for solid point conditions: in 1D-H or system type
+                    ' 0 a point must be a vertex in the first half of some region's first polygon.
+                    If cau.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H OrElse cau.SystemType = 0 Then
+                        For regionIndex As Integer = 0 To cau.RegionInfoList.Count - 1
+                            Dim regionInfo As OneRegion = CType(cau.RegionInfoList(regionIndex), OneRegion)
+                            If regionInfo.PolygonList.Count > 0 Then
+                                Dim polygon As OneRegionPolygon = CType(regionInfo.PolygonList(0), OneRegionPolygon)
+                                For vertexIndex As Integer = 0 To polygon.nVertex \ 2 - 1
+                                    If polygon.pVertex(vertexIndex).Key = pointBC.Key Then
+                                        isUsed = True
+                                        Exit For
+                                    End If
+                                Next
+                            End If
+                            If isUsed Then
+                                Exit For
+                            End If
+                        Next
+                    Else
+                        isUsed = True
+                    End If
+                    If isUsed Then
+                        If Not isSegment Then
+                            cau.GetUniqueIndexID()
+                        End If
+                        caj.Invoke(seismicBC, pointBC.Key, isSegment, isLine, pointBC.Key, pointBC.Key, surfaceIndex, modernBCs)
+                    End If
+                End If
+            End Sub
+
+            Friend Sub AddFluxSurfaceBC(bc As GeneralDEF.BC_FLUX_HEAT_CHEM, keyModern As Integer, boundaryKey As Integer, surfaceIndex As Integer, softwareID As GlobalSettings.SYMENIA_SOFTWARE, modernBCs As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))
+                Dim matcher As New SYMENIAFrontEndModelSource.rl(Nothing)
+                matcher.cdk = keyModern
+                Dim matches As IEnumerable(Of GeneralDEF.BC_FLUX_HEAT_CHEM) = modernBCs.Where(AddressOf matcher.cdl)
+                If matches.Count() > 0 Then
+                    ' A match on keyModern only gets this boundary and surface appended. The two
+                    ' lists grow in step, so the same index in each describes one application.
+                    matches.ElementAtOrDefault(0).AppliedSurfaceBoundaryIDs.Add(boundaryKey)
+                    matches.ElementAtOrDefault(0).AppliedSurfaceSurfaceIDs.Add(surfaceIndex)
+                    Return
+                End If
+                Dim newBC As GeneralDEF.BC_FLUX_HEAT_CHEM = CType(bc.Clone(), GeneralDEF.BC_FLUX_HEAT_CHEM)
+                ' The key is the caller's keyModern, not a new one, so later calls with the same
+                ' key find this entry.
+                newBC.Key = keyModern
+                newBC.Title = newBC.DisplayName(softwareID) & " / " & cak.Invoke(boundaryKey, surfaceIndex)
+                newBC.AppliedSurfaceBoundaryIDs.Add(boundaryKey)
+                newBC.AppliedSurfaceSurfaceIDs.Add(surfaceIndex)
+                modernBCs.Add(newBC)
+            End Sub
+
+            Friend Sub ConvertFluxSurfaceBC(pointBC As SYMENIA.Model.BoundaryConditionSet, boundaryKey As Integer, regionIndex As Integer, surfaceIndex As Integer, softwareID As GlobalSettings.SYMENIA_SOFTWARE, modernBCs As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))
+                Dim fluxBC As GeneralDEF.BC_FLUX_HEAT_CHEM = pointBC.BoundaryConditions(regionIndex)
+                ' Entries reported as having no surface condition for this software produce no
+                ' modern entry and consume no index ID.
+                If Not fluxBC.Is_SurfaceNoBC(softwareID) Then
+                    Dim keyModern As Integer = cau.GetUniqueIndexID()
+                    cal.Invoke(fluxBC, keyModern, boundaryKey, surfaceIndex, softwareID, modernBCs)
+                End If
+            End Sub
+
+            Friend Sub AddSolidSurfaceBC(bc As GeneralDEF.BC_SOLID, keyModern As Integer, boundaryKey As Integer, surfaceIndex As Integer, modernBCs As List(Of GeneralDEF.BC_SOLID))
+                Dim matcher As New SYMENIAFrontEndModelSource.rm(Nothing)
+                matcher.cdm = keyModern
+                Dim matches As IEnumerable(Of GeneralDEF.BC_SOLID) = modernBCs.Where(AddressOf matcher.cdn)
+                If matches.Count() > 0 Then
+                    ' The boundary and surface ID lists are appended in pairs, so the same index
+                    ' in each belongs to the same application.
+                    matches.ElementAtOrDefault(0).AppliedSurfaceBoundaryIDs.Add(boundaryKey)
+                    matches.ElementAtOrDefault(0).AppliedSurfaceSurfaceIDs.Add(surfaceIndex)
+                    Return
+                End If
+                Dim newBC As GeneralDEF.BC_SOLID = CType(bc.Clone(), GeneralDEF.BC_SOLID)
+                newBC.Key = keyModern
+                ' The display name is always built for a 3D sidewall, whatever the model's system
+                ' type.
+                newBC.Title = newBC.DisplayName(GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION, True, False) & " / " & cak.Invoke(boundaryKey, surfaceIndex)
+                cab.Invoke(bc, newBC, True, 0, False)
+                cab.Invoke(bc, newBC, True, 1, False)
+                cab.Invoke(bc, newBC, True, 2, False)
+                newBC.AppliedSurfaceBoundaryIDs.Add(boundaryKey)
+                newBC.AppliedSurfaceSurfaceIDs.Add(surfaceIndex)
+                ' The point, line and segment staging flags are overwritten with the surface flag,
+                ' so the surface setting decides staging for all of them.
+                newBC.blnStageLine = newBC.blnStageSurface
+                newBC.blnStagePoint = newBC.blnStageSurface
+                newBC.blnStageSegment = newBC.blnStageSurface
+                modernBCs.Add(newBC)
+            End Sub
+
+            Friend Sub ConvertSolidSurfaceBC(pointBC As SYMENIA.Model.SolidBoundaryConditionSet, boundaryKey As Integer, regionIndex As Integer, surfaceIndex As Integer, modernBCs As List(Of GeneralDEF.BC_SOLID))
+                Dim solidBC As GeneralDEF.BC_SOLID = pointBC.SolidBoundaryConditions(regionIndex)
+                ' A fresh index ID is drawn only for non-default settings. Defaults add nothing.
+                If Not solidBC.AreAllDefaults(cau.SystemType, True, False) Then
+                    Dim keyModern As Integer = cau.GetUniqueIndexID()
+                    cam.Invoke(solidBC, keyModern, boundaryKey, surfaceIndex, modernBCs)
+                End If
+            End Sub
+
+            Friend Sub AddSeismicSurfaceBC(bc As GeneralDEF.BC_SEISMIC, keyModern As Integer, boundaryKey As Integer, surfaceIndex As Integer, modernBCs As List(Of GeneralDEF.BC_SEISMIC))
+                Dim matcher As New SYMENIAFrontEndModelSource.ro(Nothing)
+                matcher.cdo = keyModern
+                Dim matches As IEnumerable(Of GeneralDEF.BC_SEISMIC) = modernBCs.Where(AddressOf matcher.cdp)
+                If matches.Count() > 0 Then
+                    matches.ElementAtOrDefault(0).AppliedSurfaceBoundaryIDs.Add(boundaryKey)
+                    matches.ElementAtOrDefault(0).AppliedSurfaceSurfaceIDs.Add(surfaceIndex)
+                    Return
+                End If
+                Dim newBC As GeneralDEF.BC_SEISMIC = CType(bc.Clone(), GeneralDEF.BC_SEISMIC)
+                newBC.Key = keyModern
+                ' The display name is always built for 3D with the segment flag set, whatever the
+                ' model's system type.
+                newBC.Title = newBC.DisplayName(GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION, True, False) & " / " & cak.Invoke(boundaryKey, surfaceIndex)
+                cac.Invoke(bc, newBC, True, 0, False)
+                cac.Invoke(bc, newBC, True, 1, False)
+                cac.Invoke(bc, newBC, True, 2, False)
+                newBC.AppliedSurfaceBoundaryIDs.Add(boundaryKey)
+                newBC.AppliedSurfaceSurfaceIDs.Add(surfaceIndex)
+                modernBCs.Add(newBC)
+            End Sub
+
+            Friend Sub ConvertSeismicSurfaceBC(pointBC As SYMENIA.Model.SeismicBoundaryConditionSet, boundaryKey As Integer, regionIndex As Integer, surfaceIndex As Integer, modernBCs As List(Of GeneralDEF.BC_SEISMIC))
+                Dim seismicBC As GeneralDEF.BC_SEISMIC = pointBC.SeismicBoundaryConditions(regionIndex)
+                ' A fresh index ID is drawn only when the settings are not all defaults.
+                If Not seismicBC.AreAllDefaults(cau.SystemType, True) Then
+                    Dim keyModern As Integer = cau.GetUniqueIndexID()
+                    can.Invoke(seismicBC, keyModern, boundaryKey, surfaceIndex, modernBCs)
+                End If
+            End Sub
+
+            Friend Sub ConvertFluxBCs(legacyPointBCs As SYMENIA.Model.BoundaryConditionSetList, legacySurfaceBCs As SYMENIA.Model.BoundaryConditionSetList, softwareID As GlobalSettings.SYMENIA_SOFTWARE, modernBCs As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))
+                For Each pointBC As SYMENIA.Model.BoundaryConditionSet In legacyPointBCs
+                    ' Entries with an invalid key or no stored conditions are skipped entirely.
+                    If pointBC.IsKeyValid() AndAlso pointBC.BoundaryConditions.Count > 0 Then
+                        If cau.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                            ' Only surfaces 0 to Count - 2 are visited, so with one surface or
+                            ' none no point condition is converted in 3D.
+                            For surfaceIndex As Integer = 0 To cau.SurfaceInfoList.Count - 2
+                                cao.Invoke(legacyPointBCs, pointBC, surfaceIndex, softwareID, modernBCs)
+                            Next
+                        Else
+                            cao.Invoke(legacyPointBCs, pointBC, -1, softwareID, modernBCs)
+                        End If
+                    End If
+                Next
+                For Each surfaceBC As SYMENIA.Model.BoundaryConditionSet In legacySurfaceBCs
+                    If surfaceBC.IsKeyValid() AndAlso surfaceBC.BoundaryConditions.Count > 0 Then
+                        Dim surfaceKey As Integer = surfaceBC.Key
+                        ' Every region is visited, so BoundaryConditions is indexed by region
+                        ' index and needs an entry per region. The Count > 0 check does not ensure
+                        ' that.
+                        For regionIndex As Integer = 0 To cau.RegionInfoList.Count - 1
+                            Dim regionInfo As OneRegion = CType(cau.RegionInfoList(regionIndex), OneRegion)
+                            ' The first polygon's shape index is used, otherwise the first
+                            ' circle's. A region with neither passes -1.
+                            Dim shapeIndex As Integer = -1
+                            If regionInfo.PolygonList.Count > 0 Then
+                                shapeIndex = CType(regionInfo.PolygonList(0), OneRegionPolygon).shapeIndex
+                            ElseIf regionInfo.CircleList.Count > 0 Then
+                                shapeIndex = CType(regionInfo.CircleList(0), OneRegionCircle).shapeIndex
+                            End If
+                            ' The shape index, region index and surface key are passed in this
+                            ' order.
+                            cap.Invoke(surfaceBC, shapeIndex, regionIndex, surfaceKey, softwareID, modernBCs)
+                        Next
+                    End If
+                Next
+                ' Same backward merge as for solid conditions. Only the segment, sidewall and
+                ' surface ID lists move to the earlier entry before the later one is removed.
+                For outerIndex As Integer = modernBCs.Count - 1 To 0 Step -1
+                    For innerIndex As Integer = outerIndex - 1 To 0 Step -1
+                        If modernBCs(outerIndex).HasSameSettingsAs(modernBCs(innerIndex)) Then
+                            modernBCs(innerIndex).AppliedSegmentIDs.AddRange(modernBCs(outerIndex).AppliedSegmentIDs)
+                            modernBCs(innerIndex).AppliedSidewallLayerIDs.AddRange(modernBCs(outerIndex).AppliedSidewallLayerIDs)
+                            modernBCs(innerIndex).AppliedSidewallSegmentIDs.AddRange(modernBCs(outerIndex).AppliedSidewallSegmentIDs)
+                            modernBCs(innerIndex).AppliedSurfaceBoundaryIDs.AddRange(modernBCs(outerIndex).AppliedSurfaceBoundaryIDs)
+                            modernBCs(innerIndex).AppliedSurfaceSurfaceIDs.AddRange(modernBCs(outerIndex).AppliedSurfaceSurfaceIDs)
+                            modernBCs.RemoveAt(outerIndex)
+                            Exit For
+                        End If
+                    Next
+                Next
+            End Sub
+
+            Friend Sub ConvertSolidBCs(legacyPointBCs As SYMENIA.Model.SolidBoundaryConditionSetList, legacySurfaceBCs As SYMENIA.Model.SolidBoundaryConditionSetList, modernBCs As List(Of GeneralDEF.BC_SOLID))
+                For Each pointBC As SYMENIA.Model.SolidBoundaryConditionSet In legacyPointBCs
+                    If pointBC.IsKeyValid() AndAlso pointBC.SolidBoundaryConditions.Count > 0 Then
+                        If cau.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                            ' Sidewall conversion stops one short of the last surface, while lines
+                            ' and points cover every surface. For example, with 4 surfaces,
+                            ' sidewalls use 0 to 2 and lines and points use 0 to 3.
+                            For surfaceIndex As Integer = 0 To cau.SurfaceInfoList.Count - 1
+                                If surfaceIndex < cau.SurfaceInfoList.Count - 1 Then
+                                    ' Per surface the order is sidewall, line, then point. List
+                                    ' order decides which entry later matches and which one
+                                    ' survives the merge.
+                                    caq.Invoke(legacyPointBCs, pointBC, True, False, surfaceIndex, modernBCs)
+                                End If
+                                caq.Invoke(legacyPointBCs, pointBC, False, True, surfaceIndex, modernBCs)
+                                caq.Invoke(legacyPointBCs, pointBC, False, False, surfaceIndex, modernBCs)
+                            Next
+                        Else
+                            caq.Invoke(legacyPointBCs, pointBC, True, False, -1, modernBCs)
+                            caq.Invoke(legacyPointBCs, pointBC, False, False, -1, modernBCs)
+                        End If
+                    End If
+                Next
+                For Each surfaceBC As SYMENIA.Model.SolidBoundaryConditionSet In legacySurfaceBCs
+                    If surfaceBC.IsKeyValid() AndAlso surfaceBC.SolidBoundaryConditions.Count > 0 Then
+                        Dim surfaceKey As Integer = surfaceBC.Key
+                        ' Same region walk as for flux conditions. SolidBoundaryConditions is
+                        ' indexed by region index.
+                        For regionIndex As Integer = 0 To cau.RegionInfoList.Count - 1
+                            Dim regionInfo As OneRegion = CType(cau.RegionInfoList(regionIndex), OneRegion)
+                            Dim shapeIndex As Integer = -1
+                            If regionInfo.PolygonList.Count > 0 Then
+                                shapeIndex = CType(regionInfo.PolygonList(0), OneRegionPolygon).shapeIndex
+                            ElseIf regionInfo.CircleList.Count > 0 Then
+                                shapeIndex = CType(regionInfo.CircleList(0), OneRegionCircle).shapeIndex
+                            End If
+                            ' The shape index, region index and surface key are passed in this
+                            ' order.
+                            car.Invoke(surfaceBC, shapeIndex, regionIndex, surfaceKey, modernBCs)
+                        Next
+                    End If
+                Next
+                ' Walks backwards so that RemoveAt(outerIndex) only shifts entries already
+                ' visited. Each entry merges into the nearest earlier entry with the same
+                ' settings, so a chain collapses into the first one. For example, with [A, B, A2,
+                ' A3] all alike, A3 goes into A2, then A2 (now holding A3's IDs) goes into B, then
+                ' B goes into A.
+                For outerIndex As Integer = modernBCs.Count - 1 To 0 Step -1
+                    For innerIndex As Integer = outerIndex - 1 To 0 Step -1
+                        ' AddRange appends without removing duplicates. Only the lists named below
+                        ' carry over. The surviving entry keeps its own Key and Title.
+                        If modernBCs(outerIndex).HasSameSettingsAs(modernBCs(innerIndex)) Then
+                            modernBCs(innerIndex).AppliedPointPointIDs.AddRange(modernBCs(outerIndex).AppliedPointPointIDs)
+                            modernBCs(innerIndex).AppliedPointSurfaceIDs.AddRange(modernBCs(outerIndex).AppliedPointSurfaceIDs)
+                            modernBCs(innerIndex).AppliedSegmentSegmentIDs.AddRange(modernBCs(outerIndex).AppliedSegmentSegmentIDs)
+                            modernBCs(innerIndex).AppliedSegmentSurfaceIDs.AddRange(modernBCs(outerIndex).AppliedSegmentSurfaceIDs)
+                            modernBCs(innerIndex).AppliedSidewallLayerIDs.AddRange(modernBCs(outerIndex).AppliedSidewallLayerIDs)
+                            modernBCs(innerIndex).AppliedSidewallSegmentIDs.AddRange(modernBCs(outerIndex).AppliedSidewallSegmentIDs)
+                            modernBCs(innerIndex).AppliedSurfaceBoundaryIDs.AddRange(modernBCs(outerIndex).AppliedSurfaceBoundaryIDs)
+                            modernBCs(innerIndex).AppliedSurfaceSurfaceIDs.AddRange(modernBCs(outerIndex).AppliedSurfaceSurfaceIDs)
+                            modernBCs.RemoveAt(outerIndex)
+                            Exit For
+                        End If
+                    Next
+                Next
+            End Sub
+        End Class
+
+    End Class
+
+End Namespace

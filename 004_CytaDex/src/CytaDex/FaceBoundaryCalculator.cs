@@ -1,0 +1,15 @@
+using System.Collections.Generic;
+
+namespace CytaDex {
+	/// <summary>
+	/// Returns a new empty list on every call and ignores the input.
+	/// </summary>
+	public class FaceBoundaryCalculator {
+
+		public static List<int> ExtractBoundaryFaces(List<int> indices) {
+			var outputInds = new List<int>();
+
+			return outputInds;
+		}
+	}
+}

@@ -1,0 +1,42 @@
+using System;
+using System.Runtime.InteropServices;
+
+namespace CytaDex
+{
+    public partial class KdTree3 : IDisposable
+    {
+        /// <summary>
+        /// Owns the native point buffer and the nanoflann tree built over it; Dispose releases both
+        /// through DisposeUnmanaged.
+        /// </summary>
+        private unsafe KdTree3PointBuffer* kdPoints;
+        private unsafe nanoflann.KdTree3Native* kdTree;
+        private void InternalDispose()
+        {
+            this.DisposeUnmanaged();
+        }
+
+        /// <summary>
+        /// Native memory is released on both branches, since only managed cleanup would depend on
+        /// disposing.
+        /// </summary>
+        [global::System.Runtime.ExceptionServices.HandleProcessCorruptedStateExceptions]
+        protected virtual void Dispose([param: global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.U1)] bool disposing)
+        {
+            if (disposing)
+            {
+                this.DisposeUnmanaged();
+            }
+            else
+            {
+                this.DisposeUnmanaged();
+            }
+        }
+
+        public void Dispose()
+        {
+            this.Dispose(true);
+            GC.SuppressFinalize(this);
+        }
+    }
+}

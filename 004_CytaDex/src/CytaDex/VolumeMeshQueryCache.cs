@@ -1,0 +1,46 @@
+using System;
+
+namespace CytaDex
+{
+    public class VolumeMeshQueryCache : IDisposable
+    {
+        private unsafe ElevationQuadtree* _quadtree;
+
+        /// <summary>
+        /// Frees the native quadtree once. Clearing the field makes repeated Dispose calls do
+        /// nothing.
+        /// </summary>
+        private unsafe void ReleaseNative()
+        {
+            ElevationQuadtree* ptr = _quadtree;
+            if (ptr != null)
+            {
+                ElevationQuadtree* o = ptr;
+                Module1.DestroyElevationQuadtree(o);
+                Module1.delete(o, 176);
+                _quadtree = null;
+            }
+            GC.KeepAlive(this);
+        }
+
+        [System.Runtime.ExceptionServices.HandleProcessCorruptedStateExceptions]
+        protected virtual void Dispose([System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool managed)
+        {
+            // Both branches do the same release, so the flag has no effect on what is freed.
+            if (managed)
+            {
+                ReleaseNative();
+            }
+            else
+            {
+                ReleaseNative();
+            }
+        }
+
+        public void Dispose()
+        {
+            Dispose(true);
+            GC.SuppressFinalize(this);
+        }
+    }
+}

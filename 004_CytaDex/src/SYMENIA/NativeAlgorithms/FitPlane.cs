@@ -1,0 +1,91 @@
+using System.Runtime.InteropServices;
+using SYMENIA.CalroTec.Geometry;
+
+namespace SYMENIA.NativeAlgorithms
+{
+    unsafe public partial class FitPlane : System.IDisposable
+    {
+        private LeastSquaresNative* _leastSquares;
+        private int _functionIndex;
+        /// <summary>
+        /// Selects _functionIndex from the strictly smallest extent of bbDelta: 2 for Z, 1 for Y,
+        /// otherwise 0.
+        /// </summary>
+        public unsafe FitPlane(int numPoints, Vec3 bbDelta)
+        {
+            LeastSquaresNative* intPtr = (LeastSquaresNative*)C3Dll.@new(56uL);
+            // Stays false only if ConstructLeastSquares throws, and then the raw allocation is
+            // freed.
+            bool flag = false;
+            LeastSquaresNative* intPtr2;
+            int functionIndex;
+            try
+            {
+                if (intPtr != null)
+                {
+                    intPtr2 = C3Dll.ConstructLeastSquares(intPtr, numPoints);
+                }
+                else
+                {
+                    intPtr2 = null;
+                }
+                flag = true;
+            }
+            finally
+            {
+                if (!flag)
+                {
+                    C3Dll.delete((void*)intPtr, 56uL);
+                }
+            }
+            _leastSquares = intPtr2;
+            double z;
+            double x;
+            double y;
+            // For example, bbDelta (10, 8, 0.5) gives 2 and (10, 0.5, 8) gives 1. A tie for
+            // smallest, as in (5, 1, 1), falls through to 0.
+            if ((z = bbDelta.Z) < (x = bbDelta.X) && z < (y = bbDelta.Y))
+            {
+                functionIndex = 2;
+            }
+            else if ((y = bbDelta.Y) < x && y < z)
+            {
+                functionIndex = 1;
+            }
+            else
+            {
+                functionIndex = 0;
+            }
+            _functionIndex = functionIndex;
+            System.GC.KeepAlive(this);
+        }
+
+        private void InternalDispose()
+        {
+            this.DisposeUnmanaged();
+        }
+
+        [global::System.Runtime.ExceptionServices.HandleProcessCorruptedStateExceptions]
+        protected virtual void Dispose([param: MarshalAs(UnmanagedType.U1)] bool disposing)
+        {
+            if (disposing)
+            {
+                this.DisposeUnmanaged();
+            }
+            else
+            {
+                this.DisposeUnmanaged();
+            }
+        }
+
+        //
+        // Summary:
+        //     Performs application-defined tasks associated with freeing, releasing, or resetting
+        //     unmanaged resources.
+        public void Dispose()
+        {
+            this.Dispose(true);
+            System.GC.SuppressFinalize((object)this);
+        }
+    }
+}

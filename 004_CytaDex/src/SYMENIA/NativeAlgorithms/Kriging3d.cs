@@ -1,0 +1,88 @@
+namespace SYMENIA.NativeAlgorithms
+{
+    public class Kriging3d : System.IDisposable
+    {
+        unsafe private KrigingNative3d* _kriging;
+        /// <summary>
+        /// Allocates raw native memory, then constructs the kriging object in it. The enums are
+        /// cast by numeric value, so the managed and native enums must keep matching values.
+        /// </summary>
+        public unsafe Kriging3d(int numPoints, int driftOrder, Semivariogram semivariogram, PointSelection pointSelection)
+        {
+            KrigingNative3d* intPtr = (KrigingNative3d*)C3Dll.@new(168uL);
+            // Set only once construction returns; if the constructor throws, the finally block
+            // frees the raw allocation.
+            bool flag = false;
+            KrigingNative3d* intPtr2;
+            try
+            {
+                if (intPtr != null)
+                {
+                    intPtr2 = C3Dll.ConstructKriging3d(intPtr, numPoints, driftOrder, (KrigingNative3d.Semivariogram)semivariogram, (KrigingNative3d.PointSelection)pointSelection);
+                }
+                else
+                {
+                    // When @new returns null, _kriging stays null and Dispose does nothing.
+                    intPtr2 = null;
+                }
+                flag = true;
+            }
+            finally
+            {
+                if (!flag)
+                {
+                    C3Dll.delete((void*)intPtr, 168uL);
+                }
+            }
+            _kriging = intPtr2;
+            System.GC.KeepAlive(this);
+        }
+
+        private void InternalDispose()
+        {
+            this.DisposeUnmanaged();
+        }
+
+        private unsafe void DisposeUnmanaged()
+        {
+            KrigingNative3d* kriging = _kriging;
+            if (kriging != null)
+            {
+                C3Dll.UninitKriging3d(kriging);
+                // This size must stay equal to the 168 passed to @new in the constructor.
+                C3Dll.delete((void*)kriging, 168uL);
+                _kriging = null;
+            }
+            System.GC.KeepAlive(this);
+        }
+
+        public unsafe void Cache()
+        {
+            C3Dll.CacheKriging3d(_kriging);
+            System.GC.KeepAlive(this);
+        }
+
+        [global::System.Runtime.ExceptionServices.HandleProcessCorruptedStateExceptions]
+        protected virtual void Dispose([param: global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.U1)] bool disposing)
+        {
+            if (disposing)
+            {
+                this.DisposeUnmanaged();
+            }
+            else
+            {
+                this.DisposeUnmanaged();
+            }
+        }
+
+        //
+        // Summary:
+        //     Performs application-defined tasks associated with freeing, releasing, or resetting
+        //     unmanaged resources.
+        public void Dispose()
+        {
+            this.Dispose(true);
+            System.GC.SuppressFinalize((object)this);
+        }
+    }
+}

@@ -1,0 +1,90 @@
+using System.Runtime.InteropServices;
+
+namespace SYMENIA.NativeAlgorithms
+{
+    public class Kriging4d : System.IDisposable
+    {
+        unsafe private KrigingNative4d* _kriging;
+        /// <summary>
+        /// Allocates raw native memory, then constructs the kriging object in it. The enums are
+        /// cast by numeric value, so the managed and native enums must keep matching values.
+        /// </summary>
+        public unsafe Kriging4d(int numPoints, int driftOrder, Semivariogram semivariogram, PointSelection pointSelection)
+        {
+            KrigingNative4d* intPtr = (KrigingNative4d*)C3Dll.@new(184uL);
+            // Set only once construction returns; if the constructor throws, the finally block
+            // frees the raw allocation.
+            bool flag = false;
+            KrigingNative4d* intPtr2;
+            try
+            {
+                if (intPtr != null)
+                {
+                    intPtr2 = C3Dll.ConstructKriging4d(intPtr, numPoints, driftOrder, (KrigingNative4d.Semivariogram)semivariogram, (KrigingNative4d.PointSelection)pointSelection);
+                }
+                else
+                {
+                    // When @new returns null, _kriging stays null and Dispose does nothing.
+                    intPtr2 = null;
+                }
+                flag = true;
+            }
+            finally
+            {
+                if (!flag)
+                {
+                    C3Dll.delete((void*)intPtr, 184uL);
+                }
+            }
+            _kriging = intPtr2;
+            System.GC.KeepAlive(this);
+        }
+
+        private void InternalDispose()
+        {
+            this.DisposeUnmanaged();
+        }
+
+        private unsafe void DisposeUnmanaged()
+        {
+            KrigingNative4d* kriging = _kriging;
+            if (kriging != null)
+            {
+                C3Dll.UninitKriging4d(kriging);
+                // This size must stay equal to the 184 passed to @new in the constructor.
+                C3Dll.delete((void*)kriging, 184uL);
+                _kriging = null;
+            }
+            System.GC.KeepAlive(this);
+        }
+
+        public unsafe void Cache()
+        {
+            C3Dll.CacheKriging4d(_kriging);
+            System.GC.KeepAlive(this);
+        }
+
+        [global::System.Runtime.ExceptionServices.HandleProcessCorruptedStateExceptions]
+        protected virtual void Dispose([param: global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.U1)] bool disposing)
+        {
+            if (disposing)
+            {
+                this.DisposeUnmanaged();
+            }
+            else
+            {
+                this.DisposeUnmanaged();
+            }
+        }
+
+        //
+        // Summary:
+        //     Performs application-defined tasks associated with freeing, releasing, or resetting
+        //     unmanaged resources.
+        public void Dispose()
+        {
+            this.Dispose(true);
+            System.GC.SuppressFinalize((object)this);
+        }
+    }
+}
