@@ -21,7 +21,7 @@ Imports System.Globalization
 Imports System.Threading
 
 Partial Module RenleLor
-    Private ReadOnly Plax As New PrinotecDotNet_API
+    Friend ReadOnly Plax As New PrinotecDotNet_API
     ''' <summary>
     ''' Module-level and shared by every caller. Nothing means no culture change is waiting to
     ''' be undone.
@@ -33,7 +33,7 @@ Partial Module RenleLor
         model.ReadWithTemplate(fileName)
 
         Select Case model.svFEModelDataSource.SystemType
-            Case GeneralDEF.SYSTEM_TYPE.STANDARD2D
+            Case GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION
                 ' This version of the importer does not support multiprocess models.
                 If model.svFEModelDataSource.ModelProcessDetailsList.Count > 1 Then
                     ' The check runs after the file has been read into model, so model is
@@ -42,18 +42,18 @@ Partial Module RenleLor
                 End If
 
                 ' Set the global software ID.  This should be reworked eventually and driven off the model settings.
-                GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.EVNERA2D
+                GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.EVNERA
 
                 ' Update interfaces
                 model.svFEModelDataSource.RebuildEntityLookupCache()
                 ' SlipPlane.Is3D is set through the type, not the instance, so the value stays
                 ' in force for later work until the next load changes it.
-                SlipPlane.Is3D = model.svFEModelDataSource.SolrotorMode = SOLROTORModes.SOLROTOR_3D
+                SlipPlane.Is3D = model.svFEModelDataSource.SolrotorMode = SOLROTORModes.ThreeDimensional
 
                 ' Recalculate model
                 Recalculate(model)
 
-            ' Every system type other than STANDARD2D is rejected, including STANDARD3D, again
+            ' Every system type other than TWO_DIMMENSION is rejected, including THREE_DIMMENSION, again
             ' after the file has already been read into model.
             Case Else
                 Throw New InvalidDataException("Only standard 2D models are supported by the importer at this time.")
@@ -80,7 +80,7 @@ Partial Module RenleLor
             ' The entity key is the polyline's shapeIndex. The name joins index and label, for
             ' example index 2 with label "Piezo" gives "2_PiezoTable2D", so piezometric, water
             ' and final lines with the same index still get distinct names.
-            FrontEndEntity = New SYMENIAEntities.GeometryNode(watertableline.Polyline.shapeIndex, index & "_" & label & "Table2D", SYMENIAEntities.GeometryNode.GEOMETRY_DATA_TYPE.LINE, WaterLine2D)
+            FrontEndEntity = New SYMENIAEntities.GeometryNode(watertableline.Polyline.shapeIndex, index & "_" & label & "Table2D", SYMENIAEntities.GeometryNode.GEOMETRY_DATA_TYPE.POLYLINE, WaterLine2D)
             ' The default of -1 means the feature's own LineKey is used. Any value of zero or
             ' more replaces it.
             If FinalWaterTableLineKey < 0 Then
@@ -90,10 +90,10 @@ Partial Module RenleLor
             End If
             FrontEndEntity.PointKey = 399
             FrontEndEntity.Visible = watertableline.Show
-            FrontEndEntity.SelectionModeEnabled(GeneralDEF.SelectionMode.SELECT) = True
-            FrontEndEntity.SelectionModeEnabled(GeneralDEF.SelectionMode.SELECTPOINT) = False
-            FrontEndEntity.SelectionModeEnabled(GeneralDEF.SelectionMode.SELECTGROUP) = True
-            FrontEndEntity.SelectionModeEnabled(GeneralDEF.SelectionMode.SELECTREGION) = False
+            FrontEndEntity.SelectionModeEnabled(GeneralDEF.SelectionMode.EntireObject) = True
+            FrontEndEntity.SelectionModeEnabled(GeneralDEF.SelectionMode.Points) = False
+            FrontEndEntity.SelectionModeEnabled(GeneralDEF.SelectionMode.LineSegments) = True
+            FrontEndEntity.SelectionModeEnabled(GeneralDEF.SelectionMode.ObjectCells) = False
             FrontEndEntity.RebuildGeometryCache()
             model.svFEModelDataSource.WaterTableEntities.Add(FrontEndEntity)
             ' The lookup cache and the water surfaces are rebuilt once per drawn line, not
@@ -101,7 +101,7 @@ Partial Module RenleLor
             model.svFEModelDataSource.RebuildEntityLookupCache()
 
             ' Update the water table surface - create it of it doesn't exist
-            ConvertFromLegacy.UpdateWaterEntities(model.svFEModelDataSource)
+            ConvertFromLegacy.UpdateWaterEntities(model.svFEModelDataSource, True, False)
 
             ' This assumes the entity just added is still the last item in WaterTableEntities
             ' after UpdateWaterEntities has run. The entity is hidden only after it has been
@@ -124,21 +124,21 @@ Partial Module RenleLor
         ' slope loads or no Slope2D. Loads are appended to ExternalLoads without clearing it,
         ' so a second run adds a second set.
         If LineLoadList IsNot Nothing Then
-            For Each OneLineLoad As EvneRa.Common.Slope_DEF.LineLoad In LineLoadList
+            For Each OneLineLoad As SVSFEModels.EvneRa.Common.Slope_DEF.LineLoad In LineLoadList
                 ' Build Front-End Slice Entities
                 Dim NewExtLoad As ExternalLoad = New SYMENIAEntities.ExternalLoad(model.svFEModelDataSource.GetUniqueIndexID, OneLineLoad, Nothing, model.svFEModelDataSource.GlobalModelSettings.StageIndexSelected, model.svFEModelDataSource.GlobalModelSettings.UnitType, False)
                 With NewExtLoad
                     .Visible = True
                     .DisableAllSelection()
-                    .SelectionModeEnabled(GeneralDEF.SelectionMode.SELECT) = True
+                    .SelectionModeEnabled(GeneralDEF.SelectionMode.EntireObject) = True
                     .RebuildGeometryCache()
                 End With
                 model.svFEModelDataSource.ExternalLoads.Add(NewExtLoad)
             Next
         End If
 
-        Dim DistributedLoadList As List(Of EvneRa.Common.Slope_DEF.DistributedLoad) = Nothing
-        Dim DistributedLoadListOneList As List(Of EvneRa.Common.Slope_DEF.DistributedLoad) = Nothing
+        Dim DistributedLoadList As List(Of SVSFEModels.EvneRa.Common.Slope_DEF.DistributedLoad) = Nothing
+        Dim DistributedLoadListOneList As List(Of SVSFEModels.EvneRa.Common.Slope_DEF.DistributedLoad) = Nothing
 
         If model.svFEModelDataSource.HasEvneRa AndAlso model.svFEModelDataSource.slpSlope2D IsNot Nothing Then
             DistributedLoadList = model.svFEModelDataSource.slpSlope2D.DistributedLoadList
@@ -146,26 +146,26 @@ Partial Module RenleLor
             DistributedLoadList = model.svFEModelDataSource.GlobalModelSettings.SolidModelSettings.DistributedLoadList
         End If
         If DistributedLoadList IsNot Nothing Then
-            For Each OneDistributedLoad As EvneRa.Common.Slope_DEF.DistributedLoad In DistributedLoadList
+            For Each OneDistributedLoad As SVSFEModels.EvneRa.Common.Slope_DEF.DistributedLoad In DistributedLoadList
                 ' Build Front-End Slice Entities
                 Dim NewExtLoad As ExternalLoad = New SYMENIAEntities.ExternalLoad(model.svFEModelDataSource.GetUniqueIndexID, Nothing, OneDistributedLoad, model.svFEModelDataSource.GlobalModelSettings.StageIndexSelected, model.svFEModelDataSource.GlobalModelSettings.UnitType, False)
                 With NewExtLoad
                     .Visible = True
                     .DisableAllSelection()
-                    .SelectionModeEnabled(GeneralDEF.SelectionMode.SELECT) = True
+                    .SelectionModeEnabled(GeneralDEF.SelectionMode.EntireObject) = True
                     .RebuildGeometryCache()
                 End With
                 model.svFEModelDataSource.ExternalLoads.Add(NewExtLoad)
             Next
         End If
         If DistributedLoadListOneList IsNot Nothing Then
-            For Each OneDistributedLoad As EvneRa.Common.Slope_DEF.DistributedLoad In DistributedLoadListOneList
+            For Each OneDistributedLoad As SVSFEModels.EvneRa.Common.Slope_DEF.DistributedLoad In DistributedLoadListOneList
                 ' Build Front-End Slice Entities
                 Dim NewExtLoad As ExternalLoad = New SYMENIAEntities.ExternalLoad(model.svFEModelDataSource.GetUniqueIndexID, Nothing, OneDistributedLoad, model.svFEModelDataSource.GlobalModelSettings.StageIndexSelected, model.svFEModelDataSource.GlobalModelSettings.UnitType, False)
                 With NewExtLoad
                     .Visible = True
                     .DisableAllSelection()
-                    .SelectionModeEnabled(GeneralDEF.SelectionMode.SELECT) = True
+                    .SelectionModeEnabled(GeneralDEF.SelectionMode.EntireObject) = True
                     .RebuildGeometryCache()
                 End With
                 model.svFEModelDataSource.ExternalLoads.Add(NewExtLoad)
@@ -229,7 +229,7 @@ Partial Module RenleLor
     End Sub
 
     Private Sub InitializeContourSettingsIfRequired(model As LanroRenModel)
-        If model.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.STANDARD3D Then
+        If model.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
             ' Settings are created when missing, and initialised when missing or when
             ' InitializeNeeded reports that they don't fit the current surface count.
             If model.svFEModelDataSource.EleContourSettings Is Nothing OrElse
@@ -440,10 +440,10 @@ Partial Module RenleLor
 
     Private Sub RecalculateGeometry(model As LanroRenModel)
         With model.svFEModelDataSource
-            ' Models whose process list includes EVNERA2D take the slope-specific geometry
+            ' Models whose process list includes EVNERA take the slope-specific geometry
             ' update. All other models fall back to the data source's own RecalculateGeometry.
-            If .ModelProcessDetailsList.Contains(GlobalSettings.SYMENIA_SOFTWARE.EVNERA2D) Then
-                Call EvneRa.S2D.SlopeUtils.UpdateGeometries(model.svFEModelDataSource)
+            If .ModelProcessDetailsList.Contains(GlobalSettings.SYMENIA_SOFTWARE.EVNERA) Then
+                Call SVSFEModels.EvneRa.S2D.SlopeUtils.UpdateGeometries(model.svFEModelDataSource)
                 'Geometry updates required after opening the project from older GEO file.
 
                 'update RFEM random field contours
@@ -452,7 +452,7 @@ Partial Module RenleLor
                     SVSFEModels.EvneRa.Common.RFEM.Calculate_MinXY_dxdy(.RegionInfoList, .GlobalModelSettings.SlopeAnalysisSettings.RandomFieldSettings, .SoilInfoList)
 
                     'Load RFEM random fields
-                    EvneRa.Common.RFEM.Generate_Random_Fields(.GlobalModelSettings.SlopeAnalysisSettings.SpatiaVariability.iSeed, .SoilInfoList, .GlobalModelSettings.SlopeAnalysisSettings.SpatiaVariability, .GlobalModelSettings.SlopeAnalysisSettings.RandomFieldSettings)
+                    SVSFEModels.EvneRa.Common.RFEM.Generate_Random_Fields(.GlobalModelSettings.SlopeAnalysisSettings.SpatiaVariability.iSeed, .SoilInfoList, .GlobalModelSettings.SlopeAnalysisSettings.SpatiaVariability, .GlobalModelSettings.SlopeAnalysisSettings.RandomFieldSettings)
 
                     Dim mainTemplate As ContourTemplate = model.viewTemplate.AllContourTemplates.ItemByKey(.GlobalModelSettings.SlopeAnalysisSettings.RandomFieldSettings.ContourTemplateKey)
 
@@ -474,7 +474,7 @@ Partial Module RenleLor
 
             'System cannot handle a non-aligned slice view, so check if we have an empty slice key...and valid
             'data to align it with.
-            If .SystemType = GeneralDEF.SYSTEM_TYPE.STANDARD3D Then
+            If .SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                 ' A slice is placed only while its value is still NaN and a bounding box
                 ' exists. XZ goes to the box's Y midpoint and YZ to its X midpoint, so
                 ' positions that were already set are kept.
@@ -503,19 +503,19 @@ Partial Module RenleLor
 
     Private Sub RecalculateModel(model As LanroRenModel)
         ' Initialize the contoured settings if it's not yet been initialized (if needed)
-        If (model.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.STANDARD3D) Then
+        If (model.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION) Then
             InitializeContourSettingsIfRequired(model)
         End If
 
         ConvertFromLegacy.RebuildRegionData(model.svFEModelDataSource)
 
         ' Ensure data to map defaults is present
-        If (model.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.STANDARD3D) Then
+        If (model.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION) Then
             EnsureContouredSurfaceRegionsExist(model)
         End If
 
         'update internal boundaries
-        model.svFEModelDataSource.ClearFeatureEntityMap(GeneralDEF.FEATURE_TYPE.InternalBoundary)
+        model.svFEModelDataSource.ClearFeatureEntityMap(GeneralDEF.FEATURE_TYPE.InternalBoundaryLine)
 
         For index = 0 To model.svFEModelDataSource.FeatureInfoList.Count - 1
             ' DirectCast throws if a list element is not a OneFeature. The same holds for the
@@ -528,15 +528,15 @@ Partial Module RenleLor
             Dim entity = feature.ToEntity(featureKey, featureName)
 
             With entity
-                .SelectionModeEnabled(GeneralDEF.SelectionMode.SELECT) = True
-                .SelectionModeEnabled(GeneralDEF.SelectionMode.SELECTPOINT) = True
-                .SelectionModeEnabled(GeneralDEF.SelectionMode.SELECTGROUP) = True
-                .SelectionModeEnabled(GeneralDEF.SelectionMode.SELECTREGION) = False
+                .SelectionModeEnabled(GeneralDEF.SelectionMode.EntireObject) = True
+                .SelectionModeEnabled(GeneralDEF.SelectionMode.Points) = True
+                .SelectionModeEnabled(GeneralDEF.SelectionMode.LineSegments) = True
+                .SelectionModeEnabled(GeneralDEF.SelectionMode.ObjectCells) = False
                 .RebuildGeometryCache()
                 model.svFEModelDataSource.InternalBoundaryEntities.Add(entity)
             End With
 
-            model.svFEModelDataSource.AddFeatureToEntityMap(GeneralDEF.FEATURE_TYPE.InternalBoundary, featureKey, index)
+            model.svFEModelDataSource.AddFeatureToEntityMap(GeneralDEF.FEATURE_TYPE.InternalBoundaryLine, featureKey, index)
         Next
 
         'update creaseline
@@ -549,10 +549,10 @@ Partial Module RenleLor
             Dim entity = feature.ToEntity(featureKey, featureName)
 
             With entity
-                .SelectionModeEnabled(GeneralDEF.SelectionMode.SELECT) = True
-                .SelectionModeEnabled(GeneralDEF.SelectionMode.SELECTPOINT) = True
-                .SelectionModeEnabled(GeneralDEF.SelectionMode.SELECTGROUP) = True
-                .SelectionModeEnabled(GeneralDEF.SelectionMode.SELECTREGION) = False
+                .SelectionModeEnabled(GeneralDEF.SelectionMode.EntireObject) = True
+                .SelectionModeEnabled(GeneralDEF.SelectionMode.Points) = True
+                .SelectionModeEnabled(GeneralDEF.SelectionMode.LineSegments) = True
+                .SelectionModeEnabled(GeneralDEF.SelectionMode.ObjectCells) = False
                 .RebuildGeometryCache()
                 model.svFEModelDataSource.CreaseLineEntities.Add(entity)
             End With
@@ -570,10 +570,10 @@ Partial Module RenleLor
             Dim entity = feature.ToEntity(featureKey, featureName)
 
             With entity
-                .SelectionModeEnabled(GeneralDEF.SelectionMode.SELECT) = True
-                .SelectionModeEnabled(GeneralDEF.SelectionMode.SELECTPOINT) = True
-                .SelectionModeEnabled(GeneralDEF.SelectionMode.SELECTGROUP) = True
-                .SelectionModeEnabled(GeneralDEF.SelectionMode.SELECTREGION) = False ' this is technically not implemented
+                .SelectionModeEnabled(GeneralDEF.SelectionMode.EntireObject) = True
+                .SelectionModeEnabled(GeneralDEF.SelectionMode.Points) = True
+                .SelectionModeEnabled(GeneralDEF.SelectionMode.LineSegments) = True
+                .SelectionModeEnabled(GeneralDEF.SelectionMode.ObjectCells) = False ' this is technically not implemented
                 .RebuildGeometryCache()
                 model.svFEModelDataSource.MeshLineEntities.Add(entity)
             End With
@@ -583,7 +583,7 @@ Partial Module RenleLor
 
         ' Update the plan geometry and mesh from loaded data
         Dim lookupKeyList As List(Of Integer)
-        If (model.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.STANDARD3D) Then
+        If (model.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION) Then
             lookupKeyList = New List(Of Integer) From {
                 50000,
                 50002
@@ -640,7 +640,7 @@ Partial Module RenleLor
                 UpdateGeometrySurfaceEntities(model, surfaceList)
                 model.svFEModelDataSource.RebuildEntityLookupCache()
 
-                ConvertFromLegacy.BuildModelVolume(model.svFEModelDataSource, surfaceList)
+                ConvertFromLegacy.BuildModelVolume(model.svFEModelDataSource, surfaceList, False)
                 ModelGeometry.BuildClippedRegions(model.svFEModelDataSource.ModelVolume, model.svFEModelDataSource.RegionInfoList)
             End If
 
@@ -728,7 +728,7 @@ Partial Module RenleLor
             For i = 0 To model.svFEModelDataSource.Piezoline2DInfoList.Count - 1
                 Dim oneFeature = DirectCast(model.svFEModelDataSource.Piezoline2DInfoList(i), OneFeature)
 
-                If GeneralCode.IsWaterTableDisplayInCurrentStage(model.svFEModelDataSource, i + 1, GeneralDEF.PIEZOLINE_TYPE.PORE_WATER_PRESSURE) Then
+                If GeneralCode.IsWaterTableDisplayInCurrentStage(model.svFEModelDataSource, i + 1, GeneralDEF.PIEZOLINE_TYPE.PIEZO_LINE) Then
                     DrawOneWaterTableLine2D(model, oneFeature, "Piezo", i)
                 End If
             Next
@@ -740,7 +740,7 @@ Partial Module RenleLor
             For i = 0 To model.svFEModelDataSource.WaterTable2DInfoList.Count - 1
                 Dim oneFeature = DirectCast(model.svFEModelDataSource.WaterTable2DInfoList(i), OneFeature)
 
-                If GeneralCode.IsWaterTableDisplayInCurrentStage(model.svFEModelDataSource, i + 1, GeneralDEF.PIEZOLINE_TYPE.WATER_TABLE_LINE) Then
+                If GeneralCode.IsWaterTableDisplayInCurrentStage(model.svFEModelDataSource, i + 1, GeneralDEF.PIEZOLINE_TYPE.WATER_TABLE) Then
                     DrawOneWaterTableLine2D(model, oneFeature, "Water", i)
                 End If
             Next
@@ -773,7 +773,7 @@ Partial Module RenleLor
         'In old GEO files, a Material Mesh can define up to 2 boundary water tables (top and bottom), but there are only 1 water table entity
         'This is brutally force disassociating boundary water tables when loading old GEO files so we can have consistent boundary water tables
         'before adjusting LANROREN GEO for SYMENIA Legacy
-        ConvertFromLegacy.UpdateWaterEntities(model.svFEModelDataSource, True)
+        ConvertFromLegacy.UpdateWaterEntities(model.svFEModelDataSource, True, False)
     End Sub
 
     Private Sub UpdateGeometrySurfaceEntities(model As LanroRenModel, ByRef frontEndSurfaces As List(Of GeometryNode))
@@ -793,16 +793,16 @@ Partial Module RenleLor
         ' ModelID is the trimmed file name without extension. " Dam A .geo" gives "Dam A".
         Dim model = New OneModel() With {
             .ModelID = Trim(Path.GetFileNameWithoutExtension(strFilePath)),
-            .ApplicationID = GlobalSettings.SYMENIA_SOFTWARE.EVNERA2D,
+            .ApplicationID = GlobalSettings.SYMENIA_SOFTWARE.EVNERA,
             .ModelProcessDetailsList = New ArrayList()
         }
 
-        model.ModelProcessDetailsList.Add(GlobalSettings.SYMENIA_SOFTWARE.EVNERA2D)
-        ' With ModelSystem set to STANDARD2D here, the data source below gets a Slope2D and
+        model.ModelProcessDetailsList.Add(GlobalSettings.SYMENIA_SOFTWARE.EVNERA)
+        ' With ModelSystem set to TWO_DIMMENSION here, the data source below gets a Slope2D and
         ' none of the 3D-only search or rotation settings.
-        model.ModelSystem = GeneralDEF.SYSTEM_TYPE.STANDARD2D
+        model.ModelSystem = GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION
         model.IsTransient = False
-        model.Solver = GlobalSettings.SOLVER.SOLVER_NULL
+        model.Solver = GlobalSettings.SOLVER.NONE
 
         Dim aModel = New LanroRenModel With {
             .LanroRenVersion = GlobalSettings.SoftwareVersion,
@@ -829,40 +829,40 @@ Partial Module RenleLor
 
         aModel.svFEModelDataSource.GlobalModelSettings = New SVSFEModelSettings(aModel.svFEModelDataSource.ModelProcessDetailsList)
 
-        ' Any unit type other than English becomes SI.
-        If unitType = GeneralDEF.UNIT_TYPE.English Then
+        ' Any unit type other than IMPERIAL becomes METRIC.
+        If unitType = GeneralDEF.UNIT_TYPE.IMPERIAL Then
             ' LanroRen only(no integrated slope analysis)
-            aModel.svFEModelDataSource.GlobalModelSettings.UnitType = GeneralDEF.UNIT_TYPE.English
+            aModel.svFEModelDataSource.GlobalModelSettings.UnitType = GeneralDEF.UNIT_TYPE.IMPERIAL
         Else
-            aModel.svFEModelDataSource.GlobalModelSettings.UnitType = GeneralDEF.UNIT_TYPE.SI
+            aModel.svFEModelDataSource.GlobalModelSettings.UnitType = GeneralDEF.UNIT_TYPE.METRIC
         End If
 
-        If model.ApplicationID = GlobalSettings.SYMENIA_SOFTWARE.EVNERA2D Then
+        If model.ApplicationID = GlobalSettings.SYMENIA_SOFTWARE.EVNERA Then
 
-            If aModel.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.STANDARD3D Then
-                aModel.svFEModelDataSource.slpSlope3D = New EvneRa.S3D.Model.Slope3D
+            If aModel.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                aModel.svFEModelDataSource.slpSlope3D = New SVSFEModels.EvneRa.S3D.Model.Slope3D
             Else
-                aModel.svFEModelDataSource.slpSlope2D = New EvneRa.S2D.Model.Slope2D()
+                aModel.svFEModelDataSource.slpSlope2D = New SVSFEModels.EvneRa.S2D.Model.Slope2D()
             End If
             ' This is required because this is for the first time direction get set
             If aModel.svFEModelDataSource.GlobalModelSettings.SlopeAnalysisSettings Is Nothing Then
                 aModel.svFEModelDataSource.GlobalModelSettings.SlopeAnalysisSettings = New AnalysisSettings
                 ' Conditional settings
-                If aModel.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.STANDARD3D Then
-                    aModel.svFEModelDataSource.GlobalModelSettings.SlopeAnalysisSettings.SearchMethod = Constant.SEARCH_METHOD.SPENCER_DYNAMIC_PROGRAM_2D
+                If aModel.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                    aModel.svFEModelDataSource.GlobalModelSettings.SlopeAnalysisSettings.SearchMethod = Constant.SEARCH_METHOD.Dynamic
                 End If
             End If
             With aModel.svFEModelDataSource.GlobalModelSettings.SlopeAnalysisSettings
                 'Set direction based on user selection
                 .SlipSurfaceDirection = slopeDirection
 
-                If aModel.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.STANDARD3D Then
+                If aModel.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                     ' This is used when created a 3D model to convert it to 2D view.
-                    If slopeDirection = Constant.SLOPE_DIRECTION.BACK_SLOPE Then
+                    If slopeDirection = Constant.SLOPE_DIRECTION.Right_To_Left Then
                         .RotationEnabled = True
                     End If
 
-                    .SearchMethod = Constant.SEARCH_METHOD.SPENCER_DYNAMIC_PROGRAM_2D
+                    .SearchMethod = Constant.SEARCH_METHOD.Dynamic
                 End If
             End With
         End If

@@ -28,7 +28,7 @@ Public Class frmLoadFromRenleLorProject
 
             ' The shared SQLite helper is created only if no other code has set it.
             If (SYMENIA.SYMENIAUtilities.SVManagerDBFunctions.SQLite Is Nothing) Then
-                SYMENIA.SYMENIAUtilities.SVManagerDBFunctions.SQLite = New SYMENIA.SYMENIAUtilities.SQLiteDBFunctions(GlobalSettings.SYMENIA_Config.ProjectDatabaseName, GlobalSettings.SYMENIA_SOFTWARE.Modeler)
+                SYMENIA.SYMENIAUtilities.SVManagerDBFunctions.SQLite = New SYMENIA.SYMENIAUtilities.SQLiteDBFunctions(GlobalSettings.SYMENIA_Config.ProjectDatabaseName, GlobalSettings.SYMENIA_SOFTWARE.RENLELOR)
             End If
 
             _objProjectAndModel.ReadProjectModelFromDB(False)

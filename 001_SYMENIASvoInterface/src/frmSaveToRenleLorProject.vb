@@ -1,6 +1,6 @@
 Imports System.ComponentModel
 Imports System.IO
-Imports SYMENIA.Global.GlobalSettings
+Imports SYMENIA.GlobalSettings
 Imports SYMENIA.SvoInterface.My.Resources
 Imports SYMENIA.SVSFEModels
 Imports SYMENIA.SYMENIAUtilities
@@ -52,7 +52,7 @@ Public Class frmSaveToRenleLorProject
             ' The shared database connection is created only once and reused if it already exists.
             If SVManagerDBFunctions.SQLite Is Nothing Then
                 SVManagerDBFunctions.SQLite = New SQLiteDBFunctions(SYMENIA_Config.ProjectDatabaseName,
-                                                                    SYMENIA_SOFTWARE.LE)
+                                                                    SYMENIA_SOFTWARE.EVNERA)
             End If
             _objProjectAndModel = New SYMENIAProjectAndModel
             _objProjectAndModel.ReadProjectModelFromDB(False)

@@ -9,12 +9,12 @@ namespace Prinotec
    /// <summary>
    /// Prinotec Image.
    /// </summary>
-   public class BritetorImage
+   public class PlxImage
    {
       /// <summary>
       /// Image object
       /// </summary>
-      internal BritetorImage(System.Drawing.Image img)
+      internal PlxImage(System.Drawing.Image img)
       {
          Image = img;
       }
@@ -50,7 +50,7 @@ namespace Prinotec
       /// </summary>
       /// <param name="imgData">Json with image data</param>
       /// <returns>Image object</returns>
-      public static BritetorImage CreateImage(JToken imgData)
+      public static PlxImage CreateImage(JToken imgData)
       {
          var data = imgData["data"];
          if (data == null)
@@ -65,7 +65,7 @@ namespace Prinotec
             // The returned image is created from a stream that is disposed when this block ends.
             // GDI+ images usually need their source stream kept open, so Save and Bytes may fail
             // later.
-            return new BritetorImage(Image.FromStream(ms));
+            return new PlxImage(Image.FromStream(ms));
          }
       }
 

@@ -9,26 +9,26 @@ namespace Prinotec
    /// Avoids sending the same request for the same property
    /// multiple times.
    /// </summary>
-   public class BritetorPropertyList
+   public class PlxPropertyList
    {
-      private readonly BritetorProxyServer server_;
-      private readonly BritetorProxyObjectListable listableParent_;
+      private readonly PlxProxyServer server_;
+      private readonly PlxProxyObjectListable listableParent_;
       private readonly string propertyName_;
-      private readonly BritetorProxyObject phaseObject_;
-      private readonly BritetorProxyObject[] ownersCache_;
+      private readonly PlxProxyObject phaseObject_;
+      private readonly PlxProxyObject[] ownersCache_;
 
 
-      internal BritetorPropertyList(
-          BritetorProxyServer server,
-          BritetorProxyObjectListable listableParent,
+      internal PlxPropertyList(
+          PlxProxyServer server,
+          PlxProxyObjectListable listableParent,
           string propertyName,
-          BritetorProxyObject phaseObject = null)
+          PlxProxyObject phaseObject = null)
       {
          server_ = server;
          listableParent_ = listableParent;
          // The cache size is fixed from the parent's count at construction. If the parent grows
          // later, indexes past the original size fall outside the array.
-         ownersCache_ = new BritetorProxyObject[listableParent_.Count];
+         ownersCache_ = new PlxProxyObject[listableParent_.Count];
          propertyName_ = propertyName;
          phaseObject_ = phaseObject;
       }
@@ -71,9 +71,9 @@ namespace Prinotec
          {
             // "memberindex" and "membersublist" are the server's own list method names and need to
             // stay exactly as written.
-            return server_.CallListableMethod(listableParent_, "memberindex", start, -1, propertyName_) as BritetorProxyProperty;
+            return server_.CallListableMethod(listableParent_, "memberindex", start, -1, propertyName_) as PlxProxyProperty;
          }
-         return server_.CallListableMethod(listableParent_, "membersublist", start, end, propertyName_) as List<BritetorProxyProperty>;
+         return server_.CallListableMethod(listableParent_, "membersublist", start, end, propertyName_) as List<PlxProxyProperty>;
       }
 
       /// <summary>
@@ -92,8 +92,8 @@ namespace Prinotec
          {
             // Staged properties are unwrapped to their values. Everything else is returned as it
             // is.
-            return property is BritetorProxyIPStaged ?
-                  ((BritetorProxyIPStaged)property).Value : property;
+            return property is PlxProxyIPStaged ?
+                  ((PlxProxyIPStaged)property).Value : property;
          }).ToList();
       }
 
@@ -113,7 +113,7 @@ namespace Prinotec
          {
             if (ownersCache_[storageIdx] == null)
             {
-               ownersCache_[storageIdx] = listableParent_[storageIdx];
+               ownersCache_[storageIdx] = (PlxProxyObject)listableParent_[storageIdx];
             }
             start++;
             storageIdx++;
@@ -153,7 +153,7 @@ namespace Prinotec
 
             // The setter looks up the property object through the unstaged path even when a phase
             // is set. The phase goes only into the arguments.
-            BritetorProxyProperty prop = GetPropertiesForIndex_(index);
+            PlxProxyProperty prop = GetPropertiesForIndex_(index);
             server_.SetObjectProperty(prop, propType.ToArray());
          }
       }
@@ -164,12 +164,12 @@ namespace Prinotec
       /// <param name="start">Start index</param>
       /// <param name="end">End index</param>
       /// <returns> List of values in given range </returns>
-      public List<BritetorProxyProperty> this[int start, int end]
+      public List<PlxProxyProperty> this[int start, int end]
       {
          get
          {
             // The staged path returns whatever GetObjectsProperty returns through dynamic, which
-            // must convert to List<BritetorProxyProperty> or the conversion fails at runtime.
+            // must convert to List<PlxProxyProperty> or the conversion fails at runtime.
             return phaseObject_ != null ?
                 GetStagedPropertiesForIndex_(start, end) :
                 GetPropertiesForIndex_(start, end);

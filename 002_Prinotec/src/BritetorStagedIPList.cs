@@ -4,15 +4,15 @@ namespace Prinotec
    /// <summary>
    /// Britetor PropertyList object with verified phase.
    /// </summary>
-   internal class BritetorStagedIPList
+   public class PlxStagedIPList
    {
-      readonly BritetorProxyServer server_;
-      readonly BritetorProxyObjectListable listableParent_;
+      readonly PlxProxyServer server_;
+      readonly PlxProxyObjectListable listableParent_;
       readonly string propertyName_;
 
-      internal BritetorStagedIPList(
-          BritetorProxyServer server,
-          BritetorProxyObjectListable listableParent,
+      internal PlxStagedIPList(
+          PlxProxyServer server,
+          PlxProxyObjectListable listableParent,
           string propertyName)
       {
          server_ = server;
@@ -21,14 +21,14 @@ namespace Prinotec
       }
 
       /// <summary>
-      /// Each lookup builds a new BritetorPropertyList with an empty owner cache, so caching
+      /// Each lookup builds a new PlxPropertyList with an empty owner cache, so caching
       /// happens only within one returned list.
       /// </summary>
-      public BritetorPropertyList this[BritetorProxyObject phaseObject]
+      public PlxPropertyList this[PlxProxyObject phaseObject]
       {
          get
          {
-            return new BritetorPropertyList(server_, listableParent_, propertyName_, phaseObject);
+            return new PlxPropertyList(server_, listableParent_, propertyName_, phaseObject);
          }
       }
    }

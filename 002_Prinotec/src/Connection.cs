@@ -105,7 +105,7 @@ namespace Prinotec
             SendRequest_("members", payload);
             return true;
          }
-         catch (BritetorScriptingError)
+         catch (PlxScriptingError)
          {
             // We have a connection to the server but we don't have the right password
             // Since we're just polling a connection we consider this a success
@@ -166,7 +166,7 @@ namespace Prinotec
             if (exceptions?.Length > 0)
             {
                // Intentionally throw exception to be caught by error mode behavior handler
-               var error = new BritetorScriptingPreconditionError(exceptions);
+               var error = new PlxScriptingPreconditionError(exceptions);
                // TriggerErrorModeBehaviour_ always throws, so the original request is never sent
                // once a pending server exception has been found.
                TriggerErrorModeBehaviour_(error);
@@ -198,13 +198,13 @@ namespace Prinotec
                JObject jsonRsp = JObject.Parse(rsp.Content.ReadAsStringAsync().Result);
 
                string madException = CleanMadExceptionLog_(jsonRsp["bugreport"].Value<string>() ?? "");
-               var err = new BritetorScriptingError(rsp.ReasonPhrase + "\n" + madException);
+               var err = new PlxScriptingError(rsp.ReasonPhrase + "\n" + madException);
                // This always throws, so the return below is reached only by successful responses.
                TriggerErrorModeBehaviour_(err);
             }
             else
             {
-               throw new BritetorScriptingError(rsp.ReasonPhrase);
+               throw new PlxScriptingError(rsp.ReasonPhrase);
             }
          }
 
@@ -272,7 +272,7 @@ namespace Prinotec
       /// Trigger error mode handler
       /// </summary>
       /// <param name="error">Error</param>
-      /// <exception cref="BritetorScriptingError">Error mode handler couldn't be triggered</exception>
+      /// <exception cref="PlxScriptingError">Error mode handler couldn't be triggered</exception>
       private void TriggerErrorModeBehaviour_(Exception error)
       {
          // Raise is the only behaviour there is, so any other value reaching here turns into a
@@ -283,7 +283,7 @@ namespace Prinotec
          }
          else
          {
-            throw new BritetorScriptingError("Can not start the chosen error mode behaviour");
+            throw new PlxScriptingError("Can not start the chosen error mode behaviour");
          }
       }
 
@@ -338,7 +338,7 @@ namespace Prinotec
             var exceptionType = match.Groups[1].Value;
             var exceptionValue = match.Groups[2].Value;
 
-            foreach (var exc in BritetorConst.MAD_EXCEPTION_ITEMS_TO_KEEP)
+            foreach (var exc in PlxConst.MAD_EXCEPTION_ITEMS_TO_KEEP)
             {
                if (exceptionType.Contains(exc))
                {
@@ -523,7 +523,8 @@ namespace Prinotec
          // rather than returning an empty string.
          JValue exceptionValue = (JValue)json["exceptions"].Last;
          string exception = exceptionValue.Value<String>();
-         string results = CleanMadExceptionLog_(exception);
+         // An empty stack means no error: that gives an empty string, not an empty report.
+         string results = string.IsNullOrEmpty(exception) ? "" : CleanMadExceptionLog_(exception);
          return results;
       }
 

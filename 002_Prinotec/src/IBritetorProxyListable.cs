@@ -3,7 +3,7 @@ using System.Collections.Generic;
 
 namespace Prinotec
 {
-    internal interface IBritetorProxyListable : IEnumerable
+    internal interface IPlxProxyListable : IEnumerable
     {
         string Guid { get; }
         object this[int index] { get; set; }
@@ -11,7 +11,7 @@ namespace Prinotec
         /// <summary>
         /// Returns the proxies from start to end as a list.
         /// </summary>
-        List<BritetorProxyObject> this[int start, int end] { get; }
+        List<PlxProxyObject> this[int start, int end] { get; }
         int Count { get; }
     }
 }

@@ -125,6 +125,13 @@ namespace Prinotec
         public dynamic GlobalObject => globalObject_;
 
         /// <summary>
+        /// The selection of the server, made on first use.
+        /// </summary>
+        public Selection Selection => selection_ ?? (selection_ = new Selection(this));
+
+        private Selection selection_;
+
+        /// <summary>
         /// Communicates with our server to retrieve the name of the scripting server application.
         /// </summary>
         public string FullName
@@ -362,9 +369,9 @@ namespace Prinotec
         internal List<dynamic> GetObjectsProperty(PlxProxyObject[] owners, string propertyName, PlxProxyObject phaseObj = null)
         {
             // The key joins the owner guids with spaces, then appends the property name and the
-            // phase text without a separator. For example, guids "a" and "b" with property "X"
+            // phase guid without a separator. For example, guids "a" and "b" with property "X"
             // give "a bX".
-            var key = string.Join(" ", owners.Select(owner => owner.Guid)) + propertyName + phaseObj?.ToString();
+            var key = string.Join(" ", owners.Select(owner => owner.Guid)) + propertyName + phaseObj?.Guid;
             return (List<dynamic>)GetWithCache_(key, valuesCache_, () => GetObjectsPropertyNoCache_(owners, propertyName, phaseObj));
         }
 

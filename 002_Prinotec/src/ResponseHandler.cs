@@ -9,21 +9,21 @@ namespace Prinotec
 {
     /// <summary>
     /// Turns JSON replies from the server into proxies, primitives, lists or errors. Any
-    /// unsuccessful reply raises BritetorScriptingError with the server's extra info.
+    /// unsuccessful reply raises PlxScriptingError with the server's extra info.
     /// </summary>
     internal class ResponseHandler
     {
         internal string LastResponse { get; set; }
 
-        readonly BritetorProxyFactory factory_;
-        readonly BritetorProxyServer server_;
+        readonly PlxProxyFactory factory_;
+        readonly PlxProxyServer server_;
         /// <summary>
         /// Maps a JSON "ContentType" name to a constructor for that content. Registering the same
         /// name again replaces the earlier constructor.
         /// </summary>
         readonly Dictionary<string, Func<JToken, object>> jsonCtors_;
 
-        internal ResponseHandler(BritetorProxyServer server, BritetorProxyFactory factory)
+        internal ResponseHandler(PlxProxyServer server, PlxProxyFactory factory)
         {
             server_ = server;
             factory_ = factory;
@@ -46,7 +46,7 @@ namespace Prinotec
 
         // Returns a primitive, a proxy or a list of proxies depending on the type of json attribute
 
-        private object CreateProxyObject_(JToken objData, string propName = null, BritetorProxyObject owner = null)
+        private object CreateProxyObject_(JToken objData, string propName = null, PlxProxyObject owner = null)
         {
             // A "JSON" entry that is a bare value returns that raw value. An object with a
             // ContentType needs a registered constructor or it throws. Any other "JSON" entry
@@ -78,7 +78,7 @@ namespace Prinotec
                 // cannot be attached and the call throws.
                 owner = factory_.GetProxyObjectIfExists(objData["ownerguid"].ToString());
                 if (owner == null)
-                    throw new BritetorScriptingError("Missing owner object for property object");
+                    throw new PlxScriptingError("Missing owner object for property object");
                 // If the object already existed but was created without the proper identification parameters,
                 // its ownership is not updated so it shouldn't be returned
                 else if (factory_.GetProxyObjectIfExists(guid) == null)
@@ -141,16 +141,16 @@ namespace Prinotec
             return returnedProxies;
         }
 
-        private BritetorProxyObject CreateProxyFromReturnedObject_(JToken objData)
+        private PlxProxyObject CreateProxyFromReturnedObject_(JToken objData)
         {
-            var proxyReturn = CreateProxyObject_(objData) as BritetorProxyObject;
+            var proxyReturn = CreateProxyObject_(objData) as PlxProxyObject;
             if (proxyReturn == null)
                 return null;
             return proxyReturn;
 
         }
 
-        private BritetorProxyProperty CreateStagedIPProxy_(JToken propData, string propName)
+        private PlxProxyProperty CreateStagedIPProxy_(JToken propData, string propName)
         {
             var guid = propData["guid"].ToString();
             var type = propData["type"].ToString();
@@ -167,7 +167,7 @@ namespace Prinotec
 
         // Handle the gui communication from when the script requests a GUI element of the GUI
 
-        internal BritetorProxyObject HandleNamedObjectsResponse(JToken objsResponse)
+        internal PlxProxyObject HandleNamedObjectsResponse(JToken objsResponse)
         {
             var success = objsResponse["success"].ToObject<bool>();
             // LastResponse is set before the success check, so it also holds the error text when
@@ -177,7 +177,7 @@ namespace Prinotec
                 return CreateProxyFromReturnedObject_(objsResponse["returnedobject"]);
             else
             {
-                throw new BritetorScriptingError("Unsuccessful command: \n" + LastResponse);
+                throw new PlxScriptingError("Unsuccessful command: \n" + LastResponse);
             }
         }
 
@@ -239,7 +239,7 @@ namespace Prinotec
             // comes back as null, becomes an empty list.
             object returnedProxies = CreateProxiesFromReturnedObjects_(selection, allowOneItemList: true);
 
-            returnedProxies = returnedProxies == null ? new List<BritetorProxyObject>(): returnedProxies is List<object> list_object? list_object.Cast<BritetorProxyObject>().ToList(): returnedProxies;
+            returnedProxies = returnedProxies == null ? new List<PlxProxyObject>(): returnedProxies is List<object> list_object? list_object.Cast<PlxProxyObject>().ToList(): returnedProxies;
             return returnedProxies;
         }
 
@@ -270,10 +270,10 @@ namespace Prinotec
                     return CreateProxyFromReturnedObject_(outputData[memberName]);
                 }
             }
-            throw new BritetorScriptingError("Unsuccessful command: \n" + listResponse["extrainfo"].ToString());
+            throw new PlxScriptingError("Unsuccessful command: \n" + listResponse["extrainfo"].ToString());
         }
 
-        internal MembersCache HandleMembersResponse(JToken responseJson, BritetorProxyObject_Abstract owner)
+        internal MembersCache HandleMembersResponse(JToken responseJson, PlxProxyObject_Abstract owner)
         {
             var proxyCache = new MembersCache(server_);
             var commands = responseJson["commands"];
@@ -294,7 +294,7 @@ namespace Prinotec
                 foreach (var property_ in properties)
                 {
                     var property = (JProperty)property_;
-                    var proxy = CreateProxyObject_(properties[property.Name], property.Name, owner as BritetorProxyObject) as BritetorProxyObject;
+                    var proxy = CreateProxyObject_(properties[property.Name], property.Name, owner as PlxProxyObject) as PlxProxyObject;
                     // Entries that do not become proxies, such as raw JSON values, are left out of
                     // the cache.
                     if (proxy != null)
@@ -314,7 +314,7 @@ namespace Prinotec
 
             if (success)
                 return HandleSuccessfulCommand_(cmdFeedback);
-            throw new BritetorScriptingError("Unsuccessful command:\n " + LastResponse);
+            throw new PlxScriptingError("Unsuccessful command:\n " + LastResponse);
         }
 
     }

@@ -5,58 +5,58 @@ using System.Linq;
 
 namespace Prinotec
 {
-    // This class is an extremely simple list substitute. It can only handle BritetorProxyObjects,
+    // This class is an extremely simple list substitute. It can only handle PlxProxyObjects,
     // and its sole purpose is to (later) be able to selectively update the python selection list.
-    public class Selection : IList<BritetorProxyObject>
+    public class Selection : IList<PlxProxyObject>
     {
         /// <summary>
         /// Every change is sent to the server, and the local list is replaced by what the server
         /// returns. The local list is never edited directly, except through the explicit
         /// IList.Insert, which bypasses the server.
         /// </summary>
-        private readonly BritetorProxyServer server_;
-        private List<BritetorProxyObject> objects_;
+        private readonly PlxProxyServer server_;
+        private List<PlxProxyObject> objects_;
 
-        internal Selection(BritetorProxyServer server)
+        internal Selection(PlxProxyServer server)
         {
             server_ = server;
-            objects_ = new List<BritetorProxyObject>();
+            objects_ = new List<PlxProxyObject>();
         }
 
         /// Overloads
 
         // Returns an array copy of the stored objects. Especially useful for iterations over the stored values.
-        public static implicit operator BritetorProxyObject[] (Selection selection)
+        public static implicit operator PlxProxyObject[] (Selection selection)
         {
             // The array is a snapshot, so later changes to the selection do not affect it.
             return selection.objects_.ToArray();
         }
 
-        public static Selection operator +(Selection left, BritetorProxyObject right)
+        public static Selection operator +(Selection left, PlxProxyObject right)
         {
             // Mutates and returns the left operand rather than a new Selection, so "a + x" also
             // changes a.
-            return left + new BritetorProxyObject[] { right };
+            return left + new PlxProxyObject[] { right };
         }
 
-        public static Selection operator +(Selection left, BritetorProxyObject[] right)
+        public static Selection operator +(Selection left, PlxProxyObject[] right)
         {
             left.Append(right);
             return left;
         }
 
-        public static Selection operator -(Selection left, BritetorProxyObject right)
+        public static Selection operator -(Selection left, PlxProxyObject right)
         {
-            return left - new BritetorProxyObject[] { right };
+            return left - new PlxProxyObject[] { right };
         }
 
-        public static Selection operator -(Selection left, BritetorProxyObject[] right)
+        public static Selection operator -(Selection left, PlxProxyObject[] right)
         {
             left.Remove(right);
             return left;
         }
 
-        public BritetorProxyObject this[int index]
+        public PlxProxyObject this[int index]
         {
             get => objects_[index];
             // The local list is changed first, then the whole list is sent to the server with
@@ -75,9 +75,9 @@ namespace Prinotec
 
 
         #region Implementation of IList
-        bool ICollection<BritetorProxyObject>.IsReadOnly => ((ICollection<BritetorProxyObject>)objects_).IsReadOnly;
+        bool ICollection<PlxProxyObject>.IsReadOnly => ((ICollection<PlxProxyObject>)objects_).IsReadOnly;
 
-        void ICollection<BritetorProxyObject>.CopyTo(BritetorProxyObject[] array, int arrayIndex)
+        void ICollection<PlxProxyObject>.CopyTo(PlxProxyObject[] array, int arrayIndex)
         {
             objects_.CopyTo(array, arrayIndex);
         }
@@ -87,7 +87,7 @@ namespace Prinotec
             return objects_.GetEnumerator();
         }
 
-        void IList<BritetorProxyObject>.Insert(int index, BritetorProxyObject item)
+        void IList<PlxProxyObject>.Insert(int index, PlxProxyObject item)
         {
             objects_.Insert(index, item);
         }
@@ -100,17 +100,17 @@ namespace Prinotec
         }
 
         // The set command replaces the selection's current objects with its argument's
-        public void Set(params BritetorProxyObject[] items)
+        public void Set(params PlxProxyObject[] items)
         {
             objects_ = server_.CallSelectionCommand("set", items);
         }
 
-        public void Add(BritetorProxyObject item)
+        public void Add(PlxProxyObject item)
         {
-            objects_ = server_.CallSelectionCommand("append", new BritetorProxyObject[] { item });
+            objects_ = server_.CallSelectionCommand("append", new PlxProxyObject[] { item });
         }
 
-        public void Append(params BritetorProxyObject[] items)
+        public void Append(params PlxProxyObject[] items)
         {
             objects_ = server_.CallSelectionCommand("append", items);
         }
@@ -123,32 +123,32 @@ namespace Prinotec
         }
 
         // Returns true if the searched object is in our internal list
-        public bool Contains(BritetorProxyObject item)
+        public bool Contains(PlxProxyObject item)
         {
             return objects_.Contains(item);
         }
 
         // Ability to iterate over objects_
-        public IEnumerator<BritetorProxyObject> GetEnumerator()
+        public IEnumerator<PlxProxyObject> GetEnumerator()
         {
             return objects_.GetEnumerator();
         }
 
         // Returns the index in objects_ of the specified element, if there is one. Otherwise, returns -1
-        public int IndexOf(BritetorProxyObject item)
+        public int IndexOf(PlxProxyObject item)
         {
             return objects_.IndexOf(item);
         }
 
-        public bool Remove(BritetorProxyObject item)
+        public bool Remove(PlxProxyObject item)
         {
-            objects_ = server_.CallSelectionCommand("remove", new BritetorProxyObject[] { item });
+            objects_ = server_.CallSelectionCommand("remove", new PlxProxyObject[] { item });
             // The result depends only on whether the server returned a list, not on whether the
             // item was actually present.
             return objects_ != null;
         }
 
-        public bool Remove(params BritetorProxyObject[] items)
+        public bool Remove(params PlxProxyObject[] items)
         {
             objects_ = server_.CallSelectionCommand("remove", items);
             return objects_ != null;

@@ -60,7 +60,7 @@ namespace Prinotec
                 if (self_.success) return PartialTokens;
                 // Reading Tokens after a failed run throws with the error message; PartialTokens
                 // stays readable.
-                throw new BritetorScriptingError(self_.error);
+                throw new PlxScriptingError(self_.error);
             }
         }
 

@@ -227,6 +227,9 @@ Public Class GlobalSettings
         SVSOLVERCONTROLLER = 20
         SVSEISMIC = 21
         TALTETRO = 22
+        SVSTRESS = 23
+        EVNERA_PLUS_SVFLUX = 24
+        EVNERA_PLUS_SVSTRESS = 25
     End Enum
 
     <Serializable()>
@@ -239,6 +242,28 @@ Public Class GlobalSettings
         GP = 1
         FEHM = 2
         SEISMIC = 3
+        FEMWATER = 4
+        NA = 5
+        SVFLUX = 6
+        PRINOTEC = 7
+        FEFLOW = 8
+        FE = 9
+        SVHEAT = 10
+        SVHEATNL = 11
+        MESH2D = 12
+        SVSOLVER = 13
+        OM = 14
+        SVFEA = 15
+        GEOTECHNICAL = 16
+    End Enum
+
+    ''' <summary>
+    ''' The unit system numbers of GeneralDEF.UNIT_TYPE (METRIC = 1, IMPERIAL = 2).
+    ''' </summary>
+    <Serializable()>
+    Public Enum UNITS_SYSTEM
+        SI = 1
+        USCS = 2
     End Enum
 
     Public Shared EnableLanguageLocalization As Boolean = False
@@ -265,6 +290,10 @@ Public Class GlobalSettings
     ''' leaves this value unchanged.
     ''' </summary>
     Public Shared ServerTimeURL As String = OnlineDBhomeURL & "time.php"
+    ''' <summary>
+    ''' The URL-lookup service that Miscelllaneous.OpenBUDDIURL asks for the product links.
+    ''' </summary>
+    Public Shared BUDDIServiceURL As String = "https://buddi.example/WebService/GetUrl"
 #End Region
 
 #Region "Global Flags"

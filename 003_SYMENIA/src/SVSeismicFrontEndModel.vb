@@ -137,7 +137,7 @@ Public Class SVSeismicFrontEndModel
 			Dim timestepCount = 0
 
 			If Not officeModel.svFEModelDataSource.SVSeismicSettings Is Nothing Then
-				timestepCount = officeModel.svFEModelDataSource.SVSeismicSettings.MainTimeSteps
+				timestepCount = officeModel.svFEModelDataSource.SVSeismicSettings.MainTimeSteps.Count
 			End If
 
 			Try

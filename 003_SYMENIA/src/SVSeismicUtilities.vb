@@ -177,12 +177,29 @@ Public Class SVSeismicUtilities
     End Function
 
     Private Function Write_FEM3D_Mesh_ContrlInfo(ByVal tfw As TextFileWriter) As Boolean
-
+        ' Dimension of the mesh and the unit system of every length and force that follows.
+        Dim nDim As Integer = 2
+        Select Case SVDataSource.SystemType
+            Case GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION
+                nDim = 3
+            Case GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H, GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V
+                nDim = 1
+        End Select
+        tfw.WriteLine("#nSpaceDim," & vbTab & "Units(0:Metric/1:Imperial)")
+        tfw.WriteLine(nDim & vbTab & If(SVDataSource.GlobalModelSettings.UnitType = GeneralDEF.UNIT_TYPE.IMPERIAL, "1", "0"))
+        Return True
     End Function
 
     Private Function Write_FEM3D_Mesh_Node_Coord(ByVal tfw As TextFileWriter) As Boolean
         Dim vc As MeshDEF.NODE_INFO
         Dim i As Integer
+        tfw.WriteLine("#Node" & vbTab & "X" & vbTab & "Y" & vbTab & "Z")
+        ' Nodes are numbered from 1 in the file, in nodeList order.
+        For i = 1 To nodeList.Count
+            vc = nodeList(i - 1)
+            tfw.WriteLine(i & vbTab & String.Format(Globalization.CultureInfo.InvariantCulture, strFormat, vc.x) & vbTab & String.Format(Globalization.CultureInfo.InvariantCulture, strFormat, vc.y) & vbTab & String.Format(Globalization.CultureInfo.InvariantCulture, strFormat, vc.z))
+        Next
+        Return True
     End Function
 
     Private Sub Write_FEM3D_Mesh_Node_DOF(ByVal tfw As TextFileWriter)
@@ -248,16 +265,60 @@ Public Class SVSeismicUtilities
 
 
     Private Sub Write_FEM3D_Mesh_Elements(ByVal tfw As TextFileWriter)
-
+        ' One row per element: number from 1, material number (from 1, in applied material order),
+        ' region number (from 1) and the element's node numbers (from 1). Layers and regions run in
+        ' the order the element count was taken.
+        tfw.WriteLine("#Elem" & vbTab & "MatNo" & vbTab & "RegionNo" & vbTab & "Nodes")
+        Dim elemNo As Integer = 0
+        If SVDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
+            Dim aRegion As OneRegion = SVDataSource.RegionInfoList(0)
+            For i As Integer = 1 To nodeList.Count - 1
+                tfw.WriteLine(i & vbTab & (appliedMaterialIndexList.IndexOf(aRegion.RegionSoilIndex) + 1) & vbTab & "1" & vbTab & i & vbTab & (i + 1))
+            Next
+            Return
+        End If
+        For iLayer As Integer = 0 To totalSurface - 2
+            For iReg As Integer = 1 To SVDataSource.RegionInfoList.Count
+                Dim aRegion As OneRegion = SVDataSource.RegionInfoList(iReg - 1)
+                Dim soilIndex As Integer = aRegion.RegionSoilIndex
+                If SVDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION AndAlso aRegion.RegionLayerSoilIndex.Count > iLayer Then soilIndex = aRegion.RegionLayerSoilIndex(iLayer)
+                Dim matNo As Integer = appliedMaterialIndexList.IndexOf(soilIndex) + 1
+                For Each eleID As Integer In regionLayerEleIDs(iLayer, iReg)
+                    elemNo += 1
+                    Dim ele As MeshDEF.ELE_INFO = elementList(eleID)
+                    tfw.WriteLine(elemNo & vbTab & matNo & vbTab & iReg & vbTab & String.Join(vbTab, ele.IDs.Select(Function(id) (id + 1).ToString())))
+                Next
+            Next
+        Next
     End Sub
 
 
     Private Sub Write_FEM3D_Mesh_BC_Displacement(ByVal tfw As TextFileWriter)
-
+        ' Prescribed displacements: the model holds none apart from the fixities written with the
+        ' node degrees of freedom.
+        tfw.WriteLine("#nDisp;" & vbTab & "Node," & vbTab & "Dir," & vbTab & "Value")
+        tfw.WriteLine("0")
     End Sub
 
     Private Sub Write_FEM3D_Mesh_BC_Point_Loads(ByVal tfw As TextFileWriter)
         Dim point_Loads_ALL As New List(Of MeshDEF.Expression_ALL)
+        Dim loadNodes As New List(Of Integer)
+        Dim Ix, Iy, Iz, Dx, Dy, Dz As Integer
+        Dim blnIsNRBoundary As Boolean = False
+        ' The force values of each node come from its boundary conditions; nodes without force
+        ' are left out.
+        For i As Integer = 1 To nodeList.Count
+            GetSeismicFreedomPoint(SVDataSource, nodeList(i - 1), Ix, Iy, Iz, Dx, Dy, Dz, blnIsNRBoundary)
+            If Dx <> 0 OrElse Dy <> 0 OrElse Dz <> 0 Then
+                loadNodes.Add(i)
+                point_Loads_ALL.Add(New MeshDEF.Expression_ALL With {.strExpressX = Dx.ToString(), .strExpressY = Dy.ToString(), .strExpressZ = Dz.ToString()})
+            End If
+        Next
+        tfw.WriteLine("#nLoad;" & vbTab & "Node," & vbTab & "Fx," & vbTab & "Fy," & vbTab & "Fz")
+        tfw.WriteLine(loadNodes.Count)
+        For k As Integer = 0 To loadNodes.Count - 1
+            tfw.WriteLine(loadNodes(k) & vbTab & point_Loads_ALL(k).strExpressX & vbTab & point_Loads_ALL(k).strExpressY & vbTab & point_Loads_ALL(k).strExpressZ)
+        Next
     End Sub
 
     Private Sub Write_FEM3D_Mesh_RegionNames(ByVal tfw As TextFileWriter)
@@ -698,7 +759,7 @@ Public Class SVSeismicUtilities
                                 ' and the triangle it forms with the edge ends has a near-zero
                                 ' area (collinear).
                                 If aNode.x >= Math.Min(x1, x2) AndAlso aNode.x <= Math.Max(x1, x2) AndAlso aNode.y >= Math.Min(y1, y2) AndAlso aNode.y <= Math.Max(y1, y2) AndAlso _
-                            Math.Abs(TriangleArea(aNode.x, aNode.y, x1, y1, x2, y2)) <= areaTorelance Then
+                            Math.Abs(SYMENIAUtilities.Geometry.TriangleArea(aNode.x, aNode.y, x1, y1, x2, y2)) <= areaTorelance Then
                                     regionIndex = I
                                     polygonIndex = j
                                     pointIndex = k
@@ -719,7 +780,7 @@ Public Class SVSeismicUtilities
                                 ' Inside, the sum is about ±2π; outside it is about 0. The node is
                                 ' then taken as inside the region on this surface, without a point
                                 ' or edge index.
-                                oneAngle = Angle2D(iPoly.pVertex(k).X - aNode.x, iPoly.pVertex(k).Y - aNode.y, iPoly.pVertex((k + 1) Mod iPoly.nVertex).X - aNode.x, iPoly.pVertex((k + 1) Mod iPoly.nVertex).Y - aNode.y)
+                                oneAngle = SYMENIAUtilities.Geometry.Angle2D(iPoly.pVertex(k).X - aNode.x, iPoly.pVertex(k).Y - aNode.y, iPoly.pVertex((k + 1) Mod iPoly.nVertex).X - aNode.x, iPoly.pVertex((k + 1) Mod iPoly.nVertex).Y - aNode.y)
                                 totalAngle = totalAngle + oneAngle
                             Next
                             If Math.Abs(totalAngle) >= Math.PI Then
@@ -768,7 +829,7 @@ Public Class SVSeismicUtilities
                                 Dim y2 As Single = iCirc.point0.Y + iCirc.radius * Math.Sin((k + (360 / SVDataSource.GlobalModelSettings.GeoProMeshSettings.CIRCLE_NODES)) * Math.PI / 180)
 
                                 If aNode.x >= Math.Min(x1, x2) AndAlso aNode.x <= Math.Max(x1, x2) AndAlso aNode.y >= Math.Min(y1, y2) AndAlso aNode.y <= Math.Max(y1, y2) AndAlso _
-                        Math.Abs(TriangleArea(aNode.x, aNode.y, x1, y1, x2, y2)) <= areaTorelance Then
+                        Math.Abs(SYMENIAUtilities.Geometry.TriangleArea(aNode.x, aNode.y, x1, y1, x2, y2)) <= areaTorelance Then
                                     regionIndex = I
                                     circleIndex = j
                                     pointIndex = 0
@@ -832,7 +893,7 @@ Public Class SVSeismicUtilities
                         y2 = iFeat.Polyline.pVertex(k + 1).Y
 
                         If aNode.x >= Math.Min(x1, x2) AndAlso aNode.x <= Math.Max(x1, x2) AndAlso aNode.y >= Math.Min(y1, y2) AndAlso aNode.y <= Math.Max(y1, y2) AndAlso _
-                    Math.Abs(TriangleArea(aNode.x, aNode.y, x1, y1, x2, y2)) <= areaTorelance Then
+                    Math.Abs(SYMENIAUtilities.Geometry.TriangleArea(aNode.x, aNode.y, x1, y1, x2, y2)) <= areaTorelance Then
                             internalbcIndex = I
                             pointIndex = k
 

@@ -229,7 +229,7 @@ Public Class ThawFronts
                         ' The temperature is always column 1. The depth is column 3 in 1D, column
                         ' 5 (the Y coordinate) in plan, 2D and axisymmetric models, and column 7
                         ' otherwise.
-                        If (_systemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMMENSION) Then
+                        If (_systemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V) Then
                             OneTxtTempData.TempList.Add(s(1))
                             OneTxtTempData.DepthList.Add(s(3))
                         ElseIf (_systemType = GeneralDEF.SYSTEM_TYPE.PLAN_2D OrElse _systemType = GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION OrElse _systemType = GeneralDEF.SYSTEM_TYPE.AXISMMETRIC) Then

@@ -8,6 +8,16 @@ Imports Microsoft.Win32
 
 Partial Public Class VendorCode
 
+''' <summary>
+''' Fills the feature tables: the sub-keys and sub-key values are their enum names; the vendor's
+''' feature ids are not to be had, so every feature id is Guid.Empty.
+''' </summary>
+Shared Sub New()
+    _bentleyFeatureSubKey = [Enum].GetNames(GetType(BENTLEY_FEATURE_SUBKEY))
+    _bentleyFeatureSubKeyValue = [Enum].GetNames(GetType(BENTLEY_FEATURE_SUBKEY_VALUE))
+    _bentleyFeatureGuid = New Guid([Enum].GetValues(GetType(BENTLEY_FEATURE)).Length - 1) {}
+End Sub
+
 #Region "Common Code Related"
 #Region "BentleyProductName"
 Public Shared ReadOnly Property BentleyProductName(p As BENTLEY_PRODUCT_ID, softwareID As G.SYMENIA_SOFTWARE, includeCopyright As Boolean) As String
@@ -20,7 +30,7 @@ Public Shared ReadOnly Property BentleyProductName(p As BENTLEY_PRODUCT_ID, soft
                 ' This is the only name passed through translation. The other names are fixed
                 ' strings.
                 Return G.Language.Translate("TR_GeotechnicalSELECT")
-            Case BENTLEY_PRODUCT_ID.SOLSADEX
+            Case BENTLEY_PRODUCT_ID.SVDESIGNER
                 Return "PRINOTEC Designer" & tm
             Case BENTLEY_PRODUCT_ID.PRINOTEC_2D
                 Return "PRINOTEC 2D"

@@ -5,7 +5,7 @@ using System.Linq;
 using System.Runtime.InteropServices;
 using SYMENIA.CalroTec.Geometry;
 
-internal class Module1
+internal partial class Module1
 {
     /// <summary>
     /// On equal values, _Left is returned.
@@ -581,7 +581,7 @@ internal class Module1
             CytaDex.Serialization.Buffers.compressed = new byte[CytaDex.Serialization.Buffers.compressed.Length * 2];
         }
         int compressedLength = LZ4.LZ4Codec.Encode(CytaDex.Serialization.Buffers.raw, 0, *bufLength, CytaDex.Serialization.Buffers.compressed, 0, CytaDex.Serialization.Buffers.compressed.Length);
-        if (compressedLength < *bufLength)
+        if (compressedLength > 0 && compressedLength < *bufLength)
         {
             *bufLength = compressedLength;
             return true;

@@ -91,7 +91,7 @@ Namespace Model
         Public Function HasDefaultSettings() As Boolean
             ' An empty list also counts as default settings.
             For Each bc As SYMENIA.SVSFEModels.GeneralDEF.BC_FLUX_HEAT_CHEM In _boundaryConditions
-                If bc.BCType <> SVSFEModels.GeneralDEF.FluxLoading_Types_Heat.BC_NONE Then Return False
+                If bc(GlobalSettings.SoftwareID) <> SVSFEModels.SVSBCSettings.USER_BC_TYPE.None Then Return False
             Next
             Return True
         End Function

@@ -270,7 +270,7 @@ Public Class GeometricStructure
                 For i As Integer = 0 To rData.Polygons.Count - 1
                     symeniaFESurface.AddPolygonIntersection(rData.Polygons(i),
                                                         rData.Sidewalls(i).Polygon(symeniaFESurface.ID),
-                                                        Geometry.PolygonPreference.ppSurface,
+                                                        GEODECIMALS,
                                                         Nothing)
                 Next
             Next

@@ -281,7 +281,7 @@ Namespace Model
                     ' 3D Slope model
                     If svFEModelDataSource.Is2DView AndAlso svFEModelDataSource IsNot Nothing AndAlso svFEModelDataSource.dataSource3DTo2D IsNot Nothing Then
                         Select Case svFEModelDataSource.CurrentView()
-                            Case GeneralDEF.VIEW_MODE.SD_YZ
+                            Case GeneralDEF.VIEW_MODE.YZ_2D
                                 Return ScaleY()
                             Case Else
                                 Return ScaleX()
@@ -326,7 +326,7 @@ Namespace Model
                     If svFEModelDataSource.Is2DView AndAlso svFEModelDataSource IsNot Nothing AndAlso svFEModelDataSource.dataSource3DTo2D IsNot Nothing Then
                         Dim viewType As GeneralDEF.VIEW_MODE = svFEModelDataSource.CurrentView()
                         Select Case viewType
-                            Case GeneralDEF.VIEW_MODE.SD_YZ, GeneralDEF.VIEW_MODE.XZ_2D, GeneralDEF.VIEW_MODE.SD_2D
+                            Case GeneralDEF.VIEW_MODE.YZ_2D, GeneralDEF.VIEW_MODE.XZ_2D, GeneralDEF.VIEW_MODE.SD_2D
                                 Return ScaleZ()
                             Case Else
                                 Return ScaleY()
@@ -729,7 +729,7 @@ Namespace Model
         Dim xs As XmlSerializer = GetXmlSerializer(Me.GetType())
 
         If Not fHashMatch AndAlso fOfficeModelIsDistribution Then
-            If svsauthorization.LicenseManager.IsDeveloperAuthorized() = True Then
+            If SYMENIAAuthorization.LicenseManager.IsDeveloperAuthorized() = True Then
                 MessageBox.Show(String.Format(GlobalSettings.GetBrandedSoftwareName(GlobalSettings.SYMENIA_SOFTWARE.LANROREN) & " distribution model file {0} has an invalid checksum and needs to be re-saved", fileName), "Invalid checksum", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Return TransformAndDeserialize(fileName, version, navigator, xs)
             Else

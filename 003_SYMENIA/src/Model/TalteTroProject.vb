@@ -14,7 +14,7 @@ Imports System.IO
 Imports System.Threading
 
 Imports SYMENIA.CalroTec.Utilities
-Imports GlobalSettings
+Imports SYMENIA.GlobalSettings
 
 #End Region
 

@@ -68,6 +68,12 @@ Public Class PrinotecDotNet_API
     ''' 100 (see ConfigureAPI).
     ''' </summary>
     Private Const MATX_16_USER_DEFINED As Integer = 16
+    ''' <summary>
+    ''' SoilModel numbers of the materials created from LE soils (2 is what CreateRenleLorMaterials
+    ''' reads as Mohr-Coulomb).
+    ''' </summary>
+    Private Const SOILMODEL_MOHR_COULOMB As Integer = 2
+    Private Const SOILMODEL_HOEK_BROWN As Integer = 10
     Private Const MATX_K0_METHOD As String = "K0Determination"
     Private Const MATX_K0_X As String = "K0Primary"
     Private Const MATX_K0_Z As String = "K0Secondary"
@@ -458,7 +464,7 @@ Public Class PrinotecDotNet_API
                 End If
             End If
 
-            msg = _sInput.New()
+            msg = _sInput.[New]()
 
             If msg = "OK" Then
                 _gInput = _sInput.GlobalObject
@@ -810,6 +816,109 @@ Public Class PrinotecDotNet_API
     End Function
 
     ''' <summary>
+    ''' Creates the PRINOTEC soil material for an LE soil, named after the soil, unless a material of
+    ''' that name already exists. Strength models with no PRINOTEC counterpart become Mohr-Coulomb
+    ''' from the soil's general cohesion and friction angle, with a line in results.
+    ''' </summary>
+    Public Function CreatePrinotecSoilMaterial(soil As OneSoil, ByRef results As List(Of String)) As Object
+        Dim blnPreExisting As Boolean = False
+        Dim existing = GetExistingMaterialWithRetry(soil.SoilName, blnPreExisting)
+        If existing IsNot Nothing Then Return existing
+
+        Dim general = soil.SoilSettings_General
+        Dim args As New List(Of Object) From {C_IDENTIFICATION, soil.SoilName, C_COMMENTS, soil.MaterialStrengthIndex.ToString(),
+                                              "gammaUnsat", general.UnitWeight, "Colour", ColorTranslator.ToWin32(soil.CustomColor)}
+        Dim strength = If(soil.aSlopeSoil Is Nothing, Nothing, soil.aSlopeSoil.MaterialStrength)
+        Dim note As String = Nothing
+        Select Case If(strength Is Nothing, Constant.MATERIAL_STRENGTH_INDEX.Non_Strength, soil.MaterialStrengthIndex)
+            Case Constant.MATERIAL_STRENGTH_INDEX.Mohr_Coulomb
+                args.AddRange({"SoilModel", SOILMODEL_MOHR_COULOMB, "cref", strength.MorhCoulomb.c, "phi", strength.MorhCoulomb.Phai})
+            Case Constant.MATERIAL_STRENGTH_INDEX.Frictional_Undrained
+                args.AddRange({"SoilModel", SOILMODEL_MOHR_COULOMB, "cref", strength.FrictionalUndrained.c, "phi", strength.FrictionalUndrained.Phi})
+                note = _conversionFrictionalUndrained
+            Case Constant.MATERIAL_STRENGTH_INDEX.Undrained_Strength
+                ' Total stress approach: the undrained strength as cohesion, no friction.
+                args.AddRange({"SoilModel", SOILMODEL_MOHR_COULOMB, "cref", general.Cohesion, "phi", 0.0})
+                note = _totalStressApproachUndrained
+            Case Constant.MATERIAL_STRENGTH_INDEX.Depth_Dependent_UndrainedStrength
+                ' The strength at the top of the layer, no increase with depth.
+                args.AddRange({"SoilModel", SOILMODEL_MOHR_COULOMB, "cref", strength.DepthDependent.Topc, "phi", 0.0})
+                note = _totalStressApproachUndrainedTopLayer
+            Case Constant.MATERIAL_STRENGTH_INDEX.SHANSEP
+                args.AddRange({"SoilModel", SOILMODEL_MOHR_COULOMB, "cref", general.Cohesion, "phi", 0.0})
+                note = _totalStressApproachSHANSEP
+            Case Constant.MATERIAL_STRENGTH_INDEX.Hoek_Brown_Model
+                args.AddRange({"SoilModel", SOILMODEL_HOEK_BROWN, C_SIGMA_CI, strength.HoekBrown.UCS, C_MI, strength.HoekBrown.mi, C_GSI, strength.HoekBrown.GSI})
+                note = _conversionHoekBrown
+            Case Constant.MATERIAL_STRENGTH_INDEX.Hoek_Brown_Gen
+                args.AddRange({"SoilModel", SOILMODEL_HOEK_BROWN, C_SIGMA_CI, strength.HoekBrown_Gen.UCS, C_MI, strength.HoekBrown_Gen.mi, C_GSI, strength.HoekBrown_Gen.GSI})
+                note = _conversionHoekBrown
+            Case Constant.MATERIAL_STRENGTH_INDEX.Unsaturated_Soil_Phib To Constant.MATERIAL_STRENGTH_INDEX.Unsaturated_Soil_Vilar,
+                 Constant.MATERIAL_STRENGTH_INDEX.Unsaturated_Soil_Khalili, Constant.MATERIAL_STRENGTH_INDEX.Unsaturated_Soil_Bao,
+                 Constant.MATERIAL_STRENGTH_INDEX.Unsaturated_User_Defined
+                args.AddRange({"SoilModel", SOILMODEL_MOHR_COULOMB, "cref", general.Cohesion, "phi", general.FrictionAngle})
+                note = _notAllParametersIncludedUnsaturated
+            Case Else
+                args.AddRange({"SoilModel", SOILMODEL_MOHR_COULOMB, "cref", general.Cohesion, "phi", general.FrictionAngle})
+                note = _soilModelNotSupported
+        End Select
+
+        Try
+            Using (CultureInfo.InvariantCulture.AsCurrentCulture())
+                ' A command that makes one object returns that object itself.
+                Dim material = _gInput.soilmat(args)
+                If note IsNot Nothing Then results.Add(_info.ToUpper() + ": " + note + " - " + soil.SoilName)
+                Return material
+            End Using
+        Catch ex As Exception
+            results.Add(_error.ToUpper() + ": " + _notCopied + " - " + soil.SoilName + " - " + ex.Message)
+        End Try
+
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Creates the PRINOTEC structure material for an LE support property, named after it, unless
+    ''' one of that name exists: end anchors and soil nails become anchor materials, geotextiles
+    ''' geogrid materials. Other support types return Nothing.
+    ''' </summary>
+    Public Function CreatePrinotecSupportMaterial(support As SUPPORT_PROPERTIES, ByRef results As List(Of String)) As Object
+        Dim blnPreExisting As Boolean = False
+        Dim existing = GetExistingMaterialWithRetry(support.supportName, blnPreExisting)
+        If existing IsNot Nothing Then Return existing
+
+        Dim command As String
+        Dim matError As String
+        Dim args As New List(Of Object) From {C_IDENTIFICATION, support.supportName, C_STRUCT_MAT_TYPE, C_STRUCT_MAT_TYPE_EP}
+        Select Case support.supportType
+            Case Slope_DEF.SUPPORT_TYPE.END_ANCHORED
+                command = "anchormat"
+                matError = _createN2NAnchorMatError
+                args.AddRange({"FMaxTens", support.endAnchored.capacity, "Lspacing", support.endAnchored.spacing})
+            Case Slope_DEF.SUPPORT_TYPE.SOIL_NAIL
+                command = "anchormat"
+                matError = _createN2NAnchorMatError
+                args.AddRange({"FMaxTens", support.soilNail.tensileCapacity, "Lspacing", support.soilNail.spacing})
+            Case Slope_DEF.SUPPORT_TYPE.GEOTEXTILE
+                command = "geogridmat"
+                matError = _createGeogridMatError
+                args.AddRange({"EA1", support.geotextile.tensileStrength})
+            Case Else
+                Return Nothing
+        End Select
+
+        Try
+            Using (CultureInfo.InvariantCulture.AsCurrentCulture())
+                Return CallByName(_gInput, command, CallType.Method, args)
+            End Using
+        Catch ex As Exception
+            results.Add(_error.ToUpper() + ": " + matError.Replace("<SUPPORTNAME>", support.supportName) + " - " + ex.Message)
+        End Try
+
+        Return Nothing
+    End Function
+
+    ''' <summary>
     ''' All points are sent in a single call.
     ''' </summary>
     Public Function CreatePoints(points As IList(Of Vector3d)) As Boolean
@@ -884,6 +993,7 @@ Public Class PrinotecDotNet_API
             End If
 
         End Using
+        Return True
     End Function
 
     ''' <summary>
@@ -913,6 +1023,7 @@ Public Class PrinotecDotNet_API
                 Dim s = _gInput.geoGrid(startPt, endPt)
                 s(3).Name = supportName
                 If material IsNot Nothing Then s(3).Material = material
+                Return s
             End Using
 
         Catch ex As Exception
@@ -998,6 +1109,7 @@ Public Class PrinotecDotNet_API
             Dim waterLine = _gInput.waterlevel(line)
             waterLine.Name = "PiezometricLine_" & piezoNumber
         End Using
+        Return True
     End Function
 
     Public Function SetupForAnalysis() As Boolean
@@ -1032,6 +1144,7 @@ Public Class PrinotecDotNet_API
     Public Function Calculate() As Boolean
         _gInput.GoToMesh()
         _gInput.calculate()
+        Return True
     End Function
 
 #End Region
@@ -1289,7 +1402,7 @@ Public Class PrinotecDotNet_API
                         datasource.WaterTable2DInfoList = New ArrayList()
                     End If
 
-                    Dim waterTable2D As OneFeature = New OneFeature(datasource, SVSFEModels.GeneralDEF.FEATURE_TYPE.PIEZOMETRIC_WATERTABLE_LINE)
+                    Dim waterTable2D As OneFeature = New OneFeature(datasource, SVSFEModels.GeneralDEF.PIEZOLINE_TYPE.WATER_TABLE)
 
                     ' Only rows 0 and 1 (x and y) are filled; there is one column per point.
                     Dim aWaterPoints(2, wt2dPoints.Count - 1) As Double

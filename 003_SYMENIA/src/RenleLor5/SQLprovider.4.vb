@@ -1,7 +1,7 @@
 Imports System.Data.Common
 Imports SYMENIA.SVSFEModels.Materials
 Imports SYMENIA.SYMENIAUtilities.Miscelllaneous
-Imports SYMENIA.SYMENIAUtilities.DBController
+Imports SYMENIA.RenleLor5.DBController
 Imports System.Data.SQLite
 Imports SYMENIA.SYMENIAUtilities
 

@@ -97,7 +97,7 @@ Namespace RenleLor5
         End Function
 
         Public Shared Function DeleteOneProject(pGUID As System.Guid) As String
-            Dim strComd As String = "DELETE FROM SV5_Projects WHERE Project_GUID=" & ConvertGUIDToSql(pGUID, False) & ";   "
+            Dim strComd As String = "DELETE FROM SV5_Projects WHERE Project_GUID=" & Miscelllaneous.ConvertGUIDToSql(pGUID, False) & ";   "
             Return strComd
         End Function
 
@@ -107,7 +107,7 @@ Namespace RenleLor5
         End Function
         Public Shared Function getOneProject(soilGUID As System.Guid) As String
             Dim strComd As String = "SELECT p.[Project_GUID],p.[Project_ID],p.[Project_Name],p.[Start_Date] " & _
-                "FROM SV5_Projects p, SV5_SoilSampleInfo s WHERE s.[Project_GUID] = p.[Project_GUID] AND s.[Soil_GUID] = " & ConvertGUIDToSql(soilGUID, False) & ";"
+                "FROM SV5_Projects p, SV5_SoilSampleInfo s WHERE s.[Project_GUID] = p.[Project_GUID] AND s.[Soil_GUID] = " & Miscelllaneous.ConvertGUIDToSql(soilGUID, False) & ";"
             Return strComd
         End Function
         Public Shared Function getProjectIDList() As String
@@ -127,9 +127,9 @@ Namespace RenleLor5
             Dim strComd As String = ""
             strComd = "SELECT SV5_Projects.Project_GUID, SV5_Projects.Project_ID, SV5_Projects.Project_Folder, SV5_Projects.Project_Name, SV5_Projects.Project_Lead, SV5_Projects.Project_Level, SV5_Projects.Start_Date, SV5_Projects.Description, SV5_Projects.Notes, SV5_Projects.CompanyName, SV5_Projects.Address, SV5_Projects.City, SV5_Projects.Province, SV5_Projects.Country, SV5_Projects.Project_Authorized FROM SV5_Projects WHERE "
             If IsCloud Then
-                strComd = strComd + "lower(SV5_Projects.Project_GUID) =" + ConvertGUIDToSql(prjGUID, IsCloud) + ";"
+                strComd = strComd + "lower(SV5_Projects.Project_GUID) =" + Miscelllaneous.ConvertGUIDToSql(prjGUID, IsCloud) + ";"
             Else
-                strComd = strComd + "SV5_Projects.Project_GUID =" + ConvertGUIDToSql(prjGUID, IsCloud) + ";"
+                strComd = strComd + "SV5_Projects.Project_GUID =" + Miscelllaneous.ConvertGUIDToSql(prjGUID, IsCloud) + ";"
             End If
 
             Return strComd
@@ -324,13 +324,13 @@ Namespace RenleLor5
         End Function
 
         Public Shared Function getPrjSoilList(pGUID As Guid) As String
-            Dim sql As String = "select Project_GUID,Soil_GUID,SoilID,SoilName,SampleDate,GISLocation from SV5_SoilSampleInfo where Project_GUID =  " & ConvertGUIDToSql(pGUID, False) & " order by Lower(SoilID);"
+            Dim sql As String = "select Project_GUID,Soil_GUID,SoilID,SoilName,SampleDate,GISLocation from SV5_SoilSampleInfo where Project_GUID =  " & Miscelllaneous.ConvertGUIDToSql(pGUID, False) & " order by Lower(SoilID);"
             Return sql
 
         End Function
 
         Public Shared Function getProjectSoilList(pGUID As Guid) As String
-            Dim sql As String = "SELECT Project_GUID,Soil_GUID,SoilID,SoilName,SampleDate,TextureStandard,Soil_Unit FROM SV5_SoilSampleInfo WHERE Project_GUID=" & ConvertGUIDToSql(pGUID, False) & " ORDER BY SampleDate DESC;"
+            Dim sql As String = "SELECT Project_GUID,Soil_GUID,SoilID,SoilName,SampleDate,TextureStandard,Soil_Unit FROM SV5_SoilSampleInfo WHERE Project_GUID=" & Miscelllaneous.ConvertGUIDToSql(pGUID, False) & " ORDER BY SampleDate DESC;"
             Return sql
         End Function
 
@@ -340,16 +340,16 @@ Namespace RenleLor5
         End Function
         Public Shared Function getSoilSampleName(sGuid As Guid) As String
 
-            Dim sql As String = "SELECT SoilName FROM SV5_SoilSampleInfo WHERE Soil_GUID = " & ConvertGUIDToSql(sGuid, False) & ";"
+            Dim sql As String = "SELECT SoilName FROM SV5_SoilSampleInfo WHERE Soil_GUID = " & Miscelllaneous.ConvertGUIDToSql(sGuid, False) & ";"
             Return sql
         End Function
 
         Public Shared Function getSoilModules(sGUID As Guid, isCloud As Boolean) As String
-            Dim sql As String = "SELECT DISTINCT Modules FROM SV5_SoilSampleInfo WHERE Soil_GUID = " & ConvertGUIDToSql(sGUID, isCloud) & ";"
+            Dim sql As String = "SELECT DISTINCT Modules FROM SV5_SoilSampleInfo WHERE Soil_GUID = " & Miscelllaneous.ConvertGUIDToSql(sGUID, isCloud) & ";"
             Return sql
         End Function
         Public Shared Function SoilSampleInfo(sGUID As Guid) As String
-            Dim sql As String = "SELECT * FROM SV5_SoilSampleInfo WHERE Soil_GUID = " & ConvertGUIDToSql(sGUID, False) & ";"
+            Dim sql As String = "SELECT * FROM SV5_SoilSampleInfo WHERE Soil_GUID = " & Miscelllaneous.ConvertGUIDToSql(sGUID, False) & ";"
             Return sql
         End Function
         Public Shared Function SoilSampleByName(sName As String) As String
@@ -376,7 +376,7 @@ Namespace RenleLor5
 
 
             Dim strCommand As String = "REPLACE INTO SV5_Projects (Project_GUID,Project_ID,Project_Name,Start_Date,Description,CompanyName,Address,City,Province,Country,Project_Folder,Project_Level) VALUES ( " _
-                   + ConvertGUIDToSql(aProject.Project_GUID, isSVCloud) + "," _
+                   + Miscelllaneous.ConvertGUIDToSql(aProject.Project_GUID, isSVCloud) + "," _
                    + "'" + Miscelllaneous.ConvertEscapeSequences(isSVCloud, aProject.Project_ID) + "','" _
                    + Miscelllaneous.ConvertEscapeSequences(isSVCloud, aProject.Project_Name) + "','" _
                    + aProject.Start_Date.ToString("yyyy-MM-dd") + "','" _

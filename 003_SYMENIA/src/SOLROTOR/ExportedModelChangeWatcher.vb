@@ -37,10 +37,10 @@ Public Class ExportedModelChangeWatcher
 
     Private Sub InitialCheck()
         If _childrenDir.Exists Then
-            For Each dir In _childrenDir.EnumerateDirectories
-                Dim modelPath = Path.Combine(dir.FullName, dir.Name & ".svm")
+            For Each childDir In _childrenDir.EnumerateDirectories
+                Dim modelPath = Path.Combine(childDir.FullName, childDir.Name & ".svm")
                 If IsExportDirty(modelPath) Then
-                    Dim key = NameToKey(dir.Name)
+                    Dim key = NameToKey(childDir.Name)
                     RaiseEvent ChildModified(key)
                 End If
             Next

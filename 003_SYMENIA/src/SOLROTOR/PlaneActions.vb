@@ -37,7 +37,7 @@ Public Module PlaneActions
 
         Dim leftSampleList = New List(Of Double)
         Dim rightSampleList = New List(Of Double)
-        Dim sampleAtStepDist = Sub(sampleList As List(Of Double), ByVal i As Integer, ByVal vec As Geometry.Vector3d)
+        Dim sampleAtStepDist = Sub(sampleList As List(Of Double), ByVal i As Integer, ByVal vec As SVCommon.Geometry.Vector3d)
                                    ' Try to determine surface height at major intersections
                                    Dim samplePt = plane.Point + i * vec
                                    Dim sampleZ = surface.GetInterpolatedElevation(samplePt.ToVector2d())
@@ -58,30 +58,30 @@ Public Module PlaneActions
         Return If(leftSampleList.Average() >= rightSampleList.Average(), SLOPE_DIRECTION.Left_To_Right, SLOPE_DIRECTION.Right_To_Left)
     End Function
 
-    Public Function IntersectWithSurface(ByVal ent As SlipPlane, ByVal rotationIndex As Integer, ByVal surface As SYMENIAEntities.GeometryNode) As Geometry.Polygon3d
+    Public Function IntersectWithSurface(ByVal ent As SlipPlane, ByVal rotationIndex As Integer, ByVal surface As SYMENIAEntities.GeometryNode) As SVCommon.Geometry.Polygon3d
         ' A negative rotationIndex uses the unrotated plane.
         Dim plane = If(rotationIndex < 0, ent.Plane, ent.GetRotatedPlanes()(rotationIndex))
-        Dim fromWidth, toWidth As Geometry.Vector3d
+        Dim fromWidth, toWidth As SVCommon.Geometry.Vector3d
         fromWidth = plane.Right
         toWidth = plane.Right
-        Dim fromPt = plane.Point - fromWidth * ent.Item(rotationIndex).LeftWidth
-        Dim toPt = plane.Point + toWidth * ent.Item(rotationIndex).RightWidth
+        Dim fromPt = plane.Point - fromWidth * ent.LimitsForRotation(rotationIndex).LeftWidth
+        Dim toPt = plane.Point + toWidth * ent.LimitsForRotation(rotationIndex).RightWidth
         Dim projPgy = ModelGeometry.ProjectLineOnSurface(surface, fromPt.ToVector2d, toPt.ToVector2d)
-        If projPgy Is Nothing OrElse projPgy.Count = 0 Then Return New Geometry.Polygon3d
+        If projPgy Is Nothing OrElse projPgy.Count = 0 Then Return New SVCommon.Geometry.Polygon3d
         ' Projected polygon should start on left side (relative to plane normal)
         If (projPgy(0) - plane.Point).Dot(plane.Right) > 0 Then projPgy.Reverse()
         Return projPgy
     End Function
 
-    Public Function ProjectGapOnSurface(ByVal ent As SlipPlane, ByVal surface As SYMENIAEntities.GeometryNode, ByVal gapLeft As Double, ByVal gapRight As Double) As Geometry.Polygon3d
+    Public Function ProjectGapOnSurface(ByVal ent As SlipPlane, ByVal surface As SYMENIAEntities.GeometryNode, ByVal gapLeft As Double, ByVal gapRight As Double) As SVCommon.Geometry.Polygon3d
         Dim plane = ent.Plane
-        Dim leftGapWidth, rightGapWidth As Geometry.Vector3d
+        Dim leftGapWidth, rightGapWidth As SVCommon.Geometry.Vector3d
         leftGapWidth = plane.Right * gapLeft
         rightGapWidth = plane.Right * gapRight
         Dim fromPt = plane.Point - leftGapWidth
         Dim toPt = plane.Point + rightGapWidth
         Dim projPgy = ModelGeometry.ProjectLineOnSurface(surface, fromPt.ToVector2d, toPt.ToVector2d)
-        If projPgy Is Nothing OrElse projPgy.Count = 0 Then Return New Geometry.Polygon3d
+        If projPgy Is Nothing OrElse projPgy.Count = 0 Then Return New SVCommon.Geometry.Polygon3d
         For i = 0 To projPgy.Count - 1
             projPgy(i).Z += 0.015
         Next
@@ -93,7 +93,7 @@ Public Module PlaneActions
         ' Elevations are rounded to 2 decimals and deduplicated so planes at one height share a
         ' single contour request.
         Dim sampleElevs = planes.Select(Function(s) Math.Round(s.Point.Z, 2)).Distinct().ToList()
-        Dim contourList = Algorithms.ModelGeometry.SmoothedContourLines(surface, sampleElevs, smoothingIterations, dataSource)
+        Dim contourList = ModelGeometry.SmoothedContourLines(surface, sampleElevs, smoothingIterations, dataSource)
         Dim fittedPlanes = New List(Of SVCommon.Geometry.Plane3d)
         For Each pl In planes
             Dim elev = pl.Point.Z

@@ -72,7 +72,7 @@ Namespace SOLROTOR
       'find closest contour
       Dim closestContour As Polyline3d = Nothing
 
-      Dim contourResults = ModelGeometry.SmoothedContourLines(dataSource.CompositeTopSurface, {point.Z}, smoothingIterations, dataSource)
+      Dim contourResults = SYMENIAUtilities.ModelGeometry.SmoothedContourLines(dataSource.CompositeTopSurface, {point.Z}, smoothingIterations, dataSource)
       Dim contours = contourResults(0)
 
       If contours Is Nothing OrElse contours.Count = 0 Then

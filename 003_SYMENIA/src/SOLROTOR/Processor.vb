@@ -184,7 +184,7 @@ Namespace SOLROTOR
 
 				result.Status = ChildResultStatus.Success
 
-				Dim [shared] As Slope_DEF.UnifiedSlipDescriptor = validSortedSlips.WhereMinimized(Function(s) s.Fos, Double.MaxValue)
+				Dim [shared] As Slope_DEF.UnifiedSlipDescriptor = WhereMinimized(validSortedSlips, Function(s) s.Fos, Double.MaxValue)
 				If is3d Then
 					rotationAngle = [shared].Slip3d.RotationAngle
 				End If
@@ -297,7 +297,7 @@ Namespace SOLROTOR
 			' collected.
 			Dim BEDataSource As New SYMENIASlopeBackEndDataSource(Constant.TotalMethodNumber, GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION)
 			outModel.svBEModelDataSource.svBESlopeDataSource = BEDataSource
-			GeneralCode.CopyFEDataIntoBE(parentModel.svFEModelDataSource, BEDataSource)
+			BackEnd.GeneralCode.CopyFEDataIntoBE(parentModel.svFEModelDataSource, BEDataSource)
 			BEDataSource.SlipOutlinesAreOffsets = True
 			' FE data is cleared only after being copied into the back end above.
 			outModel.svFEModelDataSource = Nothing

@@ -24,7 +24,7 @@ Public Class TransformInPlace
     Private ent As SlipPlane
     Private ds As SYMENIAFrontEndModelSource
     Private is3d As Boolean
-    Private plane As Geometry.Plane3d
+    Private plane As SVCommon.Geometry.Plane3d
     Private sas As SVSFEModels.EvneRa.Common.AnalysisSettings
 
 
@@ -78,7 +78,7 @@ Public Class TransformInPlace
 
         ' Set system type, etc.
         With ds
-            .SystemType = If(Me.is3d, SYSTEM_TYPE.THREED_SLOPE, SYSTEM_TYPE.EVNERA_2D)
+            .SystemType = If(Me.is3d, SYSTEM_TYPE.THREE_DIMMENSION, SYSTEM_TYPE.TWO_DIMMENSION)
             ' A fresh ChildInfo replaces any previous one, so Dirty starts False.
             .SolrotorChildInfo = New ChildInfo
             .SolrotorChildInfo.SlipEntity = ent
@@ -89,7 +89,7 @@ Public Class TransformInPlace
         End With
 
         ' Limits are copied from the chosen rotation; Transform2d may swap their sides.
-        Dim limits = New SlipPlane.SlopeLimits(ent(rotationInd))
+        Dim limits = New SlipPlane.SlopeLimits(ent.LimitsForRotation(rotationInd))
 
         If is3d Then
             Transform3d(limits)
@@ -121,8 +121,8 @@ Public Class TransformInPlace
         Dim endInside = ds.PointInsideRegions(slipEnd.X, slipEnd.Y)
         If Not startInside OrElse Not endInside Then
             ' We know the slip start-end line goes through at least one region, find out which one(s)
-            Dim intersectingRegionPoints = Algorithms.ModelGeometry.IntersectLineWithRegions(ds.OriginalRegionEntities.Select(Function(e) CType(e, GeometryNode)),
-                                                                           New Geometry.LineSegment2d(slipStart, slipEnd))
+            Dim intersectingRegionPoints = ModelGeometry.IntersectLineWithRegions(ds.OriginalRegionEntities.Select(Function(e) CType(e, GeometryNode)),
+                                                                           New SVCommon.Geometry.LineSegment2d(slipStart, slipEnd))
 
             If Not startInside Then
                 ' Start outside model, extend very slightly so that start is inside
@@ -138,13 +138,13 @@ Public Class TransformInPlace
             End If
         End If
 
-        sas.slopeDirectionStartPoint = New Geometry.SIMPLE_2D_POINT_D(slipStart.X, slipStart.Y)
-        sas.slopeDirectionEndPoint = New Geometry.SIMPLE_2D_POINT_D(slipEnd.X, slipEnd.Y)
+        sas.slopeDirectionStartPoint = New SVCommon.Geometry.SIMPLE_2D_POINT_D(slipStart.X, slipStart.Y)
+        sas.slopeDirectionEndPoint = New SVCommon.Geometry.SIMPLE_2D_POINT_D(slipEnd.X, slipEnd.Y)
         ' Wrapped into [0, 360). For example, an angle of -90 degrees becomes 270.
         sas.slopeDirectionAngle = (ConversionExtensions.ToDegreesFromRadians((slipEnd - slipStart).Angle()) + 360) Mod 360
 
         ds.SDSliceValue = slipStart.Y
-        ds.SDSliceOrigin = New Geometry.Vector3d(slipStart.X, slipStart.Y, 0)
+        ds.SDSliceOrigin = New SVCommon.Geometry.Vector3d(slipStart.X, slipStart.Y, 0)
         sas.RotationAngles.Clear()
         sas.SetSlipDirectionFromRotationAngle()
         ds.SolrotorChildInfo.SlopeDirection = If(slipStart.X > slipEnd.X, SLOPE_DIRECTION.Right_To_Left, SLOPE_DIRECTION.Left_To_Right)
@@ -193,7 +193,7 @@ Public Class TransformInPlace
         Dim intercept = plane.GetY(0, 0)
 
         ' Reverse direction of vertical plane if normal cancels out
-        Dim vertPlaneDir = New Geometry.Vector3d(-slope, 1, 0).Normalize()
+        Dim vertPlaneDir = New SVCommon.Geometry.Vector3d(-slope, 1, 0).Normalize()
         Dim sd = ent.SlopeDirection
         ' if either normal is not >1 or they aren't equal or opposite, the slope spin in the 3D to 2D view will be off.
         If (plane.Normal + vertPlaneDir).LengthXY() < 0.000001 Then
@@ -227,7 +227,7 @@ Public Class TransformInPlace
             .blnUseSecondLimit = ent.UseSecondarySlopeLimits
 
             ' Calculate slope limits in model coordinate space
-            Dim normal2d = New Geometry.Vector3d(plane.Normal)
+            Dim normal2d = New SVCommon.Geometry.Vector3d(plane.Normal)
             ' A 90-degree turn about Z gives the horizontal in-plane direction along which the
             ' left and right widths are measured.
             normal2d.RotateZ(90)

@@ -110,7 +110,7 @@ Namespace SVSBEMesh
                 ' Settings that already hold a variable list of a different length take the new
                 ' list. Their stored indexes are capped at the last valid index: with 20 names, an
                 ' index of 24 becomes 19. Settings with no variable list are left untouched.
-                If .ValueBlankingSettings?.VariableNames?.Count > 0 AndAlso
+                If If(.ValueBlankingSettings?.VariableNames?.Count, 0) > 0 AndAlso
                     .ValueBlankingSettings.VariableNames.Count <> .VariableNames.Count Then
                     .ValueBlankingSettings.VariableNames = .VariableNames
 
@@ -120,7 +120,7 @@ Namespace SVSBEMesh
                     Next
                 End If
 
-                If .FlowLineSettings?.VariableNames?.Count > 0 AndAlso
+                If If(.FlowLineSettings?.VariableNames?.Count, 0) > 0 AndAlso
                    .FlowLineSettings.VariableNames.Count <> .VariableNames.Count Then
                     .FlowLineSettings.VariableNames = .VariableNames
 
@@ -135,7 +135,7 @@ Namespace SVSBEMesh
                     Next
                 End If
 
-                If .ParticlePathSettings?.VariableNames?.Count > 0 AndAlso
+                If If(.ParticlePathSettings?.VariableNames?.Count, 0) > 0 AndAlso
                    .ParticlePathSettings.VariableNames.Count <> .VariableNames.Count Then
                     .ParticlePathSettings.VariableNames = .VariableNames
 

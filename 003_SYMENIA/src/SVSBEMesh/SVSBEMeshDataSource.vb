@@ -1127,15 +1127,15 @@ Namespace SVSBEMesh
                         Dim uValue As Double = 0.0
                         ' A component whose index is -1 counts as zero.
                         If uIndex <> -1 Then
-                            uValue = DirectCast(col.Zone.Datum(i, uIndex), Double)
+                            uValue = CDbl(col.Zone.Datum(i, uIndex))
                         End If
                         Dim vValue As Double = 0.0
                         If vIndex <> -1 Then
-                            vValue = DirectCast(col.Zone.Datum(i, vIndex), Double)
+                            vValue = CDbl(col.Zone.Datum(i, vIndex))
                         End If
                         Dim wValue As Double = 0.0
                         If wIndex <> -1 Then
-                            wValue = DirectCast(col.Zone.Datum(i, wIndex), Double)
+                            wValue = CDbl(col.Zone.Datum(i, wIndex))
                         End If
 
                         Dim value As Double
@@ -1675,8 +1675,8 @@ Namespace SVSBEMesh
             If svDataSource.HasSVFlux OrElse
                svDataSource.HasSVSolid Then
                 If isCurvilinear Then
-                    Dim ic As SYMENIAInitialConditions = svDataSource.InitialCondition(IC_VARIABLE_TYPE.SVFlux_Head, -1, -1)
-                    If ic.ICType = IC_DEFINITION_TYPE.NOT_DEFINED Then
+                    Dim ic As SYMENIAInitialConditions.INITIAL_CONDITIONS = svDataSource.InitialCondition(IC_VARIABLE_TYPE.SVFlux_Head, -1, -1)
+                    If ic.ICType = SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.NONE Then
                         isCurvilinear = False
                     End If
                 End If

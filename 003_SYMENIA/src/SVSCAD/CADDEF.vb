@@ -49,6 +49,15 @@ Namespace SVSCAD
         DASH_DOT_DOT = 4
     End Enum
 
+    ''' <summary>
+    ''' Axis of CADAxisSettings3D.axisType (0 is x, 1 is y, 2 is z, as in CADAxisSettings).
+    ''' </summary>
+    <Serializable()> Public Enum SYMENIA_AXIS_TYPE
+        SYMENIA_AXIS_X = 0
+        SYMENIA_AXIS_Y = 1
+        SYMENIA_AXIS_Z = 2
+    End Enum
+
 
     ''' <summary>
     ''' Scaling is stored as an XML attribute by member name, so renaming a member breaks saved XML.

@@ -737,6 +737,49 @@ Namespace SVSFEModels
                 Return True
             End Function
             ''' <summary>
+            ''' True when the id is one of the surfaces or surface boundaries this BC is applied to.
+            ''' </summary>
+            Public Function IsUsedBy(ByVal surfaceOrBoundaryID As Integer) As Boolean
+                Return AppliedSurfaceSurfaceIDs.Contains(surfaceOrBoundaryID) OrElse AppliedSurfaceBoundaryIDs.Contains(surfaceOrBoundaryID)
+            End Function
+
+            ''' <summary>
+            ''' True when any axis of the segment or point setting is considered in this stage.
+            ''' </summary>
+            Public Function IsInStage(ByVal stageIndex As Integer) As Boolean
+                For axis As Integer = 0 To 2
+                    If IsSegmentInStage(stageIndex, axis) OrElse IsPointInStage(stageIndex, axis) Then Return True
+                Next
+                Return False
+            End Function
+
+            ''' <summary>
+            ''' One flag per stage held in the staged axis lists (at least one).
+            ''' </summary>
+            Public ReadOnly Property IncludeInStagesList As List(Of Boolean)
+                Get
+                    Dim n As Integer = 1
+                    For Each l As List(Of Boolean) In {Free_Segment_X, Free_Segment_Y, Free_Segment_Z, Free_Point_X, Free_Point_Y, Free_Point_Z}
+                        If l IsNot Nothing Then n = Math.Max(n, l.Count)
+                    Next
+                    Return Enumerable.Range(0, n).Select(Function(i) IsInStage(i)).ToList()
+                End Get
+            End Property
+
+            Public Function ContainRefSegment(ByVal segmentID As Integer, ByVal isSegment As Boolean, ByVal treatZeroFluxAsUnassigned As Boolean) As Boolean
+                If isSegment Then Return ContainsReferenceSegment2D(segmentID)
+                Return ContainsReferencePoint2D(segmentID)
+            End Function
+
+            Public Function ContainRefSidewall(ByVal surfaceID As Integer, ByVal segmentID As Integer, ByVal treatZeroFluxAsUnassigned As Boolean) As Boolean
+                Return ContainsReferenceSidewall(surfaceID, segmentID)
+            End Function
+
+            Public Function ContainRefPoint(ByVal surfaceID As Integer, ByVal pointID As Integer, ByVal treatZeroFluxAsUnassigned As Boolean) As Boolean
+                Return ContainsReferencePoint3D(surfaceID, pointID)
+            End Function
+
+            ''' <summary>
             ''' Check if a segment is considered in this stage
             ''' </summary>
             Public Function IsSegmentInStage(ByVal stageIndex As Integer, ByVal axis As Integer) As Boolean
@@ -806,7 +849,7 @@ Namespace SVSFEModels
                 ' A Displacement type always shows the literal text "Displacement", whatever the
                 ' product display name is.
                 theDisplayName = SVSBCSettings.ProductBCDisplayName(GlobalSettings.SYMENIA_SOFTWARE.SVSOLID, Me.BCType(isSegment, axis, isLine))
-                If Me.BCType(isSegment, axis, isLine) = TYPE_BCCondition.Displacement Then
+                If Me.BCType(isSegment, axis, isLine) = SVSBCSettings.BC_TYPE_SVSolid.DISPLACEMENT Then
                     theDisplayName = "Displacement"
                 End If
 

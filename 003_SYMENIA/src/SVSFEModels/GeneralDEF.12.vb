@@ -251,6 +251,22 @@ Partial Public Class GeneralDEF
         End Function
 
         ''' <summary>
+        ''' True when the id is one of the surfaces or surface boundaries this BC is applied to.
+        ''' </summary>
+        Public Function IsUsedBy(surfaceOrBoundaryID As Integer) As Boolean
+            Return AppliedSurfaceSurfaceIDs.Contains(surfaceOrBoundaryID) OrElse AppliedSurfaceBoundaryIDs.Contains(surfaceOrBoundaryID)
+        End Function
+
+        ''' <summary>
+        ''' Seismic BCs are not staged: they count in every stage.
+        ''' </summary>
+        Public ReadOnly Property IncludeInStagesList As List(Of Boolean)
+            Get
+                Return New List(Of Boolean) From {True}
+            End Get
+        End Property
+
+        ''' <summary>
         ''' The argument is matched against point IDs, and every matching entry is removed across
         ''' all surfaces.
         ''' </summary>
@@ -544,7 +560,7 @@ Partial Public Class GeneralDEF
         Public Function DisplayName(isSegment As Boolean, axis As Integer, Optional isLine As Boolean = False) As String
             Dim s As String = ""
             s = SVSBCSettings.ProductBCDisplayName(GlobalSettings.SYMENIA_SOFTWARE.SVSEISMIC, Me.BCType(isSegment, axis, isLine))
-            If BCType(isSegment, axis, isLine) = BC_TREATMENT.FIXED Then
+            If BCType(isSegment, axis, isLine) = SVSBCSettings.BC_TYPE_SVSeismic.FIXED Then
                 s = "Displacement"  'special case for Seismic
             End If
             Return s

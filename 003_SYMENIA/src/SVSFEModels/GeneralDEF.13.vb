@@ -716,7 +716,7 @@ Partial Public Class GeneralDEF
                 ' included, reaches the final Return True.
                 Case SVSBCSettings.USER_BC_TYPE.NODAL_MASS_FORCE, SVSBCSettings.USER_BC_TYPE.NODAL_MASS_MOMENT, SVSBCSettings.USER_BC_TYPE.Continue ' This is only for analysis but, so long as ONLY analysis can set /continue/, we can add it to this section as always needing zero expressions
                     Return False
-                Case SVSBCSettings.USER_BC_TYPE.SESIMIC_DYNAMIC_DISPLACEMENT, SVSBCSettings.USER_BC_TYPE.SESIMIC_DYNAMIC_FORCE
+                Case SVSBCSettings.USER_BC_TYPE.SESIMIC_DYNAMIC_DIPLACEMENT, SVSBCSettings.USER_BC_TYPE.SESIMIC_DYNAMIC_FORCE
                     Return False
             End Select
             Return True

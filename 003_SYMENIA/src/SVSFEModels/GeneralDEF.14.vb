@@ -21,75 +21,75 @@ Partial Public Class GeneralDEF
 
 #Region "Get and Set Value Functions"
         'Store a value inside the data structure
-        WriteOnly Property BCConstant(ByVal theSystemType As SYSTEM_TYPE, ByVal isSegment As Boolean, ByVal axis As Integer,
-                             Optional isLine As Boolean = False) As String
+        ' WriteOnly Property BCConstant(ByVal theSystemType As SYSTEM_TYPE, ByVal isSegment As Boolean, ByVal axis As Integer,
+                             ' Optional isLine As Boolean = False) As String
 
-            Set(ByVal value As String)
+            ' Set(ByVal value As String)
                 ' A segment flag takes precedence over isLine, so a call with both set writes the
                 ' _S constants. An empty value is ignored and the stored constant is kept. A
                 ' constant is stored only when ConstantRequired agrees for this system type, kind
                 ' and axis. Axes are 0, 1 and 2 for X, Y and Z, and any other axis throws even
                 ' when the value is empty.
-                If isSegment Then
+                ' If isSegment Then
                     'X axis
-                    If axis = 0 Then
-                        If ConstantRequired(theSystemType, isSegment, axis, isLine) AndAlso value <> "" Then
-                            BCConstant_X_S = value
-                        End If
+                    ' If axis = 0 Then
+                        ' If ConstantRequired(theSystemType, isSegment, axis, isLine) AndAlso value <> "" Then
+                            ' BCConstant_X_S = value
+                        ' End If
                         'Y axis
-                    ElseIf axis = 1 Then
-                        If ConstantRequired(theSystemType, isSegment, axis, isLine) AndAlso value <> "" Then
-                            BCConstant_Y_S = value
-                        End If
+                    ' ElseIf axis = 1 Then
+                        ' If ConstantRequired(theSystemType, isSegment, axis, isLine) AndAlso value <> "" Then
+                            ' BCConstant_Y_S = value
+                        ' End If
                         'Z axis
-                    ElseIf axis = 2 Then
-                        If ConstantRequired(theSystemType, isSegment, axis, isLine) AndAlso value <> "" Then
-                            BCConstant_Z_S = value
-                        End If
-                    Else
-                        Throw New ArgumentException("Invalid segment axis " & axis & "!")
-                    End If
-                ElseIf isLine Then
+                    ' ElseIf axis = 2 Then
+                        ' If ConstantRequired(theSystemType, isSegment, axis, isLine) AndAlso value <> "" Then
+                            ' BCConstant_Z_S = value
+                        ' End If
+                    ' Else
+                        ' Throw New ArgumentException("Invalid segment axis " & axis & "!")
+                    ' End If
+                ' ElseIf isLine Then
                     'X axis
-                    If axis = 0 Then
-                        If ConstantRequired(theSystemType, isSegment, axis, isLine) AndAlso value <> "" Then
-                            BCConstant_X_L = value
-                        End If
+                    ' If axis = 0 Then
+                        ' If ConstantRequired(theSystemType, isSegment, axis, isLine) AndAlso value <> "" Then
+                            ' BCConstant_X_L = value
+                        ' End If
                         'Y axis
-                    ElseIf axis = 1 Then
-                        If ConstantRequired(theSystemType, isSegment, axis, isLine) AndAlso value <> "" Then
-                            BCConstant_Y_L = value
-                        End If
+                    ' ElseIf axis = 1 Then
+                        ' If ConstantRequired(theSystemType, isSegment, axis, isLine) AndAlso value <> "" Then
+                            ' BCConstant_Y_L = value
+                        ' End If
                         'Z axis
-                    ElseIf axis = 2 Then
-                        If ConstantRequired(theSystemType, isSegment, axis, isLine) AndAlso value <> "" Then
-                            BCConstant_Z_L = value
-                        End If
-                    Else
-                        Throw New ArgumentException("Invalid line segment axis " & axis & "!")
-                    End If
-                Else
+                    ' ElseIf axis = 2 Then
+                        ' If ConstantRequired(theSystemType, isSegment, axis, isLine) AndAlso value <> "" Then
+                            ' BCConstant_Z_L = value
+                        ' End If
+                    ' Else
+                        ' Throw New ArgumentException("Invalid line segment axis " & axis & "!")
+                    ' End If
+                ' Else
                     'X axis
-                    If axis = 0 Then
-                        If ConstantRequired(theSystemType, isSegment, axis, isLine) AndAlso value <> "" Then
-                            BCConstant_X_P = value
-                        End If
+                    ' If axis = 0 Then
+                        ' If ConstantRequired(theSystemType, isSegment, axis, isLine) AndAlso value <> "" Then
+                            ' BCConstant_X_P = value
+                        ' End If
                         'Y axis
-                    ElseIf axis = 1 Then
-                        If ConstantRequired(theSystemType, isSegment, axis, isLine) AndAlso value <> "" Then
-                            BCConstant_Y_P = value
-                        End If
+                    ' ElseIf axis = 1 Then
+                        ' If ConstantRequired(theSystemType, isSegment, axis, isLine) AndAlso value <> "" Then
+                            ' BCConstant_Y_P = value
+                        ' End If
                         'Z axis
-                    ElseIf axis = 2 Then
-                        If ConstantRequired(theSystemType, isSegment, axis, isLine) AndAlso value <> "" Then
-                            BCConstant_Z_P = value
-                        End If
-                    Else
-                        Throw New ArgumentException("Invalid point axis " & axis & "!")
-                    End If
-                End If
-            End Set
-        End Property
+                    ' ElseIf axis = 2 Then
+                        ' If ConstantRequired(theSystemType, isSegment, axis, isLine) AndAlso value <> "" Then
+                            ' BCConstant_Z_P = value
+                        ' End If
+                    ' Else
+                        ' Throw New ArgumentException("Invalid point axis " & axis & "!")
+                    ' End If
+                ' End If
+            ' End Set
+        ' End Property
 
 #End Region
     End Class
@@ -621,10 +621,10 @@ Partial Public Class GeneralDEF
         <XmlElement("Times1")>
         Public Property XMLVerificationTimesList() As String
             Get
-                Return Array1DToString(VerificationTime, -1)
+                Return SVCommon.Utilities.Conversion.Array1DToString(VerificationTime, -1)
             End Get
             Set(ByVal value As String)
-                VerificationTime = StringToArrayList1D_Double(value)
+                VerificationTime = SVCommon.Utilities.Conversion.StringToArrayList1D_Double(value)
             End Set
         End Property
 
@@ -637,10 +637,10 @@ Partial Public Class GeneralDEF
         <XmlElement("Observed_Values_List")>
         Public Property XMLObservedValuesList() As String
             Get
-                Return Array1DToString(ObservedValueList, -1)
+                Return SVCommon.Utilities.Conversion.Array1DToString(ObservedValueList, -1)
             End Get
             Set(ByVal value As String)
-                ObservedValueList = StringToArrayList1D_Double(value)
+                ObservedValueList = SVCommon.Utilities.Conversion.StringToArrayList1D_Double(value)
             End Set
         End Property
         <XmlIgnore>
@@ -848,34 +848,76 @@ Partial Public Class GeneralDEF
         ''' </summary>
         ''' <remarks></remarks>
         Public Property OutputVarListSVFlux() As String
+            Get
+                Return _OutputVarListSVFlux
+            End Get
+            Set(ByVal value As String)
+                _OutputVarListSVFlux = value
+            End Set
+        End Property
 
         ''' <summary>
         ''' This saves the selection for Variables for the next time we edit a file.
         ''' </summary>
         ''' <remarks></remarks>
         Public Property OutputVarListChemFlux() As String
+            Get
+                Return _OutputVarListChemFlux
+            End Get
+            Set(ByVal value As String)
+                _OutputVarListChemFlux = value
+            End Set
+        End Property
         ''' <summary>
         ''' This saves the selection for Variables for the next time we edit a file.
         ''' </summary>
         ''' <remarks></remarks>
 
         Public Property OutputVarListSVHeat() As String
+            Get
+                Return _OutputVarListSVHeat
+            End Get
+            Set(ByVal value As String)
+                _OutputVarListSVHeat = value
+            End Set
+        End Property
         ''' <summary>
         ''' This saves the selection for Variables for the next time we edit a file.
         ''' </summary>
         ''' <remarks></remarks>
         Public Property OutputVarListSVAirFlow() As String
+            Get
+                Return _OutputVarListSVAirFlow
+            End Get
+            Set(ByVal value As String)
+                _OutputVarListSVAirFlow = value
+            End Set
+        End Property
         ''' <summary>
         ''' This saves the selection for Variables for the next time we edit a file.
         ''' </summary>
         ''' <remarks></remarks>
 
         Public Property OutputVarListSVSolid() As String
+            Get
+                Return _OutputVarListSVSolid
+            End Get
+            Set(ByVal value As String)
+                _OutputVarListSVSolid = value
+            End Set
+        End Property
         ''' <summary>
         ''' This saves the selection for Variables for the next time we edit a file.
         ''' </summary>
         ''' <remarks></remarks>
         Public Property OutputVarListSVSeismic() As String
+            Get
+                Return _OutputVarListSVSeismic
+            End Get
+            Set(ByVal value As String)
+                _OutputVarListSVSeismic = value
+            End Set
+        End Property
 
 
 #End Region

@@ -9,6 +9,21 @@ Namespace SVSFEModels
 
 Partial Public Class GeneralDEF
 
+    ''' <summary>
+    ''' cutDirection values of a 3D-to-2D cut as Geometry.10 reads them: 0 a section at constant X,
+    ''' 1 at constant plan Z, 2 the sloped section y = a*x + b (the Y branch of the EvneRa 3D cut).
+    ''' </summary>
+    Public Enum AXIS_DIRECTION_INDEX
+        X = 0
+        Z = 1
+        Y = 2
+    End Enum
+
+    ''' <summary>boundMark of a mesh node; 0 is an interior node.</summary>
+    Public Enum STRONGWEAK_BOUNDARY
+        STRONG_BOUNDARY_TOP = 1
+    End Enum
+
     <Serializable()>
     Public Enum SURFACE_MAX_MIN_OPTION
         NONE

@@ -6,7 +6,7 @@ Imports Microsoft.Win32
 Imports SYMENIA.Utilities
 Imports SYMENIA.Prinotec
 Imports SYMENIA.PRINOTECOutputDEF
-Imports SYMENIA.SVSFEModels.GlobalSettings
+Imports SYMENIA.GlobalSettings
 
 Namespace SVSFEModels
     Partial Public Class GeneralDEF

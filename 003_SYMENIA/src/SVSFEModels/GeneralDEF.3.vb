@@ -5,7 +5,7 @@ Namespace SVSFEModels
 Partial Public Class GeneralDEF
 #Region "Units"
     Partial Public Class UNITS
-        Public Const Density_of_water As Single = 1000  'kg/m3
+        ' Public Const Density_of_water As Single = 1000  'kg/m3
         ''' <summary>
         ''' Maps a parameter key to a display unit label for metric or imperial units. The first
         ''' matching key wins. A key that matches no branch, or an empty key, returns an empty

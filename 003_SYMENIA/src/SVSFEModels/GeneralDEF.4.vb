@@ -3,12 +3,12 @@ Partial Public Class GeneralDEF
 
     Partial Public Class UNITS
         'English to metric / #/ft^2 to #/m^2
-        Public Const METERStoFEET As Single = 3.28084
-        Public Const KPATOPSF As Single = 20.885
-        Public Const PSFTOKPA As Single = 0.0478813
-        Public Const KGM3TOLBFT3 As Single = 0.062473
-        Public Const LBFT3TOKGM3 As Single = 16.0185
-        Public Const Density_of_water As Single = 1000 'kg/m^3
+        ' Public Const METERStoFEET As Single = 3.28084
+        ' Public Const KPATOPSF As Single = 20.885
+        ' Public Const PSFTOKPA As Single = 0.0478813
+        ' Public Const KGM3TOLBFT3 As Single = 0.062473
+        ' Public Const LBFT3TOKGM3 As Single = 16.0185
+        ' Public Const Density_of_water As Single = 1000 'kg/m^3
 
         ''' <summary>
         ''' Converts sngValue in the direction set by ImperialToMetric, keyed by the quantity name.

@@ -14,14 +14,14 @@ Partial Public Class GeneralDEF
         ''' FEETTOMETERS. The two are not exact reciprocals, since their product is about
         ''' 1.00000003, so a round trip can differ in the last digits.
         ''' </summary>
-        Public Const METERStoFEET As Single = 3.28084
-        Public Const KMTOMILES As Single = 0.6213712
-        Public Const MILESTOKM As Single = 1.609344
+        ' Public Const METERStoFEET As Single = 3.28084
+        ' Public Const KMTOMILES As Single = 0.6213712
+        ' Public Const MILESTOKM As Single = 1.609344
         ''' <summary>
         ''' Every "km" and "mile" path also uses this constant as the metres-per-kilometre factor,
         ''' so changing it changes all of those results.
         ''' </summary>
-        Public Const Density_of_water As Single = 1000
+        ' Public Const Density_of_water As Single = 1000
 
 
         ''' <summary>

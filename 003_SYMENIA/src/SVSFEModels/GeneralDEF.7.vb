@@ -9,7 +9,7 @@ Partial Public Class GeneralDEF
         ''' <summary>
         ''' This is the factor between m and km, also used when chaining through km toward mile.
         ''' </summary>
-        Public Const NTOKN As Double = 1000.0
+        ' Public Const NTOKN As Double = 1000.0
 
 #End Region
 

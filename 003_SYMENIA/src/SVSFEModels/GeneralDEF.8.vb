@@ -562,6 +562,43 @@ Partial Public Class GeneralDEF
             Next
         End Sub
 
+        ''' <summary>
+        ''' True when the id is one of the surfaces or surface boundaries this BC is applied to.
+        ''' </summary>
+        Public Function IsUsedBy(surfaceOrBoundaryID As Integer) As Boolean
+            Return AppliedSurfaceSurfaceIDs.Contains(surfaceOrBoundaryID) OrElse AppliedSurfaceBoundaryIDs.Contains(surfaceOrBoundaryID)
+        End Function
+
+        ''' <summary>
+        ''' One flag per stage; without staging the BC counts in every stage.
+        ''' </summary>
+        Public ReadOnly Property IncludeInStagesList As List(Of Boolean)
+            Get
+                If blnStage_CBC AndAlso StageValueList_CBC IsNot Nothing Then Return StageValueList_CBC
+                Return Enumerable.Repeat(True, If(StageValueList_CBC Is Nothing, 1, Math.Max(1, StageValueList_CBC.Count))).ToList()
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' 2D reference check: a segment, or else a point (stored as a boundary reference). With
+        ''' treatZeroFluxAsUnassigned a zero flux BC counts as not assigned.
+        ''' </summary>
+        Public Function ContainRefSegment(segmentID As Integer, isSegment As Boolean, treatZeroFluxAsUnassigned As Boolean) As Boolean
+            If treatZeroFluxAsUnassigned AndAlso Me(GlobalSettings.SoftwareID) = SVSBCSettings.USER_BC_TYPE.Zero_Flux Then Return False
+            If isSegment Then Return ContainsReferenceSegment(segmentID)
+            Return AppliedSurfaceBoundaryIDs.Contains(segmentID)
+        End Function
+
+        Public Function ContainRefSidewall(surfaceID As Integer, segmentID As Integer, treatZeroFluxAsUnassigned As Boolean) As Boolean
+            If treatZeroFluxAsUnassigned AndAlso Me(GlobalSettings.SoftwareID) = SVSBCSettings.USER_BC_TYPE.Zero_Flux Then Return False
+            Return ContainsReferenceSidewall(surfaceID, segmentID)
+        End Function
+
+        Public Function ContainRefPoint(surfaceID As Integer, pointID As Integer, treatZeroFluxAsUnassigned As Boolean) As Boolean
+            If treatZeroFluxAsUnassigned AndAlso Me(GlobalSettings.SoftwareID) = SVSBCSettings.USER_BC_TYPE.Zero_Flux Then Return False
+            Return ContainsReferenceBoundary(surfaceID, pointID)
+        End Function
+
         Public Sub ClearAllReferences()
             AppliedSegmentIDs.Clear()
             AppliedSidewallSegmentIDs.Clear()

@@ -13,9 +13,17 @@ Namespace SVSFEModels
             ''' Only Single is declared as an item type, so the XmlSerializer writes and reads back
             ''' only Single values from this list.
             ''' </summary>
-            <XmlArray("Data")>
-            <XmlArrayItem("D", GetType(Single))>
-            Public BCData As ArrayList
+            ' <XmlArray("Data")>
+            ' <XmlArrayItem("D", GetType(Single))>
+            ' Public BCData As ArrayList
+
+            ''' <summary>
+            ''' Climate-related values of BCType; climate is 14 in every product's BC type enum.
+            ''' </summary>
+            Public Enum ClimateRelatedBCType As Integer
+                CBC = 14
+            End Enum
+
 
             ''' <summary>
             ''' This property is a per-product view of BCType and is not saved. BCType alone carries

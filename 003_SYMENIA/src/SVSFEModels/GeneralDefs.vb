@@ -10,24 +10,24 @@ Namespace SVSFEModels
             '***************************************
             'Unit conversions and constants
             '***************************************
-            Public Const FEETTOMETERS As Single = 0.3048                 'ft->m, PG->P
+            ' Public Const FEETTOMETERS As Single = 0.3048                 'ft->m, PG->P
             ''' <summary>
             ''' BTUTOJ times JTOBTU is about 0.99998, so a round trip through both drifts slightly.
             ''' </summary>
-            Public Const BTUTOJ As Single = 1055.056                     'BTU->J, linear thermal conductivity
-            Public Const JTOBTU As Single = 0.0009478                    'j->BTU, linear thermal conductivity
+            ' Public Const BTUTOJ As Single = 1055.056                     'BTU->J, linear thermal conductivity
+            ' Public Const JTOBTU As Single = 0.0009478                    'j->BTU, linear thermal conductivity
             ''' <summary>
             ''' KGTOLB times LBTOKG is about 1.000002, so these two are reciprocals only to about
             ''' six figures.
             ''' </summary>
-            Public Const KGTOLB As Single = 2.20459
-            Public Const LBTOKG As Single = 0.4536
-            Public Const KNTOLBS As Single = 224.80894
-            Public Const LBSTOKN As Single = 0.0044482215
+            ' Public Const KGTOLB As Single = 2.20459
+            ' Public Const LBTOKG As Single = 0.4536
+            ' Public Const KNTOLBS As Single = 224.80894
+            ' Public Const LBSTOKN As Single = 0.0044482215
             ''' <summary>
             ''' This scales by 1000 in the "concentration" case.
             ''' </summary>
-            Public Const NTOKN As Double = 1000.0# ' KN->N
+            ' Public Const NTOKN As Double = 1000.0# ' KN->N
 
             '***************************************
             'Unit conversion function.

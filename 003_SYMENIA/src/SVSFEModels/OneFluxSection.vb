@@ -265,7 +265,7 @@ Public Class OneFluxSection
         svDataSource.ArtWorks.ArtTexts.ItemByKey(FluxSectionLabelID).Caption = "NP"
     End Sub
     Public Sub UpdateNetPercolationCoordinate(svDataSource As SYMENIAFrontEndModelSource)
-        If svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.SYS_SYMENIA AndAlso AutoAdjustNetPercolation Then
+        If svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V AndAlso AutoAdjustNetPercolation Then
             Dim y As Double
             ' Without an edge value the line and label stay where they are.
             If Geometry.GetEdge(svDataSource, False, False, True, y) Then
@@ -307,7 +307,7 @@ Public Class OneFluxSection
     Public Function ShowFluxSectionForCurrentStage(svDataSource As SYMENIAFrontEndModelSource) As Boolean
         ' Only SYS_SYMENIA models are filtered by stage; lines with fewer than two vertices are
         ' always shown.
-        If svDataSource.SystemType <> GeneralDEF.SYSTEM_TYPE.SYS_SYMENIA Then
+        If svDataSource.SystemType <> GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
             Return True
         End If
         Dim aRegionPoly = Polyline()
@@ -318,7 +318,7 @@ Public Class OneFluxSection
             Dim nRegionIndex As Integer
             ' Visibility depends only on the region holding the first vertex; no region means
             ' hidden.
-            Geometry.PointInsideRegions(GeneralDEF.SYSTEM_TYPE.SYS_SYMENIA, svDataSource.RegionInfoList, pVertex(0).X, pVertex(0).Y, nRegionIndex)
+            Geometry.PointInsideRegions(GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V, svDataSource.RegionInfoList, pVertex(0).X, pVertex(0).Y, nRegionIndex)
             If nRegionIndex = -1 Then
                 Return False
             Else

@@ -127,7 +127,7 @@ Namespace SVSFEModels
         End Property
 
         Public Function Clone() As Object Implements ICloneable.Clone
-            Return CType(CloneObject(Me), OnePileLoad)
+            Return CType(SYMENIAUtilities.Miscelllaneous.CloneObject(Me), OnePileLoad)
         End Function
 
         ''' <summary>

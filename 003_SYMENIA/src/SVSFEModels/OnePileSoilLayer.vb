@@ -54,7 +54,7 @@ Namespace SVSFEModels
 
 
         Public Function Clone() As Object Implements ICloneable.Clone
-            Return CType(CloneObject(Me), OnePileSoilLayer)
+            Return CType(SYMENIAUtilities.Miscelllaneous.CloneObject(Me), OnePileSoilLayer)
         End Function
 
     End Class

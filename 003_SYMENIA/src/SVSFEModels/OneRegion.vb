@@ -5,7 +5,7 @@ Imports SYMENIA.CalroTec.Geometry
 Imports SYMENIA.CalroTec.Extensions
 Imports SYMENIA.SVSFEModels.EvneRa.Common
 Imports SYMENIA.SVSFEModels.SYMENIAInitialConditions
-Imports SYMENIA.SVSFEModels.GlobalSettings
+Imports SYMENIA.GlobalSettings
 Imports SYMENIA.SVSFEModels.GeneralDEF
 
 Namespace SVSFEModels
@@ -674,6 +674,22 @@ Public Class OneRegion
                 theIC = Me.InitialCondition(ICProcess, theICList, theSolver, blnTransient, blnConsolidation, blnSatLSC)
             End If
             Return theIC
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The region's initial condition for a process on one layer (1-based), read from the stored
+    ''' layer list itself, so a default it creates and values callers write into it are kept.
+    ''' </summary>
+    <XmlIgnore>
+    Default Public ReadOnly Property LayerInitialCondition(ICProcess As IC_VARIABLE_TYPE, layerNumber As Integer,
+                                       theSolver As GlobalSettings.SOLVER, blnTransient As Boolean,
+                                       blnConsolidation As Boolean, blnSatLSC As Boolean) As INITIAL_CONDITIONS
+        Get
+            While Me.ICList.Count < layerNumber
+                Me.ICList.Add(New List(Of INITIAL_CONDITIONS))
+            End While
+            Return Me.InitialCondition(ICProcess, Me.ICList(layerNumber - 1), theSolver, blnTransient, blnConsolidation, blnSatLSC)
         End Get
     End Property
 

@@ -149,7 +149,7 @@ Namespace SVSFEModels
             ' A vertical segment has _deltaX = 0, so the slope becomes positive or negative
             ' infinity, or NaN when both ends coincide.
             _slope = _deltaY / _deltaX
-            _length = Distance.Compute(_endX, _endY, X, Y)
+            _length = Math.Sqrt((X - _endX) ^ 2 + (Y - _endY) ^ 2)
             _midX = (_endX + X) / 2.0
             _midY = (_endY + Y) / 2.0
         End Sub
@@ -315,9 +315,9 @@ Namespace SVSFEModels
             End If
             ' Also runs when nothing was modified but the point has no name yet.
             If blnModified OrElse svDataSource.GlobalModelSettings.FlexPDEMeshSettings.AllPointSettings.ItemByKey(Me.Key).BoundaryName = "" Then
-                ' Only index 0, or flow and one-dimension-H systems, keep a name. Any other point
+                ' Only index 0, or one-dimension V and H systems, keep a name. Any other point
                 ' loses it, even one it already had.
-                If index = 0 OrElse svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.FLOW_SYSTEM OrElse svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H Then
+                If index = 0 OrElse svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V OrElse svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H Then
                     If svDataSource.GlobalModelSettings.FlexPDEMeshSettings.AllPointSettings.ItemByKey(Me.Key).BoundaryName = "" Then
                         svDataSource.GlobalModelSettings.FlexPDEMeshSettings.AllPointSettings.ItemByKey(Me.Key).BoundaryName = svDataSource.GetUniqueBoundaryName()
                     End If
@@ -394,7 +394,7 @@ Namespace SVSFEModels
                                         PointNext = .Item(prevIndex)
                                     End If
 
-                                    If PointThis.EquivalentTo(Me) Then
+                                    If PointThis.EquivalentTo(Me, 9) Then
                                         isRegionPoint = True
                                         Dim v1X As Double = PointPrev.X - PointThis.X, v1Y As Double = PointPrev.Y - PointThis.Y
                                         Dim v2X As Double = PointNext.X - PointThis.X, v2Y As Double = PointNext.Y - PointThis.Y

@@ -137,7 +137,7 @@ Public Class OneRiver
   Public Function GeneratePointsForMesh(svDataSource As SYMENIAFrontEndModelSource) As SVCommon.Geometry.Polygon3d
 
     Dim points3d As New SVCommon.Geometry.Polygon3d
-    Dim modelType As SVClassGlobal = svDataSource.SystemType
+    Dim modelType As GeneralDEF.SYSTEM_TYPE = svDataSource.SystemType
 
     Dim x1, y1, x2, y2, segment_length, elevation_spacing As Double
 

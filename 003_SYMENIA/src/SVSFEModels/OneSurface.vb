@@ -531,10 +531,10 @@ Namespace SVSFEModels
         <XmlElement("Grid_Xs")>
         Public Property XMLGridXs() As String
             Get
-                Return Array1DToString(GridXs, -1)
+                Return SVCommon.Utilities.Conversion.Array1DToString(GridXs, -1)
             End Get
             Set(value As String)
-                GridXs = StringToList1D_Double(value)
+                GridXs = SVCommon.Utilities.Conversion.StringToList1D_Double(value)
             End Set
         End Property
 
@@ -560,10 +560,10 @@ Namespace SVSFEModels
         <XmlElement("Grid_Ys")>
         Public Property XMLGridYs() As String
             Get
-                Return Array1DToString(GridYs, -1)
+                Return SVCommon.Utilities.Conversion.Array1DToString(GridYs, -1)
             End Get
             Set(value As String)
-                GridYs = StringToList1D_Double(value)
+                GridYs = SVCommon.Utilities.Conversion.StringToList1D_Double(value)
             End Set
         End Property
 
@@ -587,10 +587,10 @@ Namespace SVSFEModels
         <XmlElement("Grid_Zs")>
         Public Property XMLGridZs() As String
             Get
-                Return GridZToString(GridZs, -1)
+                Return SVCommon.Utilities.Conversion.GridZToString(GridZs, -1)
             End Get
             Set(value As String)
-                GridZs = StringToGridZ(value)
+                GridZs = SVCommon.Utilities.Conversion.StringToGridZ(value)
             End Set
         End Property
 
@@ -622,7 +622,7 @@ Namespace SVSFEModels
                 Return Nothing
             End Get
             Set(ByVal value As String)
-                _meshNodes = StringToPolygon3D(value)
+                _meshNodes = SVCommon.Utilities.Conversion.StringToPolygon3D(value)
             End Set
         End Property
         ''' <summary>
@@ -666,7 +666,7 @@ Namespace SVSFEModels
                 Return Nothing
             End Get
             Set(ByVal value As String)
-                _meshIndexes = StringToList1D_Integer(value)
+                _meshIndexes = SVCommon.Utilities.Conversion.StringToList1D_Integer(value)
             End Set
         End Property
         ''' <summary>

@@ -46,7 +46,7 @@ Public Class PWP
 
             If objSYMENIAModel.svFEModelDataSource.HasEvneRa OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.GP AndAlso objSYMENIAModel.svFEModelDataSource.HasSVSolid) Then
 
-                If RapidDrawdownStage = Constant.RAPID_DRAWDOWN_STAGES.NOT_Performed_OR_First_Stage _
+                If RapidDrawdownStage = Constant.RAPID_DRAWDOWN_STAGES.None _
                     OrElse RapidDrawdownStage = Constant.RAPID_DRAWDOWN_STAGES.First_Stage Then
                     '// If it is not rapid drawdown, use the firstStageSet, 
                     '//If it is rapid drawdown, use the firstStageSet to calculate the initial condition

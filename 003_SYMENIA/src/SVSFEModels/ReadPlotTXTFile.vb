@@ -2,7 +2,7 @@ Option Strict On
 Imports System.Globalization.CultureInfo
 Imports System.IO
 Imports SYMENIA.CalroTec.Geometry
-Imports SYMENIA.GeneralDEF
+Imports SYMENIA.SVSFEModels.GeneralDEF
 Imports SYMENIA.Model
 
 

@@ -214,6 +214,12 @@ Public Class SVSBCSettings
         ''' "SEISMIC_NONREFLECTING" row.
         ''' </summary>
         SEISMIC_NONREFLECTING
+        NotApplicable
+        NODAL_MASS_FORCE
+        NODAL_MASS_MOMENT
+        Surface_Contact_Condition
+        Surface_Contact_Jump_Fracture_Property
+        DistributedLoad
 
     End Enum
 
@@ -788,7 +794,7 @@ Public Class SVSBCSettings
                         ' initial condition type is set.
                         If svDataSource.TransientProblem OrElse
                                 svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head, -1, -1).ICScope = SYMENIAInitialConditions.IC_SCOPE.PER_REGION OrElse
-                                svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head, -1, -1).ICType <> SYMENIAInitialConditions.IC_TYPE.NONE Then
+                                svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head, -1, -1).ICType <> SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.NONE Then
                             ' In 3D, FEHM gets no excess pore pressure type; in 2D the constant
                             ' one is still offered under FEHM.
                             If Not blnIsFEHM Then
@@ -924,7 +930,7 @@ Public Class SVSBCSettings
 
                         If svDataSource.TransientProblem OrElse
                                 svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head, -1, -1).ICScope = SYMENIAInitialConditions.IC_SCOPE.PER_REGION OrElse
-                                svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head, -1, -1).ICType <> SYMENIAInitialConditions.IC_TYPE.NONE Then
+                                svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head, -1, -1).ICType <> SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.NONE Then
                             lstUserBCs.Add(USER_BC_TYPE.Excess_Pore_Pressure_Constant)
                             If Not blnIsFEHM AndAlso Not blnIsDYNAFLOW Then
                                 lstUserBCs.Add(USER_BC_TYPE.Excess_Pore_Pressure_Expression) 'Do not show 
@@ -1021,7 +1027,7 @@ Public Class SVSBCSettings
 
                             If svDataSource.TransientProblem OrElse
                                     svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head, -1, -1).ICScope = SYMENIAInitialConditions.IC_SCOPE.PER_REGION OrElse
-                                    svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head, -1, -1).ICType <> SYMENIAInitialConditions.IC_TYPE.NONE Then
+                                    svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head, -1, -1).ICType <> SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.NONE Then
                                 lstUserBCs.Add(USER_BC_TYPE.Excess_Pore_Pressure_Constant)
                                 If Not blnIsFEHM AndAlso Not blnIsDYNAFLOW Then
                                     lstUserBCs.Add(USER_BC_TYPE.Excess_Pore_Pressure_Expression) 'Do not show 
@@ -1114,7 +1120,7 @@ Public Class SVSBCSettings
                         End If
                         If svDataSource.TransientProblem OrElse
                                 svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head, -1, -1).ICScope = SYMENIAInitialConditions.IC_SCOPE.PER_REGION OrElse
-                                svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head, -1, -1).ICType <> SYMENIAInitialConditions.IC_TYPE.NONE Then
+                                svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head, -1, -1).ICType <> SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.NONE Then
                             lstUserBCs.Add(USER_BC_TYPE.Excess_Pore_Pressure_Constant)
                             If Not blnIsFEHM AndAlso Not blnIsDYNAFLOW Then lstUserBCs.Add(USER_BC_TYPE.Excess_Pore_Pressure_Expression) 'Do not show 
                             If svDataSource.TransientProblem Then
@@ -1184,7 +1190,7 @@ Public Class SVSBCSettings
                         End If
                         If svDataSource.TransientProblem OrElse
                                 svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head, -1, -1).ICScope = SYMENIAInitialConditions.IC_SCOPE.PER_REGION OrElse
-                                svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head, -1, -1).ICType <> SYMENIAInitialConditions.IC_TYPE.NONE Then
+                                svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head, -1, -1).ICType <> SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.NONE Then
                             If Not blnSVFLUXGP Then
                                 lstUserBCs.Add(USER_BC_TYPE.Excess_Pore_Pressure_Constant)
                                 If Not blnIsDYNAFLOW Then
@@ -1737,8 +1743,8 @@ Public Class SVSBCSettings
         As Color
         ' The SVSOLID fill palette comes from the caller's view template, so the same constraint
         ' combination can colour differently under another template.
-        Dim clrPalette As ColorPaletteViewTemplate = viewTemplate.AllColorPaletteViewTemplates(
-            GlobalViewTemplateSettings.ColorPaletteTemplate.SVSolidBCFillColor)
+        Dim clrPalette As ColorPaletteViewTemplate = viewTemplate.AllColorPaletteViewTemplates.ItemByKey(
+            LanroRenTemplate.COLOR_PALETTE_SOILS_KEY)
         ' X adds 1 or 2, Y adds 3 or 6 and Z adds 9 or 18, so each axis is one base-3 digit (0
         ' unconstrained, 1 fixed, 2 displacement). Each of the 27 combinations gets a distinct
         ' index from 0 to 26; for example, Y fixed and Z displacement give 3 + 18 = 21.

@@ -471,12 +471,12 @@ Namespace SVSFEModels
             ' A layer starting at 0 would not contain time 0 under the test below, so time 0 is
             ' answered with item 0 directly.
             If theTime = 0 Then
-                Return svDataSource.Pseudo3DModel.Item(0)
+                Return 0
             End If
 
             For iLayer As Integer = 0 To svDataSource.Pseudo3DModel.DepositionalFillingData.Count - 1
                 If theTime > svDataSource.Pseudo3DModel.DepositionalFillingData.Item(iLayer).time AndAlso theTime <= svDataSource.Pseudo3DModel.DepositionalFillingData.Item(iLayer).EndTime Then
-                    Return svDataSource.Pseudo3DModel.Item(iLayer)
+                    Return iLayer
                 End If
             Next
 
@@ -1542,7 +1542,7 @@ Namespace SVSFEModels
                 KW_DUNCANRAPIDDRAWDOWN,
                 KW_DESIGNSTANDARD
             }
-            For Each str In arrStaticKW
+            For Each str As String In arrStaticKW
                 If arrTermCount.ContainsKey(str) Then
                     arrTermCount(str) += 1
                 Else
@@ -1660,7 +1660,7 @@ Namespace SVSFEModels
                     builder.Append(",Supports,Slope Supports")
                     ' One keyword per distinct support category in use. Several property types in
                     ' the same category give a single keyword.
-                    For Each itemTxt In (From support As Slope_DEF.SUPPORT In svDataSource.slpSlope2D.SupportList()
+                    For Each itemTxt In (From support As Slope_DEF.SUPPORT In svDataSource.slpSlope2D.SupportList
                                          Select typeUsed = Reinforcement.GetReinforcementProperty(support.PropertyID,
                                                                                                   svDataSource.slpSlope2D.supportPropertyList, False).supportType
                                          Distinct
@@ -1672,7 +1672,7 @@ Namespace SVSFEModels
                 If svDataSource.HasEvneRa AndAlso Not IsNothing(svDataSource.slpSlope3D) AndAlso
                     Not IsNothing(svDataSource.slpSlope3D.SupportList) AndAlso svDataSource.slpSlope3D.SupportList.Count > 0 Then
                     builder.Append(",Supports,Slope Supports")
-                    For Each itemTxt In (From support As Slope_DEF.SUPPORT_3D In svDataSource.slpSlope3D.SupportList()
+                    For Each itemTxt In (From support As Slope_DEF.SUPPORT_3D In svDataSource.slpSlope3D.SupportList
                                          Select typeUsed = Reinforcement.GetReinforcementProperty(support.PropertyID,
                                                                                                   svDataSource.slpSlope3D.SupportPropertyList, False).supportType
                                          Distinct
@@ -1914,10 +1914,10 @@ Namespace SVSFEModels
                     ' Only 2D and 3D models are checked, and any standard other than NONE counts.
                     If (svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION AndAlso
                             Not IsNothing(svDataSource.slpSlope3D.euroCode) AndAlso
-                            svDataSource.slpSlope3D.euroCode.DesignStardard <> EUROCODE_DESIGN_STANDARD.NONE) OrElse
+                            svDataSource.slpSlope3D.euroCode.DesignStardard <> EvneRa.Common.Eurocode7.DESIGN_STANDARD.NONE) OrElse
                         (svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION AndAlso
                          Not IsNothing(svDataSource.slpSlope2D.euroCode) AndAlso
-                         svDataSource.slpSlope2D.euroCode.DesignStardard <> EUROCODE_DESIGN_STANDARD.NONE) Then
+                         svDataSource.slpSlope2D.euroCode.DesignStardard <> EvneRa.Common.Eurocode7.DESIGN_STANDARD.NONE) Then
                         builder.Append(",Design Standard")
                     End If
                 End If

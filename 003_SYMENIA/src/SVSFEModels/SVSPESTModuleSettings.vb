@@ -1037,9 +1037,9 @@ Namespace SVSFEModels
             End If
 
             '- Get the unit weight
-            Dim ss = GlobalSettings.CurrentModelSetting().ModelSettings(GlobalSettings.CurrentModelSetting().UnitType)
+            Dim ss = svDataSource.GlobalModelSettings.ModelSettings(svDataSource.GlobalModelSettings.UnitType)
             ' Imperial unit weights go through the unit-weight conversion before use.
-            If GlobalSettings.CurrentModelSetting().UnitType = GeneralDEF.UNIT_TYPE.IMPERIAL Then
+            If svDataSource.GlobalModelSettings.UnitType = GeneralDEF.UNIT_TYPE.IMPERIAL Then
                 ss = GeneralDEF.UNITS.ConvertUnits("unitweight", True, ss)
             End If
 

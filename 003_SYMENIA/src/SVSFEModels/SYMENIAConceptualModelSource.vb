@@ -17,7 +17,7 @@ Imports SYMENIA.SYMENIAUtilities.SVManagerDBFunctions
 Imports SYMENIA.Algorithms
 Imports SYMENIA.SYMENIAUtilities
 Imports SYMENIA.SVSFEModels.Pseudo3D
-Imports GeneralDEF
+Imports SYMENIA.SVSFEModels.GeneralDEF
 
 Namespace SVSFEModels
     <XmlRoot("SYMENIA_Project")>

@@ -1683,10 +1683,11 @@ Namespace SVSFEModels
             ' Starts from a copy so the bounding box itself isn't changed. GenerateLevels receives
             ' each axis's min and max ByRef and overwrites them.
             WorldCoordinateBox = New BoundingBox3d(BoundingBox)
+            Dim intervals As Integer
 
-            SVCommon.Algorithms.LevelCalculations.GenerateLevels(WorldCoordinateBox.MinX, WorldCoordinateBox.MaxX, CLABEL, WorldCoordinateBox.MinX, WorldCoordinateBox.MaxX)
-            SVCommon.Algorithms.LevelCalculations.GenerateLevels(WorldCoordinateBox.MinY, WorldCoordinateBox.MaxY, CLABEL, WorldCoordinateBox.MinY, WorldCoordinateBox.MaxY)
-            SVCommon.Algorithms.LevelCalculations.GenerateLevels(WorldCoordinateBox.MinZ, WorldCoordinateBox.MaxZ, CLABEL, WorldCoordinateBox.MinZ, WorldCoordinateBox.MaxZ)
+            SVCommon.Algorithms.LevelCalculations.GenerateLevels(WorldCoordinateBox.MinX, WorldCoordinateBox.MaxX, CLABEL, WorldCoordinateBox.MinX, WorldCoordinateBox.MaxX, intervals)
+            SVCommon.Algorithms.LevelCalculations.GenerateLevels(WorldCoordinateBox.MinY, WorldCoordinateBox.MaxY, CLABEL, WorldCoordinateBox.MinY, WorldCoordinateBox.MaxY, intervals)
+            SVCommon.Algorithms.LevelCalculations.GenerateLevels(WorldCoordinateBox.MinZ, WorldCoordinateBox.MaxZ, CLABEL, WorldCoordinateBox.MinZ, WorldCoordinateBox.MaxZ, intervals)
         End Sub
 
 #End Region
@@ -1938,7 +1939,7 @@ Namespace SVSFEModels
             End If
             ' When Relative_File_Path returns the path unchanged, it stays as it is and gets no
             ' ".\" prefix.
-            Dim tmpPathAsString As String = Relative_File_Path(Path.GetDirectoryName(fileName), pathToConvert)
+            Dim tmpPathAsString As String = SYMENIAUtilities.Miscelllaneous.Relative_File_Path(Path.GetDirectoryName(fileName), pathToConvert)
             If pathToConvert = tmpPathAsString Then
                 Return
             End If
@@ -3111,7 +3112,7 @@ Namespace SVSFEModels
 
                 For Each sliceKey As Integer In Me.EntityKeys(Of ModelSlice)()
                     Dim slice As ModelSlice = DirectCast(Me(sliceKey), ModelSlice)
-                    If slice.SliceInstruction = ModelSlice.SliceInstructionType.All Then
+                    If slice.SliceInstruction = ModelSlice.SliceInstructionType.Everything Then
                         AddToReferenceMap(sliceKey, meshKeys)
                         AddToReferenceMap(sliceKey, gridKeys)
                         AddToReferenceMap(sliceKey, volumeKeys)

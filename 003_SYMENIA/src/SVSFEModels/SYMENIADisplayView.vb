@@ -457,33 +457,33 @@ Namespace SVSFEModels
 
         ''' <summary>
         ''' Items are addressed by DisplayView enum value, so each position must equal its enum
-        ''' value. Any count other than eViewMax discards the whole list, custom views included, and
+        ''' value. Any count other than NumDisplayViews discards the whole list, custom views included, and
         ''' rebuilds the standard set.
         ''' </summary>
         Public Sub Validate()
             Dim i As Integer
-            If Count <> CInt(SYMENIADataSource.DisplayView.eViewMax) Then
+            If Count <> CInt(SYMENIADataSource.DisplayView.NumDisplayViews) Then
                 Clear()
-                For i = 0 To CInt(SYMENIADataSource.DisplayView.eViewMax) - 1
+                For i = 0 To CInt(SYMENIADataSource.DisplayView.NumDisplayViews) - 1
                     ' Add merges prefix-matching titles, so this relies on no standard title being
-                    ' a prefix of another. Otherwise Count ends below eViewMax and the indexing
+                    ' a prefix of another. Otherwise Count ends below NumDisplayViews and the indexing
                     ' below can fail.
                     Add(New SYMENIADisplayView(SYMENIADataSource.DisplayViewToString(CType(i, SYMENIADataSource.DisplayView))))
                 Next
-                ' The bottom view takes the transpose of the default rotation. The scene view gets
+                ' The flyby view takes the transpose of the default rotation. The plan view gets
                 ' a zeroed rotation and a Z translation of 0 instead of the default 2.
-                Item(CInt(SYMENIADataSource.DisplayView.eViewBottom)).Rotation.SetRotationFrom(SYMENIADisplayView.GetRotationDefault.Transpose)
-                Item(CInt(SYMENIADataSource.DisplayView.eViewScene)).Rotation.SetToZero()
-                Item(CInt(SYMENIADataSource.DisplayView.eViewScene)).Translation.Z = 0
+                Item(CInt(SYMENIADataSource.DisplayView.XYZFlyby)).Rotation.SetRotationFrom(SYMENIADisplayView.GetRotationDefault.Transpose)
+                Item(CInt(SYMENIADataSource.DisplayView.PlanView)).Rotation.SetToZero()
+                Item(CInt(SYMENIADataSource.DisplayView.PlanView)).Translation.Z = 0
             End If
-            ' Runs on every call, not only after a rebuild, so these four views are always forced
+            ' Runs on every call, not only after a rebuild, so the plan and slice views are always forced
             ' to orthographic. The setter marks a view unsaved only when the value actually
             ' changes.
-            Item(CInt(SYMENIADataSource.DisplayView.eViewSuperior)).Orthographic = True
-            Item(CInt(SYMENIADataSource.DisplayView.eViewNorth)).Orthographic = True
-            Item(CInt(SYMENIADataSource.DisplayView.eViewEast)).Orthographic = True
-            Item(CInt(SYMENIADataSource.DisplayView.eViewSouth)).Orthographic = True
-            For Each view In Me
+            Item(CInt(SYMENIADataSource.DisplayView.PlanView)).Orthographic = True
+            Item(CInt(SYMENIADataSource.DisplayView.XZSlice)).Orthographic = True
+            Item(CInt(SYMENIADataSource.DisplayView.YZSlice)).Orthographic = True
+            Item(CInt(SYMENIADataSource.DisplayView.SDSlice)).Orthographic = True
+            For Each view As SYMENIADisplayView In Me
                 view.Validate()
             Next
         End Sub

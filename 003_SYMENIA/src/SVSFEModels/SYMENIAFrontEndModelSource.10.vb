@@ -17,8 +17,8 @@ Namespace SVSFEModels
         ''' Every item must be a OneRegion, and a OneFeature in the list below, for the casts in
         ''' this file.
         ''' </summary>
-        <XmlArray("Regions")> <XmlArrayItem("Region", GetType(OneRegion))> Public RegionInfoList As ArrayList
-        <XmlArray("InternalBoundaryLines")> <XmlArrayItem("InternalBoundaryLine", GetType(OneFeature))> Public FeatureInfoList As ArrayList
+        ' <XmlArray("Regions")> <XmlArrayItem("Region", GetType(OneRegion))> Public RegionInfoList As ArrayList
+        ' <XmlArray("InternalBoundaryLines")> <XmlArrayItem("InternalBoundaryLine", GetType(OneFeature))> Public FeatureInfoList As ArrayList
 
 
 
@@ -81,7 +81,7 @@ Namespace SVSFEModels
                 If HasSVFlux() OrElse HasChemFlux() OrElse HasSVHeat() OrElse HasSVAirFlow() Then
                     'Next segments in a region
                     If GlobalSettings.SoftwareID <> GlobalSettings.SYMENIA_SOFTWARE.SVSOLID AndAlso isFeatureBC = False Then
-                        Dim fluxType As SVSBCSettings.USER_BC_TYPE = GetFLUXHEATCHEMAIR_BC_ByKey(GlobalSettings.SoftwareID, bcKey).BCType(GlobalSettings.SoftwareID)
+                        Dim fluxType As SVSBCSettings.USER_BC_TYPE = GetFLUXHEATCHEMAIR_BC_ByKey(GlobalSettings.SoftwareID, bcKey).BCUserType(GlobalSettings.SoftwareID)
                         Dim region As OneRegion = CType(RegionInfoList(regionIndex), OneRegion)
                         'check that the point and/or segment is on the outer boundary and if not, add it to the array of invalid points and segments for this BC
                         If region.PolygonList.Count > 0 Then
@@ -127,7 +127,7 @@ Namespace SVSFEModels
                 End If
                 If isFeatureBC Then
 
-                    Dim chemType As SVSBCSettings.USER_BC_TYPE = GetFLUXHEATCHEMAIR_BC_ByKey(GlobalSettings.SoftwareID, bcKey).BCType(GlobalSettings.SoftwareID)
+                    Dim chemType As SVSBCSettings.USER_BC_TYPE = GetFLUXHEATCHEMAIR_BC_ByKey(GlobalSettings.SoftwareID, bcKey).BCUserType(GlobalSettings.SoftwareID)
                     Select Case chemType
                         ' Internal boundaries reject these four types, and only entries passed in
                         ' as "Segment" are reported.

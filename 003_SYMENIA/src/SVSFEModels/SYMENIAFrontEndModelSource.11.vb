@@ -10,9 +10,9 @@ Namespace SVSFEModels
 
         '#Region " XML Serializable Properties "
 
-        <XmlArray("Regions")>
-        <XmlArrayItem("Region", GetType(OneRegion))>
-        Public RegionInfoList As ArrayList
+        ' <XmlArray("Regions")>
+        ' <XmlArrayItem("Region", GetType(OneRegion))>
+        ' Public RegionInfoList As ArrayList
 
         ''' <summary>
         ''' shift all surface based references by surface delta. So that they are located after current surface count.

@@ -13,9 +13,9 @@ Namespace SVSFEModels
         ''' XmlArrayItem tells the serializer to read each Region element as OneRegion. Code below
         ''' casts every entry of this untyped ArrayList to OneRegion.
         ''' </summary>
-        <XmlArray("Regions")>
-        <XmlArrayItem("Region", GetType(OneRegion))>
-        Public RegionInfoList As ArrayList
+        ' <XmlArray("Regions")>
+        ' <XmlArrayItem("Region", GetType(OneRegion))>
+        ' Public RegionInfoList As ArrayList
 
         ''' <summary>
         ''' Finds the run of neighbouring boundary vertices that are covered by exactly the same BCs
@@ -360,26 +360,26 @@ Namespace SVSFEModels
                 Function(bc)
                     If (SystemType <> SYSTEM_TYPE.THREE_DIMMENSION) Then
                         If isSegment Then 'checking segment
-                            If bc.ContainRefSegment2D(segmentID) AndAlso atLeastOneStageMatch(bc.IncludeInStagesList, currentStageIncludeList, True) Then
+                            If bc.ContainsReferenceSegment2D(segmentID) AndAlso atLeastOneStageMatch(bc.IncludeInStagesList, currentStageIncludeList, True) Then
                                 Return True
                             End If
                         Else 'checking point
-                            If bc.ContainRefPoint2D(segmentID) AndAlso atLeastOneStageMatch(bc.IncludeInStagesList, currentStageIncludeList, True) Then
+                            If bc.ContainsReferencePoint2D(segmentID) AndAlso atLeastOneStageMatch(bc.IncludeInStagesList, currentStageIncludeList, True) Then
                                 Return True
                             End If
                         End If
                     Else
                         If isSegment Then 'checking segment
-                            If bc.ContainRefSidewall(surfaceID, segmentID) AndAlso atLeastOneStageMatch(bc.IncludeInStagesList, currentStageIncludeList, True) Then
+                            If bc.ContainsReferenceSidewall(surfaceID, segmentID) AndAlso atLeastOneStageMatch(bc.IncludeInStagesList, currentStageIncludeList, True) Then
                                 Return True
                             End If
                         ElseIf isLine Then
 
-                            If bc.ContainRefSegment3D(surfaceID, segmentID) AndAlso atLeastOneStageMatch(bc.IncludeInStagesList, currentStageIncludeList, True) Then
+                            If bc.ContainsReferenceSegment3D(surfaceID, segmentID) AndAlso atLeastOneStageMatch(bc.IncludeInStagesList, currentStageIncludeList, True) Then
                                 Return True
                             End If
                         Else
-                            If bc.ContainRefPoint3D(surfaceID, segmentID) AndAlso atLeastOneStageMatch(bc.IncludeInStagesList, currentStageIncludeList, True) Then
+                            If bc.ContainsReferencePoint3D(surfaceID, segmentID) AndAlso atLeastOneStageMatch(bc.IncludeInStagesList, currentStageIncludeList, True) Then
                                 Return True
                             End If
                         End If

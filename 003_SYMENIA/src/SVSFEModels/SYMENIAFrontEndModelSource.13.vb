@@ -16,7 +16,7 @@ Partial Public Class SYMENIAFrontEndModelSource
     ''' flux, chem, gas diffusion, heat, air flow, solid and seismic.
     ''' </summary>
     Public Sub ConvertBCData_LegacyToModern()
-        Dim fGetStratBoundaryLabelSymbols As New Func(Of Integer, Integer, OneRegionPoint)(AddressOf GetStratBoundaryLabelSymbols)
+        ' Dim fGetStratBoundaryLabelSymbols As New Func(Of Integer, Integer, OneRegionPoint)(AddressOf GetStratBoundaryLabelSymbols)
 
         Dim GetStratBoundarySegmentLabel As New Func(Of Integer, Integer, Boolean, Boolean, String)(
             Function(boundaryKey As Integer, surfaceIndex As Integer, positiveDirection As Boolean, forceUseRegionName As Boolean) As String
@@ -71,261 +71,261 @@ Partial Public Class SYMENIAFrontEndModelSource
                 Return "_" & boundaryKey & "_" & surfaceIndex & "_"
             End Function)
 
-        Dim HasPlotBoundarySettings As New Func(Of Integer, GlobalSettings.SYMENIA_SOFTWARE, Integer, Boolean)(
-            Function(surfaceIndex As Integer, softwareID As GlobalSettings.SYMENIA_SOFTWARE, bcKey As Integer) As Boolean
+        ' Dim HasPlotBoundarySettings As New Func(Of Integer, GlobalSettings.SYMENIA_SOFTWARE, Integer, Boolean)(
+            ' Function(surfaceIndex As Integer, softwareID As GlobalSettings.SYMENIA_SOFTWARE, bcKey As Integer) As Boolean
 
                 ' A software that is not among the model's process types never counts as having
                 ' boundary plots.
-                If Not ModelProcessDetailsTypeList().Contains(softwareID) Then Return False
+                ' If Not ModelProcessDetailsTypeList().Contains(softwareID) Then Return False
 
-                If SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                ' If SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
 
                     'they could have specifically turned on plotting on only this boundary key piece on this one region. 
                     'this would not have worked in the past, but we will consider there to be plotting turned on for this case.
                     '(in most cases there will only be 1 plot for the boundary key for the entire 3D model)
 
                     'so we need to look for the specific region and that way we can look if it has plotting turned off.
-                    Dim regionIndex As Integer = -1
+                    ' Dim regionIndex As Integer = -1
                     ' Finds the region owning bcKey through any vertex key of its first polygon or
                     ' point0 of its first circle.
-                    For r_index = 0 To RegionInfoList.Count - 1
-                        Dim r As OneRegion = RegionInfoList(r_index)
-                        If r.PolygonList.Count > 0 Then
-                            Dim p As OneRegionPolygon = CType(r.PolygonList(0), OneRegionPolygon)
+                    ' For r_index = 0 To RegionInfoList.Count - 1
+                        ' Dim r As OneRegion = RegionInfoList(r_index)
+                        ' If r.PolygonList.Count > 0 Then
+                            ' Dim p As OneRegionPolygon = CType(r.PolygonList(0), OneRegionPolygon)
 
-                            For v_index = 0 To p.nVertex - 1
-                                If p.pVertex(v_index).Key = bcKey Then
-                                    regionIndex = r_index
-                                    Exit For
-                                End If
-                            Next v_index
+                            ' For v_index = 0 To p.nVertex - 1
+                                ' If p.pVertex(v_index).Key = bcKey Then
+                                    ' regionIndex = r_index
+                                    ' Exit For
+                                ' End If
+                            ' Next v_index
 
-                        End If
+                        ' End If
 
-                        If r.CircleList.Count > 0 Then
-                            Dim c As OneRegionCircle = CType(r.CircleList(0), OneRegionCircle)
-                            If c.point0.Key = bcKey Then
-                                regionIndex = r_index
-                            End If
-                        End If
+                        ' If r.CircleList.Count > 0 Then
+                            ' Dim c As OneRegionCircle = CType(r.CircleList(0), OneRegionCircle)
+                            ' If c.point0.Key = bcKey Then
+                                ' regionIndex = r_index
+                            ' End If
+                        ' End If
 
                         ' The inner Exit For only leaves the vertex loop. This line stops at the
                         ' first region that matched, so a key shared by two regions resolves to
                         ' the lower index.
-                        If regionIndex > -1 Then Exit For
-                    Next
+                        ' If regionIndex > -1 Then Exit For
+                    ' Next
 
                     ' Layer and region are passed 1-based. When no region owns bcKey, regionIndex
                     ' stays -1 and region 0 is passed. The second call also accepts a plot stored
                     ' with layer -1 for the same region.
-                    Return SYMENIAOutputSettings.Get_BoundaryPlotOnLayerAndRegion(softwareID, Me, GeneralDEF.PLOT_TYPES.Boundary_Flux, bcKey, surfaceIndex + 1, regionIndex + 1) OrElse
-                        SYMENIAOutputSettings.Get_BoundaryPlotOnLayerAndRegion(softwareID, Me, GeneralDEF.PLOT_TYPES.Boundary_Flux, bcKey, -1, regionIndex + 1)
-                Else
+                    ' Return SYMENIAOutputSettings.Get_BoundaryPlotOnLayerAndRegion(softwareID, Me, GeneralDEF.PLOT_TYPES.Boundary_Flux, bcKey, surfaceIndex + 1, regionIndex + 1) OrElse
+                        ' SYMENIAOutputSettings.Get_BoundaryPlotOnLayerAndRegion(softwareID, Me, GeneralDEF.PLOT_TYPES.Boundary_Flux, bcKey, -1, regionIndex + 1)
+                ' Else
                     'for both pseudo3d and 2d model types the surfaceIndex is ignored and -1 is passed.
                     '2d models just need to see if it is set to a specific index, but 
                     '(although the surfaceIndex argument is ignored in pseudo 3d modeltypes) the bcKey needs to start with that legacy index + 1
 
-                    Return SYMENIAOutputSettings.Check_BoundaryPlotPresent(softwareID, OutputSettings.PlotSettingList, GeneralDEF.PLOT_TYPES.Boundary_Flux, bcKey)
-                End If
+                    ' Return SYMENIAOutputSettings.Check_BoundaryPlotPresent(softwareID, OutputSettings.PlotSettingList, GeneralDEF.PLOT_TYPES.Boundary_Flux, bcKey)
+                ' End If
 
-            End Function)
+            ' End Function)
 
-        Dim GetBoundaryStyle As New Func(Of SYMENIA.Model.BoundaryConditionSetList, Integer, Integer, GlobalSettings.SYMENIA_SOFTWARE, Integer, GeneralDEF.BC_FLUX_HEAT_CHEM, Boolean)(
-            Function(boundarySet As SYMENIA.Model.BoundaryConditionSetList, boundaryKey As Integer, surfaceIndex As Integer,
-                     softwareID As GlobalSettings.SYMENIA_SOFTWARE, bcKey As Integer, [Set] As GeneralDEF.BC_FLUX_HEAT_CHEM) As Boolean
+        ' Dim GetBoundaryStyle As New Func(Of SYMENIA.Model.BoundaryConditionSetList, Integer, Integer, GlobalSettings.SYMENIA_SOFTWARE, Integer, GeneralDEF.BC_FLUX_HEAT_CHEM, Boolean)(
+            ' Function(boundarySet As SYMENIA.Model.BoundaryConditionSetList, boundaryKey As Integer, surfaceIndex As Integer,
+                     ' softwareID As GlobalSettings.SYMENIA_SOFTWARE, bcKey As Integer, [Set] As GeneralDEF.BC_FLUX_HEAT_CHEM) As Boolean
 
                 ' surfaceIndex is zero-based here while BoundaryKey is indexed from 1, hence
                 ' surfaceIndex + 1. NONE and every style other than independent regions give
                 ' False.
-                Select Case boundarySet.Style
+                ' Select Case boundarySet.Style
 
-                    Case GeneralDEF.BC_SET_STYLE.NONE
-                        Return False
+                    ' Case GeneralDEF.BC_SET_STYLE.NONE
+                        ' Return False
 
                     ' The value test reduces to this: with no model BC a plot setting is needed,
                     ' and with a model BC CalculateOrPlotSet must accept its value set. It applies
                     ' only when the set varies by material; otherwise the layer's boundary key
                     ' alone decides. A plot setting found by HasPlotBoundarySettings is enough
                     ' even when the layer key is off.
-                    Case GeneralDEF.BC_SET_STYLE.SET_INDEPENDENT_REGIONS
+                    ' Case GeneralDEF.BC_SET_STYLE.SET_INDEPENDENT_REGIONS
                         'the independent var is the entire region so nothing complicated happens here
 
                         'SOMETHING ODD IS GOING ON WITH HAVING INDEPENDENT REGION SET TO FALSE BUT CHECKS VARYING BY SLOPE LAYOUT. THIS SHOULD NOT EVER BE FALSE
 
-                        Return boundarySet.BoundaryKey(surfaceIndex + 1) AndAlso
-                            (Not boundarySet.VariesByMaterial OrElse
-                             Not ((Model_BC(boundaryKey) Is Nothing AndAlso Not HasPlotBoundarySettings(surfaceIndex, softwareID, bcKey)) OrElse
-                                (Model_BC(boundaryKey) IsNot Nothing AndAlso Not CalculateOrPlotSet([Set], Model_BC(boundaryKey).ValueSet)))
-                             ) OrElse
-                            HasPlotBoundarySettings(surfaceIndex, softwareID, bcKey)
+                        ' Return boundarySet.BoundaryKey(surfaceIndex + 1) AndAlso
+                            ' (Not boundarySet.VariesByMaterial OrElse
+                             ' Not ((Model_BC(boundaryKey) Is Nothing AndAlso Not HasPlotBoundarySettings(surfaceIndex, softwareID, bcKey)) OrElse
+                                ' (Model_BC(boundaryKey) IsNot Nothing AndAlso Not CalculateOrPlotSet([Set], Model_BC(boundaryKey).ValueSet)))
+                             ' ) OrElse
+                            ' HasPlotBoundarySettings(surfaceIndex, softwareID, bcKey)
 
-                    Case Else
-                        Return False
+                    ' Case Else
+                        ' Return False
 
-                End Select
+                ' End Select
 
 
-            End Function)
+            ' End Function)
 
-        Dim HasPlotBoundarySegmentSettings As New Func(Of GeneralDEF.BC_SOLID, GeneralDEF.BC_SOLID, Boolean, Integer, Boolean)(AddressOf SYMENIAOutputSettings.Get_BoundaryPlotType)
+        ' Dim HasPlotBoundarySegmentSettings As New Func(Of GeneralDEF.BC_SOLID, GeneralDEF.BC_SOLID, Boolean, Integer, Boolean)(AddressOf SYMENIAOutputSettings.Get_BoundaryPlotType)
 
-        Dim HasPlotBoundarySegmentSettingsSeismic As New Func(Of GeneralDEF.BC_SEISMIC, GeneralDEF.BC_SEISMIC, Boolean, Integer, Boolean)(AddressOf SYMENIAOutputSettings.Get_BoundaryPlotType)
+        ' Dim HasPlotBoundarySegmentSettingsSeismic As New Func(Of GeneralDEF.BC_SEISMIC, GeneralDEF.BC_SEISMIC, Boolean, Integer, Boolean)(AddressOf SYMENIAOutputSettings.Get_BoundaryPlotType)
 
         ' The variesbysegment argument only goes to CalculateOrPlotSet. Whether that value test
         ' runs at all is decided by the set's own VariesBySegment.
-        Dim GetSegmentBoundaryStyle As New Func(Of SYMENIA.Model.SolidBoundaryConditionSetList, Integer, Boolean, Boolean, Integer, Integer, GeneralDEF.BC_SOLID, Boolean)(
-            Function(boundarySet As SYMENIA.Model.SolidBoundaryConditionSetList, boundaryKey As Integer, plotSettingVerticalFaceViewY As Boolean, variesbysegment As Boolean,
-                     surfaceIndex As Integer, bcKey As Integer, segmentBC As GeneralDEF.BC_SOLID) As Boolean
+        ' Dim GetSegmentBoundaryStyle As New Func(Of SYMENIA.Model.SolidBoundaryConditionSetList, Integer, Boolean, Boolean, Integer, Integer, GeneralDEF.BC_SOLID, Boolean)(
+            ' Function(boundarySet As SYMENIA.Model.SolidBoundaryConditionSetList, boundaryKey As Integer, plotSettingVerticalFaceViewY As Boolean, variesbysegment As Boolean,
+                     ' surfaceIndex As Integer, bcKey As Integer, segmentBC As GeneralDEF.BC_SOLID) As Boolean
 
-                Select Case boundarySet.Style
+                ' Select Case boundarySet.Style
 
-                    Case GeneralDEF.BC_SET_STYLE.NONE
-                        Return False
+                    ' Case GeneralDEF.BC_SET_STYLE.NONE
+                        ' Return False
 
                     ' AndAlso binds tighter than OrElse, so a plot setting for this segment or its
                     ' type makes the result True on its own, even with the layer's boundary key
                     ' off. When the set varies by segment, the value branch is False, and only a
                     ' plot setting or the all-surfaces key can make the segment count.
-                    Case GeneralDEF.BC_SET_STYLE.SET_SEGMENTS
+                    ' Case GeneralDEF.BC_SET_STYLE.SET_SEGMENTS
                         ' Soil-nail sets get 3 segments in any system type, other 3D sets 4, and
                         ' the rest 5. In the segment tests below only SEGMENT1 to SEGMENT4 appear,
                         ' and SEGMENT4 needs a count above 3, so a soil-nail set stops at
                         ' SEGMENT3.
-                        Dim segmentCount = If(boundarySet.Type = GeneralDEF.BC_SOLID_TYPE.SOILNAIL, 3,
-                                              If(SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION, 4, 5))
+                        ' Dim segmentCount = If(boundarySet.Type = GeneralDEF.BC_SOLID_TYPE.SOILNAIL, 3,
+                                              ' If(SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION, 4, 5))
 
                         'SOMETHING ODD IS GOING ON WITH HAVING INDEPENDENT REGION SET TO FALSE BUT CHECKS VARYING BY SLOPE LAYOUT. THIS SHOULD NOT EVER BE FALSE
 
                         'WATCH OUT FOR HORIZONTALSEQenegement for no vertical face!!
 
-                        Return (
-                               (boundarySet.BoundaryKey(surfaceIndex + 1) AndAlso
-                                (boundarySet.Style = GeneralDEF.BC_SET_STYLE.SET_SEGMENTS AndAlso
-                                 (
-                                  segmentBC = GeneralDEF.BC_SOLID.SEGMENT1 OrElse
-                                  segmentBC = GeneralDEF.BC_SOLID.SEGMENT2 OrElse
-                                  (segmentCount > 2 AndAlso segmentBC = GeneralDEF.BC_SOLID.SEGMENT3) OrElse
-                                  (segmentCount > 3 AndAlso segmentBC = GeneralDEF.BC_SOLID.SEGMENT4)
-                                 ) AndAlso
-                                 (
-                                  (Not boundarySet.VariesBySegment AndAlso
-                                    Not ((Model_BC_Solid(boundaryKey) Is Nothing AndAlso Not HasPlotBoundarySegmentSettings(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey)) OrElse
-                                         (Model_BC_Solid(boundaryKey) IsNot Nothing AndAlso Not CalculateOrPlotSet(variesbysegment, Model_BC_Solid(boundaryKey))))
-                                  )
-                                 ) OrElse
-                                HasPlotBoundarySegmentSettings(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey) OrElse
-                                   HasPlotBoundaryTypeSettings(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey)
-                            )) OrElse
-                           (boundarySet.BoundaryKey(boundarySet.AllSurfaces) AndAlso boundarySet.Style = GeneralDEF.BC_SET_STYLE.SET_SEGMENTS AndAlso
-                            (segmentBC = GeneralDEF.BC_SOLID.SEGMENT1 OrElse
-                                  segmentBC = GeneralDEF.BC_SOLID.SEGMENT2 OrElse
-                                  (segmentCount > 2 AndAlso segmentBC = GeneralDEF.BC_SOLID.SEGMENT3) OrElse
-                                  (segmentCount > 3 AndAlso segmentBC = GeneralDEF.BC_SOLID.SEGMENT4)
-                            )))
+                        ' Return (
+                               ' (boundarySet.BoundaryKey(surfaceIndex + 1) AndAlso
+                                ' (boundarySet.Style = GeneralDEF.BC_SET_STYLE.SET_SEGMENTS AndAlso
+                                 ' (
+                                  ' segmentBC = GeneralDEF.BC_SOLID.SEGMENT1 OrElse
+                                  ' segmentBC = GeneralDEF.BC_SOLID.SEGMENT2 OrElse
+                                  ' (segmentCount > 2 AndAlso segmentBC = GeneralDEF.BC_SOLID.SEGMENT3) OrElse
+                                  ' (segmentCount > 3 AndAlso segmentBC = GeneralDEF.BC_SOLID.SEGMENT4)
+                                 ' ) AndAlso
+                                 ' (
+                                  ' (Not boundarySet.VariesBySegment AndAlso
+                                    ' Not ((Model_BC_Solid(boundaryKey) Is Nothing AndAlso Not HasPlotBoundarySegmentSettings(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey)) OrElse
+                                         ' (Model_BC_Solid(boundaryKey) IsNot Nothing AndAlso Not CalculateOrPlotSet(variesbysegment, Model_BC_Solid(boundaryKey))))
+                                  ' )
+                                 ' ) OrElse
+                                ' HasPlotBoundarySegmentSettings(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey) OrElse
+                                   ' HasPlotBoundaryTypeSettings(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey)
+                            ' )) OrElse
+                           ' (boundarySet.BoundaryKey(boundarySet.AllSurfaces) AndAlso boundarySet.Style = GeneralDEF.BC_SET_STYLE.SET_SEGMENTS AndAlso
+                            ' (segmentBC = GeneralDEF.BC_SOLID.SEGMENT1 OrElse
+                                  ' segmentBC = GeneralDEF.BC_SOLID.SEGMENT2 OrElse
+                                  ' (segmentCount > 2 AndAlso segmentBC = GeneralDEF.BC_SOLID.SEGMENT3) OrElse
+                                  ' (segmentCount > 3 AndAlso segmentBC = GeneralDEF.BC_SOLID.SEGMENT4)
+                            ' )))
 
-                    Case GeneralDEF.BC_SET_STYLE.SET_INDEPENDENT_REGIONS
+                    ' Case GeneralDEF.BC_SET_STYLE.SET_INDEPENDENT_REGIONS
                         ' REGION is required before anything else, so not even a plot setting can
                         ' make a segment entry count under this style. Unlike SET_SEGMENTS, a set
                         ' that does not vary by segment passes on the layer key alone.
-                        Return segmentBC = GeneralDEF.BC_SOLID.REGION AndAlso
-                               (boundarySet.BoundaryKey(surfaceIndex + 1) AndAlso
-                                (boundarySet.Style = GeneralDEF.BC_SET_STYLE.SET_INDEPENDENT_REGIONS AndAlso
-                                 (Not boundarySet.VariesBySegment OrElse
-                                  Not ((Model_BC_Solid(boundaryKey) Is Nothing AndAlso Not HasPlotBoundarySegmentSettings(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey)) OrElse
-                                       (Model_BC_Solid(boundaryKey) IsNot Nothing AndAlso Not CalculateOrPlotSet(variesbysegment, Model_BC_Solid(boundaryKey))))
-                                 )
-                                ) OrElse
-                                HasPlotBoundarySegmentSettings(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey) OrElse
-                                   HasPlotBoundaryTypeSettings(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey))
+                        ' Return segmentBC = GeneralDEF.BC_SOLID.REGION AndAlso
+                               ' (boundarySet.BoundaryKey(surfaceIndex + 1) AndAlso
+                                ' (boundarySet.Style = GeneralDEF.BC_SET_STYLE.SET_INDEPENDENT_REGIONS AndAlso
+                                 ' (Not boundarySet.VariesBySegment OrElse
+                                  ' Not ((Model_BC_Solid(boundaryKey) Is Nothing AndAlso Not HasPlotBoundarySegmentSettings(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey)) OrElse
+                                       ' (Model_BC_Solid(boundaryKey) IsNot Nothing AndAlso Not CalculateOrPlotSet(variesbysegment, Model_BC_Solid(boundaryKey))))
+                                 ' )
+                                ' ) OrElse
+                                ' HasPlotBoundarySegmentSettings(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey) OrElse
+                                   ' HasPlotBoundaryTypeSettings(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey))
 
-                    Case Else
-                        Return False
+                    ' Case Else
+                        ' Return False
 
-                End Select
+                ' End Select
 
 
-            End Function)
+            ' End Function)
 
-        Dim GetSegmentBoundaryStyleSeismic As New Func(Of SYMENIA.Model.SeismicBoundaryConditionSetList, Integer, Boolean, Boolean, Integer, Integer, GeneralDEF.BC_SEISMIC, Boolean)(
-            Function(boundarySet As SYMENIA.Model.SeismicBoundaryConditionSetList, boundaryKey As Integer, plotSettingVerticalFaceViewY As Boolean, variesbysegment As Boolean,
-                     surfaceIndex As Integer, bcKey As Integer, segmentBC As GeneralDEF.BC_SEISMIC) As Boolean
+        ' Dim GetSegmentBoundaryStyleSeismic As New Func(Of SYMENIA.Model.SeismicBoundaryConditionSetList, Integer, Boolean, Boolean, Integer, Integer, GeneralDEF.BC_SEISMIC, Boolean)(
+            ' Function(boundarySet As SYMENIA.Model.SeismicBoundaryConditionSetList, boundaryKey As Integer, plotSettingVerticalFaceViewY As Boolean, variesbysegment As Boolean,
+                     ' surfaceIndex As Integer, bcKey As Integer, segmentBC As GeneralDEF.BC_SEISMIC) As Boolean
 
-                Select Case boundarySet.Style
+                ' Select Case boundarySet.Style
 
-                    Case GeneralDEF.BC_SET_STYLE.NONE
-                        Return False
+                    ' Case GeneralDEF.BC_SET_STYLE.NONE
+                        ' Return False
 
-                    Case GeneralDEF.BC_SET_STYLE.SET_SEGMENTS
+                    ' Case GeneralDEF.BC_SET_STYLE.SET_SEGMENTS
                         ' Here the 3D test comes first, so every 3D seismic set gets 3 segments
                         ' and rejects SEGMENT4 whatever its type. Outside 3D a TEMPERATURE set
                         ' gets 4 and the others 5.
-                        Dim segmentCount = If(SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION, 3,
-                                              If(boundarySet.Type = GeneralDEF.BC_GRAV_MAG_TEM.TEMPERATURE, 4, 5))
+                        ' Dim segmentCount = If(SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION, 3,
+                                              ' If(boundarySet.Type = GeneralDEF.BC_GRAV_MAG_TEM.TEMPERATURE, 4, 5))
 
                         'SOMETHING ODD IS GOING ON WITH HAVING INDEPENDENT REGION SET TO FALSE BUT CHECKS VARYING BY SLOPE LAYOUT. THIS SHOULD NOT EVER BE FALSE
 
                         'WATCH OUT FOR HORIZONTALSEQenegement for no vertical face!!
 
-                        Return (
-                               (boundarySet.BoundaryKey(surfaceIndex + 1) AndAlso
-                                (boundarySet.Style = GeneralDEF.BC_SET_STYLE.SET_SEGMENTS AndAlso
-                                 (
-                                  segmentBC = GeneralDEF.BC_SEISMIC.SEGMENT1 OrElse
-                                  segmentBC = GeneralDEF.BC_SEISMIC.SEGMENT2 OrElse
-                                  (segmentCount > 2 AndAlso segmentBC = GeneralDEF.BC_SEISMIC.SEGMENT3) OrElse
-                                  (segmentCount > 3 AndAlso segmentBC = GeneralDEF.BC_SEISMIC.SEGMENT4)
-                                 ) AndAlso
-                                 (
-                                  (Not boundarySet.VariesBySegment AndAlso
-                                    Not ((Model_BC_Seismic(boundaryKey) Is Nothing AndAlso Not HasPlotBoundarySegmentSettingsSeismic(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey)) OrElse
-                                         (Model_BC_Seismic(boundaryKey) IsNot Nothing AndAlso Not CalculateOrPlotSet(variesbysegment, Model_BC_Seismic(boundaryKey))))
-                                  )
-                                 ) OrElse
-                                HasPlotBoundarySegmentSettingsSeismic(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey) OrElse HasPlotBoundaryTypeSettings(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey)
-                            )) OrElse
-                           (boundarySet.BoundaryKey(boundarySet.AllSurfaces) AndAlso boundarySet.Style = GeneralDEF.BC_SET_STYLE.SET_SEGMENTS AndAlso
-                            (segmentBC = GeneralDEF.BC_SEISMIC.SEGMENT1 OrElse
-                                  segmentBC = GeneralDEF.BC_SEISMIC.SEGMENT2 OrElse
-                                  (segmentCount > 2 AndAlso segmentBC = GeneralDEF.BC_SEISMIC.SEGMENT3) OrElse
-                                  (segmentCount > 3 AndAlso segmentBC = GeneralDEF.BC_SEISMIC.SEGMENT4)
-                            )))
+                        ' Return (
+                               ' (boundarySet.BoundaryKey(surfaceIndex + 1) AndAlso
+                                ' (boundarySet.Style = GeneralDEF.BC_SET_STYLE.SET_SEGMENTS AndAlso
+                                 ' (
+                                  ' segmentBC = GeneralDEF.BC_SEISMIC.SEGMENT1 OrElse
+                                  ' segmentBC = GeneralDEF.BC_SEISMIC.SEGMENT2 OrElse
+                                  ' (segmentCount > 2 AndAlso segmentBC = GeneralDEF.BC_SEISMIC.SEGMENT3) OrElse
+                                  ' (segmentCount > 3 AndAlso segmentBC = GeneralDEF.BC_SEISMIC.SEGMENT4)
+                                 ' ) AndAlso
+                                 ' (
+                                  ' (Not boundarySet.VariesBySegment AndAlso
+                                    ' Not ((Model_BC_Seismic(boundaryKey) Is Nothing AndAlso Not HasPlotBoundarySegmentSettingsSeismic(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey)) OrElse
+                                         ' (Model_BC_Seismic(boundaryKey) IsNot Nothing AndAlso Not CalculateOrPlotSet(variesbysegment, Model_BC_Seismic(boundaryKey))))
+                                  ' )
+                                 ' ) OrElse
+                                ' HasPlotBoundarySegmentSettingsSeismic(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey) OrElse HasPlotBoundaryTypeSettings(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey)
+                            ' )) OrElse
+                           ' (boundarySet.BoundaryKey(boundarySet.AllSurfaces) AndAlso boundarySet.Style = GeneralDEF.BC_SET_STYLE.SET_SEGMENTS AndAlso
+                            ' (segmentBC = GeneralDEF.BC_SEISMIC.SEGMENT1 OrElse
+                                  ' segmentBC = GeneralDEF.BC_SEISMIC.SEGMENT2 OrElse
+                                  ' (segmentCount > 2 AndAlso segmentBC = GeneralDEF.BC_SEISMIC.SEGMENT3) OrElse
+                                  ' (segmentCount > 3 AndAlso segmentBC = GeneralDEF.BC_SEISMIC.SEGMENT4)
+                            ' )))
 
-                    Case GeneralDEF.BC_SET_STYLE.SET_INDEPENDENT_REGIONS
+                    ' Case GeneralDEF.BC_SET_STYLE.SET_INDEPENDENT_REGIONS
                         ' Same rule as the solid version: only REGION entries count, and the value
                         ' test applies only when the set varies by segment.
-                        Return segmentBC = GeneralDEF.BC_SEISMIC.REGION AndAlso
-                               (boundarySet.BoundaryKey(surfaceIndex + 1) AndAlso
-                                (boundarySet.Style = GeneralDEF.BC_SET_STYLE.SET_INDEPENDENT_REGIONS AndAlso
-                                 (Not boundarySet.VariesBySegment OrElse
-                                  Not ((Model_BC_Seismic(boundaryKey) Is Nothing AndAlso Not HasPlotBoundarySegmentSettingsSeismic(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey)) OrElse
-                                       (Model_BC_Seismic(boundaryKey) IsNot Nothing AndAlso Not CalculateOrPlotSet(variesbysegment, Model_BC_Seismic(boundaryKey))))
-                                 )
-                                ) OrElse
-                                HasPlotBoundarySegmentSettingsSeismic(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey) OrElse HasPlotBoundaryTypeSettings(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey))
+                        ' Return segmentBC = GeneralDEF.BC_SEISMIC.REGION AndAlso
+                               ' (boundarySet.BoundaryKey(surfaceIndex + 1) AndAlso
+                                ' (boundarySet.Style = GeneralDEF.BC_SET_STYLE.SET_INDEPENDENT_REGIONS AndAlso
+                                 ' (Not boundarySet.VariesBySegment OrElse
+                                  ' Not ((Model_BC_Seismic(boundaryKey) Is Nothing AndAlso Not HasPlotBoundarySegmentSettingsSeismic(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey)) OrElse
+                                       ' (Model_BC_Seismic(boundaryKey) IsNot Nothing AndAlso Not CalculateOrPlotSet(variesbysegment, Model_BC_Seismic(boundaryKey))))
+                                 ' )
+                                ' ) OrElse
+                                ' HasPlotBoundarySegmentSettingsSeismic(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey) OrElse HasPlotBoundaryTypeSettings(segmentBC, segmentBC, plotSettingVerticalFaceViewY, bcKey))
 
-                    Case Else
-                        Return False
+                    ' Case Else
+                        ' Return False
 
-                End Select
+                ' End Select
 
 
-            End Function)
+            ' End Function)
 
-        Dim WriteBC_Name As New Func(Of GeneralDEF.BC_FLUX_HEAT_CHEM, Integer, Integer, Integer, GlobalSettings.SYMENIA_SOFTWARE, List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))(AddressOf WriteBCName)
+        ' Dim WriteBC_Name As New Func(Of GeneralDEF.BC_FLUX_HEAT_CHEM, Integer, Integer, Integer, GlobalSettings.SYMENIA_SOFTWARE, List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))(AddressOf WriteBCName)
         ' AddressOf picks the overload whose signature matches each delegate. The solid and
         ' seismic delegates therefore bind different methods of the same name, as do those for
         ' GetSegmentBCKey and Get_BoundaryPlotType.
-        Dim WriteSegmentBC_Name As New Func(Of GeneralDEF.BC_SOLID, Integer, Boolean, Boolean, Integer, Integer, Integer, List(Of GeneralDEF.BC_SOLID))(AddressOf WriteSegmentBCName)
-        Dim WriteSegmentBC_NameSeismic As New Func(Of GeneralDEF.BC_SEISMIC, Integer, Boolean, Boolean, Integer, Integer, Integer, List(Of GeneralDEF.BC_SEISMIC))(AddressOf WriteSegmentBCName)
+        ' Dim WriteSegmentBC_Name As New Func(Of GeneralDEF.BC_SOLID, Integer, Boolean, Boolean, Integer, Integer, Integer, List(Of GeneralDEF.BC_SOLID))(AddressOf WriteSegmentBCName)
+        ' Dim WriteSegmentBC_NameSeismic As New Func(Of GeneralDEF.BC_SEISMIC, Integer, Boolean, Boolean, Integer, Integer, Integer, List(Of GeneralDEF.BC_SEISMIC))(AddressOf WriteSegmentBCName)
 
-        Dim GetBoundaryLocationKey As New Func(Of GeneralDEF.BC_FLUX_HEAT_CHEM, Integer, Integer, Integer, GlobalSettings.SYMENIA_SOFTWARE, List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))(AddressOf GetBCKey)
+        ' Dim GetBoundaryLocationKey As New Func(Of GeneralDEF.BC_FLUX_HEAT_CHEM, Integer, Integer, Integer, GlobalSettings.SYMENIA_SOFTWARE, List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))(AddressOf GetBCKey)
 
-        Dim GetSegmentBoundaryLocationKey As New Func(Of GeneralDEF.BC_SOLID, Integer, Integer, Integer, List(Of GeneralDEF.BC_SOLID))(AddressOf GetSegmentBCKey)
-        Dim GetSegmentBoundaryLocationKeySeismic As New Func(Of GeneralDEF.BC_SEISMIC, Integer, Integer, Integer, List(Of GeneralDEF.BC_SEISMIC))(AddressOf GetSegmentBCKey)
+        ' Dim GetSegmentBoundaryLocationKey As New Func(Of GeneralDEF.BC_SOLID, Integer, Integer, Integer, List(Of GeneralDEF.BC_SOLID))(AddressOf GetSegmentBCKey)
+        ' Dim GetSegmentBoundaryLocationKeySeismic As New Func(Of GeneralDEF.BC_SEISMIC, Integer, Integer, Integer, List(Of GeneralDEF.BC_SEISMIC))(AddressOf GetSegmentBCKey)
 
-        Dim WriteBCs As New Func(Of BoundaryConditionSetList, BoundaryConditionSetList, GlobalSettings.SYMENIA_SOFTWARE, List(Of GeneralDEF.BC_FLUX_HEAT_CHEM), Boolean)(AddressOf WriteBoundaryConditions)
-        Dim WriteSegmentBCs As New Func(Of SolidBoundaryConditionSetList, SolidBoundaryConditionSetList, List(Of GeneralDEF.BC_SOLID), Boolean)(AddressOf WriteSegmentBoundaryConditions)
-        Dim WriteSegmentBCsSeismic As New Func(Of SeismicBoundaryConditionSetList, SeismicBoundaryConditionSetList, List(Of GeneralDEF.BC_SEISMIC), Boolean)(AddressOf WriteSegmentBoundaryConditionsSeismic)
+        ' Dim WriteBCs As New Func(Of BoundaryConditionSetList, BoundaryConditionSetList, GlobalSettings.SYMENIA_SOFTWARE, List(Of GeneralDEF.BC_FLUX_HEAT_CHEM), Boolean)(AddressOf WriteBoundaryConditions)
+        ' Dim WriteSegmentBCs As New Func(Of SolidBoundaryConditionSetList, SolidBoundaryConditionSetList, List(Of GeneralDEF.BC_SOLID), Boolean)(AddressOf WriteSegmentBoundaryConditions)
+        ' Dim WriteSegmentBCsSeismic As New Func(Of SeismicBoundaryConditionSetList, SeismicBoundaryConditionSetList, List(Of GeneralDEF.BC_SEISMIC), Boolean)(AddressOf WriteSegmentBoundaryConditionsSeismic)
 
         ' Emptied before being passed as targets below, so entries from an earlier conversion are
         ' not kept beside those rebuilt from the legacy lists.
@@ -337,15 +337,45 @@ Partial Public Class SYMENIAFrontEndModelSource
         SVSOLID_BCs.Clear()
         SVSEISMIC_BCs.Clear()
 
-        WriteBCs.Invoke(SVFlux_PointBCs, SVFlux_SurfaceBCs, GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, SVFLUX_BCs)
-        WriteBCs.Invoke(ChemFlux_PointBCs, ChemFlux_SurfaceBCs, GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, SVCHEM_BCs)
-        WriteBCs.Invoke(SVGasDiffusion_PointBCs, SVGasDiffusion_SurfaceBCs, GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, SVGasDiffusion_BCs)
+        ' WriteBCs.Invoke(SVFlux_PointBCs, SVFlux_SurfaceBCs, GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, SVFLUX_BCs)
+        ' WriteBCs.Invoke(ChemFlux_PointBCs, ChemFlux_SurfaceBCs, GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, SVCHEM_BCs)
+        ' WriteBCs.Invoke(SVGasDiffusion_PointBCs, SVGasDiffusion_SurfaceBCs, GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, SVGasDiffusion_BCs)
 
-        WriteBCs.Invoke(SVHeat_PointBCs, SVHeat_SurfaceBCs, GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, SVHEAT_BCs)
-        WriteBCs.Invoke(SVAirFlow_PointBCs, SVAirFlow_SurfaceBCs, GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW, SVAIR_BCs)
+        ' WriteBCs.Invoke(SVHeat_PointBCs, SVHeat_SurfaceBCs, GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, SVHEAT_BCs)
+        ' WriteBCs.Invoke(SVAirFlow_PointBCs, SVAirFlow_SurfaceBCs, GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW, SVAIR_BCs)
 
-        WriteSegmentBCs.Invoke(SVSolid_PointBCs, SVSolid_SurfaceBCs, SVSOLID_BCs)
-        WriteSegmentBCsSeismic.Invoke(SVSeismic_PointBCs, SVSeismic_SurfaceBCs, SVSEISMIC_BCs)
+        ' WriteSegmentBCs.Invoke(SVSolid_PointBCs, SVSolid_SurfaceBCs, SVSOLID_BCs)
+        ' WriteSegmentBCsSeismic.Invoke(SVSeismic_PointBCs, SVSeismic_SurfaceBCs, SVSEISMIC_BCs)
+
+        ' The conversion closure ra holds the converters; its delegate fields point at its own
+        ' methods and at the two label functions above.
+        Dim conversion As New ra()
+        conversion.cau = Me
+        conversion.cad = New dh(Of Integer, Integer, Boolean, Boolean, String)(AddressOf GetStratBoundarySegmentLabel.Invoke)
+        conversion.cak = New dj(Of Integer, Integer, String)(AddressOf GetStratBoundaryLabel.Invoke)
+        conversion.cab = AddressOf conversion.CopySolidAxisSetting
+        conversion.cac = AddressOf conversion.CopySeismicAxisSetting
+        conversion.cag = AddressOf conversion.ResolveSolidContinue
+        conversion.cai = AddressOf conversion.ResolveSeismicContinue
+        conversion.cah = AddressOf conversion.AddSolidPointBC
+        conversion.caj = AddressOf conversion.AddSeismicPointBC
+        conversion.cal = AddressOf conversion.AddFluxSurfaceBC
+        conversion.cam = AddressOf conversion.AddSolidSurfaceBC
+        conversion.can = AddressOf conversion.AddSeismicSurfaceBC
+        conversion.cao = AddressOf conversion.ConvertFluxPointBC
+        conversion.cap = AddressOf conversion.ConvertFluxSurfaceBC
+        conversion.caq = AddressOf conversion.ConvertSolidPointBC
+        conversion.car = AddressOf conversion.ConvertSolidSurfaceBC
+        conversion.cas = AddressOf conversion.ConvertSeismicPointBC
+        conversion.cat = AddressOf conversion.ConvertSeismicSurfaceBC
+
+        conversion.ConvertFluxBCs(SVFlux_PointBCs, SVFlux_SurfaceBCs, GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, SVFLUX_BCs)
+        conversion.ConvertFluxBCs(ChemFlux_PointBCs, ChemFlux_SurfaceBCs, GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, SVCHEM_BCs)
+        conversion.ConvertFluxBCs(SVGasDiffusion_PointBCs, SVGasDiffusion_SurfaceBCs, GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, SVGasDiffusion_BCs)
+        conversion.ConvertFluxBCs(SVHeat_PointBCs, SVHeat_SurfaceBCs, GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, SVHEAT_BCs)
+        conversion.ConvertFluxBCs(SVAirFlow_PointBCs, SVAirFlow_SurfaceBCs, GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW, SVAIR_BCs)
+        conversion.ConvertSolidBCs(SVSolid_PointBCs, SVSolid_SurfaceBCs, SVSOLID_BCs)
+        conversion.ConvertLegacySeismicBCs(SVSeismic_PointBCs, SVSeismic_SurfaceBCs, SVSEISMIC_BCs)
 
         ' Called after all seven modern lists are filled, so it sees every converted entry.
         SetAllSequentialBoundarySegmentCommonNames()

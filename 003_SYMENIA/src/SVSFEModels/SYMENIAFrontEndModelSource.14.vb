@@ -12,27 +12,27 @@ Namespace SVSFEModels
         ''' safe while its attribute name stays. Fields without an attribute, such as SourceData,
         ''' are written under the field name itself.
         ''' </summary>
-        <System.Xml.Serialization.XmlElement("Model_Configurations")>
-        Public GlobalModelSettings As SVSFEModelSettings
+        ' <System.Xml.Serialization.XmlElement("Model_Configurations")>
+        ' Public GlobalModelSettings As SVSFEModelSettings
         ''' <summary>
         ''' ArrayList items serialize only as the types listed in XmlArrayItem. XmlSerializer fails
         ''' on any other item type.
         ''' </summary>
-        <System.Xml.Serialization.XmlArray("Regions")>
-        <System.Xml.Serialization.XmlArrayItem("Region", GetType(OneRegion))>
-        Public RegionInfoList As ArrayList
-        <System.Xml.Serialization.XmlArray("Surfaces")>
-        <System.Xml.Serialization.XmlArrayItem("Surface", GetType(OneSurface))>
-        Public SurfaceInfoList As List(Of OneSurface)
-        <System.Xml.Serialization.XmlArray("WaterTables_2D")>
-        <System.Xml.Serialization.XmlArrayItem("WaterTable_2D", GetType(OneFeature))>
-        Public WaterTable2DInfoList As ArrayList
-        <System.Xml.Serialization.XmlArray("PiezoLines_2D")>
-        <System.Xml.Serialization.XmlArrayItem("PiezoLine_2D", GetType(OneFeature))>
-        Public Piezoline2DInfoList As ArrayList
+        ' <System.Xml.Serialization.XmlArray("Regions")>
+        ' <System.Xml.Serialization.XmlArrayItem("Region", GetType(OneRegion))>
+        ' Public RegionInfoList As ArrayList
+        ' <System.Xml.Serialization.XmlArray("Surfaces")>
+        ' <System.Xml.Serialization.XmlArrayItem("Surface", GetType(OneSurface))>
+        ' Public SurfaceInfoList As List(Of OneSurface)
+        ' <System.Xml.Serialization.XmlArray("WaterTables_2D")>
+        ' <System.Xml.Serialization.XmlArrayItem("WaterTable_2D", GetType(OneFeature))>
+        ' Public WaterTable2DInfoList As ArrayList
+        ' <System.Xml.Serialization.XmlArray("PiezoLines_2D")>
+        ' <System.Xml.Serialization.XmlArrayItem("PiezoLine_2D", GetType(OneFeature))>
+        ' Public Piezoline2DInfoList As ArrayList
 
-        <System.Xml.Serialization.XmlElement("Output_Settings")>
-        Public OutputSettings As SYMENIAOutputSettings
+        ' <System.Xml.Serialization.XmlElement("Output_Settings")>
+        ' Public OutputSettings As SYMENIAOutputSettings
 
 #End Region
 
@@ -202,7 +202,7 @@ Namespace SVSFEModels
                         End If
 
                         ' Fix legacy settings when geoslope types need to be converted
-                        If GlobalModelSettings.ModelSettings.CurrentSolver() = GlobalSettings.SOLVER.GP AndAlso tmpICData.ICType = SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.EXPRESSION Then
+                        If CurrentSolver() = GlobalSettings.SOLVER.GP AndAlso tmpICData.ICType = SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.EXPRESSION Then
                             tmpICData.ICType = SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.CONSTANT
                             ' ICConstant takes the expression only when it parses as a number;
                             ' otherwise the earlier constant stays.
@@ -214,7 +214,7 @@ Namespace SVSFEModels
                         ' Runs after the GP conversion above, which has already turned GP
                         ' expression entries into constants. So only EXPRESSION entries under
                         ' SOLVER.NONE are removed here.
-                        If GlobalModelSettings.ModelSettings.CurrentSolver() = GlobalSettings.SOLVER.NONE OrElse GlobalModelSettings.ModelSettings.CurrentSolver() = GlobalSettings.SOLVER.GP Then
+                        If CurrentSolver() = GlobalSettings.SOLVER.NONE OrElse CurrentSolver() = GlobalSettings.SOLVER.GP Then
                             If tmpICData.ICType = SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.EXPRESSION Then
                                 InitialConditionSettings.InitialConditionList.RemoveAt(i)
                                 Continue For
@@ -285,7 +285,7 @@ Namespace SVSFEModels
 
 
                         ' Fix the legacy issue with EvneRa File_Back value to support either new dat and/or trn format when the SVHWF is connected
-                        If Me.GlobalModelSettings.ModelSettings.CurrentSolver() = GlobalSettings.SOLVER.MESH2D Then
+                        If Me.CurrentSolver() = GlobalSettings.SOLVER.MESH2D Then
                             ' Given the second test, this condition amounts to the process being
                             ' EvneRa_Stress. Those entries were forced to DAT_FILE or
                             ' REFERENCE_LINK above, so under MESH2D every one not using a
@@ -302,7 +302,7 @@ Namespace SVSFEModels
                             ' option 1 => model1 tri, model 1 .tri => [default condition] (current user's attention step)
                             ' option 2 => model1 tri, [default-condition] => model 1 .tri (later step)
                             ' option 3 => model1 [default-condition], [default-condition] => model 1 .trn  (later step)
-                            If Me.GlobalModelSettings.ModelSettings.CurrentSolver() <> GlobalSettings.SOLVER.NONE Then
+                            If Me.CurrentSolver() <> GlobalSettings.SOLVER.NONE Then
                                 If tmpICData.ICType = SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.ABSOLUTEPATH_DAT_FILE OrElse tmpICData.ICType = SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.REFERENCE_LINK Then
                                     If Not (tmpICData.ICProcess = SYMENIAInitialConditions.IC_VARIABLE_TYPE.EvneRa_PWP) AndAlso
                                     (tmpICData.ICProcess = SYMENIAInitialConditions.IC_VARIABLE_TYPE.EvneRa_Stress) Then
@@ -398,7 +398,7 @@ Namespace SVSFEModels
 
                                         ' The values below are written into the entry the region
                                         ' returns for this process and layer.
-                                        tmpICData = tmpRegion(tmpData.BRVariableID, tmpData.LayerNumber, GlobalModelSettings.ModelSettings.CurrentSolver, GlobalModelSettings.ModelSettings.TransientProblem, HasGeneralConsolidation(), HasSaturatedLargeStrainConsolidation())
+                                        tmpICData = tmpRegion(tmpData.BRVariableID, tmpData.LayerNumber, CurrentSolver, TransientProblem, HasGeneralConsolidation(), HasSaturatedLargeStrainConsolidation())
 
 
                                         ' Legacy entries take the PWP variable: CONSTANT without
@@ -418,7 +418,7 @@ Namespace SVSFEModels
                                         End If
 
                                         ' Should fix the legacy issue with EvneRa File_Back value to support either new dat and/or trn format when the SVHWF is connected
-                                        If Me.GlobalModelSettings.ModelSettings.CurrentSolver() = GlobalSettings.SOLVER.MESH2D Then
+                                        If Me.CurrentSolver() = GlobalSettings.SOLVER.MESH2D Then
                                             If tmpICData.ICType = SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.DAT_FILE AndAlso Not (tmpICData.ICProcess = SYMENIAInitialConditions.IC_VARIABLE_TYPE.EvneRa_PWP) AndAlso
                                             (tmpICData.ICProcess = SYMENIAInitialConditions.IC_VARIABLE_TYPE.EvneRa_Stress) Then
                                                 tmpICData.ICType = SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.PRIMARY_TRN
@@ -431,7 +431,7 @@ Namespace SVSFEModels
                                             ' option 1 => model1 tri, model 1 .tri => [default condition] (current user's attention step)
                                             ' option 2 => model1 tri, [default-condition] => model 1 .tri (later step)
                                             ' option 3 => model1 [default-condition], [default-condition] => model 1 .trn  (later step)
-                                            If Me.GlobalModelSettings.ModelSettings.CurrentSolver() <> GlobalSettings.SOLVER.NONE Then
+                                            If Me.CurrentSolver() <> GlobalSettings.SOLVER.NONE Then
                                                 If tmpICData.ICType = SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.ABSOLUTEPATH_DAT_FILE OrElse tmpICData.ICType = SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.REFERENCE_LINK Then
                                                     If Not (tmpICData.ICProcess = SYMENIAInitialConditions.IC_VARIABLE_TYPE.EvneRa_PWP) AndAlso
                                                        (tmpICData.ICProcess = SYMENIAInitialConditions.IC_VARIABLE_TYPE.EvneRa_Stress) Then
@@ -512,8 +512,8 @@ Namespace SVSFEModels
                             If (.SeismicLoad?.blnUseSpectralPseudoStatic Or False) Then
                                 .EnableAdvancedSeismic = True
                                 .SeismicLoad.blnUseSpectralPseudoStatic = True
-                                .advancedSeismicAnalysisSettings?.EnableDisplacementCalculation = False
-                                .advancedSeismicAnalysisSettings?.EnableKyCalculation = False
+                                If .advancedSeismicAnalysisSettings IsNot Nothing Then .advancedSeismicAnalysisSettings.EnableDisplacementCalculation = False
+                                If .advancedSeismicAnalysisSettings IsNot Nothing Then .advancedSeismicAnalysisSettings.EnableKyCalculation = False
                                 Return
                             End If
                         End If
@@ -523,34 +523,34 @@ Namespace SVSFEModels
                             If (.SeismicLoad?.SeismicCoefficient_H > 0) Then
                                 .EnableAdvancedSeismic = True
                                 .SeismicLoad.blnUseConstantPseudoStatic = True
-                                .advancedSeismicAnalysisSettings?.EnableDisplacementCalculation = False
-                                .advancedSeismicAnalysisSettings?.EnableKyCalculation = False
+                                If .advancedSeismicAnalysisSettings IsNot Nothing Then .advancedSeismicAnalysisSettings.EnableDisplacementCalculation = False
+                                If .advancedSeismicAnalysisSettings IsNot Nothing Then .advancedSeismicAnalysisSettings.EnableKyCalculation = False
                                 Return
                             End If
                         End If
                         If Not (.EnableAdvancedSeismic) Then
                             If (.advancedSeismicAnalysisSettings?.EnableKyCalculation Or False) Then
                                 .EnableAdvancedSeismic = True
-                                .SeismicLoad?.blnUseConstantPseudoStatic = False
+                                If .SeismicLoad IsNot Nothing Then .SeismicLoad.blnUseConstantPseudoStatic = False
                                 Return
                             End If
                         End If
                         If Not (.EnableAdvancedSeismic) Then
                             If (.advancedSeismicAnalysisSettings?.EnableDisplacementCalculation Or False) Then
                                 .EnableAdvancedSeismic = True
-                                .SeismicLoad?.blnUseConstantPseudoStatic = False
+                                If .SeismicLoad IsNot Nothing Then .SeismicLoad.blnUseConstantPseudoStatic = False
                                 Return
                             End If
                         End If
                         If .EnableAdvancedSeismic Then
                             If (.advancedSeismicAnalysisSettings?.EnableKyCalculation Or False) Then
-                                .SeismicLoad?.blnUseConstantPseudoStatic = False
+                                If .SeismicLoad IsNot Nothing Then .SeismicLoad.blnUseConstantPseudoStatic = False
                                 Return
                             End If
                         End If
                         If .EnableAdvancedSeismic Then
                             If (.advancedSeismicAnalysisSettings?.EnableDisplacementCalculation Or False) Then
-                                .SeismicLoad?.blnUseConstantPseudoStatic = False
+                                If .SeismicLoad IsNot Nothing Then .SeismicLoad.blnUseConstantPseudoStatic = False
                                 Return
                             End If
                         End If
@@ -708,7 +708,7 @@ Namespace SVSFEModels
                     Not layerDeterminedRegion.RegionLayer_WaterPiezoType Is Nothing Then
                     ' Padded the same way, defaulting to PIEZOLINE when the list is empty.
                     Do While layerDeterminedRegion.RegionLayer_WaterPiezoType.Count < layerDeterminedRegion.RegionLayerSoilIndex.Count
-                        Dim tmpType As GeneralDEF.PIEZOLINE_TYPE = If(layerDeterminedRegion.RegionLayer_WaterPiezoType.Count > 0, layerDeterminedRegion.RegionLayer_WaterPiezoType.Last, GeneralDEF.PIEZOLINE_TYPE.PIEZOLINE)
+                        Dim tmpType As GeneralDEF.PIEZOLINE_TYPE = If(layerDeterminedRegion.RegionLayer_WaterPiezoType.Count > 0, layerDeterminedRegion.RegionLayer_WaterPiezoType.Last, GeneralDEF.PIEZOLINE_TYPE.PIEZO_LINE)
                         layerDeterminedRegion.RegionLayer_WaterPiezoType.Add(tmpType)
                     Loop
                 End If

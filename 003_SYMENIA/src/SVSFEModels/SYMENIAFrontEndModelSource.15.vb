@@ -21,29 +21,29 @@ Namespace SVSFEModels
         ''' The XmlArray and XmlArrayItem names are the element names in saved files. Renaming them
         ''' stops older files from loading these lists.
         ''' </summary>
-        <XmlArray("Surfaces")>
-        <XmlArrayItem("Surface", GetType(OneSurface))>
-        Public SurfaceInfoList As List(Of OneSurface)
+        ' <XmlArray("Surfaces")>
+        ' <XmlArrayItem("Surface", GetType(OneSurface))>
+        ' Public SurfaceInfoList As List(Of OneSurface)
 
-        <XmlArray("WaterTables_2D")>
-        <XmlArrayItem("WaterTable_2D", GetType(OneFeature))>
-        Public WaterTable2DInfoList As ArrayList
+        ' <XmlArray("WaterTables_2D")>
+        ' <XmlArrayItem("WaterTable_2D", GetType(OneFeature))>
+        ' Public WaterTable2DInfoList As ArrayList
 
-        <XmlArray("WaterTables_2D_Final")>
-        <XmlArrayItem("WaterTable_2D_F", GetType(OneFeature))>
-        Public WaterTable2DInfoList_Final As ArrayList
+        ' <XmlArray("WaterTables_2D_Final")>
+        ' <XmlArrayItem("WaterTable_2D_F", GetType(OneFeature))>
+        ' Public WaterTable2DInfoList_Final As ArrayList
 
-        <XmlArray("PiezoLines_2D")>
-        <XmlArrayItem("PiezoLine_2D", GetType(OneFeature))>
-        Public Piezoline2DInfoList As ArrayList
+        ' <XmlArray("PiezoLines_2D")>
+        ' <XmlArrayItem("PiezoLine_2D", GetType(OneFeature))>
+        ' Public Piezoline2DInfoList As ArrayList
 
-        <XmlArray("WaterTables_3D")>
-        <XmlArrayItem("WaterTable_3D", GetType(OneSurface))>
-        Public WaterTable3DInfoList As List(Of OneSurface)
+        ' <XmlArray("WaterTables_3D")>
+        ' <XmlArrayItem("WaterTable_3D", GetType(OneSurface))>
+        ' Public WaterTable3DInfoList As List(Of OneSurface)
 
-        <XmlArray("WaterTables_3D_Final")>
-        <XmlArrayItem("WaterTable_3D_F", GetType(OneSurface))>
-        Public WaterTable3DInfoList_Final As List(Of OneSurface)
+        ' <XmlArray("WaterTables_3D_Final")>
+        ' <XmlArrayItem("WaterTable_3D_F", GetType(OneSurface))>
+        ' Public WaterTable3DInfoList_Final As List(Of OneSurface)
 
 #End Region
 #Region "Boundary Condition"
@@ -122,7 +122,7 @@ Namespace SVSFEModels
                 ' if point i and the last point are at the same location
                 ' region (ii) = last
                 ' atMatch(last) = i
-                If ((SystemType = GeneralDEF.SYSTEM_TYPE.PLANE_STRAIN _
+                If ((SystemType = GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION _
                     AndAlso aPolygon.pVertex(ii).Y = aPolygon.pVertex(first).Y) _
                     OrElse (SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H _
                     AndAlso aPolygon.pVertex(ii).X = aPolygon.pVertex(first).X)) Then
@@ -135,7 +135,7 @@ Namespace SVSFEModels
                     first -= 1
                 Else
                     If first > 0 Then
-                        If ((SystemType = GeneralDEF.SYSTEM_TYPE.PLANE_STRAIN _
+                        If ((SystemType = GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION _
                              AndAlso aPolygon.pVertex(ii).Y = aPolygon.pVertex(first - 1).Y) _
                              OrElse (SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H _
                              AndAlso aPolygon.pVertex(ii).X = aPolygon.pVertex(first - 1).X)) Then
@@ -156,7 +156,7 @@ Namespace SVSFEModels
                     ' 5, 10, 10, 0: the vertex at Y = 5 becomes -2, every other vertex is paired,
                     ' and nVertex drops from 5 to 4.
                     If (ii < aPolygon.pVertex.Length - 1) AndAlso _
-                        ((SystemType = GeneralDEF.SYSTEM_TYPE.PLANE_STRAIN _
+                        ((SystemType = GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION _
                             AndAlso aPolygon.pVertex(ii + 1).Y = aPolygon.pVertex(first).Y) _
                             OrElse (SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H _
                             AndAlso aPolygon.pVertex(ii + 1).X = aPolygon.pVertex(first).X)) Then
@@ -409,7 +409,7 @@ Namespace SVSFEModels
             ' Continue means inherit from the previous vertex, so the search walks back one vertex
             ' at a time. At vertex 0 it returns whatever is stored there, even Continue. A clone
             ' is returned, so changing the result does not change the stored condition.
-            If Not (ParentBCs Is Nothing) AndAlso ParentBCs.Item(softwareID) <> SVSBCSettings.USER_BC_TYPE.Continue OrElse pointIndex <= 0 Then
+            If Not (ParentBCs Is Nothing) AndAlso ParentBCs(softwareID) <> SVSBCSettings.USER_BC_TYPE.Continue OrElse pointIndex <= 0 Then
                 Return CType(ParentBCs.Clone(), GeneralDEF.BC_FLUX_HEAT_CHEM)
             Else
                 Return Legacy_GetParentBC(aPolygon, softwareID, pointIndex - 1, surfaceIndex)

@@ -25,13 +25,13 @@ Namespace SVSFEModels
 Partial Public Class SYMENIAFrontEndModelSource
     Inherits SYMENIADataSource
 
-    <XmlArray("ModelProcessDetails_List")>
-    <XmlArrayItem("ModelProcessDetailsList", GetType(GlobalSettings.SYMENIA_SOFTWARE))>
-    Public ModelProcessDetailsList As ArrayList
+    ' <XmlArray("ModelProcessDetails_List")>
+    ' <XmlArrayItem("ModelProcessDetailsList", GetType(GlobalSettings.SYMENIA_SOFTWARE))>
+    ' Public ModelProcessDetailsList As ArrayList
 
-    <XmlArray("Surfaces")>
-    <XmlArrayItem("Surface", GetType(OneSurface))>
-    Public SurfaceInfoList As List(Of OneSurface)
+    ' <XmlArray("Surfaces")>
+    ' <XmlArrayItem("Surface", GetType(OneSurface))>
+    ' Public SurfaceInfoList As List(Of OneSurface)
 
     ''' <summary>
     ''' Gives a region point default BCs for each enabled process that has none yet, then fixes its

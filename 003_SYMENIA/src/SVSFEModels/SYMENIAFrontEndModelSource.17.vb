@@ -145,7 +145,7 @@ Namespace SVSFEModels
                             For kk As Integer = 0 To polygonX.nVertex - 1
                                 onePoint = polygonX.pVertex(kk)
                                 For k As Integer = 0 To Me.SurfaceInfoList.Count - 1
-                                    Dim listBCs As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM) = Me.get_BCs_Legacy(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX).ItemByKey(onePoint.Key).BoundaryConditions
+                                    Dim listBCs As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM) = Me.BCs_Legacy(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX).ItemByKey(onePoint.Key).BoundaryConditions
                                     If listBCs.Count > k Then
                                         Dim fluxBC As GeneralDEF.BC_FLUX_HEAT_CHEM = listBCs(k)
                                         If fluxBC(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX) = SVSBCSettings.USER_BC_TYPE.GroundSurfacePond OrElse fluxBC(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX) = SVSBCSettings.USER_BC_TYPE.GroundSurfacePond_Constant Then
@@ -252,10 +252,10 @@ Namespace SVSFEModels
                                         Dim softwares() As GlobalSettings.SYMENIA_SOFTWARE = {GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW}
                                         For n As Integer = 0 To softwares.Length - 1
                                             Dim software As GlobalSettings.SYMENIA_SOFTWARE = softwares(n)
-                                            If Not Me.get_BCs_Legacy(software) Is Nothing Then
-                                                Dim listBCs As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM) = Me.get_BCs_Legacy(software).ItemByKey(onePoint.Key).BoundaryConditions
+                                            If Not Me.BCs_Legacy(software) Is Nothing Then
+                                                Dim listBCs As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM) = Me.BCs_Legacy(software).ItemByKey(onePoint.Key).BoundaryConditions
                                                 If listBCs.Count > k AndAlso m >= polygonX.nVertex \ 2 Then
-                                                    Dim listBCs1 As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM) = Me.get_BCs_Legacy(software).ItemByKey(polygonX.pVertex(polygonX.nVertex - 1 - m).Key).BoundaryConditions
+                                                    Dim listBCs1 As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM) = Me.BCs_Legacy(software).ItemByKey(polygonX.pVertex(polygonX.nVertex - 1 - m).Key).BoundaryConditions
                                                     If listBCs1.Count > k Then
                                                         Dim onebc1 As GeneralDEF.BC_FLUX_HEAT_CHEM = listBCs1(k).Clone()
                                                         listBCs(k) = onebc1
@@ -293,7 +293,7 @@ Namespace SVSFEModels
                         If Me.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION AndAlso Me.HasSVFlux() Then
                             onePoint = oneCircle.point0
                             For kk As Integer = 0 To Me.SurfaceInfoList.Count - 1
-                                Dim listBCs As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM) = Me.get_BCs_Legacy(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX).ItemByKey(onePoint.Key).BoundaryConditions
+                                Dim listBCs As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM) = Me.BCs_Legacy(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX).ItemByKey(onePoint.Key).BoundaryConditions
                                 If listBCs.Count > kk Then
                                     Dim fluxBC As GeneralDEF.BC_FLUX_HEAT_CHEM = listBCs(kk)
                                     If fluxBC(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX) = SVSBCSettings.USER_BC_TYPE.GroundSurfacePond OrElse fluxBC(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX) = SVSBCSettings.USER_BC_TYPE.GroundSurfacePond_Constant Then
@@ -396,8 +396,8 @@ Namespace SVSFEModels
                             For Each software As GlobalSettings.SYMENIA_SOFTWARE In Softwares
                                 ' Skips points with no entry for this software, unlike the 3D pond
                                 ' pass below, which reads every vertex with ItemByKey.
-                                If Not Me.get_BCs_Legacy(software) Is Nothing AndAlso Me.get_BCs_Legacy(software).ExistsByKey(onePoint.Key) Then
-                                    Dim listBCs As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM) = Me.get_BCs_Legacy(software).ItemByKey(onePoint.Key).BoundaryConditions
+                                If Not Me.BCs_Legacy(software) Is Nothing AndAlso Me.BCs_Legacy(software).ExistsByKey(onePoint.Key) Then
+                                    Dim listBCs As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM) = Me.BCs_Legacy(software).ItemByKey(onePoint.Key).BoundaryConditions
                                     For li As Integer = 0 To Me.SurfaceInfoList.Count - 1
                                         If listBCs.Count > li Then
                                             Dim bcType As SVSBCSettings.USER_BC_TYPE = listBCs.Item(li)(software)
@@ -431,7 +431,7 @@ Namespace SVSFEModels
                             For kk As Integer = 0 To polygonX.nVertex - 1
                                 onePoint = polygonX.pVertex(kk)
                                 For li As Integer = 0 To Me.SurfaceInfoList.Count - 1
-                                    Dim listBCs As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM) = Me.get_BCs_Legacy(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX).ItemByKey(onePoint.Key).BoundaryConditions
+                                    Dim listBCs As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM) = Me.BCs_Legacy(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX).ItemByKey(onePoint.Key).BoundaryConditions
                                     If listBCs.Count > li Then
                                         Dim bc As GeneralDEF.BC_FLUX_HEAT_CHEM = listBCs(li)
                                         If bc(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX) = SVSBCSettings.USER_BC_TYPE.GroundSurfacePond OrElse bc(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX) = SVSBCSettings.USER_BC_TYPE.GroundSurfacePond_Constant Then

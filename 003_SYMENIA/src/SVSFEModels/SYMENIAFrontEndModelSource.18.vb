@@ -6,15 +6,15 @@ Namespace SVSFEModels
     Partial Class SYMENIAFrontEndModelSource
         Inherits SYMENIADataSource
 
-        <XmlArray("Regions")>
-        <XmlArrayItem("Region", GetType(OneRegion))>
-        Public RegionInfoList As ArrayList
-        <XmlArray("Surfaces")>
-        <XmlArrayItem("Surface", GetType(OneSurface))>
-        Public SurfaceInfoList As List(Of OneSurface)
-        <XmlArray("Soils")>
-        <XmlArrayItem("Soil", GetType(SYMENIA.SVSFEModels.Materials.OneSoil))>
-        Public SoilInfoList As List(Of SYMENIA.SVSFEModels.Materials.OneSoil)
+        ' <XmlArray("Regions")>
+        ' <XmlArrayItem("Region", GetType(OneRegion))>
+        ' Public RegionInfoList As ArrayList
+        ' <XmlArray("Surfaces")>
+        ' <XmlArrayItem("Surface", GetType(OneSurface))>
+        ' Public SurfaceInfoList As List(Of OneSurface)
+        ' <XmlArray("Soils")>
+        ' <XmlArrayItem("Soil", GetType(SYMENIA.SVSFEModels.Materials.OneSoil))>
+        ' Public SoilInfoList As List(Of SYMENIA.SVSFEModels.Materials.OneSoil)
 
 #Region "PLX Format Model Files"
 

@@ -21,11 +21,11 @@ Partial Public Class SYMENIAFrontEndModelSource
     ''' XmlSerializer reads and writes saved models by these element names. Renaming them stops
     ''' existing files from loading these lists.
     ''' </summary>
-    <XmlArray("ModelProcessDetails_List"), XmlArrayItem(GetType(GlobalSettings.SYMENIA_SOFTWARE), ElementName:="ModelProcessDetailsList")>
-    Public ModelProcessDetailsList As ArrayList
+    ' <XmlArray("ModelProcessDetails_List"), XmlArrayItem(GetType(GlobalSettings.SYMENIA_SOFTWARE), ElementName:="ModelProcessDetailsList")>
+    ' Public ModelProcessDetailsList As ArrayList
 #Region "Simulation Parameters Inherited From SYMENIA"
-    <XmlArray("Regions"), XmlArrayItem(GetType(OneRegion), ElementName:="Region")>
-    Public RegionInfoList As ArrayList
+    ' <XmlArray("Regions"), XmlArrayItem(GetType(OneRegion), ElementName:="Region")>
+    ' Public RegionInfoList As ArrayList
 #End Region
 #Region "SVSolder Validation"
     ''' <summary>
@@ -441,7 +441,7 @@ Partial Public Class SYMENIAFrontEndModelSource
         End If
         ' A seismic theory left unset becomes LINEAR_ELASTIC.
         If HasSVSeismic() Then
-            If Not aSoil.SoilSettings_SVSeismic Is Nothing AndAlso (aSoil.SoilSettings_SVSeismic.SVSeismicTheoryType = Materials.SVSeismic.SVSEISMIC_MODEL_THEORY.NULL) Then
+            If Not aSoil.SoilSettings_SVSeismic Is Nothing AndAlso (aSoil.SoilSettings_SVSeismic.SVSeismicTheoryType = Materials.SVSeismic.SVSEISMIC_MODEL_THEORY.NONE) Then
 
                 aSoil.SoilSettings_SVSeismic.SVSeismicTheoryType = Materials.SVSeismic.SVSEISMIC_MODEL_THEORY.LINEAR_ELASTIC
             End If

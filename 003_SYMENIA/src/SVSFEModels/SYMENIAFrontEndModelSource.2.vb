@@ -21,7 +21,7 @@ Namespace SVSFEModels
 		Public ReadOnly Property Is2DView() As Boolean
 			Get
 				' XY_3D counts as a 2D view here, together with the three slice views.
-				Return CurrentDisplayView = SYMENIADataSource.DisplayView.XY_3D OrElse CurrentDisplayView = SYMENIADataSource.DisplayView.XZSlice OrElse CurrentDisplayView = SYMENIADataSource.DisplayView.YZSlice OrElse CurrentDisplayView = SYMENIADataSource.DisplayView.SDSlice
+				Return CurrentDisplayView = SYMENIADataSource.DisplayView.PlanView OrElse CurrentDisplayView = SYMENIADataSource.DisplayView.XZSlice OrElse CurrentDisplayView = SYMENIADataSource.DisplayView.YZSlice OrElse CurrentDisplayView = SYMENIADataSource.DisplayView.SDSlice
 			End Get
 		End Property
 
@@ -366,7 +366,7 @@ Namespace SVSFEModels
 			' These settings objects are replaced, not cleared, so any reference taken before
 			' Initialize keeps the old instance.
 			GlobalModelSettings = New SVSFEModelSettings
-			SourceData = New SYMENIA.Backends.SourceData
+			SourceData = New SourceData
 			_initialConditionSettings = New SYMENIAInitialConditions
 			OutputSettings = New SYMENIAOutputSettings
 
@@ -403,7 +403,7 @@ Namespace SVSFEModels
 			' Otherwise the axes are used as X horizontal and Y vertical.
 			If dataSource3DTo2D IsNot Nothing AndAlso Is2DView Then
 				Select Case CurrentView()
-					Case GeneralDEF.VIEW_MODE.XY_3D
+					Case GeneralDEF.VIEW_MODE.YZ_2D
 						Return Scaling.Y
 					Case Else
 						Return Scaling.X
@@ -422,7 +422,7 @@ Namespace SVSFEModels
 
 			If dataSource3DTo2D IsNot Nothing AndAlso Is2DView Then
 				Select Case CurrentView()
-					Case GeneralDEF.VIEW_MODE.XY_3D, GeneralDEF.VIEW_MODE.XZ_2D, GeneralDEF.VIEW_MODE.SD_2D
+					Case GeneralDEF.VIEW_MODE.YZ_2D, GeneralDEF.VIEW_MODE.XZ_2D, GeneralDEF.VIEW_MODE.SD_2D
 						Return Scaling.Z
 					Case Else
 						Return Scaling.Y

@@ -37,13 +37,13 @@ Namespace SVSFEModels
         ''' Each ArrayList item is written as an SYMENIA_SOFTWARE element named
         ''' ModelProcessDetailsList inside ModelProcessDetails_List.
         ''' </summary>
-        <XmlArray("ModelProcessDetails_List"), XmlArrayItem(GetType(GlobalSettings.SYMENIA_SOFTWARE), ElementName:="ModelProcessDetailsList")>
-        Public ModelProcessDetailsList As ArrayList
+        ' <XmlArray("ModelProcessDetails_List"), XmlArrayItem(GetType(GlobalSettings.SYMENIA_SOFTWARE), ElementName:="ModelProcessDetailsList")>
+        ' Public ModelProcessDetailsList As ArrayList
         ''' <summary>
         ''' The running flag is not written to or read from the XML file.
         ''' </summary>
-        <XmlIgnore>
-        Public SlopeSolverIsRunning As Boolean
+        ' <XmlIgnore>
+        ' Public SlopeSolverIsRunning As Boolean
 #End Region
 
 
@@ -383,7 +383,7 @@ Namespace SVSFEModels
                 Else
                     ' A plot with an empty Variable is dropped unless it is one of the plot types
                     ' or type indexes listed, which carry no variable.
-                    If pItem.PlotType <> GeneralDEF.PLOT_TYPES.Output_File AndAlso pItem.PlotType <> GeneralDEF.PLOT_TYPES.NULL AndAlso _
+                    If pItem.PlotType <> GeneralDEF.PLOT_TYPES.Output_File AndAlso pItem.PlotType <> GeneralDEF.PLOT_TYPES.NONE AndAlso _
                       pItem.PlotType <> GeneralDEF.PLOT_TYPES.SRFVSMTD AndAlso
                       pItem.Variable.Length < 1 AndAlso _
                       pItem.TypeIndex <> GeneralDEF.PLOT_INDEX.GRID_MESH AndAlso _
@@ -559,7 +559,7 @@ Namespace SVSFEModels
 
                 ' The stress file is read only while the slope solver is not running, and the
                 ' variable is checked only if the load succeeds.
-                If SlopeSolverIsRunning = False AndAlso SlopeUtils.LoadStressFile_DAT_ForEVNERA(Me, viewTemplate, ICFile, False, False, False, 0) Then 'else we could just load header too
+                If SlopeSolverIsRunning = False AndAlso EvneRa.S2D.SlopeUtils.LoadStressFile_DAT_ForEVNERA(Me, viewTemplate, ICFile, False, False, False, 0) Then 'else we could just load header too
                     'initial this variable name 
                     If ICFile.DATFileStructure_Stress.arrVariableNames IsNot Nothing Then
                         ' If the stored variable name is not in the file's variable list, the

@@ -4,7 +4,7 @@ Imports System.Xml.Serialization
 Imports System.Xml.XPath
 Imports System.Xml.Schema
 
-Imports SYMENIA.GeneralDEF
+Imports SYMENIA.SVSFEModels.GeneralDEF
 Imports SYMENIA.SVSFEModels.SYMENIAFileIO
 Imports SYMENIA.SVSFEModels.Boundary
 Imports SYMENIA.SVSFEModels.BusinessRules
@@ -25,6 +25,21 @@ Namespace SVSFEModels
         Inherits SYMENIADataSource
 
 #Region "Private Validation Subs"
+        ''' <summary>
+        ''' Removes the flux section at this position of the output settings' list, and with
+        ''' blnDeletePlots the plots drawn for it. Without it the plots stay until the plot
+        ''' validation drops the ones whose section is gone.
+        ''' </summary>
+        Private Shared Sub DeleteOneFluxSection(ByVal svDataSource As SYMENIAFrontEndModelSource, ByVal index As Integer, ByVal blnDeletePlots As Boolean)
+            Dim aFluxSection As OneFluxSection = DirectCast(svDataSource.OutputSettings.FluxSectionList(index), OneFluxSection)
+            svDataSource.OutputSettings.FluxSectionList.RemoveAt(index)
+            If Not blnDeletePlots OrElse svDataSource.OutputSettings.PlotSettingList Is Nothing Then Return
+            For i As Integer = svDataSource.OutputSettings.PlotSettingList.Count - 1 To 0 Step -1
+                Dim aPlot As GeneralDEF.PLOT_SETTINGS = svDataSource.OutputSettings.PlotSettingList(i)
+                If aPlot.PlotType = GeneralDEF.PLOT_TYPES.Flux_Section AndAlso aPlot.DataSetIndex = aFluxSection.FluxSectionID Then svDataSource.OutputSettings.PlotSettingList.RemoveAt(i)
+            Next
+        End Sub
+
         Private Sub SYMENIAValidate_NetPercolation()
             If Not IsNothing(OutputSettings.FluxSectionList) AndAlso OutputSettings.FluxSectionList.Count > 0 Then
                 Dim NetPerCount As Integer = 0
@@ -37,7 +52,7 @@ Namespace SVSFEModels
                         ' axisymmetric models only the first MaxNetPerCount - 1 found from the end
                         ' are deleted. For example, with a count of 3 the last two are removed and
                         ' any earlier ones are kept.
-                        If SystemType <> GeneralDEF.SYSTEM_TYPE.AXISYMMETRIC OrElse NetPerCount < (MaxNetPerCount - 1) Then
+                        If SystemType <> GeneralDEF.SYSTEM_TYPE.AXISMMETRIC OrElse NetPerCount < (MaxNetPerCount - 1) Then
                             NetPerCount += 1
                             DeleteOneFluxSection(Me, iCount, False)
                         End If
@@ -72,7 +87,7 @@ Namespace SVSFEModels
                             ' plotted with a variable other than "19", "20" or "np", and transient
                             ' sections plotted with "19" or "20".
                             If IsNothing(oneFluxSection) OrElse (oneFluxSection.FluxType = OneFluxSection.FluxSectionType.NetPercolation AndAlso onePlot.Variable <> "19" AndAlso onePlot.Variable <> "20" AndAlso onePlot.Variable <> "np") _
-                                OrElse (oneFluxSection.FluxType = OneFluxSection.FluxSectionType.Transient AndAlso (onePlot.Variable = "19" OrElse onePlot.Variable = "20")) Then
+                                OrElse (oneFluxSection.FluxType = OneFluxSection.FluxSectionType.Flux AndAlso (onePlot.Variable = "19" OrElse onePlot.Variable = "20")) Then
                                 OutputSettings.PlotSettingList.RemoveAt(ichildPLot)
                                 Continue For
                             End If
@@ -160,7 +175,7 @@ Namespace SVSFEModels
                     If oneplot.TypeIndex = PLOT_INDEX.DATASUMMARY_CUMULATIVE OrElse oneplot.TypeIndex = PLOT_INDEX.DATASUMMARY_INSTANTANEOUS Then
                         ' Data summary plots are kept only for transient axisymmetric models with
                         ' SVFlux.
-                        If (SystemType <> GeneralDEF.SYSTEM_TYPE.AXISYMMETRIC) OrElse (TransientProblem = False OrElse HasSVFlux() = False) Then
+                        If (SystemType <> GeneralDEF.SYSTEM_TYPE.AXISMMETRIC) OrElse (TransientProblem = False OrElse HasSVFlux() = False) Then
                             OutputSettings.PlotSettingList.RemoveAt(Iplot)
                         End If
                     End If
@@ -170,7 +185,7 @@ Namespace SVSFEModels
             ' Both the cumulative and the instantaneous records are created if missing and then
             ' refreshed. This needs a positive end time. With an end time of zero, records that
             ' survived the loop above are kept but not updated.
-            If SystemType = GeneralDEF.SYSTEM_TYPE.AXISYMMETRIC AndAlso TransientProblem = True AndAlso HasSVFlux() = True AndAlso GlobalModelSettings.ModelSettings.EndTime > 0 Then
+            If SystemType = GeneralDEF.SYSTEM_TYPE.AXISMMETRIC AndAlso TransientProblem = True AndAlso HasSVFlux() = True AndAlso GlobalModelSettings.ModelSettings.EndTime > 0 Then
                 If IsNothing(SYMENIAOutputSettings.Get_DataSummaryRecord(Me, PLOT_INDEX.DATASUMMARY_CUMULATIVE)) Then
                     SYMENIAOutputSettings.Add_DataSummaryRecord(Me, PLOT_INDEX.DATASUMMARY_CUMULATIVE)
                 End If
@@ -221,7 +236,7 @@ Namespace SVSFEModels
 
             ' The calculated gradient option is kept only for axisymmetric models. Other models
             ' are switched to GITIRANA2005.
-            If aCBC.ROCorrectionOption = SVSFEModels.ClimateBC.Climate.RO_CORRECTION_OPTIONS.CALCULATEDGRADIENT AndAlso SystemType <> GeneralDEF.SYSTEM_TYPE.AXISYMMETRIC Then
+            If aCBC.ROCorrectionOption = SVSFEModels.ClimateBC.Climate.RO_CORRECTION_OPTIONS.CALCULATEDGRADIENT AndAlso SystemType <> GeneralDEF.SYSTEM_TYPE.AXISMMETRIC Then
                 aCBC.ROCorrectionOption = SVSFEModels.ClimateBC.Climate.RO_CORRECTION_OPTIONS.GITIRANA2005
             End If
 
@@ -362,7 +377,7 @@ Namespace SVSFEModels
             If Not IsNothing(aCBC.Crust) Then
                 If Not IsNothing(aCBC.Crust.PhysicalCrust) Then
                     'preciptation resolved issue for crust cumulative precipitation
-                    aCBC.Crust.PhysicalCrust.MinPreciResolvedCrust = SYMENIA.GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, "velocity", 1, GlobalModelSettings.UnitType, "day", GlobalModelSettings.UnitS.time, 0.0005F, "", "") 'in /day
+                    aCBC.Crust.PhysicalCrust.MinPreciResolvedCrust = SYMENIA.SVSFEModels.GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, "velocity", 1, GlobalModelSettings.UnitType, "day", GlobalModelSettings.UnitS.time, 0.0005F, "", "") 'in /day
 
                     'Crust Block Complete Time 
                     aCBC.Crust.PhysicalCrust.CrustCompleteTime = GeneralDEF.UNITS.ConvertTime("day", GlobalModelSettings.UnitS.time, 1.0F)
@@ -484,6 +499,147 @@ Namespace SVSFEModels
                 RegionSticky = GlobalModelSettings.ModelOptions.StickyPoint
             End If
 
+        End Sub
+
+#End Region
+
+#Region "Legacy option and index ID validation"
+
+        ''' <summary>
+        ''' A legacy "lump" value read from an older file becomes the water storage lumping flag.
+        ''' </summary>
+        Private Sub SYMENIAValidate_Lump()
+            With GlobalModelSettings.ModelSettings
+                If .IsLumpLegacyValid Then
+                    .lumpM2W = .GetLumpLegacy
+                    .IsLumpLegacyValid = False
+                End If
+            End With
+        End Sub
+
+        ''' <summary>
+        ''' A legacy RESOLVE text becomes the resolve variable of the current product.
+        ''' </summary>
+        Private Sub SYMENIAValidate_RESOLVE()
+            With GlobalModelSettings.SelectData
+                If .IsRESOLVELegacyValid Then
+                    If Not String.IsNullOrEmpty(.GetRESOLVELegacy) Then
+                        Dim rv As New ResolveVar
+                        rv.ApplicationID = GlobalSettings.SoftwareID
+                        rv.clc = .GetRESOLVELegacy
+                        .UpdateResolveVar(rv)
+                    End If
+                    .IsRESOLVELegacyValid = False
+                End If
+            End With
+        End Sub
+
+        ''' <summary>
+        ''' Speed and stability are alternatives: when both or neither are set, speed wins.
+        ''' </summary>
+        Private Sub SYMENIAValidate_PREFER()
+            With GlobalModelSettings.SelectData
+                If .PREFER_SPEED = .PREFER_STABILITY Then
+                    .PREFER_SPEED = True
+                    .PREFER_STABILITY = False
+                End If
+            End With
+        End Sub
+
+        ''' <summary>
+        ''' Node and cell limits are deprecated outside 1D models (see Reset_FEMMeshOptions).
+        ''' </summary>
+        Private Sub SYMENIAValidate_CELL_LIMIT()
+            If SystemType <> GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H AndAlso SystemType <> GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
+                GlobalModelSettings.SelectData.CELL_LIMIT = -1
+                GlobalModelSettings.SelectData.NODELIMIT = -1
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Files that never set AUTOMERGEDIST get the default of their system type: automatic
+        ''' merge distance everywhere except 3D.
+        ''' </summary>
+        Private Sub SYMENIAValidate_AUTOMERGEDIST()
+            With GlobalModelSettings.SelectData
+                If Not .IsAUTOMERGEDISTSet Then
+                    .AUTOMERGEDIST = SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION
+                    .IsAUTOMERGEDISTSet = True
+                End If
+            End With
+        End Sub
+
+        ''' <summary>
+        ''' ThresholdorRange is 0 (threshold) or 1 (range); anything else goes back to threshold.
+        ''' </summary>
+        Private Sub SYMENIAValidate_THRESHOLD()
+            If GlobalModelSettings.SelectData.ThresholdorRange <> 0 AndAlso GlobalModelSettings.SelectData.ThresholdorRange <> 1 Then
+                GlobalModelSettings.SelectData.ThresholdorRange = 0
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' A tunnel without a valid ID gets a unique one.
+        ''' </summary>
+        Private Sub SYMENIAValidate_TunnelOptions()
+            If TunnelInfoList Is Nothing Then Return
+            For Each oTunnel As OneTunnel In TunnelInfoList
+                If Not oTunnel.IsValidID() Then oTunnel.TunnelID = GetUniqueIndexID()
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' A well without a valid ID gets a unique one.
+        ''' </summary>
+        Private Sub SYMENIAValidate_WellOptions()
+            If WellPumpInfoList Is Nothing Then Return
+            For Each oWell As OneWellPump In WellPumpInfoList
+                If Not oWell.IsValidID() Then oWell.WellPumpID = GetUniqueIndexID()
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' A flux section without a valid ID gets a unique one.
+        ''' </summary>
+        Private Sub SYMENIAValidate_FluxSections()
+            If OutputSettings Is Nothing OrElse OutputSettings.FluxSectionList Is Nothing Then Return
+            For Each oFluxSection As OneFluxSection In OutputSettings.FluxSectionList
+                If Not oFluxSection.IsValidID() Then oFluxSection.FluxSectionID = GetUniqueIndexID()
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' Registers the entity keys above 99999 in the key table. A key already taken gets a new
+        ''' unique one when fixDuplicates is set.
+        ''' </summary>
+        Private Sub SYMENIAValidate_IndexIDs(fixDuplicates As Boolean)
+            SYMENIAValidate_IndexIDsFromCollection(UserEntities, fixDuplicates)
+            SYMENIAValidate_IndexIDsFromCollection(ExternalUserEntities1, fixDuplicates)
+        End Sub
+
+        Private Sub SYMENIAValidate_IndexIDsFromCollection(collection As SYMENIA.SYMENIAEntities.EntityCollection, fixDuplicates As Boolean)
+            If collection Is Nothing Then Return
+            For i As Integer = 0 To collection.Count - 1
+                If collection(i).Key > 99999 AndAlso Not SYMENIAValidate_InsertIndexID(collection(i).Key) AndAlso fixDuplicates Then
+                    collection(i).Key = GetUniqueIndexID()
+                End If
+                If TypeOf collection(i) Is SYMENIA.SYMENIAEntities.GroupingEntity Then
+                    SYMENIAValidate_IndexIDsFromCollection(CType(collection(i), SYMENIA.SYMENIAEntities.GroupingEntity).Collection, fixDuplicates)
+                End If
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' Reserves the keys of the model's view templates so new entity keys never take them.
+        ''' </summary>
+        Public Sub SYMENIAValidate_TemplateIndexIDs(viewTemplate As SYMENIA.View.LanroRenTemplate)
+            If viewTemplate Is Nothing Then Return
+            For Each t As SYMENIA.View.TemplateBase In viewTemplate.AllPointViewTemplates
+                If t.Key > 99999 Then SYMENIAValidate_InsertIndexID(t.Key)
+            Next
+            For Each t As SYMENIA.View.TemplateBase In viewTemplate.AllFontViewTemplates
+                If t.Key > 99999 Then SYMENIAValidate_InsertIndexID(t.Key)
+            Next
         End Sub
 
 #End Region

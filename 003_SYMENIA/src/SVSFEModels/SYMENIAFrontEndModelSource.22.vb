@@ -1,5 +1,5 @@
 Imports System.Xml.Serialization
-Imports SYMENIA.GeneralDEF
+Imports SYMENIA.SVSFEModels.GeneralDEF
 Imports SYMENIA.ModelDef
 Imports SYMENIA.FrontEndDef
 Imports SYMENIA.CommonDEF
@@ -67,7 +67,7 @@ Partial Public Class SYMENIAFrontEndModelSource
       ' factor of zero is left as is.
       If GlobalModelSettings.FluxModelSettings.SurfaceSuctionCorrectionFactor < 0 Then GlobalModelSettings.FluxModelSettings.SurfaceSuctionCorrectionFactor = Math.Abs(GlobalModelSettings.FluxModelSettings.SurfaceSuctionCorrectionFactor)
 
-      If GlobalModelSettings.FluxModelSettings.SurfaceRHsCorrectionMethod = SurfRHsCorrectMethod.Default_Max_Gradient OrElse GlobalModelSettings.FluxModelSettings.SurfaceRHsCorrectionMethod = SurfRHsCorrectMethod.MaxGradient Then GlobalModelSettings.FluxModelSettings.ApplySurfSuctionFactor = False
+      If GlobalModelSettings.FluxModelSettings.SurfaceRHsCorrectionMethod = SurfRHsCorrectMethod.MaxGradient OrElse GlobalModelSettings.FluxModelSettings.SurfaceRHsCorrectionMethod = SurfRHsCorrectMethod.MaxGradient Then GlobalModelSettings.FluxModelSettings.ApplySurfSuctionFactor = False
 
       ' This runs after the two MaxGradient checks above. The remapped combined method therefore
       ' neither sets ApplyGradientLimit nor clears ApplySurfSuctionFactor in this pass, and

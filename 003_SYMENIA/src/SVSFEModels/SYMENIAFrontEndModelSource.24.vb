@@ -22,8 +22,8 @@ Namespace SVSFEModels
         Inherits SYMENIADataSource
 
 #Region "Model Settings Properties"
-        <XmlElement("Model_Configurations")>
-        Public GlobalModelSettings As SVSFEModelSettings
+        ' <XmlElement("Model_Configurations")>
+        ' Public GlobalModelSettings As SVSFEModelSettings
 
 #End Region
 #Region "Region Variables Properties"
@@ -31,24 +31,24 @@ Namespace SVSFEModels
         ''' XmlArrayItem gives XmlSerializer the element type of the untyped ArrayList. Items of any
         ''' other type would not serialize.
         ''' </summary>
-        <XmlArray("Regions")>
-        <XmlArrayItem("Region", GetType(OneRegion))>
-        Public RegionInfoList As ArrayList
-        <XmlArray("Surfaces")>
-        <XmlArrayItem("Surface", GetType(OneSurface))>
-        Public SurfaceInfoList As Generic.List(Of OneSurface)
+        ' <XmlArray("Regions")>
+        ' <XmlArrayItem("Region", GetType(OneRegion))>
+        ' Public RegionInfoList As ArrayList
+        ' <XmlArray("Surfaces")>
+        ' <XmlArrayItem("Surface", GetType(OneSurface))>
+        ' Public SurfaceInfoList As Generic.List(Of OneSurface)
 #End Region
 
 #Region "Used in front end to define materials in back end"
         'XmlIgnore keeps this list out of the input file,
         'as the properties sections already supply that info
-        <XmlIgnore>
-        Public BEDataSource As SYMENIAAcuMeshDataSource
+        ' <XmlIgnore>
+        ' Public BEDataSource As SYMENIAAcuMeshDataSource
 #End Region
 
 #Region "Slope Analysis Variables"
         'Information for slope analysis
-        Public slpSlope2D As EvneRa.S2D.Model.Slope2D
+        ' Public slpSlope2D As EvneRa.S2D.Model.Slope2D
 
 #End Region
 

@@ -406,9 +406,9 @@ Partial Public Class SYMENIAFrontEndModelSource
     Public Function HasEVNERAMultipleIterations() As Boolean
         If HasEvneRa() = False Then Return False
         '1. check Stress.DAT file
-        If (GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(SEARCH_METHOD.GravityLinkedUniformGrid) = True) OrElse
-          (GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(SEARCH_METHOD.GLOBAL_MIN_FC_GRID_SEARCHING) = True) Then
-            ' The stress DAT file matters only for the two grid search methods.
+        If (GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(METHOD_INDEX.Kulhawy) = True) OrElse
+          (GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(METHOD_INDEX.SAFE) = True) Then
+            ' The stress DAT file matters only for the two stress-based methods (Kulhawy, SAFE).
             Dim oIC As SYMENIAInitialConditions.INITIAL_CONDITIONS = InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.EvneRa_Stress, -1, -1)
             If oIC Is Nothing Then
                 ' When one of those methods is selected but there is no stress initial condition,
@@ -466,7 +466,7 @@ Partial Public Class SYMENIAFrontEndModelSource
                 Return False
             Case SOLROTORModes.TwoDimensional
                 For Each slipPlane In Me.SlipPlanes.GetEntitiesRecursive(Of SYMENIAEntities.SlipPlane)()
-                    If (slipPlane.SearchMethods.SelectedMethod = SEARCH_METHOD.GLOBAL_MIN_FC_CUCKOO_SEARCH) Then
+                    If (slipPlane.SearchMethods.SelectedMethod = SOLROTOR.SearchMethod.CuckooNonCirc) Then
 
                         Return True
                     End If
@@ -539,8 +539,8 @@ Partial Public Class SYMENIAFrontEndModelSource
         If HasEvneRa() = False Then Return False
 
         '1. if user did not chosen a method which need a Stress.DAT
-        If (GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(SEARCH_METHOD.GravityLinkedUniformGrid) = False) AndAlso
-          (GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(SEARCH_METHOD.GLOBAL_MIN_FC_GRID_SEARCHING) = False) Then Return False
+        If (GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(METHOD_INDEX.Kulhawy) = False) AndAlso
+          (GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(METHOD_INDEX.SAFE) = False) Then Return False
 
         Dim oIC_Stress As SYMENIAInitialConditions.INITIAL_CONDITIONS = InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.EvneRa_Stress, -1, -1)
         If oIC_Stress Is Nothing Then
@@ -680,7 +680,7 @@ Partial Public Class SYMENIAFrontEndModelSource
         Dim highestSurface As OneSurface
         Dim p As SVCommon.Geometry.SIMPLE_2D_POINT_D
         If slpSlope3D.SlopeSearch IsNot Nothing Then
-            highestSurface = Me.SurfaceEntities().Item(Me.SurfaceEntities.Count - 1)
+            highestSurface = Me.SurfaceInfoList.Item(Me.SurfaceInfoList.Count - 1)
             With Me.slpSlope3D.SlopeSearch
                 p = .rightPoint
                 p = .leftPoint

@@ -7,9 +7,9 @@ Namespace SVSFEModels
     Partial Public Class SYMENIAFrontEndModelSource
         Inherits SYMENIADataSource
 
-        <XmlArray("Regions")>
-        <XmlArrayItem("Region", GetType(OneRegion))>
-        Public RegionInfoList As ArrayList
+        ' <XmlArray("Regions")>
+        ' <XmlArrayItem("Region", GetType(OneRegion))>
+        ' Public RegionInfoList As ArrayList
 
         ''' <summary>
         ''' The name match ignores case. When no region matches, an error dialog is shown and -1 is
@@ -120,7 +120,7 @@ Namespace SVSFEModels
         ''' compared against every other vertex, so cost grows with the square of the vertex count.
         ''' </summary>
         Public Sub AddMissingBCReferences()
-            If SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION OrElse SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H OrElse SystemType = GeneralDEF.SYSTEM_TYPE.NO_SYSTEM_TYPE Then
+            If SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION OrElse SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H OrElse SystemType = GeneralDEF.SYSTEM_TYPE.NULL Then
                 Return
             End If
 
@@ -249,9 +249,9 @@ Namespace SVSFEModels
 
             For i = 0 To keys.Count - 1
                 mechanicalPointBCs.Add(FindAllSolidPointBCs(keys(i), False))
-                ' Only solid BCs whose ReferenceSegmentKey equals this segment's key count as on
+                ' Only solid BCs that reference this segment's key count as on
                 ' this segment. Other solid BCs found on the point are ignored.
-                mechanicalSegmentBCs.Add(mechanicalPointBCs(i).Where(Function(solidBC) solidBC.ReferenceSegmentKey = keys(i)))
+                mechanicalSegmentBCs.Add(mechanicalPointBCs(i).Where(Function(solidBC) solidBC.ContainsReferenceSegment2D(keys(i))))
             Next
 
             Dim seismicPointBCs As New List(Of IEnumerable(Of GeneralDEF.BC_SEISMIC))
@@ -385,6 +385,41 @@ Namespace SVSFEModels
                 End If
             End If
 
+        End Sub
+
+        ''' <summary>
+        ''' Links or unlinks the point boundary conditions of points that stand at the same place,
+        ''' by the rule of SynchronizeSegmentBoundaryConditionAssignments: when every point that
+        ''' carries BCs of a kind carries the same set, each of those BCs is given all points of the
+        ''' group; otherwise the group's points are taken off them.
+        ''' </summary>
+        Private Sub SynchronizePointBoundaryConditionAssignments(keys As List(Of Integer))
+            Dim softwares As GlobalSettings.SYMENIA_SOFTWARE() = {GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX,
+                                                              GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW}
+            ' The lists are taken before any reference changes, because the finders filter the live BC lists.
+            SynchronizeSamePlaceBCs(keys.Select(Function(key) softwares.SelectMany(Function(software) FindAllPointBCs(software, key, False)).ToList()).ToList(),
+                                    Function(bc) bc.Key, Sub(bc, key) bc.AddReferenceBoundary(-1, key), Sub(bc, key) bc.RemoveAllReferenceBoundary(key), keys)
+            SynchronizeSamePlaceBCs(keys.Select(Function(key) FindAllSolidPointBCs(key, False).ToList()).ToList(),
+                                    Function(bc) bc.Key, Sub(bc, key) bc.AddReferencePoint2D(key), Sub(bc, key) bc.RemoveReferencePoint2D(key), keys)
+            SynchronizeSamePlaceBCs(keys.Select(Function(key) FindAllSeismicPointBCs(key, False).ToList()).ToList(),
+                                    Function(bc) bc.Key, Sub(bc, key) bc.AddReferencePoint2D(key), Sub(bc, key) bc.RemoveReferencePoint2D(key), keys)
+        End Sub
+
+        Private Sub SynchronizeSamePlaceBCs(Of T)(pointBCs As List(Of List(Of T)), keyOf As Func(Of T, Integer), addReference As Action(Of T, Integer), removeReference As Action(Of T, Integer), keys As List(Of Integer))
+            Dim withBCs As List(Of List(Of T)) = pointBCs.Where(Function(bcs) bcs.Count > 0).ToList()
+            If withBCs.Count = 0 Then Return
+            Dim firstKeys As List(Of Integer) = withBCs(0).Select(keyOf).OrderBy(Function(k) k).ToList()
+            Dim sameBCs As Boolean = withBCs.All(Function(bcs) bcs.Select(keyOf).OrderBy(Function(k) k).SequenceEqual(firstKeys))
+            For Each bc As T In withBCs.SelectMany(Function(bcs) bcs).Distinct()
+                For Each key As Integer In keys
+                    If sameBCs Then
+                        addReference(bc, key)
+                        Me.SetSequentialBoundarySegmentCommonName(key)
+                    Else
+                        removeReference(bc, key)
+                    End If
+                Next
+            Next
         End Sub
 
     End Class

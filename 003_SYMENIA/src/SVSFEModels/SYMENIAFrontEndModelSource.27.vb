@@ -9,26 +9,26 @@ Namespace SVSFEModels
     Partial Public Class SYMENIAFrontEndModelSource
         Inherits SYMENIADataSource
 
-        Public Property ProjectID As String
-        Public Property ModelID As String
-        Public Property slpSlope3D As Slope3D
+        ' Public Property ProjectID As String
+        ' Public Property ModelID As String
+        ' Public Property slpSlope3D As Slope3D
 
         ''' <summary>
         ''' The list is an untyped ArrayList. XmlArrayItem names OneRegion so XmlSerializer can read
         ''' and write its items, and every method here casts the items to OneRegion.
         ''' </summary>
-        <XmlArray("Regions")>
-        <XmlArrayItem("Region", GetType(OneRegion))>
-        Public RegionInfoList As ArrayList
+        ' <XmlArray("Regions")>
+        ' <XmlArrayItem("Region", GetType(OneRegion))>
+        ' Public RegionInfoList As ArrayList
 
 #Region "There are two public data lists that define many features that extend beyond the boundary of any single region."
-        <XmlArray("Surfaces")>
-        <XmlArrayItem("Surface", GetType(OneSurface))>
-        Public SurfaceInfoList As List(Of OneSurface)
+        ' <XmlArray("Surfaces")>
+        ' <XmlArrayItem("Surface", GetType(OneSurface))>
+        ' Public SurfaceInfoList As List(Of OneSurface)
 
-        <XmlArray("Soils")>
-        <XmlArrayItem("Soil", GetType(OneSoil))>
-        Public SoilInfoList As List(Of OneSoil)
+        ' <XmlArray("Soils")>
+        ' <XmlArrayItem("Soil", GetType(OneSoil))>
+        ' Public SoilInfoList As List(Of OneSoil)
 #End Region
 
 #Region "These commnad sets are used in many forms to define the aspects of the common model configuration."

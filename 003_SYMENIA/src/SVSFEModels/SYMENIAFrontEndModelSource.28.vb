@@ -3,8 +3,8 @@ Imports System.Xml.Serialization
 Imports SYMENIA.CalroTec
 Imports SYMENIA.CalroTec.Extensions
 Imports SYMENIA.SYMENIASettings
-Imports SYMENIA.SYMENIASettings.GlobalSettings
-Imports GP = SYMENIA.GeneralDEF
+Imports SYMENIA.GlobalSettings
+Imports GP = SYMENIA.SVSFEModels.GeneralDEF
 
 Namespace SVSFEModels
 Partial Public Class SYMENIAFrontEndModelSource
@@ -14,14 +14,14 @@ Partial Public Class SYMENIAFrontEndModelSource
     ''' Items are written as Region elements of type OneRegion, and every caller here casts them to
     ''' OneRegion.
     ''' </summary>
-    <XmlArray("Regions")>
-    <XmlArrayItem(GetType(OneRegion), ElementName:="Region")>
-    Public RegionInfoList As ArrayList   ' this is used for FE analysis
+    ' <XmlArray("Regions")>
+    ' <XmlArrayItem(GetType(OneRegion), ElementName:="Region")>
+    ' Public RegionInfoList As ArrayList   ' this is used for FE analysis
 
     '[Surfaces]
-    <XmlArray("Surfaces")>
-    <XmlArrayItem(GetType(OneSurface), ElementName:="Surface")>
-    Public SurfaceInfoList As List(Of OneSurface)
+    ' <XmlArray("Surfaces")>
+    ' <XmlArrayItem(GetType(OneSurface), ElementName:="Surface")>
+    ' Public SurfaceInfoList As List(Of OneSurface)
 
     Public Function Get1DLeftPoint() As Double?
         Dim idx As Integer
@@ -166,13 +166,13 @@ Partial Public Class SYMENIAFrontEndModelSource
     End Function
 
     '[Soils]
-    <XmlArray("Soils")>
-    <XmlArrayItem(GetType(Materials.OneSoil), ElementName:="Soil")>
-    Public SoilInfoList As List(Of Materials.OneSoil)
+    ' <XmlArray("Soils")>
+    ' <XmlArrayItem(GetType(Materials.OneSoil), ElementName:="Soil")>
+    ' Public SoilInfoList As List(Of Materials.OneSoil)
 
-    <XmlArray("SVChemFehmComp")>
-    <XmlArrayItem(GetType(Materials.SVChem.SOIL_SVCHEM_FEHMCOMP), ElementName:="SVChemFehmComp")>
-    Public SVChemFehmCompList As ArrayList
+    ' <XmlArray("SVChemFehmComp")>
+    ' <XmlArrayItem(GetType(Materials.SVChem.SOIL_SVCHEM_FEHMCOMP), ElementName:="SVChemFehmComp")>
+    ' Public SVChemFehmCompList As ArrayList
 
     Public Sub DeleteOneSoil(ByVal materialIndex As Integer)
         For idx As Integer = 0 To SoilInfoList.Count - 1

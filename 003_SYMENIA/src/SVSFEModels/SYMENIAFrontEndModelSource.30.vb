@@ -208,12 +208,35 @@ Namespace SVSFEModels
             End If
         End Function
         ''' <summary>
+        ''' The region polygon vertex with this key, and in im the index of the first region that
+        ''' holds it; Nothing and -1 when no region holds it.
+        ''' </summary>
+        Private Function Get_RegionPoint_Pointer(ByVal key As Integer, ByRef im As Integer) As OneRegionPoint
+            For im = 0 To RegionInfoList.Count - 1
+                For Each oPolygon As OneRegionPolygon In CType(RegionInfoList(im), OneRegion).PolygonList
+                    For k As Integer = 0 To oPolygon.nVertex - 1
+                        If oPolygon.pVertex(k).Key = key Then Return oPolygon.pVertex(k)
+                    Next
+                Next
+            Next
+            im = -1
+            Return Nothing
+        End Function
+        ''' <summary>
+        ''' The group inherit check of a point without a condition: no boundary-condition group in this
+        ''' model source hands its condition on to member points, so the check never passes.
+        ''' </summary>
+        Private Function Get_group_inherit_check(ByVal surfaceIndex As Integer, ByVal softwareID As GlobalSettings.SYMENIA_SOFTWARE, ByVal key As Integer) As Boolean
+            Return False
+        End Function
+
+        ''' <summary>
         ''' Finds the point whose flux, heat or chemical condition a "continue" point inherits. The
         ''' first polygon of each region is searched first, then the internal boundary polylines.
         ''' The first feature that holds bcKey decides the result, even when that result is False.
         ''' parentKey and parentBC are written only when True is returned.
         ''' </summary>
-        Private Function GetBC_Parent(ByVal legacyPointBCs As SYMENIA.Model.BoundaryConditionSetList, ByVal bcKey As Integer, ByVal surfaceIndex As Integer, ByVal softwareID As SYMENIA_SOFTWARE, ByRef parentKey As Integer, ByRef parentBC As GeneralDEF.BC_FLUX_HEAT_CHEM) As Boolean
+        Private Function GetBC_Parent(ByVal legacyPointBCs As SYMENIA.Model.BoundaryConditionSetList, ByVal bcKey As Integer, ByVal surfaceIndex As Integer, ByVal softwareID As GlobalSettings.SYMENIA_SOFTWARE, ByRef parentKey As Integer, ByRef parentBC As GeneralDEF.BC_FLUX_HEAT_CHEM) As Boolean
 
             Dim oRegion As OneRegion
             Dim oPolygon As OneRegionPolygon
@@ -381,7 +404,7 @@ Namespace SVSFEModels
         ''' sidewall reference on surfaceIndex. If a matching group exists, segmentKey is added to
         ''' it. Otherwise a new group is made from bc.
         ''' </summary>
-        Private Sub ConvertQueuedFluxHeatChemBC(ByVal bc As GeneralDEF.BC_FLUX_HEAT_CHEM, segmentParentKey As Integer, segmentKey As Integer, surfaceIndex As Integer, ByVal softwareID As SYMENIA_SOFTWARE, ByVal modernBCs As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))
+        Private Sub ConvertQueuedFluxHeatChemBC(ByVal bc As GeneralDEF.BC_FLUX_HEAT_CHEM, segmentParentKey As Integer, segmentKey As Integer, surfaceIndex As Integer, ByVal softwareID As GlobalSettings.SYMENIA_SOFTWARE, ByVal modernBCs As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))
 
             ' linkedBC is a deferred query, so Count and linkedBC(0) each run the filter over
             ' modernBCs again.
@@ -426,7 +449,7 @@ Namespace SVSFEModels
         ''' Converts one legacy point condition. A continue point joins the group of the point it
         ''' inherits from. Any other point starts or joins a group keyed by itself.
         ''' </summary>
-        Private Sub ConvertFluxHeatChemBC(ByVal legacyPointBCs As SYMENIA.Model.BoundaryConditionSetList, ByVal pointBC As SYMENIA.Model.BoundaryConditionSet, ByVal surfaceIndex As Integer, ByVal softwareID As SYMENIA_SOFTWARE, ByVal modernBCs As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))
+        Private Sub ConvertFluxHeatChemBC(ByVal legacyPointBCs As SYMENIA.Model.BoundaryConditionSetList, ByVal pointBC As SYMENIA.Model.BoundaryConditionSet, ByVal surfaceIndex As Integer, ByVal softwareID As GlobalSettings.SYMENIA_SOFTWARE, ByVal modernBCs As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))
             Dim pointOneBC = pointBC.BoundaryConditions(If(surfaceIndex = -1, 0, surfaceIndex))
             If pointOneBC.Is_ContinueBC(softwareID) Then
                 Dim parentKey As Integer = -1

@@ -2,6 +2,19 @@ Namespace SVSFEModels
     Partial Public Class SYMENIAFrontEndModelSource
         Inherits SYMENIADataSource
 
+        ' Delegate shapes of the conversion closures held by ra (dn passes the parent key ByRef).
+        Friend Delegate Function dh(Of T1, T2, T3, T4, TResult)(a1 As T1, a2 As T2, a3 As T3, a4 As T4) As TResult
+        Friend Delegate Function dj(Of T1, T2, TResult)(a1 As T1, a2 As T2) As TResult
+        Friend Delegate Function dn(Of T1, T2, T3, T4, T5, T6, T7, TResult)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5, ByRef a6 As T6, a7 As T7) As TResult
+        Friend Delegate Sub dm(Of T1, T2, T3, T4, T5)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5)
+        Friend Delegate Sub ea(Of T1, T2, T3, T4, T5, T6, T7, T8)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5, a6 As T6, a7 As T7, a8 As T8)
+        Friend Delegate Sub ec(Of T1, T2, T3, T4, T5, T6)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5, a6 As T6)
+        Friend Delegate Sub ee(Of T1, T2, T3, T4, T5)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5)
+        Friend Delegate Sub dw(Of T1, T2, T3, T4, T5)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5)
+        Friend Delegate Sub ed(Of T1, T2, T3, T4, T5, T6)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5, a6 As T6)
+        Friend Delegate Sub eb(Of T1, T2, T3, T4, T5, T6)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5, a6 As T6)
+        Friend Delegate Sub ef(Of T1, T2, T3, T4, T5)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5)
+
         Partial Friend NotInheritable Class ra
             Public cab As dm(Of GeneralDEF.BC_SOLID, GeneralDEF.BC_SOLID, Boolean, Integer, Boolean)
             Public cac As dm(Of GeneralDEF.BC_SEISMIC, GeneralDEF.BC_SEISMIC, Boolean, Integer, Boolean)
@@ -25,13 +38,13 @@ Namespace SVSFEModels
             Public cau As SYMENIAFrontEndModelSource
 
             Friend Sub AddSolidPointBC(bc As GeneralDEF.BC_SOLID, originalPointBCKey As Integer, isSegment As Boolean, isLine As Boolean, segmentParentKey As Integer, segmentKey As Integer, surfaceIndex As Integer, modernBCs As List(Of GeneralDEF.BC_SOLID))
-                Dim matcher As New SYMENIAFrontEndModelSource.rj(Nothing)
-                matcher.cdc = Me
-                matcher.ccy = isSegment
-                matcher.ccz = segmentParentKey
-                matcher.cda = segmentKey
-                matcher.cdb = surfaceIndex
-                Dim matches As IEnumerable(Of GeneralDEF.BC_SOLID) = modernBCs.Where(AddressOf matcher.cdd)
+                Dim matcher As New SYMENIAFrontEndModelSource.SolidSegmentClosure(Nothing)
+                matcher.parent = Me
+                matcher.isApplicable = isSegment
+                matcher.segmentID = segmentParentKey
+                matcher.prevSegmentID = segmentKey
+                matcher.layerID = surfaceIndex
+                Dim matches As IEnumerable(Of GeneralDEF.BC_SOLID) = modernBCs.Where(AddressOf matcher.IsMatchingSegment)
                 ' Where is lazy, so each ElementAtOrDefault(0) below re-runs the predicate. All of
                 ' them act on the same first match only while modernBCs is unchanged.
                 If matches.Count() > 0 Then
@@ -136,13 +149,13 @@ Namespace SVSFEModels
             End Sub
 
             Friend Sub AddSeismicPointBC(bc As GeneralDEF.BC_SEISMIC, originalPointBCKey As Integer, isSegment As Boolean, isLine As Boolean, segmentParentKey As Integer, segmentKey As Integer, surfaceIndex As Integer, modernBCs As List(Of GeneralDEF.BC_SEISMIC))
-                Dim matcher As New SYMENIAFrontEndModelSource.rk(Nothing)
-                matcher.cdi = Me
-                matcher.cde = isSegment
-                matcher.cdf = segmentParentKey
-                matcher.cdg = segmentKey
-                matcher.cdh = surfaceIndex
-                Dim matches As IEnumerable(Of GeneralDEF.BC_SEISMIC) = modernBCs.Where(AddressOf matcher.cdj)
+                Dim matcher As New SYMENIAFrontEndModelSource.SeismicSegmentClosure(Nothing)
+                matcher.parent = Me
+                matcher.isApplicable = isSegment
+                matcher.segmentID = segmentParentKey
+                matcher.prevSegmentID = segmentKey
+                matcher.layerID = surfaceIndex
+                Dim matches As IEnumerable(Of GeneralDEF.BC_SEISMIC) = modernBCs.Where(AddressOf matcher.IsMatchingSegment)
                 If matches.Count() > 0 Then
                     If segmentParentKey <> segmentKey Then
                         If cau.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
@@ -230,9 +243,9 @@ Namespace SVSFEModels
             End Sub
 
             Friend Sub AddFluxSurfaceBC(bc As GeneralDEF.BC_FLUX_HEAT_CHEM, keyModern As Integer, boundaryKey As Integer, surfaceIndex As Integer, softwareID As GlobalSettings.SYMENIA_SOFTWARE, modernBCs As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))
-                Dim matcher As New SYMENIAFrontEndModelSource.rl(Nothing)
-                matcher.cdk = keyModern
-                Dim matches As IEnumerable(Of GeneralDEF.BC_FLUX_HEAT_CHEM) = modernBCs.Where(AddressOf matcher.cdl)
+                Dim matcher As New SYMENIAFrontEndModelSource.FluxKeyClosure(Nothing)
+                matcher.key = keyModern
+                Dim matches As IEnumerable(Of GeneralDEF.BC_FLUX_HEAT_CHEM) = modernBCs.Where(AddressOf matcher.HasKey)
                 If matches.Count() > 0 Then
                     ' A match on keyModern only gets this boundary and surface appended. The two
                     ' lists grow in step, so the same index in each describes one application.
@@ -261,9 +274,9 @@ Namespace SVSFEModels
             End Sub
 
             Friend Sub AddSolidSurfaceBC(bc As GeneralDEF.BC_SOLID, keyModern As Integer, boundaryKey As Integer, surfaceIndex As Integer, modernBCs As List(Of GeneralDEF.BC_SOLID))
-                Dim matcher As New SYMENIAFrontEndModelSource.rm(Nothing)
-                matcher.cdm = keyModern
-                Dim matches As IEnumerable(Of GeneralDEF.BC_SOLID) = modernBCs.Where(AddressOf matcher.cdn)
+                Dim matcher As New SYMENIAFrontEndModelSource.SolidKeyClosure(Nothing)
+                matcher.key = keyModern
+                Dim matches As IEnumerable(Of GeneralDEF.BC_SOLID) = modernBCs.Where(AddressOf matcher.HasKey)
                 If matches.Count() > 0 Then
                     ' The boundary and surface ID lists are appended in pairs, so the same index
                     ' in each belongs to the same application.
@@ -299,9 +312,9 @@ Namespace SVSFEModels
             End Sub
 
             Friend Sub AddSeismicSurfaceBC(bc As GeneralDEF.BC_SEISMIC, keyModern As Integer, boundaryKey As Integer, surfaceIndex As Integer, modernBCs As List(Of GeneralDEF.BC_SEISMIC))
-                Dim matcher As New SYMENIAFrontEndModelSource.ro(Nothing)
-                matcher.cdo = keyModern
-                Dim matches As IEnumerable(Of GeneralDEF.BC_SEISMIC) = modernBCs.Where(AddressOf matcher.cdp)
+                Dim matcher As New SYMENIAFrontEndModelSource.SeismicKeyClosure(Nothing)
+                matcher.key = keyModern
+                Dim matches As IEnumerable(Of GeneralDEF.BC_SEISMIC) = modernBCs.Where(AddressOf matcher.HasKey)
                 If matches.Count() > 0 Then
                     matches.ElementAtOrDefault(0).AppliedSurfaceBoundaryIDs.Add(boundaryKey)
                     matches.ElementAtOrDefault(0).AppliedSurfaceSurfaceIDs.Add(surfaceIndex)
@@ -448,6 +461,121 @@ Namespace SVSFEModels
                         End If
                     Next
                 Next
+            End Sub
+
+            ''' <summary>
+            ''' cab: copies one axis (type first, then constant) from a legacy condition to a modern one.
+            ''' </summary>
+            Friend Sub CopySolidAxisSetting(oldBC As GeneralDEF.BC_SOLID, newBC As GeneralDEF.BC_SOLID, isSegment As Boolean, axis As Integer, isLine As Boolean)
+                newBC(isSegment, axis, isLine) = oldBC(isSegment, axis, isLine)
+                newBC.BCConstant(cau.SystemType, isSegment, axis, isLine) = oldBC.BCConstant(cau.SystemType, isSegment, axis, isLine)
+            End Sub
+
+            ''' <summary>
+            ''' cac: the seismic form of CopySolidAxisSetting.
+            ''' </summary>
+            Friend Sub CopySeismicAxisSetting(oldBC As GeneralDEF.BC_SEISMIC, newBC As GeneralDEF.BC_SEISMIC, isSegment As Boolean, axis As Integer, isLine As Boolean)
+                newBC(isSegment, axis, isLine) = oldBC(isSegment, axis, isLine)
+                newBC.BCConstant(cau.SystemType, isSegment, axis, isLine) = oldBC.BCConstant(cau.SystemType, isSegment, axis, isLine)
+            End Sub
+
+            ''' <summary>
+            ''' cag: resolves each Continue axis of bc from the earlier vertices of the region polygon
+            ''' holding couplePointKey. parentKey becomes the key of the vertex the setting came from.
+            ''' False when no region polygon holds the key.
+            ''' </summary>
+            Friend Function ResolveSolidContinue(legacyPointBCs As SYMENIA.Model.SolidBoundaryConditionSetList, couplePointKey As Integer, isFront As Boolean, isSecondary As Boolean, surfaceID As Integer, ByRef parentKey As Integer, bc As GeneralDEF.BC_SOLID) As Boolean
+                Dim settings As New SolidPointSettingsClosure(Nothing) With {.legacyPointBCs = legacyPointBCs, .couplePointKey = couplePointKey, .surfaceID = surfaceID, .isFront = isFront, .isSecondary = isSecondary, .parent = Me}
+                For Each regionInfo As OneRegion In cau.RegionInfoList
+                    If regionInfo.PolygonList.Count = 0 Then Continue For
+                    Dim region As New SolidRegionClosure(Nothing) With {.oneRegion = CType(regionInfo.PolygonList(0), OneRegionPolygon), .settings = settings}
+                    For vertexIndex As Integer = 0 To region.oneRegion.nVertex - 1
+                        If region.oneRegion.pVertex(vertexIndex).Key <> couplePointKey Then Continue For
+                        Dim resolvedIndex As Integer = vertexIndex
+                        For axis As Integer = 0 To 2
+                            If bc(isFront, axis, isSecondary) <> SVSBCSettings.USER_BC_TYPE.Continue Then Continue For
+                            Dim walk As New SolidPointContinueClosure(Nothing) With {.couplePointID = vertexIndex, .newModernBC = bc, .region = region}
+                            walk.ApplyContinuedSetting(axis)
+                            resolvedIndex = Math.Min(resolvedIndex, walk.curCouplePointID)
+                        Next
+                        parentKey = region.oneRegion.pVertex(resolvedIndex).Key
+                        Return True
+                    Next
+                Next
+                Return False
+            End Function
+
+            ''' <summary>
+            ''' cai: the seismic form of ResolveSolidContinue.
+            ''' </summary>
+            Friend Function ResolveSeismicContinue(legacyPointBCs As SYMENIA.Model.SeismicBoundaryConditionSetList, couplePointKey As Integer, isFront As Boolean, isSecondary As Boolean, surfaceID As Integer, ByRef parentKey As Integer, bc As GeneralDEF.BC_SEISMIC) As Boolean
+                Dim settings As New SeismicPointSettingsClosure(Nothing) With {.legacyPointBCs = legacyPointBCs, .couplePointKey = couplePointKey, .surfaceID = surfaceID, .isFront = isFront, .isSecondary = isSecondary, .parent = Me}
+                For Each regionInfo As OneRegion In cau.RegionInfoList
+                    If regionInfo.PolygonList.Count = 0 Then Continue For
+                    Dim region As New SeismicRegionClosure(Nothing) With {.oneRegion = CType(regionInfo.PolygonList(0), OneRegionPolygon), .settings = settings}
+                    For vertexIndex As Integer = 0 To region.oneRegion.nVertex - 1
+                        If region.oneRegion.pVertex(vertexIndex).Key <> couplePointKey Then Continue For
+                        Dim resolvedIndex As Integer = vertexIndex
+                        For axis As Integer = 0 To 2
+                            If bc(isFront, axis, isSecondary) <> SVSBCSettings.USER_BC_TYPE.Continue Then Continue For
+                            Dim walk As New SeismicPointContinueClosure(Nothing) With {.couplePointID = vertexIndex, .newModernBC = bc, .region = region}
+                            walk.ApplyContinuedSetting(axis)
+                            resolvedIndex = Math.Min(resolvedIndex, walk.curCouplePointID)
+                        Next
+                        parentKey = region.oneRegion.pVertex(resolvedIndex).Key
+                        Return True
+                    Next
+                Next
+                Return False
+            End Function
+
+            ''' <summary>
+            ''' cao: converts one legacy flux segment condition. A Continue segment takes the
+            ''' condition of the nearest earlier non-Continue segment of its region polygon, and joins
+            ''' the modern entry that already holds that segment; otherwise a new entry is made.
+            ''' </summary>
+            Friend Sub ConvertFluxPointBC(legacyPointBCs As SYMENIA.Model.BoundaryConditionSetList, pointBC As SYMENIA.Model.BoundaryConditionSet, surfaceIndex As Integer, softwareID As GlobalSettings.SYMENIA_SOFTWARE, modernBCs As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))
+                Dim conditionIndex As Integer = If(surfaceIndex = -1, 0, surfaceIndex)
+                Dim fluxBC As GeneralDEF.BC_FLUX_HEAT_CHEM = pointBC.BoundaryConditions(conditionIndex)
+                Dim parentKey As Integer = pointBC.Key
+                If fluxBC.Is_ContinueBC(softwareID) Then
+                    For Each regionInfo As OneRegion In cau.RegionInfoList
+                        If regionInfo.PolygonList.Count = 0 Then Continue For
+                        Dim polygon As OneRegionPolygon = CType(regionInfo.PolygonList(0), OneRegionPolygon)
+                        For vertexIndex As Integer = 0 To polygon.nVertex - 1
+                            If polygon.pVertex(vertexIndex).Key <> pointBC.Key Then Continue For
+                            While fluxBC.Is_ContinueBC(softwareID) AndAlso vertexIndex > 0
+                                vertexIndex -= 1
+                                parentKey = polygon.pVertex(vertexIndex).Key
+                                fluxBC = legacyPointBCs.ItemByKey(parentKey).BoundaryConditions(conditionIndex)
+                            End While
+                            Exit For
+                        Next
+                        If parentKey <> pointBC.Key Then Exit For
+                    Next
+                End If
+                If fluxBC.Is_NoBC(softwareID) OrElse fluxBC.Is_ContinueBC(softwareID) Then Return
+
+                Dim matcher As New SYMENIAFrontEndModelSource.FluxSegmentClosure(Nothing) With {.parent = Me, .segmentID = parentKey, .prevSegmentID = pointBC.Key, .layerID = surfaceIndex}
+                Dim match As GeneralDEF.BC_FLUX_HEAT_CHEM = modernBCs.Where(AddressOf matcher.IsMatchingSegment).FirstOrDefault()
+                If match Is Nothing Then
+                    match = CType(fluxBC.Clone(), GeneralDEF.BC_FLUX_HEAT_CHEM)
+                    match.Key = cau.GetUniqueIndexID()
+                    match.Title = match.DisplayName(softwareID) & " / " & cad.Invoke(parentKey, surfaceIndex, True, False)
+                    If parentKey <> pointBC.Key Then AddFluxSegmentReference(match, surfaceIndex, parentKey)
+                    modernBCs.Add(match)
+                ElseIf parentKey = pointBC.Key Then
+                    Return
+                End If
+                AddFluxSegmentReference(match, surfaceIndex, pointBC.Key)
+            End Sub
+
+            Private Sub AddFluxSegmentReference(bc As GeneralDEF.BC_FLUX_HEAT_CHEM, surfaceIndex As Integer, segmentKey As Integer)
+                If cau.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                    bc.AddReferenceSegment(segmentKey)
+                Else
+                    bc.AddReferenceSidewall(surfaceIndex, segmentKey)
+                End If
             End Sub
         End Class
 

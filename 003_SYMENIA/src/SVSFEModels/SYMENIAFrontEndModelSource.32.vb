@@ -572,6 +572,32 @@ Namespace SVSFEModels
             Piezo03 = 7
             Piezo04 = 8
             Piezo05 = 9
+            ElevationWaterDepth = 10
+            FluxSectionAtZeroDepth = 11
+            PiezometricHeadAboveTopSurface = 12
+            WaterDepth = 13
+            WaterPressureAtZeroDepth = 14
+            WaterVelocityAndContour = 15
+            MaterialIndex = 16
+        End Enum
+
+        ''' <summary>
+        ''' Model category values of the project manager's category filter (a list of integers).
+        ''' </summary>
+        Public Enum MODEL_CATEGORY As Integer
+            MY_MODELS = 0
+            LIBRARY_DISTRIBUTION = 1
+            EXAMPLES = 2
+            BENCHMARKS = 3
+        End Enum
+
+        ''' <summary>
+        ''' Model origin values of the project manager's origin filter (a list of integers).
+        ''' </summary>
+        Public Enum MODEL_ORIGIN As Integer
+            LICENSED_STANDARD = 0
+            LICENSED_ADVANCED = 1
+            GSE_ENTITLEMENTS = 2
         End Enum
     End Class
 End Namespace

@@ -20,9 +20,9 @@ Namespace SVSFEModels
         ''' <summary>
         ''' The information of all model regions.
         ''' </summary>
-        <XmlArray("Regions")>
-        <XmlArrayItem("Region", GetType(OneRegion))>
-        Public RegionInfoList As System.Collections.ArrayList
+        ' <XmlArray("Regions")>
+        ' <XmlArrayItem("Region", GetType(OneRegion))>
+        ' Public RegionInfoList As System.Collections.ArrayList
 #End Region
 
 #Region "Model Surfaces"
@@ -32,9 +32,9 @@ Namespace SVSFEModels
         ''' <summary>
         ''' The information of all the model surfaces
         ''' </summary>
-        <XmlArray("Surfaces")>
-        <XmlArrayItem("Surface", GetType(OneSurface))>
-        Public SurfaceInfoList As List(Of OneSurface)
+        ' <XmlArray("Surfaces")>
+        ' <XmlArrayItem("Surface", GetType(OneSurface))>
+        ' Public SurfaceInfoList As List(Of OneSurface)
 #End Region
 
 #Region "IC Iso Surface Information List"
@@ -52,9 +52,9 @@ Namespace SVSFEModels
         ''' <summary>
         ''' The global stage variables
         ''' </summary>
-        <XmlArray("GlobalStageVariables")>
-        <XmlArrayItem("GlobalStageVariable", GetType(VariablesStageable.STAGE_VARIABLES))>
-        Public GlobalStageVariables As System.Collections.ArrayList
+        ' <XmlArray("GlobalStageVariables")>
+        ' <XmlArrayItem("GlobalStageVariable", GetType(VariablesStageable.STAGE_VARIABLES))>
+        ' Public GlobalStageVariables As System.Collections.ArrayList
 
 #End Region
 
@@ -124,7 +124,7 @@ Namespace SVSFEModels
         ''' <remarks></remarks>
         Public Function InitialCondition(icProcess As SYMENIAInitialConditions.IC_VARIABLE_TYPE, Optional intBNIndex As Integer = -1, Optional intBCSurfaceIndex As Integer = -1) As SYMENIAInitialConditions.INITIAL_CONDITIONS
             ' run search function
-            Return InitialConditionSettings.Item(icProcess,
+            Return InitialConditionSettings(icProcess,
                                                             CurrentSolver(),
                                                             TransientProblem,
                                                             HasGeneralConsolidation, HasSaturatedLargeStrainConsolidation,
@@ -500,7 +500,7 @@ Namespace SVSFEModels
         ''' Recalculates the bounding box for the model (live).
         ''' </summary>
         ''' <remarks></remarks>
-        Public Overrides Sub RecalculateBoundingBox(<Runtime.InteropServices.Optional(), Runtime.InteropServices.DefaultParameterValue(False)> ByRef modelExtentsChanged As Boolean)
+        Public Overrides Sub RecalculateBoundingBox(Optional ByRef modelExtentsChanged As Boolean = False)
 
             ' get the initial extents
             Dim initialExtents = GetModelExtents()
@@ -661,9 +661,9 @@ Namespace SVSFEModels
                         If oPolygon.pVertex(pointIndex).X > x0 AndAlso oPolygon.pVertex(((pointIndex + 1) Mod oPolygon.nVertex)).X > x0 Then Continue For
 
                         Dim X As Double, Y As Double
-                        If LineLine2DIntersected(x0, y1, x0, modelMaxY, oPolygon.pVertex(pointIndex).X, oPolygon.pVertex(pointIndex).Y,
+                        If SYMENIAUtilities.Geometry.LineLine2DIntersected(x0, y1, x0, modelMaxY, oPolygon.pVertex(pointIndex).X, oPolygon.pVertex(pointIndex).Y,
                                                  oPolygon.pVertex((pointIndex + 1) Mod oPolygon.nVertex).X,
-                                                 oPolygon.pVertex((pointIndex + 1) Mod oPolygon.nVertex).Y, X, Y, CoincideConnected:=False) Then
+                                                 oPolygon.pVertex((pointIndex + 1) Mod oPolygon.nVertex).Y, X, Y, False) Then
                             ' Only crossings at or below y0 count, and the highest of them is
                             ' kept.
                             If Y > highestLowerBound AndAlso
@@ -804,8 +804,8 @@ Namespace SVSFEModels
                         ' Does the starting vertex of the segment needs to be selected for the requested selection (isSegmentOrLine)
                         Dim segment = oPolygon.pVertex(segmentIndex)
                         ' If selectionMode is by Lines then exclude PointsOnly
-                        If selectionMode = GeneralDEF.SelectionMode.PointsOnly AndAlso oPolygon.Selected OrElse
-                          selectionMode <> GeneralDEF.SelectionMode.PointsOnly AndAlso (segment.Selected OrElse segment.LineSelected OrElse segment.SideWallSelected) Then
+                        If selectionMode = GeneralDEF.SelectionMode.Points AndAlso oPolygon.Selected OrElse
+                          selectionMode <> GeneralDEF.SelectionMode.Points AndAlso (segment.Selected OrElse segment.LineSelected OrElse segment.SideWallSelected) Then
                             list.Add((regionIndex, segment.Key))
                         End If
                     Next
@@ -818,8 +818,8 @@ Namespace SVSFEModels
                     ' A circle contributes only its point0 key, under the same rule as polygon
                     ' vertices.
                     Dim segment = oCircle.point0
-                    If selectionMode = GeneralDEF.SelectionMode.PointsOnly AndAlso oCircle.Selected OrElse
-                            selectionMode <> GeneralDEF.SelectionMode.PointsOnly AndAlso (segment.Selected OrElse segment.LineSelected OrElse segment.SideWallSelected) Then
+                    If selectionMode = GeneralDEF.SelectionMode.Points AndAlso oCircle.Selected OrElse
+                            selectionMode <> GeneralDEF.SelectionMode.Points AndAlso (segment.Selected OrElse segment.LineSelected OrElse segment.SideWallSelected) Then
                         list.Add((regionIndex, segment.Key))
                     End If
                 Next

@@ -16,30 +16,30 @@ Namespace SVSFEModels
         ''' combined from different processes
         '''<para>ArrayList of GlobalSettings.SYMENIA_SOFTWARE</para>
         '''</summary>
-        <Xml.Serialization.XmlArray("ModelProcessDetails_List")>
-        <Xml.Serialization.XmlArrayItem("ModelProcessDetailsList", GetType(GlobalSettings.SYMENIA_SOFTWARE))>
-        Public ModelProcessDetailsList As ArrayList
+        ' <Xml.Serialization.XmlArray("ModelProcessDetails_List")>
+        ' <Xml.Serialization.XmlArrayItem("ModelProcessDetailsList", GetType(GlobalSettings.SYMENIA_SOFTWARE))>
+        ' Public ModelProcessDetailsList As ArrayList
 
         '''<summary>
         ''' ArrayList of OneRegion
         '''</summary>
-        <Xml.Serialization.XmlArray("Regions")>
-        <Xml.Serialization.XmlArrayItem("Region", GetType(OneRegion))>
-        Public RegionInfoList As ArrayList
+        ' <Xml.Serialization.XmlArray("Regions")>
+        ' <Xml.Serialization.XmlArrayItem("Region", GetType(OneRegion))>
+        ' Public RegionInfoList As ArrayList
 
         '''<summary>
         ''' List(Of OneSurface)
         '''</summary>
-        <Xml.Serialization.XmlArray("Surfaces")>
-        <Xml.Serialization.XmlArrayItem("Surface", GetType(OneSurface))>
-        Public SurfaceInfoList As List(Of OneSurface)
+        ' <Xml.Serialization.XmlArray("Surfaces")>
+        ' <Xml.Serialization.XmlArrayItem("Surface", GetType(OneSurface))>
+        ' Public SurfaceInfoList As List(Of OneSurface)
 
         '''<summary>
         ''' region with multiple polygons => combine the polygons to one region polygon (poly shape)
         ''' Max level 1 (Multiple rows are not tested yet)
         '''</summary>
-        <Xml.Serialization.XmlIgnore>
-        Public Clipped2dRegions As List(Of List(Of Algorithms.Polygons.SimplePolygon3D))
+        ' <Xml.Serialization.XmlIgnore>
+        ' Public Clipped2dRegions As List(Of List(Of Algorithms.Polygons.SimplePolygon3D))
 
         ''' <summary>
         ''' Both lists are flat, with two entries per segment that hold the pool indexes of its end
@@ -412,7 +412,7 @@ Namespace SVSFEModels
                     End If
                 Else
                     If GeneralCode.Check_SurfaceAndRegionLimited(Me, surfaceIndex, regionIndex, True) <> True Then
-                        For Each aBC As GeneralDEF.BC_FLUX_HEAT_CHEM In get_BCs(GlobalSettings.SoftwareID)
+                        For Each aBC As GeneralDEF.BC_FLUX_HEAT_CHEM In BCs(GlobalSettings.SoftwareID)
                             If (SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION AndAlso aPoint Is Nothing AndAlso aBC.ContainsReferenceBoundary(surfaceIndex, regionShapeIndex)) OrElse
                                 (SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION AndAlso aPoint IsNot Nothing AndAlso aBC.ContainsReferenceSidewall(surfaceIndex, aPoint.Key)) OrElse
                                 (SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION AndAlso aPoint IsNot Nothing AndAlso aBC.ContainsReferenceSegment(aPoint.Key)) Then
@@ -420,9 +420,9 @@ Namespace SVSFEModels
                                 'For HEAT we show the boundary name if the BC is "assgined"
                                 Dim userBCType As SVSBCSettings.USER_BC_TYPE = aBC(GlobalSettings.SoftwareID)
                                 ' This test relies on the order of USER_BC_TYPE: only types
-                                ' declared after Assigned count, and Free is excluded even though
-                                ' it comes after Assigned.
-                                If userBCType > SVSBCSettings.USER_BC_TYPE.Assigned AndAlso userBCType <> SVSBCSettings.USER_BC_TYPE.Free Then
+                                ' declared after Continue count, and Free is excluded even though
+                                ' it comes after Continue.
+                                If userBCType > SVSBCSettings.USER_BC_TYPE.[Continue] AndAlso userBCType <> SVSBCSettings.USER_BC_TYPE.Free Then
                                     Return True
                                 End If
                             End If
@@ -664,8 +664,8 @@ Namespace SVSFEModels
 
             Me.ReCalculateTunnels()
             If Me.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
-                Set_River_High(Me)
-                Set_Well_High(Me)
+                SYMENIAUtilities.Geometry.Set_River_High(Me)
+                SYMENIAUtilities.Geometry.Set_Well_High(Me)
             End If
             Me.ReCalculateWells()
         End Sub

@@ -21,20 +21,20 @@ Partial Public Class SYMENIAFrontEndModelSource
 
 
     Inherits SYMENIADataSource
-    <Xml.Serialization.XmlArray("Regions"), Xml.Serialization.XmlArrayItem("Region", GetType(OneRegion))> Public RegionInfoList As Collections.ArrayList
+    ' <Xml.Serialization.XmlArray("Regions"), Xml.Serialization.XmlArrayItem("Region", GetType(OneRegion))> Public RegionInfoList As Collections.ArrayList
 
-    <Xml.Serialization.XmlArray("Surfaces"), Xml.Serialization.XmlArrayItem("Surface", GetType(OneSurface))> Public SurfaceInfoList As List(Of OneSurface)
+    ' <Xml.Serialization.XmlArray("Surfaces"), Xml.Serialization.XmlArrayItem("Surface", GetType(OneSurface))> Public SurfaceInfoList As List(Of OneSurface)
 
     '* will contains clipped region (2D Region/SubRegion can contain holes so instead of having one closed region, a region with holes will be a line composed of a polygon for the exterior boundary followed by polygon(s) for the interior one(s). This breaks the idea that a list of point can define a closed region so any methods that depends on the SYMENIA.CalroTec.Geometry.getBoundingBox will be broken. 
-    <Xml.Serialization.XmlIgnore()> Public Clipped2dRegions As List(Of List(Of SimplePolygon3D))
+    ' <Xml.Serialization.XmlIgnore()> Public Clipped2dRegions As List(Of List(Of SimplePolygon3D))
 
-    <Xml.Serialization.XmlArray("WaterTables_3D"), Xml.Serialization.XmlArrayItem("WaterTable_3D", GetType(OneSurface))> Public WaterTable3DInfoList As List(Of OneSurface)
+    ' <Xml.Serialization.XmlArray("WaterTables_3D"), Xml.Serialization.XmlArrayItem("WaterTable_3D", GetType(OneSurface))> Public WaterTable3DInfoList As List(Of OneSurface)
 
-    <Xml.Serialization.XmlIgnore()> Public EdgeList As List(Of Edge)
+    ' <Xml.Serialization.XmlIgnore()> Public EdgeList As List(Of Edge)
     ''' <summary>
     ''' Entries are 1-based indices into EdgeList.
     ''' </summary>
-    <Xml.Serialization.XmlIgnore()> Public GroundSurfaceEdgeList As List(Of Integer)
+    ' <Xml.Serialization.XmlIgnore()> Public GroundSurfaceEdgeList As List(Of Integer)
 
     Public Sub GenerateEdges()
 
@@ -106,7 +106,7 @@ Partial Public Class SYMENIAFrontEndModelSource
                 If aSurface.SurfaceOption = SURFACE_DEFINITION_OPTIONS.MESH Then
                     ' Lookup tables are addressed by SurfaceID - 1, so IDs must start at 1;
                     ' surface 1 uses table 0.
-                    GenerateLookupTablesForMesh(aSurface.SurfaceID - 1, aSurface.MeshNodes, aSurface.MeshIndexes)
+                    CalroTec.Algorithms.Miscellaneous.GenerateLookupTablesForMesh(aSurface.SurfaceID - 1, aSurface.MeshNodes, aSurface.MeshIndexes)
                 End If
             Next
         End If
@@ -116,7 +116,7 @@ Partial Public Class SYMENIAFrontEndModelSource
             Dim aSurface As OneSurface = Me.WaterTable3DInfoList(0)
             aSurface.SurfaceID = 101   ' conventional water surface id
             If aSurface.SurfaceOption = SURFACE_DEFINITION_OPTIONS.MESH Then
-                GenerateLookupTablesForMesh(aSurface.SurfaceID - 1, aSurface.MeshNodes, aSurface.MeshIndexes)
+                CalroTec.Algorithms.Miscellaneous.GenerateLookupTablesForMesh(aSurface.SurfaceID - 1, aSurface.MeshNodes, aSurface.MeshIndexes)
             End If
         End If
         ' piezometric
@@ -127,7 +127,7 @@ Partial Public Class SYMENIAFrontEndModelSource
                 ' stored ID.
                 aSurface.SurfaceID = 102 + iSurface     ' conventional piezometric surface id
                 If aSurface.SurfaceOption = SURFACE_DEFINITION_OPTIONS.MESH Then
-                    GenerateLookupTablesForMesh(aSurface.SurfaceID - 1, aSurface.MeshNodes, aSurface.MeshIndexes)
+                    CalroTec.Algorithms.Miscellaneous.GenerateLookupTablesForMesh(aSurface.SurfaceID - 1, aSurface.MeshNodes, aSurface.MeshIndexes)
                 End If
             Next
         End If
@@ -138,7 +138,7 @@ Partial Public Class SYMENIAFrontEndModelSource
                 ' General surfaces get IDs from 301 upward, reassigned on every call.
                 aSurface.SurfaceID = 301 + iSurface
                 If aSurface.SurfaceOption = SURFACE_DEFINITION_OPTIONS.MESH Then
-                    GenerateLookupTablesForMesh(aSurface.SurfaceID - 1, aSurface.MeshNodes, aSurface.MeshIndexes)
+                    CalroTec.Algorithms.Miscellaneous.GenerateLookupTablesForMesh(aSurface.SurfaceID - 1, aSurface.MeshNodes, aSurface.MeshIndexes)
                 End If
             Next
 
@@ -207,7 +207,7 @@ Partial Public Class SYMENIAFrontEndModelSource
         ' find the ground edge start with the lowest X, so going from left to right we find the edges from left to right....
         For index As Integer = 0 To GroundSurfaceEdgeList.Count - 1
             Dim edge As Edge = EdgeList.Item(GroundSurfaceEdgeList.Item(index) - 1)   ' point index is 1 based
-            If edge.Position = EdgePosition.Outer Then
+            If edge.Position = EDGE_POSITION.Upper Then
                 If Math.Min(edge.Point1.X, edge.Point2.X) < YMax Then
                     edgeIndex = index
                     YMax = Math.Min(edge.Point1.X, edge.Point2.X)
@@ -219,7 +219,7 @@ Partial Public Class SYMENIAFrontEndModelSource
         ' Mod. If no edge is outer, edgeIndex stays 0 and the result is empty.
         For i As Integer = edgeIndex To (GroundSurfaceEdgeList.Count() + edgeIndex - 1)
             Dim edge As Edge = EdgeList.Item(GroundSurfaceEdgeList.Item(i Mod GroundSurfaceEdgeList.Count) - 1)   ' point index is 1 based
-            If edge.Position = EdgePosition.Outer Then
+            If edge.Position = EDGE_POSITION.Upper Then
                 Dim p1 As SIMPLE_2D_POINT_D = edge.Point1
                 Dim p2 As SIMPLE_2D_POINT_D = edge.Point2
 
@@ -283,7 +283,7 @@ Partial Public Class SYMENIAFrontEndModelSource
                     End If
                 Next
                 currentRegion.PolygonList.Item(iPolygon) = currentPolygon
-                If SystemType <> SYSTEM_TYPE.ZERO_DIMMENSION And SystemType <> SYSTEM_TYPE.ONE_DIMENSION_H Then
+                If SystemType <> SYSTEM_TYPE.NULL And SystemType <> SYSTEM_TYPE.ONE_DIMENSION_H Then
 
                     Dim selectedPolygon As OneRegionPolygon = CType(currentRegion.PolygonList.Item(iPolygon), OneRegionPolygon)
                     Dim pointIndex As Integer = 0

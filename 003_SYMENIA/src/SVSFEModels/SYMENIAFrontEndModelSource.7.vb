@@ -18,15 +18,15 @@ Partial Public Class SYMENIAFrontEndModelSource
     ''' Save all the models processes that will included in the selected model. i.e. a seepage-only model will include 
     ''' SVFlux only; a couple model will include more than one model
     ''' </summary>
-    <Xml.Serialization.XmlArray("ModelProcessDetails_List")>
-    <Xml.Serialization.XmlArrayItem("ModelProcessDetailsList", GetType(GlobalSettings.SYMENIA_SOFTWARE))>
-    Public ModelProcessDetailsList As ArrayList
+    ' <Xml.Serialization.XmlArray("ModelProcessDetails_List")>
+    ' <Xml.Serialization.XmlArrayItem("ModelProcessDetailsList", GetType(GlobalSettings.SYMENIA_SOFTWARE))>
+    ' Public ModelProcessDetailsList As ArrayList
 
     ''' <summary>
     ''' This object contains information about the problem dimensions, analysis type, options, and environment.
     ''' </summary>
-    <Xml.Serialization.XmlElement("Model_Configurations")>
-    Public GlobalModelSettings As SVSFEModelSettings
+    ' <Xml.Serialization.XmlElement("Model_Configurations")>
+    ' Public GlobalModelSettings As SVSFEModelSettings
 
 #End Region 'FEM Environmental and Tools Settings
 
@@ -34,9 +34,9 @@ Partial Public Class SYMENIAFrontEndModelSource
 
     ''' <summary>Holds collection of Region data
     ''' </summary>
-    <Xml.Serialization.XmlArray("Regions")>
-    <Xml.Serialization.XmlArrayItem("Region", GetType(OneRegion))>
-    Public RegionInfoList As ArrayList
+    ' <Xml.Serialization.XmlArray("Regions")>
+    ' <Xml.Serialization.XmlArrayItem("Region", GetType(OneRegion))>
+    ' Public RegionInfoList As ArrayList
 
 #End Region 'FEM Regions Settings
 
@@ -44,9 +44,9 @@ Partial Public Class SYMENIAFrontEndModelSource
 
     ''' <summary>Holds collection of Soil Material data
     ''' </summary>
-    <Xml.Serialization.XmlArray("Soils")>
-    <Xml.Serialization.XmlArrayItem("Soil", GetType(OneSoil))>
-    Public SoilInfoList As List(Of OneSoil)
+    ' <Xml.Serialization.XmlArray("Soils")>
+    ' <Xml.Serialization.XmlArrayItem("Soil", GetType(OneSoil))>
+    ' Public SoilInfoList As List(Of OneSoil)
 
 
 #End Region 'FEM Materials Settings
@@ -63,8 +63,8 @@ Partial Public Class SYMENIAFrontEndModelSource
 
     ''' <summary>Holds information on solver process
     ''' </summary>
-    <Xml.Serialization.XmlIgnore()>
-    Public SlopeSolverIsRunning As Boolean
+    ' <Xml.Serialization.XmlIgnore()>
+    ' Public SlopeSolverIsRunning As Boolean
 
 #End Region 'FEM Solving Information
 
@@ -196,7 +196,7 @@ Partial Public Class SYMENIAFrontEndModelSource
         ' Rebuilt on every call. It is sorted by key and holds the points to insert at each
         ' region/vertex position.
         Me.PlotRegionVertexDictionary = New SortedDictionary(Of Integer, List(Of SIMPLE_2D_POINT_D))
-        Dim assignPointToDictionary As New Action(Of Integer, Integer, Double, Double)(AddressOf AddPointToRegionLineDictionary)
+        Dim assignPointToDictionary As New Action(Of Integer, Integer, Double, Double)(Sub(r, v, x, y) AddPointToRegionLineDictionary(r * largestPointCount + v, x, y))
 
         For i = 0 To Me.RegionInfoList.Count - 1
             aRegion = DirectCast(Me.RegionInfoList(i), OneRegion)
@@ -298,6 +298,26 @@ Partial Public Class SYMENIAFrontEndModelSource
 
     End Function
 
+    ''' <summary>
+    ''' Points that CreateMissingRegionPoints inserts, keyed by region index * largest point count
+    ''' + insertion index.
+    ''' </summary>
+    Private PlotRegionVertexDictionary As SortedDictionary(Of Integer, List(Of SIMPLE_2D_POINT_D))
+
+    Private Sub AddPointToRegionLineDictionary(key As Integer, x As Double, y As Double)
+        Dim points As List(Of SIMPLE_2D_POINT_D) = Nothing
+        If Not PlotRegionVertexDictionary.TryGetValue(key, points) Then
+            points = New List(Of SIMPLE_2D_POINT_D)
+            PlotRegionVertexDictionary.Add(key, points)
+        End If
+        If Not points.Any(Function(p) p.X = x AndAlso p.Y = y) Then
+            Dim p2 As New SIMPLE_2D_POINT_D
+            p2.X = x
+            p2.Y = y
+            points.Add(p2)
+        End If
+    End Sub
+
 
     ''' <summary>
     ''' Exact equality is used, with no tolerance. In a vertical slice only Y is compared, in a
@@ -320,11 +340,11 @@ Partial Public Class SYMENIAFrontEndModelSource
                     ' aPoint is overwritten on every visit. On a False result it holds the last
                     ' point or circle centre examined, not Nothing.
                     aPoint = aPolygon.pVertex(k)
-                    If GlobalModelSettings.SystemType = GeneralDEF.SYSTEM_TYPE.VERTICAL_SLICE Then
+                    If SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
                         If aPoint.Y = sngY Then
                             Return True
                         End If
-                    ElseIf GlobalModelSettings.SystemType = GeneralDEF.SYSTEM_TYPE.HORIZONTAL_SLICE Then
+                    ElseIf SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H Then
                         If aPoint.X = sngX Then
                             Return True
                         End If
@@ -512,7 +532,7 @@ Partial Public Class SYMENIAFrontEndModelSource
             If Not o_Layer.Show Then Continue For
             ' The stage check is indexed by RegionID - 1, while the region itself is looked up by
             ' originalRegionIndex.
-            If Not GeneralCode.RegionStageIncluded(Me, o_Layer.RegionID - 1) Then Continue For
+            If Not GeneralCode.RegionStageIncluded(Me, o_Layer.RegionID - 1, 0) Then Continue For
 
             Dim oldPolygon As New Polygon2d(DirectCast(jamu.xyPolygon, Points2))
             If oldPolygon.PointInside(x, y) Then Return jamu
@@ -521,6 +541,16 @@ Partial Public Class SYMENIAFrontEndModelSource
 
         Return Nothing
 
+    End Function
+
+    ''' <summary>
+    ''' The region polygons that the current display slice holds for the volume with this key;
+    ''' Nothing when no slice is shown or the volume has not been sliced.
+    ''' </summary>
+    Public Function GetCurrentEntityList(Of T As SYMENIAEntities.ModelSlice)(key As Integer) As List(Of SYMENIAEntities.ModelSlice.RegionPolygonRecord)
+        Dim slice As T = GetEntity(Of T)(CurrentDisplaySlice)
+        If slice Is Nothing Then Return Nothing
+        Return slice.ExtractedRegionsForVolume(key)
     End Function
 
     ''' <summary>

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Xml
 Imports System.Xml.Serialization
-Imports SYMENIA.GeneralDEF
+Imports SYMENIA.SVSFEModels.GeneralDEF
 Imports SYMENIA.GlobalSettings
 Imports SYMENIA.CalroTec.Geometry
 Imports SYMENIA.SYMENIAEntities
@@ -22,8 +22,8 @@ Partial Public Class SYMENIAFrontEndModelSource
     ''' that SVSolid (SVSOLID_GEOSTUDIO) and if it has water it also includes SVFlux (SVFLUX_GEOSTUDIO and SVFLUX_PLANT)</para>
     ''' </summary>
     ''' <remarks>Not sure if PLANT and GEOSTUDIO are used in the XML</remarks>
-    <XmlArray("ModelProcessDetails_List"), XmlArrayItem(GetType(GlobalSettings.SYMENIA_SOFTWARE), ElementName:="ModelProcessDetailsList")>
-    Public ModelProcessDetailsList As ArrayList
+    ' <XmlArray("ModelProcessDetails_List"), XmlArrayItem(GetType(GlobalSettings.SYMENIA_SOFTWARE), ElementName:="ModelProcessDetailsList")>
+    ' Public ModelProcessDetailsList As ArrayList
 
 #Region "Surfaces and Points"
 
@@ -34,14 +34,14 @@ Partial Public Class SYMENIAFrontEndModelSource
     ''' <summary>
     ''' List of materials
     ''' </summary>
-    <XmlArray("Soils"), XmlArrayItem("Soil", GetType(SYMENIA.SVSFEModels.Materials.OneSoil))> 
-    Public SoilInfoList As List(Of SYMENIA.SVSFEModels.Materials.OneSoil)
+    ' <XmlArray("Soils"), XmlArrayItem("Soil", GetType(SYMENIA.SVSFEModels.Materials.OneSoil))> 
+    ' Public SoilInfoList As List(Of SYMENIA.SVSFEModels.Materials.OneSoil)
 
     ''' <summary>
     ''' List of materials definitions by Fehm reference for aqueous and rock materials
     ''' </summary>
-    <XmlArray("SVChemFehmComp"), XmlArrayItem("SVChemFehmComp", GetType(SYMENIA.SVSFEModels.Materials.SVChem.SOIL_SVCHEM_FEHMCOMP))>
-    Public SVChemFehmCompList As ArrayList
+    ' <XmlArray("SVChemFehmComp"), XmlArrayItem("SVChemFehmComp", GetType(SYMENIA.SVSFEModels.Materials.SVChem.SOIL_SVCHEM_FEHMCOMP))>
+    ' Public SVChemFehmCompList As ArrayList
 
 #End Region
 

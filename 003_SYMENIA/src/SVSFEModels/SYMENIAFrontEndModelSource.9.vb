@@ -415,13 +415,13 @@ Namespace SVSFEModels
             End If
         End Function
 
-        Public Function FindAllPointBCs(softwareID As GlobalSettings.SYMENIA_SOFTWARE, pointBNIndex As Integer, createIfMissing As Boolean) As IEnumerable(Of GeneralDEF.BC_FLUX_HEAT_CHEM)
+        Public Function FindAllPointBCs(softwareID As GlobalSettings.SYMENIA_SOFTWARE, pointBNIndex As Integer, Optional createIfMissing As Boolean = False) As IEnumerable(Of GeneralDEF.BC_FLUX_HEAT_CHEM)
             Dim bclist = BCs(softwareID)
             If bclist IsNot Nothing Then
                 ' This returns a lazy filter over the live list, so BCs added or removed before
                 ' enumeration are seen. When the module is absent, an empty array stands in for
                 ' Nothing so callers can always enumerate.
-                Return bclist.Where(Function(bc) bc.BCBNTypeList.IndexBN = pointBNIndex)
+                Return bclist.Where(Function(bc) bc.AppliedSurfaceBoundaryIDs.Contains(pointBNIndex))
             Else
                 Return New GeneralDEF.BC_FLUX_HEAT_CHEM() {}
             End If
@@ -429,7 +429,7 @@ Namespace SVSFEModels
 
         Public Function FindAllSolidPointBCs(pointBNIndex As Integer, createIfMissing As Boolean) As IEnumerable(Of GeneralDEF.BC_SOLID)
             If HasSVSolid() Then
-                Return SVSOLID_BCs.Where(Function(bc) bc.BCBNTypeList.IndexBN = pointBNIndex)
+                Return SVSOLID_BCs.Where(Function(bc) bc.AppliedPointPointIDs.Contains(pointBNIndex))
             Else
                 Return New GeneralDEF.BC_SOLID() {}
             End If
@@ -437,7 +437,7 @@ Namespace SVSFEModels
 
         Public Function FindAllSeismicPointBCs(pointBNIndex As Integer, createIfMissing As Boolean) As IEnumerable(Of GeneralDEF.BC_SEISMIC)
             If HasSVSeismic() Then
-                Return SVSEISMIC_BCs.Where(Function(bc) bc.BCBNTypeList.IndexBN = pointBNIndex)
+                Return SVSEISMIC_BCs.Where(Function(bc) bc.AppliedPointPointIDs.Contains(pointBNIndex))
             Else
                 Return New GeneralDEF.BC_SEISMIC() {}
             End If
@@ -463,9 +463,9 @@ Namespace SVSFEModels
             ' Only BCs on this point index that also reference the given surface are kept.
             Dim isOnBoundary = Function(bc As GeneralDEF.BC_FLUX_HEAT_CHEM) bc.ContainsReferenceBoundary(surfaceIndex, pointBNIndex)
             If isForAqueousChemBC Then
-                Return SVCHEM_BCs.Where(Function(bc) bc.BCBNTypeList.IndexBN = pointBNIndex).Where(isOnBoundary)
+                Return SVCHEM_BCs.Where(Function(bc) bc.AppliedSurfaceBoundaryIDs.Contains(pointBNIndex)).Where(isOnBoundary)
             Else
-                Return SVGasDiffusion_BCs.Where(Function(bc) bc.BCBNTypeList.IndexBN = pointBNIndex).Where(isOnBoundary)
+                Return SVGasDiffusion_BCs.Where(Function(bc) bc.AppliedSurfaceBoundaryIDs.Contains(pointBNIndex)).Where(isOnBoundary)
             End If
         End Function
 

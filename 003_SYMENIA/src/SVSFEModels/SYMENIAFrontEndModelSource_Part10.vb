@@ -11,17 +11,17 @@ Partial Public Class SYMENIAFrontEndModelSource
     ''' region information which is effective for physics and chemical simulations, but the region information may also be defined in BC
     ''' Note: If you use this as a List, then you must keep backward compatibilities. So far (20200127), this is used as a Fixed Size Array of size 2
     ''' </summary>
-    <XmlArray("Regions")>
-    <XmlArrayItem("Region", GetType(OneRegion))>
-    Public RegionInfoList As ArrayList
+    ' <XmlArray("Regions")>
+    ' <XmlArrayItem("Region", GetType(OneRegion))>
+    ' Public RegionInfoList As ArrayList
 
 
     ''' <summary>
     ''' List of surfaces
     ''' </summary>
-    <XmlArray("Surfaces")>
-    <XmlArrayItem("Surface", GetType(OneSurface))>
-    Public SurfaceInfoList As List(Of OneSurface)
+    ' <XmlArray("Surfaces")>
+    ' <XmlArrayItem("Surface", GetType(OneSurface))>
+    ' Public SurfaceInfoList As List(Of OneSurface)
 
 
 
@@ -44,6 +44,22 @@ Partial Public Class SYMENIAFrontEndModelSource
                Where IsSame(pointBNIndex, isSegment, isLine, surfaceIndex, p)
     End Function
 
+    ''' <summary>
+    ''' True when bc refers to pointBNIndex as the kind asked for: a 2D segment or point, or in 3D a
+    ''' sidewall, line segment or point on surfaceIndex.
+    ''' </summary>
+    Private Function IsSame(pointBNIndex As Integer, isSegment As Boolean, isLine As Boolean, surfaceIndex As Integer, bc As GeneralDEF.BC_SEISMIC) As Boolean
+        If SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+            Return If(isSegment, bc.ContainsReferenceSegment2D(pointBNIndex), bc.ContainsReferencePoint2D(pointBNIndex))
+        ElseIf isSegment Then
+            Return bc.ContainsReferenceSidewall(surfaceIndex, pointBNIndex)
+        ElseIf isLine Then
+            Return bc.ContainsReferenceSegment3D(surfaceIndex, pointBNIndex)
+        Else
+            Return bc.ContainsReferencePoint3D(surfaceIndex, pointBNIndex)
+        End If
+    End Function
+
 #End Region
 
 #Region "Remove BCs"
@@ -61,8 +77,8 @@ Partial Public Class SYMENIAFrontEndModelSource
                                    ' cleared for this index. This loop only drops references. The
                                    ' BC objects stay in their lists even if nothing refers to them
                                    ' any more.
-                                   oneBC.RemoveAllReferencePoint(pointBNIndex)
-                                   oneBC.RemoveAllReferenceSegment(pointBNIndex)
+                                   oneBC.RemoveAllReferenceBoundary(pointBNIndex)
+                                   oneBC.RemoveReferenceSegment(pointBNIndex)
                                    oneBC.RemoveAllReferenceSidewall(pointBNIndex)
                                Next
                            End If
@@ -393,7 +409,7 @@ Partial Public Class SYMENIAFrontEndModelSource
         ' Matching is by the surface and boundary pair, with no region lookup. This means no -1
         ' short-circuit applies here.
         Return From p In FindAllSurfaceBCs(softwareID, surfaceID, False)
-               Where p.IsUsedBy(surfaceID, boundaryIndex)
+               Where p.ContainsReferenceBoundary(surfaceID, boundaryIndex)
     End Function
 
     ''' <summary>
@@ -493,7 +509,7 @@ Partial Public Class SYMENIAFrontEndModelSource
     Public Function GetSolidSurfaceBC_Boundary(surfaceID As Integer, boundaryIndex As Integer) As IEnumerable(Of GeneralDEF.BC_SOLID)
 
         Return From p In FindAllSolidSurfaceBCs(surfaceID, False)
-               Where p.IsUsedBy(surfaceID, boundaryIndex)
+               Where p.ContainsReferenceBoundary(surfaceID, boundaryIndex)
     End Function
 
     ''' <summary>
@@ -524,7 +540,7 @@ Partial Public Class SYMENIAFrontEndModelSource
     Public Function GetSeismicSurfaceBC_Boundary(surfaceID As Integer, boundaryIndex As Integer) As IEnumerable(Of GeneralDEF.BC_SEISMIC)
 
         Return From p In FindAllSeismicSurfaceBCs(surfaceID, False)
-               Where p.IsUsedBy(surfaceID, boundaryIndex)
+               Where p.ContainsReferenceBoundary(surfaceID, boundaryIndex)
     End Function
 
 
@@ -705,7 +721,7 @@ Partial Public Class SYMENIAFrontEndModelSource
         ' Only these four modules and the solid list are reset. Gas diffusion and seismic surface
         ' BCs are not touched by this method.
         Dim AllBCSoftwares = {GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW}
-        For Each softwareID In AllBCSoftwares
+        For Each softwareID As GlobalSettings.SYMENIA_SOFTWARE In AllBCSoftwares
             ' Every region index is visited. A region whose shape index is -1 is skipped inside
             ' RemoveSurfaceBC, so no check is needed here.
             For regionIndex = 0 To RegionInfoList.Count - 1

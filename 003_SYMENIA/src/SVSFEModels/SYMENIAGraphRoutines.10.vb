@@ -284,7 +284,7 @@ Namespace SVSFEModels
             Dim targetregionName As String = ""
 
             If (objSYMENIAModel.svBEModelDataSource IsNot Nothing) AndAlso (objSYMENIAModel.svBEModelDataSource.svBEMeshDataSource IsNot Nothing) Then
-                Dim lowerMeshVarNames As List(Of String) = SYMENIAUtilities.Variables.VarListToLower(objSYMENIAModel.svBEModelDataSource.svBEMeshDataSource.VariableNamesList(False))
+                Dim lowerMeshVarNames As List(Of String) = Variables.VarListToLower(objSYMENIAModel.svBEModelDataSource.svBEMeshDataSource.VariableNamesList(False))
                 ' IndexOf returns -1 when the mesh has no variable of that name.
                 Dim varTeNum As Integer = lowerMeshVarNames.IndexOf("te")
                 Dim varKtNumAsec As Integer
@@ -296,7 +296,7 @@ Namespace SVSFEModels
                     Case HEAT_GRAPH_TYPE.SolverResults_ThermalConductivity
                         ' The conductivity component follows the system type: kty for 1D, ktr for
                         ' axisymmetric, ktx otherwise.
-                        If objSYMENIAModel.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMMENSION Then
+                        If objSYMENIAModel.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
                             varKtNumAsec = lowerMeshVarNames.IndexOf("kty")
                         ElseIf objSYMENIAModel.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.AXISMMETRIC Then
                             varKtNumAsec = lowerMeshVarNames.IndexOf("ktr")
@@ -325,7 +325,7 @@ Namespace SVSFEModels
 
                 If State IsNot Nothing Then
                     If objSYMENIAModel.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
-                        targetregionName = CType(objSYMENIAModel.svFEModelDataSource.RegionInfoList(currentRegionIndex), Model.FiniteElement.OneRegion).RegionName
+                        targetregionName = CType(objSYMENIAModel.svFEModelDataSource.RegionInfoList(currentRegionIndex), OneRegion).RegionName
                         For iZone = 0 To State.Collection.Count - 1
                             zoneCur = CType(State.Collection(iZone), SYMENIAEntities.ZoneNode).Zone
                             ' A zone matches when both the region name and the layer name are
@@ -446,7 +446,7 @@ Namespace SVSFEModels
             If currentSoil Is Nothing Then
                 Return False
             End If
-            Dim lowerMeshVarNames As List(Of String) = SYMENIAUtilities.Variables.VarListToLower(objSYMENIAModel.svBEModelDataSource.svBEMeshDataSource.VariableNamesList(False))
+            Dim lowerMeshVarNames As List(Of String) = Variables.VarListToLower(objSYMENIAModel.svBEModelDataSource.svBEMeshDataSource.VariableNamesList(False))
 
             varTeNum = lowerMeshVarNames.IndexOf("te")
 
@@ -584,7 +584,7 @@ Namespace SVSFEModels
                 TeMax = currentSoil.SoilData.HCte(currentSoil.SoilData.HCte.Count - 1)
                 TeMin = currentSoil.SoilData.HCte(0)
             ElseIf (objSYMENIAModel.svBEModelDataSource IsNot Nothing) AndAlso (objSYMENIAModel.svBEModelDataSource.svBEMeshDataSource IsNot Nothing) Then
-                Dim lowerMeshVarNames As List(Of String) = SYMENIAUtilities.Variables.VarListToLower(objSYMENIAModel.svBEModelDataSource.svBEMeshDataSource.VariableNamesList(False))
+                Dim lowerMeshVarNames As List(Of String) = Variables.VarListToLower(objSYMENIAModel.svBEModelDataSource.svBEMeshDataSource.VariableNamesList(False))
                 varTeNum = lowerMeshVarNames.IndexOf("te")
 
                 Dim CurrentMesh As SYMENIAEntities.AcuMeshFEAState

@@ -54,7 +54,7 @@ Partial Public Class SYMENIAGraphRoutines
 
         Select Case currentSoil.SoilSettings_SVHeat.ThermalCondProperties.CondMethod
 
-            Case SVHeat.COND_METHOD.LaboratoryData
+            Case Materials.SVHeat.COND_METHOD.LaboratoryData
                 ' Laboratory values fill the lists only when conductivity changes with
                 ' temperature. The point count always comes from y_values.
                 If currentSoil.SoilSettings_SVHeat.ThermalCondProperties.DataBasedConductivity.IsChangedWithTemperature Then
@@ -63,7 +63,7 @@ Partial Public Class SYMENIAGraphRoutines
                 nPoints = y_values.Count
                 Return True
 
-            Case SVHeat.COND_METHOD.ConstantExpression
+            Case Materials.SVHeat.COND_METHOD.ConstantExpression
                 Return False
 
             Case Else
@@ -71,7 +71,7 @@ Partial Public Class SYMENIAGraphRoutines
                 ' fixed and only temperature varies.
                 xTemp = currentSoil.SoilSettings_SVHeat.DrawGraphThermalConductivityData(objSYMENIAModel.svFEModelDataSource, Crv_xmin, Crv_xmax,
                                                                                          currentSoil.SoilSettings_SVHeat.Vwc, currentSoil.SoilSettings_SVHeat.Vwc,
-                                                                                         SVHeat.GRAPH_INFLUCE_FACTORS.Temperature,
+                                                                                         Materials.SVHeat.GRAPH_INFLUCE_FACTORS.Temperature,
                                                                                          nPoints, 1, currentSoil)
         End Select
 
@@ -151,7 +151,7 @@ Partial Public Class SYMENIAGraphRoutines
                 n_spot = Chem_Digi_Total(currentSoil, sMarker, StageState, x_values, y_values, sCurveAbounds, nMarker, nLines, nColor)
                 ' Each call overwrites New_Data, so only the result of the last series decides
                 ' whether the graph is finished.
-                New_Data = GraphicsServer_Series(objGraph, n_spot, x_values, y_values, z_values, False, sCurveAbounds, nMarker, nLines, nColor)
+                New_Data = GraphicsServer_Series(objGraph, n_spot, x_values, y_values, z_values, False, sCurveAbounds, nMarker, nLines, nColor, "", 0, 0, 0, 0)
 
 
             Next x
@@ -447,7 +447,7 @@ Partial Public Class SYMENIAGraphRoutines
                 ' Empty curves are not added and do not reset New_Data. The graph is drawn if any
                 ' curve added data.
                 If n_spot > 0 Then
-                    New_Data = GraphicsServer_Series(objGraph, n_spot, x_values, y_values, z_values, False, sCurveAbounds, nMarker, nLines, nColor)
+                    New_Data = GraphicsServer_Series(objGraph, n_spot, x_values, y_values, z_values, False, sCurveAbounds, nMarker, nLines, nColor, "", 0, 0, 0, 0)
                 End If
             Next x
 
@@ -658,7 +658,7 @@ Partial Public Class SYMENIAGraphRoutines
     ''' / 100 = 10. Both lists are cleared in place, so they must be existing lists.
     ''' </summary>
     Private Shared Sub Det_ThawStrainData(ByRef xData As List(Of Double), ByVal yData As List(Of Double), ByRef currentSoil As OneSoil,
-                                          ByVal thawstrainMethod As SVSolid.THAWSTRAIN_CONSTITUTIVE)
+                                          ByVal thawstrainMethod As Materials.SVSolid.THAWSTRAIN_CONSTITUTIVE)
 
         xData.Clear()
         yData.Clear()
@@ -678,13 +678,13 @@ Partial Public Class SYMENIAGraphRoutines
         For i As Integer = 0 To GRAPH_PROPERTIES.Digitized_Points
             xValue = xMin + i * xRange / GRAPH_PROPERTIES.Digitized_Points
             Select Case thawstrainMethod
-                Case SVSolid.THAWSTRAIN_CONSTITUTIVE.LOGARITHMIC_FUNCTION
+                Case Materials.SVSolid.THAWSTRAIN_CONSTITUTIVE.LOGARITHMIC_FUNCTION
                     Dim ath As Double = currentSoil.SoilSettings_SVSolid.ThawCompressProp.thawstrainConstitutive.AThawStrain_Log
                     Dim bth As Double = currentSoil.SoilSettings_SVSolid.ThawCompressProp.thawstrainConstitutive.BThawStrain_Log
                     ' Math.Log is the natural logarithm.
                     yValue = ath + bth * Math.Log(xValue)
 
-                Case SVSolid.THAWSTRAIN_CONSTITUTIVE.POWER_FUNCTION
+                Case Materials.SVSolid.THAWSTRAIN_CONSTITUTIVE.POWER_FUNCTION
                     Dim ath As Double = currentSoil.SoilSettings_SVSolid.ThawCompressProp.thawstrainConstitutive.AThawStrain_Power
                     Dim bth As Double = currentSoil.SoilSettings_SVSolid.ThawCompressProp.thawstrainConstitutive.BThawStrain_Power
                     yValue = ath * xValue ^ bth
@@ -744,7 +744,7 @@ Partial Public Class SYMENIAGraphRoutines
                                                  View.SYMENIAGraphTemplate.SERIES_DISPLAY_TYPE.LINE, _
                                                  View.SYMENIAGraphTemplate.SERIES_COLOR_SOURCE.CONTOUR_COLOR)
             ' Any method other than the logarithmic one is labelled as a power function.
-            If currentSoil.SoilSettings_SVSolid.ThawCompressProp.thawstrainConstitutive.ThawStrainMethod = SVSolid.THAWSTRAIN_CONSTITUTIVE.LOGARITHMIC_FUNCTION Then
+            If currentSoil.SoilSettings_SVSolid.ThawCompressProp.thawstrainConstitutive.ThawStrainMethod = Materials.SVSolid.THAWSTRAIN_CONSTITUTIVE.LOGARITHMIC_FUNCTION Then
                 theChartTemplate.AddSeriesLabel((MaterialName & " (Logarithmic Function)"), View.SYMENIAGraphTemplate.SERIES_LABEL_LOCATION.HEAD, True)
             Else
                 theChartTemplate.AddSeriesLabel((MaterialName & " (Power Function)"), View.SYMENIAGraphTemplate.SERIES_LABEL_LOCATION.HEAD, True)

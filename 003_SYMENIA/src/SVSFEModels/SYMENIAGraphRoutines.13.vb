@@ -40,7 +40,7 @@ Partial Public Class SYMENIAGraphRoutines
                                                aSoil.SoilSettings_General.VoidRatio,
                                                SolverXList.Count,
                                                New List(Of Double)(SolverXList.ToArray),
-                                               New List(Of Double)(SolverYList.ToArray),
+                                               New List(Of Double)(SolverYList.ToArray), -1
                                          )
                         ' Formatted to four decimals in the current culture, for example 0.987654
                         ' becomes "0.9877".
@@ -261,7 +261,7 @@ Partial Public Class SYMENIAGraphRoutines
                 ' The title comes from the soil's selected conductivity method, not from the
                 ' methods plotted.
                 MyBooleanVariable = Graph_Finish_Specific(objGraph, SYMENIAGraphSource.AXISTYPEOPTION.NONE,
-                        SYMENIAGraphSource.XFONT_WEIGHT_SIZE_PERC_TEXT.PERC_WIDTH_FONT_16, Materials.SVFlux.Permeability.GetKSATMethodTitle(currentSoil.SoilSettings_SVFlux.SatConductivityMethod), "Void Ratio",
+                        16, Materials.SVFlux.Permeability.GetKSATMethodTitle(currentSoil.SoilSettings_SVFlux.SatConductivityMethod), "Void Ratio",
                         "Hydraulic Conductivity (" & sUnits & ")",
                         "", True, False, True, True,
                         10, 1, 1, 10, 1, 1, 10, 1, 1, 10, "",
@@ -416,7 +416,7 @@ Partial Public Class SYMENIAGraphRoutines
                                         aSoil.SoilSettings_General.VoidRatio,
                                         SolverXList.Count,
                                         New List(Of Double)(SolverXList.ToArray),
-                                        New List(Of Double)(SolverYList.ToArray),
+                                        New List(Of Double)(SolverYList.ToArray), -1
                                         )
                         RSquared = String.Format("{0:F4}", rsq)
                     Else
@@ -431,7 +431,7 @@ Partial Public Class SYMENIAGraphRoutines
                     Dim sksatName As String = "k"
                     ' The conductivity variable read depends on the system type: ky for plane XY,
                     ' kr for axisymmetric, and kx for anything else.
-                    If objSYMENIAModel.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.PLANE_XY Then
+                    If objSYMENIAModel.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.PLAN_2D Then
                         sksatName = "ky"
                     ElseIf objSYMENIAModel.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.AXISMMETRIC Then
                         sksatName = "kr"

@@ -107,8 +107,8 @@ Namespace SVSFEModels
             ' The graph is built only when the solver produced the needed conductivity output: kx
             ' for general 2D/3D, ky for 1D, and both kr and vr for axisymmetric. Otherwise nothing
             ' is drawn, and theGraphSource and RSquared are left as passed in.
-            If (theModel.svFEModelDataSource.SystemType <> GeneralDEF.SYSTEM_TYPE.ONE_DIMMENSION AndAlso theModel.svFEModelDataSource.SystemType <> GeneralDEF.SYSTEM_TYPE.AXISMMETRIC AndAlso Variables.CheckAvailableVariable(theModel.svFEModelDataSource.SystemType, theModel.svFEModelDataSource.HasLargeStrain(), theModel.svFEModelDataSource.HasTotalStressAnalysis(), theModel.svFEModelDataSource.HasCentrifugeAnalysis(), "kx", theModel.svBEModelDataSource.svBEMeshDataSource.VariableNamesList(False))) _
-            OrElse (theModel.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMMENSION AndAlso Variables.CheckAvailableVariable(theModel.svFEModelDataSource.SystemType, theModel.svFEModelDataSource.HasLargeStrain(), theModel.svFEModelDataSource.HasTotalStressAnalysis(), theModel.svFEModelDataSource.HasCentrifugeAnalysis(), "ky", theModel.svBEModelDataSource.svBEMeshDataSource.VariableNamesList(False))) OrElse
+            If (theModel.svFEModelDataSource.SystemType <> GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V AndAlso theModel.svFEModelDataSource.SystemType <> GeneralDEF.SYSTEM_TYPE.AXISMMETRIC AndAlso Variables.CheckAvailableVariable(theModel.svFEModelDataSource.SystemType, theModel.svFEModelDataSource.HasLargeStrain(), theModel.svFEModelDataSource.HasTotalStressAnalysis(), theModel.svFEModelDataSource.HasCentrifugeAnalysis(), "kx", theModel.svBEModelDataSource.svBEMeshDataSource.VariableNamesList(False))) _
+            OrElse (theModel.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V AndAlso Variables.CheckAvailableVariable(theModel.svFEModelDataSource.SystemType, theModel.svFEModelDataSource.HasLargeStrain(), theModel.svFEModelDataSource.HasTotalStressAnalysis(), theModel.svFEModelDataSource.HasCentrifugeAnalysis(), "ky", theModel.svBEModelDataSource.svBEMeshDataSource.VariableNamesList(False))) OrElse
                (theModel.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.AXISMMETRIC AndAlso Variables.CheckAvailableVariable(theModel.svFEModelDataSource.SystemType, theModel.svFEModelDataSource.HasLargeStrain(), theModel.svFEModelDataSource.HasTotalStressAnalysis(), theModel.svFEModelDataSource.HasCentrifugeAnalysis(), "kr", theModel.svBEModelDataSource.svBEMeshDataSource.VariableNamesList(False)) AndAlso Variables.CheckAvailableVariable(theModel.svFEModelDataSource.SystemType, theModel.svFEModelDataSource.HasLargeStrain(), theModel.svFEModelDataSource.HasTotalStressAnalysis(), theModel.svFEModelDataSource.HasCentrifugeAnalysis(), "vr", theModel.svBEModelDataSource.svBEMeshDataSource.VariableNamesList(False))) Then
                 ' The solver-result method is listed first, followed by the soil's own saturated
                 ' conductivity method.
@@ -235,7 +235,7 @@ Namespace SVSFEModels
             ' Outline nodes are collected only for the GP and FEHM solvers in 2D/3D. In every
             ' other case the set is empty and no node is excluded.
             If svDataSource.CurrentSolver() = GlobalSettings.SOLVER.GP OrElse svDataSource.CurrentSolver() = GlobalSettings.SOLVER.FEHM Then
-                If (svDataSource.SystemType <> GeneralDEF.SYSTEM_TYPE.ONE_DIMMENSION) Then
+                If (svDataSource.SystemType <> GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V) Then
                     For Each item As Integer In soilZone.GLOutlineIndices
                         BoundaryNodeHashSet.Add(item)
                     Next

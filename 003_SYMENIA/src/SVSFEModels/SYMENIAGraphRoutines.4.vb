@@ -1,5 +1,5 @@
 Imports System.Collections.Generic
-Imports SYMENIA.GeneralDEF
+Imports SYMENIA.SVSFEModels.GeneralDEF
 Imports SYMENIA.Model
 Imports SYMENIA.SYMENIAUtilities
 
@@ -196,7 +196,7 @@ Partial Public Class SYMENIAGraphRoutines
     zMinimum As Single, zMaximum As Single, zMajorDiv As Integer, zMinorDiv As Integer,
     sXLabelFormat As String, sYLabelFormat As String, sZLabelFormat As String, xVisible As Boolean,
     yVisible As Boolean, zVisible As Boolean, nUniform As Boolean,
-    nLegendPosition As Integer) As Boolean
+    Optional nLegendPosition As Integer = 0) As Boolean
         Try
             objGraph.LegendPosition = nLegendPosition
             ' Graph types 25 and 26 switch the chart to 3D, and every other type is 2D. The soil

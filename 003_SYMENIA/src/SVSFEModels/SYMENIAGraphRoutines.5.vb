@@ -365,13 +365,13 @@ Partial Public Class SYMENIAGraphRoutines
             End If
         Else
             Select Case aSoil.SoilModelType
-                Case SVSolid.MODEL_THEORY.NE_GITIRANA
+                Case Materials.SVSolid.MODEL_THEORY.NE_GITIRANA
                     If aSoil.SoilSettings_SD_NEG.Get_VRSParameters(k, p) = False Then Return 0
                     If aSoil.SoilSettings_General.IsVoidRatioValid() = False Then
                         Return 0
                     End If
                     vr = aSoil.SoilSettings_General.VoidRatio
-                Case SVSolid.MODEL_THEORY.NE_VU
+                Case Materials.SVSolid.MODEL_THEORY.NE_VU
                     If aSoil.SoilSettings_SD_NEV.Get_6Parameters(a, b, C, d1, d2, d3) = False Then
                         Return 0
                     End If
@@ -412,7 +412,7 @@ Partial Public Class SYMENIAGraphRoutines
                 ' "deny" adds an x with no y, which leaves the two lists of different lengths.
                 x_values.Add(dblCurrentSuction)
                 Select Case aSoil.SoilModelType
-                    Case SVSolid.MODEL_THEORY.NE_GITIRANA
+                    Case Materials.SVSolid.MODEL_THEORY.NE_GITIRANA
                         If Gtype = "denx" Then
                             g6 = genu_G_DEDX(dblCurrentSuction, dblSmean, k, p, vr)
                             y_values.Add(g6)
@@ -420,7 +420,7 @@ Partial Public Class SYMENIAGraphRoutines
                             g6 = genu_G_DEDY(dblCurrentSuction, dblSmean, k, p, vr)
                             y_values.Add(g6)
                         End If
-                    Case SVSolid.MODEL_THEORY.NE_VU
+                    Case Materials.SVSolid.MODEL_THEORY.NE_VU
                         If Gtype = "denx" Then
                             g6 = genu_V6P_DENX(dblCurrentSuction, dblSmean, a, b, C, d1, d2, d3)
                             y_values.Add(g6)
@@ -466,13 +466,13 @@ Partial Public Class SYMENIAGraphRoutines
             End If
         Else
             Select Case aSoil.SoilModelType
-                Case SVSolid.MODEL_THEORY.NE_GITIRANA
+                Case Materials.SVSolid.MODEL_THEORY.NE_GITIRANA
                     If aSoil.SoilSettings_SD_NEG.Get_VRSParameters(k, p) = False Then Return 0
                     If aSoil.SoilSettings_General.IsVoidRatioValid() = False Then
                         Return 0
                     End If
                     vr = aSoil.SoilSettings_General.VoidRatio
-                Case SVSolid.MODEL_THEORY.NE_VU
+                Case Materials.SVSolid.MODEL_THEORY.NE_VU
                     If aSoil.SoilSettings_SD_NEV.Get_6Parameters(a, b, C, d1, d2, d3) = False Then
                         Return 0
                     End If
@@ -515,7 +515,7 @@ Partial Public Class SYMENIAGraphRoutines
                 x_values.Add(sngStress)
 
                 Select Case aSoil.SoilModelType
-                    Case SVSolid.MODEL_THEORY.NE_GITIRANA
+                    Case Materials.SVSolid.MODEL_THEORY.NE_GITIRANA
                         If Gtype = "denx" Then
                             g6 = genu_G_DEDX(dblSuction, sngStress, k, p, vr)
                             y_values.Add(g6)
@@ -523,7 +523,7 @@ Partial Public Class SYMENIAGraphRoutines
                             g6 = genu_G_DEDY(dblSuction, sngStress, k, p, vr)
                             y_values.Add(g6)
                         End If
-                    Case SVSolid.MODEL_THEORY.NE_VU
+                    Case Materials.SVSolid.MODEL_THEORY.NE_VU
                         If Gtype = "denx" Then
                             g6 = genu_V6P_DENX(dblSuction, sngStress, a, b, C, d1, d2, d3)
                             y_values.Add(g6)
@@ -581,13 +581,13 @@ Partial Public Class SYMENIAGraphRoutines
         ' other theVar, k, p and the vu_ values stay unused.
         If theVar = COUPLEDGRAPHVAR.VWC Then
             Select Case aSoil.SoilModelType
-                Case SVSolid.MODEL_THEORY.NE_GITIRANA
+                Case Materials.SVSolid.MODEL_THEORY.NE_GITIRANA
                     If aSoil.SoilSettings_SD_NEG.Get_VRSParameters(k, p) = False Then Return 0
                     If aSoil.SoilSettings_General.IsVoidRatioValid() = False Then
                         Return 0
                     End If
                     vrInitial = aSoil.SoilSettings_General.VoidRatio
-                Case SVSolid.MODEL_THEORY.NE_VU
+                Case Materials.SVSolid.MODEL_THEORY.NE_VU
                     If aSoil.SoilSettings_SD_NEV.Get_6Parameters(vu_vr0, vu_vr30, vu_ce, vu_alfa, vu_n, vu_m) = False Then Return 0
                 Case Else
                     Return 0
@@ -620,9 +620,9 @@ Partial Public Class SYMENIAGraphRoutines
                     x_values.Add(sngStress)
                     If theVar = COUPLEDGRAPHVAR.VWC Then
                         Select Case aSoil.SoilModelType
-                            Case SVSolid.MODEL_THEORY.NE_GITIRANA
+                            Case Materials.SVSolid.MODEL_THEORY.NE_GITIRANA
                                 vr = genu_VRS_G(dblSuction, sngStress, k, p, vrInitial)
-                            Case SVSolid.MODEL_THEORY.NE_VU
+                            Case Materials.SVSolid.MODEL_THEORY.NE_VU
                                 vr = genu_V6P(dblSuction, sngStress, vu_vr0, vu_vr30, vu_ce, vu_alfa, vu_n, vu_m)
                         End Select
                         ' vr / (1 + vr) is the porosity for void ratio vr. For example, vr = 0.8

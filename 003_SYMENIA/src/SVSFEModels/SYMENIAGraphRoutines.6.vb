@@ -72,12 +72,12 @@ Partial Public Class SYMENIAGraphRoutines
 
                 'Get the parameters of the selected soil model
                 Select Case aSoil.SoilModelType
-                    Case SVSolid.MODEL_THEORY.NE_GITIRANA
+                    Case Materials.SVSolid.MODEL_THEORY.NE_GITIRANA
                         If Not aSoil.SoilSettings_SD_NEG.Get_VRSParameters(dblv, dblVc) Then Return 0
                         If Not aSoil.SoilSettings_General.IsVoidRatioValid Then Return 0
                         dblEG = aSoil.SoilSettings_General.VoidRatio
 
-                    Case SVSolid.MODEL_THEORY.NE_VU
+                    Case Materials.SVSolid.MODEL_THEORY.NE_VU
                         If Not aSoil.SoilSettings_SD_NEV.Get_6Parameters(xoG, BetaG, rG, theta_sG, theta_rG, theta_0satG) Then Return 0
 
                     ' Any other solid model gives no VWC curve.
@@ -123,9 +123,9 @@ Partial Public Class SYMENIAGraphRoutines
                     x_values.Add(dblCurrentX)
                     If (theVar = COUPLEDGRAPHVAR.VWC) Then
                         Select Case aSoil.SoilModelType
-                            Case SVSolid.MODEL_THEORY.NE_GITIRANA
+                            Case Materials.SVSolid.MODEL_THEORY.NE_GITIRANA
                                 dblTemp_Y_GS = genu_VRS_G(dblCurrentX, dblSmean, dblv, dblVc, dblEG)
-                            Case SVSolid.MODEL_THEORY.NE_VU
+                            Case Materials.SVSolid.MODEL_THEORY.NE_VU
                                 dblTemp_Y_GS = genu_V6P(dblCurrentX, dblSmean, xoG, BetaG, rG, theta_sG, theta_rG, theta_0satG)
                         End Select
                         ' e/(1+e) is the porosity for a void ratio e, so the curve value is scaled

@@ -961,7 +961,7 @@ Namespace SVSFEModels
                             SWCCRSquared = ""
                         End If
 
-                    Case SVFlux.SWCC.SWCC_METHOD.vanGenuchten
+                    Case Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchten
                         If GeneralCode.Get_Theta_S(aSoil, blnShowMsg, zz_USER_SWCC) = False Then
                             Exit Select
                         End If
@@ -1353,6 +1353,129 @@ Namespace SVSFEModels
                 Return 0
             End Try
 
+        End Function
+
+        ''' <summary>
+        ''' Digitizes a fitted SWCC: nPts suctions spaced over the graph's suction range (log or
+        ''' linear, GRAPH_PROPERTIES) and the water content of theswccMethod at each, with thetaS
+        ''' the saturated value and p1-p4 the fit parameters (p5-p8 only for the bimodal curve).
+        ''' The lists are emptied and refilled in place. Returns the point count.
+        ''' </summary>
+        Public Shared Function Digi_SWCC(ByVal unitType As GeneralDEF.UNIT_TYPE, ByVal aSoil As OneSoil, ByVal thetaS As Double, ByVal p1 As Double, ByVal p2 As Double, ByVal p3 As Double, ByVal p4 As Double,
+                                         ByVal theswccMethod As SWCC.SWCC_METHOD, ByVal nPts As Integer, ByRef x_values As List(Of Double), ByRef y_values As List(Of Double),
+                                         ByVal mayIncorrectUnitType As Boolean, ByVal p5 As Double, ByVal p6 As Double, ByVal p7 As Double, ByVal p8 As Double) As Integer
+            If x_values Is Nothing Then x_values = New List(Of Double) Else x_values.Clear()
+            If y_values Is Nothing Then y_values = New List(Of Double) Else y_values.Clear()
+            ' The unit type handed in may not be the soil's own one: the soil's unit then sets the range.
+            If mayIncorrectUnitType AndAlso aSoil IsNot Nothing Then unitType = aSoil.SoilUnit
+            Dim minSuction, maxSuction As Double
+            Dim isLog As Boolean = True
+            GeneralCode.Get_FitEstimationLimits(theswccMethod, unitType, aSoil, minSuction, maxSuction, 0, isLog)
+            If nPts < 2 Then nPts = GRAPH_PROPERTIES.Digitized_Points
+            If minSuction <= 0 Then isLog = False
+            For i As Integer = 0 To nPts - 1
+                Dim ms As Double
+                If isLog Then
+                    ms = 10 ^ (Math.Log10(minSuction) + (Math.Log10(maxSuction) - Math.Log10(minSuction)) * i / (nPts - 1))
+                Else
+                    ms = minSuction + (maxSuction - minSuction) * i / (nPts - 1)
+                End If
+                Dim vwc As Double
+                If theswccMethod = SWCC.SWCC_METHOD.PeltatraBimodal Then
+                    vwc = GeneralCode.SWCC_Bi(ms, thetaS, p8, p1, p2, p3, p5, p6, p7, p4)
+                Else
+                    vwc = GeneralCode.genu_vwc(ms, p1, p2, p3, p4, 1000000.0, theswccMethod, thetaS)
+                End If
+                x_values.Add(ms)
+                y_values.Add(vwc)
+            Next
+            Return x_values.Count
+        End Function
+
+        ''' <summary>
+        ''' Linear SWCC through laboratory points: the points sorted by suction and resampled on
+        ''' log suction (GeneralCode.Seep_Linear). Returns the point count.
+        ''' </summary>
+        Public Shared Function Digi_SWCC_Linear(ByVal aSoil As OneSoil, ByVal suction As List(Of Double), ByVal vwc As List(Of Double), ByRef x_values As List(Of Double), ByRef y_values As List(Of Double)) As Integer
+            x_values = New List(Of Double)(suction)
+            y_values = New List(Of Double)(vwc)
+            SYMENIA.SYMENIAUtilities.Algorithms.Bubble_Sort_Ascending_ForDoubleList(x_values.Count, y_values, x_values)
+            Return GeneralCode.Seep_Linear(aSoil.SoilUnit, x_values.Count, x_values, y_values, "LOGLIN")
+        End Function
+
+        ''' <summary>
+        ''' Peltatra two-point SWCC (SWCCHelper.CalculateVWC_SWCCF2P) at nPts suctions over the
+        ''' graph's suction range. Returns the point count.
+        ''' </summary>
+        Public Shared Function Digi_SWCCPeltatra2Point(ByVal unitType As GeneralDEF.UNIT_TYPE, ByVal aSoil As OneSoil, ByRef x_values As List(Of Double), ByRef y_values As List(Of Double),
+                                                       ByVal nPts As Integer, ByVal mayIncorrectUnitType As Boolean) As Integer
+            If mayIncorrectUnitType AndAlso aSoil IsNot Nothing Then unitType = aSoil.SoilUnit
+            Dim minSuction, maxSuction As Double
+            GeneralCode.Get_FitEstimationLimits(SWCC.SWCC_METHOD.Peltatra2PointMethod, unitType, aSoil, minSuction, maxSuction)
+            If nPts < 2 Then nPts = GRAPH_PROPERTIES.Digitized_Points
+            Dim helper As SWCCHelper = SWCCHelper.Instance(Nothing, aSoil)
+            x_values = New List(Of Double)
+            y_values = New List(Of Double)
+            For i As Integer = 0 To nPts - 1
+                Dim ms As Double = 10 ^ (Math.Log10(minSuction) + (Math.Log10(maxSuction) - Math.Log10(minSuction)) * i / (nPts - 1))
+                x_values.Add(ms)
+                y_values.Add(helper.CalculateVWC_SWCCF2P(ms))
+            Next
+            Return x_values.Count
+        End Function
+
+        ''' <summary>
+        ''' SWCC Positive Fit: at positive pore-water pressures the soil is saturated, so the fit is
+        ''' the saturated water content from 0.01 to the largest solver pressure in SuctionList (or
+        ''' the right-hand limit), scored against SuctionList/VWCList. False without a saturated
+        ''' water content.
+        ''' </summary>
+        Public Shared Function Seep_Digi_SWCC_Fit_NegativeSuction(ByVal aSoil As OneSoil, ByVal unitType As GeneralDEF.UNIT_TYPE, ByRef intArrayEnd As Integer, ByRef sLegend As String,
+                                                                  ByRef nMarker As Integer, ByRef nLine As Integer, ByRef nColor As Integer, ByRef nGallery As Integer,
+                                                                  ByRef x_values As List(Of Double), ByRef y_values As List(Of Double), ByVal SuctionList As List(Of Double), ByVal VWCList As List(Of Double),
+                                                                  ByRef dblRSquared As Double, ByRef SWCCRSquared As String) As Boolean
+            Return Digi_SWCC_SaturatedLine(SWCC.SWCC_METHOD.Fit_NegativeSuction, aSoil, unitType, intArrayEnd, sLegend, nMarker, nLine, nColor, nGallery, x_values, y_values, SuctionList, VWCList, dblRSquared, SWCCRSquared)
+        End Function
+
+        ''' <summary>
+        ''' Saturated VWC (IC=NONE): an FEHM stage without a head initial condition starts
+        ''' saturated, so the curve is the saturated water content over the solver suctions, as in
+        ''' Seep_Digi_SWCC_Fit_NegativeSuction.
+        ''' </summary>
+        Public Shared Function Seep_Digi_SWCC_NONEIC_FEHM(ByVal aSoil As OneSoil, ByVal unitType As GeneralDEF.UNIT_TYPE, ByRef intArrayEnd As Integer, ByRef sLegend As String,
+                                                          ByRef nMarker As Integer, ByRef nLine As Integer, ByRef nColor As Integer, ByRef nGallery As Integer,
+                                                          ByRef x_values As List(Of Double), ByRef y_values As List(Of Double), ByVal SuctionList As List(Of Double), ByVal VWCList As List(Of Double),
+                                                          ByRef dblRSquared As Double, ByRef SWCCRSquared As String) As Boolean
+            Return Digi_SWCC_SaturatedLine(SWCC.SWCC_METHOD.NONEIC_FEHM, aSoil, unitType, intArrayEnd, sLegend, nMarker, nLine, nColor, nGallery, x_values, y_values, SuctionList, VWCList, dblRSquared, SWCCRSquared)
+        End Function
+
+        Private Shared Function Digi_SWCC_SaturatedLine(ByVal theswccMethod As SWCC.SWCC_METHOD, ByVal aSoil As OneSoil, ByVal unitType As GeneralDEF.UNIT_TYPE, ByRef intArrayEnd As Integer, ByRef sLegend As String,
+                                                        ByRef nMarker As Integer, ByRef nLine As Integer, ByRef nColor As Integer, ByRef nGallery As Integer,
+                                                        ByRef x_values As List(Of Double), ByRef y_values As List(Of Double), ByVal SuctionList As List(Of Double), ByVal VWCList As List(Of Double),
+                                                        ByRef dblRSquared As Double, ByRef SWCCRSquared As String) As Boolean
+            If Not aSoil.SoilSettings_General.IssatVWCValid Then Return False
+            x_values = New List(Of Double) From {0.01}
+            If SuctionList IsNot Nothing AndAlso SuctionList.Count > 0 Then
+                x_values.Add(SuctionList.Max())
+            ElseIf unitType = GeneralDEF.UNIT_TYPE.IMPERIAL Then
+                x_values.Add(2.088 * 10 ^ 7)
+            Else
+                x_values.Add(10 ^ 6)
+            End If
+            y_values = New List(Of Double) From {aSoil.SoilSettings_General.satVWC, aSoil.SoilSettings_General.satVWC}
+            intArrayEnd = 2
+            sLegend = SWCC.GetSWCCMethodTitle(theswccMethod)
+            nMarker = 14
+            nLine = 1
+            nColor = 2
+            nGallery = 0
+            If SuctionList IsNot Nothing AndAlso SuctionList.Count > 0 AndAlso VWCList IsNot Nothing Then
+                dblRSquared = GeneralCode.RSquared_LabData(2, New List(Of Double)(x_values), New List(Of Double)(y_values), -1, SuctionList.Count, New List(Of Double)(SuctionList), New List(Of Double)(VWCList), -1)
+                SWCCRSquared = String.Format("{0:F4}", dblRSquared)
+            Else
+                SWCCRSquared = ""
+            End If
+            Return True
         End Function
 
     End Class

@@ -8,7 +8,7 @@ Partial Public Class SYMENIAGraphRoutines
 
     Public Shared Function Seep_Digi_Storage_Total(svDataSource As SYMENIAFrontEndModelSource,
                                              ByVal aSoil As OneSoil,
-                                             ByVal theswccMethod As SVFlux.SWCC.SWCC_METHOD,
+                                             ByVal theswccMethod As Materials.SVFlux.SWCC.SWCC_METHOD,
                                              ByVal nData As Integer,
                                              ByRef x_values As List(Of Double),
                                              ByRef y_values As List(Of Double),
@@ -33,7 +33,7 @@ Partial Public Class SYMENIAGraphRoutines
         Dim sStressUnit As String = GeneralDEF.UNITS.GetUnits(GlobalSettings.SoftwareID, svDataSource.GlobalModelSettings.UnitType, svDataSource.GlobalModelSettings.UnitS.time, "Stress")
 
         'Define Digi Temp Variables
-        Dim theswccMethodDigi As SVFlux.SWCC.SWCC_METHOD = theswccMethod
+        Dim theswccMethodDigi As Materials.SVFlux.SWCC.SWCC_METHOD = theswccMethod
         Dim xMax As Double
         Dim nLog As Boolean
 
@@ -85,7 +85,7 @@ Partial Public Class SYMENIAGraphRoutines
         Dim m2 As Double
 
         Select Case theswccMethodDigi
-            Case SVFlux.SWCC.SWCC_METHOD.None
+            Case Materials.SVFlux.SWCC.SWCC_METHOD.None
                 'Calculate X Min then calculate X Max, then form matrix
                 'This is a special case just for the No voledured data and no Sigma-w data
 
@@ -100,7 +100,7 @@ Partial Public Class SYMENIAGraphRoutines
                  x_values.Add(xMax)
                  y_values.Add(aSoil.SoilSettings_SVFlux.mv)
 
-            Case SVFlux.SWCC.SWCC_METHOD.LaboratoryData
+            Case Materials.SVFlux.SWCC.SWCC_METHOD.LaboratoryData
                 'This is a special case just for the voledured data and no Sigma-w data
 
                 If Not aSoil.SoilData.VoledUserSuction Is Nothing Then
@@ -136,7 +136,7 @@ Partial Public Class SYMENIAGraphRoutines
                 nLine = 5
                 nColor = 2
                 nGallery = 18
-            Case SVFlux.SWCC.SWCC_METHOD.InterpolatedLaboratoryData
+            Case Materials.SVFlux.SWCC.SWCC_METHOD.InterpolatedLaboratoryData
                 'This is a case to interpolate data
 
                 If Not aSoil.SoilData.VoledUserSuction Is Nothing Then
@@ -173,18 +173,18 @@ Partial Public Class SYMENIAGraphRoutines
                 nMarker = 14
                 nLine = 0
                 nColor = 8
-            Case SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing
+            Case Materials.SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing
 
                 ' In all fitted cases, if a parameter lookup fails, nStorages stays 0 and the
                 ' lists are left as passed in. The legend and marker values are still set.
                 If GeneralCode.Get_Theta_S(aSoil, blnShowMsg, theta_s) = True Then
 
-                    If GeneralCode.Find_Param(SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing, aSoil, intStage, blnShowMsg, afc, bfc, cfc, dfc) = True Then
+                    If GeneralCode.Find_Param(Materials.SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing, aSoil, intStage, blnShowMsg, afc, bfc, cfc, dfc) = True Then
 
                         ' nStorage is passed as the nPDF flag, so when it is True the slopes come
                         ' back per log10 cycle of suction. True adds the negative section. Both
                         ' apply in every fitted case below.
-                        nStorages = Digi_Storage(SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing, unitType, aSoil, theta_s, afc, bfc, cfc, dfc, nPts, x_values, y_values, nStorage, True) 'last one is added neg
+                        nStorages = Digi_Storage(Materials.SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing, unitType, aSoil, theta_s, afc, bfc, cfc, dfc, nPts, x_values, y_values, nStorage, True) 'last one is added neg
                     End If
 
                 End If
@@ -194,16 +194,16 @@ Partial Public Class SYMENIAGraphRoutines
                 nMarker = 14
                 nLine = 0
                 nColor = 11
-            Case SVFlux.SWCC.SWCC_METHOD.vanGenuchten
+            Case Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchten
 
                 If GeneralCode.Get_Theta_S(aSoil, blnShowMsg, theta_s) = True Then
 
-                    If GeneralCode.Find_Param(SVFlux.SWCC.SWCC_METHOD.vanGenuchten, aSoil, intStage, blnShowMsg, afx, bfx, cfx) = True Then
+                    If GeneralCode.Find_Param(Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchten, aSoil, intStage, blnShowMsg, afx, bfx, cfx) = True Then
 
                         'Get_VWC_AtResidualSuction() is not used since it uses the fitted residualSuction which can put a jump in the curve
-                        If GeneralCode.Get_ResidualVWC(SVFlux.SWCC.SWCC_METHOD.vanGenuchten, aSoil, True, intStage, blnShowMsg, theta_r) = True Then
+                        If GeneralCode.Get_ResidualVWC(Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchten, aSoil, True, intStage, blnShowMsg, theta_r) = True Then
 
-                            nStorages = Digi_Storage(SVFlux.SWCC.SWCC_METHOD.vanGenuchten, unitType, aSoil, theta_s, afx, bfx, cfx, theta_r, nPts, x_values, y_values, nStorage, True) 'last one is added neg
+                            nStorages = Digi_Storage(Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchten, unitType, aSoil, theta_s, afx, bfx, cfx, theta_r, nPts, x_values, y_values, nStorage, True) 'last one is added neg
                         End If
                     End If
                 End If
@@ -214,17 +214,17 @@ Partial Public Class SYMENIAGraphRoutines
                 nLine = 0
                 nColor = 11
 
-            Case SVFlux.SWCC.SWCC_METHOD.vanGenuchtenAndMualem
+            Case Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchtenAndMualem
 
                 If GeneralCode.Get_Theta_S(aSoil, blnShowMsg, theta_s) = True Then
 
-                    If GeneralCode.Find_Param(SVFlux.SWCC.SWCC_METHOD.vanGenuchtenAndMualem, aSoil, intStage, blnShowMsg, alpha, m) = True Then
+                    If GeneralCode.Find_Param(Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchtenAndMualem, aSoil, intStage, blnShowMsg, alpha, m) = True Then
 
-                        If GeneralCode.Get_ResidualVWC(SVFlux.SWCC.SWCC_METHOD.vanGenuchtenAndMualem, aSoil, True, intStage, blnShowMsg, theta_r) = True Then
+                        If GeneralCode.Get_ResidualVWC(Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchtenAndMualem, aSoil, True, intStage, blnShowMsg, theta_r) = True Then
 
                             'Digitizes function at each 1 log-cycle increment beginning ten percent (0.1) from
                             'the saturated water content (Theta = Theta_s) and ending at theta = Theta_r where
-                            nStorages = Digi_Storage(SVFlux.SWCC.SWCC_METHOD.vanGenuchtenAndMualem, unitType, aSoil, theta_s, alpha, m, theta_r, 0, nPts, x_values, y_values, nStorage, True)
+                            nStorages = Digi_Storage(Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchtenAndMualem, unitType, aSoil, theta_s, alpha, m, theta_r, 0, nPts, x_values, y_values, nStorage, True)
                         End If
                     End If
 
@@ -236,17 +236,17 @@ Partial Public Class SYMENIAGraphRoutines
                 nLine = 0
                 nColor = 11
 
-            Case SVFlux.SWCC.SWCC_METHOD.Gardner
+            Case Materials.SVFlux.SWCC.SWCC_METHOD.Gardner
 
                 If GeneralCode.Get_Theta_S(aSoil, blnShowMsg, theta_s) = True Then
 
-                    If GeneralCode.Find_Param(SVFlux.SWCC.SWCC_METHOD.Gardner, aSoil, intStage, blnShowMsg, aGardner, bGardner) = True Then
+                    If GeneralCode.Find_Param(Materials.SVFlux.SWCC.SWCC_METHOD.Gardner, aSoil, intStage, blnShowMsg, aGardner, bGardner) = True Then
 
-                        If GeneralCode.Get_ResidualVWC(SVFlux.SWCC.SWCC_METHOD.Gardner, aSoil, True, intStage, blnShowMsg, theta_r) = True Then
+                        If GeneralCode.Get_ResidualVWC(Materials.SVFlux.SWCC.SWCC_METHOD.Gardner, aSoil, True, intStage, blnShowMsg, theta_r) = True Then
 
                             'Digitizes function at each 1 log-cycle increment beginning ten percent (0.1) from
                             'the saturated water content (Theta = Theta_s) and ending at theta = Theta_r where
-                            nStorages = Digi_Storage(SVFlux.SWCC.SWCC_METHOD.Gardner, unitType, aSoil, theta_s, aGardner, bGardner, theta_r, 0, nPts, x_values, y_values, nStorage, True)
+                            nStorages = Digi_Storage(Materials.SVFlux.SWCC.SWCC_METHOD.Gardner, unitType, aSoil, theta_s, aGardner, bGardner, theta_r, 0, nPts, x_values, y_values, nStorage, True)
                         End If
                     End If
 
@@ -257,14 +257,14 @@ Partial Public Class SYMENIAGraphRoutines
                 nMarker = 14
                 nLine = 0
                 nColor = 11
-            Case SVFlux.SWCC.SWCC_METHOD.BrooksAndCorey
+            Case Materials.SVFlux.SWCC.SWCC_METHOD.BrooksAndCorey
                 If GeneralCode.Get_Theta_S(aSoil, blnShowMsg, theta_s) = True Then
-                    If GeneralCode.Find_Param(SVFlux.SWCC.SWCC_METHOD.BrooksAndCorey, aSoil, intStage, blnShowMsg, aBrooks, bBrooks) = True Then
+                    If GeneralCode.Find_Param(Materials.SVFlux.SWCC.SWCC_METHOD.BrooksAndCorey, aSoil, intStage, blnShowMsg, aBrooks, bBrooks) = True Then
 
-                        If GeneralCode.Get_ResidualVWC(SVFlux.SWCC.SWCC_METHOD.BrooksAndCorey, aSoil, True, intStage, blnShowMsg, theta_r) Then
+                        If GeneralCode.Get_ResidualVWC(Materials.SVFlux.SWCC.SWCC_METHOD.BrooksAndCorey, aSoil, True, intStage, blnShowMsg, theta_r) Then
                             'Digitizes function at each 1 log-cycle increment beginning ten percent (0.1) from
                             'the saturated water content (Theta = Theta_s) and ending at theta = Theta_r where
-                            nStorages = Digi_Storage(SVFlux.SWCC.SWCC_METHOD.BrooksAndCorey, unitType, aSoil, theta_s, aBrooks, bBrooks, theta_r, 0, nPts, x_values, y_values, nStorage, True)
+                            nStorages = Digi_Storage(Materials.SVFlux.SWCC.SWCC_METHOD.BrooksAndCorey, unitType, aSoil, theta_s, aBrooks, bBrooks, theta_r, 0, nPts, x_values, y_values, nStorage, True)
                         End If
                     End If
                 End If
@@ -274,17 +274,17 @@ Partial Public Class SYMENIAGraphRoutines
                 nMarker = 14
                 nLine = 0
                 nColor = 11
-            Case SVFlux.SWCC.SWCC_METHOD.Burdine
+            Case Materials.SVFlux.SWCC.SWCC_METHOD.Burdine
 
                 If GeneralCode.Get_Theta_S(aSoil, blnShowMsg, theta_s) = True Then
 
-                    If GeneralCode.Find_Param(SVFlux.SWCC.SWCC_METHOD.Burdine, aSoil, intStage, blnShowMsg, aBurdine, bBurdine) = True Then
+                    If GeneralCode.Find_Param(Materials.SVFlux.SWCC.SWCC_METHOD.Burdine, aSoil, intStage, blnShowMsg, aBurdine, bBurdine) = True Then
 
-                        If GeneralCode.Get_ResidualVWC(SVFlux.SWCC.SWCC_METHOD.Burdine, aSoil, True, intStage, blnShowMsg, theta_r) = True Then
+                        If GeneralCode.Get_ResidualVWC(Materials.SVFlux.SWCC.SWCC_METHOD.Burdine, aSoil, True, intStage, blnShowMsg, theta_r) = True Then
 
                             'Digitizes function at each 1 log-cycle increment beginning ten percent (0.1) from
                             'the saturated water content (Theta = Theta_s) and ending at theta = Theta_r where
-                            nStorages = Digi_Storage(SVFlux.SWCC.SWCC_METHOD.Burdine, unitType, aSoil, theta_s, aBurdine, bBurdine, theta_r, 0, nPts, x_values, y_values, nStorage, True)
+                            nStorages = Digi_Storage(Materials.SVFlux.SWCC.SWCC_METHOD.Burdine, unitType, aSoil, theta_s, aBurdine, bBurdine, theta_r, 0, nPts, x_values, y_values, nStorage, True)
 
                         End If
                     End If
@@ -296,7 +296,7 @@ Partial Public Class SYMENIAGraphRoutines
                 nMarker = 14
                 nLine = 0
                 nColor = 11
-            Case SVFlux.SWCC.SWCC_METHOD.PeltatraBimodal
+            Case Materials.SVFlux.SWCC.SWCC_METHOD.PeltatraBimodal
 
                 If GeneralCode.Get_Theta_S(aSoil, blnShowMsg, theta_s) = True Then
 
@@ -304,11 +304,11 @@ Partial Public Class SYMENIAGraphRoutines
                     ' curve slot, and bBimodal, cBimodal, nBimodal and ps1 become j, K, l and s.
                     ' In Digi_Storage, ps2 is used only for the water content at minSuction, not
                     ' for the slope.
-                    If GeneralCode.Find_Param(SVFlux.SWCC.SWCC_METHOD.PeltatraBimodal, aSoil, intStage, blnShowMsg, alphaPDF, nPDF, aBimodal, bBimodal, cBimodal, nBimodal, ps1, ps2) = True Then
+                    If GeneralCode.Find_Param(Materials.SVFlux.SWCC.SWCC_METHOD.PeltatraBimodal, aSoil, intStage, blnShowMsg, alphaPDF, nPDF, aBimodal, bBimodal, cBimodal, nBimodal, ps1, ps2) = True Then
 
                         'Digitizes function at each 1 log-cycle increment beginning ten percent (0.1) from
                         'the saturated water content (Theta = Theta_s) and ending at theta = Theta_r where
-                        nStorages = Digi_Storage(SVFlux.SWCC.SWCC_METHOD.PeltatraBimodal, unitType, aSoil, theta_s, alphaPDF, nPDF, aBimodal, ps2, nPts, x_values, y_values, nStorage, True, bBimodal, cBimodal, nBimodal, ps1)
+                        nStorages = Digi_Storage(Materials.SVFlux.SWCC.SWCC_METHOD.PeltatraBimodal, unitType, aSoil, theta_s, alphaPDF, nPDF, aBimodal, ps2, nPts, x_values, y_values, nStorage, True, bBimodal, cBimodal, nBimodal, ps1)
                     End If
 
                 End If
@@ -318,15 +318,15 @@ Partial Public Class SYMENIAGraphRoutines
                 nMarker = 14
                 nLine = 0
                 nColor = 11
-            Case SVFlux.SWCC.SWCC_METHOD.GitiranaAndPeltatra
+            Case Materials.SVFlux.SWCC.SWCC_METHOD.GitiranaAndPeltatra
 
                 If GeneralCode.Get_Theta_S(aSoil, blnShowMsg, theta_s) = True Then
 
-                    If GeneralCode.Find_Param(SVFlux.SWCC.SWCC_METHOD.GitiranaAndPeltatra, aSoil, intStage, blnShowMsg, a1, m1, a2, m2) = True Then
+                    If GeneralCode.Find_Param(Materials.SVFlux.SWCC.SWCC_METHOD.GitiranaAndPeltatra, aSoil, intStage, blnShowMsg, a1, m1, a2, m2) = True Then
 
                         'Digitizes function at each 1 log-cycle increment beginning ten percent (0.1) from
                         'the saturated water content (Theta = Theta_s) and ending at theta = Theta_r where
-                        nStorages = Digi_Storage(SVFlux.SWCC.SWCC_METHOD.GitiranaAndPeltatra, unitType, aSoil, theta_s, a1, m1, a2, m2, nPts, x_values, y_values, nStorage, True)
+                        nStorages = Digi_Storage(Materials.SVFlux.SWCC.SWCC_METHOD.GitiranaAndPeltatra, unitType, aSoil, theta_s, a1, m1, a2, m2, nPts, x_values, y_values, nStorage, True)
                     End If
                 End If
 
@@ -346,7 +346,7 @@ Partial Public Class SYMENIAGraphRoutines
     'This subroutine places the digitized function in an array
     'This overload is used for digitizing the total storage curve
 
-    Public Shared Function Digi_Storage(ByVal theswccMethod As SVFlux.SWCC.SWCC_METHOD,
+    Public Shared Function Digi_Storage(ByVal theswccMethod As Materials.SVFlux.SWCC.SWCC_METHOD,
                                    ByVal unitType As GeneralDEF.UNIT_TYPE,
                                ByVal aSoil As OneSoil,
                                ByVal Theta_S As Double,
@@ -404,27 +404,27 @@ Partial Public Class SYMENIAGraphRoutines
         ' lists.
         While i <= maxSuction And Digi_Storage < nPts * 2 + Nneg_pts
             Select Case theswccMethod
-                Case SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing
+                Case Materials.SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing
 
                     yslope = GeneralCode.Curve_1_Slope(i, Theta_S, p1, p2, p3, p4, maxSuction)
-                Case SVFlux.SWCC.SWCC_METHOD.vanGenuchten
+                Case Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchten
 
                     'p4 = Residual vwc
                     yslope = GeneralCode.Curve_2_Slope(i, Theta_S, p1, p2, p3, p4)
-                Case SVFlux.SWCC.SWCC_METHOD.vanGenuchtenAndMualem
+                Case Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchtenAndMualem
                     'residual vwc not needed as used residual suction
                     yslope = GeneralCode.Curve_3_Slope(i, Theta_S, p1, p2, p3)
-                Case SVFlux.SWCC.SWCC_METHOD.Gardner
+                Case Materials.SVFlux.SWCC.SWCC_METHOD.Gardner
                     yslope = GeneralCode.Curve_5_Slope(i, Theta_S, p1, p2, p3)
-                Case SVFlux.SWCC.SWCC_METHOD.BrooksAndCorey
+                Case Materials.SVFlux.SWCC.SWCC_METHOD.BrooksAndCorey
                     yslope = GeneralCode.Curve_6_Slope(i, Theta_S, p1, p2, p3)
-                Case SVFlux.SWCC.SWCC_METHOD.Burdine
+                Case Materials.SVFlux.SWCC.SWCC_METHOD.Burdine
                     'residual vwc not needed as used residual suction
                     yslope = GeneralCode.Curve_4_Slope(i, Theta_S, p1, p2, p3)
-                Case SVFlux.SWCC.SWCC_METHOD.PeltatraBimodal
+                Case Materials.SVFlux.SWCC.SWCC_METHOD.PeltatraBimodal
                     yslope = GeneralCode.Curve_Slope_BI(i, Theta_S, s, p1, p2, p3, j, K, l)
 
-                Case SVFlux.SWCC.SWCC_METHOD.GitiranaAndPeltatra
+                Case Materials.SVFlux.SWCC.SWCC_METHOD.GitiranaAndPeltatra
                     yslope = GeneralCode.Curve_8_Slope(i, p1, p2, p3, p4)
                 Case Else
                     MessageBox.Show(GlobalSettings.Language.Translate("WrongCurveIndex"), "Digi_Storage", MessageBoxButtons.OK, MessageBoxIcon.Hand)
@@ -480,7 +480,7 @@ Partial Public Class SYMENIAGraphRoutines
     '   4. Burdine
     '   5. Brooks and Corey
 
-    Public Shared Function Digi_m2wNegSuction(theswccMethod As SVFlux.SWCC.SWCC_METHOD, aSoil As OneSoil, sNegMin As Double, sMin As Double, nLog As Boolean, blnAddNeg As Boolean, ByRef nPts As Integer, ByRef nNegpts As Integer, ByRef x_values As List(Of Double), y_values As List(Of Double), nPDF As Boolean) As Integer
+    Public Shared Function Digi_m2wNegSuction(theswccMethod As Materials.SVFlux.SWCC.SWCC_METHOD, aSoil As OneSoil, sNegMin As Double, sMin As Double, nLog As Boolean, blnAddNeg As Boolean, ByRef nPts As Integer, ByRef nNegpts As Integer, ByRef x_values As List(Of Double), y_values As List(Of Double), nPDF As Boolean) As Integer
 
         Dim xNeg As Double, sbase As Double
         Digi_m2wNegSuction = 0
@@ -532,6 +532,43 @@ Partial Public Class SYMENIAGraphRoutines
         ' The transition point sits at sMin minus transitionWidth and always carries +mv, even
         ' when nPDF made the negative section -mv.
         y_values.Add(aSoil.SoilSettings_SVFlux.mv)
+
+    End Function
+
+    '-----------------------------------------------------------------------------------------------------------------------------------------
+    'Subroutine which digitizes the negative section of the volumetric water content curve
+    'The points run from -|sNegMin| toward zero with the same spacing as Digi_m2wNegSuction; below zero suction the
+    'soil is saturated, so each carries the saturated volumetric water content. The points are appended to the lists.
+
+    Public Shared Function Digi_vwcNegSuction(theswccMethod As Materials.SVFlux.SWCC.SWCC_METHOD, aSoil As OneSoil, sNegMin As Double, sMin As Double, nLog As Boolean, blnAddNeg As Boolean, ByRef nPts As Integer, ByRef nNegpts As Integer, ByRef x_values As List(Of Double), y_values As List(Of Double), nPDF As Boolean) As Integer
+
+        Dim xNeg As Double, sbase As Double
+        Digi_vwcNegSuction = 0
+        If Not blnAddNeg Then Exit Function
+
+        nNegpts = nPts - CInt(nPts * 0.9)
+        nPts = nPts - nNegpts
+        If nLog = True Then
+            sbase = (Math.Log(sMin) + Math.Log(Math.Abs(sNegMin))) / (nNegpts - 1)
+        Else
+            sbase = (sMin - sNegMin) / (nNegpts - 1)
+        End If
+
+        xNeg = Math.Abs(sNegMin)
+        While xNeg >= -sMin And Digi_vwcNegSuction < nNegpts - 1
+            x_values.Add(-xNeg)
+            y_values.Add(aSoil.SoilSettings_General.satVWC)
+            Digi_vwcNegSuction = Digi_vwcNegSuction + 1
+            If nLog = True Then
+                If xNeg > 0 Then
+                    xNeg = Math.Exp(Math.Log(xNeg) - sbase)
+                Else
+                    xNeg = Math.Exp(Math.Log(-xNeg) + sbase)
+                End If
+            Else
+                xNeg = xNeg - sbase
+            End If
+        End While
 
     End Function
 

@@ -20,7 +20,7 @@ Partial Public Class SYMENIAGraphRoutines
     ''' points, kSquared receives the fit value against SuctionList/KList.
     ''' </summary>
     Public Shared Function Seep_Digi_Perm_Total(ByVal softwareID As GlobalSettings.SYMENIA_SOFTWARE,
-                                                 ByVal aSoil As Materials.OneSoil, ByVal thepermMethod As SVFlux.Permeability.PERM_METHOD,
+                                                 ByVal aSoil As Materials.OneSoil, ByVal thepermMethod As Materials.SVFlux.Permeability.PERM_METHOD,
                                                  ByVal theSWCCMethod As Materials.SVFlux.SWCC.SWCC_METHOD,
                                                  ByVal theksat As Double, ByVal blnApplyKMin As Boolean,
                                                  ByVal theKmin As Double,
@@ -55,15 +55,15 @@ Partial Public Class SYMENIAGraphRoutines
                     ' The suction column name depends on the product: "ua" for air flow, "c" for
                     ' chemical transport, "uw" for all others.
                     intUaID = theVariableNamesListInLower.IndexOf("ua")
-                    If thepermMethod <> SVFlux.Permeability.PERM_METHOD.None AndAlso
+                    If thepermMethod <> Materials.SVFlux.Permeability.PERM_METHOD.None AndAlso
                        intUaID = -1 Then MessageBox.Show(GlobalSettings.Language.Translate("TR_TheVariable{param1}IsNotFoundInThe{param2}File", "ua", theFileFullName), GlobalSettings.Language.Translate(GlobalSettings.Language.Translate("TR_MaterialPropertiesVerification")), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 ElseIf softwareID = GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX Then
                     intUaID = theVariableNamesListInLower.IndexOf("c")
-                    If thepermMethod <> SVFlux.Permeability.PERM_METHOD.None AndAlso
+                    If thepermMethod <> Materials.SVFlux.Permeability.PERM_METHOD.None AndAlso
                        intUaID = -1 Then MessageBox.Show(GlobalSettings.Language.Translate("TR_TheVariable{param1}IsNotFoundInThe{param2}File", "c", theFileFullName), GlobalSettings.Language.Translate(GlobalSettings.Language.Translate("TR_MaterialPropertiesVerification")), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Else
                     intUaID = theVariableNamesListInLower.IndexOf("uw")
-                    If thepermMethod <> SVFlux.Permeability.PERM_METHOD.None AndAlso
+                    If thepermMethod <> Materials.SVFlux.Permeability.PERM_METHOD.None AndAlso
                        intUaID = -1 Then MessageBox.Show(GlobalSettings.Language.Translate("TR_TheVariable{param1}IsNotFoundInThe{param2}File", "uw", theFileFullName), GlobalSettings.Language.Translate(GlobalSettings.Language.Translate("TR_MaterialPropertiesVerification")), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 End If
 
@@ -71,33 +71,33 @@ Partial Public Class SYMENIAGraphRoutines
                 ' Plane problems read the y-direction property column and axisymmetric problems
                 ' the r-direction one. All other system types use the x-direction column. CHEMFLUX
                 ' maps to "sorb" only in that last group.
-                If svDataSource.SystemType = SYMENIA.GeneralDEF.SYSTEM_TYPE.PLANESTRAIN OrElse
-                        svDataSource.SystemType = SYMENIA.GeneralDEF.SYSTEM_TYPE.PLANESTRESS Then
+                If svDataSource.SystemType = SYMENIA.SVSFEModels.GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION OrElse
+                        svDataSource.SystemType = SYMENIA.SVSFEModels.GeneralDEF.SYSTEM_TYPE.PLAN_2D Then
                     If softwareID = GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW Then
                         intK1ID = theVariableNamesListInLower.IndexOf("kay")
-                        If thepermMethod <> SVFlux.Permeability.PERM_METHOD.None AndAlso
+                        If thepermMethod <> Materials.SVFlux.Permeability.PERM_METHOD.None AndAlso
                    intK1ID = -1 Then MessageBox.Show(GlobalSettings.Language.Translate("TR_TheVariable{param1}IsNotFoundInThe{param2}File", "kay", theFileFullName), GlobalSettings.Language.Translate(GlobalSettings.Language.Translate("TR_MaterialPropertiesVerification")), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     ElseIf softwareID = GlobalSettings.SYMENIA_SOFTWARE.SVHEAT Then
                         intK1ID = theVariableNamesListInLower.IndexOf("kty")
-                        If thepermMethod <> SVFlux.Permeability.PERM_METHOD.None AndAlso
+                        If thepermMethod <> Materials.SVFlux.Permeability.PERM_METHOD.None AndAlso
                    intK1ID = -1 Then MessageBox.Show(GlobalSettings.Language.Translate("TR_TheVariable{param1}IsNotFoundInThe{param2}File", "kty", theFileFullName), GlobalSettings.Language.Translate(GlobalSettings.Language.Translate("TR_MaterialPropertiesVerification")), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Else
                         intK1ID = theVariableNamesListInLower.IndexOf("ky")
-                        If thepermMethod <> SVFlux.Permeability.PERM_METHOD.None AndAlso
+                        If thepermMethod <> Materials.SVFlux.Permeability.PERM_METHOD.None AndAlso
                    intK1ID = -1 Then MessageBox.Show(GlobalSettings.Language.Translate("TR_TheVariable{param1}IsNotFoundInThe{param2}File", "ky", theFileFullName), GlobalSettings.Language.Translate(GlobalSettings.Language.Translate("TR_MaterialPropertiesVerification")), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     End If
-                ElseIf svDataSource.SystemType = SYMENIA.GeneralDEF.SYSTEM_TYPE.AXISMMETRIC Then
+                ElseIf svDataSource.SystemType = SYMENIA.SVSFEModels.GeneralDEF.SYSTEM_TYPE.AXISMMETRIC Then
                     If softwareID = GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW Then
                         intK1ID = theVariableNamesListInLower.IndexOf("kar")
-                        If thepermMethod <> SVFlux.Permeability.PERM_METHOD.None AndAlso
+                        If thepermMethod <> Materials.SVFlux.Permeability.PERM_METHOD.None AndAlso
                    intK1ID = -1 Then MessageBox.Show(GlobalSettings.Language.Translate("TR_TheVariable{param1}IsNotFoundInThe{param2}File", "kar", theFileFullName), GlobalSettings.Language.Translate(GlobalSettings.Language.Translate("TR_MaterialPropertiesVerification")), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     ElseIf softwareID = GlobalSettings.SYMENIA_SOFTWARE.SVHEAT Then
                         intK1ID = theVariableNamesListInLower.IndexOf("ktr")
-                        If thepermMethod <> SVFlux.Permeability.PERM_METHOD.None AndAlso
+                        If thepermMethod <> Materials.SVFlux.Permeability.PERM_METHOD.None AndAlso
                    intK1ID = -1 Then MessageBox.Show(GlobalSettings.Language.Translate("TR_TheVariable{param1}IsNotFoundInThe{param2}File", "ktr", theFileFullName), GlobalSettings.Language.Translate("TR_MaterialPropertiesVerification"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Else
                         intK1ID = theVariableNamesListInLower.IndexOf("kr")
-                        If thepermMethod <> SVFlux.Permeability.PERM_METHOD.None AndAlso
+                        If thepermMethod <> Materials.SVFlux.Permeability.PERM_METHOD.None AndAlso
                    intK1ID = -1 Then MessageBox.Show(GlobalSettings.Language.Translate("TR_TheVariable{param1}IsNotFoundInThe{param2}File", "kr", theFileFullName), GlobalSettings.Language.Translate("TR_MaterialPropertiesVerification"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     End If
 
@@ -105,19 +105,19 @@ Partial Public Class SYMENIAGraphRoutines
                 Else
                     If softwareID = GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW Then
                         intK1ID = theVariableNamesListInLower.IndexOf("kax")
-                        If thepermMethod <> SVFlux.Permeability.PERM_METHOD.None AndAlso
+                        If thepermMethod <> Materials.SVFlux.Permeability.PERM_METHOD.None AndAlso
                    intK1ID = -1 Then MessageBox.Show(GlobalSettings.Language.Translate("TR_TheVariable{param1}IsNotFoundInThe{param2}File", "kax", theFileFullName), GlobalSettings.Language.Translate("TR_MaterialPropertiesVerification"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     ElseIf softwareID = GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX Then
                         intK1ID = theVariableNamesListInLower.IndexOf("sorb")
-                        If thepermMethod <> SVFlux.Permeability.PERM_METHOD.None AndAlso
+                        If thepermMethod <> Materials.SVFlux.Permeability.PERM_METHOD.None AndAlso
                    intK1ID = -1 Then MessageBox.Show(GlobalSettings.Language.Translate("TR_TheVariable{param1}IsNotFoundInThe{param2}File", "Sorb", theFileFullName), GlobalSettings.Language.Translate("TR_MaterialPropertiesVerification"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     ElseIf softwareID = GlobalSettings.SYMENIA_SOFTWARE.SVHEAT Then
                         intK1ID = theVariableNamesListInLower.IndexOf("ktx")
-                        If thepermMethod <> SVFlux.Permeability.PERM_METHOD.None AndAlso
+                        If thepermMethod <> Materials.SVFlux.Permeability.PERM_METHOD.None AndAlso
                    intK1ID = -1 Then MessageBox.Show(GlobalSettings.Language.Translate("TR_TheVariable{param1}IsNotFoundInThe{param2}File", "ktx", theFileFullName), GlobalSettings.Language.Translate("TR_MaterialPropertiesVerification"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Else
                         intK1ID = theVariableNamesListInLower.IndexOf("kx")
-                        If thepermMethod <> SVFlux.Permeability.PERM_METHOD.None AndAlso
+                        If thepermMethod <> Materials.SVFlux.Permeability.PERM_METHOD.None AndAlso
                    intK1ID = -1 Then MessageBox.Show(GlobalSettings.Language.Translate("TR_TheVariable{param1}IsNotFoundInThe{param2}File", "kx", theFileFullName), GlobalSettings.Language.Translate("TR_MaterialPropertiesVerification"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     End If
 
@@ -129,24 +129,24 @@ Partial Public Class SYMENIAGraphRoutines
 
                 'Seep/Chem Saturation Based Vertical Line
                 If softwareID = GlobalSettings.SYMENIA_SOFTWARE.SVFLUX AndAlso
-                        (thepermMethod <> SVFlux.Permeability.PERM_METHOD.SolverResults_PositiveSuction AndAlso thepermMethod <> SVFlux.Permeability.PERM_METHOD.SolverResults_NegativeSuction) Then
+                        (thepermMethod <> Materials.SVFlux.Permeability.PERM_METHOD.SolverResults_PositiveSuction AndAlso thepermMethod <> Materials.SVFlux.Permeability.PERM_METHOD.SolverResults_NegativeSuction) Then
                     Select Case thepermMethod
                         ' None and Fit_NegativeSuction always draw the horizontal ksat line in
                         ' this SVFLUX branch.
-                        Case SVFlux.Permeability.PERM_METHOD.None, SVFlux.Permeability.PERM_METHOD.Fit_NegativeSuction
+                        Case Materials.SVFlux.Permeability.PERM_METHOD.None, Materials.SVFlux.Permeability.PERM_METHOD.Fit_NegativeSuction
                         Case Else
                             ' For methods other than None and Fit_NegativeSuction, the ksat line
                             ' takes the place of the curve only in one case: a steady FlexPDE run
                             ' with more than one FEA state, at state 0, with no staging chosen for
                             ' the soil. In every other case the method's own curve is drawn below.
                             If svDataSource.CurrentSolver() <> GlobalSettings.SOLVER.FlexPDE OrElse svDataSource.FEAStates.Count<=1 OrElse  _
-                                currentStateNumber <> 0 OrElse svDataSource.TransientProblem OrElse(Variables.Check_StagingChoosen(aSoil)) Then  _
+                                currentStateNumber <> 0 OrElse svDataSource.TransientProblem OrElse(VariablesStageable.Check_StagingChoosen(aSoil)) Then  _
                                 GoTo SkipCalibrationCheck
                             
                     End Select
                     ' The soil's SWCC and permeability methods replace the fitting placeholder
                     ' here.
-                    If thepermMethod = SVFlux.Permeability.PERM_METHOD.Fit_NegativeSuction Then
+                    If thepermMethod = Materials.SVFlux.Permeability.PERM_METHOD.Fit_NegativeSuction Then
                         'GET thepermMethod from VALUE OF K Function Fitting Method
                         theSWCCMethod = aSoil.SoilSettings_SVFlux.swccMethod
                         thepermMethod = aSoil.SoilSettings_SVFlux.permMethod
@@ -200,7 +200,7 @@ SkipCalibrationCheck:
             End If
 
             Select Case thepermMethod
-                Case SVFlux.Permeability.PERM_METHOD.LaboratoryData
+                Case Materials.SVFlux.Permeability.PERM_METHOD.LaboratoryData
                     If softwareID = GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW Then
                         If aSoil.SoilData.AirUserVar IsNot Nothing AndAlso aSoil.SoilData.AirUserKa IsNot Nothing Then
                             x_values = New List(Of Double)(aSoil.SoilData.AirUserVar)
@@ -241,11 +241,11 @@ SkipCalibrationCheck:
                         kSquared = ""
                     End If
 
-                Case SVFlux.Permeability.PERM_METHOD.ModifiedCampbell
+                Case Materials.SVFlux.Permeability.PERM_METHOD.ModifiedCampbell
                     ' Modified Campbell, Leong and Rahardjo, Mualem and Campbell use the SWCC
                     ' method passed in. van Genuchten and Mualem, Brooks and Corey, and Gardner
                     ' force their own matching SWCC method.
-                    l = Digi_kEstimation(SVFlux.Permeability.PERM_METHOD.ModifiedCampbell, theSWCCMethod,
+                    l = Digi_kEstimation(Materials.SVFlux.Permeability.PERM_METHOD.ModifiedCampbell, theSWCCMethod,
                                 theksat, blnApplyKMin, theKmin, aSoil, inputUnits, nPts, blnCheckCalibrationVariables, intStage, blnShowMsg, True,
                                 x_values, y_values, unitweight, gravitationalConst)
                     If SuctionList IsNot Nothing AndAlso SuctionList.Count > 0 Then
@@ -261,7 +261,7 @@ SkipCalibrationCheck:
                     nLine = 0
                     nColor = 1
                     nGallery = 0
-                Case SVFlux.Permeability.PERM_METHOD.PeltatraAndXing
+                Case Materials.SVFlux.Permeability.PERM_METHOD.PeltatraAndXing
                     l = Digi_PermFX(theksat, blnApplyKMin, theKmin,
                                             aSoil, inputUnits, nPts, blnCheckCalibrationVariables, intStage, blnShowMsg, True, x_values, y_values)
                     sLegend = "Peltatra and Xing PTF"
@@ -274,9 +274,9 @@ SkipCalibrationCheck:
                     Else
                         kSquared = ""
                     End If
-                Case SVFlux.Permeability.PERM_METHOD.VanGenuchtenAndMualem
+                Case Materials.SVFlux.Permeability.PERM_METHOD.VanGenuchtenAndMualem
 
-                    l = Digi_kEstimation(SVFlux.Permeability.PERM_METHOD.VanGenuchtenAndMualem, Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchtenAndMualem, theksat, blnApplyKMin, theKmin,
+                    l = Digi_kEstimation(Materials.SVFlux.Permeability.PERM_METHOD.VanGenuchtenAndMualem, Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchtenAndMualem, theksat, blnApplyKMin, theKmin,
                                                          aSoil, inputUnits, nPts, blnCheckCalibrationVariables, intStage, blnShowMsg, True,
                                                             x_values, y_values, unitweight, gravitationalConst)
                     sLegend = "van Genuchten and Mualem"
@@ -289,8 +289,8 @@ SkipCalibrationCheck:
                     Else
                         kSquared = ""
                     End If
-                Case SVFlux.Permeability.PERM_METHOD.BrooksAndCorey
-                    l = Digi_kEstimation(SVFlux.Permeability.PERM_METHOD.BrooksAndCorey, Materials.SVFlux.SWCC.SWCC_METHOD.BrooksAndCorey, theksat, blnApplyKMin, theKmin,
+                Case Materials.SVFlux.Permeability.PERM_METHOD.BrooksAndCorey
+                    l = Digi_kEstimation(Materials.SVFlux.Permeability.PERM_METHOD.BrooksAndCorey, Materials.SVFlux.SWCC.SWCC_METHOD.BrooksAndCorey, theksat, blnApplyKMin, theKmin,
                                                          aSoil, inputUnits, nPts, blnCheckCalibrationVariables, intStage, blnShowMsg, True,
                                                             x_values, y_values, unitweight, gravitationalConst)
 
@@ -304,8 +304,8 @@ SkipCalibrationCheck:
                     Else
                         kSquared = ""
                     End If
-                Case SVFlux.Permeability.PERM_METHOD.Gardner
-                    l = Digi_kEstimation(SVFlux.Permeability.PERM_METHOD.Gardner, Materials.SVFlux.SWCC.SWCC_METHOD.Gardner, theksat, blnApplyKMin, theKmin,
+                Case Materials.SVFlux.Permeability.PERM_METHOD.Gardner
+                    l = Digi_kEstimation(Materials.SVFlux.Permeability.PERM_METHOD.Gardner, Materials.SVFlux.SWCC.SWCC_METHOD.Gardner, theksat, blnApplyKMin, theKmin,
                                                          aSoil, inputUnits, nPts, blnCheckCalibrationVariables, intStage, blnShowMsg, True,
                                                             x_values, y_values, unitweight, gravitationalConst)
 
@@ -319,8 +319,8 @@ SkipCalibrationCheck:
                     Else
                         kSquared = ""
                     End If
-                Case SVFlux.Permeability.PERM_METHOD.LeongAndRahardjo
-                    l = Digi_kEstimation(SVFlux.Permeability.PERM_METHOD.LeongAndRahardjo, theSWCCMethod, theksat, blnApplyKMin, theKmin,
+                Case Materials.SVFlux.Permeability.PERM_METHOD.LeongAndRahardjo
+                    l = Digi_kEstimation(Materials.SVFlux.Permeability.PERM_METHOD.LeongAndRahardjo, theSWCCMethod, theksat, blnApplyKMin, theKmin,
                                                          aSoil, inputUnits, nPts, blnCheckCalibrationVariables, intStage, blnShowMsg, True,
                                                             x_values, y_values, unitweight, gravitationalConst)
 
@@ -336,8 +336,8 @@ SkipCalibrationCheck:
                     Else
                         kSquared = ""
                     End If
-                Case SVFlux.Permeability.PERM_METHOD.Mualem
-                    l = Digi_kEstimation(SVFlux.Permeability.PERM_METHOD.Mualem, theSWCCMethod, theksat, blnApplyKMin, theKmin,
+                Case Materials.SVFlux.Permeability.PERM_METHOD.Mualem
+                    l = Digi_kEstimation(Materials.SVFlux.Permeability.PERM_METHOD.Mualem, theSWCCMethod, theksat, blnApplyKMin, theKmin,
                                                          aSoil, inputUnits, nPts, blnCheckCalibrationVariables, intStage, blnShowMsg, True,
                                                             x_values, y_values, unitweight, gravitationalConst)
 
@@ -351,8 +351,8 @@ SkipCalibrationCheck:
                     Else
                         kSquared = ""
                     End If
-                Case SVFlux.Permeability.PERM_METHOD.Campbell
-                    l = Digi_kEstimation(SVFlux.Permeability.PERM_METHOD.Campbell, theSWCCMethod, theksat, blnApplyKMin, theKmin,
+                Case Materials.SVFlux.Permeability.PERM_METHOD.Campbell
+                    l = Digi_kEstimation(Materials.SVFlux.Permeability.PERM_METHOD.Campbell, theSWCCMethod, theksat, blnApplyKMin, theKmin,
                                                          aSoil, inputUnits, nPts, blnCheckCalibrationVariables, intStage, blnShowMsg, True,
                                                             x_values, y_values, unitweight, gravitationalConst)
                     sLegend = "Campbell"
@@ -365,7 +365,7 @@ SkipCalibrationCheck:
                     Else
                         kSquared = ""
                     End If
-                Case SVFlux.Permeability.PERM_METHOD.Kunze
+                Case Materials.SVFlux.Permeability.PERM_METHOD.Kunze
                     If aSoil.SoilData.HydeUserSuction IsNot Nothing Then
                         x_values = New List(Of Double)(aSoil.SoilData.HydeUserSuction)
                         y_values = New List(Of Double)(aSoil.SoilData.HydeUserConductivity)
@@ -381,8 +381,8 @@ SkipCalibrationCheck:
                     ' caller passed them.
                     If theksat > 0 Then
                         Dim vm As Dictionary(Of String, Double)
-                        vm = SYMENIA.SVSFEModels.Materials.SVFlux.SWCCEstimation.Get_VolumeMass(aSoil)
-                        Dim theta_r As Double = Materials.SeepSoilSWCC.Get_Residual_VWC(aSoil)
+                        vm = SYMENIA.SVSFEModels.Materials.SVFlux.SWCCEstimation.Get_VolumeMass(aSoil, False)
+                        Dim theta_r As Double : GeneralCode.Get_ResidualVWC(aSoil.SoilSettings_SVFlux.swccMethod, aSoil, False, -1, False, theta_r)
                         If vm IsNot Nothing Then
                             Dim Theta_w As Double = vm.Item("watercontent")
                             Dim DryDensity As Double = vm.Item("drydensity")
@@ -412,28 +412,28 @@ SkipCalibrationCheck:
                             End If
                         End If
                     End If
-                Case SVFlux.Permeability.PERM_METHOD.InterpolatedLaboratoryData, SVFlux.Permeability.PERM_METHOD.InterpolatedLaboratoryDataLINLIN, SVFlux.Permeability.PERM_METHOD.InterpolatedLaboratoryDataLOGLIN
+                Case Materials.SVFlux.Permeability.PERM_METHOD.InterpolatedLaboratoryData, Materials.SVFlux.Permeability.PERM_METHOD.InterpolatedLaboratoryDataLINLIN, Materials.SVFlux.Permeability.PERM_METHOD.InterpolatedLaboratoryDataLOGLIN
                     ' An invalid ksat returns 0 before any interpolation. The three variants
                     ' differ only in the axes used for interpolation, as the legends show.
                     If SYMENIA.SYMENIAUtilities.Validator.IsValidDouble(theksat) Then
                         Select Case thepermMethod
-                            Case SVFlux.Permeability.PERM_METHOD.InterpolatedLaboratoryData
+                            Case Materials.SVFlux.Permeability.PERM_METHOD.InterpolatedLaboratoryData
                                 GetInterpolatedLaboratoryData(svDataSource.CurrentSolver(), theksat,
                                                             aSoil, x_values, y_values)
-                            Case SVFlux.Permeability.PERM_METHOD.InterpolatedLaboratoryDataLINLIN
+                            Case Materials.SVFlux.Permeability.PERM_METHOD.InterpolatedLaboratoryDataLINLIN
                                 GetInterpolatedLaboratoryDataLINLIN(theksat,
                                                             aSoil, x_values, y_values)
-                            Case SVFlux.Permeability.PERM_METHOD.InterpolatedLaboratoryDataLOGLIN
+                            Case Materials.SVFlux.Permeability.PERM_METHOD.InterpolatedLaboratoryDataLOGLIN
                                 GetInterpolatedLaboratoryDataLOGLIN(theksat,
                                                             aSoil, x_values, y_values)
                         End Select
                         l = x_values.Count
                         Select Case thepermMethod
-                            Case SVFlux.Permeability.PERM_METHOD.InterpolatedLaboratoryData
+                            Case Materials.SVFlux.Permeability.PERM_METHOD.InterpolatedLaboratoryData
                                 sLegend = "Interpolated Data LOG/LOG"
-                            Case SVFlux.Permeability.PERM_METHOD.InterpolatedLaboratoryDataLINLIN
+                            Case Materials.SVFlux.Permeability.PERM_METHOD.InterpolatedLaboratoryDataLINLIN
                                 sLegend = "Interpolated Data LIN/LIN"
-                            Case SVFlux.Permeability.PERM_METHOD.InterpolatedLaboratoryDataLOGLIN
+                            Case Materials.SVFlux.Permeability.PERM_METHOD.InterpolatedLaboratoryDataLOGLIN
                                 sLegend = "Interpolated Data LOG/LIN"
                         End Select
                         nMarker = 14
@@ -448,7 +448,7 @@ SkipCalibrationCheck:
                     Else
                         Return 0
                     End If
-                Case SVFlux.Permeability.PERM_METHOD.Peltatra2PointMethod
+                Case Materials.SVFlux.Permeability.PERM_METHOD.Peltatra2PointMethod
                     Dim lnK1, lnK2, lnAEV, lnResidSuction As Double
                     Dim loc_kslope As Double
                     Dim k_AEV As Double, k_RS As Double
@@ -476,7 +476,7 @@ SkipCalibrationCheck:
                                     lnAEV = aSoil.SeepSoilF2PM.AEV
                                     lnResidSuction = aSoil.SeepSoilF2PM.ResidualSuction
                                     loc_kslope = aSoil.SeepPermeabilityF2PM.slope
-                                    k_RS = SEEP_PERMEABILITY_F2PMethod.Calculate_Residualk(theksat, lnAEV, loc_kslope, lnResidSuction)
+                                    k_RS = Materials.SVFlux.Permeability.SEEP_PERMEABILITY_F2PMethod.Calculate_Residualk(theksat, lnAEV, loc_kslope, lnResidSuction)
                                 End If
                                 If x_values IsNot Nothing Then x_values.Clear()
                                 If y_values IsNot Nothing Then y_values.Clear()
@@ -555,8 +555,8 @@ SkipCalibrationCheck:
                     Else
                         kSquared = ""
                     End If
-                Case SVFlux.Permeability.PERM_METHOD.SolverResults_PositiveSuction,
-                     SVFlux.Permeability.PERM_METHOD.SolverResults_NegativeSuction
+                Case Materials.SVFlux.Permeability.PERM_METHOD.SolverResults_PositiveSuction,
+                     Materials.SVFlux.Permeability.PERM_METHOD.SolverResults_NegativeSuction
                     sLegend = "Solver Results"
                     nMarker = 1
                     nLine = 5
@@ -579,14 +579,14 @@ SkipCalibrationCheck:
                                     ' and flips their sign. NegativeSuction keeps positive values
                                     ' as they are. Values at or below 0.01 after this step are
                                     ' dropped, including zero.
-                                    If thepermMethod = SVFlux.Permeability.PERM_METHOD.SolverResults_PositiveSuction AndAlso aSuctionValue < 0 Then
+                                    If thepermMethod = Materials.SVFlux.Permeability.PERM_METHOD.SolverResults_PositiveSuction AndAlso aSuctionValue < 0 Then
                                         aSuctionValue *= -1
                                         If aSuctionValue > 0.01 Then
                                             x_values.Add(aSuctionValue)
                                             y_values.Add(CType(theZoned.Datum(i, intK1ID), Double))
                                             l += 1
                                         End If
-                                    ElseIf thepermMethod = SVFlux.Permeability.PERM_METHOD.SolverResults_NegativeSuction AndAlso aSuctionValue > 0 Then
+                                    ElseIf thepermMethod = Materials.SVFlux.Permeability.PERM_METHOD.SolverResults_NegativeSuction AndAlso aSuctionValue > 0 Then
                                         If aSuctionValue > 0.01 Then
                                             x_values.Add(aSuctionValue)
                                             y_values.Add(CType(theZoned.Datum(i, intK1ID), Double))
@@ -685,7 +685,7 @@ SkipCalibrationCheck:
                     Else
                         Return 0
                     End If
-                Case SVFlux.Permeability.PERM_METHOD.None
+                Case Materials.SVFlux.Permeability.PERM_METHOD.None
                     ' A ksat of -1 means no value is set, and it returns 0 like any invalid
                     ' number.
                     If theksat <> -1 AndAlso SYMENIA.SYMENIAUtilities.Validator.IsValidDouble(theksat) Then
@@ -723,7 +723,212 @@ SkipCalibrationCheck:
         End Try
     End Function
 
+
+    ''' <summary>
+    ''' Digitizes an estimated unsaturated conductivity curve: the soil's SWCC (theSWCCMethod and
+    ''' its fit parameters, Digi_SWCC) gives the suctions and water contents, and the relative
+    ''' conductivity of thePermMethod scales ksat: van Genuchten-Mualem, Brooks-Corey and Gardner
+    ''' from their closed forms, Leong-Rahardjo as Θ^p, Campbell and modified Campbell as
+    ''' (θ/θs)^p, Peltatra-Xing and Mualem from integrals of the SWCC. With blnApplyKMin values stay at or above
+    ''' kMin. Returns the point count, 0 when the SWCC parameters are missing.
+    ''' </summary>
+    Public Shared Function Digi_kEstimation(ByVal thePermMethod As Materials.SVFlux.Permeability.PERM_METHOD, ByVal theSWCCMethod As Materials.SVFlux.SWCC.SWCC_METHOD,
+                                            ByVal ksat As Double, ByVal blnApplyKMin As Boolean, ByVal kMin As Double, ByVal aSoil As Materials.OneSoil,
+                                            ByVal unitType As GeneralDEF.UNIT_TYPE, ByVal nPts As Integer, ByVal blnCheckCalibration As Boolean, ByVal intStage As Integer,
+                                            ByVal blnShowMsg As Boolean, ByVal mayIncorrectUnitType As Boolean, ByRef x_values As List(Of Double), ByRef y_values As List(Of Double),
+                                            ByVal unitWeight As Double, ByVal gravitationalConst As Double) As Integer
+        Dim thetaS, thetaR, p1, p2, p3, p4 As Double
+        Dim stage As Integer = If(blnCheckCalibration, intStage, -1)
+        If Not GeneralCode.Get_Theta_S(aSoil, blnShowMsg, thetaS) OrElse Not GeneralCode.Find_Param(theSWCCMethod, aSoil, stage, blnShowMsg, p1, p2, p3, p4) Then Return 0
+        GeneralCode.Get_ResidualVWC(theSWCCMethod, aSoil, blnCheckCalibration, stage, False, thetaR)
+        Dim suction As New List(Of Double), vwc As New List(Of Double)
+        Dim n As Integer = Digi_SWCC(unitType, aSoil, thetaS, p1, p2, p3, If(theSWCCMethod = Materials.SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing, p4, thetaR), theSWCCMethod, nPts, suction, vwc, mayIncorrectUnitType, Double.MinValue, Double.MinValue, Double.MinValue, Double.MinValue)
+        If n < 2 Then Return 0
+        ' Mualem: running integral of dθ/ψ from dry to wet, over the whole curve.
+        Dim integ(n - 1) As Double
+        For i As Integer = n - 2 To 0 Step -1
+            integ(i) = integ(i + 1) + (vwc(i) - vwc(i + 1)) * 0.5 * (1 / suction(i) + 1 / suction(i + 1))
+        Next
+        If x_values Is Nothing Then x_values = New List(Of Double) Else x_values.Clear()
+        If y_values Is Nothing Then y_values = New List(Of Double) Else y_values.Clear()
+        For i As Integer = 0 To n - 1
+            Dim ms As Double = suction(i)
+            Dim se As Double = If(thetaS > thetaR, Math.Max(0, Math.Min(1, (vwc(i) - thetaR) / (thetaS - thetaR))), 0)
+            Dim kr As Double
+            Select Case thePermMethod
+                Case Materials.SVFlux.Permeability.PERM_METHOD.VanGenuchtenAndMualem
+                    Dim m As Double = 1 - 1 / p2
+                    Dim s As Double = 1 / (1 + (p1 * ms) ^ p2) ^ m
+                    kr = s ^ 0.5 * (1 - (1 - s ^ (1 / m)) ^ m) ^ 2
+                Case Materials.SVFlux.Permeability.PERM_METHOD.BrooksAndCorey
+                    kr = If(ms <= p1, 1, (p1 / ms) ^ (2 + 3 * p2))
+                Case Materials.SVFlux.Permeability.PERM_METHOD.Gardner
+                    kr = 1 / (1 + p1 * ms ^ p2)
+                Case Materials.SVFlux.Permeability.PERM_METHOD.LeongAndRahardjo
+                    kr = se ^ aSoil.SeepPermeabilityLeong.p
+                Case Materials.SVFlux.Permeability.PERM_METHOD.Campbell
+                    kr = (vwc(i) / thetaS) ^ aSoil.SeepPermeabilityCamp.p
+                Case Materials.SVFlux.Permeability.PERM_METHOD.ModifiedCampbell
+                    kr = (vwc(i) / thetaS) ^ aSoil.SeepPermeabilityMcamp.p
+                Case Materials.SVFlux.Permeability.PERM_METHOD.PeltatraAndXing
+                    ' Peltatra and Xing: integral of (θ(y) − θ(ψ))·θ'(y)/y from ψ to the dry end,
+                    ' over the same integral of (θ(y) − θs).
+                    Dim num As Double = 0, den As Double = 0
+                    For j As Integer = 0 To n - 2
+                        Dim dTheta As Double = vwc(j) - vwc(j + 1)
+                        Dim thetaMid As Double = 0.5 * (vwc(j) + vwc(j + 1))
+                        Dim psiMid As Double = 0.5 * (suction(j) + suction(j + 1))
+                        If j >= i Then num += (vwc(i) - thetaMid) * dTheta / psiMid
+                        den += (thetaS - thetaMid) * dTheta / psiMid
+                    Next
+                    kr = If(den > 0, num / den, 0)
+                Case Else
+                    kr = If(integ(0) > 0, se ^ 0.5 * (integ(i) / integ(0)) ^ 2, 0)
+            End Select
+            Dim k As Double = ksat * kr
+            If blnApplyKMin AndAlso k < kMin Then k = kMin
+            x_values.Add(ms)
+            y_values.Add(k)
+        Next
+        Return x_values.Count
+    End Function
+
+    ''' <summary>
+    ''' Peltatra and Xing conductivity curve from the soil's Peltatra and Xing SWCC.
+    ''' </summary>
+    Public Shared Function Digi_PermFX(ByVal ksat As Double, ByVal blnApplyKMin As Boolean, ByVal kMin As Double, ByVal aSoil As Materials.OneSoil,
+                                       ByVal unitType As GeneralDEF.UNIT_TYPE, ByVal nPts As Integer, ByVal blnCheckCalibration As Boolean, ByVal intStage As Integer,
+                                       ByVal blnShowMsg As Boolean, ByVal mayIncorrectUnitType As Boolean, ByRef x_values As List(Of Double), ByRef y_values As List(Of Double)) As Integer
+        Return Digi_kEstimation(Materials.SVFlux.Permeability.PERM_METHOD.PeltatraAndXing, Materials.SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing, ksat, blnApplyKMin, kMin, aSoil,
+                                unitType, nPts, blnCheckCalibration, intStage, blnShowMsg, mayIncorrectUnitType, x_values, y_values, 0, 0)
+    End Function
+
+    ''' <summary>
+    ''' Kunze, Uehara and Graham conductivity from the van Genuchten SWCC (a, n, m): the water
+    ''' content range thetaS to thetaR is cut into equal steps, the suction of each step midpoint
+    ''' comes from the inverted SWCC, and k(i) = ksat × Σ j≥i (2j+1−2i)/ψj² over Σ j (2j+1)/ψj², so
+    ''' the wettest point matches ksat. The lists are replaced. Returns the point count.
+    ''' </summary>
+    Public Shared Function Digi_Kunze(ByVal aSoil As Materials.OneSoil, ByVal ksat As Double, ByVal thetaS As Double, ByVal a As Double, ByVal n As Double, ByVal m As Double,
+                                      ByVal thetaR As Double, ByRef x_values As List(Of Double), ByRef y_values As List(Of Double)) As Integer
+        x_values = New List(Of Double)
+        y_values = New List(Of Double)
+        If thetaS <= thetaR OrElse a <= 0 OrElse n <= 0 OrElse m <= 0 Then Return 0
+        Dim nInt As Integer = GRAPH_PROPERTIES.Digitized_Points
+        Dim psi(nInt - 1) As Double
+        For j As Integer = 0 To nInt - 1
+            Dim se As Double = 1 - (j + 0.5) / nInt
+            psi(j) = (se ^ (-1 / m) - 1) ^ (1 / n) / a
+        Next
+        Dim total As Double = 0
+        For j As Integer = 0 To nInt - 1
+            total += (2 * j + 1) / psi(j) ^ 2
+        Next
+        For i As Integer = 0 To nInt - 1
+            Dim sum As Double = 0
+            For j As Integer = i To nInt - 1
+                sum += (2 * (j - i) + 1) / psi(j) ^ 2
+            Next
+            x_values.Add(psi(i))
+            y_values.Add(ksat * sum / total)
+        Next
+        Return x_values.Count
+    End Function
+
+    ''' <summary>
+    ''' Peltatra two-point conductivity at the soil's DataPoints suctions over the graph's suction
+    ''' range: ksat up to the AEV, then falling with the two-point slope in log-log space. With
+    ''' blnApplyKMin it stays at or above kMin, otherwise it stays flat beyond the residual suction.
+    ''' The lists are replaced. Returns the point count.
+    ''' </summary>
+    Public Shared Function Digi_PermPeltatra2Point(ByVal unitType As GeneralDEF.UNIT_TYPE, ByVal ksat As Double, ByVal blnApplyKMin As Boolean, ByVal kMin As Double,
+                                                   ByVal mayIncorrectUnitType As Boolean, ByVal aSoil As Materials.OneSoil, ByRef x_values As List(Of Double), ByRef y_values As List(Of Double)) As Integer
+        If mayIncorrectUnitType AndAlso aSoil IsNot Nothing Then unitType = aSoil.SoilUnit
+        Dim minSuction, maxSuction As Double
+        GeneralCode.Get_FitEstimationLimits(Materials.SVFlux.SWCC.SWCC_METHOD.Peltatra2PointMethod, unitType, aSoil, minSuction, maxSuction)
+        Dim nPts As Integer = aSoil.SeepPermeabilityF2PM.DataPoints
+        Dim aev As Double = aSoil.SeepSoilF2PM.AEV
+        Dim slope As Double = aSoil.SeepPermeabilityF2PM.slope
+        Dim kRes As Double = Materials.SVFlux.Permeability.SEEP_PERMEABILITY_F2PMethod.Calculate_Residualk(ksat, aev, slope, aSoil.SeepSoilF2PM.ResidualSuction)
+        x_values = New List(Of Double)
+        y_values = New List(Of Double)
+        For i As Integer = 0 To nPts - 1
+            Dim ms As Double = 10 ^ (Math.Log10(minSuction) + (Math.Log10(maxSuction) - Math.Log10(minSuction)) * i / (nPts - 1))
+            Dim k As Double = ksat
+            If ms > aev Then k = Materials.SVFlux.Permeability.SEEP_PERMEABILITY_F2PMethod.Calculate_Residualk(ksat, aev, slope, ms)
+            If blnApplyKMin Then
+                k = Math.Max(k, kMin)
+            ElseIf ms > aSoil.SeepSoilF2PM.ResidualSuction Then
+                k = kRes
+            End If
+            x_values.Add(ms)
+            y_values.Add(k)
+        Next
+        Return x_values.Count
+    End Function
+
+    ''' <summary>
+    ''' With viscous flow on, ksat is scaled for the model's constant initial temperature
+    ''' (SOIL_SVFLUX.GetKsatViscousRecuctionFactor). Without it, or without a constant initial
+    ''' temperature, ksat is left as it is.
+    ''' </summary>
+    Public Shared Sub ApplyViscosityToKsat(ByVal svDataSource As SYMENIAFrontEndModelSource, ByRef ksat As Double)
+        If Not svDataSource.GlobalModelSettings.FluxModelSettings.ApplyViscousFlow Then Exit Sub
+        Dim ic As SYMENIAInitialConditions.INITIAL_CONDITIONS = svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVHeat_Temperature)
+        If ic Is Nothing OrElse ic.ICType <> SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.CONSTANT OrElse Single.IsNaN(ic.ICConstant) Then Exit Sub
+        ksat = ksat * New Materials.SVFlux.SOIL_SVFLUX().GetKsatViscousRecuctionFactor(svDataSource, ic.ICConstant)
+    End Sub
+
+    ''' <summary>
+    ''' Laboratory suction/conductivity points of the soil, sorted by suction, conductivity at
+    ''' most ksat and positive. False when the soil has fewer than two such points.
+    ''' </summary>
+    Private Shared Function GetLaboratoryConductivityData(ByVal ksat As Double, ByVal aSoil As Materials.OneSoil, ByRef x_values As List(Of Double), ByRef y_values As List(Of Double)) As Boolean
+        x_values = New List(Of Double)
+        y_values = New List(Of Double)
+        If aSoil.SoilData.HydeUserSuction Is Nothing OrElse aSoil.SoilData.HydeUserConductivity Is Nothing Then Return False
+        For i As Integer = 0 To Math.Min(aSoil.SoilData.HydeUserSuction.Count, aSoil.SoilData.HydeUserConductivity.Count) - 1
+            If aSoil.SoilData.HydeUserSuction(i) > 0 AndAlso aSoil.SoilData.HydeUserConductivity(i) > 0 Then
+                x_values.Add(aSoil.SoilData.HydeUserSuction(i))
+                y_values.Add(Math.Min(aSoil.SoilData.HydeUserConductivity(i), ksat))
+            End If
+        Next
+        If x_values.Count < 2 Then Return False
+        SYMENIA.SYMENIAUtilities.Algorithms.Bubble_Sort_Ascending_ForDoubleList(x_values.Count, y_values, x_values)
+        Return True
+    End Function
+
+    ''' <summary>Laboratory conductivity resampled on log suction and log conductivity.</summary>
+    Public Shared Function GetInterpolatedLaboratoryData(ByVal theSolver As GlobalSettings.SOLVER, ByVal ksat As Double, ByVal aSoil As Materials.OneSoil, ByRef x_values As List(Of Double), ByRef y_values As List(Of Double)) As Integer
+        If Not GetLaboratoryConductivityData(ksat, aSoil, x_values, y_values) Then Return 0
+        y_values = y_values.ConvertAll(Function(v) Math.Log10(v))
+        GeneralCode.Seep_Linear(aSoil.SoilUnit, x_values.Count, x_values, y_values, "LOGLIN")
+        y_values = y_values.ConvertAll(Function(v) 10 ^ v)
+        Return x_values.Count
+    End Function
+
+    ''' <summary>Laboratory conductivity resampled on linear suction and conductivity.</summary>
+    Public Shared Function GetInterpolatedLaboratoryDataLINLIN(ByVal ksat As Double, ByVal aSoil As Materials.OneSoil, ByRef x_values As List(Of Double), ByRef y_values As List(Of Double)) As Integer
+        If Not GetLaboratoryConductivityData(ksat, aSoil, x_values, y_values) Then Return 0
+        Return GeneralCode.Seep_Linear(aSoil.SoilUnit, x_values.Count, x_values, y_values, "LINLIN")
+    End Function
+
+    ''' <summary>Laboratory conductivity resampled on log suction and linear conductivity.</summary>
+    Public Shared Function GetInterpolatedLaboratoryDataLOGLIN(ByVal ksat As Double, ByVal aSoil As Materials.OneSoil, ByRef x_values As List(Of Double), ByRef y_values As List(Of Double)) As Integer
+        If Not GetLaboratoryConductivityData(ksat, aSoil, x_values, y_values) Then Return 0
+        Return GeneralCode.Seep_Linear(aSoil.SoilUnit, x_values.Count, x_values, y_values, "LOGLIN")
+    End Function
+
 #End Region
+
+    ''' <summary>
+    ''' R² of a digitized conductivity curve (the first nFit points of xFit/yFit) against the
+    ''' measured suction/conductivity pairs, taken on log10 of conductivity; formatted "F4".
+    ''' </summary>
+    Public Shared Function getKRSquaredVal(ByVal nFit As Integer, ByVal xFit As List(Of Double), ByVal yFit As List(Of Double), ByVal SuctionList As List(Of Double), ByVal KList As List(Of Double)) As String
+        If SuctionList Is Nothing OrElse KList Is Nothing OrElse nFit <= 0 Then Return ""
+        Return String.Format("{0:F4}", GeneralCode.RSquared_LabData(nFit, xFit, yFit, Double.MinValue, SuctionList.Count, SuctionList, KList, 1))
+    End Function
 
 End Class
 End Namespace

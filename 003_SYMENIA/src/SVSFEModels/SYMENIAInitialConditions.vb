@@ -21,11 +21,13 @@ Namespace SVSFEModels
     Private Const SINGLETOLERANCE As Single = -1000000000000000000000000000000.0F
 
     <Serializable()> Public Enum IC_SCOPE
+        NONE = -1
         PER_MODEL = 0
         PER_REGION = 1
     End Enum
 
     <Serializable()> Public Enum IC_VARIABLE_TYPE
+        NONE = -1
         IC = 0
         SVFlux_Head = 1
         ChemFlux_Concentration = 2
@@ -91,6 +93,8 @@ Namespace SVSFEModels
         FEHM_INIT = 22
         SATURATION_BY_REGION = 23
         LEGACY = 24
+        KRIGING = 25
+        KRIGING_VERSION_2 = 26
     End Enum
 
     <Serializable()> Public Enum IC_CONSTANT_EXPRESSION_TYPE
@@ -680,7 +684,7 @@ Namespace SVSFEModels
     ''' ICType are never compared.
     ''' </summary>
     <XmlIgnore()> _
-    Public ReadOnly Property [InitialCondition](icProcess As IC_VARIABLE_TYPE, _
+    Default Public ReadOnly Property [InitialCondition](icProcess As IC_VARIABLE_TYPE, _
                                                 theSolver As GlobalSettings.SOLVER, _
                                                 blnTransient As Boolean, _
                                                 blnConsolidation As Boolean, blnSatLSC As Boolean, _

@@ -8,13 +8,13 @@ Partial Public Class SYMENIAOutputSettings
     ''' The XML element names are part of the saved file format. Every entry must be a
     ''' OneFluxSection, or XmlSerializer fails when it writes the list.
     ''' </summary>
-    <Xml.Serialization.XmlArray("Flux_Section_List"), Xml.Serialization.XmlArrayItem("One_Flux_Section", GetType(OneFluxSection))>
-    Public FluxSectionList As System.Collections.ArrayList
+    ' <Xml.Serialization.XmlArray("Flux_Section_List"), Xml.Serialization.XmlArrayItem("One_Flux_Section", GetType(OneFluxSection))>
+    ' Public FluxSectionList As System.Collections.ArrayList
     ''' <summary>
     ''' Entries must be PLOT_SETTINGS, the only item type the serializer is told about.
     ''' </summary>
-    <Xml.Serialization.XmlArray("Plot_Setting_List"), Xml.Serialization.XmlArrayItem("Plot_Settings", GetType(GeneralDEF.PLOT_SETTINGS))>
-    Public PlotSettingList As System.Collections.ArrayList
+    ' <Xml.Serialization.XmlArray("Plot_Setting_List"), Xml.Serialization.XmlArrayItem("Plot_Settings", GetType(GeneralDEF.PLOT_SETTINGS))>
+    ' Public PlotSettingList As System.Collections.ArrayList
 
     Public Function Get_ElevPlot_GraphLabel(ByVal objSYMENIAModel As SYMENIA.Model.LanroRenModel, ByVal aPlot As GeneralDEF.PLOT_SETTINGS, ByRef plotOrientation As Integer) As String
 
@@ -163,7 +163,7 @@ Partial Public Class SYMENIAOutputSettings
                 ' PLOT_TYPES.NONE matches plots of every type. Cumulative and instantaneous
                 ' data-summary plots are always kept.
                 If PlotType = GeneralDEF.PLOT_TYPES.NONE OrElse PlotType = aPlot.PlotType Then
-                    If aPlot.TypeIndex() <> GeneralDEF.PLOT_INDEX.DATASUMMARY_CUMULATIVE AndAlso aPlot.TypeIndex() <> GeneralDEF.PLOT_INDEX.DATASUMMARY_INSTANTANEOUS Then
+                    If aPlot.TypeIndex <> GeneralDEF.PLOT_INDEX.DATASUMMARY_CUMULATIVE AndAlso aPlot.TypeIndex <> GeneralDEF.PLOT_INDEX.DATASUMMARY_INSTANTANEOUS Then
                         plotList.Add(aPlot.PlotIndex)
                         countPlot += 1
                     End If
@@ -185,9 +185,9 @@ Partial Public Class SYMENIAOutputSettings
         For i = 0 To plotList.Count - 1
             aPlot = CType(plotList(i), GeneralDEF.PLOT_SETTINGS)
             ' A plot with software NULL applies to every software.
-            If aPlot.PlotSoftwareID() = softwareID OrElse aPlot.PlotSoftwareID() = GlobalSettings.SYMENIA_SOFTWARE.NULL Then
+            If aPlot.PlotSoftwareID = softwareID OrElse aPlot.PlotSoftwareID = GlobalSettings.SYMENIA_SOFTWARE.NULL Then
                 ' Plots switched to PLOTOFF do not count as present.
-                If aPlot.DataSetIndex() = intBNIndex AndAlso aPlot.PlotType() = PlotType AndAlso aPlot.PlotSolverOption() <> GeneralDEF.PLOT_SETTINGS.PLOT_SOLVER_OPTIONS.PLOTOFF Then
+                If aPlot.DataSetIndex = intBNIndex AndAlso aPlot.PlotType = PlotType AndAlso aPlot.PlotSolverOption() <> GeneralDEF.PLOT_SETTINGS.PLOT_SOLVER_OPTIONS.PLOTOFF Then
                     Return True
                 End If
             End If
@@ -198,8 +198,8 @@ Partial Public Class SYMENIAOutputSettings
         Dim aPlot As GeneralDEF.PLOT_SETTINGS
         For i = 0 To svDataSource.OutputSettings.PlotSettingList.Count - 1
             aPlot = CType(svDataSource.OutputSettings.PlotSettingList(i), GeneralDEF.PLOT_SETTINGS)
-            If aPlot.PlotSoftwareID() = softwareID OrElse aPlot.PlotSoftwareID() = GlobalSettings.SYMENIA_SOFTWARE.NULL Then
-                If aPlot.DataSetIndex() = intBNIndex AndAlso aPlot.PlotType() = PlotType Then
+            If aPlot.PlotSoftwareID = softwareID OrElse aPlot.PlotSoftwareID = GlobalSettings.SYMENIA_SOFTWARE.NULL Then
+                If aPlot.DataSetIndex = intBNIndex AndAlso aPlot.PlotType = PlotType Then
                     ' A region of -1 is filled in from the boundary name before comparing. When no
                     ' boundary name is found it stays -1 and matches only intRegionID = -1.
                     If aPlot.RegionID = -1 Then
@@ -208,7 +208,7 @@ Partial Public Class SYMENIAOutputSettings
                             aPlot.RegionID = GeneralCode.Get_RegionFromBN(svDataSource, bnName, Nothing).RegionID
                         End If
                     End If
-                    If aPlot.OnLayer() = intLayer AndAlso aPlot.RegionID = intRegionID Then
+                    If aPlot.OnLayer = intLayer AndAlso aPlot.RegionID = intRegionID Then
                         Return True
                     End If
                 End If
@@ -238,7 +238,7 @@ Partial Public Class SYMENIAOutputSettings
     End Function
     Public Shared Function Get_FluxVariableForOneSegment(ByVal varList As System.Collections.ArrayList, ByVal varIndex As Integer) As Boolean
         For i = 0 To varList.Count - 1
-            If CType(varList(i), FLUX_SECTION_VARIABLE).VariableIndex = varIndex Then Return CType(varList(i), FLUX_SECTION_VARIABLE).ForOneSegment()
+            If CType(varList(i), FLUX_SECTION_VARIABLE).VariableIndex = varIndex Then Return CType(varList(i), FLUX_SECTION_VARIABLE).ForOneSegment
         Next
         ' An unknown variable counts as usable for a single segment.
         Return True
@@ -264,7 +264,7 @@ Partial Public Class SYMENIAOutputSettings
     Public Shared Function Get_FluxVariableUnitType(ByVal varList As System.Collections.ArrayList, ByVal varIndex As Integer) As String
         For i = 0 To varList.Count - 1
             If CType(varList.Item(i), FLUX_SECTION_VARIABLE).VariableIndex = varIndex Then
-                Return CType(varList.Item(i), FLUX_SECTION_VARIABLE).UnitType()
+                Return CType(varList.Item(i), FLUX_SECTION_VARIABLE).UnitType
             End If
         Next
         ' An unknown index gives an empty unit type, so both checks above return False.
@@ -320,14 +320,14 @@ Partial Public Class SYMENIAOutputSettings
     End Function
     Public Shared Function GetFluxVariableCreateAs3D(ByVal varList As System.Collections.ArrayList, ByVal varIndex As Integer) As Boolean
         For i = 0 To varList.Count - 1
-            If CType(varList.Item(i), FLUX_SECTION_VARIABLE).VariableIndex = varIndex Then Return CType(varList.Item(i), FLUX_SECTION_VARIABLE).CreateAs3D()
+            If CType(varList.Item(i), FLUX_SECTION_VARIABLE).VariableIndex = varIndex Then Return CType(varList.Item(i), FLUX_SECTION_VARIABLE).CreateAs3D
         Next
         ' An unknown index is never created as 3D.
         Return False
     End Function
     Public Shared Function GetFluxVariableCreateAs3DVar(ByVal varList As System.Collections.ArrayList, ByVal varIndex As Integer) As Integer
         For i = 0 To varList.Count - 1
-            If CType(varList.Item(i), FLUX_SECTION_VARIABLE).VariableIndex = varIndex Then Return CType(varList.Item(i), FLUX_SECTION_VARIABLE).CreateAs3DVarID()
+            If CType(varList.Item(i), FLUX_SECTION_VARIABLE).VariableIndex = varIndex Then Return CType(varList.Item(i), FLUX_SECTION_VARIABLE).CreateAs3DVarID
         Next
         ' An unknown index maps to itself, so callers always get a usable variable ID. The Axi and
         ' 2D-from-Axi lookups below behave the same way.
@@ -335,25 +335,25 @@ Partial Public Class SYMENIAOutputSettings
     End Function
     Public Shared Function GetFluxVariableCreateAsAxisymmetric(ByVal varList As System.Collections.ArrayList, ByVal varIndex As Integer) As Boolean
         For i = 0 To varList.Count - 1
-            If CType(varList.Item(i), FLUX_SECTION_VARIABLE).VariableIndex = varIndex Then Return CType(varList.Item(i), FLUX_SECTION_VARIABLE).CreateAsAxisymmetric()
+            If CType(varList.Item(i), FLUX_SECTION_VARIABLE).VariableIndex = varIndex Then Return CType(varList.Item(i), FLUX_SECTION_VARIABLE).CreateAsAxisymmetric
         Next
         Return False
     End Function
     Public Shared Function GetFluxVariableCreateAsAxiVar(ByVal varList As System.Collections.ArrayList, ByVal varIndex As Integer) As Integer
         For i = 0 To varList.Count - 1
-            If CType(varList.Item(i), FLUX_SECTION_VARIABLE).VariableIndex = varIndex Then Return CType(varList.Item(i), FLUX_SECTION_VARIABLE).CreateAsAxiVarID()
+            If CType(varList.Item(i), FLUX_SECTION_VARIABLE).VariableIndex = varIndex Then Return CType(varList.Item(i), FLUX_SECTION_VARIABLE).CreateAsAxiVarID
         Next
         Return varIndex
     End Function
     Public Shared Function GetFluxVariableCreateAs2DFromAxi(ByVal varList As System.Collections.ArrayList, ByVal varIndex As Integer) As Boolean
         For i = 0 To varList.Count - 1
-            If CType(varList.Item(i), FLUX_SECTION_VARIABLE).VariableIndex = varIndex Then Return CType(varList.Item(i), FLUX_SECTION_VARIABLE).CreateAs2DFromAxi()
+            If CType(varList.Item(i), FLUX_SECTION_VARIABLE).VariableIndex = varIndex Then Return CType(varList.Item(i), FLUX_SECTION_VARIABLE).CreateAs2DFromAxi
         Next
         Return False
     End Function
     Public Shared Function GetFluxVariableCreateAs2DFromAxiVar(ByVal varList As System.Collections.ArrayList, ByVal varIndex As Integer) As Integer
         For i = 0 To varList.Count - 1
-            If CType(varList.Item(i), FLUX_SECTION_VARIABLE).VariableIndex = varIndex Then Return CType(varList.Item(i), FLUX_SECTION_VARIABLE).CreateAs2DFromAxiVarID()
+            If CType(varList.Item(i), FLUX_SECTION_VARIABLE).VariableIndex = varIndex Then Return CType(varList.Item(i), FLUX_SECTION_VARIABLE).CreateAs2DFromAxiVarID
         Next
         Return varIndex
     End Function

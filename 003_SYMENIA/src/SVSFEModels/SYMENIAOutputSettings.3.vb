@@ -1,7 +1,7 @@
 Imports System.Xml.Serialization
 Imports SYMENIA.CommonSubroutines
-Imports SYMENIA.GeneralDEF
-Imports SYMENIA.GeneralDEF.EVAPORATION_VARIABLE
+Imports SYMENIA.SVSFEModels.GeneralDEF
+Imports SYMENIA.SVSFEModels.GeneralDEF.EVAPORATION_VARIABLE
 Imports SYMENIA.GlobalSettings
 Imports SYMENIA.GlobalSettings.SOLVER
 Imports SYMENIA.GlobalSettings.SYMENIA_SOFTWARE
@@ -20,9 +20,17 @@ Partial Public Class SYMENIAOutputSettings
     ''' XmlSerializer writes this list as element "Plot_Setting_List" with "Plot_Settings" items.
     ''' Renaming either stops saved files from loading, and items must be PLOT_SETTINGS.
     ''' </summary>
-    <XmlArray("Plot_Setting_List")>
-    <XmlArrayItem("Plot_Settings", GetType(PLOT_SETTINGS))>
-    Public PlotSettingList As ArrayList
+    ' <XmlArray("Plot_Setting_List")>
+    ' <XmlArrayItem("Plot_Settings", GetType(PLOT_SETTINGS))>
+    ' Public PlotSettingList As ArrayList
+
+    ''' <summary>
+    ''' The process prefix of a history variable, as FluxHistoryVar's strProcess carries it: the
+    ''' software's name, then the process number where one is given (ChemFlux passes 3), then "_".
+    ''' </summary>
+    Private Shared Function Get_ProcessString(ByVal softwareID As SYMENIA_SOFTWARE, Optional ByVal process As Integer = 0) As String
+        Return GlobalSettings.GetSoftwareName(softwareID) & If(process > 0, process.ToString(), "") & "_"
+    End Function
 
     ''' <summary>
     ''' Returns the expression name of a flux-type plot variable and builds its legend in strLegend.
@@ -51,7 +59,7 @@ Partial Public Class SYMENIAOutputSettings
             ' Layer and region suffixes come from RestrictRegionLayerVarSyntax, which can omit the
             ' region, while the legend below always names it.
             strVar = strProcess & aVar.Syntax & NameNonLetterDigitReplace(strFluxSectionID) & RestrictRegionLayerVarSyntax(objSYMENIAModel, aPlot)
-            strLegend = strVar & " - " & strProcess & Get_FluxVariableDescription(aVar) & " for flux section '" & strFluxSectionID & "'"
+            strLegend = strVar & " - " & strProcess & Get_FluxVariableDescription(aVar, False) & " for flux section '" & strFluxSectionID & "'"
             If aPlot.OnLayer <> -1 Then
                 strLegend = strLegend & " for layer " & aPlot.OnLayer
             End If
@@ -66,7 +74,7 @@ Partial Public Class SYMENIAOutputSettings
             aRegion = Get_RegionFromBN(objSYMENIAModel.svFEModelDataSource, strBN, aReturnedPoint)
 
             strVar = strProcess & aVar.Syntax & NameNonLetterDigitReplace(strBN)
-            strLegend = strVar & " - " & strProcess & Get_FluxVariableDescription(aVar) & " for boundary '" & strBN & "'"
+            strLegend = strVar & " - " & strProcess & Get_FluxVariableDescription(aVar, False) & " for boundary '" & strBN & "'"
 
             If aPlot.OnLayer <> -1 Then
                 ' Boundary fluxes mark the layer as "_2" for layer 2, not "_L2" as flux sections
@@ -86,7 +94,7 @@ Partial Public Class SYMENIAOutputSettings
             End If
         ElseIf aPlot.PlotType = PLOT_TYPES.Flux_Surface Then
             strVar = strProcess & aVar.Syntax & aPlot.OnSurface
-            strLegend = strVar & " - " & strProcess & Get_FluxVariableDescription(aVar) & " for surface " & aPlot.OnSurface
+            strLegend = strVar & " - " & strProcess & Get_FluxVariableDescription(aVar, False) & " for surface " & aPlot.OnSurface
             ' A region ID takes precedence over a boundary ID. Region IDs are treated as 1-based
             ' positions in RegionInfoList.
             If aPlot.RegionID <> -1 Then
@@ -161,7 +169,7 @@ Partial Public Class SYMENIAOutputSettings
         ' The region suffix is never added for ONE_DIMENSION_H or NONE systems. In 3D it is added
         ' only together with a layer. For example, layer 3 and region "Clay" in 3D give
         ' "_L3_Clay", while region "Clay" without a layer gives "".
-        If aPlot.RegionID <> -1 AndAlso objSYMENIAModel.svFEModelDataSource.SystemType <> SYSTEM_TYPE.ONE_DIMENSION_H AndAlso objSYMENIAModel.svFEModelDataSource.SystemType <> SYSTEM_TYPE.NONE Then
+        If aPlot.RegionID <> -1 AndAlso objSYMENIAModel.svFEModelDataSource.SystemType <> SYSTEM_TYPE.ONE_DIMENSION_H AndAlso objSYMENIAModel.svFEModelDataSource.SystemType <> SYSTEM_TYPE.NULL Then
             If objSYMENIAModel.svFEModelDataSource.SystemType = SYSTEM_TYPE.THREE_DIMMENSION Then
                 If aPlot.OnLayer <> -1 Then
                     strVar = strVar & "_" & NameNonLetterDigitReplace(objSYMENIAModel.svFEModelDataSource.GetRegionName(aPlot.RegionID))
@@ -266,7 +274,7 @@ Partial Public Class SYMENIAOutputSettings
             Return Variables.GetVariableUnitType(softwareID, aPlot.Variable)
         ElseIf aPlot.PlotType = PLOT_TYPES.Evaporation _
             Or aPlot.PlotType = PLOT_TYPES.Global_Evaporation Then
-            Return GetEBCVar(aPlot.Variable).UnitType
+            Return ClimateBC.Climate.GetEBCVar(aPlot.Variable).UnitType
         ElseIf aPlot.PlotType = PLOT_TYPES.Flux_Section _
             Or aPlot.PlotType = PLOT_TYPES.Flux_Surface _
             Or aPlot.PlotType = PLOT_TYPES.Boundary_Flux _
@@ -308,7 +316,7 @@ Partial Public Class SYMENIAOutputSettings
         ElseIf aPlot.PlotType = PLOT_TYPES.Evaporation OrElse aPlot.PlotType = PLOT_TYPES.Global_Evaporation Then
             Return GeneralDEF.UNITS.GetUnits(aPlot.PlotSoftwareID, svDatasource.GlobalModelSettings.UnitType,
                                          svDatasource.GlobalModelSettings.UnitS.time,
-                                                 GetEBCVariableUnitType(aPlot.Variable), "")
+                                                 ClimateBC.Climate.GetEBCVariableUnitType(aPlot.Variable), "")
         ElseIf aPlot.PlotType = PLOT_TYPES.SRFVSMTD Then
             Return ""
         Else
@@ -595,6 +603,22 @@ Partial Public Class SYMENIAOutputSettings
         End Try
 
     End Function
+
+    ''' <summary>
+    ''' Default times of an output file: from model start to end in tenths of the span for a
+    ''' transient model (the end time when the span is not positive), the model end for a steady one.
+    ''' </summary>
+    Public Shared Sub Default_OutPutFileTimes(ByVal svDataSource As SYMENIAFrontEndModelSource, ByRef aPlot As PLOT_SETTINGS)
+        If svDataSource.TransientProblem Then
+            aPlot.TimeOption = TIME_OPTIONS.MODEL_STARTANDEND_TIMES
+            aPlot.StartTime = svDataSource.GlobalModelSettings.ModelSettings.StartTime
+            aPlot.EndTime = svDataSource.GlobalModelSettings.ModelSettings.EndTime
+            aPlot.TimeIncrement = Math.Round((aPlot.EndTime - aPlot.StartTime) / 10, 4)
+            If aPlot.TimeIncrement <= 0 Then aPlot.TimeIncrement = aPlot.EndTime
+        Else
+            aPlot.TimeOption = TIME_OPTIONS.MODEL_END
+        End If
+    End Sub
 
     ''' <summary>
     ''' Rewrites an existing mesh-export record in place rather than adding one. It restores the

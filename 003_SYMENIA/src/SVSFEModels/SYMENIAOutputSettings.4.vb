@@ -15,9 +15,9 @@ Namespace SVSFEModels
         ''' because ArrayList is untyped, and XmlSerializer can only write item types it has been
         ''' told about.
         ''' </summary>
-        <XmlArray("Plot_Setting_List")>
-        <XmlArrayItem("Plot_Settings", GetType(GeneralDEF.PLOT_SETTINGS))>
-        Public PlotSettingList As System.Collections.ArrayList
+        ' <XmlArray("Plot_Setting_List")>
+        ' <XmlArrayItem("Plot_Settings", GetType(GeneralDEF.PLOT_SETTINGS))>
+        ' Public PlotSettingList As System.Collections.ArrayList
 
         ''' <summary>
         ''' Rebuilds the default mesh-file variable list for each process present in the model and
@@ -632,6 +632,39 @@ Namespace SVSFEModels
                 MessageBox.Show(ex.ToString, "Add Data Summary", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return False
             End Try
+        End Function
+
+        ''' <summary>
+        ''' Refreshes an existing data summary record for the model's current settings (its
+        ''' update method). False when the model has no such record.
+        ''' </summary>
+        Public Shared Function Update_DataSummaryRecord(ByRef svDataSource As SYMENIAFrontEndModelSource, theTypeIndex As GeneralDEF.PLOT_INDEX) As Boolean
+            Dim aPlot As GeneralDEF.PLOT_SETTINGS = Get_DataSummaryRecord(svDataSource, theTypeIndex)
+            If IsNothing(aPlot) Then Return False
+            Set_DefaultPlotUpdateMethod(svDataSource, aPlot)
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' Plan extent of the model geometry. False when the model has no geometry yet.
+        ''' </summary>
+        Public Shared Function GetAllGeometryMinMax(svDataSource As SYMENIAFrontEndModelSource, ByRef xMin As Double, ByRef xMax As Double, ByRef yMin As Double, ByRef yMax As Double) As Boolean
+            If Not CheckGeometryPresent(svDataSource) Then Return False
+            Dim box As SYMENIA.CalroTec.Geometry.BoundingBox3d = svDataSource.ModelGeometricBoundingBox
+            xMin = box.MinX : xMax = box.MaxX
+            yMin = box.MinY : yMax = box.MaxY
+            Return xMax >= xMin AndAlso yMax >= yMin
+        End Function
+
+        ''' <summary>True when the model holds at least one region.</summary>
+        Public Shared Function CheckGeometryPresent(svDataSource As SYMENIAFrontEndModelSource) As Boolean
+            Return svDataSource IsNot Nothing AndAlso svDataSource.RegionInfoList IsNot Nothing AndAlso svDataSource.RegionInfoList.Count > 0
+        End Function
+
+        ''' <summary>Number of plot records of softwareID (0 when there is no plot list).</summary>
+        Public Shared Function Get_PlotDefinitionCount(softwareID As GlobalSettings.SYMENIA_SOFTWARE, svDataSource As SYMENIAFrontEndModelSource) As Integer
+            If svDataSource.OutputSettings.PlotSettingList Is Nothing Then Return 0
+            Return svDataSource.OutputSettings.PlotSettingList.Cast(Of GeneralDEF.PLOT_SETTINGS).Count(Function(p) p.PlotSoftwareID = softwareID)
         End Function
 
 

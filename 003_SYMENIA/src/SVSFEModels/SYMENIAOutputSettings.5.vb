@@ -3,12 +3,12 @@ Imports SYMENIA.SVSFEModels.GeneralDEF
 
 Namespace SVSFEModels
 
-	<Serializable>
+	' <Serializable>
 	Partial Public Class SYMENIAOutputSettings
 
-		<XmlArray("Plot_Setting_List")>
-		<XmlArrayItem("Plot_Settings", GetType(PLOT_SETTINGS))>
-		Public PlotSettingList As ArrayList
+		' <XmlArray("Plot_Setting_List")>
+		' <XmlArrayItem("Plot_Settings", GetType(PLOT_SETTINGS))>
+		' Public PlotSettingList As ArrayList
 
 		''' <summary>
 		''' Start-and-end times is always offered; start, end and one-time are dropped for GP and

@@ -13,8 +13,8 @@ Namespace SVSFEModels
         ''' element type, so only PLOT_SETTINGS items can be written. Renaming either tag changes
         ''' the saved XML layout.
         ''' </summary>
-        <XmlArray("Plot_Setting_List")> <XmlArrayItem("Plot_Settings", GetType(GeneralDEF.PLOT_SETTINGS))>
-        Public PlotSettingList As ArrayList
+        ' <XmlArray("Plot_Setting_List")> <XmlArrayItem("Plot_Settings", GetType(GeneralDEF.PLOT_SETTINGS))>
+        ' Public PlotSettingList As ArrayList
 #End Region
 
 #Region "Add Default Plots Methods"
@@ -250,9 +250,9 @@ Namespace SVSFEModels
                                                ByVal intTypeIndex As GeneralDEF.PLOT_INDEX,
                                                ByVal strTitle As String,
                                                ByVal strVar As String,
-                                               ByVal str3DCoor As String,
-                                               ByVal intRegionID As Integer,
-                                               ByVal strGroup As String,
+                                               Optional ByVal str3DCoor As String = "",
+                                               Optional ByVal intRegionID As Integer = -1,
+                                               Optional ByVal strGroup As String = "",
                                                Optional blnMsg As Boolean = True) As Boolean
             If Not IsDefaultValid(softwareID, objSYMENIAModel, intTypeIndex, strVar) Then Return True
             If CheckDefaultPlot(softwareID, objSYMENIAModel.svFEModelDataSource, GeneralDEF.PLOT_TYPES.Plot, intTypeIndex, strTitle, strVar) Then Return True
@@ -453,7 +453,7 @@ Namespace SVSFEModels
                         If Not Check_SurfaceAndRegionLimited(objSYMENIAModel.svFEModelDataSource, intS, intR, True) Then 'if surface is not internal of region (3d only)
                             'check surface to see if it is climate, then default climate for all the surface
                             For Each objSurfaceBC As GeneralDEF.BC_FLUX_HEAT_CHEM In objSYMENIAModel.svFEModelDataSource.GetSurfaceBC(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, objOneSurface.SurfaceID, intR)
-                                If objSurfaceBC IsNot Nothing AndAlso objSurfaceBC.Index_CBC <> -1 AndAlso (objSurfaceBC.BCType = BC_FLUX.NEUMANN_SVFLUX_SEEPW.CLIMATE OrElse objSurfaceBC.BCType = BC_FLUX.NEUMANN_SVFLUX_CRANE.CLIMATE) Then
+                                If objSurfaceBC IsNot Nothing AndAlso objSurfaceBC.Index_CBC <> -1 AndAlso (objSurfaceBC.BCType = BC_FLUX_HEAT_CHEM.ClimateRelatedBCType.CBC OrElse objSurfaceBC.BCType = BC_FLUX_HEAT_CHEM.ClimateRelatedBCType.CBC) Then
                                     ' Surface climate plots are keyed by SurfaceBNIndex of the
                                     ' surface and region, while point climate plots below are
                                     ' keyed by the point key.
@@ -473,7 +473,7 @@ Namespace SVSFEModels
                                 ' As with surfaces, only the first boundary condition for each
                                 ' vertex is examined.
                                 For Each objPointBC As GeneralDEF.BC_FLUX_HEAT_CHEM In objSYMENIAModel.svFEModelDataSource.GetPointBC(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, objOneRegionPoint.Key, intS)
-                                    If objPointBC IsNot Nothing AndAlso objPointBC.Index_CBC <> -1 AndAlso (objPointBC.BCType = BC_FLUX.NEUMANN_SVFLUX_SEEPW.CLIMATE OrElse objPointBC.CauchyBC.SecondTypeBCs.BCType = BC_FLUX.NEUMANN_SVFLUX_CRANE.CLIMATE) Then
+                                    If objPointBC IsNot Nothing AndAlso objPointBC.Index_CBC <> -1 AndAlso (objPointBC.BCType = BC_FLUX_HEAT_CHEM.ClimateRelatedBCType.CBC OrElse objPointBC.CauchyBC.SecondTypeBCs.BCType = BC_FLUX_HEAT_CHEM.ClimateRelatedBCType.CBC) Then
                                         SYMENIA.SVSFEModels.ClimateBC.Climate.Generate_DefaultClimatePlots(objSYMENIAModel, objOneRegionPoint.Key)
                                     End If
                                     Exit For
@@ -485,7 +485,7 @@ Namespace SVSFEModels
                         For intV = 0 To objOneRegion.CircleList.Count - 1
                             objOneRegionPoint = (CType(objOneRegion.CircleList(intV), OneRegionCircle)).point0
                             For Each objPointBC As GeneralDEF.BC_FLUX_HEAT_CHEM In objSYMENIAModel.svFEModelDataSource.GetPointBC(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, objOneRegionPoint.Key, intS)
-                                If objPointBC IsNot Nothing AndAlso objPointBC.Index_CBC <> -1 AndAlso (objPointBC.BCType = BC_FLUX.NEUMANN_SVFLUX_SEEPW.CLIMATE OrElse objPointBC.CauchyBC.SecondTypeBCs.BCType = BC_FLUX.NEUMANN_SVFLUX_CRANE.CLIMATE) Then
+                                If objPointBC IsNot Nothing AndAlso objPointBC.Index_CBC <> -1 AndAlso (objPointBC.BCType = BC_FLUX_HEAT_CHEM.ClimateRelatedBCType.CBC OrElse objPointBC.CauchyBC.SecondTypeBCs.BCType = BC_FLUX_HEAT_CHEM.ClimateRelatedBCType.CBC) Then
                                     SYMENIA.SVSFEModels.ClimateBC.Climate.Generate_DefaultClimatePlots(objSYMENIAModel, objOneRegionPoint.Key)
                                 End If
                                 Exit For

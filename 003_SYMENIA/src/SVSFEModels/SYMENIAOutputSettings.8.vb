@@ -18,16 +18,16 @@ Partial Public Class SYMENIAOutputSettings
     ''' The XML names are part of the saved file format, so renaming them stops existing files from
     ''' loading. Entries must be OneFluxSection for serialization to handle them.
     ''' </summary>
-    <XmlArray("Flux_Section_List")>
-    <XmlArrayItem("One_Flux_Section", GetType(OneFluxSection))>
-    Public FluxSectionList As ArrayList
+    ' <XmlArray("Flux_Section_List")>
+    ' <XmlArrayItem("One_Flux_Section", GetType(OneFluxSection))>
+    ' Public FluxSectionList As ArrayList
 
     ''' <summary>
     ''' Same format rule as above: entries must be PLOT_SETTINGS.
     ''' </summary>
-    <XmlArray("Plot_Setting_List")>
-    <XmlArrayItem("Plot_Settings", GetType(PLOT_SETTINGS))>
-    Public PlotSettingList As ArrayList
+    ' <XmlArray("Plot_Setting_List")>
+    ' <XmlArrayItem("Plot_Settings", GetType(PLOT_SETTINGS))>
+    ' Public PlotSettingList As ArrayList
 
     ''' <summary>
     ''' This is a Structure, so it is copied by value. Changing a copy taken from a collection does
@@ -93,7 +93,7 @@ Partial Public Class SYMENIAOutputSettings
     ''' blnPlotsAdded is only ever set to True here, never reset, so the caller must pass it in as
     ''' False to learn whether anything was added.
     ''' </summary>
-    Public Shared Sub AutoAdd_DefaultPlots(softwareID As SYMENIA_SOFTWARE, objSYMENIAModel As Model.LanroRenModel,
+    Public Shared Sub AutoAdd_DefaultPlots(softwareID As GlobalSettings.SYMENIA_SOFTWARE, objSYMENIAModel As Model.LanroRenModel,
                                            Optional ByRef blnPlotsAdded As Boolean = False)
 
         ' The AcuMesh record is added only when it is missing, so repeated calls do not duplicate
@@ -118,12 +118,12 @@ Partial Public Class SYMENIAOutputSettings
                 arlVariableLegends.Add("Basic Plot Variables")
                 ' A Saturation legend is added only for transient SVFLUX models that have Gs
                 ' present.
-                If softwareID = SYMENIA_SOFTWARE.SVFLUX AndAlso objSYMENIAModel.svFEModelDataSource.TransientProblem AndAlso Check_GsPresent(objSYMENIAModel.svFEModelDataSource) Then
+                If softwareID = GlobalSettings.SYMENIA_SOFTWARE.SVFLUX AndAlso objSYMENIAModel.svFEModelDataSource.TransientProblem AndAlso Check_GsPresent(objSYMENIAModel.svFEModelDataSource) Then
                     arlVariableLegends.Add("Saturation")
                 End If
                 '========================================
                 If objSYMENIAModel.svFEModelDataSource.SystemType = SYSTEM_TYPE.THREE_DIMMENSION AndAlso
-                        Not softwareID = SYMENIA_SOFTWARE.SVSOLID Then
+                        Not softwareID = GlobalSettings.SYMENIA_SOFTWARE.SVSOLID Then
                     Dim regionIndex As Integer
                     For regionIndex = 0 To objSYMENIAModel.svFEModelDataSource.RegionInfoList.Count - 1
                         For surfaceIndex As Integer = 0 To objSYMENIAModel.svFEModelDataSource.SurfaceInfoList.Count - 1
@@ -163,20 +163,20 @@ Partial Public Class SYMENIAOutputSettings
     ''' <summary>
     ''' An unlisted softwareID yields "", which reads as an empty list.
     ''' </summary>
-    Public Shared Function Get_SoftwareOutputVarList(softwareID As SYMENIA_SOFTWARE,
+    Public Shared Function Get_SoftwareOutputVarList(softwareID As GlobalSettings.SYMENIA_SOFTWARE,
                                                   aPlot As PLOT_SETTINGS) As String
         Select Case softwareID
-            Case SYMENIA_SOFTWARE.SVFLUX
+            Case GlobalSettings.SYMENIA_SOFTWARE.SVFLUX
                 Return aPlot.OutputVarListSVFlux
-            Case SYMENIA_SOFTWARE.CHEMFLUX
+            Case GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX
                 Return aPlot.OutputVarListChemFlux
-            Case SYMENIA_SOFTWARE.SVHEAT
+            Case GlobalSettings.SYMENIA_SOFTWARE.SVHEAT
                 Return aPlot.OutputVarListSVHeat
-            Case SYMENIA_SOFTWARE.SVAIRFLOW
+            Case GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW
                 Return aPlot.OutputVarListSVAirFlow
-            Case SYMENIA_SOFTWARE.SVSOLID
+            Case GlobalSettings.SYMENIA_SOFTWARE.SVSOLID
                 Return aPlot.OutputVarListSVSolid
-            Case SYMENIA_SOFTWARE.SVSEISMIC
+            Case GlobalSettings.SYMENIA_SOFTWARE.SVSEISMIC
                 Return aPlot.OutputVarListSVSeismic
         End Select
 
@@ -190,27 +190,27 @@ Partial Public Class SYMENIAOutputSettings
     ''' it also takes no comma. Duplicates are not checked, and an unlisted softwareID changes
     ''' nothing.
     ''' </summary>
-    Public Shared Sub Add_SoftwareOutputVarList(softwareID As SYMENIA_SOFTWARE,
+    Public Shared Sub Add_SoftwareOutputVarList(softwareID As GlobalSettings.SYMENIA_SOFTWARE,
                                              ByRef aPlot As PLOT_SETTINGS, strVar As String)
         Select Case softwareID
-            Case SYMENIA_SOFTWARE.SVFLUX
+            Case GlobalSettings.SYMENIA_SOFTWARE.SVFLUX
                 If aPlot.OutputVarListSVFlux <> "" Then strVar = "," & strVar
                 aPlot.OutputVarListSVFlux &= strVar
 
-            Case SYMENIA_SOFTWARE.CHEMFLUX
+            Case GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX
                 If aPlot.OutputVarListChemFlux <> "" Then strVar = "," & strVar
                 aPlot.OutputVarListChemFlux &= strVar
 
-            Case SYMENIA_SOFTWARE.SVHEAT
+            Case GlobalSettings.SYMENIA_SOFTWARE.SVHEAT
                 If aPlot.OutputVarListSVHeat <> "" Then strVar = "," & strVar
                 aPlot.OutputVarListSVHeat &= strVar
-            Case SYMENIA_SOFTWARE.SVAIRFLOW
+            Case GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW
                 If aPlot.OutputVarListSVAirFlow <> "" Then strVar = "," & strVar
                 aPlot.OutputVarListSVAirFlow &= strVar
-            Case SYMENIA_SOFTWARE.SVSOLID
+            Case GlobalSettings.SYMENIA_SOFTWARE.SVSOLID
                 If aPlot.OutputVarListSVSolid <> "" Then strVar = "," & strVar
                 aPlot.OutputVarListSVSolid &= strVar
-            Case SYMENIA_SOFTWARE.SVSEISMIC
+            Case GlobalSettings.SYMENIA_SOFTWARE.SVSEISMIC
                 If aPlot.OutputVarListSVSeismic <> "" Then strVar = "," & strVar
                 aPlot.OutputVarListSVSeismic &= strVar
         End Select
@@ -220,7 +220,7 @@ Partial Public Class SYMENIAOutputSettings
     ''' <summary>
     ''' if nothing, remove all
     ''' </summary>
-    Public Shared Sub Remove_SoftwareOutputVarList(softwareID As SYMENIA_SOFTWARE,
+    Public Shared Sub Remove_SoftwareOutputVarList(softwareID As GlobalSettings.SYMENIA_SOFTWARE,
                                                    ByRef aPlot As PLOT_SETTINGS,
                                                    Optional strVar As String = "")
 
@@ -254,17 +254,17 @@ Partial Public Class SYMENIAOutputSettings
 
         ' An unlisted softwareID leaves every list unchanged.
         Select Case softwareID
-            Case SYMENIA_SOFTWARE.SVFLUX
+            Case GlobalSettings.SYMENIA_SOFTWARE.SVFLUX
                 aPlot.OutputVarListSVFlux = newList
-            Case SYMENIA_SOFTWARE.CHEMFLUX
+            Case GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX
                 aPlot.OutputVarListChemFlux = newList
-            Case SYMENIA_SOFTWARE.SVHEAT
+            Case GlobalSettings.SYMENIA_SOFTWARE.SVHEAT
                 aPlot.OutputVarListSVHeat = newList
-            Case SYMENIA_SOFTWARE.SVAIRFLOW
+            Case GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW
                 aPlot.OutputVarListSVAirFlow = newList
-            Case SYMENIA_SOFTWARE.SVSOLID
+            Case GlobalSettings.SYMENIA_SOFTWARE.SVSOLID
                 aPlot.OutputVarListSVSolid = newList
-            Case SYMENIA_SOFTWARE.SVSEISMIC
+            Case GlobalSettings.SYMENIA_SOFTWARE.SVSEISMIC
                 aPlot.OutputVarListSVSeismic = newList
         End Select
     End Sub
@@ -298,7 +298,7 @@ Partial Public Class SYMENIAOutputSettings
 
         ' Only SVFLUX models get a variable legend. The result is True only when a legend was
         ' actually added, which is how AutoAdd_DefaultPlots decides to raise blnPlotsAdded.
-        If svDataSource.CurrentSolver <> SYMENIA_SOFTWARE.SVFLUX Then Return False
+        If svDataSource.CurrentSolver <> GlobalSettings.SYMENIA_SOFTWARE.SVFLUX Then Return False
 
         For index As Integer = 0 To svDataSource.OutputSettings.PlotSettingList.Count - 1
             Dim aPlot As PLOT_SETTINGS = svDataSource.OutputSettings.PlotSettingList.Item(index)
@@ -341,7 +341,7 @@ Partial Public Class SYMENIAOutputSettings
 
     Public Shared Sub Add_PlotModelProperties(svDataSource As SYMENIAFrontEndModelSource)
 
-        If svDataSource.CurrentSolver <> SYMENIA_SOFTWARE.SVFLUX Then Exit Sub
+        If svDataSource.CurrentSolver <> GlobalSettings.SYMENIA_SOFTWARE.SVFLUX Then Exit Sub
 
         For index As Integer = 0 To svDataSource.OutputSettings.PlotSettingList.Count - 1
             Dim aPlot As PLOT_SETTINGS = svDataSource.OutputSettings.PlotSettingList.Item(index)
@@ -514,7 +514,7 @@ Partial Public Class SYMENIAOutputSettings
 
         If FluxSectionList IsNot Nothing Then
             For Each aFluxSection As OneFluxSection In FluxSectionList
-                If aFluxSection.FluxType = OneFluxSection.FluxSectionType.FluxSection Then
+                If aFluxSection.FluxType = OneFluxSection.FluxSectionType.Flux Then
                     outList.Add(aFluxSection)
                 End If
             Next
@@ -564,7 +564,7 @@ Partial Public Class SYMENIAOutputSettings
             ' either leaves FluxSectionList unchanged.
             found.FluxType = OneFluxSection.FluxSectionType.NetPercolation
             found.Reset_NetPercolation(svDataSource)
-            AddOneFluxSectionPlots(SYMENIA_SOFTWARE.SVFLUX, svDataSource, found)
+            AddOneFluxSectionPlots(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, svDataSource, found)
             FluxSectionList.Add(found)
             Return found
         Else
@@ -572,6 +572,61 @@ Partial Public Class SYMENIAOutputSettings
         End If
 
     End Function
+
+    ''' <summary>
+    ''' Adds one history plot per plot variable of the section (net percolation 19/20 or normal
+    ''' flow 9/10; the cumulative one only for transient problems), tied to the section by its ID.
+    ''' </summary>
+    Public Sub AddOneFluxSectionPlots(softwareID As GlobalSettings.SYMENIA_SOFTWARE, svDataSource As SYMENIAFrontEndModelSource, aFluxSection As OneFluxSection)
+        If PlotSettingList Is Nothing Then PlotSettingList = New ArrayList()
+        Dim plotVariables As ArrayList
+        If aFluxSection.FluxType = OneFluxSection.FluxSectionType.NetPercolation Then
+            plotVariables = GetNetPercolationPlotVariable(svDataSource.TransientProblem)
+        Else
+            plotVariables = GetFluxSectionPlotVariable(svDataSource.TransientProblem)
+        End If
+        For Each aVar As FLUX_SECTION_VARIABLE In plotVariables
+            Dim aPlot As New PLOT_SETTINGS()
+            aPlot.PlotIndex = svDataSource.GetUniqueIndexID()
+            aPlot.PlotSoftwareID = softwareID
+            aPlot.PlotType = PLOT_TYPES.Flux_Section
+            aPlot.TypeIndex = PLOT_INDEX.HISTORY
+            aPlot.DataSetIndex = aFluxSection.FluxSectionID
+            aPlot.Variable = aVar.VariableIndex.ToString()
+            aPlot.Title = Get_NewPlotTitle(aVar.Description)
+            aPlot.IsDefault = True
+            PlotSettingList.Add(aPlot)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Counts afresh the model's plots that carry observed values for verification, by kind, into
+    ''' the project database entry. Plots without observed values are not counted.
+    ''' </summary>
+    Public Shared Sub GetVerificationResultsStatistics(objSYMENIAModel As Model.LanroRenModel, oneModel As SYMENIAProjectAndModel.OneModel)
+        Dim settings As SYMENIAOutputSettings = objSYMENIAModel.svFEModelDataSource.OutputSettings
+        oneModel.ResetVerificationResultsStatistics()
+        oneModel.NumVerificationGraphs = 0
+        oneModel.NumVerResults_ExternalData = 0
+        If settings Is Nothing OrElse settings.PlotSettingList Is Nothing Then Return
+        For Each aPlot As PLOT_SETTINGS In settings.PlotSettingList
+            If aPlot.ObservedValueList Is Nothing OrElse aPlot.ObservedValueList.Count = 0 Then Continue For
+            oneModel.NumVerificationGraphs += 1
+            Select Case aPlot.PlotType
+                Case PLOT_TYPES.Flux_Section : oneModel.NumVerResults_Flux += 1
+                Case PLOT_TYPES.Boundary_Flux : oneModel.NumVerResults_BoundaryFlux += 1
+                Case PLOT_TYPES.Flux_Surface : oneModel.NumVerResults_SurfaceFlux += 1
+                Case PLOT_TYPES.Well : oneModel.NumVerResults_Well += 1
+                Case PLOT_TYPES.Tunnel : oneModel.NumVerResults_Tunnel += 1
+                Case PLOT_TYPES.Piezometer : oneModel.NumVerResults_PZHistory += 1
+                Case PLOT_TYPES.Review_Boundary : oneModel.NumVerResults_Review += 1
+                Case PLOT_TYPES.NaturalBC_Data, PLOT_TYPES.Evaporation, PLOT_TYPES.Global_Evaporation : oneModel.NumVerResults_ClimateHistory += 1
+                Case PLOT_TYPES.AtPoint, PLOT_TYPES.AtBoundary, PLOT_TYPES.AtGroundSurface
+                    If aPlot.TypeIndex = PLOT_INDEX.HISTORY Then oneModel.NumVerResults_PointHistory += 1 Else oneModel.NumVerResults_Range += 1
+                Case Else : oneModel.NumVerResults_ExternalData += 1
+            End Select
+        Next
+    End Sub
 
     Public Function GetNetPercolationnCount() As Integer
 

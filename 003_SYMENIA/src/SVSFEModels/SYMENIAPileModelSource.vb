@@ -296,7 +296,7 @@ Namespace SVSFEModels
 
                                     Else
                                         ''Save to the file, for further check
-                                        Dim myStream As New IO.StreamWriter(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) & "\" & SYMENIA.CalroTec.GlobalSettings.GetBrandedSoftwareName(GlobalSettings.SYMENIA_SOFTWARE.LANROREN) & "\System_Error.log", True)
+                                        Dim myStream As New IO.StreamWriter(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) & "\" & SYMENIA.GlobalSettings.GetBrandedSoftwareName(GlobalSettings.SYMENIA_SOFTWARE.LANROREN) & "\System_Error.log", True)
 
                                         ' The writer was opened in append mode, so notes build up
                                         ' across runs instead of replacing each other.

@@ -1,5 +1,5 @@
 Imports SYMENIA.AnalysisGeneric
-Imports SYMENIA.GeneralDEF
+Imports SYMENIA.SVSFEModels.GeneralDEF
 Imports SYMENIA.GlobalSettings
 Imports SYMENIA.RenleLor5
 Imports SYMENIA.SYMENIAOnlineDB
@@ -14,11 +14,11 @@ Partial Class SYMENIAProjectAndModel
     ''' Only this list goes into the XML file. Dictionary fields cannot be handled by XmlSerializer,
     ''' so they carry XmlIgnore and must be rebuilt after loading.
     ''' </summary>
-    <XmlArray("Project_Lists"), XmlArrayItem("Project", GetType(OneProject))>
-    Public ProjectLists As ArrayList
+    ' <XmlArray("Project_Lists"), XmlArrayItem("Project", GetType(OneProject))>
+    ' Public ProjectLists As ArrayList
 
-    <XmlIgnore()>
-    Public ModelDic As Dictionary(Of Guid, OneModel)
+    ' <XmlIgnore()>
+    ' Public ModelDic As Dictionary(Of Guid, OneModel)
 
     'For gathering the model when it's drag and drop into the group
 
@@ -117,7 +117,7 @@ Partial Class SYMENIAProjectAndModel
             End If
             AddOneModel = oneModel
         Catch ex As Exception
-            MessageBox.Show(ex.ToString(), Language.Translate("LoadingProjectConfigurationFile"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate("LoadingProjectConfigurationFile"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             AddOneModel = Nothing
         End Try
     End Function
@@ -145,7 +145,7 @@ Partial Class SYMENIAProjectAndModel
 
             AddOneModelGroup = oneModelGroup
         Catch ex As Exception
-            MessageBox.Show(ex.ToString(), Language.Translate("LoadingProjectConfigurationFile"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate("LoadingProjectConfigurationFile"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             AddOneModelGroup = Nothing
         End Try
     End Function
@@ -189,7 +189,7 @@ Partial Class SYMENIAProjectAndModel
                 ProjectLists.Add(oneProject)
             Next
         Catch ex As Exception
-            MessageBox.Show(ex.ToString(), Language.Translate("LoadingProjectConfigurationFile"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate("LoadingProjectConfigurationFile"), MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
@@ -228,7 +228,7 @@ Partial Class SYMENIAProjectAndModel
             End If
             MergeProjectAndModels = True
         Catch ex As Exception
-            MessageBox.Show(ex.ToString(), Language.Translate(GlobalSettings.SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate(GlobalSettings.SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         End Try
         Return True
@@ -265,7 +265,7 @@ Partial Class SYMENIAProjectAndModel
 
             UpdateLocalGroupInfoAndModelGroupInfo = True
         Catch ex As Exception
-            MessageBox.Show(ex.ToString(), Language.Translate(GlobalSettings.SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate(GlobalSettings.SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         End Try
         Return True
@@ -350,7 +350,7 @@ Partial Class SYMENIAProjectAndModel
 
             oneLocalProject.ModelList.Sort(New OneModelComparer)
         Catch ex As Exception
-            MessageBox.Show(ex.ToString(), Language.Translate(GlobalSettings.SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate(GlobalSettings.SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
@@ -405,7 +405,7 @@ Partial Class SYMENIAProjectAndModel
                 oneLocalModel.Sync = OneDBSync.SYNC_TYPE.NO
             End If
         Catch ex As Exception
-            MessageBox.Show(ex.ToString(), Language.Translate(GlobalSettings.SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate(GlobalSettings.SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 #End Region
@@ -422,7 +422,7 @@ Partial Class SYMENIAProjectAndModel
             writer.Serialize(aFile, Me)
             bSuccess = True
         Catch ex As Exception
-            MessageBox.Show(ex.ToString(), Language.Translate(GlobalSettings.SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate(GlobalSettings.SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             ' Closes the stream on both success and failure.
             If aFile IsNot Nothing Then aFile.Close()
@@ -456,7 +456,7 @@ Partial Class SYMENIAProjectAndModel
 
             bWriteSuccess = True
         Catch ex As Exception
-            MessageBox.Show(ex.ToString(), Language.Translate(GlobalSettings.SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate(GlobalSettings.SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
         Return bWriteSuccess
@@ -478,7 +478,7 @@ Partial Class SYMENIAProjectAndModel
 
             SVManagerDBFunctions.UpdateOneModelGroupSequence(gGUID, ModelGUIDList)
         Catch ex As Exception
-            MessageBox.Show(ex.ToString(), Language.Translate(GlobalSettings.SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate(GlobalSettings.SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         End Try
 
@@ -497,7 +497,7 @@ Partial Class SYMENIAProjectAndModel
 
             bWriteSuccess = True
         Catch ex As Exception
-            MessageBox.Show(ex.ToString(), Language.Translate(GlobalSettings.SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate(GlobalSettings.SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
         Return bWriteSuccess
     End Function

@@ -8,7 +8,7 @@ Imports Newtonsoft.Json
 Imports SV.SVCommon
 Imports SV.SVCommon.ProgressBarWithTextFormat
 Imports SYMENIA.CalroTec.Extensions
-Imports SYMENIA.GeneralDEF
+Imports SYMENIA.SVSFEModels.GeneralDEF
 Imports SYMENIA.SYMENIABaseClass
 Imports SYMENIA.SYMENIAUtilities
 Imports System.Data.SQLite
@@ -26,24 +26,24 @@ Namespace SVSFEModels
     Partial Public Class SYMENIAProjectAndModel
         Implements ICloneable
 
-        <Xml.Serialization.XmlArray("Project_Lists")>
-        <Xml.Serialization.XmlArrayItem(GetType(OneProject), ElementName:="Project")>
-        Public ProjectLists As ArrayList
+        ' <Xml.Serialization.XmlArray("Project_Lists")>
+        ' <Xml.Serialization.XmlArrayItem(GetType(OneProject), ElementName:="Project")>
+        ' Public ProjectLists As ArrayList
 
         ''' <summary>
         ''' Maps a project ID to the GUIDs of its models. Every GUID listed here is expected to be a
         ''' key in ModelDic.
         ''' </summary>
-        <Xml.Serialization.XmlIgnore> Public ProjectDic As Dictionary(Of String, List(Of Guid))
+        ' <Xml.Serialization.XmlIgnore> Public ProjectDic As Dictionary(Of String, List(Of Guid))
 
-        <Xml.Serialization.XmlIgnore> Public WatchFolders As List(Of String)
-        <Xml.Serialization.XmlIgnore> Public SearchFolders As List(Of String)
+        ' <Xml.Serialization.XmlIgnore> Public WatchFolders As List(Of String)
+        ' <Xml.Serialization.XmlIgnore> Public SearchFolders As List(Of String)
 
-        <Xml.Serialization.XmlIgnore> Public ProjectMappingDic As Dictionary(Of String, OneProjectPathMapping)
+        ' <Xml.Serialization.XmlIgnore> Public ProjectMappingDic As Dictionary(Of String, OneProjectPathMapping)
 
-        <Xml.Serialization.XmlArray("ModelGroup_List")>
-        <Xml.Serialization.XmlArrayItem(GetType(OneModelGroup), ElementName:="ModelGroup")>
-        Public ModelGroupList As ArrayList
+        ' <Xml.Serialization.XmlArray("ModelGroup_List")>
+        ' <Xml.Serialization.XmlArrayItem(GetType(OneModelGroup), ElementName:="ModelGroup")>
+        ' Public ModelGroupList As ArrayList
 
 
         Public Function WriteWatchingFolderInDB() As Boolean
@@ -52,7 +52,7 @@ Namespace SVSFEModels
                 ' and turns into False.
                 Return SVManagerDBFunctions.InsertWatchFolders(Me.WatchFolders)
             Catch ex As Exception
-                Windows.Forms.MessageBox.Show(ex.ToString(), Language.Translate(SoftwareName), Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
+                Windows.Forms.MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate(GlobalSettings.SoftwareName), Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
                 Return False
             End Try
 
@@ -62,7 +62,7 @@ Namespace SVSFEModels
             Try
                 Return SVManagerDBFunctions.InsertSearchFolders(Me.SearchFolders)
             Catch ex As Exception
-                Windows.Forms.MessageBox.Show(ex.ToString(), Language.Translate(SoftwareName), Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
+                Windows.Forms.MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate(GlobalSettings.SoftwareName), Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
                 Return False
             End Try
         End Function
@@ -71,7 +71,7 @@ Namespace SVSFEModels
             Try
                 Return SVManagerDBFunctions.InsertOneFavoriteModel(ModelGUID)
             Catch ex As Exception
-                Windows.Forms.MessageBox.Show(ex.ToString(), Language.Translate(SoftwareName), Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
+                Windows.Forms.MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate(GlobalSettings.SoftwareName), Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
                 Return False
             End Try
         End Function
@@ -79,7 +79,7 @@ Namespace SVSFEModels
             Try
                 Return SVManagerDBFunctions.InsertProjectMapping(Me.ProjectMappingDic)
             Catch ex As Exception
-                Windows.Forms.MessageBox.Show(ex.ToString(), Language.Translate(SoftwareName), Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
+                Windows.Forms.MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate(GlobalSettings.SoftwareName), Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
                 Return False
             End Try
         End Function
@@ -310,14 +310,14 @@ removeKey:
                             theModel = AddOneModel(result.Rows(i))
                         Else
                             Dim processDetailsID As Integer = CInt(result.Rows(i).Item("ModelProcessID"))
-                            theModel.ModelProcessDetailsList.Add(CType(processDetailsID, SYMENIA_SOFTWARE))
+                            theModel.ModelProcessDetailsList.Add(CType(processDetailsID, GlobalSettings.SYMENIA_SOFTWARE))
                         End If
                     Next
                 End If
 
                 Return theModel
             Catch ex As Exception
-                Windows.Forms.MessageBox.Show(ex.ToString(), Language.Translate("Model"), Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
+                Windows.Forms.MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate("Model"), Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
                 Return Nothing
             End Try
 
@@ -333,14 +333,14 @@ removeKey:
                             theModel = AddOneModel(result.Rows(i))
                         Else
                             Dim processDetailsID As Integer = CInt(result.Rows(i).Item("ModelProcessID"))
-                            theModel.ModelProcessDetailsList.Add(CType(processDetailsID, SYMENIA_SOFTWARE))
+                            theModel.ModelProcessDetailsList.Add(CType(processDetailsID, GlobalSettings.SYMENIA_SOFTWARE))
                         End If
                     Next
                 End If
 
                 Return theModel
             Catch ex As Exception
-                Windows.Forms.MessageBox.Show(ex.ToString(), Language.Translate("Model"), Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
+                Windows.Forms.MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate("Model"), Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
                 Return Nothing
             End Try
 
@@ -381,7 +381,7 @@ removeKey:
                     Next
                 End If
             Catch ex As Exception
-                Windows.Forms.MessageBox.Show(ex.ToString(), Language.Translate("Model"), Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
+                Windows.Forms.MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate("Model"), Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
             End Try
 
             Return False
@@ -398,7 +398,7 @@ removeKey:
                 Dim isThisSolver As Boolean = False
 
                 'Check solver
-                If app.solver = SOLVER.NONE Then
+                If app.solver = GlobalSettings.SOLVER.NONE Then
                     isThisSolver = True
                 ElseIf app.solver = aModel.Solver Then
                     isThisSolver = True
@@ -409,7 +409,7 @@ removeKey:
                     'Multiple applications?
                     If app.applications.Count > 1 Then
                         If aModel.ModelProcessDetailsList.Count <> app.applications.Count Then Return False  'Must be equal
-                        For Each mpd As SYMENIA_SOFTWARE In aModel.ModelProcessDetailsList
+                        For Each mpd As GlobalSettings.SYMENIA_SOFTWARE In aModel.ModelProcessDetailsList
                             'Every model process detail must be contained in array of app processes
                             If Not app.applications.Contains(mpd) Then
                                 Return False
@@ -418,7 +418,7 @@ removeKey:
                         Return True
                     Else
                         'Single application
-                        For Each mpd As SYMENIA_SOFTWARE In aModel.ModelProcessDetailsList
+                        For Each mpd As GlobalSettings.SYMENIA_SOFTWARE In aModel.ModelProcessDetailsList
                             If app.applications.Contains(mpd) Then
                                 ' With displayMultipleModules off, a model that has more than one
                                 ' process is rejected even when one of its processes matches.

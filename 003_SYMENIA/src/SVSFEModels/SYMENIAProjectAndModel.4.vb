@@ -13,8 +13,8 @@ Namespace SVSFEModels
 
 #Region "Properties"
 
-        <XmlIgnore()>
-        Public ModelDic As Dictionary(Of Guid, OneModel)
+        ' <XmlIgnore()>
+        ' Public ModelDic As Dictionary(Of Guid, OneModel)
 
         'New model group
 
@@ -52,7 +52,7 @@ Namespace SVSFEModels
             ' Only the RECENTMODEL option looks at the file records, and the model passes when one
             ' record holds its GUID.
             If GlobalSettings.SYMENIA_Config.displayModelRecentOption = MODEL_RECENT.RECENTMODEL Then
-                For Each theRecord As SYMENIABaseClass.SYMENIAGlobalConfig.FILE_RECORD In GlobalSettings.SYMENIA_Config(False)
+                For Each theRecord As SYMENIABaseClass.SYMENIAGlobalConfig.FILE_RECORD In GlobalSettings.SYMENIA_Config.RecentFileList(False)
                     If theRecord.modelGUID = aModel.ModelGUID Then
                         Return True
                     End If
@@ -633,14 +633,14 @@ Namespace SVSFEModels
         ''' </summary>
         Public Shared Function GetModelFileGUID(strFilePath As String, ByRef ProjectID As String) As Guid
             Dim ID As Guid = Guid.Empty
-            Dim aNavi As XPath.XPathNavigator = Nothing
+            Dim aNavi As System.Xml.XPath.XPathNavigator = Nothing
 
             Try
                 If Not String.IsNullOrEmpty(strFilePath) AndAlso IO.File.Exists(strFilePath) Then
-                    Dim xPathDoc As XPath.XPathDocument = Nothing
+                    Dim xPathDoc As System.Xml.XPath.XPathDocument = Nothing
 
                     Try
-                        xPathDoc = New XPath.XPathDocument(strFilePath)
+                        xPathDoc = New System.Xml.XPath.XPathDocument(strFilePath)
                     Catch ex As Exception
                         ' The outer handler catches this FormatException, so callers only ever see
                         ' Guid.Empty.

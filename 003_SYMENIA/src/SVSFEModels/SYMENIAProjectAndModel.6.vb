@@ -23,27 +23,27 @@ Partial Public Class SYMENIAProjectAndModel
         ''' Serialized as a ModelProcess_List element whose items are ModelProcessList elements,
         ''' each holding an SYMENIA_SOFTWARE name.
         ''' </summary>
-        <XmlArray("ModelProcess_List")> <XmlArrayItem("ModelProcessList", Type:=GetType(GlobalSettings.SYMENIA_SOFTWARE))> Public ModelProcessDetailsList As ArrayList
+        ' <XmlArray("ModelProcess_List")> <XmlArrayItem("ModelProcessList", Type:=GetType(GlobalSettings.SYMENIA_SOFTWARE))> Public ModelProcessDetailsList As ArrayList
 
         ''' <summary>
         ''' This and the other XmlIgnore fields are not written when the entry is serialized. A
         ''' deserialized entry holds their initializer values: -1, "" or the enum default.
         ''' </summary>
-        <XmlIgnore()> Public OnlineModelId As Integer = -1
+        ' <XmlIgnore()> Public OnlineModelId As Integer = -1
 
-        <XmlIgnore()> Public ModelProjectSequence As Integer = -1
-        <XmlIgnore()> Public ModelGroupSequence As Integer = -1
+        ' <XmlIgnore()> Public ModelProjectSequence As Integer = -1
+        ' <XmlIgnore()> Public ModelGroupSequence As Integer = -1
 
 
-        <XmlIgnore()> Public ModelUnitType As GeneralDEF.UNIT_TYPE
-        <XmlIgnore()> Public ModelTimeUnit As String = ""
+        ' <XmlIgnore()> Public ModelUnitType As GeneralDEF.UNIT_TYPE
+        ' <XmlIgnore()> Public ModelTimeUnit As String = ""
 
         ''' <summary>
         ''' XmlSerializer cannot serialize Dictionary types, so these must stay XmlIgnore for the
         ''' serializer to be built. After deserialization they are Nothing.
         ''' </summary>
-        <XmlIgnore()> Public ModelLinkInfoList As Dictionary(Of Guid, SYMENIAModelLink)
-        <XmlIgnore()> Public MaterialInfoList As Dictionary(Of Guid, List(Of String))
+        ' <XmlIgnore()> Public ModelLinkInfoList As Dictionary(Of Guid, SYMENIAModelLink)
+        ' <XmlIgnore()> Public MaterialInfoList As Dictionary(Of Guid, List(Of String))
 
         'constructor
         Public Sub New(ByVal navigator As XPathNavigator, ByVal filePathAndName As String)
@@ -700,7 +700,7 @@ Partial Public Class SYMENIAProjectAndModel
         ''' Clears only the per-type result counts; NumVerificationGraphs and
         ''' NumVerResults_ExternalData keep their values.
         ''' </summary>
-        Private Sub ResetVerificationResultsStatistics()
+        Friend Sub ResetVerificationResultsStatistics()
             Me.NumVerResults_Flux = 0
             Me.NumVerResults_BoundaryFlux = 0
             Me.NumVerResults_SurfaceFlux = 0

@@ -22,20 +22,20 @@ Partial Public Class SYMENIAProjectAndModel
         ''' These element names are what stored XML uses. Items are declared as SYMENIA_SOFTWARE so
         ''' the serializer can write and read the untyped ArrayList.
         ''' </summary>
-        <XmlArray("ModelProcess_List")>
-        <XmlArrayItem("ModelProcessList", GetType(GlobalSettings.SYMENIA_SOFTWARE))>
-        Public ModelProcessDetailsList As ArrayList
+        ' <XmlArray("ModelProcess_List")>
+        ' <XmlArrayItem("ModelProcessList", GetType(GlobalSettings.SYMENIA_SOFTWARE))>
+        ' Public ModelProcessDetailsList As ArrayList
         ''' <summary>
         ''' XmlIgnore fields are not written to or read from XML, so they must be set after loading.
         ''' </summary>
-        <XmlIgnore>
-        Public ModelProjectSequence As Integer
-        <XmlIgnore>
-        Public ModelGroupGUID As Guid
-        <XmlIgnore>
-        Public ModelUnitType As GeneralDEF.UNIT_TYPE
-        <XmlIgnore>
-        Public ModelTimeUnit As String
+        ' <XmlIgnore>
+        ' Public ModelProjectSequence As Integer
+        ' <XmlIgnore>
+        ' Public ModelGroupGUID As Guid
+        ' <XmlIgnore>
+        ' Public ModelUnitType As GeneralDEF.UNIT_TYPE
+        ' <XmlIgnore>
+        ' Public ModelTimeUnit As String
 
         ''' <summary>
         ''' Only update OneModel values

@@ -490,7 +490,7 @@ Namespace SVSFEModels
 
                         ' Folders are de-duplicated per project, so ten models in one folder give
                         ' one path.
-                        For Each mID In kvp.Value()
+                        For Each mID As Guid In kvp.Value()
                             amod = ModelDic(mID)
                             If amod IsNot Nothing Then
                                 ProjectFolder = OneModel.GetModelParentFolderV2(projectID, amod.FilePathAndName)

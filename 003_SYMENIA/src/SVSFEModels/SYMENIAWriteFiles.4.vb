@@ -17,7 +17,7 @@ Partial Public Class SYMENIAWriteFiles
     ''' It returns True only when the whole table has been written; every other path shows a message
     ''' box and returns False.
     ''' </summary>
-    Public Shared Function Write_RHADetailedTableFile(ByVal svDataSource As SYMENIA.Models.SYMENIAFrontEndModelSource, ByVal lngCBCIndex As Integer, ByVal strFileName As String, ByVal intMinMax As Integer, ByVal defaultMsgTitle As String, ByVal currentSection As String) As Boolean
+    Public Shared Function Write_RHADetailedTableFile(ByVal svDataSource As SYMENIA.SVSFEModels.SYMENIAFrontEndModelSource, ByVal lngCBCIndex As Integer, ByVal strFileName As String, ByVal intMinMax As Integer, ByVal defaultMsgTitle As String, ByVal currentSection As String) As Boolean
 
         Dim sr As StreamWriter = Nothing
         Dim lngCBCIndexFound As Integer
@@ -38,7 +38,7 @@ Partial Public Class SYMENIAWriteFiles
                 ' returns before the StreamWriter is created, which means no file is created or
                 ' overwritten for a one-point dataset.
                 If objClimate.RHAMinMaxDataList.Count < 2 Then
-                    MessageBox.Show(Language.Translate("RelativeHumidityDataMustHaveAtLeast2PointsForClimateDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "RH"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    MessageBox.Show(GlobalSettings.Language.Translate("RelativeHumidityDataMustHaveAtLeast2PointsForClimateDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "RH"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Return False
                 End If
 
@@ -133,14 +133,14 @@ Partial Public Class SYMENIAWriteFiles
                 Return True
 
             Else
-                MessageBox.Show(Language.Translate("MissingRelativeHumidityDataForDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "RH"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(GlobalSettings.Language.Translate("MissingRelativeHumidityDataForDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "RH"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return False
             End If
 
         Catch ex As Exception
             ' Any exception, including an I/O failure while opening or writing, is shown in full
             ' and turned into a False result.
-            MessageBox.Show(ex.ToString, defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "RH"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.ToString, defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "RH"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         Finally
             If sr IsNot Nothing Then
@@ -159,7 +159,7 @@ Partial Public Class SYMENIAWriteFiles
     ''' The output name is derived from the model and dataset. ModelID "M1" with index 3 gives
     ''' "M1_Wind_3.tbd".
     ''' </summary>
-    Public Shared Function Write_WindTableFile(ByVal svDataSource As SYMENIA.Models.SYMENIAFrontEndModelSource, ByVal lngCBCIndex As Integer, ByVal defaultMsgTitle As String, ByVal currentSection As String) As Boolean
+    Public Shared Function Write_WindTableFile(ByVal svDataSource As SYMENIA.SVSFEModels.SYMENIAFrontEndModelSource, ByVal lngCBCIndex As Integer, ByVal defaultMsgTitle As String, ByVal currentSection As String) As Boolean
 
         Dim strOutputFileName As String
         Dim writer As StreamWriter = Nothing
@@ -180,7 +180,7 @@ Partial Public Class SYMENIAWriteFiles
                 ' Rejects a one-point dataset before the StreamWriter exists, so no file is
                 ' touched.
                 If objClimate.WindDataList.Count < 2 Then
-                    MessageBox.Show(Language.Translate("WindSpeedDataMustHaveAtLeast2PointsForClimateDataset{param1}", objClimate.CBCName) & "!", Language.Translate("{param1} - {param2} - WriteWindSpeedTableFile", defaultMsgTitle, currentSection), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    MessageBox.Show(GlobalSettings.Language.Translate("WindSpeedDataMustHaveAtLeast2PointsForClimateDataset{param1}", objClimate.CBCName) & "!", GlobalSettings.Language.Translate("{param1} - {param2} - WriteWindSpeedTableFile", defaultMsgTitle, currentSection), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Return False
                 End If
 
@@ -204,7 +204,7 @@ Partial Public Class SYMENIAWriteFiles
                 SYMENIA.SYMENIAUtilities.Algorithms.QuickSortIncreasing_ForDoubleList(T_List, wind_List, 0, T_List.Count - 1)
                 ' Two rows sharing one time stop the write and return False.
                 If SYMENIA.SYMENIAUtilities.Algorithms.DuplicatePresent(T_List) Then
-                    MessageBox.Show(Language.Translate("TR_DuplicateDataIn{param1}TableValues", "Wind"), defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "Wind"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    MessageBox.Show(GlobalSettings.Language.Translate("TR_DuplicateDataIn{param1}TableValues", "Wind"), defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "Wind"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Return False
                 End If
 
@@ -253,12 +253,12 @@ Partial Public Class SYMENIAWriteFiles
 
             Else
                 ' Reached when the lookup fails or the dataset has no wind records.
-                MessageBox.Show(Language.Translate("MissingWindSpeedDataForDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "Wind"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(GlobalSettings.Language.Translate("MissingWindSpeedDataForDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "Wind"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return False
             End If
 
         Catch ex As Exception
-            MessageBox.Show(ex.ToString, defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "Wind"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.ToString, defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "Wind"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         Finally
             If writer IsNot Nothing Then
@@ -277,7 +277,7 @@ Partial Public Class SYMENIAWriteFiles
     ''' Writes the minimum (intMinMax = 0) or maximum (any other value) wind column for dataset
     ''' lngCBCIndex into strFileName. Returns True only after the whole table is written.
     ''' </summary>
-    Public Shared Function Write_WindDetailedTableFile(ByVal svDataSource As SYMENIA.Models.SYMENIAFrontEndModelSource, ByVal lngCBCIndex As Integer, ByVal strFileName As String, ByVal intMinMax As Integer, ByVal defaultMsgTitle As String, ByVal currentSection As String) As Boolean
+    Public Shared Function Write_WindDetailedTableFile(ByVal svDataSource As SYMENIA.SVSFEModels.SYMENIAFrontEndModelSource, ByVal lngCBCIndex As Integer, ByVal strFileName As String, ByVal intMinMax As Integer, ByVal defaultMsgTitle As String, ByVal currentSection As String) As Boolean
 
         Dim sr As StreamWriter = Nothing
         Dim lngCBCIndexFound As Integer
@@ -294,7 +294,7 @@ Partial Public Class SYMENIAWriteFiles
 
                 ' Rejects a one-point dataset before the file is opened.
                 If objClimate.WindMinMaxDataList.Count < 2 Then
-                    MessageBox.Show(Language.Translate("WindSpeedDataMustHaveAtLeast2PointsForClimateDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "Wind Speed"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    MessageBox.Show(GlobalSettings.Language.Translate("WindSpeedDataMustHaveAtLeast2PointsForClimateDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "Wind Speed"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Return False
                 End If
 
@@ -371,12 +371,12 @@ Partial Public Class SYMENIAWriteFiles
                 Return True
 
             Else
-                MessageBox.Show(Language.Translate("MissingWindSpeedDataForDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "Wind Speed"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(GlobalSettings.Language.Translate("MissingWindSpeedDataForDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "Wind Speed"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return False
             End If
 
         Catch ex As Exception
-            MessageBox.Show(ex.ToString, defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "Wind Speed"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.ToString, defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "Wind Speed"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         Finally
             If sr IsNot Nothing Then
@@ -395,7 +395,7 @@ Partial Public Class SYMENIAWriteFiles
     ''' Writes the radiation table for one dataset to ModelID_QN_index.tbd, overwriting any existing
     ''' file.
     ''' </summary>
-    Public Shared Function Write_QNTableFile(ByVal svDataSource As SYMENIA.Models.SYMENIAFrontEndModelSource, ByVal lngCBCIndex As Integer, ByVal defaultMsgTitle As String, ByVal currentSection As String) As Boolean
+    Public Shared Function Write_QNTableFile(ByVal svDataSource As SYMENIA.SVSFEModels.SYMENIAFrontEndModelSource, ByVal lngCBCIndex As Integer, ByVal defaultMsgTitle As String, ByVal currentSection As String) As Boolean
 
         Dim strOutputFileName As String
         Dim writer As StreamWriter = Nothing
@@ -413,7 +413,7 @@ Partial Public Class SYMENIAWriteFiles
 
                 ' Rejects a one-point dataset before the file is opened.
                 If objClimate.QNDataList.Count < 2 Then
-                    MessageBox.Show(Language.Translate("RadiationDataMustHaveAtLeast2PointsForClimateDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "Qn"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    MessageBox.Show(GlobalSettings.Language.Translate("RadiationDataMustHaveAtLeast2PointsForClimateDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "Qn"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Return False
                 End If
 
@@ -437,7 +437,7 @@ Partial Public Class SYMENIAWriteFiles
                 SYMENIA.SYMENIAUtilities.Algorithms.QuickSortIncreasing_ForDoubleList(T_List, QN_List, 0, T_List.Count - 1)
                 ' Two rows sharing one time stop the write and return False.
                 If SYMENIA.SYMENIAUtilities.Algorithms.DuplicatePresent(T_List) Then
-                    MessageBox.Show(Language.Translate("TR_DuplicateDataIn{param1}TableValues", "Qn"), defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "Qn"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    MessageBox.Show(GlobalSettings.Language.Translate("TR_DuplicateDataIn{param1}TableValues", "Qn"), defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "Qn"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Return False
                 End If
 
@@ -482,12 +482,12 @@ Partial Public Class SYMENIAWriteFiles
                 Return True
 
             Else
-                MessageBox.Show(Language.Translate("MissingNetRadiationDataForDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "Qn"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(GlobalSettings.Language.Translate("MissingNetRadiationDataForDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "Qn"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return False
             End If
 
         Catch ex As Exception
-            MessageBox.Show(ex.ToString, defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "Qn"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.ToString, defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "Qn"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         Finally
             If writer IsNot Nothing Then
@@ -506,7 +506,7 @@ Partial Public Class SYMENIAWriteFiles
     ''' Writes the minimum (intMinMax = 0) or maximum (any other value) radiation column for dataset
     ''' lngCBCIndex into strFileName.
     ''' </summary>
-    Public Shared Function Write_QNDetailedTableFile(ByVal svDataSource As SYMENIA.Models.SYMENIAFrontEndModelSource, ByVal lngCBCIndex As Integer, ByVal strFileName As String, ByVal intMinMax As Integer, ByVal defaultMsgTitle As String, ByVal currentSection As String) As Boolean
+    Public Shared Function Write_QNDetailedTableFile(ByVal svDataSource As SYMENIA.SVSFEModels.SYMENIAFrontEndModelSource, ByVal lngCBCIndex As Integer, ByVal strFileName As String, ByVal intMinMax As Integer, ByVal defaultMsgTitle As String, ByVal currentSection As String) As Boolean
 
         Dim sr As StreamWriter = Nothing
         Dim lngCBCIndexFound As Integer
@@ -523,7 +523,7 @@ Partial Public Class SYMENIAWriteFiles
 
                 ' Rejects a one-point dataset before the file is opened.
                 If objClimate.QNDetailedDataList.Count < 2 Then
-                    MessageBox.Show(Language.Translate("RadiationDataMustHaveAtLeast2PointsForClimateDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "Qn"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    MessageBox.Show(GlobalSettings.Language.Translate("RadiationDataMustHaveAtLeast2PointsForClimateDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "Qn"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Return False
                 End If
 
@@ -601,12 +601,12 @@ Partial Public Class SYMENIAWriteFiles
                 Return True
 
             Else
-                MessageBox.Show(Language.Translate("MissingNetRadiationDataForDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "Qn"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(GlobalSettings.Language.Translate("MissingNetRadiationDataForDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "Qn"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return False
             End If
 
         Catch ex As Exception
-            MessageBox.Show(ex.ToString, defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "Qn"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.ToString, defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "Qn"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         Finally
             If sr IsNot Nothing Then
@@ -625,7 +625,7 @@ Partial Public Class SYMENIAWriteFiles
     ''' Writes the potential evaporation table to ModelID_PE_index.tbd. Here the offset and the
     ''' switch that enables it come from the caller, not from the dataset.
     ''' </summary>
-    Public Shared Function Write_PETableFile(ByVal svDataSource As SYMENIA.Models.SYMENIAFrontEndModelSource, ByVal lngCBCIndex As Integer,
+    Public Shared Function Write_PETableFile(ByVal svDataSource As SYMENIA.SVSFEModels.SYMENIAFrontEndModelSource, ByVal lngCBCIndex As Integer,
                                              ByVal blnOffset As Boolean, ByVal dblPEOffset As Double,
                                              ByVal defaultMsgTitle As String, ByVal currentSection As String) As Boolean
 
@@ -661,7 +661,7 @@ Partial Public Class SYMENIAWriteFiles
                     SYMENIA.SYMENIAUtilities.Algorithms.QuickSortIncreasing_ForDoubleList(T_List2, Value_List2, 0, T_List2.Count - 1)
                     ' Two rows sharing one time stop the write and return False.
                     If SYMENIA.SYMENIAUtilities.Algorithms.DuplicatePresent(T_List2) Then
-                        MessageBox.Show(Language.Translate("TR_DuplicateDataIn{param1}TableValues", "PE"), defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "PE"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                        MessageBox.Show(GlobalSettings.Language.Translate("TR_DuplicateDataIn{param1}TableValues", "PE"), defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "PE"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         Return False
                     End If
 
@@ -708,7 +708,7 @@ Partial Public Class SYMENIAWriteFiles
 
                     Return True
                 Else
-                    MessageBox.Show(Language.Translate("PotentialEvaporationDataMustHaveAtLeast2PointsForClimateDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "PE"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show(GlobalSettings.Language.Translate("PotentialEvaporationDataMustHaveAtLeast2PointsForClimateDataset{param1}", objClimate.CBCName) & "!", defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "PE"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Return False
                 End If
             Else 'If CBC not found
@@ -717,7 +717,7 @@ Partial Public Class SYMENIAWriteFiles
         Catch ex As Exception
             ' Any exception is shown in full and turned into a False result. The writer is still
             ' closed afterwards in Finally.
-            MessageBox.Show(ex.ToString, defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "PE"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.ToString, defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "PE"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         Finally
             ' Close the text file

@@ -55,11 +55,11 @@ Partial Public Class SYMENIAWriteFiles
                 ' The water contents are sorted together with the temperatures so each pair stays
                 ' aligned. They are read at the same indices, so a water list shorter than the
                 ' temperature list makes Item throw into the Catch.
-                QuickSortIncreasing_ForDoubleList(newTitrxList, newTotWaterList, 0, newTitrxList.Count - 1)
+                SYMENIAUtilities.Algorithms.QuickSortIncreasing_ForDoubleList(newTitrxList, newTotWaterList, 0, newTitrxList.Count - 1)
 
                 '-- Check for Duplicate Temperature Values
-                If DuplicatePresent(newTitrxList) Then
-                    MessageBox.Show(Translate("TR_DuplicateDataIn{param1}TableValues", "m2i", Nothing, Nothing, Nothing, Nothing) & Environment.NewLine & Environment.NewLine & aSoil.SoilName, defaultMsgTitle & " - " & currentSection & " - " & Translate("TR_Write{param1}TableFile", "m2i", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                If SYMENIAUtilities.Algorithms.DuplicatePresent(newTitrxList) Then
+                    MessageBox.Show(GlobalSettings.Language.Translate("TR_DuplicateDataIn{param1}TableValues", "m2i", Nothing, Nothing, Nothing, Nothing) & Environment.NewLine & Environment.NewLine & aSoil.SoilName, defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "m2i", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Return False
                 End If
 
@@ -76,7 +76,7 @@ Partial Public Class SYMENIAWriteFiles
                     avgTitrxList.Add((lastTitrx + avTitrx) / 2.0)
                     avgdSitDTitrxList.Add((avSit_Sait - lastSait) / (avTitrx - lastTitrx))
                 Else
-                    MessageBox.Show(Translate("ZeroSlopeFoundOnTheUnfrozenSaturationCurveForMaterial{param1}", aSoil.SoilName, Nothing, Nothing, Nothing, Nothing) & "!", defaultMsgTitle & " - " & currentSection & " - " & Translate("TR_Write{param1}TableFile", "m2i", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show(GlobalSettings.Language.Translate("ZeroSlopeFoundOnTheUnfrozenSaturationCurveForMaterial{param1}", aSoil.SoilName, Nothing, Nothing, Nothing, Nothing) & "!", defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "m2i", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Error)
                     ' Leaving the loop keeps the pairs already computed. The count check below
                     ' alone decides whether the file is written.
                     Exit For
@@ -87,7 +87,7 @@ Partial Public Class SYMENIAWriteFiles
             If avgTitrxList.Count <= 1 Then
                 ' Fewer than two slopes means fewer than three points. With zero or one point the
                 ' loop above never runs and the list stays empty.
-                MessageBox.Show(Translate("UnfrozenSaturationCurveMustHaveAtLeastThreePointsInATransientAnalysisForMaterial{param1}", aSoil.SoilName, Nothing, Nothing, Nothing, Nothing) & "!", defaultMsgTitle & " - " & currentSection & " - " & Translate("TR_Write{param1}TableFile", "m2i", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                MessageBox.Show(GlobalSettings.Language.Translate("UnfrozenSaturationCurveMustHaveAtLeastThreePointsInATransientAnalysisForMaterial{param1}", aSoil.SoilName, Nothing, Nothing, Nothing, Nothing) & "!", defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "m2i", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Return False
             End If
 
@@ -139,7 +139,7 @@ Partial Public Class SYMENIAWriteFiles
             Return True
 
         Catch excepErr As Exception
-            MessageBox.Show(excepErr.ToString(), defaultMsgTitle & " - " & currentSection & " - " & Translate("TR_Write{param1}TableFile", "m2i", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(excepErr.ToString(), defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "m2i", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         Finally
             ' Finally runs on every Return, so the writer is closed even when an early Return
@@ -188,11 +188,11 @@ Partial Public Class SYMENIAWriteFiles
 
                 ' The header line was already written from the unsorted count. Sorting does not
                 ' change the count, so the header still matches the number of values written.
-                QuickSortIncreasing_ForDoubleList(newTitrxList, newTotWaterList, 0, newTitrxList.Count - 1)
+                SYMENIAUtilities.Algorithms.QuickSortIncreasing_ForDoubleList(newTitrxList, newTotWaterList, 0, newTitrxList.Count - 1)
 
                 '--- Check for Duplicate Temperature Values
-                If DuplicatePresent(newTitrxList) Then
-                    MessageBox.Show(Translate("TR_DuplicateDataIn{param1}TableValues", "USAT", Nothing, Nothing, Nothing, Nothing) & Environment.NewLine & Environment.NewLine & aSoil.SoilName, defaultMsgTitle & " - " & currentSection & " - " & Translate("TR_Write{param1}TableFile", "USAT", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                If SYMENIAUtilities.Algorithms.DuplicatePresent(newTitrxList) Then
+                    MessageBox.Show(GlobalSettings.Language.Translate("TR_DuplicateDataIn{param1}TableValues", "USAT", Nothing, Nothing, Nothing, Nothing) & Environment.NewLine & Environment.NewLine & aSoil.SoilName, defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "USAT", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Return False
                 End If
 
@@ -233,12 +233,12 @@ Partial Public Class SYMENIAWriteFiles
                 Return True
 
             Else
-                MessageBox.Show(Translate("TheUnfrozenSaturationCurveMustHaveAtLeast2PointsForMaterial{param1}", aSoil.SoilName, Nothing, Nothing, Nothing, Nothing) & "!", defaultMsgTitle & " - " & currentSection & " - " & Translate("TR_Write{param1}TableFile", "USAT", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                MessageBox.Show(GlobalSettings.Language.Translate("TheUnfrozenSaturationCurveMustHaveAtLeast2PointsForMaterial{param1}", aSoil.SoilName, Nothing, Nothing, Nothing, Nothing) & "!", defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "USAT", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Return False
             End If
 
         Catch excepErr As Exception
-            MessageBox.Show(excepErr.ToString(), defaultMsgTitle & " - " & currentSection & " - " & Translate("TR_Write{param1}TableFile", "USAT", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(excepErr.ToString(), defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "USAT", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         Finally
             If newTableFile IsNot Nothing Then newTableFile.Close()
@@ -281,11 +281,11 @@ Partial Public Class SYMENIAWriteFiles
                 ' temperature. It must be at least as long as HCte for the paired sort and the
                 ' writes below.
                 newVHCList = New List(Of Double)(aSoil.SoilData.HCvhc)
-                QuickSortIncreasing_ForDoubleList(newTeList, newVHCList, 0, newTeList.Count - 1)
+                SYMENIAUtilities.Algorithms.QuickSortIncreasing_ForDoubleList(newTeList, newVHCList, 0, newTeList.Count - 1)
 
                 '--- Check for Duplicate Temperature Values
-                If DuplicatePresent(newTeList) Then
-                    MessageBox.Show(Translate("TR_DuplicateDataIn{param1}TableValues", "HC", Nothing, Nothing, Nothing, Nothing) & Environment.NewLine & Environment.NewLine & aSoil.SoilName, defaultMsgTitle & " - " & currentSection & " - " & Translate("TR_Write{param1}TableFile", "HC", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                If SYMENIAUtilities.Algorithms.DuplicatePresent(newTeList) Then
+                    MessageBox.Show(GlobalSettings.Language.Translate("TR_DuplicateDataIn{param1}TableValues", "HC", Nothing, Nothing, Nothing, Nothing) & Environment.NewLine & Environment.NewLine & aSoil.SoilName, defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "HC", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Return False
                 End If
 
@@ -324,12 +324,12 @@ Partial Public Class SYMENIAWriteFiles
                 Return True
 
             Else
-                MessageBox.Show(Translate("TR_TheHeatCapacityCurveMustHaveAtLeast2PointsForMaterial{param1}", aSoil.SoilName, Nothing, Nothing, Nothing, Nothing) & "!", defaultMsgTitle & " - " & currentSection & " - " & Translate("TR_Write{param1}TableFile", "HC", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                MessageBox.Show(GlobalSettings.Language.Translate("TR_TheHeatCapacityCurveMustHaveAtLeast2PointsForMaterial{param1}", aSoil.SoilName, Nothing, Nothing, Nothing, Nothing) & "!", defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "HC", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Return False
             End If
 
         Catch excepErr As Exception
-            MessageBox.Show(excepErr.ToString(), defaultMsgTitle & " - " & currentSection & " - " & Translate("TR_Write{param1}TableFile", "HC", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(excepErr.ToString(), defaultMsgTitle & " - " & currentSection & " - " & GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "HC", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         Finally
             If newTableFile IsNot Nothing Then newTableFile.Close()

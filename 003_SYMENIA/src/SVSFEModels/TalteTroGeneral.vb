@@ -137,7 +137,7 @@ Namespace SVSFEModels
             Return (_waterNormalViscosity > 0 AndAlso Not Single.IsNaN(_waterNormalViscosity))
         End Function
         Public Function Clone() As Object Implements ICloneable.Clone
-            Return CType(CloneObject(Me), TalteTroGeneral)
+            Return CType(SYMENIAUtilities.Miscelllaneous.CloneObject(Me), TalteTroGeneral)
         End Function
     End Class
 

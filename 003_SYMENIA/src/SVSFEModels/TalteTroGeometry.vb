@@ -155,7 +155,7 @@ Namespace SVSFEModels
         End Function
 
         Public Function Clone() As Object Implements ICloneable.Clone
-            Return CType(CloneObject(Me), TalteTroGeometry)
+            Return CType(SYMENIAUtilities.Miscelllaneous.CloneObject(Me), TalteTroGeometry)
         End Function
 
         ''' <summary>

@@ -50,7 +50,7 @@ Namespace SVSFEModels
         End Function
 
         Public Function Clone() As Object Implements ICloneable.Clone
-            Return CType(CloneObject(Me), TalteTroMaterial)
+            Return CType(SYMENIAUtilities.Miscelllaneous.CloneObject(Me), TalteTroMaterial)
         End Function
 
         ''' <summary>

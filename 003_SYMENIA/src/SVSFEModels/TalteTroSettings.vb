@@ -36,7 +36,7 @@ Namespace SVSFEModels
         ''' TalteTroSettings.
         ''' </summary>
         Public Function Clone() As Object Implements ICloneable.Clone
-            Return CType(CloneObject(Me), TalteTroSettings)
+            Return CType(SYMENIAUtilities.Miscelllaneous.CloneObject(Me), TalteTroSettings)
         End Function
 
         Dim _pileType As PILE_TYPE

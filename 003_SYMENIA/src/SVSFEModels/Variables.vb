@@ -780,7 +780,7 @@ Namespace SVSFEModels
 					' The initial head counts as missing only when scope is None and type is
 					' Default together. Setting either one is enough to pass.
 					If SeepVariables.GetVariableNeedsh0(strVariable) = True Then
-						If svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head).ICScope = SYMENIAInitialConditions.IC_SCOPE.None AndAlso svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head).ICType = SYMENIAInitialConditions.IC_TYPE.Default Then
+						If svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head).ICScope = SYMENIAInitialConditions.IC_SCOPE.None AndAlso svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head).ICType = SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.NONE Then
 							If blnMsg = True Then
 								MessageBox.Show(GlobalSettings.Language.Translate("TR_TheinitialHeadOptionMustNotBeNoneInOrderToOutputVariable{param1}{param2}", strVariable, strTitle), strHeader & " " & GlobalSettings.Language.Translate("TR_CheckVariables"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 							End If
@@ -943,7 +943,7 @@ Namespace SVSFEModels
 					' The temperature can come from an initial temperature condition or from
 					' coupled SVHeat. The check fails only when neither is present and the
 					' variable needs it.
-					If svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVAirFlow_Temperature).ICScope = SYMENIAInitialConditions.IC_SCOPE.None AndAlso svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVAirFlow_Temperature).ICType = SYMENIAInitialConditions.IC_TYPE.Default AndAlso
+					If svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVAirFlow_Temperature).ICScope = SYMENIAInitialConditions.IC_SCOPE.None AndAlso svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVAirFlow_Temperature).ICType = SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.NONE AndAlso
 						svDataSource.HasSVHeat = False AndAlso SYMENIA.SVSFEModels.SVAirFlow.AirFlowVariables.GetVariableNeedsCT(strVariable) = True Then
 						If blnMsg = True Then
 							MessageBox.Show(GlobalSettings.Language.Translate("TheVariable{param1}RequiresTheTemperatureToBeProvidedToBeOutput", strVariable), GlobalSettings.Language.Translate("VariableRequirements"), MessageBoxButtons.OK, MessageBoxIcon.Information)

@@ -72,6 +72,13 @@ Public Class LicenseManager
                 _productPLAXISLE = product
                 _runstatus = _client.StartLicense(handle, _productPLAXISLE, projectID, _usagePLAXISLE)
         End Select
+        ' A refused start keeps no product, so only a granted licence counts as licensed.
+        If _runstatus <> CType(1001, LicenseRunStatus) AndAlso _runstatus <> CType(1002, LicenseRunStatus) Then
+            If _productPRINOTEC2D Is product Then _productPRINOTEC2D = Nothing
+            If _productGEOSELECT Is product Then _productGEOSELECT = Nothing
+            If _productSVDESIGNER Is product Then _productSVDESIGNER = Nothing
+            If _productPLAXISLE Is product Then _productPLAXISLE = Nothing
+        End If
 
         NLog.LogManager.GetCurrentClassLogger.Info("Starting license for """ & VendorCode.BentleyProductName(productID, GlobalSettings.SYMENIA_SOFTWARE.NULL, False) & """ {" & productID & "} returned status " & System.Enum.GetName(GetType(LicenseRunStatus), _runstatus) & " {" & _runstatus & "}")
 

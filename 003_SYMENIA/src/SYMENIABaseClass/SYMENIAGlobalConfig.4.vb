@@ -834,7 +834,7 @@ Partial Public Class SYMENIAGlobalConfig
 
         ' The first entry of SYMENIALanguages is the fallback, so that list must hold at least one
         ' entry.
-        Return ReadRegistryKey(REGKEY_USER_LANGUAGE, REGISTRY_ADMIN_BEHAVIOR.USER_WITH_ADMIN_DEFAULT, SYMENIALanguages(0))
+        Return ReadRegistryKey(REGKEY_USER_LANGUAGE, REGISTRY_ADMIN_BEHAVIOR.USER_WITH_ADMIN_DEFAULT, GlobalSettings.SYMENIALanguages(0))
 
     End Function
 

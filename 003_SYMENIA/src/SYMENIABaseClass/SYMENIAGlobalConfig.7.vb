@@ -648,7 +648,7 @@ Partial Public Class SYMENIAGlobalConfig
    ''' </summary>
    Public Sub UseDefault()
       Try
-         Dim xmlKey As Microsoft.Win32.RegistryKey = SYMENIAGlobalConfig.FindUserRegistryKey(True)
+         Dim xmlKey As Microsoft.Win32.RegistryKey = FindUserRegistryKey(True)
          If (xmlKey IsNot Nothing) Then
             Dim propertyNames() As String = xmlKey.GetValueNames()
             For Each p As String In propertyNames

@@ -147,7 +147,7 @@ Namespace SYMENIAEntities
             ' Without a canvas, _positionCache keeps its previous value, which may be Nothing.
             If Nothing IsNot CanvasCache Then
 
-                Dim projectedPoints As Geometry.Polygon3d = CanvasCache.FromLocal(LocalPoints)
+                Dim projectedPoints As Polygon3d = CanvasCache.FromLocal(LocalPoints)
 
                 ApplyPlanViewSpec(projectedPoints)
 

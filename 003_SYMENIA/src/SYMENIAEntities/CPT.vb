@@ -207,7 +207,7 @@ Namespace SYMENIAEntities
 
             For ix = 0 To Samples.Count - 1
                 Dim pt As New Vec3(Position.X, Position.Y, TopElevation - Samples(ix).depth)
-                out(ix) = New ValueScatter() With {
+                out(ix) = New SVCommon.Geometry.ValueScatter() With {
                     .Point = pt,
                     .Value = Samples(ix).value
                     }

@@ -53,10 +53,10 @@ Namespace SYMENIAEntities
         ''' <summary>
         ''' Points which represent a series of samples down a ConeTec CPTu hole.
         ''' </summary>
-        Public Function GetValues() As ValueScatter() Implements IVec3ValueData.GetValues
+        Public Function GetValues() As SVCommon.Geometry.ValueScatter() Implements IVec3ValueData.GetValues
             ' The array has exactly Samples.Count entries. An empty Samples list gives a
             ' zero-length array, not Nothing.
-            Dim vals As ValueScatter() = New ValueScatter(Samples.Count - 1) {}
+            Dim vals As SVCommon.Geometry.ValueScatter() = New SVCommon.Geometry.ValueScatter(Samples.Count - 1) {}
 
             For i As Integer = 0 To Samples.Count - 1
                 ' Every point shares the hole's X and Y, and only Z varies, so the scatter is one
@@ -66,7 +66,7 @@ Namespace SYMENIAEntities
 
                 ' SampleCsvProxy starts MidZ and PercentFines at NaN, so a field the importer
                 ' never sets carries NaN into this point and value.
-                vals(i) = New ValueScatter With {
+                vals(i) = New SVCommon.Geometry.ValueScatter With {
                 .Point = point,
                 .Value = Samples(i).PercentFines}
 

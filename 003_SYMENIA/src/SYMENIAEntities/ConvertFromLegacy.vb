@@ -44,7 +44,7 @@ Public Module ConvertFromLegacy
                     ' The circle is approximated by cSeg evenly spaced points, for example 20
                     ' points 18 degrees apart. The last point stops one step short of 360 degrees,
                     ' and the closing edge is left implicit.
-                    Dim theta As Double = TWO_PI * psInd / cSeg
+                    Dim theta As Double = 2 * Math.PI * psInd / cSeg
                     ' Z carries the vertex index here, not a height. BuildRegionEntity resets
                     ' every Z to 0.
                     tPnts.Add(New Vector3d(theCircle.point0.X + theCircle.radius * Math.Cos(theta), theCircle.point0.Y + theCircle.radius * Math.Sin(theta), psInd))
@@ -416,7 +416,7 @@ Public Module ConvertFromLegacy
                                     ' For EVNERA a region layer of type WATER_TABLE is required,
                                     ' whatever its number. For other software, the first region is
                                     ' enough once the water table line is shown.
-                                    If GeneralCode.ShowWaterTableLine(FEDataSource) AndAlso rgn.RegionLayer_WaterPiezoType(sInd) = SVSFEModels.GeneralDEF.PIEZOLINE_TYPE.WATER_TABLE Then
+                                    If FEDataSource.Has_WaterTableLine() AndAlso rgn.RegionLayer_WaterPiezoType(sInd) = SVSFEModels.GeneralDEF.PIEZOLINE_TYPE.WATER_TABLE Then
                                         FEDataSource.WaterTableEntities(FEDataSource.WaterTableEntities.Count - 1).Visible =
                         FEDataSource.WaterTable3DInfoList.Item(indx).ShowSurface
                                         usedInModel = True
@@ -424,7 +424,7 @@ Public Module ConvertFromLegacy
                                     End If
                                 Next
                             Else
-                                If GeneralCode.ShowWaterTableLine(FEDataSource) Then
+                                If FEDataSource.Has_WaterTableLine() Then
                                     FEDataSource.WaterTableEntities(FEDataSource.WaterTableEntities.Count - 1).Visible =
                         FEDataSource.WaterTable3DInfoList.Item(indx).ShowSurface
                                     usedInModel = True
@@ -445,7 +445,7 @@ Public Module ConvertFromLegacy
                             End If
                         Else
                             ' A water table is hidden when it is unused, when there are no
-                            ' regions, or when ShowWaterTableLine is False.
+                            ' regions, or when Has_WaterTableLine is False.
                             FEDataSource.WaterTableEntities(FEDataSource.WaterTableEntities.Count - 1).Visible = False
                         End If
 
@@ -489,14 +489,14 @@ Public Module ConvertFromLegacy
                                 Dim rgn As OneRegion = CType(FEDataSource.RegionInfoList(rgnInd), OneRegion)
                                 If GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.EVNERA AndAlso rgn.RegionLayer_WaterPiezoNumber IsNot Nothing AndAlso rgn.RegionLayer_WaterPiezoNumber.Count > 0 Then
                                     For sInd As Integer = 0 To rgn.RegionLayer_WaterPiezoNumber.Count - 1
-                                        If GeneralCode.ShowWaterTableLine(FEDataSource) AndAlso rgn.RegionLayer_WaterPiezoType(sInd) = SVSFEModels.GeneralDEF.PIEZOLINE_TYPE.WATER_TABLE Then
+                                        If FEDataSource.Has_WaterTableLine() AndAlso rgn.RegionLayer_WaterPiezoType(sInd) = SVSFEModels.GeneralDEF.PIEZOLINE_TYPE.WATER_TABLE Then
                                             FEDataSource.WaterTableEntities(waterTableEntityIndex).Visible = FEDataSource.WaterTable3DInfoList_Final.Item(indx).ShowSurface
                                             usedInModel = True
                                             Exit For
                                         End If
                                     Next
                                 Else
-                                    If GeneralCode.ShowWaterTableLine(FEDataSource) Then
+                                    If FEDataSource.Has_WaterTableLine() Then
                                         FEDataSource.WaterTableEntities(waterTableEntityIndex).Visible = FEDataSource.WaterTable3DInfoList_Final.Item(indx).ShowSurface
                                         usedInModel = True
                                         Exit For
@@ -968,7 +968,7 @@ Public Module ConvertFromLegacy
                 FEDataSource.InternalEntities.Add(New GroupingEntity(60032, "Tension Cracks")) 'create the new entity
                 FEDataSource.RebuildEntityLookupCache()
             End If
-            Dim tensioCrack3D As New EvneRa.Common.Slope_DEF.Tension_Crack_3D
+            Dim tensioCrack3D As New SVSFEModels.EvneRa.Common.Slope_DEF.Tension_Crack_3D
             ' The back-end crack settings are used only in the back end, with a slope data source
             ' present and SlopeBackEnd set.
             If GlobalSettings.IsBackEnd AndAlso Not BEDataSource Is Nothing AndAlso Not BEDataSource.svBESlopeDataSource Is Nothing _
@@ -977,7 +977,7 @@ Public Module ConvertFromLegacy
             Else
                 tensioCrack3D = FEDataSource.slpSlope3D.Tension_Crack
             End If
-            If tensioCrack3D.TensionOption = EvneRa.Common.Constant.TENSION_CRACK_TYPE_3D.BY_Surface Then
+            If tensioCrack3D.TensionOption = SVSFEModels.EvneRa.Common.Constant.TENSION_CRACK_TYPE_3D.BY_Surface Then
                 Dim crackTensionSurface As OneSurface = tensioCrack3D.TensionCrackSurface
                 ' Returning here skips the lookup cache rebuild at the end.
                 If crackTensionSurface Is Nothing Then Return
@@ -1007,7 +1007,7 @@ Public Module ConvertFromLegacy
                         fEntity.Visible = crackTensionSurface.ShowSurface AndAlso FEDataSource.slpSlope3D.blnTensionCrack
                     End If
                 End If
-            ElseIf FEDataSource.slpSlope3D.Tension_Crack.TensionOption = EvneRa.Common.Constant.TENSION_CRACK_TYPE_3D.BY_Location Then
+            ElseIf FEDataSource.slpSlope3D.Tension_Crack.TensionOption = SVSFEModels.EvneRa.Common.Constant.TENSION_CRACK_TYPE_3D.BY_Location Then
                 ' A fresh key and name are made on every call, so the location crack never keeps
                 ' its key across rebuilds.
                 Dim surfaceKey As Integer = FEDataSource.GetUniqueIndexID()

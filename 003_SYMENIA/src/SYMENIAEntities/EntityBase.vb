@@ -447,7 +447,7 @@ Namespace SYMENIAEntities
         ''' <returns></returns>
         ''' <remarks>Quick way to determine if anything is selected for this mode</remarks>
         <Xml.Serialization.XmlIgnore()>
-        Default Public ReadOnly Property ContainsSelection(ByVal selectionMode As GeneralDEF.SelectionMode) As Boolean
+        Default Public ReadOnly Property ContainsSelection(ByVal selectionMode As SVSFEModels.GeneralDEF.SelectionMode) As Boolean
             Get
                 ' The array itself always exists with four slots; the per-slot check below is what
                 ' matters.
@@ -468,7 +468,7 @@ Namespace SYMENIAEntities
         ''' <returns></returns>
         ''' <remarks></remarks>
         <Xml.Serialization.XmlIgnore()>
-        Public ReadOnly Property NumSelectableValues(ByVal selectionMode As GeneralDEF.SelectionMode) As Integer
+        Public ReadOnly Property NumSelectableValues(ByVal selectionMode As SVSFEModels.GeneralDEF.SelectionMode) As Integer
             Get
                 ' The mode must be 0 to 3, or the array access throws. An unsized slot counts as 0
                 ' selectable values.
@@ -494,7 +494,7 @@ Namespace SYMENIAEntities
         ''' <value></value>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public ReadOnly Property NumSelectedValues(ByVal selectionMode As GeneralDEF.SelectionMode) As Integer
+        Public ReadOnly Property NumSelectedValues(ByVal selectionMode As SVSFEModels.GeneralDEF.SelectionMode) As Integer
             Get
                 Dim num As Integer = 0
                 ' Cost grows with the number of selectable values, because every index is visited.
@@ -511,7 +511,7 @@ Namespace SYMENIAEntities
         ''' <value></value>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Property Selected(ByVal selectionMode As GeneralDEF.SelectionMode, ByVal index As Integer) As Boolean
+        Public Property Selected(ByVal selectionMode As SVSFEModels.GeneralDEF.SelectionMode, ByVal index As Integer) As Boolean
             Get
                 ' An index past the sized length reads as not selected instead of throwing. A
                 ' negative index still reaches BitArray and throws.
@@ -533,7 +533,7 @@ Namespace SYMENIAEntities
         ''' <returns></returns>
         ''' <remarks></remarks>
         <Xml.Serialization.XmlIgnore()>
-        Public Property SelectionModeEnabled(ByVal selectionMode As GeneralDEF.SelectionMode) As Boolean
+        Public Property SelectionModeEnabled(ByVal selectionMode As SVSFEModels.GeneralDEF.SelectionMode) As Boolean
             Get
                 ' The mode must be 0 to 3, or the array access throws.
                 Return _selectionEnabled(selectionMode)
@@ -689,7 +689,7 @@ Namespace SYMENIAEntities
         ''' Update the contour ranges
         ''' </summary>
         ''' <remarks></remarks>
-        Public Overridable Sub UpdateContourRanges(ByVal reverseColorMap As Boolean, ByVal colorScheme As GeneralDEF.COLOR_SCHEME)
+        Public Overridable Sub UpdateContourRanges(ByVal reverseColorMap As Boolean, ByVal colorScheme As SVSFEModels.GeneralDEF.COLOR_SCHEME)
 
         End Sub
 
@@ -751,7 +751,7 @@ Namespace SYMENIAEntities
         ''' Any selection type
         ''' </summary>
         ''' <remarks></remarks>
-        Public Overridable Sub ClearSelection(ByVal selectionMode As GeneralDEF.SelectionMode)
+        Public Overridable Sub ClearSelection(ByVal selectionMode As SVSFEModels.GeneralDEF.SelectionMode)
             ' Bits are cleared but the length stays, so the selectable count does not change. The
             ' scene is not told.
             If _selectionValues(selectionMode) IsNot Nothing Then _selectionValues(selectionMode).SetAll(False)
@@ -906,8 +906,8 @@ Namespace SYMENIAEntities
         ''' <remarks></remarks>
         Public MustInherit Class SceneInterfaceBase
 
-            Public MustOverride Sub ApplySelectionToScene(ByVal selectionMode As GeneralDEF.SelectionMode)
-            Public MustOverride Sub ApplyHighlightToScene(ByVal selectionMode As GeneralDEF.SelectionMode, ByVal id As Integer)
+            Public MustOverride Sub ApplySelectionToScene(ByVal selectionMode As SVSFEModels.GeneralDEF.SelectionMode)
+            Public MustOverride Sub ApplyHighlightToScene(ByVal selectionMode As SVSFEModels.GeneralDEF.SelectionMode, ByVal id As Integer)
 
             ''' <summary>
             ''' The object is still the same but the visible location has Insert Delete or Update changed
@@ -943,7 +943,7 @@ Namespace SYMENIAEntities
 
 #Region "Rays"
         Public Class RayTraceQueryConfig
-            Public selectionMode As GeneralDEF.SelectionMode
+            Public selectionMode As SVSFEModels.GeneralDEF.SelectionMode
             Public pickOnlyVisible As Boolean = False
             Public checkFrustumInCells As Boolean = False
             ''' <summary>
@@ -1061,35 +1061,35 @@ Namespace SYMENIAEntities
         Protected Sub ResizeSelectionArrays(numPoints As Integer, numSegments As Integer, numFaces As Integer)
             ' The whole-object selection slot is a single bit. It is created once and never
             ' resized or removed.
-            If _selectionValues(GeneralDEF.SelectionMode.Selection) Is Nothing Then
-                _selectionValues(GeneralDEF.SelectionMode.Selection) = New System.Collections.BitArray(1, False)
+            If _selectionValues(SVSFEModels.GeneralDEF.SelectionMode.EntireObject) Is Nothing Then
+                _selectionValues(SVSFEModels.GeneralDEF.SelectionMode.EntireObject) = New System.Collections.BitArray(1, False)
             End If
 
             ' A count of zero or less drops the array, losing any selection for that mode.
             If numPoints <= 0 Then
-                _selectionValues(GeneralDEF.SelectionMode.Point) = Nothing
-            ElseIf _selectionValues(GeneralDEF.SelectionMode.Point) Is Nothing Then
-                _selectionValues(GeneralDEF.SelectionMode.Point) = New System.Collections.BitArray(numPoints, False)
-            ElseIf _selectionValues(GeneralDEF.SelectionMode.Point).Length <> numPoints Then
+                _selectionValues(SVSFEModels.GeneralDEF.SelectionMode.Points) = Nothing
+            ElseIf _selectionValues(SVSFEModels.GeneralDEF.SelectionMode.Points) Is Nothing Then
+                _selectionValues(SVSFEModels.GeneralDEF.SelectionMode.Points) = New System.Collections.BitArray(numPoints, False)
+            ElseIf _selectionValues(SVSFEModels.GeneralDEF.SelectionMode.Points).Length <> numPoints Then
                 ' Resizing keeps the bits at indices that still exist, and new bits start False.
                 ' Example: 5 points with index 4 selected, resized to 3, loses that selection.
-                _selectionValues(GeneralDEF.SelectionMode.Point).Length = numPoints
+                _selectionValues(SVSFEModels.GeneralDEF.SelectionMode.Points).Length = numPoints
             End If
 
             If numSegments <= 0 Then
-                _selectionValues(GeneralDEF.SelectionMode.Line) = Nothing
-            ElseIf _selectionValues(GeneralDEF.SelectionMode.Line) Is Nothing Then
-                _selectionValues(GeneralDEF.SelectionMode.Line) = New System.Collections.BitArray(numSegments, False)
-            ElseIf _selectionValues(GeneralDEF.SelectionMode.Line).Length <> numSegments Then
-                _selectionValues(GeneralDEF.SelectionMode.Line).Length = numSegments
+                _selectionValues(SVSFEModels.GeneralDEF.SelectionMode.LineSegments) = Nothing
+            ElseIf _selectionValues(SVSFEModels.GeneralDEF.SelectionMode.LineSegments) Is Nothing Then
+                _selectionValues(SVSFEModels.GeneralDEF.SelectionMode.LineSegments) = New System.Collections.BitArray(numSegments, False)
+            ElseIf _selectionValues(SVSFEModels.GeneralDEF.SelectionMode.LineSegments).Length <> numSegments Then
+                _selectionValues(SVSFEModels.GeneralDEF.SelectionMode.LineSegments).Length = numSegments
             End If
 
             If numFaces <= 0 Then
-                _selectionValues(GeneralDEF.SelectionMode.Face) = Nothing
-            ElseIf _selectionValues(GeneralDEF.SelectionMode.Face) Is Nothing Then
-                _selectionValues(GeneralDEF.SelectionMode.Face) = New System.Collections.BitArray(numFaces, False)
-            ElseIf _selectionValues(GeneralDEF.SelectionMode.Face).Length <> numFaces Then
-                _selectionValues(GeneralDEF.SelectionMode.Face).Length = numFaces
+                _selectionValues(SVSFEModels.GeneralDEF.SelectionMode.ObjectCells) = Nothing
+            ElseIf _selectionValues(SVSFEModels.GeneralDEF.SelectionMode.ObjectCells) Is Nothing Then
+                _selectionValues(SVSFEModels.GeneralDEF.SelectionMode.ObjectCells) = New System.Collections.BitArray(numFaces, False)
+            ElseIf _selectionValues(SVSFEModels.GeneralDEF.SelectionMode.ObjectCells).Length <> numFaces Then
+                _selectionValues(SVSFEModels.GeneralDEF.SelectionMode.ObjectCells).Length = numFaces
             End If
         End Sub
 

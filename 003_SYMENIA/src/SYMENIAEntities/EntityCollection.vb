@@ -261,7 +261,7 @@ Namespace SYMENIAEntities
                 ' Contours export only when all three grids exist. Indexed meshes are expanded
                 ' through their indexes, so shared points repeat. Other listed types export their
                 ' raw points, and any other type exports only the name.
-                If gn.DataType = GeometryNode.GEOMETRY_DATA_TYPE.CONTOUR AndAlso gn.GridXCurrent IsNot Nothing AndAlso gn.GridYCurrent IsNot Nothing AndAlso gn.GridZCurrent IsNot Nothing Then
+                If gn.DataType = GeometryNode.GEOMETRY_DATA_TYPE.GRID AndAlso gn.GridXCurrent IsNot Nothing AndAlso gn.GridYCurrent IsNot Nothing AndAlso gn.GridZCurrent IsNot Nothing Then
                     For Each pt As Vector3d In gn.GridCurrentAsPolygon
                         text.AppendFormat("{0}{1}{2}{3}{4}", pt.X, vbTab, pt.Y, vbTab, pt.Z)
                         csv.AppendFormat("{0}{1}{2}{3}{4}", pt.X, decimalSeparator, pt.Y, decimalSeparator, pt.Z)
@@ -504,7 +504,7 @@ Namespace SYMENIAEntities
                             'added option to ignore all surfaces in the bounding box combination.
                             If ignoreSurfaces AndAlso TypeOf entity Is GeometryNode Then
                                 Dim gn As GeometryNode = CType(entity, GeometryNode)
-                                If gn.DataType = GeometryNode.GEOMETRY_DATA_TYPE.CONTOUR OrElse gn.DataType = GeometryNode.GEOMETRY_DATA_TYPE.MESH Then
+                                If gn.DataType = GeometryNode.GEOMETRY_DATA_TYPE.GRID OrElse gn.DataType = GeometryNode.GEOMETRY_DATA_TYPE.MESH Then
                                     combineEntityLabel = False
                                 End If
                             End If
@@ -522,13 +522,13 @@ Namespace SYMENIAEntities
                                 End SyncLock
                             End If
 
-                            ' Visible model slices can show a hidden entity again. An All slice
+                            ' Visible model slices can show a hidden entity again. An Everything slice
                             ' shows it; a Specified slice shows it only if its key is among the
                             ' layer keys. Each slice overwrites the result, so the last slice
-                            ' wins. Example: slices All then Specified {7} leave key 3 hidden.
+                            ' wins. Example: slices Everything then Specified {7} leave key 3 hidden.
                             If showEntity = False Then
                                 For Each ms As ModelSlice In allModelSlices
-                                    If ms.SliceInstruction = ModelSlice.SliceInstructionType.All Then
+                                    If ms.SliceInstruction = ModelSlice.SliceInstructionType.Everything Then
                                         showEntity = True
                                     ElseIf ms.SliceInstruction = ModelSlice.SliceInstructionType.Specified Then
                                         showEntity = allLayerKeys.ContainsKey(entity.Key)

@@ -24,8 +24,8 @@ Namespace SYMENIAEntities
 
     Public Sub New()
     End Sub
-    Public Sub New(key As Integer, dataLine As EvneRa.Common.Slope_DEF.LineLoad,
-                   dataDist As EvneRa.Common.Slope_DEF.DistributedLoad,
+    Public Sub New(key As Integer, dataLine As SVSFEModels.EvneRa.Common.Slope_DEF.LineLoad,
+                   dataDist As SVSFEModels.EvneRa.Common.Slope_DEF.DistributedLoad,
                    stageIndex As Integer, unitType As UNIT_TYPE,
                    Optional blnPonded As Boolean = False)
       MyBase.New(key, "ExternalLoad_" & key.ToString)

@@ -674,6 +674,7 @@ Namespace SYMENIAEntities
             TiledImageTexture
             Pond
             None
+            StandardTexture
         End Enum
 
 #Region "IDisposable Support"

@@ -23,7 +23,7 @@ Namespace SYMENIAEntities
     <Serializable> _
     Public Class GeometryNode
         Inherits LoadableEntity
-        Implements Geometry.IGeometry3, SYMENIA.SVCommon.Extensions.CloneExtensions.IDeepCopy
+        Implements Geometry.IGeometry3, SVCommon.Extensions.CloneExtensions.IDeepCopy
 
         Public Shared DEFAULT_BORDER_FILL_COLOR As Color = Color.FromArgb(54, Color.Gray)
 
@@ -45,6 +45,7 @@ Namespace SYMENIAEntities
             LINESEGMENTS
             SCATTER
             PLANE3D
+            NONE
         End Enum
         ''' <summary>
         ''' Any value outside the enum throws.
@@ -659,7 +660,7 @@ Namespace SYMENIAEntities
                     With PointsCurrent
                         Dim ret As New List(Of Vector3d)(PointsCurrent.Count)
                         For ip = 0 To .Count - 1
-                            If Not selectedOnly OrElse Selected(SelectionMode.Points, ip) Then
+                            If Not selectedOnly OrElse Selected(GeneralDEF.SelectionMode.Points, ip) Then
                                 ret.Add(.Item(ip))
                             End If
                         Next
@@ -1238,20 +1239,20 @@ Namespace SYMENIAEntities
             End If
 
             Select Case config.selectionMode
-                Case SelectionMode.EntireObject
+                Case GeneralDEF.SelectionMode.EntireObject
                     ' The whole object and its segments can be picked only when fill or lines are
                     ' shown, unless pickOnlyVisible is off. Points ignore visibility.
                     If object2DTree IsNot Nothing AndAlso (ShowFill OrElse ShowLines OrElse Not config.pickOnlyVisible) Then
                         Return (object2DTree.TraceRay(origin, direction).t, 0, Me)
                     End If
 
-                Case SelectionMode.LineSegments
+                Case GeneralDEF.SelectionMode.LineSegments
                     If segments2DTree IsNot Nothing AndAlso (ShowFill OrElse ShowLines OrElse Not config.pickOnlyVisible) Then
                         Dim hit = segments2DTree.TraceFrustumSingle(origin, frustum)
                         Return (hit.t, hit.id, Me)
                     End If
 
-                Case SelectionMode.Points
+                Case GeneralDEF.SelectionMode.Points
                     If points2DTree IsNot Nothing Then
                         Dim hit = points2DTree.TraceFrustumSingle(origin, frustum)
                         Return (hit.t, hit.id, Me)
@@ -1578,8 +1579,8 @@ Namespace SYMENIAEntities
             stableFormat.AppendLine(Me.Name)
             humanFormat.AppendLine(Me.Name)
             If DataType = GEOMETRY_DATA_TYPE.MESH AndAlso IsIndexedMesh AndAlso MeshCurrent IsNot Nothing Then
-                For iCell = 0 To NumSelectableValues(SelectionMode.ObjectCells) - 1
-                    If Selected(SelectionMode.ObjectCells, iCell) Then
+                For iCell = 0 To NumSelectableValues(GeneralDEF.SelectionMode.ObjectCells) - 1
+                    If Selected(GeneralDEF.SelectionMode.ObjectCells, iCell) Then
                         ' Cell i is the triangle made from indices 3i, 3i + 1 and 3i + 2. Cells
                         ' are copied only for an indexed mesh; otherwise only the name line is
                         ' placed on the clipboard.
@@ -1609,8 +1610,8 @@ Namespace SYMENIAEntities
             stableFormat.AppendLine(Me.Name)
             humanFormat.AppendLine(Me.Name)
             If DataType = GEOMETRY_DATA_TYPE.GRID AndAlso GridXCurrent IsNot Nothing AndAlso GridYCurrent IsNot Nothing AndAlso GridZCurrent IsNot Nothing Then
-                For iPt = 0 To NumSelectableValues(SelectionMode.Points) - 1
-                    If Selected(SelectionMode.Points, iPt) Then
+                For iPt = 0 To NumSelectableValues(GeneralDEF.SelectionMode.Points) - 1
+                    If Selected(GeneralDEF.SelectionMode.Points, iPt) Then
                         ' Selection indices follow the Z storage order. Example: with 4 X values,
                         ' index 9 is iy = 2, ix = 1.
                         Dim iy As Integer = iPt \ GridXCurrent.Count
@@ -1622,8 +1623,8 @@ Namespace SYMENIAEntities
                     End If
                 Next
             ElseIf DataType <> GEOMETRY_DATA_TYPE.GRID AndAlso PointsCurrent IsNot Nothing Then
-                For iPt = 0 To NumSelectableValues(SelectionMode.Points) - 1
-                    If Selected(SelectionMode.Points, iPt) Then
+                For iPt = 0 To NumSelectableValues(GeneralDEF.SelectionMode.Points) - 1
+                    If Selected(GeneralDEF.SelectionMode.Points, iPt) Then
                         With PointsCurrent(iPt)
                             stableFormat.AppendFormat("{0}{1}{2}{3}{4}", .X, vbTab, .Y, vbTab, .Z)
                             humanFormat.AppendFormat("{0}{1}{2}{3}{4}", .X, listSeparator, .Y, listSeparator, .Z)
@@ -1768,7 +1769,7 @@ Namespace SYMENIAEntities
                             y0 = GridYCurrent.Item(iy + 1)
                             z0 = GridZCurrent((iy + 1) * GridXCurrent.Count + ix + 1)
                         End If
-                        Algorithms.GetBarycentricCoordinates(x0, y0, x1, y1, x2, y2, x, y, bary(0), bary(1), bary(2))
+                        Algorithms.Miscellaneous.GetBarycentricCoordinates(x0, y0, x1, y1, x2, y2, x, y, bary(0), bary(1), bary(2))
                         ret = bary(0) * z0 + bary(1) * z1 + bary(2) * z2
                         ' Only the triangle result is clamped to the Z range of
                         ' internalBoundingBox; the bilinear branch is not. internalBoundingBox
@@ -1813,7 +1814,7 @@ Namespace SYMENIAEntities
                 Else
                     ' A non-indexed mesh is first merged into shared nodes within 1e-9 so that
                     ' boundary edges can be found.
-                    GetMeshNodesAndIndexes(PointsCurrent, meshPoints, inds, 1.0E-09)
+                    Algorithms.Miscellaneous.GetMeshNodesAndIndexes(PointsCurrent, meshPoints, inds, 1.0E-09)
                 End If
             Finally
                 RWLock.ExitReadLock()
@@ -1965,7 +1966,7 @@ Namespace SYMENIAEntities
             Select Case DataType
                 Case GeometryNode.GEOMETRY_DATA_TYPE.POLYGON
                     If PointsCurrent IsNot Nothing Then
-                        PolygonToMesh(PointsCurrent, pointsOut, indsOut)
+                        Algorithms.Polygons.PolygonToMesh(PointsCurrent, pointsOut, indsOut)
                     End If
 
                 Case GeometryNode.GEOMETRY_DATA_TYPE.GRID
@@ -2013,7 +2014,7 @@ Namespace SYMENIAEntities
                         ' Without it, each point keeps its own index 0..n-1, so every three
                         ' consecutive points form a triangle.
                         If normalizeIfIndexing Then
-                            GetMeshNodesAndIndexes(PointsCurrent, pointsOut, indsOut, 1.0E-09)
+                            Algorithms.Miscellaneous.GetMeshNodesAndIndexes(PointsCurrent, pointsOut, indsOut, 1.0E-09)
                         ElseIf PointsCurrent Is Nothing Then
                             indsOut = Nothing
                             pointsOut = New Polygon3d()
@@ -2218,7 +2219,7 @@ Namespace SYMENIAEntities
 
             Dim flatPoints As Polygon3d = Nothing
             Dim flatInds As List(Of Integer) = Nothing
-            PolygonToMesh(New Polygon3d(CachedRegionPoints2D), flatPoints, flatInds)
+            Algorithms.Polygons.PolygonToMesh(New Polygon3d(CachedRegionPoints2D), flatPoints, flatInds)
             ' If triangulation gives no triangles, an empty mesh is stored and the method returns
             ' early. Picking the whole object then finds no triangles.
             If flatInds.IsNullOrEmpty Then
@@ -2538,7 +2539,7 @@ Namespace SYMENIAEntities
 
 #Region " IDeepCopy Implementation "
 
-        Public Function DeepCopy() As Object Implements SYMENIA.SVCommon.Extensions.CloneExtensions.IDeepCopy.DeepCopy
+        Public Function DeepCopy() As Object Implements SVCommon.Extensions.CloneExtensions.IDeepCopy.DeepCopy
             Return Clone()
         End Function
 

@@ -17,6 +17,14 @@ Namespace SYMENIAEntities
 
         Private _collection As EntityCollection = Nothing
 
+        ''' <summary>
+        ''' Keys of the built-in folders (as created in ModelGeometry).
+        ''' </summary>
+        Public Enum Groups
+            EG_WaterTable = 60002
+            EG_Piezometric = 60003
+        End Enum
+
         Public Sub New()
 
         End Sub

@@ -262,7 +262,7 @@ Namespace SYMENIAEntities
                     For j As Integer = 0 To zone.ElementCount - 1
 
                         If Not zone.IsElementBlanked(j) Then
-                            If zone.ElementType = SVCommon.Geometry.Zoned.eELEMENT_TYPE.ST Then
+                            If zone.ElementType = SVCommon.Geometry.Zoned.ELEMENT_TYPE.BRICK Then
 
                                 Dim nodes(zone.ElementNodeCount - 1) As Integer
                                 For k As Integer = 0 To zone.ElementNodeCount - 1

@@ -210,7 +210,7 @@ Namespace SYMENIAEntities
             For Each profileRegion As Region In Regions
 
                 ' - Coarse Extent -
-                Dim msh As Mesh2 = CalroTec.Algorithms.Polygons.PolygonToMesh(profileRegion.Poly, Nothing, 0.001)
+                Dim msh As Mesh2 = CalroTec.Algorithms.Polygons.PolygonToMesh(profileRegion.Poly, holes:=Nothing, tol:=0.001)
 
                 ' --- New Poly3
 
@@ -392,7 +392,7 @@ Namespace SYMENIAEntities
                     Next
                 Next
 
-                Dim polySplit = Algorithms.SegmentsToPolys.SegmentsToPolys(fixer.GetSegments, True, False, False)
+                Dim polySplit = Algorithms.SegmentsToPolys.ToPolys(fixer.GetSegments, True, False, False)
                 Dim disjointRegions() As Poly2 = polySplit.Select(Function(poly) poly.poly).ToArray()
 
 
@@ -483,7 +483,7 @@ Namespace SYMENIAEntities
 
             ' Each captured line maps to this profile's key. Because AllowDeletionOfReferenced
             ' returns True, deleting one of those lines also deletes the profile.
-            For Each key In Me.CapturedLineKeys
+            For Each key As Integer In Me.CapturedLineKeys
 
                 If Not referencingMap.ContainsKey(key) Then
                     referencingMap.Add(key, New List(Of Integer)({Me.Key}))

@@ -37,7 +37,7 @@ Namespace SYMENIAEntities
 
         Public Sub New(key As Integer, name As String, type As SliceType, Optional constant As Double = 0)
             MyBase.New(key, name)
-            _sliceType = SliceType.XZPlane
+            _sliceType = type
             Select Case type
                 ' An XZ or custom default is the plane y = constant with normal +Y. YZ is x =
                 ' constant with normal +X. Any other type throws.
@@ -831,7 +831,7 @@ Namespace SYMENIAEntities
             ' Accurate records carry no data block (gnsdb is Nothing), which is why only
             ' DisplayOnly turns regions into meshes after extraction.
             If QualityMode = QualityModes.Accurate Then
-                Dim polysWithHoles = SYMENIA.CalroTec.Algorithms.SegmentsToPolys.ConvertSegmentsToPolys(tol.GetSegments, True, False, False)
+                Dim polysWithHoles = SYMENIA.CalroTec.Algorithms.SegmentsToPolys.ToPolys(tol.GetSegments, True, False, False)
                 regionPolygons = polysWithHoles.Select(Function(poly) _
                                                            New RegionPolygonRecord(poly.poly, Nothing, "")).ToList()
             Else
@@ -1167,7 +1167,7 @@ Namespace SYMENIAEntities
                             ' fixed small tolerance and no holes.
                             If m.Points.Count > CType(pr.xyPolygon, Points2).Count * 100 Then
                                 _logger.Debug("PolygonToMesh produced unreasonable output; trying again with a small tolerance")
-                                m = Polygons.PolygonToMesh(pr.xyPolygon, Nothing, 0.001)
+                                m = Polygons.PolygonToMesh(pr.xyPolygon, holes:=Nothing, tol:=0.001)
                             End If
 
                             If m.Points.Count > 0 AndAlso m.Inds.Count > 0 Then

@@ -749,9 +749,9 @@ Public Class ModelVolumeDataBlock
             SidewallSections.Add(clippedSection)
             For j As Int32 = 0 To sidewalls(i).Count - 1 Step 1
                 ' Add the top point
-                clippedSection.SidewallPoints.Add(New Vector3d(sidewalls(i)(j).X, sidewalls(i)(j).Y, sidewalls(i)(j)(0)))
+                clippedSection.SidewallPoints.Add(New Vector3d(sidewalls(i)(j).X, sidewalls(i)(j).Y, sidewalls(i)(j).E(0)))
                 ' Add the bottom point
-                clippedSection.SidewallPoints.Add(New Vector3d(sidewalls(i)(j).X, sidewalls(i)(j).Y, sidewalls(i)(j)(1)))
+                clippedSection.SidewallPoints.Add(New Vector3d(sidewalls(i)(j).X, sidewalls(i)(j).Y, sidewalls(i)(j).E(1)))
                 ' A negative id repeats the previous column's id. This throws if the first
                 ' elevation of a list is negative, because there is no previous entry.
                 If sidewalls(i)(j).RegionPointID < 0 Then

@@ -102,7 +102,7 @@ Public Class Piezometer
 
             Me.SelectionModeEnabled(GeneralDEF.SelectionMode.EntireObject) = True
 
-            Using meshBb As ManagedGeometry.AABB3d = geom.CalcBounds()                                 'Recursively insert triangles and build an AABB tree
+            Dim meshBb As ManagedGeometry.AABB3d = geom.CalcBounds()                                 'Recursively insert triangles and build an AABB tree
                 Dim t As Vec3 = TopPosition.ToVec3()
                 Dim worldBb As BoundingBox3d = New BoundingBox3d(meshBb.MinX + t.X, meshBb.MaxX + t.X, meshBb.MinY + t.Y, meshBb.MaxY + t.Y, meshBb.MinZ + t.Z, meshBb.MaxZ + t.Z)
                 If Me.In2d Then
@@ -125,7 +125,7 @@ Public Class Piezometer
                     ' All triangles go into group 0, which is why both ray queries report index 0.
                     Me.selectionTree.AddTriangle(0, a, b, c)
                 Next
-            End Using
+            ' End Using (AABB3d is a managed box, not IDisposable)
         Else
             MeshGfx = Nothing
             internalBoundingBox = Nothing

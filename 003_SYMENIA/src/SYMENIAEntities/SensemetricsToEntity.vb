@@ -119,7 +119,7 @@ Namespace SYMENIAEntities
             ' Groups keep the order in which each time first appeared, and values within a group
             ' keep metric order. For example, time t gives {lon, lat, el}. Groups are added in
             ' reverse, so the first-seen time becomes the last sample.
-            For Each val In xyzValues.Reverse
+            For Each val As (Double, Double()) In xyzValues.Reverse
                 ' Times already stored are skipped, so an overlapping date range adds no
                 ' duplicates.
                 If Not existing.Contains(val.Item1) Then

@@ -324,6 +324,19 @@ Namespace SYMENIAEntities
             End Get
         End Property
 
+        ''' <summary>
+        ''' A circle of the given radius about (cx, cy) in the local XY plane as n segments.
+        ''' </summary>
+        Private Shared Function MakeCircleSegments(cx As Double, cy As Double, radius As Double, n As Integer) As List(Of LineSegment3)
+            Dim segs As New List(Of LineSegment3)(n)
+            For i = 0 To n - 1
+                Dim a0 = 2 * Math.PI * i / n
+                Dim a1 = 2 * Math.PI * (i + 1) / n
+                segs.Add(New LineSegment3() With {.StartPoint = New Vec3(cx + radius * Math.Cos(a0), cy + radius * Math.Sin(a0), 0), .EndPoint = New Vec3(cx + radius * Math.Cos(a1), cy + radius * Math.Sin(a1), 0)})
+            Next
+            Return segs
+        End Function
+
         Public Function Length() As Double
             Return (_descriptor.endPoint - _descriptor.startPoint).Length()
         End Function

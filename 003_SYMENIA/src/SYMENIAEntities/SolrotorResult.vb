@@ -21,10 +21,10 @@ Public Class SolrotorResult
 
     Public Const TypeName As String = "SOLROTOR Result"
     Public Const TypeNamePlural As String = "SOLROTOR Results"
-    Public Plane As Geometry.Plane3d
+    Public Plane As SVCommon.Geometry.Plane3d
     Public SliceFileName As String
     Public UserPrefix As String = String.Empty
-    Public RotationOrigin As Geometry.Vector2d = Nothing
+    Public RotationOrigin As SVCommon.Geometry.Vector2d = Nothing
     Public StoredSlopeDirection As System.Nullable(Of SLOPE_DIRECTION)
     ''' <summary>
     ''' Used only when StoredSlopeDirection has no value. The direction is Left_To_Right when
@@ -46,7 +46,7 @@ Public Class SolrotorResult
     End Property
     <XmlArrayItem("USlip")>
     Public SlipSurfaces As List(Of Slope_DEF.UnifiedSlipDescriptor)
-    Public InverseTransform As Geometry.Matrix4d
+    Public InverseTransform As SVCommon.Geometry.Matrix4d
     Public IsOverallCritical As Boolean = False
     Public IsPointGroupCritical As Boolean = False
 
@@ -63,7 +63,7 @@ Public Class SolrotorResult
     Public Sub New()
     End Sub
 
-    Public Sub New(plane As Geometry.Plane3d, sliceFileName As String, userPrefix As String, slipSurfaces As List(Of Slope_DEF.UnifiedSlipDescriptor))
+    Public Sub New(plane As SVCommon.Geometry.Plane3d, sliceFileName As String, userPrefix As String, slipSurfaces As List(Of Slope_DEF.UnifiedSlipDescriptor))
         MyBase.New(-1, "SolrotorResult_-1")
         Me.Plane = plane
         Me.SlipSurfaces = slipSurfaces
@@ -71,7 +71,7 @@ Public Class SolrotorResult
         Me.UserPrefix = userPrefix
     End Sub
 
-    Public Sub New(key As Integer, plane As Geometry.Plane3d, sliceFileName As String, userPrefix As String, slipSurfaces As List(Of Slope_DEF.UnifiedSlipDescriptor))
+    Public Sub New(key As Integer, plane As SVCommon.Geometry.Plane3d, sliceFileName As String, userPrefix As String, slipSurfaces As List(Of Slope_DEF.UnifiedSlipDescriptor))
         MyBase.New(key, "SolrotorResult_" & key)
         Me.Plane = plane
         Me.SlipSurfaces = slipSurfaces
@@ -91,11 +91,11 @@ Public Class SolrotorResult
 
     <NonSerialized()>
     <XmlIgnore()>
-    Public CachedDisplayData As Geometry.Polygon3d
+    Public CachedDisplayData As SVCommon.Geometry.Polygon3d
 
     <NonSerialized()>
     <XmlIgnore()>
-    Public CachedDisplayBounds As Geometry.BoundingBox3d
+    Public CachedDisplayBounds As SVCommon.Geometry.BoundingBox3d
 
     <NonSerialized>
     <XmlIgnore()>
@@ -144,7 +144,7 @@ Public Class SolrotorResult
         For i = 0 To CachedDisplayData.Count - 2
             Dim p1 = CachedDisplayData.Item(i)
             Dim p2 = CachedDisplayData.Item(i + 1)
-            selectionTree.AddSegment(CULng(i), New Geometry.Vec3(p1.X, p1.Y, p1.Z + 0.001), New Geometry.Vec3(p2.X, p2.Y, p2.Z + 0.001))
+            selectionTree.AddSegment(CULng(i), New SVCommon.Geometry.Vec3(p1.X, p1.Y, p1.Z + 0.001), New SVCommon.Geometry.Vec3(p2.X, p2.Y, p2.Z + 0.001))
         Next
     End Sub
 
@@ -185,7 +185,7 @@ Public Class SolrotorResult
             SlipSurfaces = New List(Of Slope_DEF.UnifiedSlipDescriptor)(member.SlipSurfaces)
             SliceFileName = member.SliceFileName
             SlipsToShow = New HashSet(Of Slope_DEF.UnifiedSlipDescriptor)(member.SlipsToShow)
-            InverseTransform = New Geometry.Matrix4d(member.InverseTransform)
+            InverseTransform = New SVCommon.Geometry.Matrix4d(member.InverseTransform)
             IsOverallCritical = member.IsOverallCritical
             IsPointGroupCritical = member.IsPointGroupCritical
             MFFoS = member.MFFoS

@@ -206,7 +206,7 @@ Namespace SYMENIAEntities
             MyBase.Validate()
         End Sub
 
-        Public Function GetBoundingBox() As Geometry.BoundingBox3d
+        Public Function GetBoundingBox() As SVCommon.Geometry.BoundingBox3d
             Return New BoundingBox3d(ModelPointsCache)
         End Function
     End Class

@@ -70,7 +70,7 @@ Namespace SYMENIAEntities
     Public Overrides Sub MemberCopy(entity As EntityBase)
       MyBase.MemberCopy(entity)
 
-      Throw New NotImplementedException()
+      Vectors = New List(Of LineSegment3)(DirectCast(entity, VectorField).Vectors)
     End Sub
 
   End Class

@@ -3,7 +3,7 @@
 Imports System.Text
 Imports System.Text.RegularExpressions
 Imports System.Threading
-Imports SYMENIA.CalroTec
+Imports SYMENIA.CalroTec.Geometry
 Imports SYMENIA.SVSFEModels
 
 Namespace SYMENIAUtilities

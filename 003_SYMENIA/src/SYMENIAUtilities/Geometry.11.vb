@@ -45,8 +45,8 @@ Partial Public Class Geometry
 				oneWT.Polyline.pVertex(i).Y = dy
 			ElseIf cutDirection = 2 Then
 
-				' In direction 2, view modes other than SD_3D and SD_2D keep the old X.
-				If viewMode = SVSFEModels.GeneralDEF.VIEW_MODE.SD_3D Then
+				' In direction 2, view modes other than 0 and SD_2D keep the old X.
+				If viewMode = 0 Then
 					oneWT.Polyline.pVertex(i).X = x
 				ElseIf viewMode = SVSFEModels.GeneralDEF.VIEW_MODE.SD_2D Then
 					oneWT.Polyline.pVertex(i).X = x
@@ -493,12 +493,12 @@ Partial Public Class Geometry
 
 	End Function
 
-	Public Shared Function BuildSegmentQuadtree(ByVal points As Polygon3d, ByVal segments As List(Of Integer)) As Algorithms.LooseQuadtree(Of Vector3d())
+	Public Shared Function BuildSegmentQuadtree(ByVal points As Polygon3d, ByVal segments As List(Of Integer)) As CalroTec.Algorithms.LooseQuadtree(Of Vector3d())
 		' The root bounds come from the X and Y extents of all points; Z plays no part in the
 		' search.
 		Dim bb3 As New BoundingBox3d(points)
 		Dim bb2 As New BoundingBox2d(bb3.MinX, bb3.MaxX, bb3.MinY, bb3.MaxY)
-		Dim segmentQT As New Algorithms.LooseQuadtree(Of Vector3d())(5, bb2)
+		Dim segmentQT As New CalroTec.Algorithms.LooseQuadtree(Of Vector3d())(5, bb2)
 
 		' segments holds two point numbers per segment, and an odd last entry is skipped. Each
 		' segment is stored as its two end points together with its plan box.
@@ -517,7 +517,7 @@ Partial Public Class Geometry
 	''' <summary>
 	''' Helper routine that only handles a single segment at a time.
 	''' </summary>
-	Public Shared Function SplitOneSegmentIntoPieces(ByVal segmentQT As Algorithms.LooseQuadtree(Of Vector3d()), ByVal newSegmentStart As Vector3d, ByVal newSegmentEnd As Vector3d) As Polygon3d
+	Public Shared Function SplitOneSegmentIntoPieces(ByVal segmentQT As CalroTec.Algorithms.LooseQuadtree(Of Vector3d()), ByVal newSegmentStart As Vector3d, ByVal newSegmentEnd As Vector3d) As Polygon3d
 		Dim searchBox As New BoundingBox2d
 		searchBox.Combine(newSegmentStart.X, newSegmentStart.Y)
 		searchBox.Combine(newSegmentEnd.X, newSegmentEnd.Y)
@@ -562,7 +562,7 @@ Partial Public Class Geometry
 	''' finds no crossing is flagged False and never tested again, and the loop ends after a pass
 	''' with no split.
 	''' </summary>
-	Public Shared Function SplitOneSegmentIntoPiecesPossibleFutureVersion(ByVal segmentQT As Algorithms.LooseQuadtree(Of Vector3d()), ByVal newSegmentStart As Vector3d, ByVal newSegmentEnd As Vector3d) As Polygon3d
+	Public Shared Function SplitOneSegmentIntoPiecesPossibleFutureVersion(ByVal segmentQT As CalroTec.Algorithms.LooseQuadtree(Of Vector3d()), ByVal newSegmentStart As Vector3d, ByVal newSegmentEnd As Vector3d) As Polygon3d
 		Dim piecesSoFar As Polygon3d = SplitOneSegmentIntoPiecesHelperPossibleFutureVersion(segmentQT, newSegmentStart, newSegmentEnd)
 
 		If piecesSoFar.Count < 3 Then
@@ -605,7 +605,7 @@ Partial Public Class Geometry
 
 	End Function
 
-	Private Shared Function SplitOneSegmentIntoPiecesHelperPossibleFutureVersion(ByVal segmentQT As Algorithms.LooseQuadtree(Of Vector3d()), ByVal newSegmentStart As Vector3d, ByVal newSegmentEnd As Vector3d) As Polygon3d
+	Private Shared Function SplitOneSegmentIntoPiecesHelperPossibleFutureVersion(ByVal segmentQT As CalroTec.Algorithms.LooseQuadtree(Of Vector3d()), ByVal newSegmentStart As Vector3d, ByVal newSegmentEnd As Vector3d) As Polygon3d
 		Dim searchBox As New BoundingBox2d
 		searchBox.Combine(newSegmentStart.X, newSegmentStart.Y)
 		searchBox.Combine(newSegmentEnd.X, newSegmentEnd.Y)

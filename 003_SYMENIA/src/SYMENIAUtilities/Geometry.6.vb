@@ -344,7 +344,7 @@ Namespace SYMENIAUtilities
         ''' unless x0 &lt; x1.
         ''' </summary>
         Public Shared Sub GetIntersectedGroundSurfacePoints(ByVal EdgeList As System.Collections.Generic.List(Of SVSFEModels.GeneralDEF.Edge), ByVal GroundSurfaceEdgeList As System.Collections.Generic.List(Of Integer), ByVal x0 As Double, ByVal y0 As Double, ByVal x1 As Double, ByVal y1 As Double, ByVal pList As System.Collections.Generic.List(Of SVCommon.Geometry.SIMPLE_2D_POINT_D))
-            Const EqualLimit As Double = SVSFEModels.EvneRa.Common.Constant.EqualLimit
+            Dim EqualLimit As Double = SVSFEModels.EvneRa.Common.Constant.EqualLimit
             Dim p0 As SVCommon.Geometry.SIMPLE_2D_POINT_D
             p0.X = CDbl(x0)
             Dim p1 As SVCommon.Geometry.SIMPLE_2D_POINT_D

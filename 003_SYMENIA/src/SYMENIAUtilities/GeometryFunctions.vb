@@ -323,8 +323,8 @@ Namespace SYMENIAUtilities
       Dim meshBoundingBox3d As New BoundingBox3d(MeshPoints)
       ' Mesh points and new segment points share one duplicate-removal index space, so a new
       ' segment that matches an existing mesh edge is recognised by its vertex indices.
-      Dim rnd3d As New Algorithms.RemoveDuplicateNodes3D(meshBoundingBox3d, False, 9)
-      Dim rlsd As New Algorithms.RemoveDuplicateLineSegments()
+      Dim rnd3d As New CalroTec.Algorithms.RemoveDuplicateNodes3D(meshBoundingBox3d, False, 9)
+      Dim rlsd As New CalroTec.Algorithms.RemoveDuplicateLineSegments()
 
       For u As Int32 = 0 To MeshPoints.Count - 1
         rnd3d.AddNonDuplicate(MeshPoints(u))
@@ -547,8 +547,8 @@ Namespace SYMENIAUtilities
       ' Same steps as EmbedSegmentsIntoSurfaceMesh, but the mesh order given to the intersector is
       ' reversed, points are rounded to 10 decimals, and the result is not merged again.
       Dim meshBoundingBox3d As New BoundingBox3d(MeshPoints)
-      Dim rnd3d As New Algorithms.RemoveDuplicateNodes3D(meshBoundingBox3d, False, 9)
-      Dim rlsd As New Algorithms.RemoveDuplicateLineSegments()
+      Dim rnd3d As New CalroTec.Algorithms.RemoveDuplicateNodes3D(meshBoundingBox3d, False, 9)
+      Dim rlsd As New CalroTec.Algorithms.RemoveDuplicateLineSegments()
 
       For u As Int32 = 0 To MeshPoints.Count - 1
         rnd3d.AddNonDuplicate(MeshPoints(u))
@@ -671,9 +671,9 @@ Namespace SYMENIAUtilities
       mySegmentedVertexListMerged.Points.Offset(neg_new_midpt)
 
       ' - DUMP LISTS FOR MATLAB TESTING TOOL
-      Algorithms.Miscellaneous.DumpIndexedVertexListToFile_NonIndexedMesh(
+      CalroTec.Algorithms.Miscellaneous.DumpIndexedVertexListToFile_NonIndexedMesh(
         extrudedPtsArr, extrudedInds, "C:\Users\sample.user\Desktop\m1.txt")
-      Algorithms.Miscellaneous.DumpIndexedVertexListToFile_NonIndexedMesh(
+      CalroTec.Algorithms.Miscellaneous.DumpIndexedVertexListToFile_NonIndexedMesh(
         MeshPoints, MeshIndexes, "C:\Users\sample.user\Desktop\m2.txt")
 
       ' - FIND INTERSECTIONS AMONG EXTRUDED SEGMENTS

@@ -1,7 +1,7 @@
 Imports System.Collections.Generic
 Imports System.Linq
 Imports System.Net
-Imports SYMENIA.SVSFEModels
+Imports SYMENIA.SVSFEModels, SYMENIA.GlobalSettings
 Imports System.Management
 Imports System.Runtime.Serialization.Formatters.Binary
 Imports System.Runtime.Serialization
@@ -1686,7 +1686,7 @@ Do_Return:
                     _myStringBuilder.Append(separator)
                 Next
             Catch ex As Exception
-                MessageBox.Show(ex.ToString(), language.Translate("ArrayToString"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate("ArrayToString"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
 
             Return _myStringBuilder.ToString()
@@ -1712,7 +1712,7 @@ Do_Return:
                 Next
                 Return myList
             Catch ex As Exception
-                MessageBox.Show(ex.ToString(), language.Translate("StringToArray"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate("StringToArray"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
 
             Return Nothing
@@ -2228,17 +2228,17 @@ Do_Return:
                 Try
                     theModelToUpdate.svFEModelDataSource.EvneRaMinFOS = ""
                     For j As Integer = 0 To theSourceModel.svBEModelDataSource.svBESlopeDataSource.methodIndexList.Count - 1
-                        Dim methodIndex = CType(theSourceModel.svBEModelDataSource.svBESlopeDataSource.methodIndexList(j), EvneRa.Common.Constant.METHOD_INDEX)
+                        Dim methodIndex = CType(theSourceModel.svBEModelDataSource.svBESlopeDataSource.methodIndexList(j), SVSFEModels.EvneRa.Common.Constant.METHOD_INDEX)
                         Dim analysisName As String =
-                            EvneRa.Common.Constant.getAanalysisName(methodIndex)
+                            SVSFEModels.EvneRa.Common.Constant.getAanalysisName(methodIndex)
                         ' Only the last FOS entry of each method is used.
                         Dim idx = theSourceModel.svBEModelDataSource.svBESlopeDataSource.FOSAnalysisMethod(methodIndex).Count - 1
-                        Dim fostype As EvneRa.Common.Slope_DEF.MF_FoS = New EvneRa.Common.Slope_DEF.MF_FoS
+                        Dim fostype As SVSFEModels.EvneRa.Common.Slope_DEF.MF_FoS = New SVSFEModels.EvneRa.Common.Slope_DEF.MF_FoS
                         Dim foS As String
                         Dim foSForce As String
                         ' This method has only a force value, so its moment value is treated as
                         ' empty.
-                        If methodIndex = EvneRa.Common.Constant.METHOD_INDEX.SAFE Then
+                        If methodIndex = SVSFEModels.EvneRa.Common.Constant.METHOD_INDEX.SAFE Then
                             foSForce = theSourceModel.svBEModelDataSource.svBESlopeDataSource.FOSAnalysisMethod(methodIndex)(idx).Get_FoS_Force(methodIndex)
                             foS = emptyFoS
                         Else
@@ -2423,7 +2423,7 @@ Do_Return:
                 zip.Save()
 
             Catch ex As Exception
-                MessageBox.Show(ex.ToString(), language.Translate("ZipOneModel"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate("ZipOneModel"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         End Sub
 
@@ -2473,7 +2473,7 @@ Do_Return:
                 End If
 
             Catch ex As Exception
-                MessageBox.Show(ex.ToString(), language.Translate("ZipOneModel"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate("ZipOneModel"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
 
             Return Nothing
@@ -2576,7 +2576,7 @@ Do_Return:
                 End If
 
             Catch ex As Exception
-                MessageBox.Show(ex.ToString(), language.Translate("ZipOneModelGroup"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate("ZipOneModelGroup"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
 
             Return zipResult
@@ -2669,7 +2669,7 @@ Do_Return:
                 End If
 
             Catch ex As Exception
-                MessageBox.Show(ex.ToString(), language.Translate("ZipOneModelGroup"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate("ZipOneModelGroup"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
 
             Return zipResult
@@ -3038,18 +3038,18 @@ Do_Return:
                         ' NameResolutionFailure is thrown if the network is disabled.
                         ' ConnectFailure is thrown if the server is down.
                         ' ConnectionClosed & KeepAliveFailure are thrown if a very large file is being downloaded and the user breaks their connection.
-                        MessageBox.Show(language.Translate("Can not connect to the server, please check network connection"), language.Translate("DownloadOneFile"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        MessageBox.Show(GlobalSettings.Language.Translate("Can not connect to the server, please check network connection"), GlobalSettings.Language.Translate("DownloadOneFile"), MessageBoxButtons.OK, MessageBoxIcon.Error)
 
                     ' A timeout returns False without a message.
                     Case WebExceptionStatus.Timeout
                         Exit Select
 
                     Case Else
-                        MessageBox.Show(ex.ToString(), language.Translate("DownloadOneFile"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate("DownloadOneFile"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End Select
                 Return False
             Catch ex As Exception
-                MessageBox.Show(language.Translate(ex.ToString()), language.Translate("DownloadOneFile"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(GlobalSettings.Language.Translate(ex.ToString()), GlobalSettings.Language.Translate("DownloadOneFile"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return False
             End Try
 
@@ -3479,7 +3479,7 @@ Do_Return:
                             End If
                         End If
                     Catch ex As Exception
-                        MessageBox.Show(ex.ToString(), language.Translate(SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate(SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End Try
                 Case SOLVER.SEISMIC
                     outputFilePathAndName = Path.Combine(ModelOutputFolder, "output", "ProcessFinished.txt")
@@ -3495,7 +3495,7 @@ Do_Return:
                             End If
                         End If
                     Catch ex As Exception
-                        MessageBox.Show(ex.ToString(), language.Translate(SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate(SoftwareName), MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End Try
             End Select
             ' A blank first line or an error ends here, so the result is just whether the file
@@ -3542,7 +3542,7 @@ Do_Return:
                     If Not blnBatchRun AndAlso Not SYMENIA_Config.DeleteIOFileOnAnalysis Then
                         ' The completion marker is removed before this prompt, so cancelling still
                         ' leaves no marker.
-                        If MessageBox.Show(subFolder & language.Translate("TR_SolverInputAndOutputFilesWillBeDeleted") & Environment.NewLine & Environment.NewLine & language.Translate("TR_ToKeepTheExistingFilesCreateANewModelUsingSaveAs"), defaultMsgTitle, MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.Cancel Then
+                        If MessageBox.Show(subFolder & GlobalSettings.Language.Translate("TR_SolverInputAndOutputFilesWillBeDeleted") & Environment.NewLine & Environment.NewLine & GlobalSettings.Language.Translate("TR_ToKeepTheExistingFilesCreateANewModelUsingSaveAs"), defaultMsgTitle, MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.Cancel Then
                             Return False
                         End If
                     End If
@@ -3727,7 +3727,7 @@ Do_Return:
             Try
                 Dim client As New WebClient()
                 If client.IsBusy Then client.CancelAsync()
-                Dim stream As Stream = client.OpenRead(New Uri("http://cloud.example/svcloud5/time.php"))
+                Dim stream As Stream = client.OpenRead(New Uri(GlobalSettings.ServerTimeURL))
                 Dim reader As New StreamReader(stream)
                 ' CDate parses the reply in the current culture.
                 Dim serverTime As Date = CDate(reader.ReadToEnd())
@@ -3804,7 +3804,7 @@ Do_Return:
                     ' The name and region go into the query unencoded. An empty region is sent as
                     ' an empty parameter. Network, HTTP and JSON errors all end in the catch and
                     ' return "".
-                    Dim deserialize As BUDDIURL = JsonConvert.DeserializeObject(Of BUDDIURL)(Await BUDDISearch.GetStringAsync(String.Format("https://buddi.example/WebService/GetUrl?url={0}&region={1}", urlName(url), region)))
+                    Dim deserialize As BUDDIURL = JsonConvert.DeserializeObject(Of BUDDIURL)(Await BUDDISearch.GetStringAsync(String.Format(GlobalSettings.BUDDIServiceURL & "?url={0}&region={1}", urlName(url), region)))
                     ' A URL is taken only when the service reports exactly one result. Any other
                     ' count leaves the empty string.
                     If (deserialize.resultInfo.resultCount = 1) Then result = deserialize.result.url

@@ -120,7 +120,7 @@ Public Module ModelGeometry
         Dim resPoly As New Polygon3d(elevPoints.Count)
         ' Intersections with NaN elevation fall off the surface and are dropped, so the result can
         ' have fewer points than elevPoints.
-        resPoly.AddRange(elevPoints.Where(Function(p) Not Double.IsNaN(p.Elevation(0))).Select(Function(e) New Vector3d(e.X, e.Y, e.Elevation(0))))
+        resPoly.AddRange(elevPoints.Where(Function(p) Not Double.IsNaN(p.E(0))).Select(Function(e) New Vector3d(e.X, e.Y, e.E(0))))
         Return resPoly
 
     End Function
@@ -149,7 +149,7 @@ Public Module ModelGeometry
             .RebuildEntityLookupCache()
             ConvertFromLegacy.RebuildRegionData(dataSource)
             ' build clipped surfaces
-            dataSource.Clipped2dRegions = SVCommon.Algorithms.ModelGeometry.BuildClippedRegions(dataSource.OriginalRegionEntities, dataSource.RegionInfoList)
+            dataSource.Clipped2dRegions = BuildClippedRegions(dataSource.OriginalRegionEntities, dataSource.RegionInfoList)
             If dataSource.SystemType = SVSFEModels.GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                 Dim updModifiedGeometry As New List(Of GeometryNode)
                 ' Surfaces, water and weak surfaces are updated first, and the geometry they
@@ -161,7 +161,7 @@ Public Module ModelGeometry
                 ' The model volume must exist before BuildModelVolume fills it.
                 ConvertFromLegacy.EnsureModelVolumeExists(dataSource)
                 ConvertFromLegacy.BuildModelVolume(dataSource, updModifiedGeometry, False)
-                SVCommon.Algorithms.ModelGeometry.BuildClippedRegions(dataSource.ModelVolume, dataSource.RegionInfoList)
+                BuildClippedRegions(dataSource.ModelVolume, dataSource.RegionInfoList)
             End If
             ' Runs last so the box covers all geometry built above.
             .RecalculateBoundingBox(True)

@@ -217,7 +217,7 @@ Public Class SVManagerDBFunctions
                               Miscelllaneous.ConvertGUIDToSql(oneMaterialInfo.Key, False) & ", " & _
                               "'" & SqlText(oneMaterialInfo.Value(1)) & "', " & _
                               "'" & SqlText(oneMaterialInfo.Value(0)) & "', " & _
-                              CInt(SYMENIAModelLink.LinkType.MATERIAL_REFERENCE) & ");"
+                              CInt(SYMENIAModelLink.LinkType.MATERIAL) & ");"
 
                 Else
                     Dim oneModelLink As SYMENIAModelLink = oneModel.ModelLinkInfoList.Item(oneMaterialInfo.Key)

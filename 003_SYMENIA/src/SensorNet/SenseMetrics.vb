@@ -15,8 +15,8 @@ Namespace SensorNet
             Me.ApiKey = apiKey
         End Sub
 
-        Public Host As String = "app.sensemetrics.com"
-        Public Port As Integer = 4200
+        Public Host As String = If(Environment.GetEnvironmentVariable("SENSORNET_HOST"), "app.sensemetrics.com")
+        Public Port As Integer = If(Environment.GetEnvironmentVariable("SENSORNET_PORT"), "4200")
         Public ApiKey As String
 
         Private client As TcpClient

@@ -390,7 +390,7 @@ Friend Module Geometry
                             ' rn is always the number of polygons already added plus one, so "R" &
                             ' rn matches the RegionName that CreateRegions gives this polygon.
                             ' Vertex numbers are 1-based positions in vs.
-                            MakeLog("Region R" & rn.ToString & " contains a self-intersection at (" & vs.Xs(CInt(v2) - 1).ToString & "," & vs.Ys(CInt(v2) - 1).ToString & "). This is not a valid region definition and will prevent the geometry for this region from being imported correctly.")
+                            ImportSlideFile.MakeLog("Region R" & rn.ToString & " contains a self-intersection at (" & vs.Xs(CInt(v2) - 1).ToString & "," & vs.Ys(CInt(v2) - 1).ToString & "). This is not a valid region definition and will prevent the geometry for this region from being imported correctly.")
                         End If
                         nextRound = False
 
@@ -405,7 +405,7 @@ Friend Module Geometry
                             lastvx = v3
                         Else
                             If currentPolygon.Item(0) <> v3 Then
-                                MakeLog("Region R" & rn.ToString & " contains a self-intersection at (" & vs.Xs(CInt(v3) - 1).ToString & "," & vs.Ys(CInt(v3) - 1).ToString & "). This is not a valid region definition and will prevent the geometry for this region from being imported correctly.")
+                                ImportSlideFile.MakeLog("Region R" & rn.ToString & " contains a self-intersection at (" & vs.Xs(CInt(v3) - 1).ToString & "," & vs.Ys(CInt(v3) - 1).ToString & "). This is not a valid region definition and will prevent the geometry for this region from being imported correctly.")
                             End If
                             nextRound = False
 
@@ -419,7 +419,7 @@ Friend Module Geometry
                                 lastvx = v1
                             Else
                                 If currentPolygon.Item(0) <> v1 Then
-                                    MakeLog("Region R" & rn.ToString & " contains a self-intersection at (" & vs.Xs(CInt(v1) - 1).ToString & "," & vs.Ys(CInt(v1) - 1).ToString & "). This is not a valid region definition and will prevent the geometry for this region from being imported correctly.")
+                                    ImportSlideFile.MakeLog("Region R" & rn.ToString & " contains a self-intersection at (" & vs.Xs(CInt(v1) - 1).ToString & "," & vs.Ys(CInt(v1) - 1).ToString & "). This is not a valid region definition and will prevent the geometry for this region from being imported correctly.")
                                 End If
                                 nextRound = False
 

@@ -168,7 +168,7 @@ Partial Public Class ImportSlideFile
                     MyXML.SelectSingleNode("/SVSXMLModel/SYMENIA_Front_End_Model/Model_Configurations/EvneRa_Analysis_Settings/NumberofSurfaces").InnerText = _blocks.blockSearch.samples
                     ' These settings are stored on tempModel.svFEModelDataSource rather than in
                     ' MyXML.
-                    Dim myBlockParams As New BlockSearch
+                    Dim myBlockParams As New Slope_DEF.BlockSearch
                     ' CDbl uses the current culture and throws InvalidCastException on an empty or
                     ' non-numeric angle. For example, "45.5" parses as 45.5 in a culture whose
                     ' decimal separator is a period.

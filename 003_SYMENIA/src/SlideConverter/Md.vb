@@ -159,7 +159,7 @@ Module Md
         If methodsDic(4) Then ChangeElementNodeChildN(xpath, "true", 2)
         'methodsDic(256) pas disponible
         If methodsDic(256) Then
-            MakeLog("Janbu Corrected method not available, will use Janbu Simplified instead.")
+            ImportSlideFile.MakeLog("Janbu Corrected method not available, will use Janbu Simplified instead.")
             ' Bit 256 falls back to the same child as bit 4, and the fallback is logged.
             ChangeElementNodeChildN(xpath, "true", 2)
         End If

@@ -375,6 +375,13 @@ End Structure
 ''' are Double.
 ''' </summary>
 Public Structure forces
+    ''' <summary>
+    ''' Load type codes: a type ending in 0 is given by two points (distributed), otherwise by one point (line load).
+    ''' </summary>
+    Public Enum ForceType
+        ftDistributed = 0
+        ftLine = 1
+    End Enum
     Public Numbers As List(Of Integer)
     Public type As List(Of Integer)
     Public X1s As List(Of Double)

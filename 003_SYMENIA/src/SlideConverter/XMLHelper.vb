@@ -11,7 +11,7 @@ Namespace SlideConverter
 ''' </summary>
 Public Module XMLHelper
 
-    Public Sub ChangeElementNode(ByVal nodePath As String, ByVal nodeValue As String, ByVal append As Boolean)
+    Public Sub ChangeElementNode(ByVal nodePath As String, ByVal nodeValue As String, Optional ByVal append As Boolean = False)
         'parses the xml file for the given nodepath and sets the InnerText of the first child-node to which the new value is given to
         If Not (nodeValue Is Nothing Or nodeValue = "") Then
             Dim aNode As XmlNode = ImportSlideFile.MyXML.SelectSingleNode(nodePath)

@@ -1,7 +1,7 @@
 Imports System.Xml.Serialization
 Imports System.Drawing
 Imports System.IO
-Imports SYMENIA.CalroTec.Utilities
+Imports SYMENIA.CalroTec.Utilities, SYMENIA.CalroTec.Utilities.Conversion
 Namespace View
     ''' <summary>
     ''' Describes all of the variables that go into creating and using a color palette...
@@ -20,7 +20,7 @@ Namespace View
         ''' Declared before _colors because field initialisers run in order. Moved after it, the
         ''' initial palette would hold default Color values instead of blue.
         ''' </summary>
-        Private DEFAULT_COLOR As Color = Color.Blue
+        Private DEFAULT_COLOR As Color = Drawing.Color.Blue
 
 
         ' Color palette variables ---------------------------------------------------------------------------------------------

@@ -479,7 +479,7 @@ End Class
     Public Overloads ReadOnly Property ItemByKey(ByVal templateKey As Integer) As ContourTemplate
         Get
             Dim obj As ContourTemplate = Nothing
-            For Each item In _defaultTemplates
+            For Each item As ContourTemplate In _defaultTemplates
                 If templateKey = item.Key Then
                     obj = New ContourTemplate(item)
                 End If
@@ -624,7 +624,7 @@ End Class
 #Region " ISVSSaveable "
 
     Public Overridable Function NeedsSaving() As Boolean
-        For Each item In Me
+        For Each item As ContourTemplate In Me
             If item.NeedsSaving Then
                 Return True
             End If
@@ -636,7 +636,7 @@ End Class
     End Function
 
     Public Overridable Sub MarkAsSaved()
-        For Each item In Me
+        For Each item As ContourTemplate In Me
             item.MarkAsSaved()
         Next
 
@@ -662,7 +662,7 @@ End Class
     End Sub
 
     Public Sub FixInvalidKeyReferences(allFontViewTemplates As FontViewTemplateList)
-        For Each item In Me
+        For Each item As ContourTemplate In Me
             If item.IsKeyReport Then
                 ' Report templates fall back to their own built-in default; DefaultTemplates
                 ' returns Nothing for other keys, which leads to DEFAULT_FONT_KEY. Everything else
@@ -719,7 +719,7 @@ End Class
             End If
         Next
 
-        For Each item In Me
+        For Each item As ContourTemplate In Me
             item.Validate()
         Next
     End Sub

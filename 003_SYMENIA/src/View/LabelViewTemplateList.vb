@@ -180,7 +180,7 @@ Namespace View
     Public Function ExistsByName(ByVal title As String) As Boolean
         ' Only the argument is trimmed. Stored names are compared as they are.
         Dim titleTrimmed = title.Trim()
-        For Each item In Me
+        For Each item As LabelViewTemplate In Me
             If item.Name = titleTrimmed Then
                 Return True
             End If
@@ -200,7 +200,7 @@ Namespace View
 
     Private Function GetUniqueName(baseName As String, tag As String, ByRef highestIndexSoFar As Integer) As String
 
-        For Each item In Me
+        For Each item As LabelViewTemplate In Me
             Dim index As Integer = 0
             Dim itemTag As String = baseName + tag
 

@@ -1,4 +1,4 @@
-Imports SYMENIA.SVSCAD.CADDEF
+Imports SYMENIA.SVSCAD.CADDEF, SYMENIA.GlobalSettings
 
 Namespace View
 ''' <summary>
@@ -456,7 +456,7 @@ Public Class LineViewTemplateList
   ''' </summary>
   Public Overridable Function NeedsSaving() As Boolean
     ' The list needs saving if any item does, even when the list itself has not changed.
-    For Each item In Me
+    For Each item As LineViewTemplate In Me
       If item.NeedsSaving() Then
         Return True
       End If
@@ -470,7 +470,7 @@ Public Class LineViewTemplateList
   ''' </summary>
   Public Overridable Sub MarkAsSaved()
     ' Items are cleared too, or NeedsSaving would keep returning True.
-    For Each item In Me
+    For Each item As LineViewTemplate In Me
       item.MarkAsSaved()
     Next
     _notSaved = False
@@ -486,7 +486,7 @@ Public Class LineViewTemplateList
       ' Any object that is not a LineViewTemplateList throws an InvalidCastException.
       Dim list = DirectCast(obj, LineViewTemplateList)
       Clear()
-      For Each item In list
+      For Each item As LineViewTemplate In list
         ' Each item is copied and goes through Add, so the result is in key order, and duplicate
         ' keys collapse to the last one.
         Add(New LineViewTemplate(item))

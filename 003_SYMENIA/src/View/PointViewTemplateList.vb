@@ -311,7 +311,7 @@ Namespace View
         ''' Also True when any item reports unsaved changes, even if the list itself is unchanged.
         ''' </summary>
         Public Overridable Function NeedsSaving() As Boolean
-            For Each item In Me
+            For Each item As PointViewTemplate In Me
                 If item.NeedsSaving Then Return True
             Next
             Return _notSaved
@@ -322,7 +322,7 @@ Namespace View
         ''' again.
         ''' </summary>
         Public Overridable Sub MarkAsSaved()
-            For Each item In Me
+            For Each item As PointViewTemplate In Me
                 item.MarkAsSaved()
             Next
             _notSaved = False
@@ -397,7 +397,7 @@ Namespace View
             Next
 
             'Validate each child object
-            For Each item In Me
+            For Each item As PointViewTemplate In Me
                 item.Validate()
             Next
         End Sub

@@ -2048,7 +2048,7 @@ Namespace View
             If l._overrideColor <> r.overrideColor Then
                 Return False
             End If
-            If l._theColorMap <> r.theColorMap Then
+            If l._theColorMap IsNot r.theColorMap Then
                 Return False
             End If
             If l._baseAxis <> r.baseAxis Then

@@ -1,4 +1,4 @@
-Imports SYMENIA.View.GlobalSettings
+Imports SYMENIA.GlobalSettings
 
 Namespace View
 

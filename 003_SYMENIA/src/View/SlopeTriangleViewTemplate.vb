@@ -123,7 +123,7 @@ Namespace View
 
     ' Add a range of report templates
     Public Overloads Sub AddRange(ByVal collection As IEnumerable(Of ReportViewTemplate))
-      For Each item In collection
+      For Each item As ReportViewTemplate In collection
         Add(item)
       Next
     End Sub
@@ -286,11 +286,11 @@ Namespace View
         If o.Name = baseName Then
           ' An exact match with the base name counts as index 0, so the next free name gets suffix
           ' 1.
-          highestIndexSoFar = Max(highestIndexSoFar, 0)
+          highestIndexSoFar = Math.Max(highestIndexSoFar, 0)
 
         ElseIf o.Name.StartsWith(baseNameAndTag) AndAlso
                Integer.TryParse(o.Name.Substring(baseNameAndTag.Length), val) Then
-          highestIndexSoFar = Max(highestIndexSoFar, val)
+          highestIndexSoFar = Math.Max(highestIndexSoFar, val)
         End If
       Next
 

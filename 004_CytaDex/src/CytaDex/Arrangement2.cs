@@ -7,7 +7,7 @@ namespace CytaDex {
     /// Disposable wrapper that traces polygons from 2D segments; release it with Dispose or a using
     /// block.
     /// </summary>
-    public class Arrangement2 : IDisposable {
+    public partial class Arrangement2 : IDisposable {
 
         public class PolyTreeNode {
             public int depth;
@@ -21,21 +21,20 @@ namespace CytaDex {
 
         public Arrangement2() { }
 
-        private void ReleaseManaged() { }
+        private void ReleaseManaged() { _segments.Clear(); }
 
         private void ReleaseUnmanaged() { }
 
-        public void AddSegments(IList<LineSegment2> segs, bool assumeNonIntersecting) { }
+        public void AddSegments(IList<LineSegment2> segs, bool assumeNonIntersecting) { _segments.AddRange(segs); _faces = null; }
 
         /// <summary>
-        /// GetPolys, GetOuterPoly and GetPolyTree return null as written, so callers must check
-        /// before use.
+        /// The bounded regions, each its outline and the outlines of what lies inside it.
         /// </summary>
-        public List<PolyWithHoles2> GetPolys() { return null; }
+        public List<PolyWithHoles2> GetPolys() { return Faces().ConvertAll(f => new PolyWithHoles2(f.Outer, new List<Poly2>(f.Holes))); }
 
-        public PolyWithHoles2? GetOuterPoly() { return null; }
+        public PolyWithHoles2? GetOuterPoly() { var outlines = Outlines(); return outlines.Count == 0 ? (PolyWithHoles2?)null : new PolyWithHoles2(null, outlines); }
 
-        public PolyTreeNode GetPolyTree() { return null; }
+        public PolyTreeNode GetPolyTree() { return Tree(); }
 
         protected virtual void Dispose(bool disposing) { }
 

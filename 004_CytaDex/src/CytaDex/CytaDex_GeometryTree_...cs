@@ -5,8 +5,7 @@ namespace CytaDex
 {
     public partial class GeometryTree : IDisposable
     {
-        private unsafe LookupTreeBase* _nativeTree;
-        private unsafe GTreeGroup* _nativeGroup;
+        private SpatialElements _nativeTree;
 
         private void Destroy()
         {
@@ -37,24 +36,16 @@ namespace CytaDex
         /// <summary>
         /// Owns one native intersection result container and frees it on dispose.
         /// </summary>
-        public class SegmentIntersections : IDisposable
+        public partial class SegmentIntersections : IDisposable
         {
             /// <summary>
             /// Set to null after release, so readers must check for null before use.
             /// </summary>
-            public unsafe IntersectionResults* resultContainer;
+            public System.Collections.Generic.List<System.Collections.Generic.KeyValuePair<double, Vec2>> resultContainer = new System.Collections.Generic.List<System.Collections.Generic.KeyValuePair<double, Vec2>>();
 
-            private unsafe void ReleaseNative()
+            private void ReleaseNative()
             {
-                IntersectionResults* ptr = resultContainer;
-                if (ptr != null)
-                {
-                    IntersectionResults* o = ptr;
-                    // Torn down through its base type before the storage is freed.
-                    Module1.DestroyIntersectionResultsBase((IntersectionResultsBase*)o);
-                    Module1.delete(o, 16);
-                    resultContainer = null;
-                }
+                resultContainer = null;
                 GC.KeepAlive(this);
             }
 
@@ -88,7 +79,7 @@ namespace CytaDex
         public struct ManagedResult
         {
             public ulong id;
-            public double RayParameter;
+            public double t;
             public Vec3 hit;
         }
     }

@@ -3,39 +3,24 @@ using SYMENIA.CalroTec.Geometry;
 
 namespace CytaDex
 {
-    public class PointTree : IDisposable
+    public partial class PointTree : IDisposable
     {
-        private unsafe Point3Tree* _nativeTree;
+        private SpatialElements _nativeTree;
 
         /// <summary>
         /// Destroy and ReleaseNative do the same work, so either Dispose branch frees the tree once
         /// and leaves the field null.
         /// </summary>
-        private unsafe void Destroy()
+        private void Destroy()
         {
-            Point3Tree* ptr = _nativeTree;
-            if (ptr != null)
-            {
-                Point3Tree* o = ptr;
-                // The tree is torn down as its node type, then its storage is freed. The field is
-                // cleared so repeated calls do nothing.
-                Module1.DestroyPoint3TreeNode((Point3TreeNode*)o);
-                Module1.delete(o, 56);
-                _nativeTree = null;
-            }
+            // The field is cleared so repeated calls do nothing.
+            _nativeTree = null;
             GC.KeepAlive(this);
         }
 
-        private unsafe void ReleaseNative()
+        private void ReleaseNative()
         {
-            Point3Tree* ptr = _nativeTree;
-            if (ptr != null)
-            {
-                Point3Tree* o = ptr;
-                Module1.DestroyPoint3TreeNode((Point3TreeNode*)o);
-                Module1.delete(o, 56);
-                _nativeTree = null;
-            }
+            _nativeTree = null;
             GC.KeepAlive(this);
         }
 
@@ -61,7 +46,7 @@ namespace CytaDex
         public struct ManagedResult
         {
             public ulong id;
-            public double RayParameter;
+            public double t;
             public Vec3 hit;
         }
     }

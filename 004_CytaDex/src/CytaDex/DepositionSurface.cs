@@ -4,7 +4,7 @@ using System.Runtime.InteropServices;
 using SYMENIA;
 using SYMENIA.CalroTec;
 using SYMENIA.CalroTec.Geometry;
-using nlog = NLog;
+// using nlog = NLog; (unused; NLog is not referenced by this library)
 
 namespace CytaDex
 {
@@ -35,8 +35,8 @@ namespace CytaDex
                     // The native destructor runs before the memory is freed. The builder goes
                     // before the falloff because SetFalloff handed the builder this falloff
                     // pointer.
-                    NativeMethods.DestroyDepositionSurfaceBuilder(dsb);
-                    NativeMethods.Delete(dsb, 88);
+                    Module1.DestroyDepositionSurfaceBuilder(dsb);
+                    Module1.delete(dsb, 88);
                     _dsbInternal = null;
                 }
 
@@ -44,7 +44,7 @@ namespace CytaDex
 
                 if (falloff != null)
                 {
-                    NativeMethods.Delete(falloff, 8);
+                    Module1.delete(falloff, 8);
                     _falloffCallback = null;
                 }
             }
@@ -62,7 +62,7 @@ namespace CytaDex
 
         public unsafe void SetConstantSlope(double slope)
         {
-            DepositionConstantSlope* memory = (DepositionConstantSlope*)NativeMethods.New(24);
+            DepositionConstantSlope* memory = (DepositionConstantSlope*)Module1.@new(24);
             DepositionConstantSlope* falloff = null;
             // Only set once construction has returned. If ConstructDepositionConstantSlope throws,
             // the finally block frees the 24-byte block, and ownership never reaches
@@ -75,7 +75,7 @@ namespace CytaDex
                 // receives.
                 if (memory != null)
                 {
-                    falloff = NativeMethods.ConstructDepositionConstantSlope(memory, slope);
+                    falloff = Module1.ConstructDepositionConstantSlope(memory, slope);
                 }
 
                 constructed = true;
@@ -84,19 +84,19 @@ namespace CytaDex
             {
                 if (!constructed)
                 {
-                    NativeMethods.Delete(memory, 24);
+                    Module1.delete(memory, 24);
                 }
             }
 
             _falloffCallback = (DepositionFalloff*)falloff;
-            NativeMethods.SetFalloff(_dsbInternal, (DepositionFalloff*)falloff);
+            Module1.SetFalloff(_dsbInternal, (DepositionFalloff*)falloff);
             GC.KeepAlive(this);
         }
 
 
         public unsafe void AddDepositionPoint(double x, double y)
         {
-            NativeMethods.AddDepositionPoint(_dsbInternal, x, y);
+            Module1.AddDepositionPoint(_dsbInternal, x, y);
             GC.KeepAlive(this);
         }
 
@@ -105,13 +105,13 @@ namespace CytaDex
         {
             // The grid is sized from the native row and column counts. For example, 3 rows and 4
             // columns give 12 GetFalloffGridValue calls, filled row by row.
-            double[,] grid = new double[NativeMethods.GetFalloffGridRows(_dsbInternal), NativeMethods.GetFalloffGridColumns(_dsbInternal)];
+            double[,] grid = new double[Module1.GetFalloffGridRows(_dsbInternal), Module1.GetFalloffGridColumns(_dsbInternal)];
 
-            for (int row = 0; row < NativeMethods.GetFalloffGridRows(_dsbInternal); row++)
+            for (int row = 0; row < Module1.GetFalloffGridRows(_dsbInternal); row++)
             {
-                for (int column = 0; column < NativeMethods.GetFalloffGridColumns(_dsbInternal); column++)
+                for (int column = 0; column < Module1.GetFalloffGridColumns(_dsbInternal); column++)
                 {
-                    grid[row, column] = NativeMethods.GetFalloffGridValue(_dsbInternal, row, column);
+                    grid[row, column] = Module1.GetFalloffGridValue(_dsbInternal, row, column);
                 }
             }
 

@@ -24,8 +24,8 @@ namespace CytaDex
             {
                 // The quadtree's internals are destroyed before its memory is freed; the reverse
                 // order would work on freed memory.
-                C3Dll.DestroyElevationQuadtree(quadtree);
-                C3Dll.delete((void*)quadtree, 176uL);
+                Module1.DestroyElevationQuadtree(quadtree);
+                Module1.delete((void*)quadtree, 176uL);
                 _quadtree = null;
             }
             // Keeps this object reachable until the native calls above have returned.

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 
 namespace CytaDex
 {
-    unsafe public class IndexedMeshBuilder : System.IDisposable
+    unsafe public partial class IndexedMeshBuilder : System.IDisposable
     {
         /// <summary>
         /// Native point tree; null after DisposeUnmanaged, which makes a second Dispose a no-op.
@@ -23,8 +23,8 @@ namespace CytaDex
             {
                 // The children are freed through the root first; the root itself is freed by the
                 // delete that follows.
-                C3Dll.DestroyPoint3TreeChildren((Point3TreeNode*)octree);
-                C3Dll.delete((void*)octree, 56uL);
+                Module1.DestroyPoint3TreeChildren((Point3TreeNode*)octree);
+                Module1.delete((void*)octree, 56uL);
                 _octree = null;
             }
             GC.KeepAlive(this);

@@ -8,7 +8,7 @@ namespace CytaDex
         /// Native tree owned by this wrapper; the garbage collector never frees it, so it is
         /// released only through Dispose.
         /// </summary>
-        private IntegerKdTree3DNative* _tree;
+        private KdIndex _tree;
         private void InternalDispose()
         {
             this.DisposeUnmanaged();

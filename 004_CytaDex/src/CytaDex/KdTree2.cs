@@ -1,5 +1,6 @@
 using System;
 using System.Runtime.InteropServices;
+using SYMENIA.CalroTec.Geometry;
 
 namespace CytaDex
 {
@@ -9,8 +10,8 @@ namespace CytaDex
         /// Owns the native point buffer and the 2D nanoflann tree over it; the garbage collector
         /// never frees either.
         /// </summary>
-        private unsafe KdTree2PointBuffer* kdPoints;
-        private unsafe nanoflann.KdTree2Native* kdTree;
+        private Points2 kdPoints;
+        private KdIndex kdTree;
         private void InternalDispose()
         {
             this.DisposeUnmanaged();

@@ -1,5 +1,6 @@
 using System;
 using System.Runtime.InteropServices;
+using SYMENIA.CalroTec.Geometry;
 
 namespace CytaDex
 {
@@ -9,8 +10,8 @@ namespace CytaDex
         /// Owns the native point buffer and the nanoflann tree built over it; Dispose releases both
         /// through DisposeUnmanaged.
         /// </summary>
-        private unsafe KdTree3PointBuffer* kdPoints;
-        private unsafe nanoflann.KdTree3Native* kdTree;
+        private Points3 kdPoints;
+        private KdIndex kdTree;
         private void InternalDispose()
         {
             this.DisposeUnmanaged();

@@ -1,6 +1,6 @@
 using System.Runtime.InteropServices;
 using CytaDex;
-using static CytaDex.Module1;
+using static Module1;
 using static System.GC;
 using System;
 using System.Runtime.ExceptionServices;

@@ -9,7 +9,7 @@ namespace CytaDex
         private readonly List<int> _inputToNonDuplicate;
         private readonly List<int> _nonDuplicateToInput;
         private readonly Dictionary<ulong, object> _resultSegments;
-        private IntegerKdTree3DNative* _pointsLookup;
+        private KdIndex _pointsLookup;
         private double _tolerance;
         /// <summary>
         /// A segment key packs the first point index into the high 32 bits and the second into the

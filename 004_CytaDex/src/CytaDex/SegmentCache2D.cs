@@ -22,8 +22,8 @@ namespace CytaDex
             {
                 // The quadtree is deinitialized before its memory is freed; the reverse order
                 // would deinitialize freed memory.
-                C3Dll.DeinitializeSegmentQuadtree(quadtree);
-                C3Dll.delete((void*)quadtree, 176uL);
+                Module1.DeinitializeSegmentQuadtree(quadtree);
+                Module1.delete((void*)quadtree, 176uL);
                 _quadtree = null;
             }
             System.GC.KeepAlive(this);

@@ -11,7 +11,7 @@ namespace CytaDex
     /// <summary>
     /// SurfaceIntersector handles surface intersections
     /// </summary>
-    public class SurfaceIntersector : IDisposable
+    public partial class SurfaceIntersector : IDisposable
     {
         public void FindIntersectionBoundaries(bool includeBoundaries)
         {
@@ -52,7 +52,7 @@ namespace CytaDex
         public List<Mesh> GetMeshes()
         {
             // A new list is made per call and is never null.
-            List<Mesh> meshes = new List<Mesh>();
+            List<Mesh> meshes = new List<Mesh>(_meshes);
            
             
             return meshes;

@@ -49,7 +49,7 @@ namespace CytaDex
 
             try
             {
-                NativeReadStream* memory = (NativeReadStream*)NativeMethods.New(272);
+                NativeReadStream* memory = (NativeReadStream*)Module1.@new(272);
                 NativeReadStream* stream = null;
                 bool constructed = false;
 
@@ -57,7 +57,7 @@ namespace CytaDex
                 {
                     if (memory != null)
                     {
-                        stream = NativeMethods.ConstructReadStream(memory, (sbyte*)fnPtr.ToPointer(), 1, 64, 1);
+                        stream = Module1.ConstructReadStream(memory, (sbyte*)fnPtr.ToPointer(), 1, 64, 1);
                     }
 
                     // Reached only if ConstructReadStream returned. On an exception, the finally
@@ -68,7 +68,7 @@ namespace CytaDex
                 {
                     if (!constructed)
                     {
-                        NativeMethods.Delete(memory, 272);
+                        Module1.delete(memory, 272);
                     }
                 }
 
@@ -146,7 +146,7 @@ namespace CytaDex
 
             try
             {
-                NativeWriteStream* memory = (NativeWriteStream*)NativeMethods.New(264);
+                NativeWriteStream* memory = (NativeWriteStream*)Module1.@new(264);
                 NativeWriteStream* stream = null;
                 bool constructed = false;
 
@@ -154,7 +154,7 @@ namespace CytaDex
                 {
                     if (memory != null)
                     {
-                        stream = NativeMethods.ConstructWriteStream(memory, (sbyte*)fnPtr.ToPointer(), 2, 64, 1);
+                        stream = Module1.ConstructWriteStream(memory, (sbyte*)fnPtr.ToPointer(), 2, 64, 1);
                     }
 
                     // Reached only if ConstructWriteStream returned. Otherwise the 264-byte block
@@ -165,7 +165,7 @@ namespace CytaDex
                 {
                     if (!constructed)
                     {
-                        NativeMethods.Delete(memory, 264);
+                        Module1.delete(memory, 264);
                     }
                 }
 

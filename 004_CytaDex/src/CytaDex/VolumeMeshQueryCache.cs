@@ -2,7 +2,7 @@ using System;
 
 namespace CytaDex
 {
-    public class VolumeMeshQueryCache : IDisposable
+    public partial class VolumeMeshQueryCache : IDisposable
     {
         private unsafe ElevationQuadtree* _quadtree;
 

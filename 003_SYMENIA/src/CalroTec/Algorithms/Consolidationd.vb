@@ -227,10 +227,10 @@ Public Class Consolidationd
 
             ' A rectangle built from the first and last grid indexes. It is the boundary for every
             ' volume calculation and is cloned into later steps.
-            _basePolygon.Add(New Geometry.Vector2d(bottomSurface(0), bottomSurface.Y(0)))
-            _basePolygon.Add(New Geometry.Vector2d(bottomSurface(0), bottomSurface.Y(bottomSurface.NY - 1)))
-            _basePolygon.Add(New Geometry.Vector2d(bottomSurface(bottomSurface.NX - 1), bottomSurface.Y(bottomSurface.NY - 1)))
-            _basePolygon.Add(New Geometry.Vector2d(bottomSurface(bottomSurface.NX - 1), bottomSurface.Y(0)))
+            _basePolygon.Add(New Geometry.Vector2d(bottomSurface.X(0), bottomSurface.Y(0)))
+            _basePolygon.Add(New Geometry.Vector2d(bottomSurface.X(0), bottomSurface.Y(bottomSurface.NY - 1)))
+            _basePolygon.Add(New Geometry.Vector2d(bottomSurface.X(bottomSurface.NX - 1), bottomSurface.Y(bottomSurface.NY - 1)))
+            _basePolygon.Add(New Geometry.Vector2d(bottomSurface.X(bottomSurface.NX - 1), bottomSurface.Y(0)))
         End Sub
 
         Public Sub New(prev As TimeStep, topSurface As Geometry.Gridd, decimalPlaces As Integer)

@@ -36,10 +36,10 @@ Namespace CalroTec.Algorithms
 
                 ' Determine the common polygon area for both surfaces.
 
-                _basePolygon.Add(New Vector2f(bottomSurface(0), bottomSurface.Y(0)))
-                _basePolygon.Add(New Vector2f(bottomSurface(0), bottomSurface.Y(bottomSurface.NY - 1)))
-                _basePolygon.Add(New Vector2f(bottomSurface(bottomSurface.NX - 1), bottomSurface.Y(bottomSurface.NY - 1)))
-                _basePolygon.Add(New Vector2f(bottomSurface(bottomSurface.NX - 1), bottomSurface.Y(0)))
+                _basePolygon.Add(New Vector2f(bottomSurface.X(0), bottomSurface.Y(0)))
+                _basePolygon.Add(New Vector2f(bottomSurface.X(0), bottomSurface.Y(bottomSurface.NY - 1)))
+                _basePolygon.Add(New Vector2f(bottomSurface.X(bottomSurface.NX - 1), bottomSurface.Y(bottomSurface.NY - 1)))
+                _basePolygon.Add(New Vector2f(bottomSurface.X(bottomSurface.NX - 1), bottomSurface.Y(0)))
 
             End Sub
 

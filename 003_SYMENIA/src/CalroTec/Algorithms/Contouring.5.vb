@@ -13,7 +13,7 @@ Namespace CalroTec.Algorithms
             ''' three rows (vertices) of three columns (x, y, z). regionColor needs at least three
             ''' bytes whenever a custom bounding colour applies.
             ''' </summary>
-            Public Shared Sub CalculateContourFlood3D_Triangle(ByVal fill As ContourFilld, ByVal settings As SYMENIAContourSettings _
+            Public Overloads Shared Sub CalculateContourFlood3D_Triangle(ByVal fill As ContourFilld, ByVal settings As SYMENIAContourSettings _
                                                         , ByVal contourValue() As Single, ByVal regionNumber As Integer, ByVal regionColor As Byte() _
                                                         , ByVal pointXYZ(,) As Single, ByVal averageValue As Single)
                 Dim color As Byte() = settings.GetColorMap().AverageColor(averageValue)
@@ -54,7 +54,7 @@ Namespace CalroTec.Algorithms
                                         , CDbl(pointXYZ(2, 0)), CDbl(pointXYZ(2, 1)), CDbl(pointXYZ(2, 2))))
             End Sub
 
-            Public Shared Sub CalculateContourFlood3D_Triangle(ByVal fill As ContourFilld, ByVal settings As SYMENIAContourSettings _
+            Public Overloads Shared Sub CalculateContourFlood3D_Triangle(ByVal fill As ContourFilld, ByVal settings As SYMENIAContourSettings _
                                                         , ByVal contourValue() As Single, ByVal regionNumber As Integer, ByVal regionColor As Byte() _
                                                         , ByVal pointXYZ(,) As Double, ByVal averageValue As Single)
                 Dim color As Byte() = settings.GetColorMap().AverageColor(averageValue)
@@ -85,7 +85,7 @@ Namespace CalroTec.Algorithms
                                         , pointXYZ(1, 0), pointXYZ(1, 1), pointXYZ(1, 2) _
                                         , pointXYZ(2, 0), pointXYZ(2, 1), pointXYZ(2, 2)))
             End Sub
-            Public Shared Sub CalculateContourFlood3D_Triangle(ByVal fill As ContourFilld, ByVal settings As SYMENIAContourSettings _
+            Public Overloads Shared Sub CalculateContourFlood3D_Triangle(ByVal fill As ContourFilld, ByVal settings As SYMENIAContourSettings _
                                                         , ByVal contourValue() As Double, ByVal regionNumber As Integer, ByVal regionColor As Byte() _
                                                         , ByVal pointXYZ(,) As Double, ByVal averageValue As Double)
                 ' The colour lookup uses a Single, but the range tests below use the full Double.

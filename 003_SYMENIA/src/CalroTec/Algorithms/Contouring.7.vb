@@ -16,7 +16,7 @@ Namespace CalroTec.Algorithms
             ''' _levelQuadsD and _levelPolysD. The counters restart at zero on each call, so slots
             ''' beyond them left by an earlier call are never emitted.
             ''' </summary>
-            Public Shared Sub CalculateContourFlood3D_Triangle(fill As ContourFilld, settings As SYMENIAContourSettings, contourValue As Double(), regionNumber As Integer, regionColor As Byte(),
+            Public Overloads Shared Sub CalculateContourFlood3D_Triangle(fill As ContourFilld, settings As SYMENIAContourSettings, contourValue As Double(), regionNumber As Integer, regionColor As Byte(),
                                                                pointXYZ As Double(,), pointValues As Double())
 
                 Dim zSum As Double()

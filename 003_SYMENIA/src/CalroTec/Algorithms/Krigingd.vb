@@ -621,7 +621,7 @@ Namespace CalroTec.Algorithms
 
     ' Calculate APS for specific grid point
     Public Sub CalculateOnePoint(ByVal i As Integer, ByVal j As Integer)
-      Dim p As New Vector2d(_grid(i), _grid.Y(j))
+      Dim p As New Vector2d(_grid.X(i), _grid.Y(j))
       Dim drift As Integer = 0
       Select Case _driftType
         Case KRIGGING_DRIFT.LINEAR
@@ -634,7 +634,7 @@ Namespace CalroTec.Algorithms
           _grid.Z(i, j) = CalculateSinglePoint(p, _scatter, drift)
         Case KRIGGING_POINT_SELECTION.NEAREST_N
           ' FindKNearest returns flat x, y, z triples; NEAREST_NEIGHBOR asks for a single point.
-          Dim data As List(Of Double) = _scatterData.FindKNearest(_grid(i), _grid.Y(j), CInt(IIf(_gridInterpolationMethod = GRID_INTERPOLATION_METHOD.NEAREST_NEIGHBOR, 1, _numPoints)))
+          Dim data As List(Of Double) = _scatterData.FindKNearest(_grid.X(i), _grid.Y(j), CInt(IIf(_gridInterpolationMethod = GRID_INTERPOLATION_METHOD.NEAREST_NEIGHBOR, 1, _numPoints)))
           Dim selection As New Polygon3d
           ' Reading the triples back to front reverses the returned order, which decides the first
           ' and last point used for the range.
@@ -646,7 +646,7 @@ Namespace CalroTec.Algorithms
           ' If user requires less than 8 points per octant, then set it to 1:
           Dim NPoints As Integer = _numPoints \ 8
           If NPoints = 0 Then NPoints = 1
-          Dim data As List(Of Double) = _scatterData.FindKNearest(_grid(i), _grid.Y(j), 8 * NPoints)
+          Dim data As List(Of Double) = _scatterData.FindKNearest(_grid.X(i), _grid.Y(j), 8 * NPoints)
           Dim search As New Polygon3d
           For li As Integer = data.Count - 3 To 0 Step -3
             search.Add(New Vector3d(data(li), data(li + 1), data(li + 2)))
@@ -668,28 +668,28 @@ Namespace CalroTec.Algorithms
             ' A point on a grid line goes to the first test that accepts it. Quad5–Quad8 repeat
             ' the Quad1–Quad4 tests, so each quarter can take up to 2·NPoints. The Else keeps any
             ' remaining point, so every searched point is kept until 8·NPoints is reached.
-            If Quad1 < NPoints AndAlso search(li).X >= _grid(i) AndAlso search(li).Y >= _grid.Y(j) Then
+            If Quad1 < NPoints AndAlso search(li).X >= _grid.X(i) AndAlso search(li).Y >= _grid.Y(j) Then
               selection.Add(New Vector3d(search(li)))
               Quad1 += 1
-            ElseIf Quad2 < NPoints AndAlso search(li).X <= _grid(i) AndAlso search(li).Y >= _grid.Y(j) Then
+            ElseIf Quad2 < NPoints AndAlso search(li).X <= _grid.X(i) AndAlso search(li).Y >= _grid.Y(j) Then
               selection.Add(New Vector3d(search(li)))
               Quad2 += 1
-            ElseIf Quad3 < NPoints AndAlso search(li).X <= _grid(i) AndAlso search(li).Y <= _grid.Y(j) Then
+            ElseIf Quad3 < NPoints AndAlso search(li).X <= _grid.X(i) AndAlso search(li).Y <= _grid.Y(j) Then
               selection.Add(New Vector3d(search(li)))
               Quad3 += 1
-            ElseIf Quad4 < NPoints AndAlso search(li).X >= _grid(i) AndAlso search(li).Y <= _grid.Y(j) Then
+            ElseIf Quad4 < NPoints AndAlso search(li).X >= _grid.X(i) AndAlso search(li).Y <= _grid.Y(j) Then
               selection.Add(New Vector3d(search(li)))
               Quad4 += 1
-            ElseIf Quad5 < NPoints AndAlso search(li).X >= _grid(i) AndAlso search(li).Y >= _grid.Y(j) Then
+            ElseIf Quad5 < NPoints AndAlso search(li).X >= _grid.X(i) AndAlso search(li).Y >= _grid.Y(j) Then
               selection.Add(New Vector3d(search(li)))
               Quad5 += 1
-            ElseIf Quad6 < NPoints AndAlso search(li).X <= _grid(i) AndAlso search(li).Y >= _grid.Y(j) Then
+            ElseIf Quad6 < NPoints AndAlso search(li).X <= _grid.X(i) AndAlso search(li).Y >= _grid.Y(j) Then
               selection.Add(New Vector3d(search(li)))
               Quad6 += 1
-            ElseIf Quad7 < NPoints AndAlso search(li).X <= _grid(i) AndAlso search(li).Y <= _grid.Y(j) Then
+            ElseIf Quad7 < NPoints AndAlso search(li).X <= _grid.X(i) AndAlso search(li).Y <= _grid.Y(j) Then
               selection.Add(New Vector3d(search(li)))
               Quad7 += 1
-            ElseIf Quad8 < NPoints AndAlso search(li).X >= _grid(i) AndAlso search(li).Y <= _grid.Y(j) Then
+            ElseIf Quad8 < NPoints AndAlso search(li).X >= _grid.X(i) AndAlso search(li).Y <= _grid.Y(j) Then
               selection.Add(New Vector3d(search(li)))
               Quad8 += 1
               ' In case we break from the first two cases and still waiting for more points, just

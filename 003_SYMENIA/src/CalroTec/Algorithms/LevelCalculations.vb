@@ -208,7 +208,7 @@ Public Class LevelCalculations
         ' remove that drift. For example, 0 to 1 with step 0.1 gives the 11 levels 0, 0.1 through
         ' 1.
         For d = newMin To newMax + (rtnDelta / 2) Step rtnDelta
-            rtnLevels.Add(RoundSignificantDigits(d, 10))
+            rtnLevels.Add(Miscellaneous.RoundSignificantDigits(d, 10))
         Next
         Return rtnLevels
     End Function
@@ -317,7 +317,7 @@ Public Class LevelCalculations
         ' The half-step slack and the rounding work as in the step-based list overload, so both
         ' limits are included.
         For d = newMin To newMax + (rtnDelta / 2) Step rtnDelta
-            rtnLevels.Add(RoundSignificantDigits(d, 10))
+            rtnLevels.Add(Miscellaneous.RoundSignificantDigits(d, 10))
         Next
         Return rtnLevels
     End Function
@@ -386,14 +386,14 @@ Public Class LevelCalculations
         delta As Single,
         ByRef newMinValue As Single)
         ' This works back from the maximum: 6 levels ending at 100 with step 20 start at 0.
-        newMinValue = FloorSignificantDigits(maxValue - (intervals - 1) * delta, 10)
+        newMinValue = Miscellaneous.FloorSignificantDigits(maxValue - (intervals - 1) * delta, 10)
     End Sub
     Public Shared Sub CalculateNewMinValue(
         intervals As Integer,
         maxValue As Double,
         delta As Double,
         ByRef newMinValue As Double)
-        newMinValue = FloorSignificantDigits(maxValue - (intervals - 1) * delta, 10)
+        newMinValue = Miscellaneous.FloorSignificantDigits(maxValue - (intervals - 1) * delta, 10)
     End Sub
     Public Shared Sub CalculateNewMaxValue(
         intervals As Integer,
@@ -401,14 +401,14 @@ Public Class LevelCalculations
         delta As Single,
         ByRef newMaxValue As Single)
         ' This works forward from the minimum: 6 levels from 0 with step 20 end at 100.
-        newMaxValue = CeilingSignificantDigits(minValue + (intervals - 1) * delta, 10)
+        newMaxValue = Miscellaneous.CeilingSignificantDigits(minValue + (intervals - 1) * delta, 10)
     End Sub
     Public Shared Sub CalculateNewMaxValue(
         intervals As Integer,
         minValue As Double,
         delta As Double,
         ByRef newMaxValue As Double)
-        newMaxValue = CeilingSignificantDigits(minValue + (intervals - 1) * delta, 10)
+        newMaxValue = Miscellaneous.CeilingSignificantDigits(minValue + (intervals - 1) * delta, 10)
     End Sub
     Public Shared Sub CalculateNewDeltaFromIntervals(
         minValue As Single,
@@ -417,7 +417,7 @@ Public Class LevelCalculations
         ByRef newDelta As Single)
         ' Counts below 2 are treated as 2, so the divisor is never zero or negative, and a missing
         ' count gives one step over the whole range. For example, 0 to 100 with 5 levels gives 25.
-        newDelta = RoundSignificantDigits(
+        newDelta = Miscellaneous.RoundSignificantDigits(
             (maxValue - minValue) / (Math.Max(requestedIntervals, 2) - 1), 10)
     End Sub
     Public Shared Sub CalculateNewDeltaFromIntervals(
@@ -425,7 +425,7 @@ Public Class LevelCalculations
         maxValue As Double,
         requestedIntervals As Integer,
         ByRef newDelta As Double)
-        newDelta = RoundSignificantDigits(
+        newDelta = Miscellaneous.RoundSignificantDigits(
             (maxValue - minValue) / (Math.Max(requestedIntervals, 2) - 1), 10)
     End Sub
     Public Shared Sub CalculateNewIntervalsFromDelta(
@@ -446,7 +446,7 @@ Public Class LevelCalculations
         ' Contouring is capped at 256 levels and grids at 10000. The delta below uses the capped
         ' count, so a clamp widens the step.
         If newIntervals > MaxIntervals(ruleSet) Then newIntervals = MaxIntervals(ruleSet)
-        newDelta = RoundSignificantDigits(
+        newDelta = Miscellaneous.RoundSignificantDigits(
             (maxValue - minValue) / (newIntervals - 1), 10)
     End Sub
     Public Shared Sub CalculateNewIntervalsFromDelta(
@@ -461,7 +461,7 @@ Public Class LevelCalculations
         newIntervals = (Math.Max((maxValue - minValue) / requestedDelta, 1.0) + 1)
         If newIntervals < 2 Then newIntervals = 2
         If newIntervals > MaxIntervals(ruleSet) Then newIntervals = MaxIntervals(ruleSet)
-        newDelta = RoundSignificantDigits(
+        newDelta = Miscellaneous.RoundSignificantDigits(
             (maxValue - minValue) / (newIntervals - 1), 10)
 
     End Sub
@@ -473,7 +473,7 @@ Public Class LevelCalculations
         ' This snaps the requested step to one that divides the range into whole steps, with no
         ' cap on the count. For example, 0 to 10 with 3 gives 3.333333333.
         Dim newIntervals = CInt(Math.Max((maxValue - minValue) / requestedDelta, 1.0F) + 1)
-        newDelta = RoundSignificantDigits(
+        newDelta = Miscellaneous.RoundSignificantDigits(
             (maxValue - minValue) / (newIntervals - 1), 10)
     End Sub
     Public Shared Sub ValidateNewDelta(
@@ -482,7 +482,7 @@ Public Class LevelCalculations
         requestedDelta As Double,
         ByRef newDelta As Double)
         Dim newIntervals = CInt(Math.Max((maxValue - minValue) / requestedDelta, 1.0) + 1)
-        newDelta = RoundSignificantDigits(
+        newDelta = Miscellaneous.RoundSignificantDigits(
             (maxValue - minValue) / (newIntervals - 1), 10)
     End Sub
     Private Shared Function TestDeltaSize(

@@ -120,8 +120,8 @@ Public Class LinearAlgebra
 
 #Region "Printing matrices and vectors"
    Public Shared Sub PrintMatf(A As [Single](,), name As [String])
-      Dim rowmax As [Integer] = A.GetUpperBound(0)
-      Dim colmax As [Integer] = A.GetUpperBound(1)
+      Dim rowmax As Integer = A.GetUpperBound(0)
+      Dim colmax As Integer = A.GetUpperBound(1)
       For i As Integer = 0 To rowmax
          For j As Integer = 0 To colmax
          Next
@@ -129,28 +129,28 @@ Public Class LinearAlgebra
    End Sub
 
    Public Shared Sub PrintMatd(A As [Double](,), name As [String])
-      Dim rowmax As [Integer] = A.GetUpperBound(0)
-      Dim colmax As [Integer] = A.GetUpperBound(1)
+      Dim rowmax As Integer = A.GetUpperBound(0)
+      Dim colmax As Integer = A.GetUpperBound(1)
       For i As Integer = 0 To rowmax
          For j As Integer = 0 To colmax
          Next
       Next
    End Sub
 
-   Public Shared Sub PrintVeci(v As [Integer](), name As [String])
-      Dim max As [Integer] = v.GetUpperBound(0)
+   Public Shared Sub PrintVeci(v As Integer(), name As [String])
+      Dim max As Integer = v.GetUpperBound(0)
       For i As Integer = 0 To max
       Next
    End Sub
 
    Public Shared Sub PrintVecf(v As [Single](), name As [String])
-      Dim max As [Integer] = v.GetUpperBound(0)
+      Dim max As Integer = v.GetUpperBound(0)
       For i As Integer = 0 To max
       Next
    End Sub
 
    Public Shared Sub PrintVecd(v As [Double](), name As [String])
-      Dim max As [Integer] = v.GetUpperBound(0)
+      Dim max As Integer = v.GetUpperBound(0)
       For i As Integer = 0 To max
       Next
    End Sub
@@ -198,7 +198,7 @@ Public Class LinearAlgebra
 #End Region
 
 #Region "Initialization routines for data classes"
-   Public Shared Function MatEyef(n As [Integer]) As [Single](,)
+   Public Shared Function MatEyef(n As Integer) As [Single](,)
       ' VB array declarations take the upper bound, so n - 1 gives an n by n matrix.
       Dim eye As [Single](,) = New [Single](n - 1, n - 1) {}
 
@@ -210,7 +210,7 @@ Public Class LinearAlgebra
       Return eye
    End Function
 
-   Public Shared Function MatEyed(n As [Integer]) As [Double](,)
+   Public Shared Function MatEyed(n As Integer) As [Double](,)
       Dim eye As [Double](,) = New [Double](n - 1, n - 1) {}
 
       For i As Integer = 0 To n - 1
@@ -225,7 +225,7 @@ Public Class LinearAlgebra
    ''' Randomize reseeds from the system timer, and Rnd lies in [0,1), so values lie in [lower,
    ''' upper).
    ''' </summary>
-   Public Shared Function MatRandf(m As [Integer], n As [Integer], lower As [Single], upper As [Single]) As [Single](,)
+   Public Shared Function MatRandf(m As Integer, n As Integer, lower As [Single], upper As [Single]) As [Single](,)
       Randomize()
 
       Dim A As [Single](,) = New [Single](m - 1, n - 1) {}
@@ -237,7 +237,7 @@ Public Class LinearAlgebra
       Return A
    End Function
 
-   Public Shared Function MatRandd(m As [Integer], n As [Integer], lower As [Double], upper As [Double]) As [Double](,)
+   Public Shared Function MatRandd(m As Integer, n As Integer, lower As [Double], upper As [Double]) As [Double](,)
       ' NextDouble lies in [0,1), so values lie in [lower, upper).
       Dim rand As New Random()
       Dim A As [Double](,) = New [Double](m - 1, n - 1) {}
@@ -249,7 +249,7 @@ Public Class LinearAlgebra
       Return A
    End Function
 
-   Public Shared Function VecRandf(m As [Integer], lower As [Single], upper As [Single]) As [Single]()
+   Public Shared Function VecRandf(m As Integer, lower As [Single], upper As [Single]) As [Single]()
       Randomize()
 
       Dim v As [Single]() = New [Single](m - 1) {}
@@ -259,7 +259,7 @@ Public Class LinearAlgebra
       Return v
    End Function
 
-   Public Shared Function VecRandd(m As [Integer], lower As [Double], upper As [Double]) As [Double]()
+   Public Shared Function VecRandd(m As Integer, lower As [Double], upper As [Double]) As [Double]()
       Dim rand As New Random()
       Dim v As [Double]() = New [Double](m - 1) {}
       For i As Integer = 0 To m - 1
@@ -500,7 +500,7 @@ Public Class LinearAlgebra
    ''' Keeps entries where j - i &gt;= offset. Offset 0 keeps the diagonal, 1 drops it, and -1 also
    ''' keeps the first subdiagonal.
    ''' </summary>
-   Public Shared Function MatTriuf(ByRef A As [Single](,), offset As [Integer]) As [Single](,)
+   Public Shared Function MatTriuf(ByRef A As [Single](,), offset As Integer) As [Single](,)
       Dim m As [Single](,) = Nothing
 
       m = New [Single](A.GetUpperBound(0), A.GetUpperBound(1)) {}
@@ -517,7 +517,7 @@ Public Class LinearAlgebra
       Return MatTriuf(A, 0)
    End Function
 
-   Public Shared Function MatTriud(ByRef A As [Double](,), offset As [Integer]) As [Double](,)
+   Public Shared Function MatTriud(ByRef A As [Double](,), offset As Integer) As [Double](,)
       Dim m As [Double](,) = Nothing
 
       m = New [Double](A.GetUpperBound(0), A.GetUpperBound(1)) {}
@@ -536,7 +536,7 @@ Public Class LinearAlgebra
    ''' Keeps entries where j - i &lt;= offset. Offset 0 keeps the diagonal and -1 gives the strictly
    ''' lower part.
    ''' </summary>
-   Public Shared Function MatTrilf(ByRef A As [Single](,), offset As [Integer]) As [Single](,)
+   Public Shared Function MatTrilf(ByRef A As [Single](,), offset As Integer) As [Single](,)
       Dim m As [Single](,) = Nothing
 
       m = New [Single](A.GetUpperBound(0), A.GetUpperBound(1)) {}
@@ -551,7 +551,7 @@ Public Class LinearAlgebra
       Return MatTrilf(A, 0)
    End Function
 
-   Public Shared Function MatTrild(ByRef A As [Double](,), offset As [Integer]) As [Double](,)
+   Public Shared Function MatTrild(ByRef A As [Double](,), offset As Integer) As [Double](,)
       Dim m As [Double](,) = Nothing
 
       m = New [Double](A.GetUpperBound(0), A.GetUpperBound(1)) {}
@@ -575,8 +575,8 @@ Public Class LinearAlgebra
    ''' bound, so A must be square and P needs at least n + 1 elements. Returns False if any pivot
    ''' fell below tinyVal.
    ''' </summary>
-   Public Shared Function MatLUf(ByRef A As [Single](,), P As [Integer](), ByRef d As [Single]) As [Boolean]
-      Dim n As [Integer] = A.GetUpperBound(0)
+   Public Shared Function MatLUf(ByRef A As [Single](,), P As Integer(), ByRef d As [Single]) As [Boolean]
+      Dim n As Integer = A.GetUpperBound(0)
       Dim badVal As [Boolean] = False
       Dim tinyVal As [Single] = _singleEpsilon
       d = 1
@@ -600,7 +600,7 @@ Public Class LinearAlgebra
                A(i, j) -= A(i, k) * A(k, j)
             Next
          Next
-         Dim imax As [Integer] = 0
+         Dim imax As Integer = 0
          Dim big As [Single] = 0
          ' Remaining rows are reduced and the largest scaled value becomes the pivot. With ">=", a
          ' tie goes to the later row.
@@ -648,7 +648,7 @@ Public Class LinearAlgebra
       Return Not badVal
    End Function
 
-   Public Shared Function MatLUf(ByRef A As [Single](,), P As [Integer]()) As [Boolean]
+   Public Shared Function MatLUf(ByRef A As [Single](,), P As Integer()) As [Boolean]
       Dim d As [Single] = 1
       Return MatLUf(A, P, d)
    End Function
@@ -657,8 +657,8 @@ Public Class LinearAlgebra
    ''' Double version of MatLUf, with the same layout, P contents and return rules, using
    ''' _doubleEpsilon.
    ''' </summary>
-   Public Shared Function MatLUd(ByRef A As [Double](,), P As [Integer](), ByRef d As [Double]) As [Boolean]
-      Dim n As [Integer] = A.GetUpperBound(0)
+   Public Shared Function MatLUd(ByRef A As [Double](,), P As Integer(), ByRef d As [Double]) As [Boolean]
+      Dim n As Integer = A.GetUpperBound(0)
       Dim badVal As [Boolean] = False
       Dim tinyVal As [Double] = _doubleEpsilon
       d = 1
@@ -678,7 +678,7 @@ Public Class LinearAlgebra
                A(i, j) -= A(i, k) * A(k, j)
             Next
          Next
-         Dim imax As [Integer] = 0
+         Dim imax As Integer = 0
          Dim big As [Double] = 0
          For i As Integer = j To n
             For k As Integer = 0 To j - 1
@@ -715,7 +715,7 @@ Public Class LinearAlgebra
 
       Return Not badVal
    End Function
-   Public Shared Function MatLUd(ByRef A As [Double](,), P As [Integer]()) As [Boolean]
+   Public Shared Function MatLUd(ByRef A As [Double](,), P As Integer()) As [Boolean]
       Dim d As [Double] = 1
       Return MatLUd(A, P, d)
    End Function
@@ -728,7 +728,7 @@ Public Class LinearAlgebra
    ''' </summary>
    Public Shared Function MatDetf(ByRef A As [Single](,), exch As [Single]) As [Single]
       Dim invert As [Single](,)
-      Dim perm As [Integer]() = New [Integer](A.GetUpperBound(0)) {}
+      Dim perm As Integer() = New Integer(A.GetUpperBound(0)) {}
 
       If exch = 0.0 Then
          ' Cloning keeps the caller's matrix unchanged. A singular matrix gives a tiny nonzero
@@ -751,7 +751,7 @@ Public Class LinearAlgebra
 
    Public Shared Function MatDetd(ByRef A As [Double](,), exch As [Double]) As [Double]
       Dim invert As [Double](,)
-      Dim perm As [Integer]() = New [Integer](A.GetUpperBound(0)) {}
+      Dim perm As Integer() = New Integer(A.GetUpperBound(0)) {}
 
       If exch = 0.0 Then
          invert = DirectCast(A.Clone(), [Double](,))
@@ -777,8 +777,8 @@ Public Class LinearAlgebra
    ''' ordering. Example: size 2, perm {1,1}: row 0 takes column 1, then row 1 takes column 0,
    ''' giving [[0,1],[1,0]].
    ''' </summary>
-   Public Shared Function MatPermVecf(size As [Integer], ByRef perm As [Integer]()) As [Single](,)
-      Dim rowSwap As [Integer]() = New [Integer](size - 1) {}
+   Public Shared Function MatPermVecf(size As Integer, ByRef perm As Integer()) As [Single](,)
+      Dim rowSwap As Integer() = New Integer(size - 1) {}
       Dim matder As [Single](,) = New [Single](size - 1, size - 1) {}
 
       For i As Integer = 0 To size - 1
@@ -786,7 +786,7 @@ Public Class LinearAlgebra
       Next
 
       For i As Integer = 0 To size - 1
-         Dim row As [Integer] = perm(i)
+         Dim row As Integer = perm(i)
          For j As Integer = 0 To size - 1
             matder(i, j) = CSng(IIf(j = rowSwap(row), 1, 0))
          Next
@@ -796,8 +796,8 @@ Public Class LinearAlgebra
       Return matder
    End Function
 
-   Public Shared Function MatPermVecd(size As [Integer], ByRef perm As [Integer]()) As [Double](,)
-      Dim rowSwap As [Integer]() = New [Integer](size - 1) {}
+   Public Shared Function MatPermVecd(size As Integer, ByRef perm As Integer()) As [Double](,)
+      Dim rowSwap As Integer() = New Integer(size - 1) {}
       Dim matder As [Double](,) = New [Double](size - 1, size - 1) {}
 
       For i As Integer = 0 To size - 1
@@ -805,7 +805,7 @@ Public Class LinearAlgebra
       Next
 
       For i As Integer = 0 To size - 1
-         Dim row As [Integer] = perm(i)
+         Dim row As Integer = perm(i)
          For j As Integer = 0 To size - 1
             matder(i, j) = CDbl(IIf(j = rowSwap(row), 1, 0))
          Next
@@ -819,10 +819,10 @@ Public Class LinearAlgebra
    ''' Solves A x = b using A and P from MatLUf. b is overwritten with x. The result is flagged
    ''' False if a U diagonal is below _singleEpsilon, but the division still happens.
    ''' </summary>
-   Public Shared Function MatLUSolvef(A As [Single](,), P As [Integer](), ByRef b As [Single]()) As [Boolean]
+   Public Shared Function MatLUSolvef(A As [Single](,), P As Integer(), ByRef b As [Single]()) As [Boolean]
       Dim badVal As [Boolean] = False
-      Dim n As [Integer] = A.GetUpperBound(0)
-      Dim index As [Integer] = 0
+      Dim n As Integer = A.GetUpperBound(0)
+      Dim index As Integer = 0
       For i As Integer = 0 To n
          ' The entry at P(i) moves to i, and the old b(i) is parked at P(i). P(i) is at least i,
          ' so that entry is handled later in the same order the decomposition swapped rows.
@@ -857,9 +857,9 @@ Public Class LinearAlgebra
    ''' <summary>
    ''' Double version of MatLUSolvef without the leading-zero skip; the results are the same.
    ''' </summary>
-   Public Shared Function MatLUSolved(A As [Double](,), P As [Integer](), ByRef b As [Double]()) As [Boolean]
+   Public Shared Function MatLUSolved(A As [Double](,), P As Integer(), ByRef b As [Double]()) As [Boolean]
       Dim badVal As [Boolean] = False
-      Dim n As [Integer] = A.GetUpperBound(0)
+      Dim n As Integer = A.GetUpperBound(0)
       For i As Integer = 0 To n
          Dim sum As [Double] = b(P(i))
          b(P(i)) = b(i)
@@ -887,14 +887,14 @@ Public Class LinearAlgebra
    ''' returned array is b itself.
    ''' </summary>
    Public Shared Function MatSolvef(A As [Single](,), ByRef b As [Single]()) As [Single]()
-      Dim perm As [Integer]() = New [Integer](A.GetUpperBound(0)) {}
+      Dim perm As Integer() = New Integer(A.GetUpperBound(0)) {}
       MatLUf(A, perm)
       MatLUSolvef(A, perm, b)
       Return b
    End Function
 
    Public Shared Function MatSolved(A As [Double](,), ByRef b As [Double]()) As [Double]()
-      Dim perm As [Integer]() = New [Integer](A.GetUpperBound(0)) {}
+      Dim perm As Integer() = New Integer(A.GetUpperBound(0)) {}
       MatLUd(A, perm)
       MatLUSolved(A, perm, b)
       Return b
@@ -908,12 +908,12 @@ Public Class LinearAlgebra
    ''' left partly reduced. Example: [[4,7],[2,6]] becomes [[0.6,-0.7],[-0.2,0.4]].
    ''' </summary>
    Public Shared Function MatInversef(ByRef A As [Single](,)) As [Boolean]
-      Dim row As [Integer], col As [Integer]
-      Dim n As [Integer] = A.GetUpperBound(0)
+      Dim row As Integer, col As Integer
+      Dim n As Integer = A.GetUpperBound(0)
       ' New Integer arrays are zero-filled, so every column starts unchosen.
-      Dim choose As [Integer]() = New [Integer](n) {}
-      Dim swapr As [Integer]() = New [Integer](n) {}
-      Dim swapc As [Integer]() = New [Integer](n) {}
+      Dim choose As Integer() = New Integer(n) {}
+      Dim swapr As Integer() = New Integer(n) {}
+      Dim swapc As Integer() = New Integer(n) {}
 
       For i As Integer = 0 To n
          choose(n) = 0
@@ -990,11 +990,11 @@ Public Class LinearAlgebra
    End Function
 
    Public Shared Function MatInversed(ByRef A As [Double](,)) As [Boolean]
-      Dim row As [Integer], col As [Integer]
-      Dim n As [Integer] = A.GetUpperBound(0)
-      Dim choose As [Integer]() = New [Integer](n) {}
-      Dim swapr As [Integer]() = New [Integer](n) {}
-      Dim swapc As [Integer]() = New [Integer](n) {}
+      Dim row As Integer, col As Integer
+      Dim n As Integer = A.GetUpperBound(0)
+      Dim choose As Integer() = New Integer(n) {}
+      Dim swapr As Integer() = New Integer(n) {}
+      Dim swapc As Integer() = New Integer(n) {}
 
       For i As Integer = 0 To n
          choose(n) = 0

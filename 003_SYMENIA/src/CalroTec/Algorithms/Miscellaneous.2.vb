@@ -488,7 +488,7 @@ Partial Public Class Miscellaneous
         aGrid.SurfaceConstant = sourceSurface.SurfaceConstant
         aGrid.NX = sourceSurface.GridXs.Count                    ' Define a Y and Y axis that gtd.xs and gtd.ys.
         For i As Integer = 0 To sourceSurface.GridXs.Count - 1
-            aGrid(i) = CSng(sourceSurface.GridXs(i))
+            aGrid.X(i) = CSng(sourceSurface.GridXs(i))
         Next
         ' NX must be set before the Z loop below, because the flat index is computed from
         ' aGrid.NX.

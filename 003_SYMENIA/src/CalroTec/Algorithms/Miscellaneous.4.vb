@@ -4,7 +4,7 @@ Option Infer Off
 
 Imports SYMENIA.CalroTec.Geometry
 Imports System.Net.Sockets
-Imports System.Data.SQLite
+'Imports System.Data.SQLite
 Imports System.IO.Compression
 Imports System.Security.Cryptography
 
@@ -693,7 +693,7 @@ Partial Public Class Miscellaneous
     ''' <param name="aPoint"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Shared Function GetTheElevationFromIndexedQuadTree(ByVal quadtree As SYMENIA.CalroTec.Algorithms.LooseQuadtree(Of Integer),
+    Public Overloads Shared Function GetTheElevationFromIndexedQuadTree(ByVal quadtree As SYMENIA.CalroTec.Algorithms.LooseQuadtree(Of Integer),
                                                               ByVal nodes As SYMENIA.CalroTec.Geometry.Polygon3d,
                                                               ByVal indexes As List(Of Integer),
                                                               ByVal aPoint As Geometry.Vector2d) As Double
@@ -713,7 +713,7 @@ Partial Public Class Miscellaneous
     ''' <param name="minDistanceSq"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Shared Function GetTheElevationFromIndexedQuadTree(ByVal quadtree As SYMENIA.CalroTec.Algorithms.LooseQuadtree(Of Integer),
+    Public Overloads Shared Function GetTheElevationFromIndexedQuadTree(ByVal quadtree As SYMENIA.CalroTec.Algorithms.LooseQuadtree(Of Integer),
                                                               ByVal nodes As SYMENIA.CalroTec.Geometry.Polygon3d,
                                                               ByVal indexes As List(Of Integer),
                                                               ByVal aPoint As Geometry.Vector2d,

@@ -21,7 +21,7 @@ Namespace CalroTec.Algorithms
         ''' A Nothing list leaves any existing file untouched. Otherwise the file is replaced with
         ''' one "X, Y" line per vertex.
         ''' </summary>
-        Public Shared Sub DumpVertexListToFile(vertexList As IEnumerable(Of SVCommon.Geometry.Vec2), fileName As String)
+        Public Overloads Shared Sub DumpVertexListToFile(vertexList As IEnumerable(Of SVCommon.Geometry.Vec2), fileName As String)
             If vertexList IsNot Nothing Then
                 Dim fileOut As System.IO.StreamWriter = Nothing
                 Try
@@ -46,7 +46,7 @@ Namespace CalroTec.Algorithms
         ''' <summary>
         ''' This follows the same rules as the Vec2 overload, with one "X, Y, Z" line per vertex.
         ''' </summary>
-        Public Shared Sub DumpVertexListToFile(vertexList As IEnumerable(Of SVCommon.Geometry.Vec3), fileName As String)
+        Public Overloads Shared Sub DumpVertexListToFile(vertexList As IEnumerable(Of SVCommon.Geometry.Vec3), fileName As String)
             If vertexList IsNot Nothing Then
                 Dim fileOut As System.IO.StreamWriter = Nothing
                 Try

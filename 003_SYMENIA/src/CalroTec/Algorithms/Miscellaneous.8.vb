@@ -57,7 +57,7 @@ Namespace CalroTec.Algorithms
                     For m As Integer = 0 To defShape.pVertex.Length - 1
                         defPoint = defShape.pVertex(m)
                         For Each oneBC In theObjModel.svFEModelDataSource.GetPointBC(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, defPoint.Key, 0)
-                            Select Case oneBC.RawBCType(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX)
+                            Select Case oneBC.BCUserType(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX)
                                 Case SVSBCSettings.USER_BC_TYPE.Head_Constant
                                     If oneBC.BCConstant <> 0 Then
                                         Return 'any elevation change requires the model to be re-created
@@ -140,11 +140,11 @@ Namespace CalroTec.Algorithms
 
             'shift all the acting lateral forces points
             'shift lateral load above rebound (it exists only in SVSolid....the current module is called for SVSolid element height changes)
-            Dim lnlLoad As EvneRa.Common.Slope_DEF.LineLoad = Nothing
+            Dim lnlLoad As SVSFEModels.EvneRa.Common.Slope_DEF.LineLoad = Nothing
             ' Each load moves through its ActingPoint. A list that is Nothing is skipped.
             If theObjModel.svFEModelDataSource.GlobalModelSettings.SolidModelSettings.LineLoadList IsNot Nothing Then
                 For i As Integer = 0 To theObjModel.svFEModelDataSource.GlobalModelSettings.SolidModelSettings.LineLoadList.Count - 1
-                    lnlLoad = CType(theObjModel.svFEModelDataSource.GlobalModelSettings.SolidModelSettings.LineLoadList(i), EvneRa.Common.Slope_DEF.LineLoad)
+                    lnlLoad = CType(theObjModel.svFEModelDataSource.GlobalModelSettings.SolidModelSettings.LineLoadList(i), SVSFEModels.EvneRa.Common.Slope_DEF.LineLoad)
                     If shiftValues = False AndAlso lnlLoad.ActingPoint.Y >= regionMinY AndAlso
                             lnlLoad.ActingPoint.Y <= regionMaxY Then
                         delLength = (lnlLoad.ActingPoint.Y - regionMinY) * lengthFactor
@@ -156,7 +156,7 @@ Namespace CalroTec.Algorithms
             End If
             If theObjModel.svFEModelDataSource.SVSeismicSettings.LineLoadList IsNot Nothing Then
                 For i As Integer = 0 To theObjModel.svFEModelDataSource.SVSeismicSettings.LineLoadList.Count - 1
-                    lnlLoad = CType(theObjModel.svFEModelDataSource.SVSeismicSettings.LineLoadList(i), EvneRa.Common.Slope_DEF.LineLoad)
+                    lnlLoad = CType(theObjModel.svFEModelDataSource.SVSeismicSettings.LineLoadList(i), SVSFEModels.EvneRa.Common.Slope_DEF.LineLoad)
                     If shiftValues = False AndAlso lnlLoad.ActingPoint.Y >= regionMinY AndAlso
                             lnlLoad.ActingPoint.Y <= regionMaxY Then
                         delLength = (lnlLoad.ActingPoint.Y - regionMinY) * lengthFactor
@@ -198,7 +198,7 @@ Namespace CalroTec.Algorithms
             With theObjModel.svFEModelDataSource.GlobalModelSettings.SolidModelSettings
                 'freeze-thaw setting
                 If .IncludeThawStrain Then
-                    If .ThawStrainProp.FrostDepthMethod = SVSFEModels.SVSolid.SimpleThawStrain.FROST_DEPTH.GIVEN_VALUE Then
+                    If .ThawStrainProp.FrostDepthMethod = SVSFEModels.SVSolid.SimpleThawStrain.FROST_DEPTH.FIXED Then
                         'given frost depth
                         If .ThawStrainProp.FrostDepth IsNot Nothing Then
                             If shiftValues = False AndAlso .ThawStrainProp.FrostDepth >= regionMinY AndAlso
@@ -319,7 +319,7 @@ Namespace CalroTec.Algorithms
                 If ic.ICProcess <> SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVSolid_Stress Then
                     Continue For
                 End If
-                If ic.ICScope = SYMENIAInitialConditions.IC_SCOPE.GLOBAL Then
+                If ic.ICScope = SYMENIAInitialConditions.IC_SCOPE.PER_MODEL Then
                     If ic.ICVariable = SYMENIAInitialConditions.IC_VARIABLE.VR Then
                         If ic.ICType = SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.CONSTANT Then
                             theVR = ic.ICConstant
@@ -347,7 +347,7 @@ Namespace CalroTec.Algorithms
                         ' Only regions that use this soil count. When several do, the values from
                         ' the last one are kept.
                         If aRegion.RegionSoilIndex = theSoil.SoilIndex Then
-                            Dim aIc As SYMENIAInitialConditions.INITIAL_CONDITIONS = aRegion.GetOneICVariableValues(igrid, nNumber,
+                            Dim aIc As SYMENIAInitialConditions.INITIAL_CONDITIONS = aRegion.LayerInitialCondition(igrid, nNumber,
                                         theObjModel.SelectedSolver, theObjModel.svFEModelDataSource.TransientProblem,
                                         theFEM.HasGeneralConsolidation, theFEM.HasSaturatedLargeStrainConsolidation)
                             If aIc.ICVariable = SYMENIAInitialConditions.IC_VARIABLE.VR Then
@@ -408,7 +408,7 @@ Namespace CalroTec.Algorithms
                     'update the initial effective stress per region
                     For i As Integer = 0 To theFEM.RegionInfoList.Count - 1
                         aRegion = CType(theFEM.RegionInfoList(i), OneRegion)
-                        Dim aIc As SYMENIAInitialConditions.INITIAL_CONDITIONS = aRegion.GetOneICVariableValues(igrid, nNumber,
+                        Dim aIc As SYMENIAInitialConditions.INITIAL_CONDITIONS = aRegion.LayerInitialCondition(igrid, nNumber,
                                     theObjModel.SelectedSolver, theObjModel.svFEModelDataSource.TransientProblem,
                                     theFEM.HasGeneralConsolidation, theFEM.HasSaturatedLargeStrainConsolidation)
                         If aIc.ICType <> SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.CONSTANT Then
@@ -461,7 +461,7 @@ Namespace CalroTec.Algorithms
                     ' not reached.
                     Exit Sub
                 End If
-                If initStressScope = SYMENIAInitialConditions.IC_SCOPE.GLOBAL Then
+                If initStressScope = SYMENIAInitialConditions.IC_SCOPE.PER_MODEL Then
                     'update the initial effective stress globally
                     Dim aIc As SYMENIAInitialConditions.INITIAL_CONDITIONS = Nothing
                     Dim theIC As SYMENIAInitialConditions = theObjModel.svFEModelDataSource.InitialConditionSettings

@@ -11,10 +11,10 @@ Partial Public Class Miscellaneous
 #Region " Private parts "
 
     ' WGS84 Ellipsoid Model
-    Private Const WGS84_ELLIPSOID_MODEL_SM_A_MAJOR_AXIS As Double = 6378137.0 ' in meters
-    Private Const WGS84_ELLIPSOID_MODEL_SM_B_MINOR_AXIS As Double = 6356752.314 ' in meters
+    ' Private Const WGS84_ELLIPSOID_MODEL_SM_A_MAJOR_AXIS As Double = 6378137.0 ' in meters
+    ' Private Const WGS84_ELLIPSOID_MODEL_SM_B_MINOR_AXIS As Double = 6356752.314 ' in meters
     Private Const WGS84_ELLIPSOID_MODEL_SM_ECC_SQUARED As Double = 0.00669437999013
-    Private Const UTM_SCALE_FACTOR As Double = 0.9996
+    ' Private Const UTM_SCALE_FACTOR As Double = 0.9996
 
     Private Shared _allBB As New List(Of BoundingBox3d)
     Private Shared _allXmins As New List(Of SortedDictionary(Of Double, List(Of Integer)))
@@ -701,7 +701,7 @@ Partial Public Class Miscellaneous
         ' All point lists must be complete before the second stage starts. A failing task makes
         ' WaitAll throw an AggregateException.
         System.Threading.Tasks.Task.WaitAll(tasks.ToArray())
-        Dim pointIndexer2 As New bj(Of Integer)(
+        Dim pointIndexer2 As New bi(Of Integer)(
         Function(index1 As Integer, index2 As Integer) As Boolean
             Return allMesns(index1).Equals(allMesns(index2))
         End Function

@@ -12,7 +12,7 @@ Public Class PolygonFixer
         Dim sFixer As New SegmentFixer(tolerance, tolerance, True)
         sFixer.AddGeometry(New Poly2(polyPoints))
         sFixer.Fix(True)
-        Return SegmentsToPolys.vt(sFixer.GetSegments, True, False, False)
+        Return SegmentsToPolys.ToPolys(sFixer.GetSegments, True, False, False)
     End Function
 
 End Class

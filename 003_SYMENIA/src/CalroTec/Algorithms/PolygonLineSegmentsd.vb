@@ -304,9 +304,9 @@ Public Class PolygonLineSegmentsd
                 N = New PathFinderd.Node(ls.endpoints(0).X, ls.endpoints(0).Y)
                 _graphNodes.Add(N)
             End If
-            ' Each segment's list holds endpoint 0, then endpoint 1, then crossing nodes in order
-            ' of the other segment's index. findConnections links consecutive entries in exactly
-            ' that order.
+            ' Each segment's list holds its crossings with lower-index segments, then endpoint 0,
+            ' endpoint 1 and its crossings with higher-index segments. findConnections sorts them
+            ' by distance from endpoint 0 and links consecutive entries.
             _segmentNodes(i).Add(N)
             ' A working node is re-pointed to the graph node at the same position. This keeps it
             ' tied to the current graph after the nodes are rebuilt.
@@ -367,7 +367,7 @@ Public Class PolygonLineSegmentsd
 
     Private Sub findConnections()
         For i = 0 To _segmentNodes.Count - 1
-            Dim nodes As List(Of PathFinderd.Node) = _segmentNodes(i)
+            Dim nodes As List(Of PathFinderd.Node) = _segmentNodes(i).OrderBy(Function(nd) (nd.X - _lineSegments(i).endpoints(0).X) ^ 2 + (nd.Y - _lineSegments(i).endpoints(0).Y) ^ 2).ToList()
             For j = 0 To nodes.Count - 2
                 nodes.Item(j).connectBoth(nodes.Item(j + 1))
             Next

@@ -433,8 +433,8 @@ Public Class PolygonLineSegmentsf
                     End If
 
 
-                    ' findConnections links consecutive entries of each list. The order of
-                    ' appending here therefore decides which nodes become adjacent.
+                    ' findConnections sorts each list by distance from endpoint 0, so the
+                    ' nodes become adjacent in their order along the segment.
                     _segmentNodes(i).Add(newnode) 'add this new node to the node list for this segment
                     _segmentNodes(j).Add(newnode) 'add this new node to the node list for the other segment
 
@@ -445,14 +445,14 @@ Public Class PolygonLineSegmentsf
     End Sub
 
     ''' <summary>
-    ''' Links each node to the next one in its segment's list, in both directions. A list of n nodes
+    ''' Links each node to the next one along its segment, in both directions. A list of n nodes
     ''' gives n - 1 links.
     ''' </summary>
     Private Sub findConnections()
         For t As Integer = 0 To _segmentNodes.Count - 1 ' Consider every line segment
             'we need to connect the pathnodes to their line segments
 
-            Dim currentsegmentNodes = _segmentNodes(t)
+            Dim currentsegmentNodes = _segmentNodes(t).OrderBy(Function(nd) (nd.X - _lineSegments(t).endpoints(0).X) ^ 2 + (nd.Y - _lineSegments(t).endpoints(0).Y) ^ 2).ToList()
             ' The following for loop connects the nodes in order.
             For n As Integer = 0 To currentsegmentNodes.Count - 2 ' node indexing structure in segmentNodes
                 currentsegmentNodes(n).connectBoth(currentsegmentNodes(n + 1)) ' Connect nodes together.

@@ -40,7 +40,7 @@ Public Class VolumeCalculation
             For s = 0 To surfaces.Length - 1
 
                 If surfaces(s).GeometryNode Is Nothing Then
-                    elevation(s) = surfaces(s).Constant
+                    elevation.E(s) = surfaces(s).Constant
                 Else
 
                     '*** If the surface is variable elevation ***
@@ -112,11 +112,11 @@ Public Class VolumeCalculation
         ' Any slot still NaN is filled from the constant or by interpolating that surface.
         For i = 0 To _r.Count - 1
             For j = 0 To _r(i).NE - 1
-                If Double.IsNaN(_r(i)(j)) Then
+                If Double.IsNaN(_r(i).E(j)) Then
                     If surfaces(j).GeometryNode Is Nothing Then
-                        _r(i)(j) = surfaces(j).Constant
+                        _r(i).E(j) = surfaces(j).Constant
                     Else
-                        _r(i)(j) = surfaces(j).GeometryNode.GetInterpolatedElevation(_r(i).X, _r(i).Y, False)
+                        _r(i).E(j) = surfaces(j).GeometryNode.GetInterpolatedElevation(_r(i).X, _r(i).Y, False)
                     End If
                 End If
             Next
@@ -194,9 +194,9 @@ Public Class VolumeCalculation
             Dim ip1 As Vector2d = polygon(i)
             Dim ip2 As Vector2d = polygon((i + 1) Mod polygon.Count)
 
-            Dim ipc01 As Vector2d = LineSegmentLineSegment2DIntersection(ip1, ip2, p0, p1)
-            Dim ipc12 As Vector2d = LineSegmentLineSegment2DIntersection(ip1, ip2, p1, p2)
-            Dim ipc20 As Vector2d = LineSegmentLineSegment2DIntersection(ip1, ip2, p2, p0)
+            Dim ipc01 As Vector2d = Miscellaneous.LineSegmentLineSegment2DIntersection(ip1, ip2, p0, p1)
+            Dim ipc12 As Vector2d = Miscellaneous.LineSegmentLineSegment2DIntersection(ip1, ip2, p1, p2)
+            Dim ipc20 As Vector2d = Miscellaneous.LineSegmentLineSegment2DIntersection(ip1, ip2, p2, p0)
 
             ' The edge enters through one triangle edge and leaves through another. The segment
             ' between the two crossings is recorded on both triangle edges.
@@ -655,7 +655,7 @@ Public Class VolumeCalculation
         For i = 0 To boundaryCacheSize - 1
             For j = 0 To boundaryCacheSize - 1
                 ' Each cell starts Inside or OutSide by its center, with holes counted as outside.
-                If PointInsidePolyWithHoles(boundary, holes, boundaryBB.MinX + (j + 0.5) * cellSizeX, boundaryBB.MinY + (i + 0.5) * cellSizeY) Then
+                If Miscellaneous.PointInsidePolyWithHoles(boundary, holes, boundaryBB.MinX + (j + 0.5) * cellSizeX, boundaryBB.MinY + (i + 0.5) * cellSizeY) Then
                     boundaryCache.Add(CellClassification.Inside)
                 Else
                     boundaryCache.Add(CellClassification.OutSide)
@@ -675,7 +675,7 @@ Public Class VolumeCalculation
         For i = 0 To boundary.Count - 1
             ' A degenerate box has zero cell size, and then no edge is walked.
             If cellSizeX <> 0.0 AndAlso cellSizeY <> 0.0 Then
-                LineGridCrossings(New LineSegment2d With {.StartPoint = boundary(p0), .EndPoint = boundary(i)},
+                Miscellaneous.LineGridCrossings(New LineSegment2d With {.StartPoint = boundary(p0), .EndPoint = boundary(i)},
                                       boundaryCacheOrigin, boundaryCacheSize, boundaryCacheSize, boundaryCacheSpacing, boundaryCache, True)
                 p0 = i
             End If
@@ -688,7 +688,7 @@ Public Class VolumeCalculation
 
                 For i = 0 To hole.Count - 1
                     If cellSizeX <> 0.0 AndAlso cellSizeY <> 0.0 Then
-                        LineGridCrossings(New LineSegment2d With {.StartPoint = hole(p0), .EndPoint = hole(i)},
+                        Miscellaneous.LineGridCrossings(New LineSegment2d With {.StartPoint = hole(p0), .EndPoint = hole(i)},
                                           boundaryCacheOrigin, boundaryCacheSize, boundaryCacheSize, boundaryCacheSpacing, boundaryCache, True)
                         p0 = i
                     End If
@@ -728,7 +728,7 @@ Public Class VolumeCalculation
                 pl3.Add(New Vector3d(pt2d.X, pt2d.Y, surface.Constant))
             Next
 
-            GetMeshNodesAndIndexes(pl3, vertices, indices, 1.0E-09)
+            Miscellaneous.GetMeshNodesAndIndexes(pl3, vertices, indices, 1.0E-09)
 
             Return VolumeUnderMesh(vertices, indices, bbMin)
 
@@ -833,7 +833,7 @@ Public Class VolumeCalculation
             Dim newIdxs As List(Of Integer) = Nothing
             ' Clipped pieces arrive as separate vertex triples. Welding them shares their vertices
             ' before they are appended, with indices shifted past the existing vertices.
-            GetMeshNodesAndIndexes(totalVerts, newVerts, newIdxs, 0.00000001)
+            Miscellaneous.GetMeshNodesAndIndexes(totalVerts, newVerts, newIdxs, 0.00000001)
 
             Dim vcnt As Integer = vertices.Count
             vertices.AddRange(newVerts)
@@ -848,7 +848,7 @@ Public Class VolumeCalculation
                 Next
                 ' Re-expanding every triangle and welding the whole set joins clipped pieces to
                 ' the vertices of the kept triangles.
-                GetMeshNodesAndIndexes(vsm, vertices, indices, 0.00000001)
+                Miscellaneous.GetMeshNodesAndIndexes(vsm, vertices, indices, 0.00000001)
 
                 Dim idxList As New List(Of Integer)(indices.Count)
                 ' Welding can collapse a triangle so two of its indices are equal; such triangles

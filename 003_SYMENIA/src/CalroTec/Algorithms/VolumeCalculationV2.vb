@@ -235,7 +235,7 @@ Public Class VolumeCalculationV2
 
             For surfaceNum As Integer = 0 To surfaces.Length - 1
                 If surfaces(surfaceNum).GeometryNode Is Nothing Then
-                    segElev(surfaceNum) = surfaces(surfaceNum).Constant
+                    segElev.E(surfaceNum) = surfaces(surfaceNum).Constant
                     Continue For
                 End If
 
@@ -295,7 +295,7 @@ Public Class VolumeCalculationV2
                     ' A polygon surface is treated as a flat level taken from the Z of its first
                     ' point.
                     Case GeometryNode.GEOMETRY_DATA_TYPE.POLYGON
-                        segElev(surfaceNum) = node.PointsCurrent(0).Z
+                        segElev.E(surfaceNum) = node.PointsCurrent(0).Z
 
                 End Select
             Next
@@ -309,12 +309,12 @@ Public Class VolumeCalculationV2
         'Remaining Null points are interpolated
         For cnt As Integer = 0 To rangedPoly.Count - 1
             For surfIndex As Integer = 0 To rangedPoly(cnt).NE - 1
-                If Not Double.IsNaN(rangedPoly(cnt)(surfIndex)) Then Continue For
+                If Not Double.IsNaN(rangedPoly(cnt).E(surfIndex)) Then Continue For
 
                 If surfaces(surfIndex).GeometryNode Is Nothing Then
-                    rangedPoly(cnt)(surfIndex) = surfaces(surfIndex).Constant
+                    rangedPoly(cnt).E(surfIndex) = surfaces(surfIndex).Constant
                 Else
-                    rangedPoly(cnt)(surfIndex) = surfaces(surfIndex).GeometryNode.GetInterpolatedElevation(
+                    rangedPoly(cnt).E(surfIndex) = surfaces(surfIndex).GeometryNode.GetInterpolatedElevation(
                         rangedPoly(cnt).X, rangedPoly(cnt).Y, False)
                 End If
             Next

@@ -461,7 +461,7 @@ Public Class Volumesd
                 ' Find matching/bounding surface
                 For Each x As Double In unique_x
                     Dim sz As Double() = Nothing
-                    If x < surface(0) OrElse x > surface(surface.NX - 1) AndAlso surface.ID > 0 Then
+                    If x < surface.X(0) OrElse x > surface.X(surface.NX - 1) AndAlso surface.ID > 0 Then
                         ' Find and interpolate from secondary surface
                         Dim sec = _surfaces(surface.ID - 1)
                         ' Values for a line taken from a secondary surface come from the surface
@@ -474,11 +474,11 @@ Public Class Volumesd
                                     ' The secondary DATA surface must hold x exactly as a grid
                                     ' line. Meeting a larger line first throws, and if all its
                                     ' lines are below x, sz stays Nothing.
-                                    If sec(i) > x Then
+                                    If sec.X(i) > x Then
                                         Throw New InvalidDataException("This should not happen!")
                                     End If
 
-                                    If sec(i) = x Then
+                                    If sec.X(i) = x Then
                                         sz = New Double(sec.NY - 1) {}
                                         For j As Integer = 0 To sz.Length - 1
                                             sz(j) = sec.Z(i, j)
@@ -552,11 +552,11 @@ Public Class Volumesd
         ' origin and scaled by 10^_decimalPlaces. Example: origin x 1000, _decimalPlaces 3 and x
         ' 1012.3456 give 12345.6, which CLng rounds to 12346, so detail below 0.001 is lost. CLng
         ' throws OverflowException past the Int64 range.
-        Return New Clipper.IntPoint(CLng((x - _surfaces(0)(0)) * 10 ^ _decimalPlaces), CLng((y - _surfaces(0).Y(0)) * 10 ^ _decimalPlaces), 0)
+        Return New Clipper.IntPoint(CLng((x - _surfaces(0).X(0)) * 10 ^ _decimalPlaces), CLng((y - _surfaces(0).Y(0)) * 10 ^ _decimalPlaces), 0)
     End Function
 
     Private Function Vector2dToIntPoint(p As Vector2d) As Clipper.IntPoint
-        Return New Clipper.IntPoint(CLng((p.X - _surfaces(0)(0)) * 10 ^ _decimalPlaces), CLng((p.Y - _surfaces(0).Y(0)) * 10 ^ _decimalPlaces), 0)
+        Return New Clipper.IntPoint(CLng((p.X - _surfaces(0).X(0)) * 10 ^ _decimalPlaces), CLng((p.Y - _surfaces(0).Y(0)) * 10 ^ _decimalPlaces), 0)
     End Function
 
     ''' <summary>
@@ -564,21 +564,21 @@ Public Class Volumesd
     ''' outline.
     ''' </summary>
     Private Function Vector3dToIntPoint(p As Vector3d) As Clipper.IntPoint
-        Return New Clipper.IntPoint(CLng((p.X - _surfaces(0)(0)) * 10 ^ _decimalPlaces), CLng((p.Y - _surfaces(0).Y(0)) * 10 ^ _decimalPlaces), 0)
+        Return New Clipper.IntPoint(CLng((p.X - _surfaces(0).X(0)) * 10 ^ _decimalPlaces), CLng((p.Y - _surfaces(0).Y(0)) * 10 ^ _decimalPlaces), 0)
     End Function
 
     ''' <summary>
     ''' This is the inverse of the scaling, so results land on the 10^-_decimalPlaces grid.
     ''' </summary>
     Private Function IntPointToVector2d(p As Clipper.IntPoint) As Vector2d
-        Return New Vector2d(p.X / 10 ^ _decimalPlaces + _surfaces(0)(0), p.Y / 10 ^ _decimalPlaces + _surfaces(0).Y(0))
+        Return New Vector2d(p.X / 10 ^ _decimalPlaces + _surfaces(0).X(0), p.Y / 10 ^ _decimalPlaces + _surfaces(0).Y(0))
     End Function
 
     ''' <summary>
     ''' Z is NaN here, and callers fill it from a plane or from a matching region vertex.
     ''' </summary>
     Private Function IntPointToVector3d(p As Clipper.IntPoint) As Vector3d
-        Return New Vector3d(p.X / 10 ^ _decimalPlaces + _surfaces(0)(0), p.Y / 10 ^ _decimalPlaces + _surfaces(0).Y(0), Double.NaN)
+        Return New Vector3d(p.X / 10 ^ _decimalPlaces + _surfaces(0).X(0), p.Y / 10 ^ _decimalPlaces + _surfaces(0).Y(0), Double.NaN)
     End Function
 
 

@@ -189,21 +189,21 @@ Namespace CalroTec.Algorithms
         ''' class must use the same origin and scale, or clipped shapes will not line up.
         ''' </summary>
         Private Function DataToIntPoint(x As Single, y As Single) As Clipper.IntPoint
-            Return New Clipper.IntPoint((x - _surfaces(0)(0)) * 10 ^ _decimalPlaces, (y - _surfaces(0).Y(0)) * 10 ^ _decimalPlaces)
+            Return New Clipper.IntPoint((x - _surfaces(0).X(0)) * 10 ^ _decimalPlaces, (y - _surfaces(0).Y(0)) * 10 ^ _decimalPlaces)
         End Function
 
         ''' <summary>
         ''' Uses the same mapping as DataToIntPoint.
         ''' </summary>
         Private Function Vector2fToIntPoint(p As Vector2f) As Clipper.IntPoint
-            Return New Clipper.IntPoint((p.X - _surfaces(0)(0)) * 10 ^ _decimalPlaces, (p.Y - _surfaces(0).Y(0)) * 10 ^ _decimalPlaces)
+            Return New Clipper.IntPoint((p.X - _surfaces(0).X(0)) * 10 ^ _decimalPlaces, (p.Y - _surfaces(0).Y(0)) * 10 ^ _decimalPlaces)
         End Function
 
         ''' <summary>
         ''' Uses the same mapping; Z is dropped because Clipper works in plan only.
         ''' </summary>
         Private Function Vector3fToIntPoint(p As Vector3f) As Clipper.IntPoint
-            Return New Clipper.IntPoint((p.X - _surfaces(0)(0)) * 10 ^ _decimalPlaces, (p.Y - _surfaces(0).Y(0)) * 10 ^ _decimalPlaces)
+            Return New Clipper.IntPoint((p.X - _surfaces(0).X(0)) * 10 ^ _decimalPlaces, (p.Y - _surfaces(0).Y(0)) * 10 ^ _decimalPlaces)
         End Function
 
         ''' <summary>
@@ -211,7 +211,7 @@ Namespace CalroTec.Algorithms
         ''' decimals and origin 500, 1234 units returns 512.34.
         ''' </summary>
         Private Function IntPointToVector2f(p As Clipper.IntPoint) As Vector2f
-            Return New Vector2f(CSng(p.X / 10 ^ _decimalPlaces) + _surfaces(0)(0), CSng(p.Y / 10 ^ _decimalPlaces) + _surfaces(0).Y(0))
+            Return New Vector2f(CSng(p.X / 10 ^ _decimalPlaces) + _surfaces(0).X(0), CSng(p.Y / 10 ^ _decimalPlaces) + _surfaces(0).Y(0))
         End Function
 
         ''' <summary>
@@ -219,7 +219,7 @@ Namespace CalroTec.Algorithms
         ''' copy it from a matching vertex.
         ''' </summary>
         Private Function IntPointToVector3f(p As Clipper.IntPoint) As Vector3f
-            Return New Vector3f(CSng(p.X / 10 ^ _decimalPlaces) + _surfaces(0)(0), CSng(p.Y / 10 ^ _decimalPlaces) + _surfaces(0).Y(0), Single.NaN)
+            Return New Vector3f(CSng(p.X / 10 ^ _decimalPlaces) + _surfaces(0).X(0), CSng(p.Y / 10 ^ _decimalPlaces) + _surfaces(0).Y(0), Single.NaN)
         End Function
 
         ''' <summary>

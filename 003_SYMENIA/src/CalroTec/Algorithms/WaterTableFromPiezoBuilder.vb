@@ -142,8 +142,10 @@ Public Class WaterTableFromPiezoBuilder
             A(i, count + 2) = yCoef(i)
         Next
         For i = count To count + 2
-            For j = 1 To count + 2
-                A(i, j) = A(1, j)
+            ' The side-condition rows mirror the plane columns: sum of weights, of weight * x and of
+            ' weight * y are zero.
+            For j = 0 To count + 2
+                A(i, j) = A(j, i)
             Next
             For j = i To count + 2
                 A(i, j) = 0.0
@@ -174,7 +176,7 @@ Public Class WaterTableFromPiezoBuilder
     End Function
 
     Private Function MakeKriger(points As List(Of Vec3)) As Kriging3d
-        Dim kriger As New Kriging3d(points.Count, _krigOptions.DriftType, _krigOptions.Variogram.ToNative, _krigOptions.PointSelection.ToNative) With {
+        Dim kriger As New Kriging3d(points.Count, _krigOptions.DriftType, GeneralDEF.ToNative(_krigOptions.Variogram), GeneralDEF.ToNative(_krigOptions.PointSelection)) With {
             .NumNearestPoints = _krigOptions.NumPoints,
             .PointsRadius = _krigOptions.PointRadius,
             .PointsRadiusElevScale = _krigOptions.RadiusElevScale,

@@ -146,7 +146,7 @@ Namespace CalroTec.Converters
             Dim val As Double
             If icPWP.DiscreteInterpolationIndex = SVSFEModels.EvneRa.Common.Constant.DISCRETE_INTERPOLATION_METHOD_INDEX.Kriging Then
                 val = SVSFEModels.PWP.CalculatePWP_3D_basedOn_DiscretePoints_and_Kriging(icPWP, dp, newk, dataSource, samplePoint.X, samplePoint.Y, z)
-            ElseIf icPWP.DiscreteInterpolationIndex = SVSFEModels.EvneRa.Common.Constant.DISCRETE_INTERPOLATION_METHOD_INDEX.MPS Then
+            ElseIf icPWP.DiscreteInterpolationIndex = SVSFEModels.EvneRa.Common.Constant.DISCRETE_INTERPOLATION_METHOD_INDEX.Spline Then
                 val = SVSFEModels.PWP.CalculatePWP_3D_basedOn_DiscretePoints_and_SplineCoefficient(icPWP, dp, dataSource.GlobalModelSettings.SlopeAnalysisSettings.PWP_SplineCoefficient, dataSource, samplePoint.X, samplePoint.Y, z)
             Else
                 Throw New Exception("Unsupported PWP IC type for this function")

@@ -15,6 +15,7 @@ Partial Public Module CloneExtensions
     ''' <summary>
     ''' original clone method.
     ''' </summary>
+    <Extension()>
     Public Function DeepClone(Of T)(original As T, Optional shallowXmlIgnore As Boolean = False) As T
         ' The clone gets its own lock instead of a copy of the original's lock state.
         Dim cloned As T = DirectCast(DeepClone(CObj(original), shallowXmlIgnore), T)

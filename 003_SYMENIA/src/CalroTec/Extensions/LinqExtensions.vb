@@ -3,10 +3,11 @@ Namespace CalroTec.Extensions
 Public Module LinqExtensions
 
     ''' <summary>
-    ''' This is not an extension, so call it as a function. Strict less-than keeps the first element
+    ''' Strict less-than keeps the first element
     ''' on ties. An empty input returns Nothing or default and leaves minVal at Double.MaxValue.
     ''' Elements scoring NaN or Double.MaxValue are never picked.
     ''' </summary>
+    <Extension()>
     Public Function WhereMinimized(Of T)(collection As IEnumerable(Of T), pred As Func(Of T, Double), Optional ByRef minVal As Double = Double.MaxValue) As T
         minVal = Double.MaxValue
         Dim minEl As T = Nothing
@@ -26,6 +27,7 @@ Public Module LinqExtensions
     ''' Returns -1 when the input is empty or no element scores below Double.MaxValue. Ties keep the
     ''' lowest index.
     ''' </summary>
+    <Extension()>
     Public Function WhereMinimizedIndex(Of T)(collection As IEnumerable(Of T), pred As Func(Of T, Double), Optional ByRef minVal As Double = Double.MaxValue) As Integer
         minVal = Double.MaxValue
         Dim minEl As Integer = -1

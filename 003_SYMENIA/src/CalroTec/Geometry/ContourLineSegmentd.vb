@@ -266,7 +266,7 @@ Namespace CalroTec.Geometry
             End If
         End Function
 
-        Public Sub RescaleNormal(scaleX As Double, scaleY As Double, scaleZ As Double, scaleOrigin As Math.Vector3d)
+        Public Sub RescaleNormal(scaleX As Double, scaleY As Double, scaleZ As Double, scaleOrigin As Vector3d)
             RescaleNormal(scaleX, scaleY, scaleZ, scaleOrigin, 0, 0, 0)
         End Sub
 
@@ -275,7 +275,7 @@ Namespace CalroTec.Geometry
         ''' Example on X: raw 10, origin 4, scale 2 and offset 1 give 4 + (10 - 4) * 2 - 1 = 15. The
         ''' saving flag is not changed.
         ''' </summary>
-        Public Sub RescaleNormal(scaleX As Double, scaleY As Double, scaleZ As Double, scaleOrigin As Math.Vector3d, offsetX As Double, offsetY As Double, offsetZ As Double)
+        Public Sub RescaleNormal(scaleX As Double, scaleY As Double, scaleZ As Double, scaleOrigin As Vector3d, offsetX As Double, offsetY As Double, offsetZ As Double)
             ' A scale of 1 gives the same result without reading scaleOrigin, so the origin is
             ' read only on axes whose scale differs from 1.
             If scaleX = 1.0 Then

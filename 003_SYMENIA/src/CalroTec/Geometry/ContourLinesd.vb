@@ -205,7 +205,7 @@ Namespace CalroTec.Geometry
         ''' </summary>
         ''' <returns>the distance</returns>
         <System.Xml.Serialization.XmlIgnore()>
-        Default Public Property ExplosionDistanceSourceID(index As Integer, axis As Integer) As Double
+        Public Property ExplosionDistanceSourceID(index As Integer, axis As Integer) As Double
             Get
                 ' A bad index or axis throws InvalidDataException rather than an argument
                 ' exception.
@@ -246,7 +246,7 @@ Namespace CalroTec.Geometry
         ''' Return the element at the specified index
         ''' </summary>
         ''' <param name="index">the index of the element to return</param>
-        Public Overloads Property Item(ByVal index As Integer) As ContourLined
+        Default Public Overloads Property Item(ByVal index As Integer) As ContourLined
             Get
                 Return MyBase.Item(index)
             End Get

@@ -393,7 +393,7 @@ Public Class Elevationd
                 ' so a point on a shared line goes to the lower cell; coordinates are expected in
                 ' ascending order.
                 For i As Integer = 0 To m.NX - 2
-                    If _x >= m(i) AndAlso _x <= m(i + 1) Then
+                    If _x >= m.X(i) AndAlso _x <= m.X(i + 1) Then
                         f = True
                         ix = i
                         Exit For

@@ -512,7 +512,7 @@ Namespace CalroTec.Geometry
                     ' Finds the first grid column interval containing X, with bounds inclusive; on
                     ' a shared boundary the lower index wins. Coordinates are assumed ascending.
                     For j As Integer = 0 To s.NX - 2
-                        If (Me._x >= s(j) AndAlso Me._x <= s(j + 1)) Then
+                        If (Me._x >= s.X(j) AndAlso Me._x <= s.X(j + 1)) Then
                             surfaceDataFromQuadTreeFound = True
                             xID = j
                             Exit For

@@ -9,44 +9,44 @@ Namespace CalroTec.Geometry
     ''' </summary>
     <Serializable> Public Structure LineSegmentd
 
-        Public StartPoint As Math.Vector3d
+        Public StartPoint As Vector3d
 
-        Public EndPoint As Math.Vector3d
+        Public EndPoint As Vector3d
 
         ''' <summary>
         ''' With False, or with the default constructor, both points stay Nothing.
         ''' </summary>
         Public Sub New(allocatePoints As Boolean)
             If allocatePoints Then
-                StartPoint = New Math.Vector3d()
-                EndPoint = New Math.Vector3d()
+                StartPoint = New Vector3d()
+                EndPoint = New Vector3d()
             End If
         End Sub
 
-        Public Sub New(startPoint As Math.Vector3d, endPoint As Math.Vector3d)
+        Public Sub New(startPoint As Vector3d, endPoint As Vector3d)
             Me.StartPoint = startPoint
             Me.EndPoint = endPoint
         End Sub
 
-        Public Function DistanceToPoint(point As Math.Vector3d, ByRef intersectPoint As Math.Vector3d, ByRef distance As Double, Optional threshold As Double = 0.000001) As Boolean
+        Public Function DistanceToPoint(point As Vector3d, ByRef intersectPoint As Vector3d, ByRef distance As Double, Optional threshold As Double = 0.000001) As Boolean
             Return point.DistanceToLineSegment(Me, intersectPoint, distance, threshold)
         End Function
     End Structure
 
     <Serializable> Public Structure LineSegment2d
 
-        Public StartPoint As Math.Vector2d
+        Public StartPoint As Vector2d
 
-        Public EndPoint As Math.Vector2d
+        Public EndPoint As Vector2d
 
         Public Sub New(allocatePoints As Boolean)
             If allocatePoints Then
-                StartPoint = New Math.Vector2d()
-                EndPoint = New Math.Vector2d()
+                StartPoint = New Vector2d()
+                EndPoint = New Vector2d()
             End If
         End Sub
 
-        Public Sub New(startPoint As Math.Vector2d, endPoint As Math.Vector2d)
+        Public Sub New(startPoint As Vector2d, endPoint As Vector2d)
             Me.StartPoint = startPoint
             Me.EndPoint = endPoint
         End Sub
@@ -64,7 +64,7 @@ Namespace CalroTec.Geometry
         ''' Uses a tolerance of 0.001. The intersection is written into the caller's existing
         ''' vector, so passing Nothing gets no point back even when the result is True.
         ''' </summary>
-        Public Function IntersectsWithSegment(other As LineSegment2d, ByRef intersectPoint As Math.Vector2d, ByRef isEndPoint As Boolean) As Boolean
+        Public Function IntersectsWithSegment(other As LineSegment2d, ByRef intersectPoint As Vector2d, ByRef isEndPoint As Boolean) As Boolean
 
             Dim x As Double
             Dim y As Double
@@ -119,7 +119,7 @@ Namespace CalroTec.Geometry
         End Function
     End Class
 
-    <Serializable(), XmlRoot("Polyline")> Public Class Polyline3d : Inherits List(Of Math.Vector3d) : Implements ICloneable, AcceptsVisitors
+    <Serializable(), XmlRoot("Polyline")> Public Class Polyline3d : Inherits List(Of Vector3d) : Implements ICloneable, AcceptsVisitors
 
         Public Sub New()
         End Sub
@@ -131,7 +131,7 @@ Namespace CalroTec.Geometry
         Public Sub New(data As Double(,))
             If data.GetLength(0) <> 3 Then Throw New IO.InvalidDataException("Array c{" & data.GetLength(0) & ", " & data.GetLength(1) & "} must contain exactly three elements in the first dimension")
             For j As Integer = 0 To data.GetLength(1) - 1
-                Add(New Math.Vector3d(data(0, j), data(1, j), data(2, j)))
+                Add(New Vector3d(data(0, j), data(1, j), data(2, j)))
             Next
         End Sub
 
@@ -139,7 +139,7 @@ Namespace CalroTec.Geometry
             If data.GetLength(0) <> 3 Then Throw New IO.InvalidDataException("Array c{" & data.GetLength(0) & ", " & data.GetLength(1) & "} must contain exactly three elements in the first dimension")
             If data.GetLength(1) < n Then Throw New IO.InvalidDataException("Array c{" & data.GetLength(0) & ", " & data.GetLength(1) & "} is too small to satisfy specified length N=" & n)
             For j As Integer = 0 To n - 1
-                Add(New Math.Vector3d(data(0, j), data(1, j), data(2, j)))
+                Add(New Vector3d(data(0, j), data(1, j), data(2, j)))
             Next
         End Sub
 
@@ -152,13 +152,13 @@ Namespace CalroTec.Geometry
             If 0 > start OrElse data.GetLength(1) - 1 < start Then Throw New IO.InvalidDataException("Array c{" & data.GetLength(0) & ", " & data.GetLength(1) & "} is too small to satisfy specified start index S=" & start)
             If data.GetLength(1) < start + n Then Throw New IO.InvalidDataException("Array c{" & data.GetLength(0) & ", " & data.GetLength(1) & "} is too small to satisfy specified length S+N=" & start + n)
             For j As Integer = start To start + n - 1
-                Add(New Math.Vector3d(data(0, j), data(1, j), data(2, j)))
+                Add(New Vector3d(data(0, j), data(1, j), data(2, j)))
             Next
         End Sub
 
         Public Sub New(p As Polygon3d)
             For j As Integer = 0 To p.Count - 1
-                Add(New Math.Vector3d(p(j)))
+                Add(New Vector3d(p(j)))
             Next
         End Sub
 
@@ -166,7 +166,7 @@ Namespace CalroTec.Geometry
             ' Preset so the list does not regrow while points are added.
             Capacity = data.Count
             For Each pv As Vec3 In data
-                Add(New Math.Vector3d(pv.X, pv.Y, pv.Z))
+                Add(New Vector3d(pv.X, pv.Y, pv.Z))
             Next
         End Sub
 
@@ -181,7 +181,7 @@ Namespace CalroTec.Geometry
         Public Sub New(p As Polyline3d, n As Integer)
             If p.Count < n Then Throw New IO.InvalidDataException("Collection c{" & p.Count & "} is too small to satisfy specified length N=" & n)
             For j As Integer = 0 To n - 1
-                Add(New Math.Vector3d(p(j)))
+                Add(New Vector3d(p(j)))
             Next
         End Sub
 
@@ -189,7 +189,7 @@ Namespace CalroTec.Geometry
             If 0 > s OrElse p.Count - 1 < s Then Throw New IO.InvalidDataException("Collection c{" & p.Count & "} is too small to satisfy specified start index S=" & s)
             If p.Count < s + n Then Throw New IO.InvalidDataException("Collection c{" & p.Count & "} is too small to satisfy specified length S+N=" & s + n)
             For j As Integer = s To s + n - 1
-                Add(New Math.Vector3d(p(j)))
+                Add(New Vector3d(p(j)))
             Next
         End Sub
 
@@ -205,28 +205,28 @@ Namespace CalroTec.Geometry
             Sort(New Vector3dByLengthComparer())
         End Sub
 
-        Public Sub SortByDistanceXYTo(origin As Math.Vector3d, k As Integer, ByRef selection As Polyline3d)
+        Public Sub SortByDistanceXYTo(origin As Vector3d, k As Integer, ByRef selection As Polyline3d)
             SortImplementation(origin, True, k, selection)
         End Sub
 
-        Public Sub SortByDistanceXYTo(origin As Math.Vector3d)
+        Public Sub SortByDistanceXYTo(origin As Vector3d)
             SortImplementation(origin, True, 0, Nothing)
         End Sub
 
-        Public Sub SortByDistanceTo(origin As Math.Vector3d, k As Integer, ByRef selection As Polyline3d)
+        Public Sub SortByDistanceTo(origin As Vector3d, k As Integer, ByRef selection As Polyline3d)
             SortImplementation(origin, False, k, selection)
         End Sub
 
-        Public Sub SortByDistanceTo(origin As Math.Vector3d)
+        Public Sub SortByDistanceTo(origin As Vector3d)
             SortImplementation(origin, False, 0, Nothing)
         End Sub
 
-        Public Sub SortByDistanceTo(origin As Math.Vector2d, k As Integer, ByRef selection As Polyline3d)
-            SortImplementation(New Math.Vector3d(origin), True, k, selection)
+        Public Sub SortByDistanceTo(origin As Vector2d, k As Integer, ByRef selection As Polyline3d)
+            SortImplementation(New Vector3d(origin), True, k, selection)
         End Sub
 
-        Public Sub SortByDistanceTo(origin As Math.Vector2d)
-            SortImplementation(New Math.Vector3d(origin), True, 0, Nothing)
+        Public Sub SortByDistanceTo(origin As Vector2d)
+            SortImplementation(New Vector3d(origin), True, 0, Nothing)
         End Sub
 
         ''' <summary>
@@ -235,11 +235,11 @@ Namespace CalroTec.Geometry
         ''' fewer points than k, selection gets all of them. A negative k fails when the list is
         ''' created.
         ''' </summary>
-        Private Sub SortImplementation(origin As Math.Vector3d, ignoreZ As Boolean, k As Integer, ByRef selection As Polyline3d)
-            Dim list As List(Of KeyValuePair(Of Double, Math.Vector3d)) = New List(Of KeyValuePair(Of Double, Math.Vector3d))(k)
+        Private Sub SortImplementation(origin As Vector3d, ignoreZ As Boolean, k As Integer, ByRef selection As Polyline3d)
+            Dim list As List(Of KeyValuePair(Of Double, Vector3d)) = New List(Of KeyValuePair(Of Double, Vector3d))(k)
             Dim vpc As Vector3dPairComparer = New Vector3dPairComparer()
 
-            For Each v As Math.Vector3d In Me
+            For Each v As Vector3d In Me
                 Dim dist As Double
                 If ignoreZ Then
                     dist = v.DistanceXYTo(origin)
@@ -248,7 +248,7 @@ Namespace CalroTec.Geometry
                 End If
 
                 If k = 0 Then
-                    list.Add(New KeyValuePair(Of Double, Math.Vector3d)(dist, v))
+                    list.Add(New KeyValuePair(Of Double, Vector3d)(dist, v))
                 Else
                     ' The list is kept sorted, so its last entry is the farthest kept, and a tie
                     ' with it keeps the earlier point. Example: k = 2 with distances 5, 3, 4 gives
@@ -260,7 +260,7 @@ Namespace CalroTec.Geometry
                         End If
                     End If
                     If list.Count < k Then
-                        Dim kvp As KeyValuePair(Of Double, Math.Vector3d) = New KeyValuePair(Of Double, Math.Vector3d)(dist, v)
+                        Dim kvp As KeyValuePair(Of Double, Vector3d) = New KeyValuePair(Of Double, Vector3d)(dist, v)
                         ' List is empty or nonfull. Insert into correct location
                         Dim idx As Integer = list.BinarySearch(kvp, vpc)
                         If idx < 0 Then
@@ -277,7 +277,7 @@ Namespace CalroTec.Geometry
                 ' List.Sort is not stable, so points at equal distance may come out in any order.
                 list.Sort(vpc)
                 Clear()
-                For Each kvp As KeyValuePair(Of Double, Math.Vector3d) In list
+                For Each kvp As KeyValuePair(Of Double, Vector3d) In list
                     Dim id As Integer = kvp.Value.ID
                     Add(kvp.Value)
                     Item(Count - 1).ID = id
@@ -290,7 +290,7 @@ Namespace CalroTec.Geometry
                 Else
                     selection.Clear()
                 End If
-                For Each kvp As KeyValuePair(Of Double, Math.Vector3d) In list
+                For Each kvp As KeyValuePair(Of Double, Vector3d) In list
                     Dim id As Integer = kvp.Value.ID
                     selection.Add(kvp.Value)
                     selection.Item(selection.Count - 1).ID = id
@@ -315,36 +315,36 @@ Namespace CalroTec.Geometry
         ''' the first match. index is left unchanged when nothing matches.
         ''' </summary>
         Public Function ContainsX(x As Double) As Boolean
-            For Each v As Math.Vector3d In Me
+            For Each v As Vector3d In Me
                 If v.X = x Then Return True
             Next
             Return False
         End Function
 
         Public Function ContainsY(y As Double) As Boolean
-            For Each v As Math.Vector3d In Me
+            For Each v As Vector3d In Me
                 If v.Y = y Then Return True
             Next
             Return False
         End Function
 
         Public Function ContainsZ(z As Double) As Boolean
-            For Each v As Math.Vector3d In Me
+            For Each v As Vector3d In Me
                 If v.Z = z Then Return True
             Next
             Return False
         End Function
 
-        Public Function Contains(tv As Math.Vector2d) As Boolean
-            For Each v As Math.Vector3d In Me
+        Public Function Contains(tv As Vector2d) As Boolean
+            For Each v As Vector3d In Me
                 If v.X = tv.X AndAlso v.Y = tv.Y Then Return True
             Next
             Return False
         End Function
 
-        Public Function Contains(tv As Math.Vector2d, ByRef index As Integer) As Boolean
+        Public Function Contains(tv As Vector2d, ByRef index As Integer) As Boolean
             Dim i As Integer = 0
-            For Each v As Math.Vector3d In Me
+            For Each v As Vector3d In Me
                 If v.X = tv.X AndAlso v.Y = tv.Y Then
                     index = i
                     Return True
@@ -357,9 +357,9 @@ Namespace CalroTec.Geometry
         ''' <summary>
         ''' The Y of tv is compared against the Z of each vertex.
         ''' </summary>
-        Public Function ContainsXZ(tv As Math.Vector2d, ByRef index As Integer) As Boolean
+        Public Function ContainsXZ(tv As Vector2d, ByRef index As Integer) As Boolean
             Dim i As Integer = 0
-            For Each v As Math.Vector3d In Me
+            For Each v As Vector3d In Me
                 If v.X = tv.X AndAlso v.Z = tv.Y Then
                     index = i
                     Return True
@@ -370,7 +370,7 @@ Namespace CalroTec.Geometry
         End Function
 
         Public Function Contains(x As Double, y As Double) As Boolean
-            For Each v As Math.Vector3d In Me
+            For Each v As Vector3d In Me
                 If v.X = x AndAlso v.Y = y Then Return True
             Next
             Return False
@@ -378,7 +378,7 @@ Namespace CalroTec.Geometry
 
         Public Function Contains(x As Double, y As Double, ByRef index As Integer) As Boolean
             Dim i As Integer = 0
-            For Each v As Math.Vector3d In Me
+            For Each v As Vector3d In Me
                 If v.X = x AndAlso v.Y = y Then
                     index = i
                     Return True
@@ -388,16 +388,16 @@ Namespace CalroTec.Geometry
             Return False
         End Function
 
-        Public Function Contains(tv As Math.Vector3d) As Boolean
-            For Each v As Math.Vector3d In Me
+        Public Function Contains(tv As Vector3d) As Boolean
+            For Each v As Vector3d In Me
                 If v.X = tv.X AndAlso v.Y = tv.Y AndAlso v.Z = tv.Z Then Return True
             Next
             Return False
         End Function
 
-        Public Function Contains(tv As Math.Vector3d, ByRef index As Integer) As Boolean
+        Public Function Contains(tv As Vector3d, ByRef index As Integer) As Boolean
             Dim i As Integer = 0
-            For Each v As Math.Vector3d In Me
+            For Each v As Vector3d In Me
                 If v.X = tv.X AndAlso v.Y = tv.Y AndAlso v.Z = tv.Z Then
                     index = i
                     Return True
@@ -408,7 +408,7 @@ Namespace CalroTec.Geometry
         End Function
 
         Public Function Contains(x As Double, y As Double, z As Double) As Boolean
-            For Each v As Math.Vector3d In Me
+            For Each v As Vector3d In Me
                 If v.X = x AndAlso v.Y = y AndAlso v.Z = z Then Return True
             Next
             Return False
@@ -416,7 +416,7 @@ Namespace CalroTec.Geometry
 
         Public Function Contains(x As Double, y As Double, z As Double, ByRef index As Integer) As Boolean
             Dim i As Integer = 0
-            For Each v As Math.Vector3d In Me
+            For Each v As Vector3d In Me
                 If v.X = x AndAlso v.Y = y AndAlso v.Z = z Then
                     index = i
                     Return True
@@ -431,13 +431,13 @@ Namespace CalroTec.Geometry
         ''' change.
         ''' </summary>
         Public Sub Round(decimalPlaces As Integer)
-            For Each v As Math.Vector3d In Me
+            For Each v As Vector3d In Me
                 v.Round(decimalPlaces)
             Next
         End Sub
 
         Public Sub Range(minimum As Double, maximum As Double)
-            For Each v As Math.Vector3d In Me
+            For Each v As Vector3d In Me
                 v.Range(minimum, maximum)
             Next
         End Sub
@@ -471,8 +471,8 @@ Namespace CalroTec.Geometry
                 Dim lso As Polyline3d = obj
                 Capacity = System.Math.Max(Capacity, lso.Count)
                 Clear()
-                For Each v As Math.Vector3d In lso
-                    Add(New Math.Vector3d(v))
+                For Each v As Vector3d In lso
+                    Add(New Vector3d(v))
                 Next
             End If
         End Sub
@@ -482,12 +482,12 @@ Namespace CalroTec.Geometry
         ''' </summary>
         Public Sub Validate()
             Dim i = 0
-            For Each v As Math.Vector3d In Me
+            For Each v As Vector3d In Me
                 v.ID = i
                 i += 1
             Next
 
-            For Each v As Math.Vector3d In Me
+            For Each v As Vector3d In Me
                 v.Validate()
             Next
         End Sub
@@ -495,7 +495,7 @@ Namespace CalroTec.Geometry
         ''' <summary>
         ''' Matches on X and Y only and returns the first match, or -1 if none.
         ''' </summary>
-        Public Function GetNodeIndex(node As Math.Vector3d) As Integer
+        Public Function GetNodeIndex(node As Vector3d) As Integer
             Dim i = 0
             For i = 0 To Count - 1
                 If General.AreValuesEqual(Item(i).X, node.X) AndAlso General.AreValuesEqual(Item(i).Y, node.Y) Then
@@ -525,8 +525,8 @@ Namespace CalroTec.Geometry
             Return plout
         End Function
 
-        Public Function LinePointClosestToPoint(point As Math.Vector3d, ByRef distance As Double) As Math.Vector3d
-            Dim ret As Math.Vector3d = New Math.Vector3d
+        Public Function LinePointClosestToPoint(point As Vector3d, ByRef distance As Double) As Vector3d
+            Dim ret As Vector3d = New Vector3d
             ' The closest point is written into ret in place, and distance is set by the call.
             point.NearestSegmentFromLines(New Polyline3d() {Me}, ret, distance, 0.000001)
 
@@ -547,8 +547,8 @@ Namespace CalroTec.Geometry
             Dim prev As Double = 0.0
 
             For i As Integer = 0 To Me.Count - 2
-                Dim p As Math.Vector3d = Item(i)
-                Dim d As Math.Vector3d = Item(i + 1) - p
+                Dim p As Vector3d = Item(i)
+                Dim d As Vector3d = Item(i + 1) - p
                 Dim mag As Double = d.Length()
                 d = d.Normalize()
 
@@ -557,8 +557,8 @@ Namespace CalroTec.Geometry
                 ' (0,0,0), (3,0,0), (5,0,0): points at 0 and 2, leftover 4 - 3 = 1, then a point
                 ' at 4, giving x = 0, 2, 4.
                 While prev <= mag
-                    Dim newp As Math.Vector3d = p + (d * prev)
-                    newPolyline.Add(New Math.Vector3d(newp))
+                    Dim newp As Vector3d = p + (d * prev)
+                    newPolyline.Add(New Vector3d(newp))
                     prev = prev + interval
                     travel = travel + interval
                 End While

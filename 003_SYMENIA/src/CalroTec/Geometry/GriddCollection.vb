@@ -90,7 +90,7 @@ Implements ICloneable
 		If Not ReferenceEquals(Me, obj) Then
 			Dim source As GriddCollection = CType(obj, GriddCollection)
 			Me.Clear()
-			For Each item In source
+			For Each item As Gridd In source
 				' Each grid is copied through New Gridd, so the two collections do not share
 				' grids.
 				Me.Add(New Gridd(item))
@@ -102,12 +102,12 @@ Implements ICloneable
         ' IDs follow list order from zero, e.g. three grids get 0, 1, 2, and all are set before
         ' any grid validates.
         Dim count = 0
-        For Each item In Me
+        For Each item As Gridd In Me
             item.ID = count
             count += 1
         Next
 
-        For Each item In Me
+        For Each item As Gridd In Me
             item.Validate()
         Next
     End Sub

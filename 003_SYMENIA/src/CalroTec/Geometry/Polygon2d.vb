@@ -377,7 +377,7 @@ Namespace CalroTec.Geometry
             sortList.Sort(New Vector2dPairComparer())
             ' Copy sorted values back into original list.
             Clear()
-            For Each item In sortList
+            For Each item As KeyValuePair(Of Double, Vector2d) In sortList
                 ' Clear does not set _notSaved, but each Add here does.
                 Add(item.Value)
             Next

@@ -266,7 +266,7 @@ Namespace CalroTec.Geometry
     Public Function ToPolygon3f() As Polygon3f
       Dim p3f As New Polygon3f
       ' Only vertices are copied, and Key is not set on the result.
-      p3f.Capacity = Max(p3f.Capacity, Count)
+      p3f.Capacity = Math.Max(p3f.Capacity, Count)
 
       For Each v As Vector2f In Me
         p3f.Add(New Vector3f(v))
@@ -278,7 +278,7 @@ Namespace CalroTec.Geometry
     Public Function ToPolygon2d() As Polygon2d
       Dim p2d As New Polygon2d
       ' Single values widen to Double exactly, so every vertex converts without loss.
-      p2d.Capacity = Max(p2d.Capacity, Count)
+      p2d.Capacity = Math.Max(p2d.Capacity, Count)
 
       For Each v As Vector2f In Me
         p2d.Add(New Vector2d(CDbl(v.X), CDbl(v.Y)))
@@ -666,10 +666,10 @@ Namespace CalroTec.Geometry
 
         ' Bounding-box test of the edge. It keeps points on the extension of an edge's line,
         ' beyond its ends, from matching, and skips the costlier test for most edges.
-        If (x >= Min(Item(i).X, Item((i + 1) Mod Me.Count).X) AndAlso
-            x <= Max(Item(i).X, Item((i + 1) Mod Me.Count).X) AndAlso
-            y >= Min(Item(i).Y, Item((i + 1) Mod Me.Count).Y) AndAlso
-            y <= Max(Item(i).Y, Item((i + 1) Mod Me.Count).Y)) Then
+        If (x >= Math.Min(Item(i).X, Item((i + 1) Mod Me.Count).X) AndAlso
+            x <= Math.Max(Item(i).X, Item((i + 1) Mod Me.Count).X) AndAlso
+            y >= Math.Min(Item(i).Y, Item((i + 1) Mod Me.Count).Y) AndAlso
+            y <= Math.Max(Item(i).Y, Item((i + 1) Mod Me.Count).Y)) Then
 
           ' The tolerance grows with edge length. For an edge 100 long, the value returned by Area
           ' must be at most 0.05.
@@ -917,14 +917,14 @@ Namespace CalroTec.Geometry
             Dim xmax As Single
             Dim ymax As Single
 
-            xmin = Min(tv1.X, tv2.X)
-            xmin = Min(xmin, tv3.X)
-            xmax = Max(tv1.X, tv2.X)
-            xmax = Max(xmax, tv3.X)
-            ymin = Min(tv1.Y, tv2.Y)
-            ymin = Min(ymin, tv3.Y)
-            ymax = Max(tv1.Y, tv2.Y)
-            ymax = Max(ymax, tv3.Y)
+            xmin = Math.Min(tv1.X, tv2.X)
+            xmin = Math.Min(xmin, tv3.X)
+            xmax = Math.Max(tv1.X, tv2.X)
+            xmax = Math.Max(xmax, tv3.X)
+            ymin = Math.Min(tv1.Y, tv2.Y)
+            ymin = Math.Min(ymin, tv3.Y)
+            ymax = Math.Max(tv1.Y, tv2.Y)
+            ymax = Math.Max(ymax, tv3.Y)
 
             ' The three candidate vertices are skipped by list position, so only other remaining
             ' vertices can reject the ear. The cheap bounding-box check runs before the exact

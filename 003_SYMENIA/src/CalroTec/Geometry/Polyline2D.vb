@@ -466,7 +466,7 @@ Namespace CalroTec.Geometry
       Return pts
     End Function
 
-    Public Function GetPolyline() As Polyline2
+    Public Function GetPolyline() As Polyline2 Implements IPolyline2.GetPolyline
 
       Dim poly As New Polyline2(Me.Count)
       For i As Integer = 0 To poly.Count - 1

@@ -71,7 +71,7 @@ Public Class VerticalStripd
         Get
             Dim res As New Polygon3d
             For Each pp As Elevationd In Me
-                res.Add(New Vector3d(pp.X, pp.Y, pp(item)))
+                res.Add(New Vector3d(pp.X, pp.Y, pp.E(item)))
             Next
             Return res
         End Get
@@ -202,7 +202,7 @@ Public Class VerticalStripd
             For j As Integer = 0 To surfaces.Count - 1
                 ' NaN marks elevations not yet known. SetElevations at the end of the build fills
                 ' them in.
-                pp(j) = Double.NaN
+                pp.E(j) = Double.NaN
             Next
             Add(pp)
             ' The Mod wraps the last edge back to vertex 0, so every boundary edge, including the
@@ -216,7 +216,7 @@ Public Class VerticalStripd
         b0.IsRegionPoint = True
         b0.RegionPointID = 0
         For i As Integer = 0 To surfaces.Count - 1
-            b0(i) = Double.NaN
+            b0.E(i) = Double.NaN
         Next
         Add(b0)
 
@@ -304,9 +304,9 @@ Public Class VerticalStripd
                 ' Grid-line points have ID left unset and get NaN for every surface until
                 ' SetElevations runs.
                 If i = v.ID Then
-                    MyBase.Item(Count - 1)(i) = v.Z
+                    MyBase.Item(Count - 1).E(i) = v.Z
                 Else
-                    MyBase.Item(Count - 1)(i) = Double.NaN
+                    MyBase.Item(Count - 1).E(i) = Double.NaN
                 End If
             Next
         Next

@@ -50,7 +50,7 @@ Namespace CalroTec.Geometry
                 _nE = value
 
                 ' Keeps every existing point at the new level count.
-                For Each item In Me
+                For Each item As Elevationf In Me
                     item.NE = _nE
                 Next
 
@@ -117,7 +117,7 @@ Namespace CalroTec.Geometry
             Get
                 Polygon = New Polygon3f
                 For Each v In Me
-                    Polygon.Add(New Vector3f(v.X, v.Y, v.Z(item)))
+                    Polygon.Add(New Vector3f(v.X, v.Y, v.E(item)))
                 Next
             End Get
         End Property
@@ -259,7 +259,7 @@ Namespace CalroTec.Geometry
                 ' Region points start with no elevation on any level. SetElevations fills them
                 ' once every point exists.
                 For iE = 0 To _nE - 1
-                    regionPoint(iE) = Single.NaN
+                    regionPoint.E(iE) = Single.NaN
                 Next
                 Me.Add(regionPoint)
                 ' The Mod makes the last vertex connect back to vertex 0, so the closing edge of
@@ -273,7 +273,7 @@ Namespace CalroTec.Geometry
             regionPoint.IsRegionPoint = True
             regionPoint.RegionPointID = 0
             For iE = 0 To _nE - 1
-                regionPoint(iE) = Single.NaN
+                regionPoint.E(iE) = Single.NaN
             Next
             Me.Add(regionPoint)
 
@@ -367,9 +367,9 @@ Namespace CalroTec.Geometry
                     ' A mesh crossing fills only its own level. The other levels stay NaN until
                     ' SetElevations runs.
                     If i = v.ID Then
-                        Me.Item(Me.Count - 1).Z(i) = v.Z
+                        Me.Item(Me.Count - 1).E(i) = v.Z
                     Else
-                        Me.Item(Me.Count - 1).Z(i) = Single.NaN
+                        Me.Item(Me.Count - 1).E(i) = Single.NaN
                     End If
                 Next
             Next

@@ -104,7 +104,7 @@ Namespace CalroTec.Importers
                 Dim delta As Vector3d = BoundingBox().Delta
                 ' With X and Y spans of 100 and a Z span of 10, nicenum receives 100 / 10 * 0.3 =
                 ' 3. The result is never below 1.
-                Return Math.Max(CInt(nicenum(Math.Min(delta.X, delta.Y) / delta.Z * 0.3F, False)), 1)
+                Return Math.Max(CInt(Miscellaneous.nicenum(Math.Min(delta.X, delta.Y) / delta.Z * 0.3F, False)), 1)
             End Function
 
             Public Function RegionColor(ByVal index As Integer) As Color

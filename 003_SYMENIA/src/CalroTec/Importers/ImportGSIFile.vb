@@ -534,9 +534,9 @@ Namespace CalroTec.Importers
                         ' files, the slip surface step may replace this with the surface's own
                         ' DirectionOfSlip.
                         If xAnalysisList.Item(idx).SelectSingleNode("SlipDirection").InnerText = "RightToLeft" Then
-                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SlipSurfaceDirection = EvneRa.Common.Constant.SLOPE_DIRECTION.Right_To_Left
+                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SlipSurfaceDirection = SVSFEModels.EvneRa.Common.Constant.SLOPE_DIRECTION.Right_To_Left
                         Else
-                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SlipSurfaceDirection = EvneRa.Common.Constant.SLOPE_DIRECTION.Left_To_Right
+                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SlipSurfaceDirection = SVSFEModels.EvneRa.Common.Constant.SLOPE_DIRECTION.Left_To_Right
                         End If
                     End If
 
@@ -545,38 +545,38 @@ Namespace CalroTec.Importers
                         ' A recognised method name only switches its own flag on. Nothing here
                         ' switches other methods off, and an unrecognised name changes nothing.
                         If analysisType = "Spencer" Then
-                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(EvneRa.Common.Constant.SLOPE_METHOD.SPENCER) = True
+                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(SVSFEModels.EvneRa.Common.Constant.METHOD_INDEX.Spencer) = True
 
                             If Not xAnalysisList.Item(idx).SelectSingleNode("Lambda") Is Nothing Then
                                 Warnings.Add(GlobalSettings.Language.Translate("TR_{param1}...ConversionNotAvailable", "Lambda values settings", Nothing, Nothing, Nothing, Nothing))
                             End If
 
                         ElseIf analysisType = "Morgenstern-Price" Then
-                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(EvneRa.Common.Constant.SLOPE_METHOD.MORGEN_PRICE) = True
+                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(SVSFEModels.EvneRa.Common.Constant.METHOD_INDEX.MP) = True
 
                         ElseIf analysisType = "Bishop" Then
-                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(EvneRa.Common.Constant.SLOPE_METHOD.BISHOPS) = True
+                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(SVSFEModels.EvneRa.Common.Constant.METHOD_INDEX.Bishop) = True
 
                         ElseIf analysisType = "Corps of Engineers #1" Then
-                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(EvneRa.Common.Constant.SLOPE_METHOD.CORPS_ENGINEER1) = True
+                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(SVSFEModels.EvneRa.Common.Constant.METHOD_INDEX.CorpsEngOne) = True
 
                         ElseIf analysisType = "Corps of Engineers #2" Then
-                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(EvneRa.Common.Constant.SLOPE_METHOD.CORPS_ENGINEER2) = True
+                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(SVSFEModels.EvneRa.Common.Constant.METHOD_INDEX.CorpsEngTwo) = True
 
                         ElseIf analysisType = "Janbu" Then
-                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(EvneRa.Common.Constant.SLOPE_METHOD.JANBU_SIMPLIFIED) = True
+                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(SVSFEModels.EvneRa.Common.Constant.METHOD_INDEX.Janbu) = True
 
                         ElseIf analysisType = "Lowe-Karafiath" Then
-                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(EvneRa.Common.Constant.SLOPE_METHOD.LOWE_KARAFIATH) = True
+                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(SVSFEModels.EvneRa.Common.Constant.METHOD_INDEX.LK) = True
 
                         ElseIf analysisType = "Janbu Generalized" Then
-                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(EvneRa.Common.Constant.SLOPE_METHOD.JANBU_GENERAL) = True
+                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(SVSFEModels.EvneRa.Common.Constant.METHOD_INDEX.JanbuGen) = True
 
                         ElseIf analysisType = "Sarma" Then
-                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(EvneRa.Common.Constant.SLOPE_METHOD.SARMA) = True
+                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(SVSFEModels.EvneRa.Common.Constant.METHOD_INDEX.Sarma) = True
 
                         ElseIf analysisType = "Ordinary" Then
-                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(EvneRa.Common.Constant.SLOPE_METHOD.FELLENIUS) = True
+                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(SVSFEModels.EvneRa.Common.Constant.METHOD_INDEX.Ordinay) = True
                         End If
                     End If
 
@@ -1002,9 +1002,9 @@ Namespace CalroTec.Importers
                 If fileVersion >= 9 AndAlso Not xSlopeItem("Entry")("SlipSurface")("DirectionOfSlip") Is Nothing Then
                     'DIRECTION_OF_SLIP
                     If xSlopeItem("Entry")("SlipSurface")("DirectionOfSlip").InnerText = "RightToLeft" Then
-                        _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SlipSurfaceDirection = EvneRa.Common.Constant.SLOPE_DIRECTION.Right_To_Left
+                        _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SlipSurfaceDirection = SVSFEModels.EvneRa.Common.Constant.SLOPE_DIRECTION.Right_To_Left
                     Else
-                        _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SlipSurfaceDirection = EvneRa.Common.Constant.SLOPE_DIRECTION.Left_To_Right
+                        _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SlipSurfaceDirection = SVSFEModels.EvneRa.Common.Constant.SLOPE_DIRECTION.Left_To_Right
                     End If
                 End If
 
@@ -1020,10 +1020,10 @@ Namespace CalroTec.Importers
                     Select Case fileVersionNodeElement.InnerText
                         Case "GridAndRadius"
                             'SEARCH_METHOD_GRID
-                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SearchMethod = EvneRa.Common.Constant.SEARCH_METHOD.GridRadius
+                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SearchMethod = SVSFEModels.EvneRa.Common.Constant.SEARCH_METHOD.GridRadius
 
                             ' Define grid
-                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SlipSurfaceType = EvneRa.Common.Constant.SLIP_TYPE.Circular
+                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SlipSurfaceType = SVSFEModels.EvneRa.Common.Constant.SLIP_TYPE.Circular
                             _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnCompositeIncluded = True
 
                             Dim ptTopLeft As New Vector2d
@@ -1157,7 +1157,7 @@ Namespace CalroTec.Importers
                                         If .TopLeft.X = .BottomLeft.X AndAlso .TopLeft.Y = .BottomLeft.Y AndAlso _
                                             .TopLeft.X = .BottomRight.X AndAlso .TopLeft.Y = .BottomRight.Y AndAlso _
                                             .TopLeft.X = .TopRight.X AndAlso .TopLeft.Y = .TopRight.Y Then
-                                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SearchMethod = EvneRa.Common.Constant.SEARCH_METHOD.FullySpecified
+                                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SearchMethod = SVSFEModels.EvneRa.Common.Constant.SEARCH_METHOD.FullySpecified
 
                                             Dim circularSurface As New SVSFEModels.EvneRa.Common.Slope_DEF.Circular_Surface
                                             circularSurface.CenterPoint.X = _dataSrc.slpSlope2D.CenterRadiusGrid.CenterGrid.TopLeft.X
@@ -1212,8 +1212,8 @@ Namespace CalroTec.Importers
                         Case "Block"
 
                             'SEARCH_METHOD_BLOCK
-                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SearchMethod = EvneRa.Common.Constant.SEARCH_METHOD.Block
-                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SlipSurfaceType = EvneRa.Common.Constant.SLIP_TYPE.NonCircular
+                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SearchMethod = SVSFEModels.EvneRa.Common.Constant.SEARCH_METHOD.Block
+                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SlipSurfaceType = SVSFEModels.EvneRa.Common.Constant.SLIP_TYPE.NonCircular
 
                             Dim ptTopLeft As New Vector2d
                             Dim ptBottomLeft As New Vector2d
@@ -1320,8 +1320,8 @@ Namespace CalroTec.Importers
                             _dataSrc.slpSlope2D.BlockSearch.FindStartAndEndPoints()
                         Case "FullySpecified"
                             'SEARCH_METHOD_FULLY_SPECIFIED
-                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SearchMethod = EvneRa.Common.Constant.SEARCH_METHOD.FullySpecified
-                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SlipSurfaceType = EvneRa.Common.Constant.SLIP_TYPE.NonCircular
+                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SearchMethod = SVSFEModels.EvneRa.Common.Constant.SEARCH_METHOD.FullySpecified
+                            _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SlipSurfaceType = SVSFEModels.EvneRa.Common.Constant.SLIP_TYPE.NonCircular
 
                             Dim dataPointDictionary As Dictionary(Of Integer, Vector2d) = ReadAllDataPoints(xSlopeItem("Entry")("DataPoints"))
                             ' Each FullySpecified option replaces the surface list, so only the
@@ -1371,7 +1371,7 @@ Namespace CalroTec.Importers
 
                     If Not (fileVersionNode Is Nothing) Then
                         'SEARCH_METHOD_ENTRY_EXIT
-                        _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SearchMethod = EvneRa.Common.Constant.SEARCH_METHOD.EntryAndExit
+                        _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SearchMethod = SVSFEModels.EvneRa.Common.Constant.SEARCH_METHOD.EntryAndExit
                         _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.blnCompositeIncluded = True
 
                         Dim ptL1 As New SVSFEModels.EvneRa.Common.Slope_DEF.EntryExitRangeLine
@@ -1399,7 +1399,7 @@ Namespace CalroTec.Importers
                         '  THEN ENTRY/EXIT RANGE TYPE IS CHANGED TO POINT
                         If leftEntryExit2 Is Nothing Then
                             ' A side with no right point becomes a point range at its left point.
-                            ptL1.RangeType = EvneRa.Common.Constant.ENTRYEXIT_TYPE.Point
+                            ptL1.RangeType = SVSFEModels.EvneRa.Common.Constant.ENTRYEXIT_TYPE.Point
                         End If
 
                         If Not (leftEntryExit3 Is Nothing) Then
@@ -1431,7 +1431,7 @@ Namespace CalroTec.Importers
                         'IF RIGHT SIDE ONLY DEFINES ONE POINT
                         '  THEN ENTRY/EXIT RANGE TYPE IS CHANGED TO POINT
                         If rightEntryExit2 Is Nothing Then
-                            ptR1.RangeType = EvneRa.Common.Constant.ENTRYEXIT_TYPE.Point
+                            ptR1.RangeType = SVSFEModels.EvneRa.Common.Constant.ENTRYEXIT_TYPE.Point
                         End If
 
                         If Not (rightEntryExit3 Is Nothing) Then
@@ -1448,7 +1448,7 @@ Namespace CalroTec.Importers
                         ' must already be final at this point. It comes from the analysis in the
                         ' settings step and, for version 9 files, from DirectionOfSlip earlier in
                         ' this same item. Left to right makes the left range the entry line.
-                        If _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SlipSurfaceDirection = EvneRa.Common.Constant.SLOPE_DIRECTION.Left_To_Right Then
+                        If _dataSrc.GlobalModelSettings.SlopeAnalysisSettings.SlipSurfaceDirection = SVSFEModels.EvneRa.Common.Constant.SLOPE_DIRECTION.Left_To_Right Then
                             _dataSrc.slpSlope2D.SlipSurfaceEntryLine = ptL1
                             _dataSrc.slpSlope2D.SlipSurfaceExitLine = ptR1
                         Else
@@ -1494,13 +1494,13 @@ Namespace CalroTec.Importers
                         Select Case tensionOption
                             Case "Angle"
                                 Dim xTensionAngle As XmlElement = xSlopeItem("Entry")("TensionCrack")("Angle")
-                                _dataSrc.slpSlope2D.TensionCracks.TensionOption = EvneRa.Common.Constant.TENSION_OPTION.Search
+                                _dataSrc.slpSlope2D.TensionCracks.TensionOption = SVSFEModels.EvneRa.Common.Constant.TENSION_OPTION.Search
                                 _dataSrc.slpSlope2D.TensionCracks.Angle = CInt(xTensionAngle.InnerText)
 
                             Case "Line"
                                 'Non-Default tension crack, Line option
                                 'Tension crack line
-                                _dataSrc.slpSlope2D.TensionCracks.TensionOption = EvneRa.Common.Constant.TENSION_OPTION.Line
+                                _dataSrc.slpSlope2D.TensionCracks.TensionOption = SVSFEModels.EvneRa.Common.Constant.TENSION_OPTION.Line
                                 Dim dataPointList As Dictionary(Of Integer, Vector2d) = ReadAllDataPoints(xSlopeItem("Entry")("DataPoints"))
 
                                 'Updates tension crack XY coords
@@ -1694,7 +1694,7 @@ Namespace CalroTec.Importers
                 ' 3D slope models default to the grid and tangent search.
                 If model.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                     'Set to Grid and Tangent plane
-                    model.svFEModelDataSource.GlobalModelSettings.SlopeAnalysisSettings.SearchMethod = EvneRa.Common.Constant.SEARCH_METHOD.GridAndTangent
+                    model.svFEModelDataSource.GlobalModelSettings.SlopeAnalysisSettings.SearchMethod = SVSFEModels.EvneRa.Common.Constant.SEARCH_METHOD.GridAndTangent
                 End If
             End If
 

@@ -1246,7 +1246,7 @@ Namespace CalroTec.Importers
                 ' For an X-direction section, the section lies at X = Coordinate, the 2D X becomes
                 ' world Y and the 2D Y becomes the elevation. Otherwise the section lies at Y =
                 ' Coordinate and the 2D X stays world X.
-                If (CType(model.svFEModelDataSource.CrossSectionDirection, CrossSectionCoordinate) = CrossSectionCoordinate.XCoordinate) Then
+                If (CType(model.svFEModelDataSource.CrossSectionDirection, CS_DIRECTION) = CS_DIRECTION.X) Then
                   poly.Add(New Geometry.Vector3d(crossSection.Coordinate, pnt.X, pnt.Y))
                 Else
                   poly.Add(New Geometry.Vector3d(pnt.X, crossSection.Coordinate, pnt.Y))

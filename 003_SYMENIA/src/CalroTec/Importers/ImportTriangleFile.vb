@@ -30,7 +30,7 @@ Namespace CalroTec.Importers
 
                 ' For a 1000 by 500 by 50 box, 500 / 50 * 0.3 = 3 goes to nicenum. The result is
                 ' never below 1.
-                Return Math.Max(CInt(nicenum(Math.Min(delta.X, delta.Y) / delta.Z * 0.3F, False)), 1)
+                Return Math.Max(CInt(Miscellaneous.nicenum(Math.Min(delta.X, delta.Y) / delta.Z * 0.3F, False)), 1)
             End Function
         End Class
 

@@ -861,7 +861,7 @@ Namespace CalroTec.Utilities
                               Optional ByRef length3 As Integer = -1)
         Dim nums(4) As Integer
         Dim offset As Integer = ENCODE_TAG.Length + 1
-        Dim useLZ4 As Boolean = source(3) = "c"c
+        Dim useLZ4 As Boolean = source(ENCODE_TAG.Length) = "c"c
         If useLZ4 Then offset += 1
         For i As Integer = 0 To nums.Length - 1
             Dim nextSpace As Integer = source.IndexOf(" ", offset)

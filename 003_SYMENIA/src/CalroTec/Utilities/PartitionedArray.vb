@@ -75,7 +75,7 @@ Namespace CalroTec.Utilities
                 Return (_length + defaultBlockSize - 1) \ defaultBlockSize
 			End Get
 		End Property
-		Default Public ReadOnly Property BlockSize(ByVal index As Integer) As Integer
+		Public ReadOnly Property BlockSize(ByVal index As Integer) As Integer
 			Get
 				' Only the last block can be partial: for 5000 items it holds 904, and a length
 				' that is a multiple of 2048 gives a full last block.
@@ -151,10 +151,11 @@ Namespace CalroTec.Utilities
 			End If
 		End Sub
 		Public Function Contains(ByVal item As T) As Boolean Implements System.Collections.Generic.ICollection(Of T).Contains
+			Return IndexOf(item) >= 0
 		End Function
 		Public Sub CopyTo(ByVal array As T(), ByVal arrayIndex As Integer) Implements System.Collections.Generic.ICollection(Of T).CopyTo
-			For i = arrayIndex To Count - 1
-				array(i) = Me.Item(i)
+			For i = 0 To Count - 1
+				array(arrayIndex + i) = Me.Item(i)
 			Next
 		End Sub
 		Public ReadOnly Property Count() As Integer Implements System.Collections.Generic.ICollection(Of T).Count
@@ -168,6 +169,10 @@ Namespace CalroTec.Utilities
 			End Get
 		End Property
 		Public Function Remove(ByVal item As T) As Boolean Implements System.Collections.Generic.ICollection(Of T).Remove
+			Dim index As Integer = IndexOf(item)
+			If index < 0 Then Return False
+			RemoveAt(index)
+			Return True
 		End Function
 		Public Function GetEnumerator() As IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
 				Return New PartitionedArrayEnumerator(Of T)(Me)
@@ -179,11 +184,21 @@ Namespace CalroTec.Utilities
 			Return GetEnumeratorOfT()
 		End Function
 		Public Function IndexOf(ByVal item As T) As Integer Implements IList(Of T).IndexOf
+			Dim comparer = EqualityComparer(Of T).Default
+			For i = 0 To Length - 1
+				If comparer.Equals(Me.Item(i), item) Then Return i
+			Next
 			Return -1
 		End Function
 		Public Sub Insert(index As Integer, ByVal item As T) Implements IList(Of T).Insert
+			If index < 0 OrElse index > Length Then Throw New ArgumentOutOfRangeException(NameOf(index))
+			Length += 1
+			For i = Length - 1 To index + 1 Step -1
+				Me.Item(i) = Me.Item(i - 1)
+			Next
+			Me.Item(index) = item
 		End Sub
-		Public Property Item(ByVal index As Integer) As T Implements IList(Of T).Item
+		Default Public Property Item(ByVal index As Integer) As T Implements IList(Of T).Item
 			Get
 				Return _blockMapping(index \ defaultBlockSize).Value(index Mod defaultBlockSize)
 			End Get
@@ -192,6 +207,11 @@ Namespace CalroTec.Utilities
 			End Set
 		End Property
 		Public Sub RemoveAt(index As Integer) Implements IList(Of T).RemoveAt
+			If index < 0 OrElse index >= Length Then Throw New ArgumentOutOfRangeException(NameOf(index))
+			For i = index To Length - 2
+				Me.Item(i) = Me.Item(i + 1)
+			Next
+			Length -= 1
 		End Sub
 		Public Sub AddRange(ByVal collection As IEnumerable(Of T))
 			For Each obj In collection

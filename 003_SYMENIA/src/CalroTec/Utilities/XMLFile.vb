@@ -21,8 +21,8 @@ Namespace CalroTec.Utilities
         ''' </summary>
         Public Sub New()
 
-            SyncLock ConversionLock
-                Array1DToString(New List(Of Integer), -1)
+            SyncLock Conversion.ConversionLock
+                Conversion.Array1DToString(New List(Of Integer), -1)
             End SyncLock
 
         End Sub
@@ -33,8 +33,8 @@ Namespace CalroTec.Utilities
         ''' </summary>
         Public Sub New(xf As XMLFile)
 
-            SyncLock ConversionLock
-                Array1DToString(New List(Of Integer), -1)
+            SyncLock Conversion.ConversionLock
+                Conversion.Array1DToString(New List(Of Integer), -1)
 
                 MemberCopy(xf)
             End SyncLock
@@ -82,7 +82,7 @@ Namespace CalroTec.Utilities
         ''' </summary>
         Public Sub Read(ByVal fileName As String, Optional ByVal stream As Stream = Nothing)
             Try
-                Monitor.Enter(ConversionLock)
+                Monitor.Enter(Conversion.ConversionLock)
 
                 ' This field is Shared, so it is written only while ConversionLock is held.
                 ' Finally restores it even when the exception comes before the culture swap.
@@ -120,7 +120,7 @@ Namespace CalroTec.Utilities
             Finally
                 'Return the current thread culture to the user culture
                 Threading.Thread.CurrentThread.CurrentCulture = _userCulture
-                Monitor.Exit(ConversionLock)
+                Monitor.Exit(Conversion.ConversionLock)
             End Try
         End Sub 'Read
 
@@ -132,7 +132,7 @@ Namespace CalroTec.Utilities
         Public Sub Write(ByVal fileName As String)
 
             Try
-                Monitor.Enter(ConversionLock)
+                Monitor.Enter(Conversion.ConversionLock)
                 _userCulture = CultureInfo.CurrentCulture
                 ' validate the file
                 Validate()
@@ -170,7 +170,7 @@ Namespace CalroTec.Utilities
                 End If
                 'Return the current thread culture to the user culture
                 Threading.Thread.CurrentThread.CurrentCulture = _userCulture
-                Monitor.Exit(ConversionLock)
+                Monitor.Exit(Conversion.ConversionLock)
             End Try
         End Sub 'Write
 
@@ -178,7 +178,7 @@ Namespace CalroTec.Utilities
             Dim xmlReader As XmlTextReader = Nothing
 
             Try
-                Monitor.Enter(ConversionLock)
+                Monitor.Enter(Conversion.ConversionLock)
                 ' read the file -- in a temporary array
                 Dim watch As New Stopwatch()
                 watch.Start()
@@ -205,7 +205,7 @@ Namespace CalroTec.Utilities
                 If xmlReader IsNot Nothing Then
                     xmlReader.Close()
                 End If
-                Monitor.Exit(ConversionLock)
+                Monitor.Exit(Conversion.ConversionLock)
             End Try
 
         End Function
@@ -217,7 +217,7 @@ Namespace CalroTec.Utilities
             Dim xw As XmlTextWriter = Nothing
 
             Try
-                Monitor.Enter(ConversionLock)
+                Monitor.Enter(Conversion.ConversionLock)
 
                 ' write the file 
                 xw = New XmlTextWriter(fileName, Nothing)
@@ -230,7 +230,7 @@ Namespace CalroTec.Utilities
                 If xw IsNot Nothing Then
                     xw.Close()
                 End If
-                Monitor.Exit(ConversionLock)
+                Monitor.Exit(Conversion.ConversionLock)
 
             End Try
 

@@ -52,7 +52,7 @@ Namespace EvneRa.BackEnd
             totalVariables = 17
             _methodIndex = 0
             ShowContourLabel = False
-            ContourTemplateKey = SYMENIA.SVSFEModels.GeneralDEF.COLOR_TEMPLATES.EvneRaSuitType15
+            ContourTemplateKey = 395
         End Sub
         ''' <summary>
         ''' MemberCopy copies every array element by element, so the clone shares no array with this

@@ -285,7 +285,7 @@ Public Module GeneralCode
     ''' the crack edge for the last slice. Sarma_NV slices carry their own right side in
     ''' Sarma_Slice, so they use the slice-only overloads.
     ''' </summary>
-    Public Sub GetSliceForceLines(ByVal svDataSource As EvneRaBackEndDataSource, ByVal sliceIndex As Integer)
+    Public Sub GetSliceForceLines(ByVal svDataSource As SYMENIASlopeBackEndDataSource, ByVal sliceIndex As Integer)
         Dim mass As SVSFEModels.EvneRa.S2D.Model.SlidingMass2D
         Dim aSlice As SVSFEModels.EvneRa.S2D.Model.Slice2D
         Dim nextSlice As SVSFEModels.EvneRa.S2D.Model.Slice2D
@@ -1037,7 +1037,7 @@ Public Module GeneralCode
 
     End Sub
     ' Smoothing of global minimum slip surfaces on plan view
-    Public Sub Update_SlopeMinimumSlipSurface(ByVal isDisp As Boolean, ByVal svBESlopeDataSource As EvneRaBackEndDataSource)
+    Public Sub Update_SlopeMinimumSlipSurface(ByVal isDisp As Boolean, ByVal svBESlopeDataSource As SYMENIASlopeBackEndDataSource)
         ' If there are minimum entries but no FoS grid, the minimum list is emptied.
         If svBESlopeDataSource.FoSMinSlipList.Count > 0 Then
             If svBESlopeDataSource.FoSGridList.Count <= 0 Then

@@ -11,7 +11,7 @@ Imports SYMENIA.Model
 Imports System.Windows.Forms
 Imports SYMENIA.SVSFEModels.lp
 Imports SYMENIA.SVSFEModels.CommonConstants
-Imports VendorCode
+Imports SYMENIA.VendorCode
 Imports SYMENIA.SYMENIAAuthorization
 
 

@@ -522,7 +522,7 @@ Namespace FeatureTracking.Analysis
 
                 If ds.GlobalModelSettings.FluxModelSettings.Formulation Then Mark(VendorCode.BENTLEY_FEATURE.F1832) 'MArk least square
 
-                If ds.GlobalModelSettings.FluxModelSettings.SpatialVariabilityType = EvneRa.Common.Constant.SPATIAL_VARIABILITY_TYPE.Two_D Then Mark(VendorCode.BENTLEY_FEATURE.F1835) 'MArk spatial 2d
+                If ds.GlobalModelSettings.FluxModelSettings.SpatialVariabilityType = SVSFEModels.EvneRa.Common.Constant.SPATIAL_VARIABILITY_TYPE.Two_D Then Mark(VendorCode.BENTLEY_FEATURE.F1835) 'MArk spatial 2d
 
                 If ds.GlobalModelSettings.FluxModelSettings.ReviewFormulationType Then Mark(VendorCode.BENTLEY_FEATURE.F1836) 'MArk review option
 
@@ -563,7 +563,7 @@ Namespace FeatureTracking.Analysis
                         ' Applies only when SVFlux is present without SVSolid. UNDEFINED counts as
                         ' saturated. With several soils, both F1753 and F1754 can be marked.
                         If ds.HasSVFlux AndAlso ds.HasSVSolid = False Then
-                            If aMaterial.SoilSettings_SVFlux.MaterialType = Materials.SVFlux.SEEP_MATERIAL_TYPE.SATURATED OrElse aMaterial.SoilSettings_SVFlux.MaterialType = Materials.SVFlux.SEEP_MATERIAL_TYPE.UNDEFINED Then
+                            If aMaterial.SoilSettings_SVFlux.MaterialType = Materials.SVFlux.SEEP_MATERIAL_TYPE.SATURATED OrElse aMaterial.SoilSettings_SVFlux.MaterialType = Materials.SVFlux.SEEP_MATERIAL_TYPE.NONE Then
                                 Mark(VendorCode.BENTLEY_FEATURE.F1753) 'saturated
                             Else
                                 Mark(VendorCode.BENTLEY_FEATURE.F1754) 'unsaturated

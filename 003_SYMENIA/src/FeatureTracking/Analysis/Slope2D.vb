@@ -7,7 +7,7 @@ Imports SYMENIA.SVSFEModels.EvneRa.Common
 Imports SYMENIA.SVSFEModels.EvneRa.S2D
 Imports SYMENIA.SVSFEModels.EvneRa.S2D.Model
 Imports SYMENIA.SVSFEModels.SOLROTORModel
-Imports VendorCode
+Imports SYMENIA.VendorCode
 Imports SYMENIA.SYMENIAAuthorization
 Imports SYMENIA.SVCommanUIUtilities
 Imports SYMENIA.CalroTec
@@ -76,7 +76,7 @@ Public Class Slope2D
 
     Private Sub StartSearchMethods()
         ' Slip surface type
-        If sas.SlipSurfaceType = SICOption.Circular Then
+        If sas.SlipSurfaceType = SLIP_TYPE.Circular Then
             Start(BENTLEY_FEATURE.F1624)
             ' Composite slip suface 
             If sas.blnCompositeIncluded Then
@@ -144,12 +144,12 @@ Public Class Slope2D
             Start(BENTLEY_FEATURE.F1677)
             If sas.SpatiaVariability.Spatial1DType = Constant.SPATIAL_TYPE.Distance Then
                 Start(BENTLEY_FEATURE.F1679)
-            ElseIf sas.SpatiaVariability.Spatial1DType = SPATIAL_TYPE.Area Then
+            ElseIf sas.SpatiaVariability.Spatial1DType = SPATIAL_TYPE.Each_Slice Then
                 Start(BENTLEY_FEATURE.F1678)
             End If
         ElseIf sas.SpatialVariabilityType = SPATIAL_VARIABILITY_TYPE.Two_D Then
             Start(BENTLEY_FEATURE.F1680)
-            If sas.SpatiaVariability.ConvarianceFunctionType = SCoV2D.Square_Exponential Then
+            If sas.SpatiaVariability.ConvarianceFunctionType = RFEM.CONVARIANCE_FUNCTION_TYPE.dlavx2 Then
                 Start(BENTLEY_FEATURE.F1681)
             ElseIf sas.SpatiaVariability.ConvarianceFunctionType = RFEM.CONVARIANCE_FUNCTION_TYPE.dlsep2 Then
                 Start(BENTLEY_FEATURE.F1682)
@@ -272,7 +272,7 @@ Public Class Slope2D
                     Start(BENTLEY_FEATURE.F1673)
             End Select
 
-            If vsettings.CSSLocation = VariabilityLocationOption.Exit Then
+            If vsettings.CSSLocation = CRITICAL_SLIPSURFACE_LOCATION.Fixed Then
                 Start(BENTLEY_FEATURE.F1695)
             Else
                 Start(BENTLEY_FEATURE.F1696)

@@ -271,7 +271,7 @@ Namespace FeatureTracking.Analysis
                             Start(VendorCode.BENTLEY_FEATURE.F1707)
                     End Select
 
-                    If pss.CSSLocation = Common.Constant.PROBABILITY_CSS_LOC.AtRandom Then
+                    If pss.CSSLocation = Common.Constant.CRITICAL_SLIPSURFACE_LOCATION.Variable Then
                         Start(VendorCode.BENTLEY_FEATURE.F1695) ' BRANDOM
                     Else
                         Start(VendorCode.BENTLEY_FEATURE.F1696)
@@ -318,7 +318,7 @@ Namespace FeatureTracking.Analysis
             ' Modes other than these three record nothing.
             If sas.Combinatorial = Common.AnalysisSettings.CombinatorialSlipModes.One Then
                 Start(VendorCode.BENTLEY_FEATURE.F1758)
-            ElseIf sas.Combinatorial = Common.AnalysisSettings.CombinatorialSlipModes.Cross Then
+            ElseIf sas.Combinatorial = Common.AnalysisSettings.CombinatorialSlipModes.EveryCombination Then
                 Start(VendorCode.BENTLEY_FEATURE.F1759)
             ElseIf sas.Combinatorial = Common.AnalysisSettings.CombinatorialSlipModes.AllAtOnce Then
                 Start(VendorCode.BENTLEY_FEATURE.F1760)

@@ -641,17 +641,17 @@ Namespace My.Resources
     End Module
 End Namespace
 
-Namespace My
-
-    <Global.Microsoft.VisualBasic.HideModuleNameAttribute(),  _
-     Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
-    Friend Module MySettingsProperty
-
-        <Global.System.ComponentModel.Design.HelpKeywordAttribute("My.Settings")>  _
-        Friend ReadOnly Property Settings() As Global.SYMENIA.My.MySettings
-            Get
-                Return Global.SYMENIA.My.MySettings.Default
-            End Get
-        End Property
-    End Module
-End Namespace
+'Namespace My
+'
+'    <Global.Microsoft.VisualBasic.HideModuleNameAttribute(),  _
+'     Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
+'    Friend Module MySettingsProperty
+'
+'        <Global.System.ComponentModel.Design.HelpKeywordAttribute("My.Settings")>  _
+'        Friend ReadOnly Property Settings() As Global.SYMENIA.My.MySettings
+'            Get
+'                Return Global.SYMENIA.My.MySettings.Default
+'            End Get
+'        End Property
+'    End Module
+'End Namespace

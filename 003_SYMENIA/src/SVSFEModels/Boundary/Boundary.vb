@@ -1,6 +1,6 @@
 Imports SYMENIA.SYMENIAUtilities
 Imports System.Xml.Serialization
-Imports SYMENIA.GeneralDEF
+Imports SYMENIA.SVSFEModels.GeneralDEF
 
 
 Namespace SVSFEModels.Boundary

@@ -77,11 +77,11 @@ Namespace SVSFEModels.Boundary
 
         Public Property FirstTypeBCs As SVBCBasicData
             Get
-                ' The getter creates the part on first read. While its type is NOT_DEFINED, it
+                ' The getter creates the part on first read. While its type is NULL, it
                 ' sets the constant type of the running module. For any other software ID the type
-                ' stays NOT_DEFINED.
+                ' stays NULL.
                 If _firstTypeBCs Is Nothing Then _firstTypeBCs = New SVBCBasicData
-                If _firstTypeBCs.UserBCType = SVSBCSettings.USER_BC_TYPE.NOT_DEFINED Then
+                If _firstTypeBCs.UserBCType = SVSBCSettings.USER_BC_TYPE.NULL Then
                     If GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.SVFLUX _
                     Then
                         _firstTypeBCs.UserBCType = SVSBCSettings.USER_BC_TYPE.Head_Constant
@@ -108,7 +108,7 @@ Namespace SVSFEModels.Boundary
                 ' Same lazy set-up as FirstTypeBCs. SVFLUX defaults to Normal_Flux_Constant, and
                 ' the other three modules default to Flux_Constant.
                 If _secondTypeBCs Is Nothing Then _secondTypeBCs = New SVBCBasicData
-                If _secondTypeBCs.UserBCType = SVSBCSettings.USER_BC_TYPE.NOT_DEFINED _
+                If _secondTypeBCs.UserBCType = SVSBCSettings.USER_BC_TYPE.NULL _
                     Then
                     If GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.SVFLUX _
                  Then
@@ -164,7 +164,7 @@ Namespace SVSFEModels.Boundary
                 ' Same lazy set-up as SecondTypeBCs. Reading this property, even just to build an
                 ' error message, creates the part and may set its type.
                 If _convectiveFlux Is Nothing Then _convectiveFlux = New SVBCBasicData
-                If _convectiveFlux.UserBCType = SVSBCSettings.USER_BC_TYPE.NOT_DEFINED _
+                If _convectiveFlux.UserBCType = SVSBCSettings.USER_BC_TYPE.NULL _
                     Then
                     If GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.SVFLUX _
                     Then
@@ -523,7 +523,7 @@ Namespace SVSFEModels.Boundary
                 ' defined SVFlux head initial condition, and they are offered under any solver.
                 If svDataSource.HasSVSolid() AndAlso
                         svDataSource.InitialCondition(SYMENIAInitialConditions.IC_VARIABLE_TYPE.SVFlux_Head, -1, -1).ICType <>
-                    SYMENIAInitialConditions.IC_TYPE.NOT_DEFINED Then
+                    SYMENIAInitialConditions.INITIAL_CONDITION_TYPES.NONE Then
 
                     availableFirstTypeBCTypes.Add(SVSBCSettings.USER_BC_TYPE.Excess_Pore_Pressure_Constant)
                     availableFirstTypeBCTypes.Add(SVSBCSettings.USER_BC_TYPE.Excess_Pore_Pressure_Expression)
@@ -586,7 +586,7 @@ Namespace SVSFEModels.Boundary
                 Then
                     availableSecondTypeBCTypes.Add(SVSBCSettings.USER_BC_TYPE.X_Flux_Data)
                 End If
-            ElseIf svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.TWO_DIMENSION _
+            ElseIf svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION _
             Then
 
                 availableSecondTypeBCTypes.Add(SVSBCSettings.USER_BC_TYPE.Y_Flux_Constant)

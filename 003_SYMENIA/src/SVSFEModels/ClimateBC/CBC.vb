@@ -32,19 +32,19 @@ Namespace SVSFEModels.ClimateBC
 
 
             'CT
-            <XmlArrayItem("CT_Data", GetType(CT_DATA)), XmlArray("CT_Data_List")>
-            Public CTDataList As ArrayList
+            '<XmlArrayItem("CT_Data", GetType(CT_DATA)), XmlArray("CT_Data_List")>
+            'Public CTDataList As ArrayList
 
-            <XmlArrayItem("CT_MinMax_Data", GetType(CT_MINMAX_DATA)), XmlArray("CT_MinMax_Data_List")>
-            Public CTMinMaxDataList As ArrayList
+            '<XmlArrayItem("CT_MinMax_Data", GetType(CT_MINMAX_DATA)), XmlArray("CT_MinMax_Data_List")>
+            'Public CTMinMaxDataList As ArrayList
 
-            <XmlArrayItem("Thornthwaite_Data", GetType(THORNTHWAITE_DATA)), XmlArray("Thornthwaite_Data_List")>
-            Public ThornthwaiteDataList As ArrayList
+            '<XmlArrayItem("Thornthwaite_Data", GetType(THORNTHWAITE_DATA)), XmlArray("Thornthwaite_Data_List")>
+            'Public ThornthwaiteDataList As ArrayList
 
             'Potential Evap
             Public RepeatEBCPotentialData As Boolean
-            <XmlArrayItem("EBC_Potential_Data", GetType(EBC_Potential_DATA)), XmlArray("EBC_Potential_Data_List")>
-            Public EBCPotentialDataList As ArrayList
+            '<XmlArrayItem("EBC_Potential_Data", GetType(EBC_Potential_DATA)), XmlArray("EBC_Potential_Data_List")>
+            'Public EBCPotentialDataList As ArrayList
 
             ''' <summary>
             ''' Appends the series points for record i and returns True to go on, including when the

@@ -697,7 +697,7 @@ Public Class ClimateCrust
     retOptList.Add(OSMOTIC_METHOD.Constant, "TR_Constant")
     retOptList.Add(OSMOTIC_METHOD.Linear_Time_Data, "DataLinear")
     ' The Expression option is offered only when the model's solver is SVHEAT.
-    If theModel.SelectedSolver = SVSFEModels.seepsolver.SVHEAT Then
+    If theModel.ApplicationID = GlobalSettings.SYMENIA_SOFTWARE.SVHEAT Then
       retOptList.Add(OSMOTIC_METHOD.Expression, "TR_Expression")
     End If
     Return retOptList

@@ -36,7 +36,7 @@ Namespace SVSFEModels.ClimateBC
                 y_output.Clear()
                 Dim maxIndex As Integer
                 Dim flagRepeat As Boolean = False
-                If CBC.RepeatAllClimateData OrElse CBC.RepeatCTMinMaxData Then
+                If Me.RepeatAllClimateData OrElse Me.RepeatCTMinMaxData Then
                     flagRepeat = True
                     ' With repeat on, the bound comes from the virtual index and can exceed the
                     ' list length. Every record is read through ReadVirtualCTDetailedTableRecord
@@ -78,7 +78,7 @@ Namespace SVSFEModels.ClimateBC
                 y_output.Clear()
                 Dim maxIndex As Integer
                 Dim flagRepeat As Boolean = False
-                If CBC.RepeatAllClimateData OrElse CBC.RepeatRHAMinMaxData Then
+                If Me.RepeatAllClimateData OrElse Me.RepeatRHAMinMaxData Then
                     flagRepeat = True
                     maxIndex = GetMaxVirtualRHAMinMaxIndex(True)
                 Else
@@ -115,7 +115,7 @@ Namespace SVSFEModels.ClimateBC
                 Dim maxIndex As Integer
                 ' Repeat only widens the loop bound here. Each record is still read with
                 ' flagRepeat False.
-                If CBC.RepeatAllClimateData OrElse CBC.RepeatEBCPotentialData Then
+                If Me.RepeatAllClimateData OrElse Me.RepeatEBCPotentialData Then
                     maxIndex = GetMaxVirtualEBCPotentialIndex(True)
                 Else
                     maxIndex = EBCPotentialDataList.Count - 1
@@ -144,7 +144,7 @@ Namespace SVSFEModels.ClimateBC
                 y_output.Clear()
                 Dim maxIndex As Integer
                 Dim flagRepeat As Boolean = False
-                If CBC.RepeatAllClimateData OrElse CBC.RepeatRHAData Then
+                If Me.RepeatAllClimateData OrElse Me.RepeatRHAData Then
                     flagRepeat = True
                     maxIndex = GetMaxVirtualRHAIndex(True)
                 Else
@@ -180,7 +180,7 @@ Namespace SVSFEModels.ClimateBC
                 y_output.Clear()
                 Dim maxIndex As Integer
                 Dim flagRepeat As Boolean = False
-                If CBC.RepeatAllClimateData OrElse CBC.RepeatCTData Then
+                If Me.RepeatAllClimateData OrElse Me.RepeatCTData Then
                     flagRepeat = True
                     maxIndex = GetMaxVirtualCTIndex(True)
                 Else
@@ -219,7 +219,7 @@ Namespace SVSFEModels.ClimateBC
                 y_output_MAX.Clear()
                 Dim maxIndex As Integer
                 Dim flagRepeat As Boolean = False
-                If CBC.RepeatAllClimateData OrElse CBC.RepeatRHAMinMaxData Then
+                If Me.RepeatAllClimateData OrElse Me.RepeatRHAMinMaxData Then
                     flagRepeat = True
                     maxIndex = GetMaxVirtualRHAMinMaxIndex(True)
                 Else
@@ -259,7 +259,7 @@ Namespace SVSFEModels.ClimateBC
                 y_output_MAX.Clear()
                 Dim maxIndex As Integer
                 Dim flagRepeat As Boolean = False
-                If CBC.RepeatAllClimateData OrElse CBC.RepeatCTMinMaxData Then
+                If Me.RepeatAllClimateData OrElse Me.RepeatCTMinMaxData Then
                     flagRepeat = True
                     maxIndex = GetMaxVirtualCTDetailedIndex(True)
                 Else
@@ -291,7 +291,7 @@ Namespace SVSFEModels.ClimateBC
                 Dim timeSeries As New List(Of SYMENIAUtilities.TimeSerialData)
                 Dim maxIndex As Integer
                 Dim flagRepeat As Boolean = False
-                If CBC.RepeatAllClimateData OrElse CBC.RepeatCTMinMaxData Then
+                If Me.RepeatAllClimateData OrElse Me.RepeatCTMinMaxData Then
                     flagRepeat = True
                     maxIndex = GetMaxVirtualCTDetailedIndex(True)
                 Else
@@ -340,9 +340,9 @@ Namespace SVSFEModels.ClimateBC
                 End If
                 Dim flagRepeat As Boolean = False
                 Dim maxIndex As Integer
-                If CBC.RepeatAllClimateData Or CBC.RepeatRHAData Then
+                If Me.RepeatAllClimateData Or Me.RepeatRHAData Then
                     flagRepeat = True
-                    maxIndex = CBC.GetMaxVirtualRHAIndex(True)
+                    maxIndex = Me.GetMaxVirtualRHAIndex(True)
                 Else
                     maxIndex = RHADataList.Count - 1
                 End If
@@ -370,7 +370,7 @@ Namespace SVSFEModels.ClimateBC
                 End If
                 ' The bound is always the virtual index, whatever flagRepeat says. The caller's
                 ' bound may be smaller.
-                Dim maxIndex As Integer = CBC.GetMaxVirtualRHAIndex(True)
+                Dim maxIndex As Integer = Me.GetMaxVirtualRHAIndex(True)
                 If i > maxIndex Then
                     Return False
                 End If
@@ -457,9 +457,9 @@ Namespace SVSFEModels.ClimateBC
                 End If
                 Dim flagRepeat As Boolean = False
                 Dim maxIndex As Integer
-                If CBC.RepeatAllClimateData Or CBC.RepeatRHAMinMaxData Then
+                If Me.RepeatAllClimateData Or Me.RepeatRHAMinMaxData Then
                     flagRepeat = True
-                    maxIndex = CBC.GetMaxVirtualRHAMinMaxIndex(True)
+                    maxIndex = Me.GetMaxVirtualRHAMinMaxIndex(True)
                 Else
                     maxIndex = RHAMinMaxDataList.Count - 1
                 End If
@@ -486,7 +486,7 @@ Namespace SVSFEModels.ClimateBC
                 If RHAMinMaxDataList.Count = 0 Then
                     Return False
                 End If
-                Dim maxIndex As Integer = CBC.GetMaxVirtualRHAMinMaxIndex(True)
+                Dim maxIndex As Integer = Me.GetMaxVirtualRHAMinMaxIndex(True)
                 If i > maxIndex Then
                     Return False
                 End If
@@ -643,24 +643,24 @@ Namespace SVSFEModels.ClimateBC
             End Function
 
             Public Function ReadVirtualRHATableRecord(ByVal i As Integer, Optional flagNewMethod As Boolean = False, Optional flagRepeat As Boolean = False) As RHA_DATA
-                Return MyBase.ReadVirtualTableRecord(Of RHA_DATA) _
+                Return Me.ReadVirtualTableRecord(Of RHA_DATA) _
                     (i, RHADataList, flagNewMethod, flagRepeat)
             End Function
 
             Public Function GetMaxVirtualRHAIndex(Optional flagNewMethod As Boolean = False) As Integer
                 ' The repeat choice comes from the class settings, not from a parameter.
-                Return MyBase.GetMaxVirtualTableIndex(Of RHA_DATA) _
-                    (CBC.RepeatAllClimateData Or CBC.RepeatRHAData, RHADataList, flagNewMethod)
+                Return Me.GetMaxVirtualTableIndex(Of RHA_DATA) _
+                    (Me.RepeatAllClimateData Or Me.RepeatRHAData, RHADataList, flagNewMethod)
             End Function
 
             Public Function ReadVirtualRHAMinMaxTableRecord(ByVal i As Integer, Optional flagNewMethod As Boolean = False, Optional flagRepeat As Boolean = False) As RHA_MINMAX_DATA
-                Return MyBase.ReadVirtualTableRecord(Of RHA_MINMAX_DATA) _
+                Return Me.ReadVirtualTableRecord(Of RHA_MINMAX_DATA) _
                     (i, RHAMinMaxDataList, flagNewMethod, flagRepeat)
             End Function
 
             Public Function GetMaxVirtualRHAMinMaxIndex(Optional flagNewMethod As Boolean = False) As Integer
-                Return MyBase.GetMaxVirtualTableIndex(Of RHA_MINMAX_DATA) _
-                    (CBC.RepeatAllClimateData Or CBC.RepeatRHAMinMaxData, RHAMinMaxDataList, flagNewMethod)
+                Return Me.GetMaxVirtualTableIndex(Of RHA_MINMAX_DATA) _
+                    (Me.RepeatAllClimateData Or Me.RepeatRHAMinMaxData, RHAMinMaxDataList, flagNewMethod)
             End Function
 
             Public Function GetRHASerialData() As IList(Of SYMENIAUtilities.TimeSerialData)
@@ -671,7 +671,7 @@ Namespace SVSFEModels.ClimateBC
                 Dim maxIndex As Integer = GetMaxVirtualRHAMinMaxIndex(True)
                 Dim timeSeries As New List(Of SYMENIAUtilities.TimeSerialData)
                 Dim flagRepeat As Boolean = False
-                If CBC.RepeatAllClimateData OrElse CBC.RepeatRHAMinMaxData Then
+                If Me.RepeatAllClimateData OrElse Me.RepeatRHAMinMaxData Then
                     flagRepeat = True
                 End If
                 For i As Integer = 0 To maxIndex
@@ -705,7 +705,7 @@ Namespace SVSFEModels.ClimateBC
                 End If
                 Dim flagRepeat As Boolean = False
                 Dim maxIndex As Integer
-                If CBC.RepeatAllClimateData Or CBC.RepeatEBCLAIData Then
+                If Me.RepeatAllClimateData Or Me.RepeatEBCLAIData Then
                     flagRepeat = True
                     maxIndex = GetMaxVirtualEBCLAIIndex(True)
                 Else
@@ -741,13 +741,13 @@ Namespace SVSFEModels.ClimateBC
             End Function
 
             Public Function ReadVirtualEBCLAITableRecord(ByVal i As Integer, Optional flagNewMethod As Boolean = False, Optional flagRepeat As Boolean = False) As EBC_LAI_DATA
-                Return MyBase.ReadVirtualTableRecord(Of EBC_LAI_DATA) _
+                Return Me.ReadVirtualTableRecord(Of EBC_LAI_DATA) _
                     (i, EBCLAIDataList, flagNewMethod, flagRepeat)
             End Function
 
             Public Function GetMaxVirtualEBCLAIIndex(Optional flagNewMethod As Boolean = False) As Integer
-                Return MyBase.GetMaxVirtualTableIndex(Of EBC_LAI_DATA) _
-                    (CBC.RepeatAllClimateData Or CBC.RepeatEBCLAIData, EBCLAIDataList, flagNewMethod)
+                Return Me.GetMaxVirtualTableIndex(Of EBC_LAI_DATA) _
+                    (Me.RepeatAllClimateData Or Me.RepeatEBCLAIData, EBCLAIDataList, flagNewMethod)
             End Function
 
             ''' <summary>
@@ -761,7 +761,7 @@ Namespace SVSFEModels.ClimateBC
                 End If
                 Dim flagRepeat As Boolean = False
                 Dim maxIndex As Integer
-                If CBC.RepeatAllClimateData Or CBC.RepeatRootDepthData Then
+                If Me.RepeatAllClimateData Or Me.RepeatRootDepthData Then
                     flagRepeat = True
                     maxIndex = GetMaxVirtualRootDepthIndex(True)
                 Else
@@ -796,13 +796,13 @@ Namespace SVSFEModels.ClimateBC
             End Function
 
             Public Function ReadVirtualRootDepthTableRecord(ByVal i As Integer, Optional flagNewMethod As Boolean = False, Optional flagRepeat As Boolean = False) As EBC_Root_DATA
-                Return MyBase.ReadVirtualTableRecord(Of EBC_Root_DATA) _
+                Return Me.ReadVirtualTableRecord(Of EBC_Root_DATA) _
                     (i, EBCRootDepthDataList, flagNewMethod, flagRepeat)
             End Function
 
             Public Function GetMaxVirtualRootDepthIndex(Optional flagNewMethod As Boolean = False) As Integer
-                Return MyBase.GetMaxVirtualTableIndex(Of EBC_Root_DATA) _
-                    (CBC.RepeatAllClimateData Or CBC.RepeatRootDepthData, EBCRootDepthDataList, flagNewMethod)
+                Return Me.GetMaxVirtualTableIndex(Of EBC_Root_DATA) _
+                    (Me.RepeatAllClimateData Or Me.RepeatRootDepthData, EBCRootDepthDataList, flagNewMethod)
             End Function
 
             ''' <summary>
@@ -815,7 +815,7 @@ Namespace SVSFEModels.ClimateBC
                 End If
                 Dim flagRepeat As Boolean = False
                 Dim maxIndex As Integer
-                If CBC.RepeatAllClimateData Or CBC.RepeatRootTopData Then
+                If Me.RepeatAllClimateData Or Me.RepeatRootTopData Then
                     flagRepeat = True
                     maxIndex = GetMaxVirtualRootTopIndex(True)
                 Else

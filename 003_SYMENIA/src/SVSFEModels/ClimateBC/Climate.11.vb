@@ -47,6 +47,7 @@ Partial Public Class Climate
         Potential_Step_Data = 6
         Potential_Thornthwaite = 7
         Potential_Priestley_Taylor = 8
+        NO_POTENTIAL_EVAP_OPTION = -1
     End Enum
 
     ''' <summary>
@@ -54,6 +55,7 @@ Partial Public Class Climate
     ''' </summary>
     <Serializable()> Public Enum ACTUAL_EVAP_METHOD
         EqualsPE = 0
+        NO_MOISTURE_FLUX_CALCULATION = 1
         Wilson_Penman = 3
         Wilson_Limiting_Equation = 4
         Wilson_Empirical_Equation = 5
@@ -74,6 +76,10 @@ Partial Public Class Climate
         SPLINE = 6
         SMOOTH_COS_FUNCTION = 7
         SMOOTH = 8
+        CUBIC_SPLINE_FUNCTION = 9
+        LAGRANGE_QUADRADIC_ALL_POINTS = 10
+        LAGRANGE_QUADRADIC_INCLUDING_NEXT_POINT = 11
+        LAGRANGE_QUADRADIC_INCLUDING_PREVIOUS_POINT = 12
     End Enum
 
     <Serializable()> Public Enum FBC_CORRECTION_OPTIONS
@@ -106,6 +112,7 @@ Partial Public Class Climate
         'Daily_Intensity (1=only trapezoid, 2 use also parabolic)
         DAILY_INTENSITY_trapezoid = 0
         DAILY_INTENSITY_parabolic = 1
+        CONSTANT_LENGTH_INTERVAL = 2
     End Enum
 
     <Serializable()> Public Enum LAI_OPTIONS
@@ -180,17 +187,24 @@ Partial Public Class Climate
         Property ElementTime() As Nullable(Of Double)
     End Interface
 
+    Public Interface ClimateTimeSeriesElement
+        Property ElementTime() As Double
+    End Interface
+
     Public Interface ClimateTimeSeriesElement_2Data
+        Inherits ClimateTimeSeriesElement
         Property ElementValue1() As Single
         Property ElementValue2() As Single
     End Interface
 
     Public Interface ClimateTimeSeriesElement_3Data
+        Inherits ClimateTimeSeriesElement
         Property ElementValue1() As Single
         Property ElementValue2() As Single
         Property ElementValue3() As Single
     End Interface
     Public Interface ClimateTimeSeriesElementBasic
+        Inherits ClimateTimeSeriesElement
         Property ElementValue() As Single
     End Interface
 #End Region

@@ -483,10 +483,10 @@ Namespace SVSFEModels.ClimateBC
 
             p2 = 1
 
-            ' In THREE_DIMMENSION_AXY and ONE_DIMENSION_H only the first nVertex / 2 polygon
+            ' In AXISMMETRIC and ONE_DIMENSION_H only the first nVertex / 2 polygon
             ' vertices are scanned. CInt rounds halves to even, so 8 vertices scan 0..3, 7 give
             ' 3.5 and also scan 0..3, and 5 give 2.5 and scan only 0..1.
-            If ((svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION_AXY) OrElse (svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H)) Then p2 = 2
+            If ((svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.AXISMMETRIC) OrElse (svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H)) Then p2 = 2
             If (svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION) Then
                 ' theSurfaceInfo is set only for THREE_DIMMENSION, and the area check that reads
                 ' it runs only for that system type, so it is never read while still Nothing.

@@ -195,7 +195,7 @@ Namespace SVSFEModels.ClimateBC
         ''' the Wilson approximation.
         ''' </summary>
         Public Shared Sub AddGlobalSoilSurfaceTempPlots(ByVal svDataSource As SYMENIAFrontEndModelSource)
-            If svDataSource.SystemType = SYMENIA_MODEL_TYPE.Office Then
+            If svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                 If svDataSource.HasSVHeat Then
                     AddGlobalPlots(svDataSource, "Ts") 'Soil surface temperature
                 Else
@@ -226,7 +226,7 @@ Namespace SVSFEModels.ClimateBC
             'When a boundary type is set (or changed), need to determine if there are any exisiting standard output
             'If so, give option to delete them all
 
-            If objSYMENIAModel.svFEModelDataSource.SystemType = SYMENIA_MODEL_TYPE.Office Then
+            If objSYMENIAModel.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                 'this is handled
                 'by other code
                 Exit Sub

@@ -1024,9 +1024,9 @@ Namespace SVSFEModels.ClimateBC
 
 #Region "EBC"
 
-            <XmlArray("EBC_Potential_Data_List")>
-            <XmlArrayItem("EBC_Potential_Data", GetType(EBC_Potential_DATA))>
-            Public EBCPotentialDataList As ArrayList
+            '<XmlArray("EBC_Potential_Data_List")>
+            '<XmlArrayItem("EBC_Potential_Data", GetType(EBC_Potential_DATA))>
+            'Public EBCPotentialDataList As ArrayList
             Public EBCPenman As EBC_Penman
             Private _EBCPotentialSimple As EBC_Potential_Simple
 

@@ -280,7 +280,7 @@ Partial Public Class Climate
     Public EvapOffDuringPrec As Boolean = False
 
     Private _AEOffTWidth As Single = DefaultAEOffTWidth
-    Public Const DefaultAEOffTWidth As Single = 0.001F
+    'Public Const DefaultAEOffTWidth As Single = 0.001F
 
 
     Public FBCType As INTERPOLATION_METHOD = INTERPOLATION_METHOD.SIN_FUNCTION
@@ -289,7 +289,7 @@ Partial Public Class Climate
     Public Tolerance As Single = 0.01
     Private _DailyTolerance As Single = DefaultDailyTolerance
     Private _PrecSTEPTolerance As Single = 0.1
-    Public Const DefaultDailyTolerance As Single = 0.24F
+    'Public Const DefaultDailyTolerance As Single = 0.24F
     Public RCF As Integer = 10000
     Public TransitionWidth As Double = 1.0
     Public PondHeight As Double = 0.0
@@ -460,28 +460,28 @@ Partial Public Class Climate
     ''' The XmlArray and XmlArrayItem names fix the element names in saved XML. Renaming them means
     ''' existing files no longer fill these lists.
     ''' </summary>
-    <System.Xml.Serialization.XmlArray("EBC_Dead_LAI_Data_List")>
-    <System.Xml.Serialization.XmlArrayItem("EBC_Dead_LAI_DATA", GetType(EBC_LAI_DATA))>
-    Public EBCDeadLAIDataList As ArrayList
+    '<System.Xml.Serialization.XmlArray("EBC_Dead_LAI_Data_List")>
+    '<System.Xml.Serialization.XmlArrayItem("EBC_Dead_LAI_DATA", GetType(EBC_LAI_DATA))>
+    'Public EBCDeadLAIDataList As ArrayList
 
     Public RepeatEBCLAIData As Boolean = False
-        <System.Xml.Serialization.XmlArray("EBC_LAI_Data_List")>
-        <System.Xml.Serialization.XmlArrayItem("EBC_LAI_DATA", GetType(EBC_LAI_DATA))>
-        Public EBCLAIDataList As ArrayList
+        '<System.Xml.Serialization.XmlArray("EBC_LAI_Data_List")>
+        '<System.Xml.Serialization.XmlArrayItem("EBC_LAI_DATA", GetType(EBC_LAI_DATA))>
+        'Public EBCLAIDataList As ArrayList
 
-        <System.Xml.Serialization.XmlArray("EBC_PLF_Data_List")>
-        <System.Xml.Serialization.XmlArrayItem("EBC_PLF_DATA", GetType(EBC_PLF_DATA))>
-        Public EBCPLFDataList As ArrayList
+        '<System.Xml.Serialization.XmlArray("EBC_PLF_Data_List")>
+        '<System.Xml.Serialization.XmlArrayItem("EBC_PLF_DATA", GetType(EBC_PLF_DATA))>
+        'Public EBCPLFDataList As ArrayList
 
         Public RepeatRootDepthData As Boolean = False
-        <System.Xml.Serialization.XmlArray("EBC_Root_Depth_Data_List")>
-        <System.Xml.Serialization.XmlArrayItem("EBC_Root_Depth_DATA", GetType(EBC_Root_DATA))>
-        Public EBCRootDepthDataList As ArrayList
+        '<System.Xml.Serialization.XmlArray("EBC_Root_Depth_Data_List")>
+        '<System.Xml.Serialization.XmlArrayItem("EBC_Root_Depth_DATA", GetType(EBC_Root_DATA))>
+        'Public EBCRootDepthDataList As ArrayList
 
         Public RepeatRootTopData As Boolean = False
-        <System.Xml.Serialization.XmlArray("EBC_Root_Top_Data_List")>
-        <System.Xml.Serialization.XmlArrayItem("EBC_Root_Top_DATA", GetType(EBC_Root_DATA))>
-        Public EBCRootTopDataList As ArrayList
+        '<System.Xml.Serialization.XmlArray("EBC_Root_Top_Data_List")>
+        '<System.Xml.Serialization.XmlArrayItem("EBC_Root_Top_DATA", GetType(EBC_Root_DATA))>
+        'Public EBCRootTopDataList As ArrayList
         'Climate Boundary Condition
         Public NFactor As Single = 1.0F
         'Thermo syphone properties

@@ -507,8 +507,8 @@ Namespace SVSFEModels.ClimateBC
 
                                 For ii = 0 To nPts
                                     time_i = deltaT * ii + t1
-                                    E0 = LinearInterpolation.LinearFit(time_i, timeList, minList)
-                                    E = LinearInterpolation.LinearFit(time_i, timeList, maxList)
+                                    E0 = Materials.LinearInterpolation.LinearFit(time_i, timeList, minList)
+                                    E = Materials.LinearInterpolation.LinearFit(time_i, timeList, maxList)
                                     cosF = 0.5 * (E - E0)
                                     x_values.Add(time_i)
                                     ' This equals E0 + cosF * (1 - cos(2 * pi * time_i)). It is a

@@ -1095,8 +1095,8 @@ Namespace SVSFEModels.ClimateBC
                                 ' the next record's pass adds that time again as its j = 0.
                                 For j As Integer = 0 To nPts
                                     t = delta * j + t1
-                                    qn_min_i = LinearInterpolation.LinearFit(t, timeList, qnMinList)
-                                    qn_max_i = LinearInterpolation.LinearFit(t, timeList, qnMaxList)
+                                    qn_min_i = Materials.LinearInterpolation.LinearFit(t, timeList, qnMinList)
+                                    qn_max_i = Materials.LinearInterpolation.LinearFit(t, timeList, qnMaxList)
                                     qn_average_i = 0.5 * (qn_max_i - qn_min_i)
 
                                     x_values.Add(t)

@@ -64,10 +64,10 @@ Namespace SVSFEModels.ClimateBC
             If (oldUnit <> newUnit OrElse oldTimeUnit <> newTimeUnit) Then
                 ParamA = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, _
                                                                "convection", oldUnit, newUnit, oldTimeUnit, newTimeUnit, _
-                                                              ParamA)
+                                                              ParamA.Value)
                 ParamB = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, _
                                                                "convection", oldUnit, newUnit, oldTimeUnit, newTimeUnit, _
-                                                               ParamB)
+                                                               ParamB.Value)
             End If
         End Sub
         Public Function Validate(ByVal climateBC As Climate.CBC) As Boolean

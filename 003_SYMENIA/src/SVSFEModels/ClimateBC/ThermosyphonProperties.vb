@@ -187,13 +187,13 @@ Namespace SVSFEModels.ClimateBC
             ' unit.
             If (oldUnit <> newUnit OrElse oldTimeUnit <> newTimeUnit) Then
                 If MaxAirTemperature IsNot Nothing Then
-                    MaxAirTemperature = GeneralDEF.UNITS.ConvertUnits("temperature", isImperial, MaxAirTemperature)
+                    MaxAirTemperature = GeneralDEF.UNITS.ConvertUnits("temperature", isImperial, MaxAirTemperature.Value)
                 End If
 
                 If PerformanceConstant IsNot Nothing Then
                     PerformanceConstant = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "performance", oldUnit, _
                                                                                  newUnit, oldTimeUnit, newTimeUnit, _
-                                                                      PerformanceConstant)
+                                                                      PerformanceConstant.Value)
                 End If
 
                 If PerformanceExpression IsNot Nothing Then
@@ -213,14 +213,14 @@ Namespace SVSFEModels.ClimateBC
                 End If
 
                 If RadiatorSize IsNot Nothing Then
-                    RadiatorSize = GeneralDEF.UNITS.ConvertUnits("area", isImperial, RadiatorSize)
+                    RadiatorSize = GeneralDEF.UNITS.ConvertUnits("area", isImperial, RadiatorSize.Value)
                 End If
 
                 If EvaporatorDiameter IsNot Nothing Then
-                    EvaporatorDiameter = GeneralDEF.UNITS.ConvertUnits("length", isImperial, EvaporatorDiameter)
+                    EvaporatorDiameter = GeneralDEF.UNITS.ConvertUnits("length", isImperial, EvaporatorDiameter.Value)
                 End If
                 If EvaporatorLength IsNot Nothing Then
-                    EvaporatorLength = GeneralDEF.UNITS.ConvertUnits("length", isImperial, EvaporatorLength)
+                    EvaporatorLength = GeneralDEF.UNITS.ConvertUnits("length", isImperial, EvaporatorLength.Value)
                 End If
 
                 ' The getter creates the AFI object if it is missing, so its A and B are always

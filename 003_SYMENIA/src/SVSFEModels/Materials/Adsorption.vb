@@ -102,9 +102,9 @@ Namespace SVSFEModels.Materials
                 For Each aProperty As PropertyInfo In propertiesArr
                     If aProperty.PropertyType.Equals(GetType(System.Guid)) Then
                         ' The GUID text form depends on the target database chosen by isSVCloud.
-                        propertiesDic.Add(aProperty.Name, ConvertGUIDToSql(CType(aProperty.GetValue(Me, Nothing), System.Guid), isSVCloud))
+                        propertiesDic.Add(aProperty.Name, Miscelllaneous.ConvertGUIDToSql(CType(aProperty.GetValue(Me, Nothing), System.Guid), isSVCloud))
                     ElseIf aProperty.PropertyType.Equals(GetType(System.Double)) Then
-                        propertiesDic.Add(aProperty.Name, ConvertDoubleToString(CDbl(aProperty.GetValue(Me, Nothing))))
+                        propertiesDic.Add(aProperty.Name, Miscelllaneous.ConvertDoubleToString(CDbl(aProperty.GetValue(Me, Nothing))))
                     ElseIf aProperty.PropertyType.Equals(GetType(System.DateTime)) Then
                         Dim dateTime As Date = CDate(aProperty.GetValue(Me, Nothing))
                         ' The fixed yyyy-MM-dd pattern keeps the text independent of the current
@@ -115,7 +115,7 @@ Namespace SVSFEModels.Materials
                         ' Text is escaped for the target database and wrapped in single quotes. A
                         ' string property set to Nothing throws here, and SaveInDB then returns
                         ' False.
-                        propertiesDic.Add(aProperty.Name, "'" & ConvertEscapeSequences(isSVCloud, aProperty.GetValue(Me, Nothing).ToString) & "'")
+                        propertiesDic.Add(aProperty.Name, "'" & Miscelllaneous.ConvertEscapeSequences(isSVCloud, aProperty.GetValue(Me, Nothing).ToString) & "'")
                     Else
                         If aProperty.PropertyType.Equals(GetType(Boolean)) Then     ' handle booleans.
                             ' CInt(True) is -1 in Visual Basic, so a true flag is stored as -1 and
@@ -634,7 +634,7 @@ Namespace SVSFEModels.Materials
                 ' Any value IsValidDouble rejects is stored as 0, not the default of 1.
                 _c = CType(value, Double)
                 ' validating the value
-                If IsValidDouble(_c) = False Then
+                If Validator.IsValidDouble(_c) = False Then
                     _c = 0
                 End If
             End Set
@@ -653,7 +653,7 @@ Namespace SVSFEModels.Materials
                 ' Any value IsValidDouble rejects is stored as 0.
                 _Adsorption_Temperature = CType(value, Double)
                 ' validating the value
-                If IsValidDouble(_Adsorption_Temperature) = False Then
+                If Validator.IsValidDouble(_Adsorption_Temperature) = False Then
                     _Adsorption_Temperature = 0
                 End If
             End Set
@@ -671,7 +671,7 @@ Namespace SVSFEModels.Materials
                 ' Any value IsValidDouble rejects is stored as 0, not the default of 1.
                 _ConstSuction = CType(value, Double)
                 ' validating the value
-                If IsValidDouble(_ConstSuction) = False Then
+                If Validator.IsValidDouble(_ConstSuction) = False Then
                     _ConstSuction = 0
                 End If
             End Set

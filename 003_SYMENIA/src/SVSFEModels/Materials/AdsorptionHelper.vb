@@ -137,7 +137,7 @@ Namespace SVSFEModels.Materials
 #Region "Graphs Properties"
         Public Shared Sub Graph_ModelType(ByVal aSoil As OneSoil, ByVal theData As SYMENIAGraphDataD,
                                                     ByVal theTemplate As SYMENIA.View.SYMENIAGraphTemplate, ByVal theModel As Model.LanroRenModel)
-            If theTemplate Is Nothing Then theTemplate = theModel.viewTemplate.AllSYMENIAGraphTemplates.Item(SYMENIAModels.VIEW_AREAS.ADSORPTION)
+            If theTemplate Is Nothing Then theTemplate = theModel.viewTemplate.AllSYMENIAGraphTemplates.ItemByKey(SYMENIAModels.VIEW_AREAS.ADSORPTION)
             If theData Is Nothing Then theData = New SYMENIAGraphDataD
             If aSoil Is Nothing Then Exit Sub
             If aSoil.SoilSettings_CHEMFLUX Is Nothing Then Exit Sub
@@ -158,7 +158,7 @@ Namespace SVSFEModels.Materials
         ''' </summary>
         Private Shared Sub Graph_Linear(ByVal aSoil As OneSoil, ByVal theData As SYMENIAGraphDataD,
                                                     ByVal theTemplate As SYMENIA.View.SYMENIAGraphTemplate, ByVal theModel As Model.LanroRenModel)
-            If theTemplate Is Nothing Then theTemplate = theModel.viewTemplate.AllSYMENIAGraphTemplates.Item(SYMENIAModels.VIEW_AREAS.ADSORPTION)
+            If theTemplate Is Nothing Then theTemplate = theModel.viewTemplate.AllSYMENIAGraphTemplates.ItemByKey(SYMENIAModels.VIEW_AREAS.ADSORPTION)
             If theData Is Nothing Then theData = New SYMENIAGraphDataD
             If aSoil Is Nothing = False Then
                 If aSoil.SoilSettings_CHEMFLUX Is Nothing = False Then
@@ -187,7 +187,7 @@ Namespace SVSFEModels.Materials
         ''' </summary>
         Private Shared Sub Graph_Freunlich(ByVal aSoil As OneSoil, ByVal theData As SYMENIAGraphDataD,
                                                     ByVal theTemplate As SYMENIA.View.SYMENIAGraphTemplate, ByVal theModel As Model.LanroRenModel)
-            If theTemplate Is Nothing Then theTemplate = theModel.viewTemplate.AllSYMENIAGraphTemplates.Item(SYMENIAModels.VIEW_AREAS.ADSORPTION)
+            If theTemplate Is Nothing Then theTemplate = theModel.viewTemplate.AllSYMENIAGraphTemplates.ItemByKey(SYMENIAModels.VIEW_AREAS.ADSORPTION)
             If theData Is Nothing Then theData = New SYMENIAGraphDataD
             If aSoil Is Nothing = False Then
                 If aSoil.SoilSettings_CHEMFLUX Is Nothing = False Then
@@ -217,7 +217,7 @@ Namespace SVSFEModels.Materials
         ''' </summary>
         Private Shared Sub Graph_Langmuir(ByVal aSoil As OneSoil, ByVal theData As SYMENIAGraphDataD,
                                                     ByVal theTemplate As SYMENIA.View.SYMENIAGraphTemplate, ByVal theModel As Model.LanroRenModel)
-            If theTemplate Is Nothing Then theTemplate = theModel.viewTemplate.AllSYMENIAGraphTemplates.Item(SYMENIAModels.VIEW_AREAS.ADSORPTION)
+            If theTemplate Is Nothing Then theTemplate = theModel.viewTemplate.AllSYMENIAGraphTemplates.ItemByKey(SYMENIAModels.VIEW_AREAS.ADSORPTION)
             If theData Is Nothing Then theData = New SYMENIAGraphDataD
             If aSoil Is Nothing = False Then
                 If aSoil.SoilSettings_CHEMFLUX Is Nothing = False Then
@@ -254,7 +254,7 @@ Namespace SVSFEModels.Materials
                                                     ByVal graphType As GRAPH_TYPE, ByVal nDependant As GRAPH_DEPENDANT) As Integer
             ' The template is looked up before any null check, so theModel must be set whenever
             ' theTemplate is Nothing.
-            If theTemplate Is Nothing Then theTemplate = theModel.viewTemplate.AllSYMENIAGraphTemplates.Item(SYMENIAModels.VIEW_AREAS.ADSORPTION)
+            If theTemplate Is Nothing Then theTemplate = theModel.viewTemplate.AllSYMENIAGraphTemplates.ItemByKey(SYMENIAModels.VIEW_AREAS.ADSORPTION)
             If theData Is Nothing Then theData = New SYMENIAGraphDataD
             If aSoil Is Nothing = True OrElse aSoil.SoilData Is Nothing = True Then Return -1
             If aSoil.Adsorption Is Nothing = True OrElse aSoil.SoilSettings_CHEMFLUX Is Nothing = True Then Return -1
@@ -559,7 +559,7 @@ Namespace SVSFEModels.Materials
             ' Adsorption.c from Digi_Adsorp_Total.
             Return ((GeneralCode.genu_1(fSuction, a, N, m, hr, hmax) * wcsat - wcres) / (wcsat - wcres)) / ((((-0.1683) * Surface_Tension(20) + 76.11) / fSuction) ^ c)
         End Function
-        Private Shared Function Surface_Tension(ByVal Temp As Double) As Double
+        Friend Shared Function Surface_Tension(ByVal Temp As Double) As Double
             'This appears to calculate the surface tension of the fluid
             Return ((-0.1683) * Temp + 76.11) * (10 ^ -6) 'Dyne/cm, need this in SI units (kg/sec^2)
         End Function

@@ -322,7 +322,7 @@ Public Class Classification
         ' Returns the first texture whose ID matches. Duplicate IDs after the first are never
         ' returned.
         If TextureList IsNot Nothing Then
-            For Each item In TextureList
+            For Each item As Texture In TextureList
                 If item.Texture_ID = id Then
                     Return item
                 End If
@@ -655,7 +655,7 @@ Public Class Classification
             Dim usdaList As New List(Of Texture)
 
             If _textureList IsNot Nothing Then
-                For Each item In _textureList
+                For Each item As Texture In _textureList
                     ' Uppercasing makes the system match case-insensitive, so "usda" and "USDA"
                     ' both qualify.
                     If item.System.ToUpper() = "USDA" Then
@@ -675,7 +675,7 @@ Public Class Classification
             Dim uscsList As New List(Of Texture)
 
             If _textureList IsNot Nothing Then
-                For Each item In _textureList
+                For Each item As Texture In _textureList
                     If item.System.ToUpper() = "USCS" Then
                         uscsList.Add(item)
                     End If
@@ -692,7 +692,7 @@ Public Class Classification
             Dim aashtoList As New List(Of Texture)
 
             If _textureList IsNot Nothing Then
-                For Each item In _textureList
+                For Each item As Texture In _textureList
                     If item.System.ToUpper() = "AASHTO" Then
                         aashtoList.Add(item)
                     End If

@@ -377,7 +377,7 @@ Namespace SVSFEModels.Materials
             Try
                 ' The four method-specific updates run only after the main record saves. Their
                 ' results are not checked, so True reflects only the main save.
-                If (aSoil.Compression.SaveInDB()) Then
+                If (aSoil.Compression.SaveInDB("", False)) Then
                     RenleLor5.DBController.Instance().UpdateCompressionTwoSlope(aSoil)
                     RenleLor5.DBController.Instance().UpdateCompressionPeltatra(aSoil)
                     RenleLor5.DBController.Instance().UpdateCompressionWeibull(aSoil)

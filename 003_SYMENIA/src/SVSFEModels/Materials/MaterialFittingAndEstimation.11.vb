@@ -186,7 +186,7 @@ Namespace SVSFEModels.Materials
                                 'd10 must convert to millimetres
                                 oneSoil.SeepSaturatedK.Slichter_ksat = 98.314839 * porosity ^ 3.2808399200439453 * (d10 / 0.03937000036239624) ^ 2
                                 oneSoil.SeepSaturatedK.Slichter_ksat /= 100
-                                oneSoil.SeepSaturatedK.Slichter_ksat = GeneralDEF.UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.Slichter_ksat)
+                                oneSoil.SeepSaturatedK.Slichter_ksat = GeneralDEF.UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.Slichter_ksat.Value)
                             End If
                             ' True is returned only for a positive ksat; a zero result gives False
                             ' with no message.
@@ -244,7 +244,7 @@ Namespace SVSFEModels.Materials
                                 ' The imperial conversion happens only after the positive check,
                                 ' and it works on the m/s value.
                                 If oneSoil.SoilUnit = GeneralDEF.UNIT_TYPE.IMPERIAL Then
-                                    oneSoil.SeepSaturatedK.Rawls_1983_ksat = GeneralDEF.UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.Rawls_1983_ksat)
+                                    oneSoil.SeepSaturatedK.Rawls_1983_ksat = GeneralDEF.UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.Rawls_1983_ksat.Value)
                                 End If
                                 Return True
                             End If

@@ -1,5 +1,5 @@
-Imports SYMENIA.GeneralDEF
-Imports SYMENIA.GeneralCode
+Imports SYMENIA.SVSFEModels.GeneralDEF
+Imports SYMENIA.SVSFEModels.GeneralCode
 Imports SYMENIA.SVSFEModels
 Imports SYMENIA.SYMENIAUtilities
 Imports SYMENIA.SVSFEModels.Materials.SVFlux.Permeability
@@ -94,7 +94,7 @@ Namespace SVSFEModels.Materials
                 ' soils are converted.
                 If oneSoil.SeepSaturatedK.Rawls_1993_ksat > 0.0R Then
                     If oneSoil.SoilUnit = UNIT_TYPE.IMPERIAL Then
-                        oneSoil.SeepSaturatedK.Rawls_1993_ksat = UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.Rawls_1993_ksat)
+                        oneSoil.SeepSaturatedK.Rawls_1993_ksat = UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.Rawls_1993_ksat.Value)
                     End If
                     Return True
                 End If
@@ -155,7 +155,7 @@ ExitProperly:
                     ' Dividing by 0.03937 turns an inch D10 into millimetres, so the metric
                     ' formula applies. For example, 0.01 in becomes about 0.254 mm.
                     oneSoil.SeepSaturatedK.k_Chapuis = 2.4622 * (((D10 / 0.03937!) ^ 2 * VoidRatio ^ 3 / (1.0R + VoidRatio)) ^ 0.7825)
-                    oneSoil.SeepSaturatedK.k_Chapuis = UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.k_Chapuis / 100.0R)
+                    oneSoil.SeepSaturatedK.k_Chapuis = UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.k_Chapuis.Value / 100.0R)
                 End If
                 If oneSoil.SeepSaturatedK.k_Chapuis > 0.0R Then Return True
 
@@ -210,7 +210,7 @@ ExitProperly:
                     oneSoil.SeepSaturatedK.k_NAVFAC = oneSoil.SeepSaturatedK.k_NAVFAC / 100.0R
                 Else
                     oneSoil.SeepSaturatedK.k_NAVFAC = 10 ^ (1.291 * VoidRatio - 0.6435) * (D10 / 0.03937!) ^ (10 ^ (0.5504 - 0.2937 * VoidRatio))
-                    oneSoil.SeepSaturatedK.k_NAVFAC = UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.k_NAVFAC / 100.0R)
+                    oneSoil.SeepSaturatedK.k_NAVFAC = UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.k_NAVFAC.Value / 100.0R)
                 End If
                 If oneSoil.SeepSaturatedK.k_NAVFAC > 0.0R Then Return True
 
@@ -301,7 +301,7 @@ ExitProperly:
                 oneSoil.SeepSaturatedK.FairHatch_ksat = oneSoil.SeepSaturatedK.FairHatch_ksat * 100.0R 'convert to cm/s
                 If oneSoil.SeepSaturatedK.FairHatch_ksat > 0.0R Then
                     If oneSoil.SoilUnit = UNIT_TYPE.IMPERIAL Then
-                        oneSoil.SeepSaturatedK.FairHatch_ksat = UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.FairHatch_ksat)
+                        oneSoil.SeepSaturatedK.FairHatch_ksat = UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.FairHatch_ksat.Value)
                     End If
                     Return True
                 End If
@@ -364,7 +364,7 @@ ExitProperly:
                 oneSoil.SeepSaturatedK.Zamarin_ksat = oneSoil.SeepSaturatedK.Zamarin_ksat / 100.0R
                 If oneSoil.SeepSaturatedK.Zamarin_ksat > 0.0R Then
                     If oneSoil.SoilUnit = UNIT_TYPE.IMPERIAL Then
-                        oneSoil.SeepSaturatedK.Zamarin_ksat = UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.Zamarin_ksat)
+                        oneSoil.SeepSaturatedK.Zamarin_ksat = UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.Zamarin_ksat.Value)
                         ' De is converted only on success for imperial soils; on failure the
                         ' caller gets whatever Calc_EffGrainDia returned, unconverted.
                         De = De * 0.03937!
@@ -417,7 +417,7 @@ ExitProperly:
                     oneSoil.SeepSaturatedK.USBR_ksat = oneSoil.SeepSaturatedK.USBR_ksat / 100.0R
                 Else
                     oneSoil.SeepSaturatedK.USBR_ksat = 0.36 * (tempD20 / 0.03937!) ^ 2.3
-                    oneSoil.SeepSaturatedK.USBR_ksat = UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.USBR_ksat / 100.0R)
+                    oneSoil.SeepSaturatedK.USBR_ksat = UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.USBR_ksat.Value / 100.0R)
                 End If
                 If oneSoil.SeepSaturatedK.USBR_ksat > 0.0R Then Return True
 ExitProperly:
@@ -468,7 +468,7 @@ ExitProperly:
                     oneSoil.SeepSaturatedK.Terzaghi_ksat = oneSoil.SeepSaturatedK.Terzaghi_ksat / 100.0R
                 Else
                     oneSoil.SeepSaturatedK.Terzaghi_ksat = 200.0R * tempVoidRatio ^ 2 * (tempD10 / 0.03937!) ^ 2
-                    oneSoil.SeepSaturatedK.Terzaghi_ksat = UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.Terzaghi_ksat / 100.0R)
+                    oneSoil.SeepSaturatedK.Terzaghi_ksat = UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.Terzaghi_ksat.Value / 100.0R)
                 End If
                 If oneSoil.SeepSaturatedK.Terzaghi_ksat > 0.0R Then Return True
 

@@ -13,7 +13,7 @@ Partial Public Class MaterialFittingAndEstimation
             Dim tempSuc As List(Of Double) = Nothing
             Dim tempCon As List(Of Double) = Nothing
             Dim SumSqrResidual, ssTot, kStar As Double
-            Dim User_Max_Points As Integer = SYMENIA.SYMENIAGraphRoutines.GRAPH_PROPERTIES.CurveFit_Points
+            Dim User_Max_Points As Integer = SYMENIAGraphRoutines.GRAPH_PROPERTIES.CurveFit_Points
 
             aSoil.SeepPermeabilityKunze.Error = 0
 
@@ -27,7 +27,7 @@ Partial Public Class MaterialFittingAndEstimation
             tempSuc = New List(Of Double)()
             tempCon = New List(Of Double)()
 
-            retVal = SYMENIAGraphRoutines.Seep_Digi_Perm_Total(1, aSoil, SYMENIA.SVSFEModels.Materials.SVFlux.Permeability.PERM_METHOD.Kunze_M, SYMENIA.SVSFEModels.Materials.SVFlux.SWCC.SWCC_METHOD.VanGenuchten_M, aSoil.SoilSettings_SVFlux.ksatUser, aSoil.ApplykMin, aSoil.kMin, tempSuc, tempCon, "", 0, 0, 0, 0, 0, User_Max_Points, True, objSYMENIAModel.svFEModelDataSource, -1, False, Nothing, "", "", -1, -1, -1, "", Nothing, Nothing, False)
+            retVal = SYMENIAGraphRoutines.Seep_Digi_Perm_Total(1, aSoil, SYMENIA.SVSFEModels.Materials.SVFlux.Permeability.PERM_METHOD.Kunze, SYMENIA.SVSFEModels.Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchten, aSoil.SoilSettings_SVFlux.ksatUser, aSoil.ApplykMin, aSoil.kMin, tempSuc, tempCon, "", 0, 0, 0, 0, User_Max_Points, True, objSYMENIAModel.svFEModelDataSource, -1, False, Nothing, "", "", -1, -1, -1, "", Nothing, Nothing, False)
 
 
             ' Predicted is set from the generated curve alone, before and independent of any user
@@ -85,7 +85,7 @@ Partial Public Class MaterialFittingAndEstimation
             ' Without a valid user ksat, nothing is fitted and False is returned with no message
             ' added.
             If aSoil.SoilSettings_SVFlux.IsksatUserValid Then
-                num_data = SYMENIAGraphRoutines.Seep_Digi_Perm_Total(1, aSoil, SYMENIA.SVSFEModels.Materials.SVFlux.Permeability.PERM_METHOD.Gardner_M, SYMENIA.SVSFEModels.Materials.SVFlux.SWCC.SWCC_METHOD.Gardner_M, aSoil.SoilSettings_SVFlux.ksatUser, False, -1, HydeUserConductivity_lg, HydeUserConductivity, "", 0, 0, 0, 0, 0, User_Max_Points, True, objSYMENIAModel.svFEModelDataSource, -1, False, Nothing, "", "", -1, -1, -1, "", Nothing, Nothing, False)
+                num_data = SYMENIAGraphRoutines.Seep_Digi_Perm_Total(1, aSoil, SYMENIA.SVSFEModels.Materials.SVFlux.Permeability.PERM_METHOD.Gardner, SYMENIA.SVSFEModels.Materials.SVFlux.SWCC.SWCC_METHOD.Gardner, aSoil.SoilSettings_SVFlux.ksatUser, False, -1, HydeUserConductivity_lg, HydeUserConductivity, "", 0, 0, 0, 0, User_Max_Points, True, objSYMENIAModel.svFEModelDataSource, -1, False, Nothing, "", "", -1, -1, -1, "", Nothing, Nothing, False)
 
                 ' At least 3 generated points are required before fitting.
                 If num_data >= 3 Then
@@ -133,7 +133,7 @@ Partial Public Class MaterialFittingAndEstimation
             tempSuc = New List(Of Double)()
             tempCon = New List(Of Double)()
 
-            retVal = SYMENIAGraphRoutines.Seep_Digi_Perm_Total(1, aSoil, SYMENIA.SVSFEModels.Materials.SVFlux.Permeability.PERM_METHOD.FX_M, SYMENIA.SVSFEModels.Materials.SVFlux.SWCC.SWCC_METHOD.FX_M, aSoil.SoilSettings_SVFlux.ksatUser, aSoil.ApplykMin, aSoil.kMin, tempSuc, tempCon, "", 0, 0, 0, 0, 0, User_Max_Points, True, objSYMENIAModel.svFEModelDataSource, -1, False, Nothing, "", "", -1, -1, -1, "", Nothing, Nothing, False)
+            retVal = SYMENIAGraphRoutines.Seep_Digi_Perm_Total(1, aSoil, SYMENIA.SVSFEModels.Materials.SVFlux.Permeability.PERM_METHOD.PeltatraAndXing, SYMENIA.SVSFEModels.Materials.SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing, aSoil.SoilSettings_SVFlux.ksatUser, aSoil.ApplykMin, aSoil.kMin, tempSuc, tempCon, "", 0, 0, 0, 0, User_Max_Points, True, objSYMENIAModel.svFEModelDataSource, -1, False, Nothing, "", "", -1, -1, -1, "", Nothing, Nothing, False)
             aSoil.SeepPermeabilityFX.Predicted = retVal > 0
 
             ' Only the user data count is tested here; retVal is not part of this condition.
@@ -175,7 +175,7 @@ Partial Public Class MaterialFittingAndEstimation
             tempSuc = New List(Of Double)()
             tempCon = New List(Of Double)()
 
-            retVal = SYMENIAGraphRoutines.Seep_Digi_Perm_Total(1, aSoil, SYMENIA.SVSFEModels.Materials.SVFlux.Permeability.PERM_METHOD.VanGenuchten_M, SYMENIA.SVSFEModels.Materials.SVFlux.SWCC.SWCC_METHOD.VanGenuchten_Mualem_M, aSoil.SoilSettings_SVFlux.ksatUser, aSoil.ApplykMin, aSoil.kMin, tempSuc, tempCon, "", 0, 0, 0, 0, 0, User_Max_Points, True, objSYMENIAModel.svFEModelDataSource, -1, False, Nothing, "", "", -1, -1, -1, "", Nothing, Nothing, False)
+            retVal = SYMENIAGraphRoutines.Seep_Digi_Perm_Total(1, aSoil, SYMENIA.SVSFEModels.Materials.SVFlux.Permeability.PERM_METHOD.VanGenuchtenAndMualem, SYMENIA.SVSFEModels.Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchtenAndMualem, aSoil.SoilSettings_SVFlux.ksatUser, aSoil.ApplykMin, aSoil.kMin, tempSuc, tempCon, "", 0, 0, 0, 0, User_Max_Points, True, objSYMENIAModel.svFEModelDataSource, -1, False, Nothing, "", "", -1, -1, -1, "", Nothing, Nothing, False)
             aSoil.SeepPermeabilityVG.Predicted = retVal > 0
 
             If Ndata > 0 And retVal > 0 Then
@@ -223,7 +223,7 @@ Partial Public Class MaterialFittingAndEstimation
 
             ' Unlike most of the other models, Leong uses the soil's own SWCC method instead of a
             ' fixed one.
-            retVal = SYMENIAGraphRoutines.Seep_Digi_Perm_Total(1, aSoil, SYMENIA.SVSFEModels.Materials.SVFlux.Permeability.PERM_METHOD.Leong_M, aSoil.SoilSettings_SVFlux.swccMethod, aSoil.SoilSettings_SVFlux.ksatUser, aSoil.ApplykMin, aSoil.kMin, tempSuc, tempCon, "", 0, 0, 0, 0, 0, User_Max_Points, True, objSYMENIAModel.svFEModelDataSource, -1, False, Nothing, "", "", -1, -1, -1, "", Nothing, Nothing, False)
+            retVal = SYMENIAGraphRoutines.Seep_Digi_Perm_Total(1, aSoil, SYMENIA.SVSFEModels.Materials.SVFlux.Permeability.PERM_METHOD.LeongAndRahardjo, aSoil.SoilSettings_SVFlux.swccMethod, aSoil.SoilSettings_SVFlux.ksatUser, aSoil.ApplykMin, aSoil.kMin, tempSuc, tempCon, "", 0, 0, 0, 0, User_Max_Points, True, objSYMENIAModel.svFEModelDataSource, -1, False, Nothing, "", "", -1, -1, -1, "", Nothing, Nothing, False)
             aSoil.SeepPermeabilityLeong.Predicted = retVal > 0
 
             ' The guard is on the generated curve count and not on the user data count. With no
@@ -269,7 +269,7 @@ Partial Public Class MaterialFittingAndEstimation
             tempSuc = New List(Of Double)()
             tempCon = New List(Of Double)()
 
-            retVal = SYMENIAGraphRoutines.Seep_Digi_Perm_Total(1, aSoil, SYMENIA.SVSFEModels.Materials.SVFlux.Permeability.PERM_METHOD.Mualem_M, SYMENIA.SVSFEModels.Materials.SVFlux.SWCC.SWCC_METHOD.Brooks_Corey_M, aSoil.SoilSettings_SVFlux.ksatUser, aSoil.ApplykMin, aSoil.kMin, tempSuc, tempCon, "", 0, 0, 0, 0, 0, User_Max_Points, True, objSYMENIAModel.svFEModelDataSource, -1, False, Nothing, "", "", -1, -1, -1, "", Nothing, Nothing, False)
+            retVal = SYMENIAGraphRoutines.Seep_Digi_Perm_Total(1, aSoil, SYMENIA.SVSFEModels.Materials.SVFlux.Permeability.PERM_METHOD.Mualem, SYMENIA.SVSFEModels.Materials.SVFlux.SWCC.SWCC_METHOD.BrooksAndCorey, aSoil.SoilSettings_SVFlux.ksatUser, aSoil.ApplykMin, aSoil.kMin, tempSuc, tempCon, "", 0, 0, 0, 0, User_Max_Points, True, objSYMENIAModel.svFEModelDataSource, -1, False, Nothing, "", "", -1, -1, -1, "", Nothing, Nothing, False)
 
             aSoil.SeepPermeabilityM.Predicted = retVal > 0
 
@@ -319,7 +319,7 @@ Partial Public Class MaterialFittingAndEstimation
                 tempSuc = New List(Of Double)()
                 tempCon = New List(Of Double)()
 
-                retVal = SYMENIAGraphRoutines.Seep_Digi_Perm_Total(1, aSoil, SYMENIA.SVSFEModels.Materials.SVFlux.Permeability.PERM_METHOD.ModCampbell_M, aSoil.SoilSettings_SVFlux.swccMethod, aSoil.SoilSettings_SVFlux.ksatUser, aSoil.ApplykMin, aSoil.kMin, tempSuc, tempCon, "", 0, 0, 0, 0, 0, User_Max_Points, True, objSYMENIAModel.svFEModelDataSource, -1, False, Nothing, "", "", -1, -1, -1, "", Nothing, Nothing, False)
+                retVal = SYMENIAGraphRoutines.Seep_Digi_Perm_Total(1, aSoil, SYMENIA.SVSFEModels.Materials.SVFlux.Permeability.PERM_METHOD.ModifiedCampbell, aSoil.SoilSettings_SVFlux.swccMethod, aSoil.SoilSettings_SVFlux.ksatUser, aSoil.ApplykMin, aSoil.kMin, tempSuc, tempCon, "", 0, 0, 0, 0, User_Max_Points, True, objSYMENIAModel.svFEModelDataSource, -1, False, Nothing, "", "", -1, -1, -1, "", Nothing, Nothing, False)
                 aSoil.SeepPermeabilityMcamp.Predicted = retVal > 0
 
                 If Ndata > 0 AndAlso retVal > 0 Then

@@ -759,7 +759,7 @@ Partial Public Class MaterialFittingAndEstimation
             If oneSoil.Compression Is Nothing Then Return False
             If oneSoil.SoilSettings_SD_NE Is Nothing Then Return False
 
-            Dim testType As GeneralDEF.Comp_test_type = oneSoil.SoilSettings_SD_NE.Comp_Test_Method
+            Dim testType As COMPTESTMETHOD = oneSoil.SoilSettings_SD_NE.Comp_Test_Method
 
 
             'Reset before regression

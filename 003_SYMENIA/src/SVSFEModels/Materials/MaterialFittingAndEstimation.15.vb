@@ -222,7 +222,7 @@ Partial Public Class MaterialFittingAndEstimation
         ''' Least-squares line through the first N points. The return value is the sum of squared
         ''' residuals, which Curve_Fit_TwoSlope compares across breakpoints.
         ''' </summary>
-        Private Shared Function Regress(ByVal x_values As List(Of Double), ByVal y_values As List(Of Double), ByVal N As Integer, ByRef Slope As Double, ByRef yIntercept As Double) As Double
+        Friend Shared Function Regress(ByVal x_values As List(Of Double), ByVal y_values As List(Of Double), ByVal N As Integer, ByRef Slope As Double, ByRef yIntercept As Double) As Double
             'Note that this is only calculating a linear regression which is not our intended purpose in some places this should not be used
 
             'INPUT x_values(N) and y_values(N) are arrays of known coordinates
@@ -890,6 +890,78 @@ Partial Public Class MaterialFittingAndEstimation
                 ErrorMsg.Add(ex.ToString)
                 Return False
             End Try
+        End Function
+
+        ''' <summary>
+        ''' Fits the hyperbolic shrinkage curve (GeneralCode.genu_sh, b = a·S/Gs) to the measured
+        ''' void ratios by a pattern search on a and c from GA_START and GC_START, and stores a, b, c,
+        ''' the shrinkage limit b and R² (−999 without spread) on the hyperbolic fit.
+        ''' </summary>
+        Public Shared Function Control_Shrinkage_Fit(ByVal aSoil As OneSoil) As Boolean
+            If aSoil Is Nothing OrElse aSoil.Shrinkage Is Nothing OrElse aSoil.Shrinkage.Shrinkage_Hyperbolic_Fit Is Nothing OrElse aSoil.SoilData Is Nothing Then Return False
+            Dim fit As Shrinkage_Fit_Hyperbolic = aSoil.Shrinkage.Shrinkage_Hyperbolic_Fit
+            fit.Shrinkage_Fit = False
+            Dim w As List(Of Double) = aSoil.SoilData.shreGWC, e As List(Of Double) = aSoil.SoilData.shreVoid_Ratio
+            If w Is Nothing OrElse e Is Nothing OrElse Math.Min(w.Count, e.Count) < MIN_SHRINKAGE_PTS Then
+                ErrorMsg.Add(GlobalSettings.Language.Translate("NeedAtLeast{param1}PointsToFitCurve", MIN_SHRINKAGE_PTS.ToString, Nothing, Nothing, Nothing, Nothing))
+                Return False
+            End If
+            If Not VolumeMassCalculator.VolumeMessCalcValidated(aSoil) Then Return False
+            Dim S As Double = aSoil.SoilSettings_General.Saturation.Value, Gs As Double = aSoil.SoilSettings_General.SpecificGravity
+            Dim sse = Function(q As Double()) Enumerable.Range(0, Math.Min(w.Count, e.Count)).Sum(Function(i) (e(i) - GeneralCode.genu_sh(w(i), q(0), q(1), S, Gs)) ^ 2)
+            Dim p() As Double = {GA_START, GC_START}, stp() As Double = {0.1 * GA_START, 0.1 * GC_START}
+            Dim best As Double = sse(p)
+            ' A step up or down on each parameter is kept when it lowers the error; the steps are
+            ' halved when none does.
+            For iter As Integer = 1 To 100000
+                Dim moved As Boolean = False
+                For k As Integer = 0 To 1
+                    For Each sgn As Integer In {1, -1}
+                        Dim q() As Double = CType(p.Clone(), Double()) : q(k) += sgn * stp(k)
+                        If q(k) <= 0 Then Continue For
+                        Dim v As Double = sse(q)
+                        If v < best Then best = v : p = q : moved = True
+                    Next
+                Next
+                If Not moved Then stp(0) /= 2 : stp(1) /= 2
+                If stp(0) < 0.000001 AndAlso stp(1) < 0.000001 Then Exit For
+            Next
+            Dim SStot As Double = GeneralCode.CalcSStot(e, -1)
+            fit.Ash = p(0) : fit.Csh = p(1) : fit.Bsh = p(0) * S / Gs : fit.Shrinkage_Limit = fit.Bsh
+            fit.Shrinkage_Error = If(SStot > 0, 1 - best / SStot, -999)
+            fit.Shrinkage_Fit = True
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' Air-entry suction from the shrinkage curve: the water of the curve at the shrinkage limit
+        ''' b = a·S/Gs (void ratio genu_sh there) is found on the soil's Peltatra and Xing SWCC by
+        ''' bisection in log10(suction) over the graph suction range. False without that SWCC or
+        ''' when the water content lies outside the range.
+        ''' </summary>
+        Public Shared Function Calc_ShrinkAEV_Suction(ByVal aSoil As OneSoil, ByVal ash As Double, ByVal Csh As Double, ByVal S As Double, ByVal Gs As Double, ByRef AEV As Double) As Boolean
+            Dim thetaS, a, n, m, hr As Double
+            If Csh <= 0 OrElse Gs <= 0 OrElse Not GeneralCode.Get_Theta_S(aSoil, False, thetaS) OrElse
+               Not GeneralCode.Find_Param(SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing, aSoil, -1, False, a, n, m, hr) Then Return False
+            Dim w As Double = ash * S / Gs
+            Dim theta As Double = GeneralCode.GWCConvert2VWC(w, Gs, GeneralCode.genu_sh(w, ash, Csh, S, Gs))
+            Dim vwc = Function(l As Double) GeneralCode.genu_vwc(10 ^ l, a, n, m, hr, 1000000.0, SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing, thetaS)
+            Dim lo As Double = Math.Log10(SYMENIAGraphRoutines.GRAPH_PROPERTIES.Suction_Min), hi As Double = Math.Log10(SYMENIAGraphRoutines.GRAPH_PROPERTIES.Suction_Max)
+            If theta >= vwc(lo) OrElse theta <= vwc(hi) Then Return False
+            For i As Integer = 1 To 60
+                If vwc((lo + hi) / 2) > theta Then lo = (lo + hi) / 2 Else hi = (lo + hi) / 2
+            Next
+            AEV = 10 ^ ((lo + hi) / 2)
+            Return True
+        End Function
+
+        ''' <summary>Air-entry suction of the hyperbolic fit, stored as its True_air_entry_value.</summary>
+        Public Shared Function Calc_ShrinkAEV_Suction(ByVal aSoil As OneSoil) As Boolean
+            If aSoil Is Nothing OrElse aSoil.Shrinkage Is Nothing OrElse aSoil.Shrinkage.Shrinkage_Hyperbolic_Fit Is Nothing OrElse Not VolumeMassCalculator.VolumeMessCalcValidated(aSoil) Then Return False
+            Dim fit As Shrinkage_Fit_Hyperbolic = aSoil.Shrinkage.Shrinkage_Hyperbolic_Fit, AEV As Double
+            If Not fit.Shrinkage_Fit OrElse Not Calc_ShrinkAEV_Suction(aSoil, fit.Ash, fit.Csh, aSoil.SoilSettings_General.Saturation.Value, aSoil.SoilSettings_General.SpecificGravity, AEV) Then Return False
+            fit.True_air_entry_value = AEV
+            Return True
         End Function
 
         Private Shared Function Calc_ash(ByVal asoil As OneSoil, ByRef ash As Double) As Boolean

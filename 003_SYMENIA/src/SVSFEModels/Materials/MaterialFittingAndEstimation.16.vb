@@ -126,6 +126,37 @@ ExitWithoutEstimation:
         End Function
 
         ''' <summary>
+        ''' Black PTF estimate of the cooling and warming unfrozen water curves
+        ''' (UnfrozenFit.Digi_Unfrozen_Total). Each is flagged estimated when it gives points, with
+        ''' R² against the measured cooling or warming points as its error (0 without spread), as
+        ''' Control_Thermal does for the Johansen prediction.
+        ''' </summary>
+        Public Shared Function Control_Unfrozen_Estimation(ByVal curSoil As OneSoil) As Boolean
+            If curSoil Is Nothing OrElse curSoil.SoilData Is Nothing OrElse curSoil.UnfrozenWaterContent Is Nothing OrElse curSoil.UnfrozenWaterContent.Unfrozen_Black_PTF Is Nothing Then Return False
+            Dim black As UnfrozenWaterBlack = curSoil.UnfrozenWaterContent.Unfrozen_Black_PTF
+            Dim ErrMessage As String = "", ErrAFC As String = "", ErrNFC As String = ""
+            Dim Iterations, DigiResult1, DigiResult2, DigiResult3 As Integer
+            For Each cooling As Boolean In {True, False}
+                Dim x As New List(Of Double), wc As New List(Of Double)
+                Dim n_num As Integer = UnfrozenFit.Digi_Unfrozen_Total(curSoil, If(cooling, SVHeat.SFCC_METHOD.BLACK_COOLING_PTF, SVHeat.SFCC_METHOD.BLACK_WARMING_PTF), x, wc, ErrMessage, Iterations, ErrAFC, ErrNFC, DigiResult1, DigiResult2, DigiResult3)
+                Dim x_msd As List(Of Double) = If(cooling, curSoil.SoilData.frocTemperature, curSoil.SoilData.frowTemperature)
+                Dim y_msd As List(Of Double) = If(cooling, curSoil.SoilData.frocUnfrozen_VWC, curSoil.SoilData.frowUnfrozen_VWC)
+                Dim sumsq1 As Double = 0
+                Dim SStot As Double = GeneralCode.CalcSStot(y_msd, -1)
+                If n_num > 0 AndAlso x_msd IsNot Nothing AndAlso y_msd IsNot Nothing AndAlso y_msd.Count > 0 AndAlso SStot > 0 Then
+                    sumsq1 = 1.0 - UnfrozenFit.Squared_Residual(n_num, y_msd.Count, x, wc, x_msd, y_msd, -1) / SStot
+                End If
+                If cooling Then
+                    black.Unfrozen_Estimated_Cooling = n_num > 0 : black.Unfrozen_Estimated_Cooling_Error = sumsq1
+                Else
+                    black.Unfrozen_Estimated_Warming = n_num > 0 : black.Unfrozen_Estimated_Warming_Error = sumsq1
+                End If
+            Next
+            If ErrMessage <> "" Then ErrorMsg.Add(ErrMessage)
+            Return black.Unfrozen_Estimated_Cooling
+        End Function
+
+        ''' <summary>
         ''' Fits p1, p2 and p3 to K points (ms temperatures, wc water contents) by minimising the
         ''' residual sum of squares with a quasi-Newton search and backtracking. K must not exceed
         ''' the count of either list. p1 to p3 carry the starting guesses in and the fit out; err

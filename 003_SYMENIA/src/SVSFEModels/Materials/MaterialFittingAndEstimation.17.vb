@@ -24,7 +24,7 @@ Namespace SVSFEModels.Materials
                         Dim Shear_Stresses As New List(Of Double)
                         For Each kvp As KeyValuePair(Of String, List(Of DirectShear_Experimental)) In DSDS
                             If kvp.Value IsNot Nothing AndAlso kvp.Value.Count > 0 Then
-                                For Each item In kvp.Value
+                                For Each item As DirectShear_Experimental In kvp.Value
                                     If item IsNot Nothing Then
                                         Normal_Stresses.Add(item.Normal_Stress)
                                         Shear_Stresses.Add(item.Shear_Stress)
@@ -103,7 +103,7 @@ Namespace SVSFEModels.Materials
                         Dim Shear_Stresses As New List(Of Double)
                         For Each kvp As KeyValuePair(Of String, List(Of DirectShear_Experimental)) In DSDS
                             If kvp.Value IsNot Nothing AndAlso kvp.Value.Count > 0 Then
-                                For Each item In kvp.Value
+                                For Each item As DirectShear_Experimental In kvp.Value
                                     If item IsNot Nothing Then
                                         Normal_Stresses.Add(item.Normal_Stress)
                                         Shear_Stresses.Add(item.Shear_Stress)
@@ -145,7 +145,7 @@ Namespace SVSFEModels.Materials
 
                             For Each kvp As KeyValuePair(Of String, List(Of ShearTriaxial_Experimental)) In tx_dSigma
                                 If kvp.Value IsNot Nothing AndAlso kvp.Value.Count > 0 Then
-                                    For Each item In kvp.Value
+                                    For Each item As ShearTriaxial_Experimental In kvp.Value
                                         If item IsNot Nothing Then
                                             Sigma_1L.Add(item.Sigma_1)
                                             Sigma_3L.Add(item.Sigma_3)
@@ -315,7 +315,7 @@ Namespace SVSFEModels.Materials
                 Diffusion_Parameter = aSoil.Diffusion.Diffusion_Parameter
                 Cf = aSoil.Diffusion.Cf
 
-                If aSoil.Diffusion.Diffusion_Drying_Source = Diffusion.DRYING_SOURCE.EXPERIMENTAL_DATA Then
+                If aSoil.Diffusion.Diffusion_Drying_Source = Diffusion.DRYING_SOURCE.EXPERMENTAL Then
                     If aSoil.soildata Is Nothing OrElse aSoil.soildata.difeSuction Is Nothing OrElse aSoil.soildata.difeDe Is Nothing Then Return False
                     ' AddRange copies the values, so sorting here and the in-place normalising in
                     ' Curve_Fit_Diffusion leave soildata unchanged.

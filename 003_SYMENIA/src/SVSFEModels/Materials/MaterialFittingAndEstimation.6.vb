@@ -378,6 +378,29 @@ Partial Public Class MaterialFittingAndEstimation
             Curve_Fit = nIterations
         End Function
 
+        ''' <summary>
+        ''' Curve_Fit with the residual p4 fitted as well: a golden-section search on p4 between 0
+        ''' and the smallest normalized data value, each trial a three-parameter Curve_Fit on copies
+        ''' of the points from the same starting p1 to p3. The best p4 is then fitted once more for
+        ''' the outputs. Returns what Curve_Fit returns.
+        ''' </summary>
+        Private Shared Function Curve_Fit_4parameter(ByVal unitType As GeneralDEF.UNIT_TYPE, ByVal currentSoil As OneSoil, ByVal nCurveType As Integer, ByVal k As Integer, ByVal ms As List(Of Double), ByVal wc As List(Of Double), ByVal Theta_S As Double, ByRef p1 As Double, ByRef p2 As Double, ByRef p3 As Double, ByRef p4 As Double, ByRef p5 As Double, ByVal theswccMethod As SVFlux.SWCC.SWCC_METHOD, ByRef errr As Double, ByVal nMaxIterations As Integer, ByRef nIterations As Integer, ByRef sngAEV As Double, ByRef m_steep As Double, ByRef fCorrectedError As Double, ByVal nPts As Integer, Optional xtmp As List(Of Double) = Nothing, Optional ytmp As List(Of Double) = Nothing) As Integer
+            Dim p0() As Double = {p1, p2, p3, p5}
+            Dim trial = Function(r As Double) As Double
+                            Dim a As Double = p0(0), b As Double = p0(1), c As Double = p0(2), d As Double = p0(3), e, aev, slope, fc As Double, it As Integer
+                            Curve_Fit(unitType, currentSoil, nCurveType, k, New List(Of Double)(ms), New List(Of Double)(wc), Theta_S, a, b, c, r, d, theswccMethod, e, nMaxIterations, it, aev, slope, fc, nPts)
+                            Return e
+                        End Function
+            Dim lo As Double = 0, hi As Double = Math.Max(0, wc.Take(k).Min() / Theta_S)
+            Dim g As Double = (Math.Sqrt(5) - 1) / 2
+            For i As Integer = 1 To 15
+                Dim x1 As Double = hi - g * (hi - lo), x2 As Double = lo + g * (hi - lo)
+                If trial(x1) <= trial(x2) Then hi = x2 Else lo = x1
+            Next
+            p4 = (lo + hi) / 2
+            Return Curve_Fit(unitType, currentSoil, nCurveType, k, ms, wc, Theta_S, p1, p2, p3, p4, p5, theswccMethod, errr, nMaxIterations, nIterations, sngAEV, m_steep, fCorrectedError, nPts, False, xtmp, ytmp)
+        End Function
+
 
 
 #Region "STORAGE SUBROUTINES ---------------------------------------------------"

@@ -2,7 +2,7 @@ Imports SYMENIA.SYMENIAUtilities.Algorithms
 Imports SYMENIA.SYMENIAGraphRoutines
 Imports SYMENIA.Model
 Imports SYMENIA.SVSFEModels.Materials.SVFlux
-Imports SYMENIA.GeneralDEF
+Imports SYMENIA.SVSFEModels.GeneralDEF
 Imports SYMENIA.SYMENIAUtilities
 Imports SYMENIA.SYMENIAUtilities.Miscelllaneous
 Imports SYMENIA.CalroTec
@@ -29,7 +29,7 @@ Namespace SVSFEModels.Materials
             ''' <remarks></remarks>
             Private Shared Function Control_Peltatra(ByVal nCurveType As Integer, ByRef nIterations As Integer, ByRef aSoil As OneSoil,
                                                      ByRef objSYMENIAModel As LanroRenModel, ByVal formTitleText As String) As Boolean
-                Dim nIter As Integer = GRAPH_PROPERTIES.CurveFit_Points
+                Dim nIter As Integer = SYMENIAGraphRoutines.GRAPH_PROPERTIES.CurveFit_Points
                 Dim dblError As Double
                 Dim tmpAEV As Double, dblResidual_VWC As Double, dblAEV As Double
                 Dim slopeDeriv As Double, tmpGTD As Double, tmpGComp As Double
@@ -169,7 +169,7 @@ Namespace SVSFEModels.Materials
             ''' <param name="aSoil">current material</param>
             ''' <param name="nCurveType">type of curve the Differential or the normal curve</param>
             Private Shared Function Control_Gardner(ByRef nIterations As Integer, ByRef aSoil As OneSoil, ByVal unitType As UNIT_TYPE, nCurveType As Integer) As Boolean
-                Dim nIter As Integer = GRAPH_PROPERTIES.CurveFit_Points
+                Dim nIter As Integer = SYMENIAGraphRoutines.GRAPH_PROPERTIES.CurveFit_Points
                 Dim dblError As Double
                 Dim AEV As Double, MaxSlope As Double
                 Dim Gros1 As Double, Gres1 As Double, Gagg1 As Double, GError1 As Double
@@ -273,7 +273,7 @@ Namespace SVSFEModels.Materials
             ''' <returns>Result of the curve fitting</returns>
             ''' <remarks></remarks>
             Private Shared Function Control_Gitirana(ByRef nIterations As Integer, ByRef aSoil As OneSoil, ByRef svDataSource As SYMENIAFrontEndModelSource, ByVal formTitleText As String) As Boolean
-                Dim nIter As Integer = GRAPH_PROPERTIES.CurveFit_Points
+                Dim nIter As Integer = SYMENIAGraphRoutines.GRAPH_PROPERTIES.CurveFit_Points
                 Dim dblError As Double
                 Dim AEV As Double, dblAEV2 As Double
                 Dim MaxSlope As Double
@@ -691,7 +691,7 @@ Namespace SVSFEModels.Materials
                         ' k becomes the point count Digi_SWCC returns for the curve built from the
                         ' fitted parameters. The air entry is taken from that curve, not from the
                         ' measured points.
-                        k = Digi_SWCC(unitType, currentSoil, 1.0, p1, p2, p3, p4, theswccMethod, _
+                        k = SYMENIAGraphRoutines.Digi_SWCC(unitType, currentSoil, 1.0, p1, p2, p3, p4, theswccMethod, _
                                       nPts, ms, wc, False, Double.MinValue, Double.MinValue, Double.MinValue, Double.MinValue)
 
                         ' Air entry needs more than two curve points. Otherwise Yb and Sres keep

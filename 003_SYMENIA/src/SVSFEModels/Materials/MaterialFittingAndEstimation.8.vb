@@ -32,7 +32,7 @@ Namespace SVSFEModels.Materials
                 Dim nMaxIterations As Integer
                 Dim X As Double
 
-                nFitPoints = GRAPH_PROPERTIES.CurveFit_Points
+                nFitPoints = SYMENIAGraphRoutines.GRAPH_PROPERTIES.CurveFit_Points
                 MaterialFittingAndEstimation.ErrorMsg.Clear()
 
                 'Limit to check
@@ -172,7 +172,7 @@ Namespace SVSFEModels.Materials
                 Dim EV, X, AEV, maxSlope, aAirEntryValue As Double
                 Dim aPoint As SIMPLE_2D_POINT_D
 
-                nFitPoints = GRAPH_PROPERTIES.CurveFit_Points
+                nFitPoints = SYMENIAGraphRoutines.GRAPH_PROPERTIES.CurveFit_Points
                 MaterialFittingAndEstimation.ErrorMsg.Clear()
 
                 'get the original RWC value
@@ -284,7 +284,7 @@ Namespace SVSFEModels.Materials
 
                 ' Passes 1 as the saturation value where the Peltatra routines pass satVWC. H is
                 ' replaced by the point count Digi_SWCC returns.
-                H = Digi_SWCC(unitType, aSoil, 1, amaxv, nmaxv, Sigma, am, SVFlux.SWCC.SWCC_METHOD.vanGenuchten, nFitPoints, aSWCCDataPoints, aGWCPoints, False, Double.MinValue, Double.MinValue, Double.MinValue, Double.MinValue)
+                H = SYMENIAGraphRoutines.Digi_SWCC(unitType, aSoil, 1, amaxv, nmaxv, Sigma, am, SVFlux.SWCC.SWCC_METHOD.vanGenuchten, nFitPoints, aSWCCDataPoints, aGWCPoints, False, Double.MinValue, Double.MinValue, Double.MinValue, Double.MinValue)
 
                 ' With two or fewer points this call is skipped. EV and aAirEntryValue then keep
                 ' their default 0 and are stored as AEV and Max_Slope.
@@ -360,14 +360,14 @@ Namespace SVSFEModels.Materials
                     aDefault_HP = aSoil.SeepSoilFX.hr
 
                     'find the fitting parameters
-                    nFitPoints = GRAPH_PROPERTIES.CurveFit_Points
+                    nFitPoints = SYMENIAGraphRoutines.GRAPH_PROPERTIES.CurveFit_Points
 
                     Dim sngSWCCDataPoints = New List(Of Double)
                     Dim sngGWCDataPoints = New List(Of Double)
-                    Dim seepParams = GeneralCode.Find_Param(MaterialFittingAndEstimation.SWCC_METHOD.PeltatraAndXing, aSoil, -1, Ovchng, af, nf, mf, aDefault_HP, 0, 0, 0, 0, 0, 0, 0, 0, 0)
+                    Dim seepParams = GeneralCode.Find_Param(SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing, aSoil, -1, Ovchng, af, nf, mf, aDefault_HP, 0, 0, 0, 0, 0, 0, 0, 0, 0)
                     If seepParams Then
                         ' Params were found, so digitize the curve they define
-                        nDataPoints = Digi_SWCC(unit_type, aSoil, aSatValue, af, nf, mf, aDefault_HP, SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing, nFitPoints, sngSWCCDataPoints, sngGWCDataPoints, False, Double.MinValue, Double.MinValue, Double.MinValue, Double.MinValue)
+                        nDataPoints = SYMENIAGraphRoutines.Digi_SWCC(unit_type, aSoil, aSatValue, af, nf, mf, aDefault_HP, SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing, nFitPoints, sngSWCCDataPoints, sngGWCDataPoints, False, Double.MinValue, Double.MinValue, Double.MinValue, Double.MinValue)
                     End If
                     aSWCCDataPoints = sngSWCCDataPoints
                     aGWCDataPoints = sngGWCDataPoints
@@ -497,7 +497,7 @@ Namespace SVSFEModels.Materials
 
                     ' Any other zapata_grainsize value leaves af, nf, mf and hr as they already
                     ' are on SeepSoilFX.
-                    If aSoil.SeepSoilFX.zapata_grainsize = ZAPATA_GRAINSIZE.PIdefault Then
+                    If aSoil.SeepSoilFX.zapata_grainsize = ZAPATA_GRAINSIZE.Fine Then
                         aSoil.SeepSoilFX.Set_Zapata_Curve_wPI(aSoil.SeepSoilFX)
                     ElseIf aSoil.SeepSoilFX.zapata_grainsize = ZAPATA_GRAINSIZE.Coarse Then
                         aSoil.SeepSoilFX.Set_Zapata_Curve_D60(aSoil.SeepSoilFX)
@@ -508,13 +508,13 @@ Namespace SVSFEModels.Materials
                     Dim aDefault_HP As Double = aSoil.SeepSoilFX.hr
 
                     'find the fitting parameters
-                    nFitPoints = GRAPH_PROPERTIES.CurveFit_Points
+                    nFitPoints = SYMENIAGraphRoutines.GRAPH_PROPERTIES.CurveFit_Points
                     Dim sngSWCCDataPoints = New List(Of Double)
                     Dim sngGWCDataPoints = New List(Of Double)
-                    Dim seepParams = GeneralCode.Find_Param(MaterialFittingAndEstimation.SWCC_METHOD.PeltatraAndXing, aSoil, -1, Ovchng, af, nf, mf, aDefault_HP, 0, 0, 0, 0, 0, 0, 0, 0, 0)
+                    Dim seepParams = GeneralCode.Find_Param(SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing, aSoil, -1, Ovchng, af, nf, mf, aDefault_HP, 0, 0, 0, 0, 0, 0, 0, 0, 0)
                     If seepParams Then
                         ' Params were found, so digitize the curve they define
-                        nDataPoints = Digi_SWCC(unit_type, aSoil, aSatValue, af, nf, mf, aDefault_HP, SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing, nFitPoints, sngSWCCDataPoints, sngGWCDataPoints, False, Double.MinValue, Double.MinValue, Double.MinValue, Double.MinValue)
+                        nDataPoints = SYMENIAGraphRoutines.Digi_SWCC(unit_type, aSoil, aSatValue, af, nf, mf, aDefault_HP, SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing, nFitPoints, sngSWCCDataPoints, sngGWCDataPoints, False, Double.MinValue, Double.MinValue, Double.MinValue, Double.MinValue)
                     End If
                     aSWCCDataPoints = sngSWCCDataPoints
                     aGWCDataPoints = sngGWCDataPoints
@@ -651,7 +651,7 @@ Namespace SVSFEModels.Materials
                 Dim mseopt, Yhatmean As Double
                 Dim mref As Integer
 
-                nFitPoints = GRAPH_PROPERTIES.CurveFit_Points
+                nFitPoints = SYMENIAGraphRoutines.GRAPH_PROPERTIES.CurveFit_Points
 
                 'limit to check
                 Dim tolerance As Double = 0.05

@@ -47,7 +47,7 @@ Namespace SVSFEModels.Materials
                                 oneSoil.SeepSaturatedK.Hazens_ksat = oneSoil.SeepSaturatedK.Hazens_Constant * (tmpD10 / 0.03937F) ^ 2
                                 ' The millimetre-based result goes through the length conversion,
                                 ' so the stored value is in the soil's imperial units.
-                                oneSoil.SeepSaturatedK.Hazens_ksat = CSng(GeneralDEF.UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.Hazens_ksat))
+                                oneSoil.SeepSaturatedK.Hazens_ksat = CSng(GeneralDEF.UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.Hazens_ksat.Value))
                             End If
                             Return True
                         Else
@@ -173,7 +173,7 @@ Namespace SVSFEModels.Materials
                         oneSoil.SeepSaturatedK.Beyer_ksat = 0.0045 * Math.Log10(500 / (D60 / D10)) * De ^ 2
 
                         If (oneSoil.SoilUnit = GeneralDEF.UNIT_TYPE.IMPERIAL) Then
-                            oneSoil.SeepSaturatedK.Beyer_ksat = CSng(GeneralDEF.UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.Beyer_ksat))
+                            oneSoil.SeepSaturatedK.Beyer_ksat = CSng(GeneralDEF.UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.Beyer_ksat.Value))
                             ' De is worked out in millimetres and turned back into inches only
                             ' after ksat is computed, so the formula never sees inches.
                             De = De * 0.03937F
@@ -238,7 +238,7 @@ Namespace SVSFEModels.Materials
 
                         If (oneSoil.SeepSaturatedK.Kozeny_ksat > 0) Then
                             If (oneSoil.SoilUnit = GeneralDEF.UNIT_TYPE.IMPERIAL) Then
-                                oneSoil.SeepSaturatedK.Kozeny_ksat = GeneralDEF.UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.Kozeny_ksat)
+                                oneSoil.SeepSaturatedK.Kozeny_ksat = GeneralDEF.UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.Kozeny_ksat.Value)
                                 De = De * 0.03937F
                             End If
                             Return True
@@ -286,7 +286,7 @@ Namespace SVSFEModels.Materials
 
                         If (oneSoil.SeepSaturatedK.Kruger_ksat > 0) Then
                             If (oneSoil.SoilUnit = GeneralDEF.UNIT_TYPE.IMPERIAL) Then
-                                oneSoil.SeepSaturatedK.Kruger_ksat = GeneralDEF.UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.Kruger_ksat)
+                                oneSoil.SeepSaturatedK.Kruger_ksat = GeneralDEF.UNITS.ConvertUnits("length", False, oneSoil.SeepSaturatedK.Kruger_ksat.Value)
                                 De = De * 0.03937F
                             End If
                             Return True

@@ -77,9 +77,9 @@ Partial Public Class MaterialFittingAndEstimation
             i = 0
             While i < K
                 'function p is p_j, partial derivative of p with respect to particle size, q is the residual
-                dqq += (wc.Item(i) - genu_g(ms.Item(i), p1, p2, p3, p4, sGs)) * pa_g(ms.Item(i), p1, p2, p3, p4, sGs)
-                dpp += (wc.Item(i) - genu_g(ms.Item(i), p1, p2, p3, p4, sGs)) * pn_g(ms.Item(i), p1, p2, p3, p4, sGs)
-                dmm += (wc.Item(i) - genu_g(ms.Item(i), p1, p2, p3, p4, sGs)) * pm_g(ms.Item(i), p1, p2, p3, p4, sGs)
+                dqq += (wc.Item(i) - genu_g(ms.Item(i), p1, p2, p3, p4, sGs)) * GrainsizeDistribution.pa_g(ms.Item(i), p1, p2, p3, p4, sGs)
+                dpp += (wc.Item(i) - genu_g(ms.Item(i), p1, p2, p3, p4, sGs)) * GrainsizeDistribution.pn_g(ms.Item(i), p1, p2, p3, p4, sGs)
+                dmm += (wc.Item(i) - genu_g(ms.Item(i), p1, p2, p3, p4, sGs)) * GrainsizeDistribution.pm_g(ms.Item(i), p1, p2, p3, p4, sGs)
                 i += 1
             End While
             'multiply all by two
@@ -227,9 +227,9 @@ Label_1:
             dpm = 0.0
             i = 0
             While i < K
-                dpa += (wc.Item(i) - genu_g(ms.Item(i), p1, p2, p3, p4, sGs)) * pa_g(ms.Item(i), p1, p2, p3, p4, sGs)
-                dpn += (wc.Item(i) - genu_g(ms.Item(i), p1, p2, p3, p4, sGs)) * pn_g(ms.Item(i), p1, p2, p3, p4, sGs)
-                dpm += (wc.Item(i) - genu_g(ms.Item(i), p1, p2, p3, p4, sGs)) * pm_g(ms.Item(i), p1, p2, p3, p4, sGs)
+                dpa += (wc.Item(i) - genu_g(ms.Item(i), p1, p2, p3, p4, sGs)) * GrainsizeDistribution.pa_g(ms.Item(i), p1, p2, p3, p4, sGs)
+                dpn += (wc.Item(i) - genu_g(ms.Item(i), p1, p2, p3, p4, sGs)) * GrainsizeDistribution.pn_g(ms.Item(i), p1, p2, p3, p4, sGs)
+                dpm += (wc.Item(i) - genu_g(ms.Item(i), p1, p2, p3, p4, sGs)) * GrainsizeDistribution.pm_g(ms.Item(i), p1, p2, p3, p4, sGs)
                 i += 1
             End While
             'multiply by 2
@@ -440,7 +440,7 @@ Label_3:
 
             Dim dBase10 As Double
             'calc diameters at sig percents
-            Call Get_GraphMinMax(gmax, gmin, logscale, showAxis)
+            Call SV5_Graph_Properties.Get_GraphMinMax(gmax, gmin, logscale, showAxis)
             'convert to imperial units
             If unitType = UNIT_TYPE.IMPERIAL Then
                 gmax *= 0.03937
@@ -473,7 +473,7 @@ Label_3:
                     Case 11
                         dBase10 = 0.95
                 End Select
-                dp = dPeltatra(gmax, dBase10, amf, nmf, mmf, hr, sGs)
+                dp = GrainsizeDistribution.dPeltatra(gmax, dBase10, amf, nmf, mmf, hr, sGs)
                 Select Case r
                     Case 1
                         dp1 = dp
@@ -645,7 +645,7 @@ Label_3:
                     Case 11
                         dBase10 = 0.95
                 End Select
-                dp = DBimodal(dBase10, W, abi, nbi, mbi, jbi, kbi, lbi, hr, sGs)
+                dp = GrainsizeDistribution.DBimodal(dBase10, W, abi, nbi, mbi, jbi, kbi, lbi, hr, sGs)
                 Select Case r
                     Case 1
                         dp1 = dp

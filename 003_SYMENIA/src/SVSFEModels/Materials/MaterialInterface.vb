@@ -18,7 +18,7 @@ Namespace SVSFEModels.Materials
             Select Case softwareID
                 Case GlobalSettings.SYMENIA_SOFTWARE.SVFLUX
                     ' The SVFLUX case also resets the PEST settings. No other case touches them.
-                    svDataSource.GlobalModelSettings.FluxModelSettings = New SVFlux.SVFluxModelSettings
+                    svDataSource.GlobalModelSettings.FluxModelSettings = New SVSFEModels.SVFlux.SVFluxModelSettings
                     svDataSource.GlobalModelSettings.CBCList = New ArrayList
                     svDataSource.GlobalModelSettings.ThreshholdVariableList = New ArrayList
                     svDataSource.GlobalModelSettings.PESTModelSettings = New SVSPESTModuleSettings

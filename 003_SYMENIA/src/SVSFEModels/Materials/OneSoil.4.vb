@@ -123,7 +123,7 @@ Partial Public Class OneSoil
         If Not svDataSource.BlockModel Is Nothing Then
             ' The ?. yields Nothing when BlockModelEnt is missing, and that counts as disabled.
             If (svDataSource.BlockModelEnt?.Enabled).HasValueAndTrue() Then
-                For Each item In svDataSource.BlockModel.GetValues
+                For Each item As String In svDataSource.BlockModel.GetValues
                     ' Block model cells are matched by soil name, not by SoilIndex. Each matching
                     ' cell adds one.
                     If SoilName = item Then
@@ -143,11 +143,11 @@ Partial Public Class OneSoil
             ' missing, and If treats that as False.
             If Not svDataSource.Pseudo3DModel Is Nothing Then
                 ' In a pseudo-3D analysis every count gathered above is thrown away and only
-                ' Add_Material depositional filling steps count. RegionList, StageList, LayerList,
+                ' FILLING depositional filling steps count. RegionList, StageList, LayerList,
                 ' MvmList and blockModel keep what was already added to them.
                 TotalApplied = 0
                 For i = 0 To svDataSource.Pseudo3DModel.DepositionalFillingData.Count - 1
-                    If svDataSource.Pseudo3DModel.DepositionalFillingData(i).actionType = Base3D_DepositionalFilling.DFAction.Add_Material Then
+                    If svDataSource.Pseudo3DModel.DepositionalFillingData(i).actionType = Pseudo3D.Pseudo3DModelSettings.StageActionType.FILLING Then
                         If svDataSource.Pseudo3DModel.DepositionalFillingData(i).soilKey = SoilIndex Then
                             TotalApplied += 1
                         End If
@@ -209,7 +209,7 @@ Partial Public Class OneSoil
             Dim blocktext As String = If(blc, "Block Model, ", "")
             'For svsolid use pseudo3D analysis
             If svDataSource.GlobalModelSettings?.SolidModelSettings?.Pseudo3DAnalysis Then
-                ' In pseudo-3D, theCount is the number of Add_Material steps, reported as stages
+                ' In pseudo-3D, theCount is the number of FILLING steps, reported as stages
                 ' in a single region.
                 Return theCount.ToString & " Stages, 1 Region"
             End If

@@ -12,21 +12,21 @@ Partial Public Class OneSoil
     ''' <summary>
     ''' One soil material has a seepage setting;
     ''' </summary>
-    Public Property SoilSettings_SVFlux As SOIL_SVFLUX
+    'Public Property SoilSettings_SVFlux As SOIL_SVFLUX
 
     ''' <summary>
     ''' One soil also has all the experimental data for various analysis
     ''' </summary>
-    Public Property SoilData As Soil_Data
+    'Public Property SoilData As Soil_Data
 
     ''' <summary>
     ''' One soil also has specific strength properties for different slope stability formulation
     ''' </summary>
-    Public Property aSlopeSoil As EvneRa.Common.Slope_Soil
+    'Public Property aSlopeSoil As EvneRa.Common.Slope_Soil
 
-    Public Property HasGrainsize As Boolean
-    Public Property HasSWCC As Boolean
-    Public Property HasPermeability As Boolean
+    'Public Property HasGrainsize As Boolean
+    'Public Property HasSWCC As Boolean
+    'Public Property HasPermeability As Boolean
 
     ''' <summary>
     ''' Flags are only ever set to True here and never cleared, so a flag stays True after its data
@@ -51,7 +51,7 @@ Partial Public Class OneSoil
 
         ' SoilSettings_SVFlux and SoilData are read with no Nothing check, so both must be
         ' assigned before this call or it throws a NullReferenceException.
-        If Me.SoilSettings_SVFlux.swccMethod <> SWCCMethod.NoMethod OrElse
+        If Me.SoilSettings_SVFlux.swccMethod <> SVFlux.SWCC.SWCC_METHOD.None OrElse
             (Not Me.SoilData.VoledUserSuction Is Nothing AndAlso Me.SoilData.VoledUserSuction.Count > 0) Then
 
             Me.HasSWCC = True
@@ -68,26 +68,26 @@ Partial Public Class OneSoil
 
         ' Either a chosen fit method or at least one measured point counts; an empty list alone
         ' does not.
-        If (Not Me.Compression Is Nothing AndAlso Me.Compression.Compression_Fit_Method <> Consolidation_Method.No_Method) OrElse
+        If (Not Me.Compression Is Nothing AndAlso Me.Compression.Compression_Fit_Method <> SVSolid.MODEL_THEORY.NONE) OrElse
             (Not Me.SoilData.ComtNet_Normal_Stress Is Nothing AndAlso Me.SoilData.ComtNet_Normal_Stress.Count > 0) Then
             Me.HasCompression = True
 
         End If
 
 
-        If (Not Me.Shrinkage Is Nothing AndAlso Me.Shrinkage.Shrinkage_Fit_Method <> Shrinkage_Method.No_Method) OrElse
+        If (Not Me.Shrinkage Is Nothing AndAlso Me.Shrinkage.Shrinkage_Fit_Method <> Shrinkage.SHRINKAGE_TYPE.NONE) OrElse
             (Not Me.SoilData.shreGWC Is Nothing AndAlso Me.SoilData.shreGWC.Count > 0) Then
             Me.HasCompression = True
 
         End If
 
-        If (Not Me.UnfrozenWaterContent Is Nothing AndAlso Me.UnfrozenWaterContent.Unfrozen_Fit_Method <> Unfrozen_Method.No_Method) OrElse
+        If (Not Me.UnfrozenWaterContent Is Nothing AndAlso Me.UnfrozenWaterContent.Unfrozen_Fit_Method <> SVHeat.SFCC_METHOD.None) OrElse
             (Not Me.SoilData.frocUnfrozen_VWC Is Nothing AndAlso Me.SoilData.frocUnfrozen_VWC.Count > 0) Then
             Me.HasUnfrozen = True
 
         End If
 
-        If Not Me.SpecificHeat Is Nothing AndAlso Me.SpecificHeat.Specific_Fit_Type <> Specific_Method.No_Method Then
+        If Not Me.SpecificHeat Is Nothing AndAlso Me.SpecificHeat.Specific_Fit_Type <> SVFlux.SWCC.SWCC_METHOD.None Then
 
             Me.HasCompression = True
         End If

@@ -404,7 +404,7 @@ Namespace SVSFEModels.Materials
                         ' SeepSWCCEstimationGeneral must be set whenever VoledUserSuction is. Its
                         ' WaterContent_Type is read here without a check, and it decides which
                         ' water content list is saved.
-                        If Me.SeepSWCCEstimationGeneral.WaterContent_Type = SWCCVWC_Type.VoidWaterContent Then
+                        If Me.SeepSWCCEstimationGeneral.WaterContent_Type = SVFlux.SWCCEstimation.WATER_CONTENT_TYPE.VWC Then
                             ' The loop length comes from the water content list, while suctions
                             ' are read at the same index. VoledUserSuction must therefore hold at
                             ' least as many entries; with 6 water contents and 5 suctions, the
@@ -672,7 +672,7 @@ Namespace SVSFEModels.Materials
                         result.Add(RenleLor5.SQLprovider.DeleteSWCCLabDataSet(SoilGUID, True))
                         ' Same precondition as the full variant: SeepSWCCEstimationGeneral must be
                         ' set whenever VoledUserSuction is.
-                        If Me.SeepSWCCEstimationGeneral.WaterContent_Type = SWCCVWC_Type.VoidWaterContent Then
+                        If Me.SeepSWCCEstimationGeneral.WaterContent_Type = SVFlux.SWCCEstimation.WATER_CONTENT_TYPE.VWC Then
                             For i As Integer = 0 To .SoilData.VoledWater_Content.Count - 1
                                 result.Add(RenleLor5.SQLprovider.insertSWCCLabDataVWC(SoilGUID, SoilID, .SoilData.VoledUserSuction(i), .SoilData.VoledWater_Content(i), True))
                             Next

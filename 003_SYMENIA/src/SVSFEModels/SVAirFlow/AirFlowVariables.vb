@@ -1,4 +1,4 @@
-Imports SYMENIA.GeneralDEF
+Imports SYMENIA.SVSFEModels.GeneralDEF
 
 Namespace SVSFEModels.SVAirFlow
 ''' <summary>

@@ -11,7 +11,7 @@ Public Class ClimatePlot
     ''' Returns a fresh copy on every call, so the conversion below and any caller edits never reach
     ''' the shared master list.
     ''' </summary>
-    Public Shared ReadOnly Property svcoreClimateAvailVars(svDataSource As Visitors.SYMENIAFrontEndModelSource) As List(Of String)
+    Public Shared ReadOnly Property svcoreClimateAvailVars(svDataSource As SYMENIAFrontEndModelSource) As List(Of String)
         Get
 
             '' NOTE: These VAR name must make sense according to the output variables in SVCore climate file

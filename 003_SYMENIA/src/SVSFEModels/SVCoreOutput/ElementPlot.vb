@@ -10,7 +10,7 @@ Public Class ElementPlot
     ''' Returns a fresh copy on every call, so the conversion below and any caller edits never alter
     ''' the shared master list.
     ''' </summary>
-    Public Shared ReadOnly Property svcoreAvailableElemVars(svDataSource As Visitors.SYMENIAFrontEndModelSource) As List(Of String)
+    Public Shared ReadOnly Property svcoreAvailableElemVars(svDataSource As SYMENIAFrontEndModelSource) As List(Of String)
         Get
             '' NOTE: These VAR name must make sense according to the output variables in SVCore node file
             Dim outputList As New List(Of String)(_svcoreAvailableElemVars)

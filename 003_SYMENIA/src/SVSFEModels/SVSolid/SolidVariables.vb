@@ -159,7 +159,7 @@ Public Class SolidVariables
         ''' 2D reject every variable. A SYSTEM_TYPE value not listed here falls through to True, and
         ''' then accepts every variable regardless of its flags.
         ''' </summary>
-        Private Function IsValid_ForSystem(ByVal theSystem As SYMENIA.GeneralDEF.SYSTEM_TYPE) As Boolean
+        Private Function IsValid_ForSystem(ByVal theSystem As SYMENIA.SVSFEModels.GeneralDEF.SYSTEM_TYPE) As Boolean
             Select Case theSystem
                 Case GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V
                     If Me.One_DY = False Then Return False
@@ -246,7 +246,7 @@ Public Class SolidVariables
                     Return Me.Surface
                 Case GeneralDEF.PLOT_INDEX.GRID_MESH
                     Return Me.Grid
-                Case SYMENIA.GeneralDEF.PLOT_INDEX.REPORT
+                Case SYMENIA.SVSFEModels.GeneralDEF.PLOT_INDEX.REPORT
                     If Me.Report = False Then Return False
                     ' "yu" is the lower-case key of the Yu entry. It is offered only at the ground
                     ' surface, so any other plot type returns False before the area-volume test.
@@ -263,7 +263,7 @@ Public Class SolidVariables
                         Return Not Me.AreaVolumeONLY
                     End If
 
-                Case SYMENIA.GeneralDEF.PLOT_INDEX.HISTORY
+                Case SYMENIA.SVSFEModels.GeneralDEF.PLOT_INDEX.HISTORY
                     If Me.History = False Then Return False
                     ' Same ground-surface restriction and area-volume rule as REPORT, applied to
                     ' History.

@@ -74,7 +74,7 @@ Namespace SVSGSIModels.Materials
 
                     'Create a new material.
                     curSVSoil = New SYMENIA.SVSFEModels.Materials.OneSoil(svDataSource)
-                    curSVSoil.SoilData = New SYMENIA.SVSFEModels.Materials.Soil_Data()
+                    curSVSoil.SoilData = New SYMENIA.SVSFEModels.SVUnsat.FunctionsBase.Soil_Data()
                     If SYMENIA.SVSFEModels.GeneralCode.NewSoilSetup(svDataSource, curSVSoil) = False Then
                         MessageBox.Show("Error in creating a new soil.", "GSI Soil Import Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Continue For

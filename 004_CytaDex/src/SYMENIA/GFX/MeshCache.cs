@@ -1,7 +1,7 @@
 using System.Runtime.InteropServices;
 using CytaDex;
 using static System.GC;
-using static CytaDex.Module1;
+using static Module1;
 using SYMENIA.CalroTec.Geometry;
 using System.Runtime.ExceptionServices;
 using System;

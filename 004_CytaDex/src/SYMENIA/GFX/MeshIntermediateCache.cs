@@ -4,7 +4,7 @@ using static System.GC;
 using static System.Threading.Thread;
 using SYMENIA.CalroTec.Geometry;
 using CytaDex;
-using static CytaDex.Module1;
+using static Module1;
 using System.Threading;
 using System.Runtime.ExceptionServices;
 using System;

@@ -73,6 +73,13 @@ namespace SYMENIA.ManagedGeometry {
 			return Contains(v.X, v.Y, v.Z);
 		}
 
+		/// <summary>
+		/// Bounds count as inside.
+		/// </summary>
+		public bool Contains(double x, double y, double z) {
+			return x >= _minX && x <= _maxX && y >= _minY && y <= _maxY && z >= _minZ && z <= _maxZ;
+		}
+
 		public Vec3d Delta { get { return new Vec3d(DeltaX, DeltaY, DeltaZ); } }
 		/// <summary>
 		/// On an empty box this is double.MinValue - double.MaxValue, which is negative infinity.

@@ -1,7 +1,7 @@
 using System;
 using System.Runtime.InteropServices;
 using CytaDex;
-using static CytaDex.Module1;
+using static Module1;
 using static System.GC;
 using System.Runtime.ExceptionServices;
 

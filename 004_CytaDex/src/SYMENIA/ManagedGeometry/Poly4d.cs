@@ -1,6 +1,6 @@
 using System;
 using System.Runtime.InteropServices;
-using static CytaDex.Module1;
+using static Module1;
 using static System.GC;
 using CytaDex;
 using System.Runtime.ExceptionServices;

@@ -13,7 +13,7 @@ namespace SYMENIA.NativeAlgorithms
         /// </summary>
         public unsafe FitPlane(int numPoints, Vec3 bbDelta)
         {
-            LeastSquaresNative* intPtr = (LeastSquaresNative*)C3Dll.@new(56uL);
+            LeastSquaresNative* intPtr = (LeastSquaresNative*)Module1.@new(56uL);
             // Stays false only if ConstructLeastSquares throws, and then the raw allocation is
             // freed.
             bool flag = false;
@@ -23,7 +23,7 @@ namespace SYMENIA.NativeAlgorithms
             {
                 if (intPtr != null)
                 {
-                    intPtr2 = C3Dll.ConstructLeastSquares(intPtr, numPoints);
+                    intPtr2 = Module1.ConstructLeastSquares(intPtr, numPoints);
                 }
                 else
                 {
@@ -35,7 +35,7 @@ namespace SYMENIA.NativeAlgorithms
             {
                 if (!flag)
                 {
-                    C3Dll.delete((void*)intPtr, 56uL);
+                    Module1.delete((void*)intPtr, 56uL);
                 }
             }
             _leastSquares = intPtr2;

@@ -1,6 +1,6 @@
 namespace SYMENIA.NativeAlgorithms
 {
-    public class Kriging3d : System.IDisposable
+    public partial class Kriging3d : System.IDisposable
     {
         unsafe private KrigingNative3d* _kriging;
         /// <summary>
@@ -9,7 +9,7 @@ namespace SYMENIA.NativeAlgorithms
         /// </summary>
         public unsafe Kriging3d(int numPoints, int driftOrder, Semivariogram semivariogram, PointSelection pointSelection)
         {
-            KrigingNative3d* intPtr = (KrigingNative3d*)C3Dll.@new(168uL);
+            KrigingNative3d* intPtr = (KrigingNative3d*)Module1.@new(168uL);
             // Set only once construction returns; if the constructor throws, the finally block
             // frees the raw allocation.
             bool flag = false;
@@ -18,7 +18,7 @@ namespace SYMENIA.NativeAlgorithms
             {
                 if (intPtr != null)
                 {
-                    intPtr2 = C3Dll.ConstructKriging3d(intPtr, numPoints, driftOrder, (KrigingNative3d.Semivariogram)semivariogram, (KrigingNative3d.PointSelection)pointSelection);
+                    intPtr2 = Module1.ConstructKriging3d(intPtr, numPoints, driftOrder, (KrigingNative3d.Semivariogram)semivariogram, (KrigingNative3d.PointSelection)pointSelection);
                 }
                 else
                 {
@@ -31,7 +31,7 @@ namespace SYMENIA.NativeAlgorithms
             {
                 if (!flag)
                 {
-                    C3Dll.delete((void*)intPtr, 168uL);
+                    Module1.delete((void*)intPtr, 168uL);
                 }
             }
             _kriging = intPtr2;
@@ -48,9 +48,9 @@ namespace SYMENIA.NativeAlgorithms
             KrigingNative3d* kriging = _kriging;
             if (kriging != null)
             {
-                C3Dll.UninitKriging3d(kriging);
+                Module1.UninitKriging3d(kriging);
                 // This size must stay equal to the 168 passed to @new in the constructor.
-                C3Dll.delete((void*)kriging, 168uL);
+                Module1.delete((void*)kriging, 168uL);
                 _kriging = null;
             }
             System.GC.KeepAlive(this);
@@ -58,7 +58,7 @@ namespace SYMENIA.NativeAlgorithms
 
         public unsafe void Cache()
         {
-            C3Dll.CacheKriging3d(_kriging);
+            Module1.CacheKriging3d(_kriging);
             System.GC.KeepAlive(this);
         }
 

@@ -2,7 +2,7 @@ using System.Runtime.InteropServices;
 
 namespace SYMENIA.NativeAlgorithms
 {
-    public class Kriging4d : System.IDisposable
+    public partial class Kriging4d : System.IDisposable
     {
         unsafe private KrigingNative4d* _kriging;
         /// <summary>
@@ -11,7 +11,7 @@ namespace SYMENIA.NativeAlgorithms
         /// </summary>
         public unsafe Kriging4d(int numPoints, int driftOrder, Semivariogram semivariogram, PointSelection pointSelection)
         {
-            KrigingNative4d* intPtr = (KrigingNative4d*)C3Dll.@new(184uL);
+            KrigingNative4d* intPtr = (KrigingNative4d*)Module1.@new(184uL);
             // Set only once construction returns; if the constructor throws, the finally block
             // frees the raw allocation.
             bool flag = false;
@@ -20,7 +20,7 @@ namespace SYMENIA.NativeAlgorithms
             {
                 if (intPtr != null)
                 {
-                    intPtr2 = C3Dll.ConstructKriging4d(intPtr, numPoints, driftOrder, (KrigingNative4d.Semivariogram)semivariogram, (KrigingNative4d.PointSelection)pointSelection);
+                    intPtr2 = Module1.ConstructKriging4d(intPtr, numPoints, driftOrder, (KrigingNative4d.Semivariogram)semivariogram, (KrigingNative4d.PointSelection)pointSelection);
                 }
                 else
                 {
@@ -33,7 +33,7 @@ namespace SYMENIA.NativeAlgorithms
             {
                 if (!flag)
                 {
-                    C3Dll.delete((void*)intPtr, 184uL);
+                    Module1.delete((void*)intPtr, 184uL);
                 }
             }
             _kriging = intPtr2;
@@ -50,9 +50,9 @@ namespace SYMENIA.NativeAlgorithms
             KrigingNative4d* kriging = _kriging;
             if (kriging != null)
             {
-                C3Dll.UninitKriging4d(kriging);
+                Module1.UninitKriging4d(kriging);
                 // This size must stay equal to the 184 passed to @new in the constructor.
-                C3Dll.delete((void*)kriging, 184uL);
+                Module1.delete((void*)kriging, 184uL);
                 _kriging = null;
             }
             System.GC.KeepAlive(this);
@@ -60,7 +60,7 @@ namespace SYMENIA.NativeAlgorithms
 
         public unsafe void Cache()
         {
-            C3Dll.CacheKriging4d(_kriging);
+            Module1.CacheKriging4d(_kriging);
             System.GC.KeepAlive(this);
         }
 

@@ -7,8 +7,8 @@ Namespace CalroTec.Algorithms.Clipper
 Public Class Clipper2D
     Inherits ClipperCommon
 
-    Private _subjPolyFillType As ClipperLib.PolyFillType
-    Private _clipPolyFillType As ClipperLib.PolyFillType
+    Private _subjPolyFillType As PolyFillType
+    Private _clipPolyFillType As PolyFillType
 
     ''' <summary>
     ''' bounding box for all input polygons used to translate to IntPoint's for conversion
@@ -18,7 +18,7 @@ Public Class Clipper2D
     Private _subjects As New List(Of Polygon2d)
     Private _clips As New List(Of Polygon2d)
 
-    Public Sub New(Optional reAddMissingPoints As Boolean = False, Optional subjPolyFillType As ClipperLib.PolyFillType = PolyFillType.pftEvenOdd, Optional clipPolyFillType As ClipperLib.PolyFillType = PolyFillType.pftEvenOdd)
+    Public Sub New(Optional reAddMissingPoints As Boolean = False, Optional subjPolyFillType As PolyFillType = PolyFillType.pftEvenOdd, Optional clipPolyFillType As PolyFillType = PolyFillType.pftEvenOdd)
         MyBase.New(reAddMissingPoints)
         _subjPolyFillType = subjPolyFillType
         _clipPolyFillType = clipPolyFillType
@@ -219,7 +219,7 @@ Public Class Clipper2D
     ''' <param name="result">tree recursion result</param>
     ''' <param name="tree">parent node</param>
     ''' <param name="pointQuadtree">for re-adding missing points</param>
-    Private Sub TreeResultBuilder(result As List(Of Polygons.SimplePolygon2D), tree As ClipperLib.PolyNode, pointQuadtree As LooseQuadtree(Of Integer()))
+    Private Sub TreeResultBuilder(result As List(Of Polygons.SimplePolygon2D), tree As PolyNode, pointQuadtree As LooseQuadtree(Of Integer()))
         For Each node In tree.Childs
             Dim r As Polygons.SimplePolygon2D
             r.polygon = BuildSingleSolutionPolygon(node.Contour, pointQuadtree)

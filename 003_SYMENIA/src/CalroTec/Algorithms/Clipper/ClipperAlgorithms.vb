@@ -9,6 +9,7 @@ Public Enum ClipType
     ctUnion
     ctDifference
     ctXor
+    ctUndefined
 End Enum
 Public Enum PolyType
     ptSubject

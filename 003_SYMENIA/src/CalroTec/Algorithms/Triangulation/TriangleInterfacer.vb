@@ -63,7 +63,7 @@ Public Class TriangleInterfacer
         _meshingType = type
 
         ' Mesh_Generate assigns no settings in this constructor.
-        If type = TriangulationType.Default Then
+        If type = TriangulationType.Intersection Then
             _meshSettings = New MESH_SETTINGS(bounds.MinX, bounds.MaxX, bounds.MinY, bounds.MaxY)
             _noSteinerPoints = True
         ElseIf type = TriangulationType.Mesh_Generate Then
@@ -112,7 +112,7 @@ Public Class TriangleInterfacer
         _mode = mode
         _meshingType = type
 
-        If type = TriangulationType.Default Then
+        If type = TriangulationType.Intersection Then
             _meshSettings = New MESH_SETTINGS(bounds.MinX, bounds.MaxX, bounds.MinY, bounds.MaxY)
             _noSteinerPoints = True
         ElseIf type = TriangulationType.Mesh_Generate Then

@@ -387,7 +387,7 @@ Public Class DegreeDaySnowMelting
         ElseIf (CurrentMeltFactorMethod = SNOW_MELT_FACTOR_METHOD.Linear_Time_Data) Then
             ' An empty list passes. Each point is checked against both limits, and the first one
             ' outside them returns False.
-            For Each item In MeltingFactorData
+            For Each item As TimeSerialData In MeltingFactorData
                 If (item.VarValue < GetMinMeltingFactorLimit(svDataSource) OrElse item.VarValue > GetMaxMeltingFactorLimit(svDataSource)) Then
                     Return False
                 End If

@@ -194,7 +194,7 @@ Namespace SVSFEModels.ClimateBC.Snow
     ''' The limit of 2 per day, expressed in the model's unit system and time unit.
     ''' </summary>
     Public Function GetMaxPrecipitationLimit(ByVal svDataSource As SYMENIAFrontEndModelSource) As Double
-        Return ConvertUnitsWithTime(SYMENIA_SOFTWARE.SVFLUX, "velocity", 1, svDataSource.GlobalModelSettings.UnitType, "day", svDataSource.GlobalModelSettings.UnitS.time, MAX_PRECIPITATION_LIMIT)
+        Return GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, "velocity", 1, svDataSource.GlobalModelSettings.UnitType, "day", svDataSource.GlobalModelSettings.UnitS.time, MAX_PRECIPITATION_LIMIT)
     End Function
 
     ''' <summary>
@@ -413,7 +413,7 @@ Namespace SVSFEModels.ClimateBC.Snow
     ''' </summary>
     Public Function WriteData(ByVal svDataSource As SYMENIAFrontEndModelSource, ByVal fileFullName As String) As Boolean
         Dim dataStreamWriter As System.IO.StreamWriter = Nothing
-        Dim fluxUnit As String = GetUnits(SYMENIA_SOFTWARE.SVFLUX, svDataSource.GlobalModelSettings.UnitType, svDataSource.GlobalModelSettings.UnitS.time, "FluxPerArea")
+        Dim fluxUnit As String = GeneralDEF.UNITS.GetUnits(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, svDataSource.GlobalModelSettings.UnitType, svDataSource.GlobalModelSettings.UnitS.time, "FluxPerArea")
         Try
             dataStreamWriter = New System.IO.StreamWriter(fileFullName, False)
             If CurrentMethod = SNOW_PRECIPITATION_METHOD.Linear_Time_Data OrElse CurrentMethod = SNOW_PRECIPITATION_METHOD.Step_Time_Data Then
@@ -442,11 +442,11 @@ Namespace SVSFEModels.ClimateBC.Snow
     Public Sub ConvertUnit(oldUnit As GeneralDEF.UNIT_TYPE, oldTimeUnit As String, newUnit As GeneralDEF.UNIT_TYPE, newTimeUnit As String)
         If oldUnit = newUnit AndAlso oldTimeUnit = newTimeUnit Then Exit Sub
         If ConstantSnowEvent IsNot Nothing Then
-            ConstantSnowEvent = ConvertUnitsWithTime(SYMENIA_SOFTWARE.SVHEAT, "velocity", oldUnit, newUnit, oldTimeUnit, newTimeUnit, ConstantSnowEvent.Value)
+            ConstantSnowEvent = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "velocity", oldUnit, newUnit, oldTimeUnit, newTimeUnit, ConstantSnowEvent.Value)
         End If
 
         If Not SnowEventExpression Is Nothing AndAlso SnowEventExpression.Trim.Length > 0 Then
-            SnowEventExpression = "(" & SnowEventExpression & ")*" & ConvertUnitsWithTime(SYMENIA_SOFTWARE.SVHEAT, "velocity", oldUnit, newUnit, oldTimeUnit, newTimeUnit, 1)
+            SnowEventExpression = "(" & SnowEventExpression & ")*" & GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "velocity", oldUnit, newUnit, oldTimeUnit, newTimeUnit, 1)
         End If
 
         For Each instance In SnowEventData
@@ -574,7 +574,7 @@ Namespace SVSFEModels.ClimateBC.Snow
     ''' air temperature method also rebuilds the derived list.
     ''' </summary>
     Public Function Validate(ByVal climateBC As Climate.CBC) As Boolean
-        If CurrentMethod = SNOW_PRECIPITATION_METHOD.Uniform_Constant Then
+        If CurrentMethod = SNOW_PRECIPITATION_METHOD.Constant Then
             If ConstantSnowEvent Is Nothing Then Throw New NullReferenceException(GlobalSettings.Language.Translate("MissingConstantSnowPrecipitation"))
         ElseIf CurrentMethod = SNOW_PRECIPITATION_METHOD.Expression Then
             If SnowEventExpression Is Nothing Then Throw New NullReferenceException(GlobalSettings.Language.Translate("MissingExpressionForSnowPrecipitation"))

@@ -138,7 +138,7 @@ Namespace SVSFEModels.ClimateBC.Snow
     Public Sub SetConstantThermalConductivity(ByVal svDataSource As SYMENIAFrontEndModelSource)
         ' Sets the constant to 0.026, given per second, expressed in the model's unit system and
         ' time unit.
-        _thermalCoductivityConstant = ConvertUnitsWithTime(SYMENIA_SOFTWARE.SVHEAT, "conductivity", 1, svDataSource.GlobalModelSettings.UnitType, "s", svDataSource.GlobalModelSettings.UnitS.time, _defaultThermalConductivityConstant)
+        _thermalCoductivityConstant = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity", 1, svDataSource.GlobalModelSettings.UnitType, "s", svDataSource.GlobalModelSettings.UnitS.time, _defaultThermalConductivityConstant)
     End Sub
 
     Public Sub ConvertUnit(ByVal svDataSource As SYMENIAFrontEndModelSource, ByVal oldUnit As UNIT_TYPE, ByVal oldTimeUnit As String, ByVal newUnit As UNIT_TYPE, ByVal newTimeUnit As String)
@@ -147,13 +147,13 @@ Namespace SVSFEModels.ClimateBC.Snow
         If ThermalConductivityConstant IsNot Nothing Then
             ' The value passes through Single, so only about seven significant digits go into the
             ' conversion.
-            ThermalConductivityConstant = ConvertUnitsWithTime(SoftwareID, "conductivity", oldUnit, newUnit, oldTimeUnit, newTimeUnit, CSng(ThermalConductivityConstant.Value))
+            ThermalConductivityConstant = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity", oldUnit, newUnit, oldTimeUnit, newTimeUnit, CSng(ThermalConductivityConstant.Value))
         End If
 
         If Not ThermalConductivityExpression Is Nothing AndAlso ThermalConductivityExpression.Trim.Length > 0 Then
             ' Wraps rather than rewrites the expression, so each conversion adds one more
             ' "*factor".
-            ThermalConductivityExpression = "(" & ThermalConductivityExpression & ")*" & ConvertUnitsWithTime(SoftwareID, "conductivity", oldUnit, newUnit, oldTimeUnit, newTimeUnit, 1)
+            ThermalConductivityExpression = "(" & ThermalConductivityExpression & ")*" & GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity", oldUnit, newUnit, oldTimeUnit, newTimeUnit, 1)
         End If
 
         ' The Yen equation is converted whatever the current method, so switching to it later

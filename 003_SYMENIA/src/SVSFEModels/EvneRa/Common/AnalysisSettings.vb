@@ -353,7 +353,7 @@ Namespace SVSFEModels.EvneRa.Common
                 End If
             Next
 
-            If Me.blnAnalysisMethodSelected(Constant.METHOD_INDEX.Optimize) Then
+            If Me.blnAnalysisMethodSelected(Constant.TotalMethodNumber) Then
                 tempNumber += 1
             End If
             Return tempNumber

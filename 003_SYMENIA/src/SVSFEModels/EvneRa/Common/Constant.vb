@@ -356,6 +356,7 @@ Public Class Constant
         Power_Curve_1 = 16
         Power_Curve_2 = 17
         Hoek_Brown_Gen = 18
+        Fluid = 19
         Curved_Mohr_Coulomb = 20
         Anisotropic_Linear_1 = 21
         Anisotropic_Linear_2 = 22
@@ -387,6 +388,13 @@ Public Class Constant
         Kulhawy
         SAFE
         Sarma_NV
+    End Enum
+    ''' <summary>
+    ''' Strength function of a shear-normal (bedding or rock) direction: 0 is the Mohr-Coulomb strength function.
+    ''' </summary>
+    <Serializable>
+    Enum SHEAR_NORMAL_FUNCTION_TYPE
+        MOHR_COULOMB_STRENGTH = 0
     End Enum
     <Serializable>
     Enum NON_LINEAR_SHEARSTRENGTH_TYPE

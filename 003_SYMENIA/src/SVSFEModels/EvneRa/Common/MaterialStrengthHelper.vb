@@ -57,7 +57,7 @@ Namespace SVSFEModels.EvneRa.Common
 
             Major_PS.Clear()
             Minor_PS.Clear()
-            If IsValidDouble(HBG.UCS) = False OrElse IsValidDouble(HBG.s) = False OrElse IsValidDouble(HBG.mi) = False OrElse IsValidDouble(HBG.a) = False Then
+            If Validator.IsValidDouble(HBG.UCS) = False OrElse Validator.IsValidDouble(HBG.s) = False OrElse Validator.IsValidDouble(HBG.mi) = False OrElse Validator.IsValidDouble(HBG.a) = False Then
                 Exit Sub
             End If
 
@@ -113,7 +113,7 @@ Namespace SVSFEModels.EvneRa.Common
 
             ' This check runs before the output lists are cleared, so invalid parameters leave
             ' Shear_S and Normal_S with their previous contents.
-            If IsValidDouble(HBG.UCS) = False OrElse IsValidDouble(HBG.s) = False OrElse IsValidDouble(HBG.mi) = False OrElse IsValidDouble(HBG.a) = False Then
+            If Validator.IsValidDouble(HBG.UCS) = False OrElse Validator.IsValidDouble(HBG.s) = False OrElse Validator.IsValidDouble(HBG.mi) = False OrElse Validator.IsValidDouble(HBG.a) = False Then
                 Exit Sub
             End If
             Shear_S.Clear()
@@ -129,7 +129,7 @@ Namespace SVSFEModels.EvneRa.Common
                         x2 = calc_ss(Major_PS.Item(i), Minor_PS.Item(i), dp) 'Shear Stress
                         ' A pair is added only when both values pass IsValidDouble, so Shear_S and
                         ' Normal_S keep equal length.
-                        If IsValidDouble(x1) AndAlso IsValidDouble(x2) Then
+                        If Validator.IsValidDouble(x1) AndAlso Validator.IsValidDouble(x2) Then
                             Shear_S.Add(x2)
                             Normal_S.Add(x1)
                         End If
@@ -148,7 +148,7 @@ Namespace SVSFEModels.EvneRa.Common
 
             Major_PS.Clear()
             Minor_PS.Clear()
-            If IsValidDouble(HB.UCS) = False OrElse IsValidDouble(HB.s) = False OrElse IsValidDouble(HB.mi) = False Then
+            If Validator.IsValidDouble(HB.UCS) = False OrElse Validator.IsValidDouble(HB.s) = False OrElse Validator.IsValidDouble(HB.mi) = False Then
                 Exit Sub
             End If
 
@@ -200,7 +200,7 @@ Namespace SVSFEModels.EvneRa.Common
             Dim Minor_PS As List(Of Double) = New List(Of Double)
 
             ' As in Digi_HBG_Shear, invalid parameters leave the output lists unchanged.
-            If IsValidDouble(HB.UCS) = False OrElse IsValidDouble(HB.s) = False OrElse IsValidDouble(HB.mi) = False Then
+            If Validator.IsValidDouble(HB.UCS) = False OrElse Validator.IsValidDouble(HB.s) = False OrElse Validator.IsValidDouble(HB.mi) = False Then
                 Exit Sub
             End If
             Shear_S.Clear()
@@ -214,7 +214,7 @@ Namespace SVSFEModels.EvneRa.Common
                         dp = calc_dp(HB, Minor_PS.Item(i))
                         x1 = calc_ns(Major_PS.Item(i), Minor_PS.Item(i), dp) 'Normal Stress
                         x2 = calc_ss(Major_PS.Item(i), Minor_PS.Item(i), dp) 'Shear Stress
-                        If IsValidDouble(x1) AndAlso IsValidDouble(x2) Then
+                        If Validator.IsValidDouble(x1) AndAlso Validator.IsValidDouble(x2) Then
                             Shear_S.Add(x2)
                             Normal_S.Add(x1)
                         End If
@@ -233,7 +233,7 @@ Namespace SVSFEModels.EvneRa.Common
 
             SS.Clear()
             NS.Clear()
-            If IsValidDouble(BB.JRC) = False OrElse IsValidDouble(BB.JCS) = False OrElse IsValidDouble(BB.phir) = False Then
+            If Validator.IsValidDouble(BB.JRC) = False OrElse Validator.IsValidDouble(BB.JCS) = False OrElse Validator.IsValidDouble(BB.phir) = False Then
                 Exit Sub
             End If
 
@@ -284,7 +284,7 @@ Namespace SVSFEModels.EvneRa.Common
             SS.Clear()
             NS.Clear()
 
-            If IsValidDouble(mc.c) = False OrElse IsValidDouble(mc.Phai) = False Then
+            If Validator.IsValidDouble(mc.c) = False OrElse Validator.IsValidDouble(mc.Phai) = False Then
                 Exit Sub
             End If
 
@@ -321,7 +321,7 @@ Namespace SVSFEModels.EvneRa.Common
 
             SS.Clear()
             NS.Clear()
-            If IsValidDouble(pc1.c) = False OrElse IsValidDouble(pc1.a) = False OrElse IsValidDouble(pc1.b) = False Then
+            If Validator.IsValidDouble(pc1.c) = False OrElse Validator.IsValidDouble(pc1.a) = False OrElse Validator.IsValidDouble(pc1.b) = False Then
                 Exit Sub
             End If
 
@@ -351,7 +351,7 @@ Namespace SVSFEModels.EvneRa.Common
 
             SS.Clear()
             NS.Clear()
-            If IsValidDouble(pc2.c) = False OrElse IsValidDouble(pc2.a) = False OrElse IsValidDouble(pc2.b) = False OrElse IsValidDouble(pc2.d) = False Then
+            If Validator.IsValidDouble(pc2.c) = False OrElse Validator.IsValidDouble(pc2.a) = False OrElse Validator.IsValidDouble(pc2.b) = False OrElse Validator.IsValidDouble(pc2.d) = False Then
                 Exit Sub
             End If
 

@@ -90,16 +90,16 @@ Public Class Reinforcement
 
         systemType = svFEModelDataSource.SystemType
         regionInfoList = svFEModelDataSource.RegionInfoList
-        Dim pOnPolygon1 As Boolean = Geometry.PointInsideRegions(systemType, regionInfoList, p0.X, p0.Y)
-        Dim pOnPolygon2 As Boolean = Geometry.PointInsideRegions(svFEModelDataSource.SystemType, svFEModelDataSource.RegionInfoList, p1.X, p1.Y)
+        Dim pOnPolygon1 As Boolean = SYMENIAUtilities.Geometry.PointInsideRegions(systemType, regionInfoList, p0.X, p0.Y, 0, 0, False, False)
+        Dim pOnPolygon2 As Boolean = SYMENIAUtilities.Geometry.PointInsideRegions(svFEModelDataSource.SystemType, svFEModelDataSource.RegionInfoList, p1.X, p1.Y, 0, 0, False, False)
         If pOnPolygon1 = False AndAlso pOnPolygon2 = True Then
             'p0 outside, p1 inside
-            CurrentReinforcement.LinesList(0) = Geometry.LinePolygonIntersection_EvneRa(svFEModelDataSource, p0, p1, pOnPolygon1, pOnPolygon2)
+            CurrentReinforcement.LinesList(0) = SYMENIAUtilities.Geometry.LinePolygonIntersection_EvneRa(svFEModelDataSource, p0, p1, pOnPolygon1, pOnPolygon2)
         ElseIf pOnPolygon1 = True AndAlso pOnPolygon2 = True Then
             'both inside
         ElseIf (pOnPolygon1 = True AndAlso pOnPolygon2 = False) Then
             'p0 inside, p1 outside
-            CurrentReinforcement.LinesList(0) = Geometry.LinePolygonIntersection_EvneRa(svFEModelDataSource, p0, p1, pOnPolygon1, pOnPolygon2)
+            CurrentReinforcement.LinesList(0) = SYMENIAUtilities.Geometry.LinePolygonIntersection_EvneRa(svFEModelDataSource, p0, p1, pOnPolygon1, pOnPolygon2)
             ' The crossing becomes the first point and the original inside start the second, so in
             ' both trimmed cases the stored line runs from the boundary into the soil. p0 holds
             ' the value read before the list was changed.
@@ -131,9 +131,9 @@ Public Class Reinforcement
 
         Dim p0_intersect As Boolean = False
         Dim regionIndex0, regionIndex1 As Integer
-        Dim p0_Insidepolygon1 As Boolean = Geometry.PointInsideRegions(svFEModelDataSource.SystemType, svFEModelDataSource.RegionInfoList, p0.X, p0.Y, regionIndex0, , p0_intersect)
+        Dim p0_Insidepolygon1 As Boolean = SYMENIAUtilities.Geometry.PointInsideRegions(svFEModelDataSource.SystemType, svFEModelDataSource.RegionInfoList, p0.X, p0.Y, regionIndex0, 0, p0_intersect, False)
         Dim p1_intersect As Boolean = False
-        Dim p1_Insidepolygon1 As Boolean = Geometry.PointInsideRegions(svFEModelDataSource.SystemType, svFEModelDataSource.RegionInfoList, p1.X, p1.Y, regionIndex1, , p1_intersect)
+        Dim p1_Insidepolygon1 As Boolean = SYMENIAUtilities.Geometry.PointInsideRegions(svFEModelDataSource.SystemType, svFEModelDataSource.RegionInfoList, p1.X, p1.Y, regionIndex1, 0, p1_intersect, False)
         If p0_Insidepolygon1 OrElse p1_Insidepolygon1 Then
             ' Regions and their polygons are scanned from last to first; since the distance tests
             ' are strict, the first crossing found keeps its place on a tie.
@@ -149,7 +149,7 @@ Public Class Reinforcement
                         inter_x3 = pNextLine.X
                         inter_y3 = pNextLine.Y
                         pNextLine.LineSelected = False
-                        Dim blnIntersected As Boolean = Geometry.LineLine2DIntersected(p0.X, p0.Y, p1.X, p1.Y, cx, cy, inter_x3, inter_y3, inter_x3, inter_y3)
+                        Dim blnIntersected As Boolean = SYMENIAUtilities.Geometry.LineLine2DIntersected(p0.X, p0.Y, p1.X, p1.Y, cx, cy, inter_x3, inter_y3, inter_x3, inter_y3)
                         If blnIntersected = True Then
                             Dim blnFind As Boolean = False
                             'reinforcement intersect to soil boundary
@@ -223,12 +223,12 @@ Public Class Reinforcement
                                 ' The winding is worked out once and cached on the polygon; 0
                                 ' means not yet known.
                                 If pPolygon.pointsDirection = 0 Then
-                                    pPolygon.pointsDirection = Geometry.TestPolygonCCWorCW(pPolygon.nVertex, pPolygon.pVertex)
+                                    pPolygon.pointsDirection = SYMENIAUtilities.Geometry.TestPolygonCCWorCW(pPolygon.nVertex, pPolygon.pVertex)
                                 End If
                                 ' Edges are always read in clockwise order, so an edge's angle
                                 ' does not depend on the order in which the polygon's vertices
                                 ' were entered.
-                                If pPolygon.pointsDirection = Geometry.POINTS_DIRECTION.CW Then
+                                If pPolygon.pointsDirection = SYMENIAUtilities.Geometry.POINTS_DIRECTION.CW Then
                                     point_Start = li
                                     point_END = (li + 1) Mod (pPolygon.nVertex)
                                 Else
@@ -252,9 +252,9 @@ Public Class Reinforcement
                     Dim pCircle As OneRegionCircle = soilRegion.CircleList.Item(ci)
                     ' A point on the circle counts as inside, so a line ending on the circle is
                     ' treated like one ending inside it.
-                    Dim blnStart_InCircle As Boolean = Geometry.PointInsideCircle(pCircle.point0.X, pCircle.point0.Y, pCircle.radius, pmj.X, pmj.Y) OrElse Geometry.IsPointOnCircle(New Geometry.Vector2d(pmj.X, pmj.Y), New Geometry.Vector2d(pCircle.point0.X, pCircle.point0.Y), pCircle.radius)
-                    Dim blnEnd_InCircle As Boolean = Geometry.PointInsideCircle(pCircle.point0.X, pCircle.point0.Y, pCircle.radius, pmj1.X, pmj1.Y) OrElse Geometry.IsPointOnCircle(New Geometry.Vector2d(pmj1.X, pmj1.Y), New Geometry.Vector2d(pCircle.point0.X, pCircle.point0.Y), pCircle.radius)
-                    Dim cInterpoints As List(Of OneRegionPoint) = Geometry.LineWithCircleGeometryIntersection(pCircle, pmj, pmj1)
+                    Dim blnStart_InCircle As Boolean = SYMENIAUtilities.Geometry.PointInsideCircle(pCircle.point0.X, pCircle.point0.Y, pCircle.radius, pmj.X, pmj.Y) OrElse SYMENIAUtilities.Geometry.IsPointOnCircle(New SVCommon.Geometry.Vector2d(pmj.X, pmj.Y), New SVCommon.Geometry.Vector2d(pCircle.point0.X, pCircle.point0.Y), pCircle.radius)
+                    Dim blnEnd_InCircle As Boolean = SYMENIAUtilities.Geometry.PointInsideCircle(pCircle.point0.X, pCircle.point0.Y, pCircle.radius, pmj1.X, pmj1.Y) OrElse SYMENIAUtilities.Geometry.IsPointOnCircle(New SVCommon.Geometry.Vector2d(pmj1.X, pmj1.Y), New SVCommon.Geometry.Vector2d(pCircle.point0.X, pCircle.point0.Y), pCircle.radius)
+                    Dim cInterpoints As List(Of OneRegionPoint) = SYMENIAUtilities.Geometry.LineWithCircleGeometryIntersection(pCircle, pmj, pmj1)
                     Dim pIntersection As OneRegionPoint = Nothing
                     For Each pPoint As OneRegionPoint In cInterpoints
                         Dim dstr As Double = Math.Sqrt((pmj1.X - pmj.X) * (pmj1.X - pmj.X) + (pmj1.Y - pmj.Y) * (pmj1.Y - pmj.Y))
@@ -548,7 +548,7 @@ Public Class Reinforcement
         Select Case CurrentReinforcement.SpaceIndex
             Case Slope_DEF.REINFORCEMENT_SPACE.BOUNDARY
                 For d = 0 To len + d1 Step CurrentReinforcement.Distance
-                    Geometry.GetSlopeOnePoint_distance(p0, p1, d, xs, ys)
+                    SYMENIAUtilities.Geometry.GetSlopeOnePoint_distance(p0, p1, d, xs, ys)
                     p2.X = xs : p2.Y = ys
                     ' p2 serves as both ends, so the pattern length must be passed; the distance
                     ' from p2 to itself is zero.

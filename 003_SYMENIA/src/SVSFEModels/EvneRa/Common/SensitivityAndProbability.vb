@@ -538,7 +538,7 @@ Namespace SVSFEModels.EvneRa.Common
             Return Points
         End Function
 
-        Public Overrides ReadOnly Property EntityTypeName As String Implements IGeometry3.EntityTypeName
+        Public Overrides ReadOnly Property EntityTypeName As String
             Get
                 Return TypeName
             End Get

@@ -246,7 +246,7 @@ Namespace SVSFEModels.EvneRa.Common
             End Set
         End Property
 
-        Public Sub Accept(ByVal visitor As Visitor) Implements SYMENIA.SVSFEModels.Materials.AcceptsVisitors.Accept
+        Public Sub Accept(ByVal visitor As SYMENIA.SVSFEModels.Materials.Visitor) Implements SYMENIA.SVSFEModels.Materials.AcceptsVisitors.Accept
             visitor.Visit(Me)
         End Sub
 

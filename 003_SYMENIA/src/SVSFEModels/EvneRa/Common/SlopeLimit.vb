@@ -33,7 +33,7 @@ Public Class SlopeLimit
             ' GroundSurfaceEdgeList holds 1-based edge numbers, while EdgeList is 0-based.
             edgeIndex = GroundSurfaceEdgeList(i) - 1
             mEdge = EdgeList(edgeIndex)
-            If mEdge.Position = GeneralDEF.EDGE_POSITION.EXTERIOR Then
+            If mEdge.Position = GeneralDEF.EDGE_POSITION.Upper Then
                 p1 = mEdge.Point1
                 p2 = mEdge.Point2
 
@@ -109,7 +109,7 @@ Public Class SlopeLimit
         For i = 0 To GroundSurfaceEdgeList.Count - 1
             edgeIndex = GroundSurfaceEdgeList(i) - 1
             checkedEdge = EdgeList(edgeIndex)
-            If checkedEdge.Position = GeneralDEF.EDGE_POSITION.EXTERIOR Then
+            If checkedEdge.Position = GeneralDEF.EDGE_POSITION.Upper Then
                 p1 = checkedEdge.Point1
                 p2 = checkedEdge.Point2                        'surface edge is defined counter clockwise and at y = y coordinate
 
@@ -219,7 +219,7 @@ Public Class SlopeLimit
     ''' <param name="ShowMessage">True indicates that a modal dialog will be shown to notify the user that input coordinates are incorrect</param>
     ''' <returns></returns>
     ''' <remarks>This method is only useful for 2D models</remarks>
-    Public Shared Function ValidateSlopeLimitData(ByVal theSource As SYMENIAFrontEndModelSource, ByVal ShowMessage As Boolean) As Boolean
+    Public Shared Function ValidateSlopeLimitData(ByVal theSource As SYMENIAFrontEndModelSource, Optional ByVal ShowMessage As Boolean = False) As Boolean
         ' No 2D checks apply to 3D models, which are always reported valid here.
         If theSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then Return True
 
@@ -396,7 +396,7 @@ Public Class SlopeLimit
     ''' <param name="pointIndex"></param>
     ''' <returns></returns>
     ''' <remarks>This method is only valid for 2D models. pointIndex = 0: firstPtL, 1: firstPtR, 2: SecondPtL, 3: SecondPtR</remarks>
-    Public Shared Function CalculateSlopeLimitCoord(ByVal SlopeLimit As Slope_DEF.SlopeLimit, ByVal GroundSurfaceEdgeList As List(Of Integer), ByVal EdgeList As List(Of GeneralDEF.Edge), ByVal pointIndex As Integer) As Boolean
+    Public Shared Function CalculateSlopeLimitCoord(ByVal SlopeLimit As Slope_DEF.SlopeLimit, ByVal GroundSurfaceEdgeList As List(Of Integer), ByVal EdgeList As List(Of GeneralDEF.Edge), Optional ByVal pointIndex As Integer = -1) As Boolean
         Dim blnDone As Boolean
         Dim blnIsVertical As Boolean
         Dim y As Double

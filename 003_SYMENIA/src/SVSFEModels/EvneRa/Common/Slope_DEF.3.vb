@@ -63,7 +63,7 @@ Namespace SVSFEModels.EvneRa.Common
                     ' The factor applies only when a design standard other than None is chosen.
                     ' For example, 0.2 with F_Seismic 1.5 gives 0.3. When objEuroCode is Nothing,
                     ' the raw value is used.
-                    If objEuroCode IsNot Nothing AndAlso objEuroCode.DesignStardard <> Eurocode7.EDesignStandard.None Then
+                    If objEuroCode IsNot Nothing AndAlso objEuroCode.DesignStardard <> Eurocode7.DESIGN_STANDARD.None Then
                         Return SeismicCoefficient_H * objEuroCode.F_Seismic
                     Else
                         Return SeismicCoefficient_H
@@ -76,7 +76,7 @@ Namespace SVSFEModels.EvneRa.Common
             Public Function Seismic_V(ByVal objEuroCode As Eurocode7) As Double
                 ' Unlike Seismic_H, the vertical coefficient does not check
                 ' blnUseConstantPseudoStatic. It is returned, scaled or not, in either mode.
-                If objEuroCode IsNot Nothing AndAlso objEuroCode.DesignStardard <> Eurocode7.EDesignStandard.None Then
+                If objEuroCode IsNot Nothing AndAlso objEuroCode.DesignStardard <> Eurocode7.DESIGN_STANDARD.None Then
                     Return _SeismicCoefficient_V * objEuroCode.F_Seismic
                 Else
                     Return _SeismicCoefficient_V
@@ -87,7 +87,7 @@ Namespace SVSFEModels.EvneRa.Common
             Public Function Seismic_Kh0(ByVal objEuroCode As Eurocode7) As Double
                 ' Kh0 counts only in spectral pseudo-static mode. Otherwise it is 0.
                 If blnUseSpectralPseudoStatic Then
-                    If objEuroCode IsNot Nothing AndAlso objEuroCode.DesignStardard <> Eurocode7.EDesignStandard.None Then
+                    If objEuroCode IsNot Nothing AndAlso objEuroCode.DesignStardard <> Eurocode7.DESIGN_STANDARD.None Then
                         Return sngKh0 * objEuroCode.F_Seismic
                     Else
                         Return sngKh0

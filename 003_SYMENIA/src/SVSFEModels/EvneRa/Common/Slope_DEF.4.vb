@@ -14,10 +14,10 @@ Partial Class Slope_DEF
             commonSettings.blnValid = False
             ' The line is valid when at least one endpoint is inside the regions; the jump skips
             ' setting it valid only when both are outside.
-            If PointInsideRegions(svDataSource.SystemType,
+            If SYMENIAUtilities.Geometry.PointInsideRegions(svDataSource.SystemType,
                                   svDataSource.RegionInfoList,
                                   p1.X, p1.Y, -1, -1, False, False) = False Then
-                If PointInsideRegions(svDataSource.SystemType,
+                If SYMENIAUtilities.Geometry.PointInsideRegions(svDataSource.SystemType,
                                       svDataSource.RegionInfoList,
                                       p2.X, p2.Y, -1, -1, False, False) = False Then
 
@@ -72,7 +72,7 @@ skipTest:
             Dim i As Integer
             ' Only the first nVertex entries are treated as vertices, even if pVertex is longer.
             For i = 0 To nVertex - 1
-                If PointInsideRegions(svDataSource.SystemType,
+                If SYMENIAUtilities.Geometry.PointInsideRegions(svDataSource.SystemType,
                                       svDataSource.RegionInfoList,
                                       pVertex(i).X, pVertex(i).Y, -1, -1, False, False) = True Then
 
@@ -150,7 +150,7 @@ skipTest:
 
             Dim i As Integer
             For i = 0 To 3
-                If PointInsideRegions(svDataSource.SystemType,
+                If SYMENIAUtilities.Geometry.PointInsideRegions(svDataSource.SystemType,
                                       svDataSource.RegionInfoList,
                                       pVertex(i).X, pVertex(i).Y, -1, -1, False, False) = True Then
                     commonSettings.blnValid = True
@@ -158,7 +158,7 @@ skipTest:
                 End If
             Next i
             '  Also validate block as "Convex"
-            If TestPolygonConvex(4, pVertex) <> POLYGON_TYPE.CONVEX Then
+            If SYMENIAUtilities.Geometry.TestPolygonConvex(4, pVertex) <> POLYGON_TYPE.CONVEX Then
                 commonSettings.blnValid = False
             End If
             If commonSettings.blnValid = False Then

@@ -12,14 +12,14 @@ Partial Public Class Slope_DEF
         'Kriging data here
 
         ' Points (For Kriging)
-        <Xml.Serialization.XmlIgnore()>
-        Public pVertex() As SVCommon.Geometry.SIMPLE_3D_POINT_D
+'        <Xml.Serialization.XmlIgnore()>
+'        Public pVertex() As SVCommon.Geometry.SIMPLE_3D_POINT_D
         ''' <summary>
         ''' Not serialized, so pVertex and pUw must be filled again before interpolation after
         ''' loading.
         ''' </summary>
-        <Xml.Serialization.XmlIgnore()>
-        Public pUw() As Double
+'        <Xml.Serialization.XmlIgnore()>
+'        Public pUw() As Double
 
         ' Kriging parameters
 
@@ -30,13 +30,13 @@ Partial Public Class Slope_DEF
         ''' Mesh values, mesh coordinates and the 3D grid are not serialized and must be supplied
         ''' before calculation.
         ''' </summary>
-        <Xml.Serialization.XmlIgnore()>
-        Public MeshPointValues As List(Of Double)
-        <Xml.Serialization.XmlIgnore()>
-        Public MeshCoordinates As SVCommon.Geometry.Polygon2d
+'        <Xml.Serialization.XmlIgnore()>
+'        Public MeshPointValues As List(Of Double)
+'        <Xml.Serialization.XmlIgnore()>
+'        Public MeshCoordinates As SVCommon.Geometry.Polygon2d
 
-        <Xml.Serialization.XmlIgnore()>
-        Public gridPointValues_3D(,,) As Double
+'        <Xml.Serialization.XmlIgnore()>
+'        Public gridPointValues_3D(,,) As Double
 
 
         ''' <summary>

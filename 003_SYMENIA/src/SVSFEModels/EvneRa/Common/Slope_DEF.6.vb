@@ -10,12 +10,12 @@ Namespace SVSFEModels.EvneRa.Common
 
         Partial Public Class FullySpecified_Surface
 
-            <XmlIgnore()>
-            Public Selected As Boolean
+'            <XmlIgnore()>
+'            Public Selected As Boolean
 
-            <XmlArray("Points")>
-            <XmlArrayItem("P")>
-            Public pVertex() As SIMPLE_2D_POINT_D
+'            <XmlArray("Points")>
+'            <XmlArrayItem("P")>
+'            Public pVertex() As SIMPLE_2D_POINT_D
 
             ''' <summary>
             ''' Replaces any previous vertices with the given points, each unselected, and marks the

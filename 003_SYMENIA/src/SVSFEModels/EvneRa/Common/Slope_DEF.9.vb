@@ -162,7 +162,7 @@ Namespace SVSFEModels.EvneRa.Common
 
     <Serializable()>
     Public Class Slope_Soil
-        Implements AcceptsVisitors
+        Implements SYMENIA.SVSFEModels.Materials.AcceptsVisitors
 
         Private _svmContainsCandPhi As Boolean = False
         Private _ci As Double = 1       '(kPa) cohesion intercept
@@ -345,7 +345,7 @@ Namespace SVSFEModels.EvneRa.Common
             End If
         End Sub
 
-        Public Sub Accept(ByVal visitor As SYMENIA.SVSFEModels.Materials.Visitor) Implements AcceptsVisitors.Accept
+        Public Sub Accept(ByVal visitor As SYMENIA.SVSFEModels.Materials.Visitor) Implements SYMENIA.SVSFEModels.Materials.AcceptsVisitors.Accept
             visitor.Visit(Me)
         End Sub
 

@@ -14,8 +14,8 @@ Namespace SVSFEModels.EvneRa.Common
 ''' </summary>
 Public Class TrialSlipReader
 
-    Public Groups3d As New List(Of (Integer, List(Of OneSlipSurface_3D)))
-    Public Groups2d As New List(Of (Integer, List(Of OneSlipSurface)))
+    Public Groups3d As New List(Of (Integer, List(Of Slope_DEF.OneSlipSurface_3D)))
+    Public Groups2d As New List(Of (Integer, List(Of Slope_DEF.OneSlipSurface)))
 
 
     Private fpath As String
@@ -91,12 +91,12 @@ Public Class TrialSlipReader
     ''' Fields are read in a fixed order that must match the writer. Most values are deltas from the
     ''' previous surface in the group, so one misread field corrupts every surface after it.
     ''' </summary>
-    Private Function Read3dGroup() As (Integer, List(Of OneSlipSurface_3D))
+    Private Function Read3dGroup() As (Integer, List(Of Slope_DEF.OneSlipSurface_3D))
         Dim groupId As Integer = reader.ReadInt32()
         Dim totalSlipsInGroup As Integer = reader.ReadInt32()
-        Dim group As New List(Of OneSlipSurface_3D)(totalSlipsInGroup) 'Allocate complete list
+        Dim group As New List(Of Slope_DEF.OneSlipSurface_3D)(totalSlipsInGroup) 'Allocate complete list
 
-        Dim last As New OneSlipSurface_3D
+        Dim last As New Slope_DEF.OneSlipSurface_3D
         Dim lastElli As New Slope_DEF.Ellipsoid
 
         ''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -107,12 +107,12 @@ Public Class TrialSlipReader
         Dim testBit As Byte = &H1
 
         For i As Integer = 0 To totalSlipsInGroup - 1
-            Dim surf As New OneSlipSurface_3D
+            Dim surf As New Slope_DEF.OneSlipSurface_3D
 
             ''' Assign an Asume Previous Slip Circle '''
             ''' Use a baseline circle every few circles '''
             If needReset OrElse i Mod 50 = 0 Then
-                last = New OneSlipSurface_3D
+                last = New Slope_DEF.OneSlipSurface_3D
                 lastElli = New Slope_DEF.Ellipsoid
                 needReset = False
             End If
@@ -246,10 +246,10 @@ Public Class TrialSlipReader
             If hasSingleWedges Then
                 ' Wedge values are stored as absolute values, not deltas.
                 Dim totalWedges = ReadInt()
-                surf.WedgeList = New List(Of Wedge)(totalWedges)
+                surf.WedgeList = New List(Of Slope_DEF.Wedge)(totalWedges)
 
                 For k As Integer = 0 To totalWedges - 1
-                    Dim wedge As New Wedge
+                    Dim wedge As New Slope_DEF.Wedge
 
                     wedge.A = ReadFloat()
                     wedge.B = ReadFloat()
@@ -278,12 +278,12 @@ Public Class TrialSlipReader
         Return (groupId, group)
     End Function
 
-    Private Function Read2dGroup() As (Integer, List(Of OneSlipSurface))
+    Private Function Read2dGroup() As (Integer, List(Of Slope_DEF.OneSlipSurface))
         Dim groupId As Integer = reader.ReadInt32()
         Dim totalSlipsInGroup As Integer = reader.ReadInt32()
-        Dim group As New List(Of OneSlipSurface)(totalSlipsInGroup) 'Allocate complete list
+        Dim group As New List(Of Slope_DEF.OneSlipSurface)(totalSlipsInGroup) 'Allocate complete list
 
-        Dim last As New OneSlipSurface
+        Dim last As New Slope_DEF.OneSlipSurface
 
         ''''''''''''''''''''''''''''''''''''''''''''''''''
         ''''''''''' Define Data Mask ''''''''''''''
@@ -293,12 +293,12 @@ Public Class TrialSlipReader
         Dim testBit As Byte = &H1
 
         For i As Integer = 0 To totalSlipsInGroup - 1
-            Dim surf As New OneSlipSurface
+            Dim surf As New Slope_DEF.OneSlipSurface
 
             ''' Assign an Asume Previous Slip Circle '''
             ''' Use a baseline circle every few circles '''
             If needReset OrElse i Mod 50 = 0 Then
-                last = New OneSlipSurface
+                last = New Slope_DEF.OneSlipSurface
                 needReset = False
             End If
 

@@ -39,12 +39,12 @@ Namespace SVSFEModels.EvneRa.S2D
             'Start with the first and the last polyline. If the point is on top of the top polyline or at the bottom of the bottom one return the angle of those polylines
             If GetElevationAndAngleOnPolylineGivenX(materialPolylines.First(), x, curEle, curAngle) = True AndAlso y <= curEle Then
                 'The angle shall be return for all lines with the same X
-                result = DirectCast(ToDegreesFromRadians(Math.Atan(curAngle)), Double)
+                result = CDbl(ToDegreesFromRadians(Math.Atan(curAngle)))
             ElseIf GetElevationAndAngleOnPolylineGivenX(materialPolylines.Last(), x, curEle, curAngle) = True AndAlso y >= curEle Then
                 ' A point at or below the first polyline takes the first polyline's angle, and a
                 ' point at or above the last polyline takes the last one's. If the first polyline
                 ' does not cover x, only the last check can apply.
-                result = DirectCast(ToDegreesFromRadians(Math.Atan(curAngle)), Double)
+                result = CDbl(ToDegreesFromRadians(Math.Atan(curAngle)))
             Else
                 'Now the point lies inside of the layers or the x coordinate does not intersect all the polylines. Start stepping from the top.
                 Dim i As Integer

@@ -125,7 +125,7 @@ Public Class Circle
             'If pt1-pt2 is vertical and pt2-pt3 is horizontal, the center is the middle of pt1 and pt3
             m_Center.X = 0.5 * (pt2.X + pt3.X)
             m_Center.Y = 0.5 * (pt1.Y + pt2.Y)
-            m_dRadius = DistanceBetween2Points(m_Center, pt1)
+            m_dRadius = SYMENIAUtilities.Geometry.DistanceBetween2Points(m_Center, pt1)
             Return m_dRadius
         Else
             Dim k1 As Double = dy1 / dx1
@@ -139,7 +139,7 @@ Public Class Circle
                 m_Center.X = (k1 * k2 * (pt1.Y - pt3.Y) + k2 * (pt1.X + pt2.X) - k1 * (pt2.X + pt3.X)) / (2.0# * (k2 - k1))
                 m_Center.Y = -1.0# * (m_Center.X - (pt1.X + pt2.X) / 2.0#) / k1 + (pt1.Y + pt2.Y) / 2.0#
                 ' The radius is the distance between center point to the first point
-                m_dRadius = DistanceBetween2Points(m_Center, pt1)
+                m_dRadius = SYMENIAUtilities.Geometry.DistanceBetween2Points(m_Center, pt1)
                 Return m_dRadius
             End If
         End If

@@ -61,7 +61,7 @@ Public Class Geometry
     ''' falls back to the single-X overload at the midpoint. outPutEdge is overwritten on every
     ''' pass, so after a False result it holds the last edge examined.
     ''' </summary>
-    Public Shared Function Get_anUpperEdge_from_BoundaryEdges(ByVal x1 As Double, ByVal x2 As Double, ByVal theSource As SYMENIAFrontEndModelSource, ByRef outPutEdge As Edge) As Boolean
+    Public Shared Function Get_anUpperEdge_from_BoundaryEdges(ByVal x1 As Double, ByVal x2 As Double, ByVal theSource As SYMENIAFrontEndModelSource, ByRef outPutEdge As GeneralDEF.Edge) As Boolean
         Dim i As Integer
         For i = 0 To theSource.GroundSurfaceEdgeList.Count - 1
             ' GroundSurfaceEdgeList holds 1-based edge numbers, hence the − 1 when indexing
@@ -89,7 +89,7 @@ Public Class Geometry
     ''' [min, max) ranges of its ends; a vertical edge matches when x is within 0.001 and y is in
     ''' range. Falls back to the X-only search.
     ''' </summary>
-    Public Shared Function Get_anUpperEdge_from_BoundaryEdges_aPoint(ByVal x As Double, ByVal y As Double, ByVal theSource As SYMENIAFrontEndModelSource, ByRef outPutEdge As Edge) As Boolean
+    Public Shared Function Get_anUpperEdge_from_BoundaryEdges_aPoint(ByVal x As Double, ByVal y As Double, ByVal theSource As SYMENIAFrontEndModelSource, ByRef outPutEdge As GeneralDEF.Edge) As Boolean
         For i = 0 To theSource.GroundSurfaceEdgeList.Count - 1
             outPutEdge = theSource.EdgeList(theSource.GroundSurfaceEdgeList(i) - 1)
             If outPutEdge.Position <> EDGE_POSITION.Lower Then
@@ -113,7 +113,7 @@ Public Class Geometry
     ''' holds x. With no match the result is False, and outPutEdge holds the last edge examined, or
     ''' is untouched when the list is empty.
     ''' </summary>
-    Public Shared Function Get_anUpperEdge_from_BoundaryEdges(ByVal x As Double, ByVal theSource As SYMENIAFrontEndModelSource, ByRef outPutEdge As Edge) As Boolean
+    Public Shared Function Get_anUpperEdge_from_BoundaryEdges(ByVal x As Double, ByVal theSource As SYMENIAFrontEndModelSource, ByRef outPutEdge As GeneralDEF.Edge) As Boolean
         For i = 0 To theSource.GroundSurfaceEdgeList.Count - 1
             outPutEdge = theSource.EdgeList(theSource.GroundSurfaceEdgeList(i) - 1)
             If outPutEdge.Position <> EDGE_POSITION.Lower Then
@@ -130,7 +130,7 @@ Public Class Geometry
     ''' matter. An edge whose end X values differ by less than calculate_error gives 90. Errors are
     ''' shown in a dialog rather than raised.
     ''' </summary>
-    Public Shared Function Edge_Angle(ByVal anEdge As Edge) As Double
+    Public Shared Function Edge_Angle(ByVal anEdge As GeneralDEF.Edge) As Double
         Try
             If Math.Abs(anEdge.Point1.X - anEdge.Point2.X) < Common.Constant.calculate_error Then
                 Edge_Angle = 90
@@ -149,13 +149,13 @@ Public Class Geometry
     ''' Point1, others from Point1 to Point2, so flipping the flag changes the result by 180.
     ''' Example: aPoint (0,0) and bPoint (−1,1) give 180 − 45 = 135.
     ''' </summary>
-    Public Shared Function Edge_Angle_new(ByVal anEdge As Edge) As Double
+    Public Shared Function Edge_Angle_new(ByVal anEdge As GeneralDEF.Edge) As Double
         Try
 
             Dim tempAngle As Double
             Dim aPoint As SVCommon.Geometry.SIMPLE_2D_POINT_D
             Dim bPoint As SVCommon.Geometry.SIMPLE_2D_POINT_D
-            If anEdge.PointsDirection = SYMENIAUtilities.Geometry.POINTS_DIRECTION.CW OrElse anEdge.PointsDirection = SYMENIAUtilities.Geometry.POINTS_DIRECTION.Uncertain Then
+            If anEdge.PointsDirection = SYMENIAUtilities.Geometry.POINTS_DIRECTION.CW OrElse anEdge.PointsDirection = SYMENIAUtilities.Geometry.POINTS_DIRECTION.NULL Then
                 aPoint = anEdge.Point2
                 bPoint = anEdge.Point1
             Else
@@ -242,7 +242,7 @@ Public Class Geometry
     ''' </summary>
     Public Shared Sub findExtremes(ByVal theSource As SYMENIAFrontEndModelSource, ByVal aMass As SlidingMass2D, ByVal projX As List(Of Double), ByVal dblEqualLimit As Double, ByVal blnSarma As Boolean)
         Dim i As Integer
-        Dim anEdge As Edge
+        Dim anEdge As GeneralDEF.Edge
         '1. find extremes with edges
         If Not blnSarma Then
             For Each i In theSource.GroundSurfaceEdgeList
@@ -388,7 +388,7 @@ Public Class Geometry
     ''' </summary>
     Private Shared Sub getExtremesWithCircularSlipSuface(ByVal theSource As SYMENIAFrontEndModelSource, ByVal aMass As SlidingMass2D, ByVal projX As List(Of Double), ByVal blnSarma As Boolean)
         Dim i, j, count As Integer
-        Dim anEdge As Edge
+        Dim anEdge As GeneralDEF.Edge
 
         Dim ps As SVCommon.Geometry.SIMPLE_2D_POINT_D
         Dim pe As SVCommon.Geometry.SIMPLE_2D_POINT_D
@@ -436,8 +436,8 @@ Public Class Geometry
                 Dim oneFeauturePiezo As OneFeature = theSource.Piezoline2DInfoList(i)
                 If oneFeauturePiezo.Polyline.nVertex > 1 Then
                     For j = 0 To oneFeauturePiezo.Polyline.nVertex - 2
-                        ps = oneFeauturePiezo.Polyline.pVertex(j).ToSimple2DPoint
-                        pe = oneFeauturePiezo.Polyline.pVertex(j + 1).ToSimple2DPoint
+                        ps = oneFeauturePiezo.Polyline.pVertex(j).ToSimple2DPointD
+                        pe = oneFeauturePiezo.Polyline.pVertex(j + 1).ToSimple2DPointD
                         SYMENIAUtilities.Geometry.LineSegmentCircleIntersected(ps.X, ps.Y, pe.X, pe.Y, aMass.RotationCenter.X, aMass.RotationCenter.Y, _
                         aMass.SlipRadius, pt1.X, pt1.Y, pt2.X, pt2.Y, count)
                         If count = 1 Then
@@ -456,8 +456,8 @@ Public Class Geometry
                 Dim oneFeauture As OneFeature = theSource.WaterTable2DInfoList(i)
                 If oneFeauture.Polyline.nVertex > 1 Then
                     For j = 0 To oneFeauture.Polyline.nVertex - 2
-                        ps = oneFeauture.Polyline.pVertex(j).ToSimple2DPoint
-                        pe = oneFeauture.Polyline.pVertex(j + 1).ToSimple2DPoint
+                        ps = oneFeauture.Polyline.pVertex(j).ToSimple2DPointD
+                        pe = oneFeauture.Polyline.pVertex(j + 1).ToSimple2DPointD
                         SYMENIAUtilities.Geometry.LineSegmentCircleIntersected(ps.X, ps.Y, pe.X, pe.Y, aMass.RotationCenter.X, aMass.RotationCenter.Y, _
                         aMass.SlipRadius, pt1.X, pt1.Y, pt2.X, pt2.Y, count)
                         If count = 1 Then
@@ -483,7 +483,7 @@ Public Class Geometry
         Dim i, j As Integer
         Dim aFullySlipsurface As Common.Slope_DEF.FullySpecified_Surface
         aFullySlipsurface = aMass.aFullySpecifiedSurface
-        Dim anEdge As Edge
+        Dim anEdge As GeneralDEF.Edge
         '1) extreames with Edge and Line
         Dim pt_ret As SVCommon.Geometry.SIMPLE_2D_POINT_D
         Dim pt3 As SVCommon.Geometry.SIMPLE_2D_POINT_D
@@ -618,7 +618,7 @@ Public Class Geometry
             aFeature = theSource.Piezoline2DInfoList(i)
 
             For j = 0 To aFeature.Polyline.nVertex - 1
-                aPt = aFeature.Polyline.pVertex(j).ToSimple2DPoint
+                aPt = aFeature.Polyline.pVertex(j).ToSimple2DPointD
                 If aPoint_is_Within_SlipSurface(aPt, aMass) Then projX.Add(aPt.X)
             Next j
         Next i
@@ -626,7 +626,7 @@ Public Class Geometry
         For i = 0 To theSource.WaterTable2DInfoList.Count - 1
             aFeature = theSource.WaterTable2DInfoList(i)
             For j = 0 To aFeature.Polyline.nVertex - 1
-                aPt = aFeature.Polyline.pVertex(j).ToSimple2DPoint
+                aPt = aFeature.Polyline.pVertex(j).ToSimple2DPointD
                 If aPoint_is_Within_SlipSurface(aPt, aMass) Then projX.Add(aPt.X)
             Next j
         Next i
@@ -661,7 +661,7 @@ Public Class Geometry
     ''' between them in ascending Y. lengthList(i) is the distance from point i to point i + 1, so
     ''' it has one entry fewer than the list.
     ''' </summary>
-    Public Shared Function IntersectedPointsWithInnerEdges(ByVal edgeList As List(Of Edge), ByVal pb As SVCommon.Geometry.SIMPLE_2D_POINT_D, _
+    Public Shared Function IntersectedPointsWithInnerEdges(ByVal edgeList As List(Of GeneralDEF.Edge), ByVal pb As SVCommon.Geometry.SIMPLE_2D_POINT_D, _
                                                         ByVal pt As SVCommon.Geometry.SIMPLE_2D_POINT_D, ByRef lengthList As List(Of Double)) As List(Of SVCommon.Geometry.SIMPLE_2D_POINT_D)
         '************************************************************************************************************
         '* Purpose: Find the intersect points within the catchment region and its length.
@@ -674,7 +674,7 @@ Public Class Geometry
         '       lengthList: All the Intersected Points's length List
         '************************************************************************************************************
         Dim i As Integer
-        Dim anEdge As Edge
+        Dim anEdge As GeneralDEF.Edge
         Dim ep As SVCommon.Geometry.SIMPLE_2D_POINT_D
         Dim IntersectedPoints As List(Of SVCommon.Geometry.SIMPLE_2D_POINT_D) = New List(Of SVCommon.Geometry.SIMPLE_2D_POINT_D)
         'now we have clear boundaries on the left and right, we can add a limit whether pb = pt
@@ -726,7 +726,7 @@ Public Class Geometry
     ''' edges above p0, plus p0.Y itself. Every added value is above p0.Y, so after sorting p0.Y is
     ''' always first.
     ''' </summary>
-    Public Shared Function IntersectedPointsWithInnerEdges(ByVal edgeList As List(Of Edge), ByVal groundEdgeList As List(Of Integer), ByVal p0 As SVCommon.Geometry.SIMPLE_2D_POINT_D) As List(Of Double)
+    Public Shared Function IntersectedPointsWithInnerEdges(ByVal edgeList As List(Of GeneralDEF.Edge), ByVal groundEdgeList As List(Of Integer), ByVal p0 As SVCommon.Geometry.SIMPLE_2D_POINT_D) As List(Of Double)
         '************************************************************************************************************
         '* Purpose: Find the intersect points within the projX with line X=p0.X and Vertical edge and top ground surface edge
         '*          and sort them from bottom to top
@@ -738,7 +738,7 @@ Public Class Geometry
         '       function-> IntersectedPointsWithInnerEdges: All the Intersected Points With Inner Edges List
         '************************************************************************************************************
         Dim i As Integer
-        Dim anEdge As Edge
+        Dim anEdge As GeneralDEF.Edge
         Dim temp_y_coord As Double
         Dim IntersectedPoints As List(Of Double) = New List(Of Double)
 
@@ -773,7 +773,7 @@ Public Class Geometry
         Next i
         For i = 0 To groundEdgeList.Count - 1
             anEdge = edgeList.Item(groundEdgeList.Item(i) - 1)
-            If anEdge.Position = EDGE_POSITION.Fixed Then
+            If anEdge.Position = EDGE_POSITION.Upper Then
                 If p0.X > Math.Min(anEdge.Point1.X, anEdge.Point2.X) AndAlso p0.X <= Math.Max(anEdge.Point1.X, anEdge.Point2.X) Then
                     If (Math.Abs(anEdge.Point1.X - anEdge.Point2.X) > calculate_error) Then
                         temp_y_coord = (p0.X - anEdge.Point1.X) * (anEdge.Point2.Y - anEdge.Point1.Y) / (anEdge.Point2.X - anEdge.Point1.X) + anEdge.Point1.Y
@@ -1235,7 +1235,7 @@ Public Class Geometry
         Dim tempy As Double, TempY1 As Double
         Dim RegionIndex As Integer
 
-        If svFEDataSource.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(AnalysisMethod.SarmaMethod) Then
+        If svFEDataSource.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(Constant.METHOD_INDEX.Sarma) Then
             x = s.Sarma_Slice.topLeftXi
         Else
             x = s.leftX
@@ -1333,7 +1333,7 @@ Public Class Geometry
         End If
 
         Dim aWatertable As OneFeature = Nothing
-        If RapidDrawdownStage = Constant.RAPID_DRAWDOWN_STAGES.Fist OrElse RapidDrawdownStage = Constant.RAPID_DRAWDOWN_STAGES.First_Stage Then
+        If RapidDrawdownStage = Constant.RAPID_DRAWDOWN_STAGES.First_Stage Then
             If svFEDataSource.WaterTable2DInfoList.Count > 0 Then aWatertable = svFEDataSource.WaterTable2DInfoList(0)
 
         ElseIf RapidDrawdownStage = Constant.RAPID_DRAWDOWN_STAGES.Second_Stage OrElse RapidDrawdownStage = Constant.RAPID_DRAWDOWN_STAGES.Third_Stage Then
@@ -1404,10 +1404,10 @@ Public Class Geometry
     ''' bottomLeftY), meets a Fixed ground edge. Among hits at or above the base, the one nearest
     ''' the base wins. topLeftXi and all three top Y values are set from it.
     ''' </summary>
-    Public Shared Sub TopLeftPoint_From_GroundSurface_NonVertical(ByVal s As Slice2D, ByVal GroundSurfaceEdgeList As List(Of Integer), ByVal EdgeList As List(Of Edge), ByVal k As Double)
+    Public Shared Sub TopLeftPoint_From_GroundSurface_NonVertical(ByVal s As Slice2D, ByVal GroundSurfaceEdgeList As List(Of Integer), ByVal EdgeList As List(Of GeneralDEF.Edge), ByVal k As Double)
         Dim x As Double, y As Double
         Dim i, n As Integer
-        Dim faceEdge As Edge
+        Dim faceEdge As GeneralDEF.Edge
         Dim a2, b2 As SVCommon.Geometry.SIMPLE_2D_POINT_D
         Dim cp As SVCommon.Geometry.SIMPLE_2D_POINT_D
         Dim c0 As Double
@@ -1423,7 +1423,7 @@ Public Class Geometry
 
         For i = 0 To n - 1
             faceEdge = EdgeList(GroundSurfaceEdgeList(i) - 1)
-            If faceEdge.Position = EDGE_POSITION.Fixed Then
+            If faceEdge.Position = EDGE_POSITION.Upper Then
                 a2 = faceEdge.Point1
                 b2 = faceEdge.Point2
                 If a2.X > b2.X Then
@@ -1468,7 +1468,7 @@ Public Class Geometry
     ''' Double.MinValue when none does. An edge narrower than EqualLimit gives the mean of its two
     ''' end Y values.
     ''' </summary>
-    Public Shared Function TopLeftY_From_GroundSurface(ByVal topX As Double, ByVal GroundSurfaceEdgeList As List(Of Integer), ByVal EdgeList As List(Of Edge)) As Double
+    Public Shared Function TopLeftY_From_GroundSurface(ByVal topX As Double, ByVal GroundSurfaceEdgeList As List(Of Integer), ByVal EdgeList As List(Of GeneralDEF.Edge)) As Double
         '************************************************************************************************************
         '* Purpose: find the y coordinate of the ground surface (ground surface edges) given x coordinate
         '* Outputs:
@@ -1477,13 +1477,13 @@ Public Class Geometry
         Dim temp_y_coord As Double
         Dim i, n As Integer
         Dim a1 As SVCommon.Geometry.SIMPLE_2D_POINT_D, b1 As SVCommon.Geometry.SIMPLE_2D_POINT_D
-        Dim faceEdge As Edge
+        Dim faceEdge As GeneralDEF.Edge
 
         TopLeftY_From_GroundSurface = System.Double.MinValue
         n = GroundSurfaceEdgeList.Count
         For i = 0 To n - 1
             faceEdge = EdgeList(GroundSurfaceEdgeList(i) - 1)
-            If faceEdge.Position = EDGE_POSITION.Fixed Then
+            If faceEdge.Position = EDGE_POSITION.Upper Then
                 a1 = faceEdge.Point1
                 b1 = faceEdge.Point2
                 If a1.X > b1.X Then
@@ -1514,10 +1514,10 @@ Public Class Geometry
     ''' end. With no Lower edge at x, the lowest end Y of any ground surface edge is returned
     ''' instead.
     ''' </summary>
-    Public Shared Function BottomY_FromBoundary_X(ByVal x As Double, ByVal GroundSurfaceEdgeList As List(Of Integer), ByVal EdgeList As List(Of Edge)) As Double
+    Public Shared Function BottomY_FromBoundary_X(ByVal x As Double, ByVal GroundSurfaceEdgeList As List(Of Integer), ByVal EdgeList As List(Of GeneralDEF.Edge)) As Double
         Dim temp_y_coord As Double
         Dim i As Integer
-        Dim theEdge As Edge
+        Dim theEdge As GeneralDEF.Edge
         Dim a1 As SVCommon.Geometry.SIMPLE_2D_POINT_D, b1 As SVCommon.Geometry.SIMPLE_2D_POINT_D
         BottomY_FromBoundary_X = System.Double.MaxValue
         Const max = System.Double.MaxValue
@@ -1577,9 +1577,9 @@ Public Class Geometry
     ''' among them; VerticalYLower stays Double.MaxValue when there are none.
     ''' </summary>
     Public Shared Function TopY_From_GroundSurfaceX_blnVerticalYLower(ByVal x As Double, ByVal GroundSurfaceEdgeList As List(Of Integer), _
-          ByVal EdgeList As List(Of Edge), ByRef blnHasVerticalY As Boolean, ByRef VerticalYLower As Double) As Double
+          ByVal EdgeList As List(Of GeneralDEF.Edge), ByRef blnHasVerticalY As Boolean, ByRef VerticalYLower As Double) As Double
         Dim temp_y_coord As Double, i, n As Integer
-        Dim faceEdge As Edge
+        Dim faceEdge As GeneralDEF.Edge
         n = GroundSurfaceEdgeList.Count
         Dim ymax As Double, temp_y_coordV As Double
         Dim a1 As SVCommon.Geometry.SIMPLE_2D_POINT_D, b1 As SVCommon.Geometry.SIMPLE_2D_POINT_D
@@ -1592,7 +1592,7 @@ Public Class Geometry
         temp_y_coord = Double.MaxValue
         For i = 0 To n - 1
             faceEdge = EdgeList(GroundSurfaceEdgeList(i) - 1)
-            If faceEdge.Position = EDGE_POSITION.Fixed Then
+            If faceEdge.Position = EDGE_POSITION.Upper Then
                 a1 = faceEdge.Point1
                 b1 = faceEdge.Point2
                 If x >= Math.Min(a1.X, b1.X) AndAlso x <= Math.Max(a1.X, b1.X) Then
@@ -1620,10 +1620,10 @@ Public Class Geometry
     ''' edge. It is only ever set, never cleared first, so the caller must pass it in as False.
     ''' </summary>
     Private Shared Function TopY_From_GroundSurfaceX_blnVerticalTop(ByVal thePoint As SVCommon.Geometry.SIMPLE_2D_POINT_D, ByVal GroundSurfaceEdgeList As List(Of Integer), _
-             ByVal EdgeList As List(Of Edge), ByRef blnVerticalTop As Boolean) As Double
+             ByVal EdgeList As List(Of GeneralDEF.Edge), ByRef blnVerticalTop As Boolean) As Double
         Dim temp_y_coord As Double
         Dim i, n As Integer
-        Dim faceEdge As Edge
+        Dim faceEdge As GeneralDEF.Edge
         Dim a1 As SVCommon.Geometry.SIMPLE_2D_POINT_D, b1 As SVCommon.Geometry.SIMPLE_2D_POINT_D
         Dim blnProcessed As Boolean
         Dim temp_ymax As Double
@@ -1703,7 +1703,7 @@ Public Class Geometry
     ''' from a vertical edge. The local flag starts False, as
     ''' TopY_From_GroundSurfaceX_blnVerticalTop requires.
     ''' </summary>
-    Public Shared Function aPointHasVerticalSlopeTop(ByVal aPoint As SVCommon.Geometry.SIMPLE_2D_POINT_D, ByVal GroundSurfaceEdgeList As List(Of Integer), ByVal EdgeList As List(Of Edge), ByRef TopPoint As SVCommon.Geometry.SIMPLE_2D_POINT_D) As Boolean
+    Public Shared Function aPointHasVerticalSlopeTop(ByVal aPoint As SVCommon.Geometry.SIMPLE_2D_POINT_D, ByVal GroundSurfaceEdgeList As List(Of Integer), ByVal EdgeList As List(Of GeneralDEF.Edge), ByRef TopPoint As SVCommon.Geometry.SIMPLE_2D_POINT_D) As Boolean
         Dim blnHasVerticalTop As Boolean
         TopPoint.Y = TopY_From_GroundSurfaceX_blnVerticalTop(aPoint, GroundSurfaceEdgeList, EdgeList, blnHasVerticalTop)
         TopPoint.X = aPoint.X
@@ -1719,13 +1719,13 @@ Public Class Geometry
     ''' otherwise leftPoint and rightPoint are left unchanged.
     ''' </summary>
     Public Shared Function SlopeCircleCutOff(ByVal SlipSurfaceDirection As Constant.SLOPE_DIRECTION, _
-                                      ByVal GroundSurfaceEdgeList As List(Of Integer), ByVal EdgeList As List(Of Edge), _
+                                      ByVal GroundSurfaceEdgeList As List(Of Integer), ByVal EdgeList As List(Of GeneralDEF.Edge), _
                                       ByVal cx As Double, ByVal cy As Double, ByVal r As Double _
                                      , ByRef leftPoint As SVCommon.Geometry.SIMPLE_2D_POINT_D, ByRef rightPoint As SVCommon.Geometry.SIMPLE_2D_POINT_D _
                                      , ByRef midPoint1 As SVCommon.Geometry.SIMPLE_2D_POINT_D, ByRef midPoint2 As SVCommon.Geometry.SIMPLE_2D_POINT_D _
                                      , ByRef blnHasMid As Boolean) As Boolean
         Dim i, count As Integer
-        Dim anEdge As Edge
+        Dim anEdge As GeneralDEF.Edge
         Dim pt1 As SVCommon.Geometry.SIMPLE_2D_POINT_D, pt2 As SVCommon.Geometry.SIMPLE_2D_POINT_D
         Dim pt3 As SVCommon.Geometry.SIMPLE_2D_POINT_D
         Dim x1, y1, x2, y2 As Double
@@ -1734,7 +1734,7 @@ Public Class Geometry
         If GroundSurfaceEdgeList Is Nothing Then Return False
         For i = 0 To GroundSurfaceEdgeList.Count - 1
             anEdge = EdgeList(GroundSurfaceEdgeList(i) - 1)
-            If anEdge.Position = EDGE_POSITION.Fixed Then
+            If anEdge.Position = EDGE_POSITION.Upper Then
                 pt1 = anEdge.Point1
                 pt2 = anEdge.Point2
                 If SYMENIAUtilities.Geometry.LineSegmentCircleIntersected(pt1.X, pt1.Y, pt2.X, pt2.Y, cx, cy, r, x1, y1, x2, y2, count) Then
@@ -1808,7 +1808,7 @@ Public Class Geometry
     Public Shared Sub GenerateOrderedTopGroundSurfaceEdges(ByVal svDataSource As SYMENIAFrontEndModelSource)
         Dim pt1 As SVCommon.Geometry.SIMPLE_2D_POINT_D, pt2 As SVCommon.Geometry.SIMPLE_2D_POINT_D
         Dim pt3 As SVCommon.Geometry.SIMPLE_2D_POINT_D, pt4 As SVCommon.Geometry.SIMPLE_2D_POINT_D
-        Dim anEdge As Edge
+        Dim anEdge As GeneralDEF.Edge
         Dim fList As List(Of Integer) = New List(Of Integer)
         Dim i As Integer, b As Boolean = True
         Dim GroundSurfacePoints As List(Of SVCommon.Geometry.SIMPLE_2D_POINT_D) = New List(Of SVCommon.Geometry.SIMPLE_2D_POINT_D)
@@ -1821,7 +1821,7 @@ Public Class Geometry
                 ' fList holds positions in GroundSurfaceEdgeList, not edge numbers.
                 If Not fList.Contains(i) Then
                     anEdge = svDataSource.EdgeList(svDataSource.GroundSurfaceEdgeList(i) - 1)
-                    If anEdge.Position = EDGE_POSITION.Fixed Then
+                    If anEdge.Position = EDGE_POSITION.Upper Then
                         pt1 = anEdge.Point1
                         pt2 = anEdge.Point2
                         If GroundSurfacePoints.Count = 0 Then

@@ -60,7 +60,7 @@ Public Module SlopeUtils
                 'circular Arc GeoData need to be reCalculated?
                 SlopeLimit.CalculateSlopeLimitCoord(svDataSource.slpSlope2D.SlopeLimit, svDataSource.GroundSurfaceEdgeList, svDataSource.EdgeList)
                 'center Slip Slip Surface need to be updated?
-                If svDataSource.slpSlope2D IsNot Nothing AndAlso svDataSource.GlobalModelSettings.SlopeAnalysisSettings.SearchMethod = Constant.SEARCH_METHOD.FullySpecified AndAlso svDataSource.GlobalModelSettings.SlopeAnalysisSettings.SlipSurfaceType = Constant.SLIP_ZONE_TYPE.Circle_Arc Then
+                If svDataSource.slpSlope2D IsNot Nothing AndAlso svDataSource.GlobalModelSettings.SlopeAnalysisSettings.SearchMethod = Constant.SEARCH_METHOD.FullySpecified AndAlso svDataSource.GlobalModelSettings.SlopeAnalysisSettings.SlipSurfaceType = Constant.SLIP_TYPE.Circular Then
                     ' Circles are recomputed only for the fully specified circular arc search.
                     ' Their angles are recalculated only when the cut-off finds the circle
                     ' crossing the ground.
@@ -230,7 +230,7 @@ Public Module SlopeUtils
         If GeneralCode.Check_UnsatSoilsWithCompleteData(svFEDataSource) = False Then
             Return False
         End If
-        If svFEDataSource.GlobalModelSettings.SlopeAnalysisSettings.SearchMethod = Constant.SEARCH_METHOD.Dynamic OrElse svFEDataSource.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(Constant.ANLYSMETHOD.SAFE) = True Then
+        If svFEDataSource.GlobalModelSettings.SlopeAnalysisSettings.SearchMethod = Constant.SEARCH_METHOD.Dynamic OrElse svFEDataSource.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(Constant.METHOD_INDEX.SAFE) = True Then
             If svFEDataSource.GlobalModelSettings.SlopeAnalysisSettings.SAFEModelSettings Is Nothing OrElse svFEDataSource.GlobalModelSettings.SlopeAnalysisSettings.SAFEModelSettings.SearchBoundary Is Nothing Then
                 If svFEDataSource.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                     ErrorMessage(GlobalSettings.Language.Translate("PleaseDefineASearchBoundaryFirst"), GlobalSettings.Language.Translate("SearchBoundaryCheck"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -240,7 +240,7 @@ Public Module SlopeUtils
         End If
         If blnEvneRaBatchRun = False Then
             If svFEDataSource.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
-                If svFEDataSource.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(Constant.ANLYSMETHOD.SAFE) = True Then
+                If svFEDataSource.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(Constant.METHOD_INDEX.SAFE) = True Then
                     ' SAFE in 2D needs a stress field already loaded. Batch runs skip this test.
                     If svFEDataSource.slpSlope2D.DATFileStructure_Stress Is Nothing OrElse svFEDataSource.slpSlope2D.DATFileStructure_Stress.AllStatesList Is Nothing OrElse svFEDataSource.slpSlope2D.DATFileStructure_Stress.AllStatesList.Count < 1 Then
                         ErrorMessage(GlobalSettings.Language.Translate("StressFieldIsMissing"), GlobalSettings.Language.Translate("StressFieldCheck"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -302,7 +302,7 @@ Public Module SlopeUtils
         'SYMENIA uses DAT file
         Dim blnChecked As Boolean = True
         Dim strCaption As String = "Project: " & svDataSource.ProjectID & " Model: " & svDataSource.ModelID & " : Checking SAFE"
-        If svDataSource.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(Constant.ANLYSMETHOD.SAFE) = True Then
+        If svDataSource.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(Constant.METHOD_INDEX.SAFE) = True Then
             Dim theIC As INITIAL_CONDITIONS = svDataSource.InitialCondition(IC_VARIABLE_TYPE.EvneRa_Stress, -1, -1)
             ' SAFE loads with blnMsg False, so the loader's no-states message is suppressed and
             ' this method shows its own message.
@@ -323,7 +323,7 @@ Public Module SlopeUtils
         'SYMENIA uses DAT file
         Dim blnChecked As Boolean = True
         Dim strCaption As String = "Project: " & svDataSource.ProjectID & " Model: " & svDataSource.ModelID & " : Checking Kulhawy"
-        If svDataSource.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(Constant.ANLYSMETHOD.KULHAWY_AF) = True Then
+        If svDataSource.GlobalModelSettings.SlopeAnalysisSettings.blnAnalysisMethodSelected(Constant.METHOD_INDEX.Kulhawy) = True Then
             Dim theIC As INITIAL_CONDITIONS = svDataSource.InitialCondition(IC_VARIABLE_TYPE.EvneRa_Stress, -1, -1)
             ' Kulhawy passes blnMsg True, so the loader may also report a file without states.
             If SlopeUtils.LoadStressFile_DAT_ForEVNERA(svDataSource, viewTemplate, theIC, blnChecked, blnEvneRaBatchRun) = False Then
@@ -799,7 +799,7 @@ Public Module SlopeUtils
         Dim projX_sorted As New List(Of SIMPLE_2D_POINT_D)
 
         'sort in increment order without redundence
-        QuickSortIncr_for_Point2DList(projX, 0, projX.Count - 1)
+        SYMENIAUtilities.Algorithms.QuickSortIncr_for_Point2DList(projX, 0, projX.Count - 1)
 
         pt = projX.Item(0)
         preX = pt
@@ -831,7 +831,7 @@ Public Module SlopeUtils
         Dim projX_sorted As New List(Of OneRegionPoint)
 
         'sort in increment order without redundence
-        QuickSortIncr_for_RegionPointList(projX, 0, projX.Count - 1)
+        SYMENIAUtilities.Algorithms.QuickSortIncr_for_RegionPointList(projX, 0, projX.Count - 1)
 
         pt = projX.Item(0)
         preX = pt
@@ -1023,7 +1023,7 @@ Public Module SlopeUtils
                     Else
                         ' For other processes the relink check runs first. When it applies, the
                         ' flag is set and no path is returned.
-                        If GeneralCode.NeedToReLink(svDataSource, theIC.ICOriginalFile_New, theIC.ICFile_New, SYMENIAInitialConditions.Get_ICProcessName(theIC.ICProcess) & " File", "Pore-Water > Settings", blnEvneRaBatchRun, True) = True Then
+                        If GeneralCode.NeedToReLink(svDataSource, theIC.ICOriginalFile_New, theIC.ICFile_New, SYMENIAInitialConditions.Get_ICProcessName(theIC.ICProcess, svDataSource.HasGeneralConsolidation, svDataSource.HasSaturatedLargeStrainConsolidation()) & " File", "Pore-Water > Settings", blnEvneRaBatchRun, True) = True Then
                             bln1MsgGiven = True
                             Return False
                         End If
@@ -1085,8 +1085,8 @@ Public Module SlopeUtils
         If bool_var_hp_Required = True Then
             tempDatFileModel.svBEModelDataSource.svBEMeshDataSource.FileFullName = strDatFileName
             tempDatFileModel.svBEModelDataSource.svBEMeshDataSource.InitializeEachLayer(svDataSource, viewTemplate)
-            tempDatFileModel.svBEModelDataSource.svBEMeshDataSource.UpdateAndCalculateCustomVariables(svDataSource.GlobalModelSettings.UnitType, svDataSource.HasLargeStrain, svDataSource.GlobalModelSettings.ModelSettings(svDataSource.GlobalModelSettings.UnitType), svDataSource.HasTotalStressAnalysis, svDataSource.HasCentrifugeAnalysis(), svDataSource.FEAStates, AcuMeshFEAStateIterationIndex)
-            tempDatFileModel.svBEModelDataSource.svBEMeshDataSource.SetDefaultContourRanges(svDataSource)
+            tempDatFileModel.svBEModelDataSource.svBEMeshDataSource.UpdateAndCalculateCustomVariables(svDataSource.GlobalModelSettings.UnitType, svDataSource.HasLargeStrain, svDataSource.GlobalModelSettings.ModelSettings(svDataSource.GlobalModelSettings.UnitType), svDataSource.HasTotalStressAnalysis, svDataSource.HasCentrifugeAnalysis(), svDataSource.FEAStates, AcuMeshFEAStateIterationIndex, False)
+            tempDatFileModel.svBEModelDataSource.svBEMeshDataSource.SetDefaultContourRanges(svDataSource, True)
         End If
         ' The states copied below are svDataSource.FEAStates. Zone geometry and vertex data are
         ' computed first for every zone, in parallel across states and zones, and then each
@@ -1184,7 +1184,7 @@ Public Module SlopeUtils
                 End If
             Else
                 If theDATFileStructure.WTIsosurfacePoints Is Nothing Then
-                    theDATFileStructure.WTIsosurfacePoints = New List(Of List(Of Geometry.Vec3))
+                    theDATFileStructure.WTIsosurfacePoints = New List(Of List(Of SVCommon.Geometry.Vec3))
                 Else
                     theDATFileStructure.WTIsosurfacePoints.Clear()
                 End If
@@ -1247,7 +1247,7 @@ Public Module SlopeUtils
 
                     For i = 0 To theDATFileStructure.AllStatesList.Count - 1
 
-                        Dim wtPointsList As New List(Of Geometry.Vec3)
+                        Dim wtPointsList As New List(Of SVCommon.Geometry.Vec3)
                         Dim onestate3d As OneState = theDATFileStructure.AllStatesList(i)
 
                         ' run isosurface from nodes
@@ -1274,7 +1274,7 @@ Public Module SlopeUtils
                                 ' Each ContourFill triangle adds three vertices, so every point
                                 ' list length is a multiple of three.
                                 For k As Integer = 0 To isoSurfaceNode.ContourFill.Count - 1
-                                    Dim tmp = isoSurfaceNode.ContourFill(k)
+                                    Dim tmp = isoSurfaceNode.ContourFill.Item(k)
                                     wtPointsList.Add(New SYMENIA.CalroTec.Geometry.Vec3(tmp.X0, tmp.Y0, tmp.Z0))
                                     wtPointsList.Add(New SYMENIA.CalroTec.Geometry.Vec3(tmp.X1, tmp.Y1, tmp.Z1))
                                     wtPointsList.Add(New SYMENIA.CalroTec.Geometry.Vec3(tmp.X2, tmp.Y2, tmp.Z2))
@@ -1329,7 +1329,7 @@ Public Module SlopeUtils
     Private Function LoadTempFEMBackend(strDataFileName As String, svDataSource As SYMENIAFrontEndModelSource, lstRequiredVariables As List(Of String), ByRef objTempDATFile As SYMENIA.Model.LanroRenModel) As Boolean
         Try
             Dim loader As New SVSBEMesh.BEMeshDataFileLoader(objTempDATFile)
-            Return loader.ReadDataFile(svDataSource, strDataFileName, lstRequiredVariables)
+            Return loader.ReadDataFile(svDataSource, strDataFileName, lstRequiredVariables, False)
         Catch ex As Exception
             ErrorMessage(GlobalSettings.Language.Translate("ErrorInReadingDataFile"), GlobalSettings.SoftwareName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
@@ -1835,7 +1835,7 @@ Public Module SlopeUtils
                 If SlopeUtils.Get_NodeValueFromDAT_3D(objSYMENIAModel.svFEModelDataSource, theIC, theDATFileStructure.AllStatesList(theDATFileStructure.indexState).VariableLookupCache3D(indexVar), x, y, z, value) = False Then
                     Return False
                 End If
-            ElseIf objSYMENIAModel.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMMENSION Then
+            ElseIf objSYMENIAModel.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
                 Dim tmpY = y
                 If SVSBEMesh.StateStress.GetStresses_aState_1D_V(tmpY, 0, value, theDATFileStructure.AllStatesList(theDATFileStructure.indexState), theDATFileStructure.indexSy, indexVar) = False Then
                     Throw New InvalidExpressionException(GlobalSettings.Language.Translate("TR_InitialConditionsValueNotInterpolatedFromDATFile") & ": Initial " & SYMENIAInitialConditions.Get_ICInTermsOfVariableName(theIC.ICVariable))
@@ -2071,11 +2071,11 @@ Public Module SlopeUtils
             ' Ground surface edge numbers are 1-based, hence edgeIndex - 1.
             For Each edgeIndex As Integer In svDataSource.GroundSurfaceEdgeList
                 Dim tempEdge As Edge = svDataSource.EdgeList(edgeIndex - 1)
-                If tempEdge.Position = Edge.POSITION.Ground_Surface Then
+                If tempEdge.Position = GeneralDEF.EDGE_POSITION.Upper Then
                     ' Only an end strictly inside the slope limit X range and near a ground
                     ' surface edge is extended. Each end is handled once.
                     If startDone = False AndAlso xs > Math.Min(slopeXstart, slopeXend) AndAlso xs < Math.Max(slopeXstart, slopeXend) Then
-                        If IsPointNearLineSegment(xs, ys, tempEdge.Point1.X, tempEdge.Point1.Y, tempEdge.Point2.X, tempEdge.Point2.Y, deltaX2, deltaY2, boundsTol) Then
+                        If SYMENIAUtilities.Geometry.IsPointNearLineSegment(xs, ys, tempEdge.Point1.X, tempEdge.Point1.Y, tempEdge.Point2.X, tempEdge.Point2.Y, deltaX2, deltaY2, boundsTol) Then
                             'ok, xs is not in cut off part, 
                             'extend the line to the model boundary on the side that lies outside the model region
                             Dim startLeftOutside As Boolean = (svDataSource.PointInsideRegion_DoNotExplicitlyCheckBoundary(xs - deltaX * 2, ys) = -1)
@@ -2105,7 +2105,7 @@ Public Module SlopeUtils
                     End If
 
                     If endDone = False AndAlso xe > Math.Min(slopeXstart, slopeXend) AndAlso xe < Math.Max(slopeXstart, slopeXend) Then
-                        If IsPointNearLineSegment(xe, ye, tempEdge.Point1.X, tempEdge.Point1.Y, tempEdge.Point2.X, tempEdge.Point2.Y, deltaX2, deltaY2, boundsTol) Then
+                        If SYMENIAUtilities.Geometry.IsPointNearLineSegment(xe, ye, tempEdge.Point1.X, tempEdge.Point1.Y, tempEdge.Point2.X, tempEdge.Point2.Y, deltaX2, deltaY2, boundsTol) Then
                             'extend the line to the model boundary on the side that lies outside the model region
                             Dim endLeftOutside As Boolean = (svDataSource.PointInsideRegion_DoNotExplicitlyCheckBoundary(xe - deltaX * 2, ye) = -1)
                             Dim endRightOutside As Boolean = (svDataSource.PointInsideRegion_DoNotExplicitlyCheckBoundary(xe + deltaX * 2, ye) = -1)
@@ -2285,8 +2285,8 @@ Public Module SlopeUtils
         For i = 4 To unsortedLine.Count - 1  Step 4
             ' A duplicate starts on a stored start and ends on a stored end of the same earlier
             ' segment. A shared start alone is not enough.
-            Dim sn1 = startTree.GetNodeAtPoint(New Double() {unsortedLine(i), unsortedLine(i + 1)})
-            Dim en1 = endTree.GetNodeAtPoint(New Double() {unsortedLine(i + 2), unsortedLine(i + 3)})
+            Dim sn1 = startTree.GetNodeAtPoint(New Double() {unsortedLine(i), unsortedLine(i + 1)}, Nothing)
+            Dim en1 = endTree.GetNodeAtPoint(New Double() {unsortedLine(i + 2), unsortedLine(i + 3)}, Nothing)
             Dim add As Boolean = False
             If sn1 IsNot Nothing AndAlso en1 IsNot Nothing Then
                 For Each e1 In sn1
@@ -2300,8 +2300,8 @@ Public Module SlopeUtils
             ' The second test catches the same segment written in the opposite direction, with
             ' start and end swapped.
             If add = False Then
-                sn1 = startTree.GetNodeAtPoint(New Double() {unsortedLine(i + 2), unsortedLine(i + 3)})
-                en1 = endTree.GetNodeAtPoint(New Double() {unsortedLine(i), unsortedLine(i + 1)})
+                sn1 = startTree.GetNodeAtPoint(New Double() {unsortedLine(i + 2), unsortedLine(i + 3)}, Nothing)
+                en1 = endTree.GetNodeAtPoint(New Double() {unsortedLine(i), unsortedLine(i + 1)}, Nothing)
                 If sn1 IsNot Nothing AndAlso en1 IsNot Nothing Then
                     For Each e2 In sn1
                         If en1.Contains(e2) Then
@@ -2756,22 +2756,22 @@ ContinueSearch:
                     'This is ok, for non-overlap edge
                     If Math.Max(.Point1.X, .Point2.X) >= xMin AndAlso Math.Min(.Point1.X, .Point2.X) <= xMin AndAlso Math.Max(.Point1.Y, .Point2.Y) >= yMin AndAlso Math.Min(.Point1.Y, .Point2.Y) <= yMin Then
                         'p1.Y1 inside
-                        area = TriangleArea(xMin, yMin, .Point1.X, .Point1.Y, .Point2.X, .Point2.Y)
+                        area = SYMENIAUtilities.Geometry.TriangleArea(xMin, yMin, .Point1.X, .Point1.Y, .Point2.X, .Point2.Y)
                         If parea > area Then parea = area
                     End If
                     If Math.Max(.Point1.X, .Point2.X) >= xMaxP AndAlso Math.Min(.Point1.X, .Point2.X) <= xMaxP AndAlso Math.Max(.Point1.Y, .Point2.Y) >= yMaxP AndAlso Math.Min(.Point1.Y, .Point2.Y) <= yMaxP Then
                         'p1.Y1 inside
-                        area = TriangleArea(xMaxP, yMaxP, .Point1.X, .Point1.Y, .Point2.X, .Point2.Y)
+                        area = SYMENIAUtilities.Geometry.TriangleArea(xMaxP, yMaxP, .Point1.X, .Point1.Y, .Point2.X, .Point2.Y)
                         If p1i11Area > area Then p1i11Area = area
                     End If
                     If Math.Max(.Point1.X, .Point2.X) >= xMinP AndAlso Math.Min(.Point1.X, .Point2.X) <= xMinP AndAlso Math.Max(.Point1.Y, .Point2.Y) >= yMinP AndAlso Math.Min(.Point1.Y, .Point2.Y) <= yMinP Then
                         'p1.Y1 inside
-                        area = TriangleArea(xMinP, yMinP, .Point1.X, .Point1.Y, .Point2.X, .Point2.Y)
+                        area = SYMENIAUtilities.Geometry.TriangleArea(xMinP, yMinP, .Point1.X, .Point1.Y, .Point2.X, .Point2.Y)
                         If p1i2Area > area Then p1i2Area = area
                     End If
                     If Math.Max(.Point1.X, .Point2.X) >= xMax AndAlso Math.Min(.Point1.X, .Point2.X) <= xMax AndAlso Math.Max(.Point1.Y, .Point2.Y) >= yMax AndAlso Math.Min(.Point1.Y, .Point2.Y) <= yMax Then
                         'p1.Y1 inside
-                        area = TriangleArea(xMax, yMax, .Point1.X, .Point1.Y, .Point2.X, .Point2.Y)
+                        area = SYMENIAUtilities.Geometry.TriangleArea(xMax, yMax, .Point1.X, .Point1.Y, .Point2.X, .Point2.Y)
                         If p1iArea > area Then p1iArea = area
                     End If
                     ' xit, yit is the first point in the list and xit1, yit1 is the last. Both are
@@ -2785,12 +2785,12 @@ ContinueSearch:
                         'This is ok, for non-overlap edge
                         If Math.Max(.Point1.X, .Point2.X) >= xit AndAlso Math.Min(.Point1.X, .Point2.X) <= xit AndAlso Math.Max(.Point1.Y, .Point2.Y) >= yit AndAlso Math.Min(.Point1.Y, .Point2.Y) <= yit Then
                             'p1.Y1 inside
-                            area = TriangleArea(xit, yit, .Point1.X, .Point1.Y, .Point2.X, .Point2.Y)
+                            area = SYMENIAUtilities.Geometry.TriangleArea(xit, yit, .Point1.X, .Point1.Y, .Point2.X, .Point2.Y)
                             If lastArea > area Then lastArea = area
                         End If
                         If Math.Max(.Point1.X, .Point2.X) >= xit1 AndAlso Math.Min(.Point1.X, .Point2.X) <= xit1 AndAlso Math.Max(.Point1.Y, .Point2.Y) >= yit1 AndAlso Math.Min(.Point1.Y, .Point2.Y) <= yit1 Then
                             'p1.Y1 inside
-                            area = TriangleArea(xit1, yit1, .Point1.X, .Point1.Y, .Point2.X, .Point2.Y)
+                            area = SYMENIAUtilities.Geometry.TriangleArea(xit1, yit1, .Point1.X, .Point1.Y, .Point2.X, .Point2.Y)
                             If lastArea1 > area Then lastArea1 = area
                         End If
                     End If
@@ -2937,7 +2937,7 @@ ContinueSearch:
                     For m = 0 To .GroundSurfaceEdgeList.Count - 1
                         iedge = .GroundSurfaceEdgeList.Item(m)
                         e1 = .EdgeList.Item(iedge - 1)
-                        If e1.Position = Edge.POSITION.Ground_Surface Then
+                        If e1.Position = GeneralDEF.EDGE_POSITION.Upper Then
                             ' Horizontal ground edges are skipped in both searches.
                             If Not (e1.Point1.Y = e1.Point2.Y) Then
                                 If Geometry.twoLineSegmentsIntersect_oneREgionPiont_RP(e1.Point1, e1.Point2, wPt, wPt1, p2) Then
@@ -3003,7 +3003,7 @@ ContinueSearch:
                 For m = 0 To .GroundSurfaceEdgeList.Count - 1
                     iedge = .GroundSurfaceEdgeList.Item(m)
                     e1 = .EdgeList.Item(iedge - 1)
-                    If e1.Position = Edge.POSITION.Ground_Surface Then
+                    If e1.Position = GeneralDEF.EDGE_POSITION.Upper Then
                         If Not (e1.Point1.Y = e1.Point2.Y) Then
                             If Geometry.twoLineSegmentsIntersect_oneREgionPiont_RP(e1.Point1, e1.Point2, wPt, wPt1, p2) Then
                                 If .GlobalModelSettings.SlopeAnalysisSettings.SlipSurfaceDirection = Constant.SLOPE_DIRECTION.Left_To_Right Then

@@ -199,7 +199,7 @@ Public Module SlopeUtils
                                           As Model.SlipEnabledFlags
         Dim wedgesEnabledFlags As New Model.SlipEnabledFlags()
         If numWedges <= 0 Then Return wedgesEnabledFlags
-        If combinatorial = Common.AnalysisSettings.CombinatorialSlipModes.Combinations Then
+        If combinatorial = Common.AnalysisSettings.CombinatorialSlipModes.EveryCombination Then
             'Return only those wedges in the wedge group at this beddingIndex 
             Dim wedgesFlags = New Model.SlipEnabledFlags(subIndex \ (numBeds + 1))
             For ir = 0 To numWedges - 1
@@ -235,7 +235,7 @@ Public Module SlopeUtils
 
         Dim surfacesEnabledFlag As New Model.SlipEnabledFlags()
         If numSurfaces <= 0 Then Return surfacesEnabledFlag
-        If combinatorial = Common.AnalysisSettings.CombinatorialSlipModes.Combinations Then
+        If combinatorial = Common.AnalysisSettings.CombinatorialSlipModes.EveryCombination Then
             'Return only those surfaces in the wedge group at this beddingIndex
             Dim selSurfaceFlags = New Model.SlipEnabledFlags(subIndex \ (numBeds + 1))
 
@@ -310,7 +310,7 @@ Public Module SlopeUtils
         ' 1 surface and 4 beddings give 8 * 5 = 40. One gives (3 + 1) * 5 = 20, where the extra 1
         ' is the group with nothing enabled. The Integer shift yields the right power of two only
         ' while wedges plus surfaces stay below 31.
-        If gs.Combinatorial = Common.AnalysisSettings.CombinatorialSlipModes.Combinations Then
+        If gs.Combinatorial = Common.AnalysisSettings.CombinatorialSlipModes.EveryCombination Then
             'All enabled will be generated
             totalCount = (1 << (numSurfs + numWedges)) * numSubGroups
         ElseIf gs.Combinatorial = Common.AnalysisSettings.CombinatorialSlipModes.One Then
@@ -367,7 +367,7 @@ Public Module BeddingGeometry
     ''' <param name="beds"></param>
     ''' <returns></returns>
     <Runtime.CompilerServices.Extension>
-    Public Function InterpolateBeddingAngle(ix As Integer, iy As Integer, baseZ As Double, beds As List(Of Geometry.RegularGrid3)) As Double
+    Public Function InterpolateBeddingAngle(ix As Integer, iy As Integer, baseZ As Double, beds As List(Of SVCommon.Geometry.RegularGrid3)) As Double
         If beds Is Nothing OrElse beds.Count = 0 Then Return Double.NaN
         Dim zL, zC, zR As Double
         Dim iCenter = beds(0).ElevIndex(ix, iy)
@@ -412,7 +412,7 @@ Public Module BeddingGeometry
         Return BeddingAngle(zL, zC, zR, dX)
     End Function
 
-    Private Sub GetBeddingAdjacentZs(bed As Geometry.RegularGrid3, ix As Integer, iy As Integer, ByRef zL As Double, ByRef zC As Double, ByRef zR As Double)
+    Private Sub GetBeddingAdjacentZs(bed As SVCommon.Geometry.RegularGrid3, ix As Integer, iy As Integer, ByRef zL As Double, ByRef zC As Double, ByRef zR As Double)
         Dim iCenter = bed.ElevIndex(ix, iy)
         ' The x neighbours are read at iCenter - 1 and iCenter + 1, which relies on ElevIndex
         ' storing x-adjacent points next to each other. At either row end the missing side is NaN.
@@ -446,22 +446,22 @@ Public Module BeddingGenerator
     ''' interpolations give 6 beddings, with pair 0 at r = 0, 1/3 and 2/3. A single guide gives an
     ''' empty list.
     ''' </summary>
-    Public Function FromBeddingGuides(colGrid As Model.ColumnGrid, guides As ICollection(Of SYMENIA.SYMENIAEntities.GeometryNode), interpolations As Integer) As List(Of Geometry.RegularGrid3)
-        If guides Is Nothing OrElse guides.Count = 0 Then Return New List(Of Geometry.RegularGrid3)
+    Public Function FromBeddingGuides(colGrid As Model.ColumnGrid, guides As ICollection(Of SYMENIA.SYMENIAEntities.GeometryNode), interpolations As Integer) As List(Of SVCommon.Geometry.RegularGrid3)
+        If guides Is Nothing OrElse guides.Count = 0 Then Return New List(Of SVCommon.Geometry.RegularGrid3)
 
-        Dim beddings((guides.Count - 1) * (interpolations + 1) - 1) As Geometry.RegularGrid3
+        Dim beddings((guides.Count - 1) * (interpolations + 1) - 1) As SVCommon.Geometry.RegularGrid3
         ' Each iteration writes only slots layerBegin to layerBegin + interpolations and owns its
         ' own pCell, so the parallel iterations share no writable state.
         Threading.Tasks.Parallel.For(0, guides.Count - 1,
             Sub(iLayer As Integer)
                 Dim layerBegin As Integer = iLayer * (interpolations + 1)
                 'BeddingsFromTwoGuides
-                Dim intpBeds(interpolations) As Geometry.RegularGrid3
+                Dim intpBeds(interpolations) As SVCommon.Geometry.RegularGrid3
                 For i = 0 To interpolations
-                    intpBeds(i) = New Geometry.RegularGrid3(colGrid.rect, colGrid.nx, colGrid.ny)
+                    intpBeds(i) = New SVCommon.Geometry.RegularGrid3(colGrid.rect, colGrid.nx, colGrid.ny)
                     beddings(layerBegin + i) = intpBeds(i)
                 Next
-                Dim pCell As Geometry.Vector2d = New Geometry.Vector2d()
+                Dim pCell As SVCommon.Geometry.Vector2d = New SVCommon.Geometry.Vector2d()
                 For yIndex = 0 To colGrid.ny - 1
                     Dim py = intpBeds(0).GetY(yIndex)
                     For xIndex = 0 To colGrid.nx - 1

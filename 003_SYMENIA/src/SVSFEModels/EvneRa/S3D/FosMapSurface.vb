@@ -62,15 +62,15 @@ Namespace SVSFEModels.EvneRa.S3D
 			ContourSettings.IsFOSContour = True
 
 			' Show for all 3D views
-			Me.PerSceneVisibility = New Dictionary(Of DisplayView, Boolean) From
-				{{DisplayView.XYZView, True},
-				{DisplayView.PlanView, True}
+			Me.PerSceneVisibility = New Dictionary(Of SYMENIADataSource.DisplayView, Boolean) From
+				{{SYMENIADataSource.DisplayView.XYZView, True},
+				{SYMENIADataSource.DisplayView.PlanView, True}
 				}
 
 
 			' Contour surface geometry is only calculated for non-negative reference keys.
 			If geometryReference.Key >= 0 Then
-				ContouringNew.CalcContourSurfaceGeometry(Me, geometryReference, clippedRegions)
+				CalcContourSurfaceGeometry(clippedRegions)
 			End If
 
 			Me.RebuildGeometryCache()
@@ -78,6 +78,20 @@ Namespace SVSFEModels.EvneRa.S3D
 			' ReDim takes an upper bound, so the array holds Width * Height + 1 values.
 			ReDim FosMapValues(Width * Height)
 
+		End Sub
+
+		''' <summary>
+		''' Keeps only the triangles of the copied reference mesh whose centroid lies in one of the
+		''' clipped regions, so the map covers the model area alone.
+		''' </summary>
+		Private Sub CalcContourSurfaceGeometry(clippedRegions As IEnumerable(Of ModelVolumeClippedRegion))
+			If Points Is Nothing OrElse Mesh Is Nothing OrElse clippedRegions Is Nothing Then Return
+			Dim kept As New List(Of Integer)
+			For i = 0 To Mesh.Count - 3 Step 3
+				Dim c = (Points(Mesh(i)) + Points(Mesh(i + 1)) + Points(Mesh(i + 2))) / 3.0
+				If clippedRegions.Any(Function(r) r.ContainsNotInHole(c.X, c.Y)) Then kept.AddRange({Mesh(i), Mesh(i + 1), Mesh(i + 2)})
+			Next
+			Mesh = kept
 		End Sub
 
 		Public Sub CalculateContourValues(slipSurfaces As IEnumerable(Of Slope_DEF.OneSlipSurface_3D), elevationReference As GeometryNode, dataSrc As SYMENIAFrontEndModelSource)
@@ -141,7 +155,7 @@ Namespace SVSFEModels.EvneRa.S3D
 					Dim pt3d = Me.BoundingBox.MinimumPoint
 					pt3d.X += col * cellSize.X
 					pt3d.Y += row * cellSize.Y
-					pt3d.Z = elevationReference.GetInterpolatedElevation(pt3d.X, pt3d.Y, clipToBounds:=False)
+					pt3d.Z = elevationReference.GetInterpolatedElevation(pt3d.X, pt3d.Y)
 					' Cells outside the elevation reference keep the value 0.
 					If Double.IsNaN(pt3d.Z) Then Continue For
 
@@ -380,7 +394,7 @@ Namespace SVSFEModels.EvneRa.S3D
 					Dim pt3d = Me.BoundingBox.MinimumPoint
 					pt3d.X += col * cellSize.X
 					pt3d.Y += row * cellSize.Y
-					pt3d.Z = elevationReference.GetInterpolatedElevation(pt3d.X, pt3d.Y, clipToBounds:=False)
+					pt3d.Z = elevationReference.GetInterpolatedElevation(pt3d.X, pt3d.Y)
 					If Double.IsNaN(pt3d.Z) Then Continue For
 
 					checkPt3d.SetValues(pt3d.X, pt3d.Y)

@@ -183,7 +183,7 @@ Namespace SVSFEModels.EvneRa.S3D
             baseSpecifiedSurfaceIndex = -1
             Dim result As Boolean = False
 
-            Dim specifiedSurfs As EntityCollection = svFEDataSource.GetEntityNonSync(Of GroupingEntity)(GeneralDEF.SVENTITY_TYPE.SPECIFIED_SURFACE).Collection
+            Dim specifiedSurfs As EntityCollection = svFEDataSource.SlopeSurfaceEntities
             Dim i As Integer
             Dim z As GeneralDEF.GRID_Z
 
@@ -486,7 +486,7 @@ Namespace SVSFEModels.EvneRa.S3D
         ''' results from earlier calls do not remain.
         ''' </summary>
         Public Sub FindGroundEdges(ByVal svDataSource As SYMENIAFrontEndModelSource, ByVal dataSource3DTo2D As SVDataSource3DTo2D)
-            Dim lstAllLimitLine As ArrayList
+            Dim lstAllLimitLine As List(Of GeneralDEF.Edge)
 
             lstAllLimitLine = SYMENIAUtilities.Geometry.FindAllTheEdges(GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION, dataSource3DTo2D.RegionInfoList_3Dto2D)
             dataSource3DTo2D.EdgeList = lstAllLimitLine

@@ -286,7 +286,7 @@ Public Class SOIL_AIRFLOW
 
         ambientPressure = 0#
 
-        temperature = svDataSource.GlobalModelSettings().AirFlowModelSettings.GetNormalTemperature(svDataSource.GlobalModelSettings.UnitType)
+        temperature = svDataSource.GlobalModelSettings.AirFlowModelSettings.GetNormalTemperature(svDataSource.GlobalModelSettings.UnitType)
 
         If AirPermProperties.AirPermMethod = AIR_PERM_METHOD.Constant Then
             If Not AirPermProperties.ConstantAirPerm Is Nothing Then

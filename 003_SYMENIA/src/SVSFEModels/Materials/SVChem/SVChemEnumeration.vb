@@ -55,6 +55,7 @@ End Enum
     ''' The brackets let the reserved word Function serve as a member name.
     ''' </summary>
     <Description("D* Functional Relationship")> [FUNCTION]
+    <Description("Data")> DATA
 End Enum
 
 #End Region

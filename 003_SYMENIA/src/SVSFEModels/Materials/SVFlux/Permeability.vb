@@ -1,7 +1,7 @@
 Option Explicit On
 Imports System.Xml.Serialization
 Imports SYMENIA.SYMENIAUtilities
-Imports SYMENIA.GeneralDEF
+Imports SYMENIA.SVSFEModels.GeneralDEF
 Imports SYMENIA.Model
 
 Namespace SVSFEModels.Materials.SVFlux

@@ -420,26 +420,26 @@ Namespace SVSFEModels.Materials.SVFlux
         ''' only when blnHasEvneRa is True. Without a soil the result is always None.
         ''' </summary>
         Public Shared Function DefaultswccMethod(Optional ByVal aSoil As OneSoil = Nothing,
-                                                 Optional ByVal blnHasEvneRa As Boolean = False) As SYMENIA.SYMENIAUtilities.SWCC.SWCC_METHOD
+                                                 Optional ByVal blnHasEvneRa As Boolean = False) As SYMENIA.SVSFEModels.Materials.SVFlux.SWCC.SWCC_METHOD
             If IsNothing(aSoil) Then
 
-                Return SYMENIAUtilities.SWCC.SWCC_METHOD.None
+                Return SWCC.SWCC_METHOD.None
             End If
             If Not IsNothing(aSoil) Then
                 ' Reads the MaterialType property, so a soil whose stored type is NONE is judged
                 ' by its DefaultMaterialType.
                 If aSoil.SoilSettings_SVFlux.MaterialType = SEEP_MATERIAL_TYPE.UNSAT_CONSOLIDATION Then
-                    Return SYMENIAUtilities.SWCC.SWCC_METHOD.PeltatraAndXing
+                    Return SWCC.SWCC_METHOD.PeltatraAndXing
 
                 End If
                 If blnHasEvneRa Then
                     If ((aSoil.MaterialStrengthIndex = EvneRa.Common.Constant.MATERIAL_STRENGTH_INDEX.Unsaturated_Soil_NonLinear) OrElse (aSoil.MaterialStrengthIndex = EvneRa.Common.Constant.MATERIAL_STRENGTH_INDEX.Unsaturated_Soil_Vanapalli)) Then
-                        Return SYMENIAUtilities.SWCC.SWCC_METHOD.PeltatraAndXing
+                        Return SWCC.SWCC_METHOD.PeltatraAndXing
                     End If
                 End If
             End If
 
-            Return SYMENIAUtilities.SWCC.SWCC_METHOD.None
+            Return SWCC.SWCC_METHOD.None
         End Function
 
         <Xml.Serialization.XmlIgnore>

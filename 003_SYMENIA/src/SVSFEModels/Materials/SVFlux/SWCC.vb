@@ -67,6 +67,11 @@ Namespace SVSFEModels.Materials.SVFlux
             SolverResults_NegativeSuction = 21
             Fit_NegativeSuction = 22
             ''' <summary>
+            ''' Peltatra equation with hr and the zero-water suction as fixed parameters; used for the
+            ''' sub-curves of the bimodal fit.
+            ''' </summary>
+            PEF = 25
+            ''' <summary>
             ''' LaboratoryDataGWC and LaboratoryDataSatruation share the title "Data" with
             ''' LaboratoryData. Only the labDataSource argument of GetSWCCMethodFromName tells them
             ''' apart.

@@ -29,6 +29,7 @@ Namespace SVSFEModels.Materials.SVFlux
             EXPERIMENTAL = 8
             USER_INPUT = 9
             DATA_MINING = 10
+            LIBRARY = 11
 
             ' Use numbers 21+ for sample soil input methods
             ZAPATA = 21

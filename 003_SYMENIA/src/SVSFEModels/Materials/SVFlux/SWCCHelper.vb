@@ -64,7 +64,7 @@ Namespace SVSFEModels.Materials.SVFlux
                 ' Despite its name this holds log10 of Suction_Max. The first segment runs from
                 ' Suction_Max down to 3000 in 100 log-spaced points. Example: if Suction_Max were
                 ' 1e6 the step would be log10(1e6/3000)/99, about 0.0255 decades.
-                logSuctionMinGraph = Math.Log10(GRAPH_PROPERTIES.Suction_Max)
+                logSuctionMinGraph = Math.Log10(SYMENIAGraphRoutines.GRAPH_PROPERTIES.Suction_Max)
                 numPointsHighSuction = 100
                 logSuctionInc = (logSuctionMinGraph - logSuctionMaxGraph) / (numPointsHighSuction - 1)
 
@@ -96,7 +96,7 @@ Namespace SVSFEModels.Materials.SVFlux
                 ' Suction_negMin, with saturation fixed at 1 rather than computed. minSucCutoff
                 ' and -Suction_negMin must both be positive for the logs to be finite.
                 numPointsLowSuction = 100
-                suction = GRAPH_PROPERTIES.Suction_negMin
+                suction = SYMENIAGraphRoutines.GRAPH_PROPERTIES.Suction_negMin
                 logSuctionInc = (Math.Log10(-suction) - Math.Log10(minSucCutoff)) / (numPointsLowSuction - 1)
 
                 For iLoop As Integer = 0 To numPointsLowSuction - 1
@@ -162,8 +162,8 @@ Namespace SVSFEModels.Materials.SVFlux
         ''' CalculateSaturation maps those suctions to 1.
         ''' </summary>
         Public Function CalculateVWC_SWCCNone(ByVal suction As Double) As Double
-            If suction > GRAPH_PROPERTIES.Suction_Max Then
-                suction = GRAPH_PROPERTIES.Suction_Max
+            If suction > SYMENIAGraphRoutines.GRAPH_PROPERTIES.Suction_Max Then
+                suction = SYMENIAGraphRoutines.GRAPH_PROPERTIES.Suction_Max
             End If
             Dim minSucCutoffVal As Double = Get_SuctionCutoff(SWCC.SWCC_METHOD.None, aSoil)
             CalculateVWC_SWCCNone = aSoil.SoilSettings_SVFlux.mv * (-suction + minSucCutoffVal) + aSoil.SoilSettings_General.satVWC

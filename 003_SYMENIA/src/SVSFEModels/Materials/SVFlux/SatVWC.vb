@@ -32,8 +32,8 @@ Namespace SVSFEModels.Materials.SVFlux
 
             If (theMaterialType = SEEP_MATERIAL_TYPE.SATURATED) Then
                 ' Grid is offered only to saturated materials in 2D or 3D systems.
-                If (svDataSource.SystemType = SVFrontEndBaseModels.GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION OrElse
-                svDataSource.SystemType = SVFrontEndBaseModels.GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION) Then
+                If (svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION OrElse
+                svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION) Then
                     theOptions.Add(SEEP_SATURATED_VWC_METHOD.GRID, SatVWC.GetVWCSATMethodTitle(SEEP_SATURATED_VWC_METHOD.GRID))
                 End If
 

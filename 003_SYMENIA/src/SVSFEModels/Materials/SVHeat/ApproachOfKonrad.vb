@@ -1,5 +1,5 @@
 Imports SYMENIA.Models
-Imports SYMENIA.GeneralDEF
+Imports SYMENIA.SVSFEModels.GeneralDEF
 Imports System.Math
 Imports SYMENIA.SYMENIAUtilities
 
@@ -200,16 +200,16 @@ Namespace SVSFEModels.Materials.SVHeat
 
             If oldUnit = newUnit AndAlso oldTimeUnit = newTimeUnit Then Exit Sub
 
-            If SolidConductivity.HasValue Then SolidConductivity = UNITS.ConvertUnitsWithTime(SYMENIA_SOFTWARE.SVHEAT, "conductivity",
+            If SolidConductivity.HasValue Then SolidConductivity = UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity",
                                                                                         oldUnit, newUnit, oldTimeUnit, newTimeUnit, SolidConductivity.Value)
 
-            If DryLabConductivity.HasValue Then DryLabConductivity = UNITS.ConvertUnitsWithTime(SYMENIA_SOFTWARE.SVHEAT, "conductivity",
+            If DryLabConductivity.HasValue Then DryLabConductivity = UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity",
                                                                                   oldUnit, newUnit, oldTimeUnit, newTimeUnit, DryLabConductivity.Value)
 
-            If UnfrozenSatLabConductivity.HasValue Then UnfrozenSatLabConductivity = UNITS.ConvertUnitsWithTime(SYMENIA_SOFTWARE.SVHEAT, "conductivity",
+            If UnfrozenSatLabConductivity.HasValue Then UnfrozenSatLabConductivity = UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity",
                                                                                   oldUnit, newUnit, oldTimeUnit, newTimeUnit, UnfrozenSatLabConductivity.Value)
 
-            If FrozenSatLabConductivity.HasValue Then FrozenSatLabConductivity = UNITS.ConvertUnitsWithTime(SYMENIA_SOFTWARE.SVHEAT, "conductivity",
+            If FrozenSatLabConductivity.HasValue Then FrozenSatLabConductivity = UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity",
                                                                                   oldUnit, newUnit, oldTimeUnit, newTimeUnit, FrozenSatLabConductivity.Value)
 
         End Sub
@@ -225,28 +225,28 @@ Namespace SVSFEModels.Materials.SVHeat
                     If Not SolidConductivity.HasValue Then
                         ' Missing inputs are shown in a modal dialog rather than thrown. In the
                         ' lab branch each missing value gets its own dialog.
-                        MessageBox.Show(Language.Translate("MissingThermalConductivityOfSolidPhaseForMaterial{param1}", materialName), Language.Translate("TR_ErrorInInput"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        MessageBox.Show(GlobalSettings.Language.Translate("MissingThermalConductivityOfSolidPhaseForMaterial{param1}", materialName), GlobalSettings.Language.Translate("TR_ErrorInInput"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Return result
                     End If
 
                 Else
                     'source is SVHEAT only
                     If Not SoilQuartzContent.HasValue Then
-                        MessageBox.Show(Language.Translate("MissingQuartzContentForMaterial{param1}", materialName), Language.Translate("TR_ErrorInInput"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        MessageBox.Show(GlobalSettings.Language.Translate("MissingQuartzContentForMaterial{param1}", materialName), GlobalSettings.Language.Translate("TR_ErrorInInput"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Return result
                     End If
                 End If
             Else
                 If DryLabConductivity Is Nothing Then
-                    MessageBox.Show(Language.Translate("MissingDryThermalConductivityDataForJohansenApproachForMaterial{param1}", materialName), Language.Translate("TR_ErrorInInput"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show(GlobalSettings.Language.Translate("MissingDryThermalConductivityDataForJohansenApproachForMaterial{param1}", materialName), GlobalSettings.Language.Translate("TR_ErrorInInput"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
 
                 If UnfrozenSatLabConductivity Is Nothing Then
-                    MessageBox.Show(Language.Translate("MissingUnfrozenSaturatedThermalConductivityDataForJohansenApproachForMaterial{param1}", materialName), Language.Translate("TR_ErrorInInput"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show(GlobalSettings.Language.Translate("MissingUnfrozenSaturatedThermalConductivityDataForJohansenApproachForMaterial{param1}", materialName), GlobalSettings.Language.Translate("TR_ErrorInInput"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
 
                 If FrozenSatLabConductivity Is Nothing Then
-                    MessageBox.Show(Language.Translate("MissingFrozenSaturatedThermalConductivityDataForJohansenApproachForMaterial{param1}", materialName), Language.Translate("TR_ErrorInInput"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show(GlobalSettings.Language.Translate("MissingFrozenSaturatedThermalConductivityDataForJohansenApproachForMaterial{param1}", materialName), GlobalSettings.Language.Translate("TR_ErrorInInput"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
 
             End If
@@ -287,9 +287,9 @@ Namespace SVSFEModels.Materials.SVHeat
             ' Calculations run in SI. LambdaTestConvert brings model conductivities into SI, and
             ' UR_TestConvert brings the results back. The quartz-based solid value and the dry
             ' formula already give SI values.
-            LambdaTestConvert = UNITS.ConvertUnitsWithTime(SYMENIA_SOFTWARE.SVHEAT, "Conductivity", svDataSource.GlobalModelSettings.UnitType, UNIT_TYPE.SI, svDataSource.GlobalModelSettings.UnitS.time, "s", 1.0, "")
+            LambdaTestConvert = UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "Conductivity", svDataSource.GlobalModelSettings.UnitType, UNIT_TYPE.METRIC, svDataSource.GlobalModelSettings.UnitS.time, "s", 1.0, "")
 
-            UR_TestConvert = UNITS.ConvertUnitsWithTime(SYMENIA_SOFTWARE.SVHEAT, "conductivity", UNIT_TYPE.SI, svDataSource.GlobalModelSettings.UnitType, "s", svDataSource.GlobalModelSettings.UnitS.time, 1.0, "")
+            UR_TestConvert = UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity", UNIT_TYPE.METRIC, svDataSource.GlobalModelSettings.UnitType, "s", svDataSource.GlobalModelSettings.UnitS.time, 1.0, "")
 
             ' Reloads the texture coefficients on each call, so a change of curMethod takes effect
             ' on the next calculation. A texture not listed here keeps whatever the previous call

@@ -1,4 +1,4 @@
-Imports SYMENIA.GeneralCode
+Imports SYMENIA.SVSFEModels.GeneralCode
 Imports SYMENIA.SVSFEModels.Materials
 
 Namespace SVSFEModels.Materials.SVHeat

@@ -1,5 +1,5 @@
 Imports SYMENIA.SYMENIAUtilities
-Imports SYMENIA.SYMENIAUtilities.GeneralDEF
+Imports SYMENIA.SVSFEModels.GeneralDEF
 
 Namespace SVSFEModels.Materials.SVHeat
 
@@ -44,9 +44,9 @@ Namespace SVSFEModels.Materials.SVHeat
         End Function
 
         Public Sub ConvertUnit(
-                               ByVal oldUnit As SYMENIA.SYMENIAUtilities.GeneralDEF.UNIT_TYPE,
+                               ByVal oldUnit As SYMENIA.SVSFEModels.GeneralDEF.UNIT_TYPE,
                                ByVal oldTimeUnit As String,
-                               ByVal newUnit As SYMENIA.SYMENIAUtilities.GeneralDEF.UNIT_TYPE,
+                               ByVal newUnit As SYMENIA.SVSFEModels.GeneralDEF.UNIT_TYPE,
                                ByVal newTimeUnit As String
                               )
             ' Only conductivities are converted. Quartz content and porosity are dimensionless and
@@ -254,7 +254,7 @@ Namespace SVSFEModels.Materials.SVHeat
         ''' <summary>
         ''' Calculates Thermal Conductivity based on the Johanson model calibrated by the LRG data (Landris and Farouki)
         ''' </summary> 
-        Public Function CalculateThermalConductivity(ByVal svDataSource As SYMENIA.SVSFEModels.SYMENIAFrontEndModelSource, ByVal curMaterial As SYMENIA.SVHeatLTVariant.SOIL_SVHEAT, ByVal temperature As Double, ByVal waterContent As Double, ByVal porosity As Double) As Nullable(Of Double)()
+        Public Function CalculateThermalConductivity(ByVal svDataSource As SYMENIA.SVSFEModels.SYMENIAFrontEndModelSource, ByVal curMaterial As SYMENIA.SVSFEModels.Materials.SVHeat.SOIL_SVHEAT, ByVal temperature As Double, ByVal waterContent As Double, ByVal porosity As Double) As Nullable(Of Double)()
             Dim K As Double
             ' Missing inputs make this return Nothing instead of throwing as Validate does. The
             ' physics path passes this check when either quartz content or solid conductivity is
@@ -274,10 +274,10 @@ Namespace SVSFEModels.Materials.SVHeat
             ' scale. The factor at 262 is its inverse.
             Dim eqSVHeatCondUnits2SIUnit As Double = UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "Conductivity",
                      svDataSource.GlobalModelSettings.UnitType,
-                     GeneralDEF.UNIT_TYPE.SI,
+                     GeneralDEF.UNIT_TYPE.METRIC,
                      svDataSource.GlobalModelSettings.UnitS.time, "s", 1)
             Dim eqSIConductivity2SVHeatCondUnits As Double = UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity",
-                     GeneralDEF.UNIT_TYPE.SI,
+                     GeneralDEF.UNIT_TYPE.METRIC,
                      svDataSource.GlobalModelSettings.UnitType, "s", svDataSource.GlobalModelSettings.UnitS.time, 1)
 
             Dim saturatedK As Double
@@ -481,9 +481,9 @@ Namespace SVSFEModels.Materials.SVHeat
         End Function
 
         Public Sub ConvertUnit(
-                               ByVal oldUnit As SYMENIA.SYMENIAUtilities.GeneralDEF.UNIT_TYPE,
+                               ByVal oldUnit As SYMENIA.SVSFEModels.GeneralDEF.UNIT_TYPE,
                                ByVal oldTimeUnit As String,
-                               ByVal newUnit As SYMENIA.SYMENIAUtilities.GeneralDEF.UNIT_TYPE,
+                               ByVal newUnit As SYMENIA.SVSFEModels.GeneralDEF.UNIT_TYPE,
                                ByVal newTimeUnit As String
                                )
             ' The conversion direction is chosen from the old unit type alone.

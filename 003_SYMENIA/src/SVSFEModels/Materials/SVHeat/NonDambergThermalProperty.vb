@@ -1,5 +1,5 @@
 Imports SYMENIA.Models
-Imports SYMENIA.GeneralDEF
+Imports SYMENIA.SVSFEModels.GeneralDEF
 Imports SYMENIA.SYMENIAUtilities
 
 
@@ -200,7 +200,7 @@ Namespace SVSFEModels.Materials.SVHeat
 
             ' Originally given as W/cm K below deg. C; fixed at 273.15
             iceThermalCond = (2.1932 - 0.0097 * temperatureConverted + 0.00003 * (temperatureConverted) * (temperatureConverted)) *
-                    UNITS.ConvertUnitsWithTime(SYMENIA_SOFTWARE.SVHEAT, "conductivity",
+                    UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity",
                                                1, svDataSource.GlobalModelSettings.UnitType,
                                                "s", svDataSource.GlobalModelSettings.UnitS.time, 1.0, "")
 
@@ -247,28 +247,28 @@ Namespace SVSFEModels.Materials.SVHeat
             ' missing value and returns True only when all three are present. Zero passes these
             ' checks, but the setters never store it.
             If Not SolidConductivity.HasValue OrElse SolidConductivity.Value < 0 Then
-                ErrorReportFactory.addError(SYMENIA_SOFTWARE.SVHEAT, "missing_deVries_solid_thermal_conductivity", "SVHEAT material",
-                      Language.Translate("MissingThermalConductivityOfSolidPhaseForMaterial{param1}", materialName),
-                      Language.Translate("EditThermalConductInSVHeatMaterialProperties"))
+                ErrorReportFactory.addError(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "missing_deVries_solid_thermal_conductivity", "SVHEAT material",
+                      GlobalSettings.Language.Translate("MissingThermalConductivityOfSolidPhaseForMaterial{param1}", materialName),
+                      GlobalSettings.Language.Translate("EditThermalConductInSVHeatMaterialProperties"))
                 result = False
-                Throw New Exception(Language.Translate("MissingThermalConductivityOfSolidPhaseForMaterial{param1}", materialName))
+                Throw New Exception(GlobalSettings.Language.Translate("MissingThermalConductivityOfSolidPhaseForMaterial{param1}", materialName))
 
             End If
 
             If Not LiquidConductivity.HasValue OrElse LiquidConductivity.Value < 0 Then
-                ErrorReportFactory.addError(SYMENIA_SOFTWARE.SVHEAT, "missing_deVries_liquid_thermal_coductivity", "SVHEAT material",
-                     Language.Translate("MissingThermalConductivityOfLiquidPhaseForMaterial{param1}", materialName),
-                      Language.Translate("EditThermalConductInSVHeatMaterialProperties"))
+                ErrorReportFactory.addError(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "missing_deVries_liquid_thermal_coductivity", "SVHEAT material",
+                     GlobalSettings.Language.Translate("MissingThermalConductivityOfLiquidPhaseForMaterial{param1}", materialName),
+                      GlobalSettings.Language.Translate("EditThermalConductInSVHeatMaterialProperties"))
                 result = False
-                Throw New Exception(Language.Translate("MissingThermalConductivityOfLiquidPhaseForMaterial{param1}", materialName))
+                Throw New Exception(GlobalSettings.Language.Translate("MissingThermalConductivityOfLiquidPhaseForMaterial{param1}", materialName))
             End If
 
             If Not DryAirConductivity.HasValue OrElse DryAirConductivity.Value < 0 Then
-                ErrorReportFactory.addError(SYMENIA_SOFTWARE.SVHEAT, "missing_deVries_air_thermal_coductivity", "SVHEAT material",
-                       Language.Translate("MissingThermalConductivityOfDryAirForMaterial{param1}", materialName),
-                      Language.Translate("EditThermalConductInSVHeatMaterialProperties"))
+                ErrorReportFactory.addError(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "missing_deVries_air_thermal_coductivity", "SVHEAT material",
+                       GlobalSettings.Language.Translate("MissingThermalConductivityOfDryAirForMaterial{param1}", materialName),
+                      GlobalSettings.Language.Translate("EditThermalConductInSVHeatMaterialProperties"))
                 result = False
-                Throw New Exception(Language.Translate("MissingThermalConductivityOfDryAirForMaterial{param1}", materialName))
+                Throw New Exception(GlobalSettings.Language.Translate("MissingThermalConductivityOfDryAirForMaterial{param1}", materialName))
 
             End If
 
@@ -282,12 +282,12 @@ Namespace SVSFEModels.Materials.SVHeat
             ' are rescaled; the depolarization factors are ratios and stay as they are.
             If oldUnit = newUnit AndAlso oldTimeUnit = newTimeUnit Then Exit Sub
 
-            If SolidConductivity.HasValue Then SolidConductivity = UNITS.ConvertUnitsWithTime(SYMENIA_SOFTWARE.SVHEAT, "conductivity",
-                                                                                         oldUnit, newUnit, oldTimeUnit, newTimeUnit, SolidConductivity)
-            If DryAirConductivity.HasValue Then DryAirConductivity = UNITS.ConvertUnitsWithTime(SYMENIA_SOFTWARE.SVHEAT, "conductivity",
-                                                                                         oldUnit, newUnit, oldTimeUnit, newTimeUnit, DryAirConductivity)
-            If LiquidConductivity.HasValue Then LiquidConductivity = UNITS.ConvertUnitsWithTime(SYMENIA_SOFTWARE.SVHEAT, "conductivity",
-                                                                                         oldUnit, newUnit, oldTimeUnit, newTimeUnit, LiquidConductivity)
+            If SolidConductivity.HasValue Then SolidConductivity = UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity",
+                                                                                         oldUnit, newUnit, oldTimeUnit, newTimeUnit, SolidConductivity.Value)
+            If DryAirConductivity.HasValue Then DryAirConductivity = UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity",
+                                                                                         oldUnit, newUnit, oldTimeUnit, newTimeUnit, DryAirConductivity.Value)
+            If LiquidConductivity.HasValue Then LiquidConductivity = UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity",
+                                                                                         oldUnit, newUnit, oldTimeUnit, newTimeUnit, LiquidConductivity.Value)
 
         End Sub
 
@@ -390,17 +390,17 @@ Namespace SVSFEModels.Materials.SVHeat
             ' The reference temperature depends only on the unit system, so a change of time unit
             ' alone leaves it unchanged.
             If oldUnit <> newUnit Then
-                If RefTemperature.HasValue Then RefTemperature = UNITS.ConvertUnits("temperature", isOldUnitMetric, RefTemperature)
+                If RefTemperature.HasValue Then RefTemperature = UNITS.ConvertUnits("temperature", isOldUnitMetric, RefTemperature.Value)
             End If
 
             If oldUnit <> newUnit OrElse oldTimeUnit <> newTimeUnit Then
-                If RefConductivity.HasValue Then RefConductivity = UNITS.ConvertUnitsWithTime(SYMENIA_SOFTWARE.SVHEAT, "conductivity",
-                                                                                              oldUnit, newUnit, oldTimeUnit, newTimeUnit, RefConductivity)
+                If RefConductivity.HasValue Then RefConductivity = UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity",
+                                                                                              oldUnit, newUnit, oldTimeUnit, newTimeUnit, RefConductivity.Value)
 
                 If LinearCoef.HasValue Then
                     temperatureFactor = UNITS.ConvertUnits("temperature", isOldUnitMetric, 1.0)
 
-                    conductivityFactor = UNITS.ConvertUnitsWithTime(SYMENIA_SOFTWARE.SVHEAT, "conductivity",
+                    conductivityFactor = UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity",
                                                                     oldUnit, newUnit, oldTimeUnit, newTimeUnit, 1.0)
 
                     ' The coefficient is conductivity per degree, so it takes the conductivity
@@ -482,10 +482,10 @@ Namespace SVSFEModels.Materials.SVHeat
             ' Skips when neither the unit system nor the time unit changes.
             If oldUnit = newUnit AndAlso oldTimeUnit = newTimeUnit Then Exit Sub
 
-            If DryConductivity.HasValue Then DryConductivity = UNITS.ConvertUnitsWithTime(SYMENIA_SOFTWARE.SVHEAT, "conductivity",
-                                                                                          oldUnit, newUnit, oldTimeUnit, newTimeUnit, DryConductivity)
-            If SatConductivity.HasValue Then SatConductivity = UNITS.ConvertUnitsWithTime(SYMENIA_SOFTWARE.SVHEAT, "conductivity",
-                                                                                          oldUnit, newUnit, oldTimeUnit, newTimeUnit, SatConductivity)
+            If DryConductivity.HasValue Then DryConductivity = UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity",
+                                                                                          oldUnit, newUnit, oldTimeUnit, newTimeUnit, DryConductivity.Value)
+            If SatConductivity.HasValue Then SatConductivity = UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity",
+                                                                                          oldUnit, newUnit, oldTimeUnit, newTimeUnit, SatConductivity.Value)
 
         End Sub
 

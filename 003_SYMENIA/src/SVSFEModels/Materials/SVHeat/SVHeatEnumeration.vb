@@ -58,6 +58,9 @@ End Enum
     <Description("Reduced Cooling to Laboratory Data")> COOLING_FIT
     <Description("Reduced Warming to Laboratory Data")> WARMING_FIT
     <Description("Laboratory Warming Data")> LaboratoryDataWarming
+    EstimatedBySFCCEquation
+    EstimatedBySWCCNoHysteresis
+    EstimatedBySWCCWithHysteresis
 End Enum
 
 <Serializable()> Public Enum PERM_REDUCTION_METHOD

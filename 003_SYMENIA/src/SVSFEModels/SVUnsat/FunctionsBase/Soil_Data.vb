@@ -155,8 +155,8 @@ Public Class Soil_Data
     ''' These lists have no XmlArray attribute, so XmlSerializer stores them under their field
     ''' names. Renaming either field changes the stored format.
     ''' </summary>
-    Public directShearData As List(Of Common.DirectShear_Experimental)
-    Public shearTriaxialData As List(Of Common.ShearTriaxial_Experimental)
+    Public directShearData As List(Of EvneRa.Common.DirectShear_Experimental)
+    Public shearTriaxialData As List(Of EvneRa.Common.ShearTriaxial_Experimental)
 
     <XmlArray("Diffusion_Suctions")>
     <XmlArrayItem("Diffusion_Suction", GetType(Double))>

@@ -9,6 +9,12 @@ namespace SYMENIA.CalroTec.Geometry
 
 		public Vec2 EndPoint;
 
+		public LineSegment2(Vec2 startPoint, Vec2 endPoint)
+		{
+			StartPoint = startPoint;
+			EndPoint = endPoint;
+		}
+
 		public bool IntersectsWithSegment(ref LineSegment2 other, ref Vec2 intersectPoint, ref bool isEndPoint, double endPointTolerance)
 		{
 			isEndPoint = false;

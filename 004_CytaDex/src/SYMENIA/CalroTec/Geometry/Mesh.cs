@@ -4,8 +4,8 @@ using System.Linq;
 
 namespace SYMENIA.CalroTec.Geometry {
 	[Serializable]
-    public class Indices : System.Xml.Serialization.IXmlSerializable {
-		public int[] Values;
+    public class Indices : System.Xml.Serialization.IXmlSerializable, IEnumerable<int> {
+		public int[] I;
 
 		/// <summary>
 		/// Takes a fresh array of other.Count entries, so later edits to the source collection do
@@ -13,33 +13,33 @@ namespace SYMENIA.CalroTec.Geometry {
 		/// </summary>
 		public Indices(ICollection<int> other) {
 			var newInds = new int[other.Count];
-			Values = newInds;
+			I = newInds;
 			other.CopyTo(newInds, 0);
 		}
 
 
 		/// <summary>
-		/// Deep copies the index array; the two instances never share Values.
+		/// Deep copies the index array; the two instances never share I.
 		/// </summary>
 		public Indices(Indices other) {
-			var newInds = new int[other.Values.Length];
-			Values = newInds;
-			other.Values.CopyTo(newInds, 0);
+			var newInds = new int[other.I.Length];
+			I = newInds;
+			other.I.CopyTo(newInds, 0);
 		}
 
 		public Indices(int capacity) {
-			Values = new int[capacity];
+			I = new int[capacity];
 		}
 
 		public Indices() {
-			Values = new int[0];
+			I = new int[0];
 		}
 
-		public int Count { get { return Values.Length; } }
+		public int Count { get { return I.Length; } }
 
 		public int this[int ind] {
-			get { return Values[ind]; }
-			set { Values[ind] = value; }
+			get { return I[ind]; }
+			set { I[ind] = value; }
 		}
 
         public virtual void WriteXml(System.Xml.XmlWriter writer) {
@@ -47,15 +47,19 @@ namespace SYMENIA.CalroTec.Geometry {
         }
 
         /// <summary>
-        /// Replaces Values with the loaded array as a whole instead of copying into the existing
+        /// Replaces I with the loaded array as a whole instead of copying into the existing
         /// one.
         /// </summary>
         public virtual void ReadXml(System.Xml.XmlReader reader) {
             var loaded = CytaDex.Serialization.VersionedHeader.Deserialize(reader);
-            this.Values = loaded.Values;
+            this.I = loaded.I;
         }
 
         public virtual System.Xml.Schema.XmlSchema GetSchema() { return null; }
+
+        public IEnumerator<int> GetEnumerator() { return ((IEnumerable<int>)I).GetEnumerator(); }
+
+        System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator() { return I.GetEnumerator(); }
     }
 
     [Serializable]
@@ -126,30 +130,30 @@ namespace SYMENIA.CalroTec.Geometry {
 		}
 
 		public Vec3 PointAt(int ind) {
-			return Points.Points[ind];
+			return Points.P[ind];
 		}
 
 		public int IndexAt(int ind) {
-			return Inds.Values[ind];
+			return Inds.I[ind];
 		}
 
 		public void Concat(Mesh other) {
 			if (indexed && other.indexed) {
-				var inds1 = Inds.Values;
+				var inds1 = Inds.I;
 				// Offset is the old point count: other's index 0 maps to the first appended point,
 				// so with 10 points here other's index 2 becomes 12.
-				int offset = Points.Points.Length;
-				Points.AddRange(other.Points.Points);
-				// Inds.Values still holds the old array until the assignment below, so
-				// Inds.Values.Length in the loop is the old count.
-				var newInds = new int[other.Inds.Values.Length + inds1.Length];
+				int offset = Points.P.Length;
+				Points.AddRange(other.Points.P);
+				// Inds.I still holds the old array until the assignment below, so
+				// Inds.I.Length in the loop is the old count.
+				var newInds = new int[other.Inds.I.Length + inds1.Length];
 				inds1.CopyTo(newInds, 0);
-				for (int i = 0; i < other.Inds.Values.Length; i++) {
-					newInds[Inds.Values.Length + i] = other.Inds.Values[i] + offset;
+				for (int i = 0; i < other.Inds.I.Length; i++) {
+					newInds[Inds.I.Length + i] = other.Inds.I[i] + offset;
 				}
-				Inds.Values = newInds;
+				Inds.I = newInds;
 			} else if (!indexed && !other.indexed) {
-				Points.AddRange(other.Points.Points);
+				Points.AddRange(other.Points.P);
 			} else throw new Exception("Can't concatenate indexed and non-indexed meshes together");
 		}
 
@@ -161,25 +165,25 @@ namespace SYMENIA.CalroTec.Geometry {
 			int j = 0;
 			pointInds.Sort();
 
-			var newPoints = new Points3(Points.Points.Length - pointInds.Count);
+			var newPoints = new Points3(Points.P.Length - pointInds.Count);
 			int ip2 = 0;
-			for (int ip = 0; ip < Points.Points.Length; ip++) {
+			for (int ip = 0; ip < Points.P.Length; ip++) {
 				if ((j < pointInds.Count) && (ip == pointInds[j])) {
 					j++;
 				} else {
-					newPoints.Points[ip2++] = Points.Points[ip];
+					newPoints.P[ip2++] = Points.P[ip];
 				}
 			}
 			var removedIndices = new HashSet<int>();
 			for (int k = 0; k < pointInds.Count; k++)
 				removedIndices.Add(pointInds[k]);
 
-			var newInds = new List<int>(Inds.Values.Length);
+			var newInds = new List<int>(Inds.I.Length);
 			// Reads indices in threes as triangles, so the count must be a multiple of 3.
-			for (int ifa = 0; ifa < Inds.Values.Length; ifa += 3) {
-				var ptA = Inds.Values[ifa];
-				var ptB = Inds.Values[ifa + 1];
-				var ptC = Inds.Values[ifa + 2];
+			for (int ifa = 0; ifa < Inds.I.Length; ifa += 3) {
+				var ptA = Inds.I[ifa];
+				var ptB = Inds.I[ifa + 1];
+				var ptC = Inds.I[ifa + 2];
 
 				var niA = ptA;
 				var niB = ptB;
@@ -222,8 +226,8 @@ namespace SYMENIA.CalroTec.Geometry {
 		public bool PointInside(ref Vec3 point) {
 			bool? side = null;
 
-			for (int ii = 0; ii < Inds.Values.Length; ii += 3) {
-				Plane p = new Plane(ref Points.Points[Inds.Values[ii]], ref Points.Points[Inds.Values[ii + 1]], ref Points.Points[Inds.Values[ii + 2]]);
+			for (int ii = 0; ii < Inds.I.Length; ii += 3) {
+				Plane p = new Plane(ref Points.P[Inds.I[ii]], ref Points.P[Inds.I[ii + 1]], ref Points.P[Inds.I[ii + 2]]);
 				bool newSide = p.DistanceToSigned(ref point) >= 0;
 
 				if (side == null) {
@@ -248,9 +252,9 @@ namespace SYMENIA.CalroTec.Geometry {
 			if (indexed) {
 				var inds = Inds;
 				if (inds != null) {
-					for (int i = 0; i < inds.Values.Length; i++) {
-						int ptInd = inds.Values[i];
-						if (ptInd < 0 || ptInd >= pts.Points.Length)
+					for (int i = 0; i < inds.I.Length; i++) {
+						int ptInd = inds.I[i];
+						if (ptInd < 0 || ptInd >= pts.P.Length)
 							return false;
 					}
 				}
@@ -265,8 +269,8 @@ namespace SYMENIA.CalroTec.Geometry {
 			var bb = new ManagedGeometry.AABB3d();
 			var points = Points;
 			if(points != null) {
-				for (int i = 0; i < points.Points.Length; i++) {
-					var p = points.Points[i];
+				for (int i = 0; i < points.P.Length; i++) {
+					var p = points.P[i];
 					bb.Combine(p.X, p.Y, p.Z);
 				}
 			}
@@ -279,12 +283,12 @@ namespace SYMENIA.CalroTec.Geometry {
 
         public override string ToString() {
 			if (indexed) {
-				string sInds = Inds != null ? Inds.Values.Length.ToString() : "-";
-				string sPts = Points != null ? Points.Points.Length.ToString() : "-";
+				string sInds = Inds != null ? Inds.I.Length.ToString() : "-";
+				string sPts = Points != null ? Points.P.Length.ToString() : "-";
 				return String.Format("Indexed, {0} points, {1} indices", sPts, sInds);
 			}
 				else {
-				string sPts = Points != null ? Points.Points.Length.ToString() : "-";
+				string sPts = Points != null ? Points.P.Length.ToString() : "-";
 				return String.Format("Non-indexed, {0} points", sPts);
 			}
 		}
@@ -302,8 +306,8 @@ namespace SYMENIA.CalroTec.Geometry {
 		}
 
 		public override string ToString() {
-			string sInds = Inds != null ? Inds.Values.Length.ToString() : "-";
-			string sPts = Points != null ? Points.Points.Length.ToString() : "-";
+			string sInds = Inds != null ? Inds.I.Length.ToString() : "-";
+			string sPts = Points != null ? Points.P.Length.ToString() : "-";
 			return String.Format("{0} points, {1} indices", sPts, sInds);
 		}
 
@@ -361,7 +365,7 @@ namespace SYMENIA.CalroTec.Geometry {
 		}
 
 		public int IndexAt(int ind) {
-			return Inds.Values[ind];
+			return Inds.I[ind];
 		}
 
 		/// <summary>
@@ -369,15 +373,15 @@ namespace SYMENIA.CalroTec.Geometry {
 		/// other must all be non-null.
 		/// </summary>
 		public void Concat(Mesh2 other) {
-			int inds1Length = Inds.Values.Length;
+			int inds1Length = Inds.I.Length;
 			int offset = Points.P.Length;
 			Points.AddRange(other.Points.P);
-			var newInds = new int[other.Inds.Values.Length + inds1Length];
-			Inds.Values.CopyTo(newInds, 0);
-			for (int i = 0; i < other.Inds.Values.Length; i++) {
-				newInds[Inds.Values.Length + i] = other.Inds.Values[i] + offset;
+			var newInds = new int[other.Inds.I.Length + inds1Length];
+			Inds.I.CopyTo(newInds, 0);
+			for (int i = 0; i < other.Inds.I.Length; i++) {
+				newInds[Inds.I.Length + i] = other.Inds.I[i] + offset;
 			}
-			Inds.Values = newInds;
+			Inds.I = newInds;
 		}
 
 		/// <summary>
@@ -401,11 +405,11 @@ namespace SYMENIA.CalroTec.Geometry {
 			for (int k = 0; k < pointInds.Count; k++)
 				removedIndices.Add(pointInds[k]);
 
-			var newInds = new List<int>(Inds.Values.Length);
-			for (int ifa = 0; ifa < Inds.Values.Length; ifa += 3) {
-				var ptA = Inds.Values[ifa];
-				var ptB = Inds.Values[ifa + 1];
-				var ptC = Inds.Values[ifa + 2];
+			var newInds = new List<int>(Inds.I.Length);
+			for (int ifa = 0; ifa < Inds.I.Length; ifa += 3) {
+				var ptA = Inds.I[ifa];
+				var ptB = Inds.I[ifa + 1];
+				var ptC = Inds.I[ifa + 2];
 
 				var niA = ptA;
 				var niB = ptB;
@@ -447,8 +451,8 @@ namespace SYMENIA.CalroTec.Geometry {
 				return false;
 			var inds = Inds;
 			if (inds != null) {
-				for (int i = 0; i < inds.Values.Length; i++) {
-					int ptInd = inds.Values[i];
+				for (int i = 0; i < inds.I.Length; i++) {
+					int ptInd = inds.I[i];
 					if (ptInd < 0 || ptInd >= pts.P.Length)
 						return false;
 				}
@@ -473,7 +477,7 @@ namespace SYMENIA.CalroTec.Geometry {
 		public virtual Points2 GetPoints() { return this.Points; }
 
 		public override string ToString() {
-			string sInds = Inds != null ? Inds.Values.Length.ToString() : "-";
+			string sInds = Inds != null ? Inds.I.Length.ToString() : "-";
 			string sPts = Points != null ? Points.P.Length.ToString() : "-";
 			return String.Format("{0} points, {1} indices", sPts, sInds);
 		}

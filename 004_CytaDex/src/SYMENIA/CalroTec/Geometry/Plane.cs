@@ -16,6 +16,36 @@ namespace SYMENIA.CalroTec.Geometry
 		public double NormalZ => normal.Z;
 
 		/// <summary>
+		/// Plane through three points, with the unit normal (p2-p1)x(p3-p1): counter-clockwise
+		/// points seen from above give an upward normal.
+		/// </summary>
+		public Plane(ref Vec3 p1, ref Vec3 p2, ref Vec3 p3)
+		{
+			point = p1;
+			normal = (p2 - p1).Cross(p3 - p1).Unit();
+		}
+
+		/// <summary>
+		/// Plane through point with the given normal, used as it is.
+		/// </summary>
+		public Plane(ref Vec3 point, ref Vec3 normal)
+		{
+			this.point = point;
+			this.normal = normal;
+		}
+
+		/// <summary>
+		/// The coefficients of Ax+By+Cz+D=0.
+		/// </summary>
+		public double A => normal.X;
+
+		public double B => normal.Y;
+
+		public double C => normal.Z;
+
+		public double D => GetD();
+
+		/// <summary>
 		/// Plane from Ax+By+Cz+D=0; the normal is not normalized, so distances come out scaled by
 		/// its length.
 		/// </summary>

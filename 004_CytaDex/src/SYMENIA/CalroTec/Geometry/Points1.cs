@@ -7,13 +7,13 @@ using System.Xml.Serialization;
 namespace SYMENIA.CalroTec.Geometry
 {
 	/// <summary>
-	/// Holds 1D values in a plain array. Like Points3, the editing methods replace Values by ref,
+	/// Holds 1D values in a plain array. Like Points3, the editing methods replace V by ref,
 	/// so references held from before go stale.
 	/// </summary>
 	[Serializable]
 	public class Points1 : IXmlSerializable
 	{
-		public double[] Values;
+		public double[] V;
 		public bool SerializeFullPrecision;
 
 		/// <summary>
@@ -24,20 +24,20 @@ namespace SYMENIA.CalroTec.Geometry
 			SerializeFullPrecision = false;
 			if (copy)
 			{
-				this.Values = new double[points.Length];
-				points.CopyTo(this.Values, 0);
+				this.V = new double[points.Length];
+				points.CopyTo(this.V, 0);
 			}
 			else
 			{
-				this.Values = points;
+				this.V = points;
 			}
 		}
 
 		public Points1(ICollection<double> other)
 		{
 			SerializeFullPrecision = false;
-			this.Values = new double[other.Count];
-			other.CopyTo(this.Values, 0);
+			this.V = new double[other.Count];
+			other.CopyTo(this.V, 0);
 		}
 
 		/// <summary>
@@ -47,8 +47,8 @@ namespace SYMENIA.CalroTec.Geometry
 		public Points1(Points1 other)
 		{
 			SerializeFullPrecision = false;
-			this.Values = new double[other.Values.Length];
-			other.Values.CopyTo(this.Values, 0);
+			this.V = new double[other.V.Length];
+			other.V.CopyTo(this.V, 0);
 			this.SerializeFullPrecision = other.SerializeFullPrecision;
 		}
 
@@ -58,39 +58,39 @@ namespace SYMENIA.CalroTec.Geometry
 		public Points1(int capacity)
 		{
 			SerializeFullPrecision = false;
-			this.Values = new double[capacity];
+			this.V = new double[capacity];
 		}
 
 		public Points1()
 		{
 			SerializeFullPrecision = false;
-			this.Values = new double[0];
+			this.V = new double[0];
 		}
 
 		public void AddRange(IEnumerable<double> other)
 		{
-			Module1.AppendDoubleItems(ref this.Values, other);
+			Module1.AppendDoubleItems(ref this.V, other);
 		}
 
 		public void RemoveRange(int startIndex, int count)
 		{
-			Module1.RemoveDoubleRange(ref this.Values, startIndex, count);
+			Module1.RemoveDoubleRange(ref this.V, startIndex, count);
 		}
 
 		public void InsertRange(int startIndex, IEnumerable<double> other)
 		{
-			Module1.InsertDoubleItems(ref this.Values, startIndex, other);
+			Module1.InsertDoubleItems(ref this.V, startIndex, other);
 		}
 
 		public int Count
 		{
-			get { return this.Values.Length; }
+			get { return this.V.Length; }
 		}
 
 		public double this[int ind]
 		{
-			get { return this.Values[ind]; }
-			set { this.Values[ind] = value; }
+			get { return this.V[ind]; }
+			set { this.V[ind] = value; }
 		}
 
 		#region XmlSerialization
@@ -100,13 +100,13 @@ namespace SYMENIA.CalroTec.Geometry
 		}
 
 		/// <summary>
-		/// Replaces Values and the flag from the deserialized object, so old references to Values
+		/// Replaces V and the flag from the deserialized object, so old references to V
 		/// are left detached.
 		/// </summary>
 		public virtual void ReadXml(XmlReader reader)
 		{
 			var pts = CytaDex.Serialization.VersionedPayload.Deserialize(reader);
-            Values = pts.Values;
+            V = pts.V;
 			SerializeFullPrecision = pts.SerializeFullPrecision;
 		}
 

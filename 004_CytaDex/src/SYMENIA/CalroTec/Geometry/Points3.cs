@@ -8,37 +8,37 @@ namespace SYMENIA.CalroTec.Geometry
 {
 	/// <summary>
 	/// Holds 3D points in a plain array. Editing methods swap in a new array by ref, so any array
-	/// obtained earlier from Points can go stale after AddRange, RemoveRange or InsertRange.
+	/// obtained earlier from P can go stale after AddRange, RemoveRange or InsertRange.
 	/// </summary>
 	[Serializable]
 	public class Points3 : IXmlSerializable, IGeometry3
 	{
-		public Vec3[] Points;
+		public Vec3[] P;
 		public bool SerializeFullPrecision;
 
 		/// <summary>
 		/// With copy false the caller's array is used as is, so later edits through either
-		/// reference show up in both until a resizing call replaces Points.
+		/// reference show up in both until a resizing call replaces P.
 		/// </summary>
 		public Points3(Vec3[] points, bool copy)
 		{
 			SerializeFullPrecision = false;
 			if (copy)
 			{
-				this.Points = new Vec3[points.Length];
-				points.CopyTo(this.Points, 0);
+				this.P = new Vec3[points.Length];
+				points.CopyTo(this.P, 0);
 			}
 			else
 			{
-				this.Points = points;
+				this.P = points;
 			}
 		}
 
 		public Points3(ICollection<Vec3> other)
 		{
 			SerializeFullPrecision = false;
-			this.Points = new Vec3[other.Count];
-			other.CopyTo(this.Points, 0);
+			this.P = new Vec3[other.Count];
+			other.CopyTo(this.P, 0);
 		}
 
 		/// <summary>
@@ -48,8 +48,8 @@ namespace SYMENIA.CalroTec.Geometry
 		public Points3(Points3 other)
 		{
 			SerializeFullPrecision = false;
-			this.Points = new Vec3[other.Points.Length];
-			other.Points.CopyTo(this.Points, 0);
+			this.P = new Vec3[other.P.Length];
+			other.P.CopyTo(this.P, 0);
 			this.SerializeFullPrecision = other.SerializeFullPrecision;
 		}
 
@@ -59,39 +59,39 @@ namespace SYMENIA.CalroTec.Geometry
 		public Points3(int capacity)
 		{
 			SerializeFullPrecision = false;
-			this.Points = new Vec3[capacity];
+			this.P = new Vec3[capacity];
 		}
 
 		public Points3()
 		{
 			SerializeFullPrecision = false;
-			this.Points = new Vec3[0];
+			this.P = new Vec3[0];
 		}
 
 		public int Count
 		{
-			get { return this.Points.Length; }
+			get { return this.P.Length; }
 		}
 
 		public Vec3 this[int ind]
 		{
-			get { return this.Points[ind]; }
-			set { this.Points[ind] = value; }
+			get { return this.P[ind]; }
+			set { this.P[ind] = value; }
 		}
 
 		public void AddRange(IEnumerable<Vec3> other)
 		{
-			Module1.AppendVec3Items(ref this.Points, other);
+			Module1.AppendVec3Items(ref this.P, other);
 		}
 
 		public void RemoveRange(int startIndex, int count)
 		{
-			Module1.RemoveVec3Range(ref this.Points, startIndex, count);
+			Module1.RemoveVec3Range(ref this.P, startIndex, count);
 		}
 
 		public void InsertRange(int startIndex, IEnumerable<Vec3> other)
 		{
-			Module1.InsertVec3Items(ref this.Points, startIndex, other);
+			Module1.InsertVec3Items(ref this.P, startIndex, other);
 		}
 
 		/// <summary>
@@ -100,7 +100,7 @@ namespace SYMENIA.CalroTec.Geometry
 		/// </summary>
 		public void Offset(ref Vec3 offset)
 		{
-			var ps = this.Points;
+			var ps = this.P;
 			for (int i = 0; i < ps.Length; i++)
 			{
 				Vec3 newVec = new Vec3();
@@ -117,10 +117,10 @@ namespace SYMENIA.CalroTec.Geometry
         /// </summary>
         public void Round(int decimalDigits)
         {
-            for(var i = 0; i < Points.Length; i++) 
+            for(var i = 0; i < P.Length; i++) 
 			{
-				var v = Points[i];
-				Points[i] = new Vec3 {
+				var v = P[i];
+				P[i] = new Vec3 {
 					X = Math.Round(v.X, decimalDigits),
 					Y = Math.Round(v.Y, decimalDigits),
 					Z = Math.Round(v.Z, decimalDigits)
@@ -134,9 +134,9 @@ namespace SYMENIA.CalroTec.Geometry
         /// </summary>
         public void Transform(ref Mat4 mat)
 		{
-			for (int i = 0; i < this.Points.Length; i++)
+			for (int i = 0; i < this.P.Length; i++)
 			{
-				this.Points[i] = mat * this.Points[i];
+				this.P[i] = mat * this.P[i];
 			}
 		}
 
@@ -145,11 +145,11 @@ namespace SYMENIA.CalroTec.Geometry
 		/// </summary>
 		public Points2 ToPoints2()
 		{
-			Points2 out2 = new Points2(this.Points.Length);
-			for (int i = 0; i < this.Points.Length; i++)
+			Points2 out2 = new Points2(this.P.Length);
+			for (int i = 0; i < this.P.Length; i++)
 			{
-				out2.P[i].X = this.Points[i].X;
-				out2.P[i].Y = this.Points[i].Y;
+				out2.P[i].X = this.P[i].X;
+				out2.P[i].Y = this.P[i].Y;
 			}
 			return out2;
 		}
@@ -171,12 +171,12 @@ namespace SYMENIA.CalroTec.Geometry
 
 		/// <summary>
 		/// Takes the array from the deserialized object rather than copying into the current one,
-		/// so any earlier Points reference is no longer this object's data.
+		/// so any earlier P reference is no longer this object's data.
 		/// </summary>
 		public virtual void ReadXml(XmlReader reader)
 		{
 			var pts = CytaDex.Serialization.VersionedRecord.Deserialize(reader);
-            Points = pts.Points;
+            P = pts.P;
 			SerializeFullPrecision = pts.SerializeFullPrecision;
 		}
 

@@ -574,13 +574,13 @@ Public Class Slope2D
     ''' and the extend of the shear failure region
     ''' </summary>
     ''' <remarks></remarks>
-    Public SlopeLimit As SlopeLimit = New SlopeLimit
+    Public SlopeLimit As Slope_DEF.SlopeLimit = New Slope_DEF.SlopeLimit
     ''' <summary>
     ''' the last model will select, for where the WaterLine intersected with the groundsurface...
     ''' the line will be treated as slope 
     ''' </summary>
     ''' <remarks></remarks>
-    Public SlopeLimitList As List(Of SlopeLimit) = New List(Of SlopeLimit)
+    Public SlopeLimitList As List(Of Slope_DEF.SlopeLimit) = New List(Of Slope_DEF.SlopeLimit)
     Public CenterRadiusGrid As CenterRadiusSurfaceGrid = Nothing
     ''' <summary>
     ''' users defined surfaces for FULLY SPECIFIED:{ FOR CHINA}
@@ -712,7 +712,7 @@ Public Class Slope2D
     ''' X only moves the upper one up or the lower one down. Example: (0,5), (0,2) and (3,9) give
     ''' left upper (0,5), left lower (0,2), and right upper and lower both (3,9).
     ''' </summary>
-    Private Sub GetTheLimitXY_One_Point(ByRef TheSlopeLimit As SlopeLimit, ByVal aPoint As SIMPLE_2D_POINT_D)
+    Private Sub GetTheLimitXY_One_Point(ByRef TheSlopeLimit As Slope_DEF.SlopeLimit, ByVal aPoint As SIMPLE_2D_POINT_D)
         ' One point can update both sides, and the first point always does.
         If (aPoint.X <= TheSlopeLimit.PtLeftUpper.X) Then
             If aPoint.X = TheSlopeLimit.PtLeftUpper.X Then

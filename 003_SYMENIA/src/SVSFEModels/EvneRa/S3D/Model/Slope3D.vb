@@ -89,7 +89,7 @@ Namespace SVSFEModels.EvneRa.S3D.Model
         SlopeLimit_Rotated.zMin = SlopeLimit.zMin
         SlopeLimit_Rotated.zMax = SlopeLimit.zMax
         If Not Double.IsNaN(angle) Then
-            RotateRectangleBoundary(SlopeLimit.XS, SlopeLimit.YS, SlopeLimit.XE, SlopeLimit.YE,
+            SYMENIAUtilities.Geometry.RotateRectangleBoundary(SlopeLimit.XS, SlopeLimit.YS, SlopeLimit.XE, SlopeLimit.YE,
                                 Me.RotationAngle, origin, SlopeLimit_Rotated.XS, SlopeLimit_Rotated.YS, SlopeLimit_Rotated.XE, SlopeLimit_Rotated.YE)
         End If
         ' The spacing is taken from the rotated limits so that pX and pY walk the rotated frame.
@@ -129,7 +129,7 @@ Namespace SVSFEModels.EvneRa.S3D.Model
         SlopeLimit_Rotated.zMin = SlopeLimit.zMin
         SlopeLimit_Rotated.zMax = SlopeLimit.zMax
         If rotated Then
-            RotateRectangleBoundary(SlopeLimit.XS, SlopeLimit.YS, SlopeLimit.XE, SlopeLimit.YE,
+            SYMENIAUtilities.Geometry.RotateRectangleBoundary(SlopeLimit.XS, SlopeLimit.YS, SlopeLimit.XE, SlopeLimit.YE,
                                     angle, origin,
                                     SlopeLimit_Rotated.XS, SlopeLimit_Rotated.YS, SlopeLimit_Rotated.XE, SlopeLimit_Rotated.YE)
         End If

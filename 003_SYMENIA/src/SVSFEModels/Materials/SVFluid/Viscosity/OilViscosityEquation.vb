@@ -11,6 +11,11 @@ Public Class OilViscosityEquation
     End Sub
 
 
+    ' The oil equation has no parameters yet, so like ConvertUnit it does nothing and gives 0.
+    Public Function CalcViscosityWithTemperature(temperature As Single) As Single
+        Return 0
+    End Function
+
     Public Function Validate() As Boolean
         Return True
     End Function

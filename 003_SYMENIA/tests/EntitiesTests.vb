@@ -1,0 +1,184 @@
+Imports System.Drawing
+Imports System.IO
+Imports SYMENIA
+Imports SYMENIA.CalroTec.Geometry
+Imports SYMENIA.CalroTec.Importers
+Imports SYMENIA.SYMENIAEntities
+Imports Xunit
+
+Public Class EntitiesTests
+
+    Private Shared Function TempFile(name As String, ParamArray lines As String()) As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "EntitiesTests_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Dim f As String = Path.Combine(dir, name)
+        File.WriteAllLines(f, lines)
+        Return f
+    End Function
+
+    ''' <summary>Two triangles over 0..10 x 0..10 on the plane z = x.</summary>
+    Private Shared Function TiltedSquare() As Polygon3d
+        Return New Polygon3d From {New Vector3d(0, 0, 0), New Vector3d(10, 0, 10), New Vector3d(10, 10, 10),
+                                   New Vector3d(0, 0, 0), New Vector3d(10, 10, 10), New Vector3d(0, 10, 0)}
+    End Function
+
+    <Fact>
+    Public Sub GeometryNode_FromStlAndAsciiGridFiles_GivesBoundsAndElevation()
+        Dim stl As String = TempFile("surface.stl", "solid s",
+            "facet normal 0 0 1", "outer loop", "vertex 0 0 0", "vertex 10 0 10", "vertex 10 10 10", "endloop", "endfacet",
+            "facet normal 0 0 1", "outer loop", "vertex 0 0 0", "vertex 10 10 10", "vertex 0 10 0", "endloop", "endfacet",
+            "endsolid s")
+        Dim fmt As FILE_FORMAT
+        Assert.Equal(GeometryNode.GEOMETRY_FILE_TYPE.STL, GeometryNode.TestFileType(stl, GeometryNode.GEOMETRY_FILE_TYPE.AUTO_DETECT, fmt))
+        Dim stlFile As New ImportSTLFile
+        stlFile.Read(stl)
+        Dim stlNode As New GeometryNode(1, "stl", GeometryNode.GEOMETRY_DATA_TYPE.MESH, stlFile.Vertices) With {.EnableRtc = True}
+        stlNode.RebuildGeometryCache()
+        Dim bb As BoundingBox3d = stlNode.GetBoundingBox()
+        Assert.Equal(10.0, bb.MaxX, 6)
+        Assert.Equal(10.0, bb.MaxZ, 6)
+        Assert.Equal(4.0, stlNode.GetInterpolatedElevation(4, 7), 3)
+
+        ' 3 x 6 nodes, cell size 5, lower-left corner (100, 200); the first row is the north one and
+        ' z = 10 * (rows from the south) + column.
+        Dim asc As String = TempFile("dem.asc", "ncols 3", "nrows 6", "xllcorner 100", "yllcorner 200", "cellsize 5", "NODATA_value -9999",
+                                     "50 51 52", "40 41 42", "30 31 32", "20 21 22", "10 11 12", "0 1 2")
+        Assert.Equal(GeometryNode.GEOMETRY_FILE_TYPE.ESRI_GRID, GeometryNode.TestFileType(asc, GeometryNode.GEOMETRY_FILE_TYPE.AUTO_DETECT, fmt))
+        Dim grid As New ImportESRIGridFile
+        grid.Read(asc)
+        Dim gn As New GeometryNode(2, "dem", grid.GridX, grid.GridY, grid.GridZ)
+        gn.RebuildGeometryCache()
+        bb = gn.GetBoundingBox()
+        Assert.Equal(0.0, bb.MinZ, 6)
+        Assert.Equal(52.0, bb.MaxZ, 6)
+        Assert.Equal(10.0, bb.MaxX - bb.MinX, 6)
+        ' Halfway between the two southern rows at the middle column: (1 + 11) / 2.
+        Assert.Equal(6.0, gn.GetInterpolatedElevation(gn.GridXCurrent(1), (gn.GridYCurrent(0) + gn.GridYCurrent(1)) / 2), 3)
+    End Sub
+
+    <Fact>
+    Public Sub ModelSlice_CutsASurfaceAlongItsPlane()
+        Dim gn As New GeometryNode(1, "tilted", GeometryNode.GEOMETRY_DATA_TYPE.MESH, TiltedSquare())
+        gn.RebuildGeometryCache()
+        ' The plane x = 4 meets the surface z = x along z = 4.
+        Dim slice As New ModelSlice(2, "x=4", ModelSlice.SliceType.YZPlane, 4)
+        Assert.Equal(ModelSlice.SliceType.YZPlane, slice.Type)
+        Dim cut As Polygon3d = slice.SliceGeometryNode(gn)
+        Assert.NotEmpty(cut)
+        For Each p In cut
+            Assert.Equal(4.0, p.X, 6)
+            Assert.Equal(4.0, p.Z, 6)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Isosurfaces_OfAValueFieldLieOnTheLevel()
+        ' One tetrahedron with h = x.
+        Dim dat As String = TempFile("h.dat", "TITLE = ""h""", "VARIABLES = ""x"" ""y"" ""z"" ""h""",
+                                     "ZONE T=""Region 1"", N=4, E=1, ZONETYPE=FETETRAHEDRON, DATAPACKING=POINT",
+                                     "0 0 0 0", "10 0 0 10", "0 10 0 0", "0 0 10 0", "1 2 3 4")
+        Dim importer As New ImportAcuMeshDATFile(0)
+        importer.Read(dat)
+        Dim iso As New Isosurfaces(1, "iso") With {.TargetZoneEntity = New ZoneNode(2, "zone", importer.Zones(0)),
+            .ContourVariableIndex = 3, .SpecificLevels = New List(Of Double) From {4.0}, .LevelsToDraw = 1,
+            .PerVariableGlobalContourData = Enumerable.Range(0, 4).Select(Function(i) New ZoneNode.ContourVariableInformation With {.values = New List(Of Double) From {0, 4, 10}}).ToList()}
+        iso.RecalculateIsosurfaces()
+
+        Assert.True(iso.ContourFill.Count > 0)
+        For Each t As ContourFillTriangled In iso.ContourFill
+            Assert.Equal(4.0, t.X0, 6)
+            Assert.Equal(4.0, t.X1, 6)
+            Assert.Equal(4.0, t.X2, 6)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub MaterialMesh_ClosedVolumeIsClosedAndAFlatSheetIsNot()
+        ' A tetrahedron: every edge is shared by two faces.
+        Dim pts As New Polygon3d From {New Vector3d(0, 0, 0), New Vector3d(10, 0, 0), New Vector3d(0, 10, 0), New Vector3d(0, 0, 10)}
+        Dim tet As New GeometryNode(1, "tet", pts, New List(Of Integer) From {0, 2, 1, 0, 1, 3, 1, 2, 3, 0, 3, 2})
+        Dim closed As New MaterialMesh(3)
+        closed.GetMeshFromGeometryNode(tet)
+        Assert.True(closed.IsClosedInXY())
+
+        ' A horizontal sheet has its open boundary in a horizontal plane.
+        Dim sheet As New MaterialMesh(4)
+        sheet.GetMeshFromGeometryNode(New GeometryNode(2, "sheet", GeometryNode.GEOMETRY_DATA_TYPE.MESH,
+                                                       New Polygon3d From {New Vector3d(0, 0, 5), New Vector3d(10, 0, 5), New Vector3d(0, 10, 5)}))
+        Assert.False(sheet.IsClosedInXY())
+    End Sub
+
+    <Fact>
+    Public Sub LegacyRegions_AreRebuiltAsRegionEntities()
+        Dim fe As New SVSFEModels.SYMENIAFrontEndModelSource With {.SystemType = SVSFEModels.GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION}
+        Dim poly As New SVSFEModels.OneRegionPolygon(fe)
+        For Each p In {(0.0, 0.0), (20.0, 0.0), (20.0, 10.0), (0.0, 10.0)}
+            poly.AppendPoint(fe, p.Item1, p.Item2)
+        Next
+        Dim rgn As New SVSFEModels.OneRegion With {.RegionID = 1, .RegionName = "Clay"}
+        rgn.PolygonList.Add(poly)
+        fe.RegionInfoList.Add(rgn)
+
+        SYMENIAUtilities.ModelGeometry.BuildMinimumModelGeomEntities(fe)
+
+        Assert.Equal(1, fe.OriginalRegionEntities.Count)
+        Dim gn As GeometryNode = DirectCast(fe.OriginalRegionEntities(0), GeometryNode)
+        Assert.Equal(GeometryNode.GEOMETRY_DATA_TYPE.REGION, gn.DataType)
+        Assert.Equal(poly.shapeIndex, gn.Key)
+        Assert.Equal({0.0, 20.0, 20.0, 0.0}, gn.Points.Select(Function(p) p.X).ToArray())
+        Assert.Equal({0.0, 0.0, 10.0, 10.0}, gn.Points.Select(Function(p) p.Y).ToArray())
+        Assert.Same(rgn, fe.RegionFromOriginalRegionKey(gn.Key))
+    End Sub
+
+    <Fact>
+    Public Sub ResultsDatFile_LoadsIntoAStateAndGivesASecondaryVariable()
+        Dim dat As String = TempFile("results.dat", "TITLE = ""pit""", "VARIABLES = ""x"" ""y"" ""vr""",
+                                     "ZONE T=""Region 1"", N=3, E=1, ZONETYPE=FETRIANGLE, DATAPACKING=POINT",
+                                     "0 0 0.5", "1 0 1", "0 1 3", "1 2 3")
+        Dim model As New Model.LanroRenModel
+        model.svFEModelDataSource = New SVSFEModels.SYMENIAFrontEndModelSource With {.SystemType = SVSFEModels.GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION}
+        ' The results entities live in the first external collection, as after reading an .sva.
+        model.svFEModelDataSource.ExternalUserEntities1 = New EntityCollection
+        Dim loader As New SVSBEMesh.BEMeshDataFileLoader(model)
+        Assert.True(loader.ReadDataFile(model.svFEModelDataSource, dat, New List(Of String), False))
+
+        Dim be As SVSBEMesh.SVSBEMeshDataSource = model.svBEModelDataSource.svBEMeshDataSource
+        Assert.Equal(1, model.svFEModelDataSource.FEAStates.Count)
+        Dim zone As Zoned = DirectCast(model.svFEModelDataSource.FEAState(0)(0), ZoneNode).Zone
+        Assert.Equal(3, zone.NodeCount)
+        ' Porosity n = e / (1 + e) from the void ratio of node 3 (e = 3).
+        Dim lookup = SVSBEMesh.SecondaryVariableCalculations.BuildVariableIndexLookupTable(be.VariableNames)
+        Dim values As Double() = {zone.Datum(2, 0), zone.Datum(2, 1), zone.Datum(2, 2)}
+        Assert.Equal(0.75, SVSBEMesh.SecondaryVariableCalculations.CalculateSecondaryVarValue("n", lookup, values,
+                     SVSFEModels.GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION, SVSFEModels.GeneralDEF.UNIT_TYPE.METRIC, False, 9.807F, False, False), 6)
+    End Sub
+
+    <Fact>
+    Public Sub DataSummary_SplitsCumulativeTotalsIntoMonths()
+        ' Cumulative precipitation and runoff (days): January ends at 20 / 4, February at 30 / 5.
+        Dim csv As String = TempFile("data_summary.csv", "<Time>,<TPRF>,<TRO>", "15,10,1", "31,20,4", "45,26,4", "59,30,5")
+        Dim plots As New SVSBEMesh.AcuMeshPlotManager("day", "m^3", "m^3/day", csv, New SVSFEModels.GeneralDEF.PLOT_SETTINGS, Nothing)
+        Assert.True(plots.HasValidSummaryData())
+        Dim months = plots.GetPeriodicalDataSummary(Nothing).OrderBy(Function(m) m.DatePeriod).ToList()
+        Assert.Equal(2, months.Count)
+        Assert.Equal(20.0, months(0).Precipitation, 6)
+        Assert.Equal(10.0, months(1).Precipitation, 6)
+        Assert.Equal(1.0, months(1).Runoff, 6)
+    End Sub
+
+    <Fact>
+    Public Sub CadTextImage_DrawsTheTextIntoTheRgbaBuffer()
+        Using f As New Font(FontFamily.GenericSansSerif, 16)
+            Dim img As New SYMENIAArtWork.CADTextImage("Hi", f, Color.Black, Color.White, False, False)
+            Assert.True(img.ImageWidth > 10)
+            Assert.Equal(img.ImageWidth * (img.ImageHeight + 1) * 4 + 1, img.PixelsInfo.Length)
+            ' White background with some dark text pixels.
+            Dim dark As Integer = 0
+            For i As Integer = 0 To img.PixelsInfo.Length - 4 Step 4
+                If img.PixelsInfo(i) < 100 Then dark += 1
+            Next
+            Assert.InRange(dark, 5, img.ImageWidth * img.ImageHeight \ 2)
+        End Using
+    End Sub
+
+End Class

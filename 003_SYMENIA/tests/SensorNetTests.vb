@@ -1,0 +1,48 @@
+Imports Newtonsoft.Json.Linq
+Imports Xunit
+Imports SYMENIA.SensorNet
+Imports SYMENIA.SYMENIAEntities
+Imports SYMENIA.SVSFEModels
+
+Public Class SensorNetTests
+
+    <Fact>
+    Public Sub ReadsSensorsAndATimeSeriesFromTheServiceIntoAPiezometer()
+        Using service As New SensorService.SensorServiceStandIn()
+            service.Users("key-1") = "alice"
+            service.Sensors.Add(JObject.Parse("{id:'S1',device:'D1',type:'VW_PIEZO',props:{Name:'PZ-1',Depth:12.0,Collar_Elevation:100.0,Location_XYZ:{type:'Point',coordinates:[5.0,7.0,100.0]}}}"))
+            service.AddReading("S1", "el_water", New Date(2024, 1, 1), 95.5)
+            service.AddReading("S1", "el_water", New Date(2024, 1, 2), 95.0)
+            service.AddReading("S1", "el_water", New Date(2024, 3, 1), 90.0)
+            service.Start()
+            Environment.SetEnvironmentVariable("SENSORNET_HOST", service.Host)
+            Environment.SetEnvironmentVariable("SENSORNET_PORT", service.Port.ToString())
+
+            Using net As New SenseMetrics("key-1")
+                net.Connect().Wait()
+                Assert.Equal("alice", net.Authenticate().Result)
+                Dim sensors = net.GetSensors().Result
+                Assert.Single(sensors)
+
+                Dim ent = SensemetricsToEntity.MakeFromSensorNet(sensors(0), 1, 0, GeneralDEF.UNIT_TYPE.METRIC, GeneralDEF.TimeUnits.Days)
+                Dim piezo = Assert.IsType(Of Piezometer)(ent)
+                Assert.Equal(12.0, piezo.Length)
+                Assert.True(SensemetricsToEntity.DownloadData(ent, sensors(0), net, 0, GeneralDEF.UNIT_TYPE.METRIC, New Date(2024, 1, 1), New Date(2024, 1, 31)).Result)
+                Assert.Equal({95.5, 95.0}, piezo.Samples.Select(Function(s) s.value).OrderByDescending(Function(v) v))
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AWrongApiKeyIsRefusedWithTheServiceError()
+        Using service As New SensorService.SensorServiceStandIn()
+            service.Start()
+            Using net As New SenseMetrics("bad") With {.Host = service.Host, .Port = service.Port}
+                net.Connect().Wait()
+                Dim ex = Assert.Throws(Of AggregateException)(Sub() net.Authenticate().Wait())
+                Assert.Equal(401, DirectCast(ex.InnerException, SenseMetrics.ResponseErrorException).code)
+            End Using
+        End Using
+    End Sub
+
+End Class

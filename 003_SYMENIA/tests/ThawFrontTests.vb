@@ -1,0 +1,33 @@
+Imports System.IO
+Imports Xunit
+Imports SYMENIA.SVSFEModels
+
+Public Class ThawFrontTests
+
+    <Fact>
+    Public Sub ThawFrontCurveFollowsTheZeroCrossingOfTheStepFiles()
+        Dim basePath As String = Path.Combine(Path.GetTempPath(), "thaw-" & Guid.NewGuid().ToString("N"))
+        ' step n: warm above depth 7.5 - 2(n - 1), frozen below (depth column 3 of a 1D result)
+        For n As Integer = 1 To 3
+            Dim front As Double = 7.5 - 2 * (n - 1)
+            Dim lines As New List(Of String) From {"Time: " & n, "{", "}"}
+            For d As Integer = 0 To 10
+                lines.Add((d + 1) & " " & (d - front).ToString(Globalization.CultureInfo.InvariantCulture) & " 0 " & d)
+            Next
+            File.WriteAllLines(basePath & "_" & n & ".txt", lines)
+        Next
+
+        Dim tf As New ThawFronts() With {.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V, .StartTime = 1, .FinalTime = 3, .ThawTemp = 0.0}
+        tf.TopCoord = 10
+        tf.BottomCoord = 0
+        tf.PathToDataFile = basePath
+        tf.DetThawFront()
+
+        ' one curve through the crossings in time order (the ends may be repeated where the curve is
+        ' extended to the time bounds)
+        Assert.Single(tf.ThawContour)
+        Dim curve = tf.ThawContour(0).xTime.Zip(tf.ThawContour(0).yThawDepth, Function(t, d) (t, Math.Round(d, 3))).Distinct().ToList()
+        Assert.Equal({(1.0, 7.5), (2.0, 5.5), (3.0, 3.5)}, curve)
+    End Sub
+
+End Class

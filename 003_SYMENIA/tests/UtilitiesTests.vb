@@ -1,0 +1,166 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports SYMENIA
+Imports SYMENIA.SYMENIAUtilities
+Imports Xunit
+
+Public Class UtilitiesTests
+
+    Private Shared Function TempPath(name As String) As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "UtilitiesTests_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Return Path.Combine(dir, name)
+    End Function
+
+    <Fact>
+    Public Sub ProjectDatabase_ManagerBuildsTheSchemaAndAProjectReadsBack()
+        Dim db As New SQLiteDBFunctions(TempPath("pm.db3"), GlobalSettings.SYMENIA_SOFTWARE.SVMANAGER)
+        Dim p As New SVSFEModels.SYMENIAProjectAndModel.OneProject
+        p.ProjectID = "Dam 'A'"
+        p.ProjectProperties.Project_Folder = "C:\Projects\DamA\"
+
+        Assert.True(SVManagerDBFunctions.InsertOneProject(db, p))
+        Dim rows As DataTable = SVManagerDBFunctions.GetEmptyProjects(db)
+        db.Close()
+
+        Assert.Equal(1, rows.Rows.Count)
+        Assert.Equal("Dam 'A'", rows.Rows(0)("Project_ID"))
+        ' The trailing separator of the folder is dropped on insert.
+        Assert.Equal("C:\Projects\DamA", rows.Rows(0)("Project_Folder"))
+    End Sub
+
+    <Fact>
+    Public Sub ProjectDatabase_OtherProgramsOpenTheFileWithoutCreatingTables()
+        Dim db As New SQLiteDBFunctions(TempPath("other.db3"), GlobalSettings.SYMENIA_SOFTWARE.LANROREN)
+        Dim tables = db.DBSelect("SELECT name FROM sqlite_master WHERE type='table'")
+        db.Close()
+        Assert.Empty(tables)
+    End Sub
+
+    <Fact>
+    Public Sub Translate_ReadsTheStringTableAndFallsBackToTheKey()
+        Dim lang As New Language
+        ' "_" adds a colon, {param1} is filled in.
+        Assert.Equal("The file specification is invalid, reference must be an existing GEO file:", lang.Translate("TR_InvalidTBLFileSpecification_"))
+        Assert.Equal("Language has changed to fr-FR", lang.Translate("TR_LanguageChange{param1}", "fr-FR"))
+        ' A key without a value comes back as given, markers included.
+        Assert.Equal("TR_NoSuchKey__", lang.Translate("TR_NoSuchKey__"))
+    End Sub
+
+    <Fact>
+    Public Sub ZipFiles_ArchiveHoldsTheListedFilesOnly()
+        Dim model As String = TempPath("model.svm")
+        File.WriteAllText(model, "<SVSXMLModel/>")
+        Dim zipName As String = Path.Combine(Path.GetDirectoryName(model), "model.zip")
+
+        Miscelllaneous.ZipFiles(zipName, New List(Of String) From {model, model & ".missing"})
+
+        Using zip = Ionic.Zip.ZipFile.Read(zipName)
+            Assert.Equal(1, zip.Count)
+            Using ms As New MemoryStream()
+                zip(0).Extract(ms)
+                Assert.Equal("<SVSXMLModel/>", Text.Encoding.UTF8.GetString(ms.ToArray()))
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Settings_ApplicationFilterIsStoredAndReadBack()
+        Dim config As New SYMENIABaseClass.SYMENIAGlobalConfig
+        Dim suite As New SVSFEModels.ApplicationSuite With {.solver = GlobalSettings.SOLVER.FEHM}
+        suite.applications.Add(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX)
+        suite.applications.Add(GlobalSettings.SYMENIA_SOFTWARE.SVSOLID)
+
+        config.displayApplicationOptionsV3 = New List(Of SVSFEModels.ApplicationSuite) From {suite, New SVSFEModels.ApplicationSuite}
+        Dim back = config.displayApplicationOptionsV3
+
+        ' An entry without modules cannot be packed and is left out.
+        Assert.Single(back)
+        Assert.Equal(GlobalSettings.SOLVER.FEHM, back(0).solver)
+        Assert.Equal(suite.applications, back(0).applications)
+    End Sub
+
+    <Fact>
+    Public Sub SlopeSolver_RunsThroughItsStandInAndReportsSuccess()
+        ' The host sets the configuration first; the running check looks for solver windows through it.
+        If GlobalSettings.SYMENIA_Config Is Nothing Then GlobalSettings.SYMENIA_Config = New SYMENIABaseClass.SYMENIAGlobalConfig
+        Dim input As String = TempPath("slope.svm")
+        File.WriteAllText(input, "<SVSXMLModel><ModelID>slope</ModelID></SVSXMLModel>")
+        Dim output As String = Path.Combine(Path.GetDirectoryName(input), "slope.sva")
+        Dim runTime As Double = -1
+
+        Dim code = EvneRaSolver.ExecuteEvneRaSolver(input, output, EvneRaSolver.ENTER_CODE.AUTO_EXIT, Nothing, runTime)
+
+        Assert.Equal(EvneRaSolver.EXIT_CODE.SUCCESS, code)
+        Assert.Equal(0.0, runTime)
+        Assert.Contains("<ModelID>slope</ModelID>", File.ReadAllText(output))
+        Assert.Equal("0", File.ReadAllText(Path.Combine(Path.GetDirectoryName(output), EvneRaSolver.RUNTIME_FILE)).Trim())
+        Assert.False(EvneRaSolver.IsEvneRaSolverRunning())
+    End Sub
+
+    Public Class RecordingService
+        Inherits MarshalByRefObject
+        Implements ICommunicationService
+        Public Shared Received As New List(Of String)
+        Public Sub Message(text As String) Implements ICommunicationService.Message
+            Received.Add(text)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub Ipc_MessageReachesTheListeningService()
+        SYMENIACommunicationServer.StartListening(GetType(RecordingService))
+        Try
+            SYMENIACommunicationClient.SendMessage("open model.svm")
+        Finally
+            SYMENIACommunicationServer.StopListening()
+        End Try
+        Assert.Equal({"open model.svm"}, RecordingService.Received)
+    End Sub
+
+    <Fact>
+    Public Sub SolverLog_FlexPDERunTimeIsReadInMinutes()
+        Assert.Equal(12.57, Miscelllaneous.Parse_FlexPDERuntimeLine("(12:34) --DONE--"), 2)
+        Assert.Equal(62.05, Miscelllaneous.Parse_FlexPDERuntime("01:02:03"), 2)
+        ' Without a time before the marker there is no run time.
+        Assert.Equal(-1.0, Miscelllaneous.Parse_FlexPDERuntimeLine("--DONE--"))
+        Assert.Equal(New DateTime(2024, 3, 5, 14, 7, 9), Miscelllaneous.Parse_FlexPDELogDate("START C:\m\slope.pde 14:07:09 3/5/24"))
+    End Sub
+
+    <Fact>
+    Public Sub Grid_DeleteSelectedRowsAndPasteFromTheClipboard()
+        Using grid As New DataGridView()
+            grid.Columns.Add("x", "X")
+            grid.Columns.Add("y", "Y")
+            SYMENIADataGridView.Format_DataGridView1(grid, True, False, "X (m)", DataGridViewColumnSortMode.NotSortable, GetType(Double), "0.00")
+            For i As Integer = 1 To 4
+                grid.Rows.Add(i, i * 10)
+            Next
+            Dim firstColumn = Function() grid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).Select(Function(r) CDbl(r.Cells(0).Value)).ToList()
+
+            Assert.True(SYMENIADataGridView.HandleDeleteRowsWithSelected(grid, New List(Of Integer) From {1, 2}))
+            Assert.Equal({1.0, 4.0}, firstColumn())
+            Assert.Equal("X (m)", grid.Columns(0).HeaderText)
+
+            Clipboard.SetText("5" & vbTab & "50" & vbCrLf & "6" & vbTab & "60" & vbCrLf)
+            Assert.True(SYMENIADataGridView.HandlePaste(grid))
+            Assert.Equal(4, firstColumn().Count)
+            Assert.Contains(6.0, firstColumn())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StyleTemplate_IsWrittenBesideTheModelAndReadBack()
+        Dim modelFile As String = TempPath("styled.svm")
+        Dim model As New Model.LanroRenModel
+        model.viewTemplate.AllLineViewTemplates.ItemByKey(View.LanroRenTemplate.RIVER_KEY).LineStroke.LineWeight = 5
+
+        model.WriteWithTemplate(modelFile)
+        Assert.True(File.Exists(Path.ChangeExtension(modelFile, GlobalSettings.FILEEXT_SVT)))
+
+        Dim back As New Model.LanroRenModel
+        back.ReadWithTemplate(modelFile)
+        Assert.Equal(5, back.viewTemplate.AllLineViewTemplates.ItemByKey(View.LanroRenTemplate.RIVER_KEY).LineStroke.LineWeight)
+    End Sub
+
+End Class
