@@ -41,7 +41,7 @@ Public Class SQLiteDBFunctions
             ' CreatePMTables can build its tables in it.
             If Not File.Exists(dbpath) Then File.Create(dbpath).Dispose()
             ' DBPath must be set before DBConnect, which reads the field.
-            DBPath = dbpath
+            Me.DBPath = dbpath
             DBConnect()
             ' Only SVMANAGER creates and patches the schema; other software opens the file with
             ' whatever tables it holds. The result of CreatePMTables is not checked here.
@@ -67,7 +67,7 @@ Public Class SQLiteDBFunctions
         Try
             If Not Directory.Exists(Path.GetDirectoryName(dbpath)) Then Directory.CreateDirectory(Path.GetDirectoryName(dbpath))
             If Not File.Exists(dbpath) Then File.Create(dbpath).Dispose()
-            DBPath = dbpath
+            Me.DBPath = dbpath
             IsDistrDB = IsDistr
             If IsDistrDB Then
                 DBConnect_Distr5()
