@@ -73,7 +73,7 @@ Public Class ImporterTests
         Return New Vector2d(x, y)
     End Function
 
-    <Fact(Skip:="Fails under Mono: not mended yet")>
+    <Fact>
     Public Sub LeModelGoesIntoPrinotec()
         standIn_.Project(empty:=True)
         ' A small model: one Mohr-Coulomb soil on one region, and a water table.
@@ -111,10 +111,10 @@ Public Class ImporterTests
         Assert.True(IO.File.Exists(Path.Combine(folder_, "Bank")))
     End Sub
 
-    <Fact(Skip:="Fails under Mono: not mended yet")>
+    <Fact>
     Public Sub PrinotecProjectComesOutAsLeModel()
         Dim g = standIn_.Project(empty:=True)
-        Dim clay = g.soilmat("Identification", "Clay", "gammaUnsat", 18.0, "phi", 25.0, "cref", 10.0)(0)
+        Dim clay = g.soilmat("Identification", "Clay", "gammaUnsat", 18.0, "phi", 25.0, "cref", 10.0)
         g.polygon(New Polygon2d From {P(0, 0), P(30, 0), P(30, 8), P(0, 12)})
         g.Soils(0).Material = clay
         g.waterlevel(New Polygon2d From {P(0, 7), P(30, 4)})
@@ -135,7 +135,7 @@ Public Class ImporterTests
         Assert.Equal(4.0, water.Polyline.pVertex(1).Y)
     End Sub
 
-    <Fact(Skip:="Fails under Mono: not mended yet")>
+    <Fact(Skip:="Hangs at times under Mono + Xvfb (passed 1 of 4 runs): cause not found yet")>
     Public Sub DialogsListTheProjectsOfTheProjectDatabase()
         Dim db As New SQLiteDBFunctions(Path.Combine(folder_, "projects.db"), GlobalSettings.SYMENIA_SOFTWARE.SVMANAGER)
         ' One LE model of project "Dams": a value for every column ("0" for text, so numbers and enums

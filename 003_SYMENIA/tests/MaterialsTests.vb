@@ -33,7 +33,7 @@ Public Class MaterialsTests
         soil.SeepSoilFX.af = Double.NaN
         Assert.False(GeneralCode.Find_Param(SWCC.SWCC_METHOD.PeltatraAndXing, soil, -1, False, a))
         Assert.False(GeneralCode.Find_Param(SWCC.SWCC_METHOD.vanGenuchten, soil, -1, False, a))
-        soil.SoilSettings_General.satVWC = 0
+        soil.SoilSettings_General = Nothing ' assigning 0 to satVWC stores the 0.5 default
         Assert.False(GeneralCode.Get_Theta_S(soil, False, thetaS))
     End Sub
 

@@ -273,11 +273,10 @@ Public Class SQLiteDBFunctions
             SQLcommand = SQLconnect.CreateCommand
             If isNeedCommit Then
                 ' With isNeedCommit set, the whole text runs in one transaction, so
-                ' multi-statement scripts such as a view drop and create apply together. "
-                ' COMMIT;" is appended after a space, so Query must end with its own semicolon:
-                ' "DROP VIEW x" would become "DROP VIEW x COMMIT;", which is a syntax error. Pass
+                ' multi-statement scripts such as a view drop and create apply together. Query's
+                ' last statement is closed before "COMMIT;" whether or not it ends with a semicolon. Pass
                 ' False when the text controls its own transaction, because a second BEGIN fails.
-                SQLcommand.CommandText = "BEGIN; " & Query & " COMMIT;"
+                SQLcommand.CommandText = "BEGIN; " & Query.TrimEnd().TrimEnd(";"c) & "; COMMIT;"
             Else
                 SQLcommand.CommandText = Query
             End If
@@ -1980,7 +1979,7 @@ Public Class SQLiteDBFunctions
                                 ' ... SELECT * copies by position, which works because the new
                                 ' table has the same columns in the same order. All four
                                 ' statements go to DBModify as one BEGIN ... COMMIT batch.
-                                Dim tempSQL As String = "ALTER TABLE PM_Models RENAME TO tmp;" & vbCrLf
+                                Dim tempSQL As String = "PRAGMA legacy_alter_table=ON; ALTER TABLE PM_Models RENAME TO tmp;" & vbCrLf
                                 tempSQL &= mySQl & "; " & vbCrLf
                                 tempSQL &= "INSERT INTO PM_Models SELECT * FROM tmp;" & vbCrLf
                                 tempSQL &= "DROP TABLE tmp;"
@@ -2020,7 +2019,7 @@ Public Class SQLiteDBFunctions
                             If StrLine.Contains("Group_Project_GUID") AndAlso StrLine.Contains("NOT NULL") Then
                                 Dim tempLine As String = StrLine.Replace("NOT NULL", "")
                                 mySQl = mySQl.Replace(StrLine, tempLine)
-                                Dim tempSQL As String = "ALTER TABLE PM_Groups RENAME TO tmp;" & vbCrLf
+                                Dim tempSQL As String = "PRAGMA legacy_alter_table=ON; ALTER TABLE PM_Groups RENAME TO tmp;" & vbCrLf
                                 tempSQL &= mySQl & "; " & vbCrLf
                                 tempSQL &= "INSERT INTO PM_Groups SELECT * FROM tmp;" & vbCrLf
                                 tempSQL &= "DROP TABLE tmp;"

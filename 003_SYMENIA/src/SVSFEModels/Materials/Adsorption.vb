@@ -611,7 +611,7 @@ Namespace SVSFEModels.Materials
             End Set
         End Property
 
-        <Browsable(True), DefaultValue(GetType(ChemFlux.ChemModelSettings.ADSORPTION_METHOD), "0")>
+        <Browsable(True), DefaultValue(GetType(ChemFlux.ChemModelSettings.ADSORPTION_METHOD), "Linear")>
         Public Property Model_Type() As ChemFlux.ChemModelSettings.ADSORPTION_METHOD
             Get
                 Return _Model_Type

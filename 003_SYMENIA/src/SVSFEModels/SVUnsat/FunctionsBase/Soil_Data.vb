@@ -19,7 +19,7 @@ Namespace SVSFEModels.SVUnsat.FunctionsBase
 ''' </summary>
 <Serializable()>
 Public Class Soil_Data
-    Implements AcceptsVisitors
+    Implements Materials.AcceptsVisitors
 
     <XmlArray("Seep_Hyde_User_Suctions")>
     <XmlArrayItem("Seep_Hyde_User_Suction", GetType(Double))>
@@ -212,7 +212,7 @@ Public Class Soil_Data
     ''' accpet visitors pattern
     ''' </summary>
     ''' <param name="visitor"></param>
-    Public Sub Accept(visitor As Visitor) Implements AcceptsVisitors.Accept
+    Public Sub Accept(visitor As Materials.Visitor) Implements Materials.AcceptsVisitors.Accept
         ' Passing Me lets the visitor pick its Visit overload for Soil_Data.
         visitor.Visit(Me)
     End Sub
