@@ -81,4 +81,179 @@ Public Class MaterialsTests
         Assert.Equal(2.0, element.ElementTime)
         Assert.Equal("(2, 0.5)", New Climate.ClimateTimeSeriesElementBasicFormatter().Format(record))
     End Sub
+
+    ' Gs 2.7, e 0.8, S 0.75: n = θs = 0.8/1.8, w = S·e/Gs, θ = n·S, ρd = 1500, ρ = ρd(1 + w).
+    Private Shared Function SoilWithVolumeMass() As OneSoil
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        With soil.SoilSettings_General
+            .SpecificGravity = 2.7 : .VoidRatio = 0.8 : .satVWC = 0.8 / 1.8 : .Saturation = 0.75
+            .WaterContent = 0.75 * 0.8 / 2.7 : .VolumetricWaterContent = 0.75 * 0.8 / 1.8
+            .DryDensity = 1500.0 : .TotalDensity = 1500.0 * (1 + 0.75 * 0.8 / 2.7) : .UnitWeight = 18.0
+        End With
+        soil.GrainsizeDistribution = New GrainsizeDistribution(soil.SoilGUID, "S", GeneralDEF.UNIT_TYPE.METRIC)
+        Return soil
+    End Function
+
+    ' Peltatra-Xing curve of SoilWithPeltatraFit (a 10, n 2, m 1, hr 3000), normalized.
+    Private Shared Function FX(ByVal psi As Double) As Double
+        Return 1 / Math.Log(Math.E + (psi / 10.0) ^ 2) * (1 - Math.Log(1 + psi / 3000.0) / Math.Log(1 + 1000000.0 / 3000.0))
+    End Function
+
+    <Fact>
+    Public Sub SwccIsEstimatedFromGrainSizeByVereecken()
+        Dim soil As OneSoil = SoilWithVolumeMass()
+        With soil.GrainsizeDistribution
+            .USDA_Percent_Clay = 0.2 : .USDA_Percent_Silt = 0.3 : .USDA_Percent_Sand = 0.5 : .USDA_Percent_Coarse = 0 : .Percent_Organic = 0.01
+        End With
+        Assert.True(MaterialFittingAndEstimation.SWCCMethods.Calc_SWCC_ESTIMATION(soil, Nothing, SWCCEstimation.SWCC_ESTIMATION.VEREECKEN_PTF))
+        ' Vereecken (1989) on sand 50 %, clay 20 %, organic 1 %, bulk density ρ/1000 g/cm³; α from 1/cm to 1/m.
+        Dim bd As Double = soil.SoilSettings_General.TotalDensity.Value / 1000
+        Dim v = soil.SeepSWCCEstimationV
+        Assert.Equal(10 * Math.Exp(-2.486 + 0.025 * 50 - 0.351 * 1 - 2.617 * bd - 0.023 * 20), v.Vereecken_avg.Value, 10)
+        Assert.Equal(Math.Exp(0.053 - 0.009 * 50 - 0.0127 * 20 + 0.00015 * 50 ^ 2), v.Vereecken_nvg.Value, 10)
+        Assert.Equal((0.015 + 0.005 * 20 + 0.0139 * 1) / soil.SoilSettings_General.WaterContent.Value, v.Vereecken_Residual_WC.Value, 10)
+        Assert.True(v.Vereecken_AEV.Value > 0.01 AndAlso v.Vereecken_AEV.Value < 1000000.0)
+    End Sub
+
+    <Fact>
+    Public Sub SaturatedConductivityByKozenyCarmanFromThePeltatraCurve()
+        Dim soil As OneSoil = SoilWithVolumeMass()
+        soil.SoilSettings_SVFlux.SatKMethod = Permeability.SEEP_SATURATED_K_METHOD.KOZENY_CARMAN
+        soil.SeepSaturatedK.Kozeny_Constant = 0.5
+        Assert.True(MaterialFittingAndEstimation.SaturatedPermeability.SaturatedKsatEstimation(soil))
+        ' k = B·θ⁴ at 33.3 kPa, θ = FX(33.3)·θ of the volume-mass data.
+        Dim theta As Double = FX(33.3) * soil.SoilSettings_General.VolumetricWaterContent.Value
+        Assert.Equal(0.5 * theta ^ 4, soil.SeepSaturatedK.Kozeny_Carman_ksat.Value, 12)
+    End Sub
+
+    <Fact>
+    Public Sub UnsaturatedConductivityByBrooksAndCoreyMatchesItsLabPoints()
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        soil.SoilSettings_SVFlux.permMethod = Permeability.PERM_METHOD.BrooksAndCorey
+        soil.SoilSettings_SVFlux.ksatUser = 0.00001
+        soil.SeepSoilBC.ac = 5.0 : soil.SeepSoilBC.nc = 0.5 : soil.SeepSoilBC.Residual_VWC = 0.05
+        soil.SeepPermeabilityBC.kmin = 1.0E-20
+        ' k = ksat·(ψb/ψ)^(2 + 3λ) beyond the air entry value ψb.
+        soil.SoilData.HydeUserSuction = New List(Of Double) From {10, 50, 200, 1000}
+        soil.SoilData.HydeUserConductivity = soil.SoilData.HydeUserSuction.ConvertAll(Function(p) 0.00001 * (5.0 / p) ^ 3.5)
+        Dim model As New Model.LanroRenModel
+        model.svFEModelDataSource = New SYMENIAFrontEndModelSource With {.SystemType = GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION}
+        Assert.True(MaterialFittingAndEstimation.UnsaturatedPermeability.Control_Unsaturated_Permeability(soil, model))
+        Assert.True(soil.SeepPermeabilityBC.Predicted)
+        Assert.InRange(soil.SeepPermeabilityBC.Error, 0.995, 1.0)
+    End Sub
+
+    <Fact>
+    Public Sub GrainSizeFitGivesDiametersPercentagesAndUscsClass()
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        Dim gs As New GrainsizeDistribution(soil.SoilGUID, "S", GeneralDEF.UNIT_TYPE.METRIC) With {
+            .Grainsize_Stats = "Unimodal", .DataType = "Measured", .hrgr = 0.00001, .Smallest_Particle_Size = 0.00001}
+        ' Points of a uniform sand on the unimodal curve a 0.4 mm, n 4, m 2.
+        For Each d As Double In {0.075, 0.1, 0.15, 0.2, 0.3, 0.4, 0.6, 1.0, 2.0}
+            gs.GSDataset.Add(New GrainsizeData(soil.SoilGUID, "S") With {.DataType = "Measured", .ParticleDiameter = d,
+                             .PercentPassing = GrainsizeDistribution.genu_g(d, 0.4, 4, 2, 0.00001, 0.00001)})
+        Next
+        soil.GrainsizeDistribution = gs
+        Assert.True(SequenceCalculation.CalcGrainsize(soil, GeneralDEF.UNIT_TYPE.METRIC))
+        Dim fit As Func(Of Double, Double) = Function(d) GrainsizeDistribution.genu_g(d, gs.agr, gs.ngr, gs.mgr, gs.hrgr, gs.Smallest_Particle_Size)
+        For Each p In gs.GSDataset
+            Assert.Equal(p.PercentPassing, fit(p.ParticleDiameter), 2)
+        Next
+        Assert.Equal(0.1, fit(gs.D10), 2)
+        Assert.Equal(0.6, fit(gs.D60), 2)
+        Assert.Equal(gs.D60 / gs.D10, gs.Cu, 6)
+        Assert.Equal(fit(4.75), gs.USCS_Percent_Clay + gs.USCS_Percent_Silt + gs.USCS_Percent_Sand, 5)
+        ' Fines under 5 %, no gravel, Cu under 6: poorly graded sand.
+        Assert.True(fit(0.075) < 0.05 AndAlso gs.Cu < 6)
+        soil.TextureStandard = "USCS"
+        soil.Classification = New Classification(soil.SoilGUID, "S") With {.Plastic_Limit = 0.2, .Liquid_Limit = 0.3}
+        Assert.True(SequenceCalculation.CalcClassification(soil))
+        Assert.Equal("Poorly graded sand", soil.Classification.USCS_Texture)
+    End Sub
+
+    <Fact>
+    Public Sub MohrCoulombFitAndUnsaturatedShearStrength()
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        soil.aSlopeSoil = New SVSFEModels.EvneRa.Common.Slope_Soil()
+        soil.SoilSettings_SVFlux.swccMethod = SWCC.SWCC_METHOD.PeltatraAndXing
+        ' Saturated boxes on τ = 10 + σ·tan 30°; then one box at 50 kPa suction on Vanapalli's
+        ' τ = c' + σ·tanφ' + ψ·Θ^κ·tanφ' with κ = 1 and Θ the Peltatra curve.
+        Dim t30 As Double = Math.Tan(Math.PI / 6)
+        soil.SoilData.directShearData = New List(Of SVSFEModels.EvneRa.Common.DirectShear_Experimental)
+        For Each sn As Double In {50, 100, 200}
+            soil.SoilData.directShearData.Add(New SVSFEModels.EvneRa.Common.DirectShear_Experimental With {.Shear_Box_Specimen_ID = "B" & sn, .Normal_Stress = sn, .Shear_Stress = 10 + sn * t30})
+        Next
+        Assert.True(MaterialFittingAndEstimation.ShearStrength.Control_MorhCoulomb(soil))
+        Assert.Equal(30.0, soil.aSlopeSoil.MaterialStrength.MorhCoulomb.Phai, 8)
+        Assert.Equal(10.0, soil.aSlopeSoil.MaterialStrength.MorhCoulomb.C, 8)
+
+        soil.SoilData.directShearData = New List(Of SVSFEModels.EvneRa.Common.DirectShear_Experimental) From {
+            New SVSFEModels.EvneRa.Common.DirectShear_Experimental With {.Shear_Box_Specimen_ID = "U", .Normal_Stress = 150,
+                .Pore_Air_Pressure = 50, .Shear_Stress = 10 + 100 * t30 + 50 * FX(50) * t30}}
+        With soil.aSlopeSoil.ShearBox
+            .Shear_Effective_Angle = 30 : .Shear_Effective_Cohesion = 10 : .Shear_Parameter = 1
+        End With
+        Assert.True(MaterialFittingAndEstimation.ShearStrength.Control_Shear(soil, GeneralDEF.FITTING_ESTIMATION_NAME.SHEAR_UNSAT))
+        Assert.Equal(0.0, soil.aSlopeSoil.ShearBox.Shear_Unsat_Error, 8)
+    End Sub
+
+    <Fact>
+    Public Sub JohansenThermalConductivityMatchesItsLabPoints()
+        Dim soil As OneSoil = SoilWithVolumeMass()
+        soil.Thermal = New Thermal(soil.SoilGUID, "S") With {.Quartz_Content = 0.5, .Soil_State = "Natural", .Soil_Gradation = "Fine"}
+        ' Johansen: λs = 7.7^q·2^(1−q), λsat = 0.57^n·λs^(1−n), λdry = (0.137ρd + 64.7)/(2700 − 0.947ρd),
+        ' λ = (λsat − λdry)(log10 Sr + 1) + λdry, Sr the Peltatra curve.
+        Dim n As Double = 0.8 / 1.8
+        Dim lSat As Double = 0.57 ^ n * (7.7 ^ 0.5 * 2 ^ 0.5) ^ (1 - n)
+        Dim lDry As Double = (0.137 * 1500 + 64.7) / (2700 - 0.947 * 1500)
+        soil.SoilData.theeSuction = New List(Of Double) From {0.1, 1, 3}
+        soil.SoilData.theeThermal_Conductivity = soil.SoilData.theeSuction.ConvertAll(Function(p) (lSat - lDry) * (Math.Log10(FX(p)) + 1) + lDry)
+        MaterialFittingAndEstimation.Thermal.Control_Thermal(soil)
+        Assert.True(soil.Thermal.Johansen_Predicted)
+        Dim x As New List(Of Double), y As New List(Of Double)
+        ThermalHelper.Digi_Thermal(10, 2, 1, 3000, x, y, soil)
+        Assert.True(x.Count > 50)
+        For i As Integer = 0 To x.Count - 1
+            Assert.Equal((lSat - lDry) * (Math.Log10(FX(x(i))) + 1) + lDry, y(i), 9)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub UnfrozenWaterContentByBlackMatchesItsLabPoints()
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        soil.UnfrozenWaterContent = New UnfrozenWaterContent(soil.SoilGUID, "S") With {.Unfrozen_Parameter = 1110}
+        If soil.UnfrozenWaterContent.Unfrozen_Black_PTF Is Nothing Then soil.UnfrozenWaterContent.Unfrozen_Black_PTF = New UnfrozenWaterBlack()
+        soil.UnfrozenWaterContent.Unfrozen_Black_PTF.Unfrozen_Fit_Type = SWCC.SWCC_METHOD.PeltatraAndXing
+        ' Black (1957): ice at T below 0 °C holds the water of suction ψ = −1110·T kPa.
+        Dim temps As New List(Of Double) From {-0.01, -0.05, -0.2, -1, -5}
+        soil.SoilData.frocTemperature = temps : soil.SoilData.frowTemperature = temps
+        soil.SoilData.frocUnfrozen_VWC = temps.ConvertAll(Function(t) 0.4 * FX(-1110 * t))
+        soil.SoilData.frowUnfrozen_VWC = soil.SoilData.frocUnfrozen_VWC
+        Assert.True(MaterialFittingAndEstimation.Unfrozen.Control_Unfrozen_Estimation(soil))
+        Assert.InRange(soil.UnfrozenWaterContent.Unfrozen_Black_PTF.Unfrozen_Estimated_Cooling_Error, 0.99, 1.0)
+    End Sub
+
+    <Fact>
+    Public Sub CloudSaveStatementsOfASoilLoadBackAsItsGeneralInfo()
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        soil.SoilID = "S-1" : soil.SoilName = "Till 'A'" : soil.Author = "Lee" : soil.YearPublished = 2001 : soil.PrjGUID = Guid.NewGuid()
+        Dim sql As List(Of String) = soil.SaveOneMaterialToSVCloud(False, New RenleLor5.SV5OneProject With {.Project_GUID = soil.PrjGUID, .Project_ID = "P-1"})
+        Assert.Contains(sql, Function(s) s.Contains("SWCC") AndAlso s.Contains(soil.SoilGUID.ToString()))
+        ' The sample row read back as the online database gives it: "s.Column" → value.
+        Dim m = Text.RegularExpressions.Regex.Match(sql(0), "SV5_SoilSampleInfo\s*\((.*?)\)\s*VALUES\s*\((.*)\)\s*;")
+        Dim cols As String() = m.Groups(1).Value.Split(","c)
+        Dim vals = Text.RegularExpressions.Regex.Matches(m.Groups(2).Value, "'((?:\\.|[^'\\])*)'|[^,\s]+")
+        Assert.Equal(cols.Length, vals.Count)
+        Dim row As New Dictionary(Of String, String) From {{"s.Saturated", "0"}}
+        For i As Integer = 0 To cols.Length - 1
+            row("s." & cols(i).Trim()) = If(vals(i).Groups(1).Success, vals(i).Groups(1).Value.Replace("\'", "'").Replace("\\", "\"), vals(i).Value)
+        Next
+        Dim back As New OneSoil(soil.SoilGUID)
+        back.LoadOneMaterialGeneralInfoFromCloud(row)
+        Assert.Equal(soil.SoilName, back.SoilName)
+        Assert.Equal(soil.SoilID, back.SoilID)
+        Assert.Equal(soil.PrjGUID, back.PrjGUID)
+        Assert.Equal(2001, back.YearPublished)
+        Assert.Equal("Lee", back.Author)
+    End Sub
 End Class

@@ -2,6 +2,11 @@ Imports System.IO
 Imports Xunit
 Imports SYMENIA.CalroTec.Geometry
 Imports SYMENIA.SVSFEModels.EvneRa.Common
+Imports SYMENIA.SVSFEModels.EvneRa.S2D
+Imports SYMENIA.SVSFEModels
+Imports SYMENIA.SVSFEModels.Materials
+Imports SYMENIA.SVSFEModels.SYMENIAInitialConditions
+Imports SYMENIA.Model
 
 Public Class SlopeTests
 
@@ -56,6 +61,150 @@ Public Class SlopeTests
         Finally
             SYMENIA.GlobalSettings.SoftwareID = software
         End Try
+    End Sub
+
+    ' A new 2D slope model as the program makes one (RenleLor.CreateNew2DEvneRaModel): one Mohr-Coulomb soil on a 20 x 10 bank.
+    Private Shared Function NewSlopeModel() As LanroRenModel
+        Dim processes As New ArrayList From {GlobalSettings.SYMENIA_SOFTWARE.EVNERA}
+        Dim model As New LanroRenModel With {.ApplicationID = GlobalSettings.SYMENIA_SOFTWARE.EVNERA, .viewTemplate = New SYMENIA.View.LanroRenTemplate,
+            .svFEModelDataSource = New SYMENIAFrontEndModelSource With {.ArtWorks = New SYMENIA.SYMENIAArtWork.SYMENIAArtWorkSource}}
+        Dim ds = model.svFEModelDataSource
+        ds.SystemType = GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION
+        ds.ModelID = "Bank"
+        ds.ModelProcessDetailsList = processes
+        ds.GlobalModelSettings = New SVSFEModelSettings(processes)
+        ds.slpSlope2D = New SYMENIA.SVSFEModels.EvneRa.S2D.Model.Slope2D()
+        ds.GlobalModelSettings.SlopeAnalysisSettings = New AnalysisSettings With {.SlipSurfaceDirection = Constant.SLOPE_DIRECTION.Left_To_Right}
+        Dim soil As New OneSoil(ds) With {.SoilIndex = ds.GetUniqueIndexID(), .SoilName = "Sand", .aSlopeSoil = New Slope_Soil}
+        soil.MaterialStrengthIndex = Constant.MATERIAL_STRENGTH_INDEX.Mohr_Coulomb
+        soil.SoilSettings_General.UnitWeight = 19.0
+        soil.aSlopeSoil.MaterialStrength.MorhCoulomb.c = 4.0
+        soil.aSlopeSoil.MaterialStrength.MorhCoulomb.Phai = 32.0
+        ds.SoilInfoList.Add(soil)
+        Dim region As New OneRegion With {.RegionName = "Bank", .RegionSoilIndex = soil.SoilIndex}
+        Dim outline As New OneRegionPolygon(ds)
+        For Each xy In {(0.0, 0.0), (20.0, 0.0), (20.0, 10.0), (0.0, 10.0)}
+            outline.AppendPoint(ds, xy.Item1, xy.Item2)
+        Next
+        region.PolygonList.Add(outline)
+        ds.RegionInfoList.Add(region)
+        Dim water As New OneFeature(ds, GeneralDEF.PIEZOLINE_TYPE.WATER_TABLE)
+        water.AddOnePolyline(model, 2, New Double(,) {{0.0, 20.0}, {4.0, 4.0}})
+        ds.WaterTable2DInfoList = New ArrayList From {water}
+        Return model
+    End Function
+
+    ' A results .dat over the bank (x 0..20, y 0..10, four triangles) with one value column computed from (x, y).
+    Private Shared Function WriteDat(name As String, variable As String, value As Func(Of Double, Double, Double)) As String
+        Dim file As String = Path.Combine(Path.GetTempPath(), "slope-" & Guid.NewGuid().ToString("N") & "-" & name)
+        Dim lines As New List(Of String) From {"TITLE = ""bank""", "VARIABLES = ""x"" ""y"" """ & variable & """",
+            "ZONE T=""Region 1"", N=6, E=4, ZONETYPE=FETRIANGLE, DATAPACKING=POINT"}
+        For Each xy In {(0.0, 0.0), (10.0, 0.0), (20.0, 0.0), (0.0, 10.0), (10.0, 10.0), (20.0, 10.0)}
+            lines.Add(String.Format(Globalization.CultureInfo.InvariantCulture, "{0} {1} {2}", xy.Item1, xy.Item2, value(xy.Item1, xy.Item2)))
+        Next
+        lines.AddRange({"1 2 5", "1 5 4", "2 3 6", "2 6 5"})
+        IO.File.WriteAllLines(file, lines)
+        Return file
+    End Function
+
+    <Fact>
+    Public Sub ChecksBeforeRunning_PassAGoodModelAndNameAMissingProbabilityInput()
+        Dim messages As New List(Of String)
+        SlopeUtils.ShowErrorMessage = Sub(msg, title, buttons, icon) messages.Add(msg)
+        Try
+            Dim model = NewSlopeModel()
+            Assert.True(SlopeUtils.Checks_Before_Running(model))
+            Assert.Empty(messages)
+
+            With model.svFEModelDataSource.GlobalModelSettings.SlopeAnalysisSettings
+                .ProbabilityAndSensitivitySettings = New Slope_DEF.ProbabilityANDSensitivitySettings
+                .StatisticAnalysisMethod = Constant.STATISTIC_METHOD.Probability
+            End With
+            Assert.False(SlopeUtils.Checks_Before_Running(model))
+            Assert.Equal({"Probability has been selected, but no probability parameters are specified!"}, messages)
+        Finally
+            SlopeUtils.ShowErrorMessage = Nothing
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PorePressureDat_GivesTheWaterTableWherePressureIsZero()
+        ' uw = 9.81 (4 - y): the water table lies at y = 4 across the bank.
+        Dim model = NewSlopeModel()
+        Dim ds = model.svFEModelDataSource
+        Dim ic As INITIAL_CONDITIONS = ds.InitialCondition(IC_VARIABLE_TYPE.EvneRa_PWP)
+        ic.ICType = INITIAL_CONDITION_TYPES.ABSOLUTEPATH_DAT_FILE
+        ic.ICAbsolutePath = WriteDat("pwp.dat", "uw", Function(x, y) 9.81 * (4 - y))
+        Dim msgGiven As Boolean = False
+
+        Assert.True(SlopeUtils.LoadPWPFile_DAT_ForEVNERA(ds, model.viewTemplate, ic, True, msgGiven))
+        Dim line As List(Of Double) = ds.slpSlope2D.InterWTLineSegments
+        Assert.NotEmpty(line)
+        For i As Integer = 1 To line.Count - 1 Step 2
+            Assert.Equal(4.0, line(i), 6)
+        Next
+        Assert.Equal(0.0, line.Where(Function(v, i) i Mod 2 = 0).Min(), 6)
+        Assert.Equal(20.0, line.Where(Function(v, i) i Mod 2 = 0).Max(), 6)
+    End Sub
+
+    <Fact>
+    Public Sub StressDat_LoadsALookupThatInterpolatesTheStress()
+        ' sy = -19 (10 - y) + x: at (5, 5) that is -90.
+        Dim model = NewSlopeModel()
+        Dim ds = model.svFEModelDataSource
+        Dim ic As INITIAL_CONDITIONS = ds.InitialCondition(IC_VARIABLE_TYPE.EvneRa_Stress)
+        ic.ICType = INITIAL_CONDITION_TYPES.ABSOLUTEPATH_DAT_FILE
+        ic.ICAbsolutePath = WriteDat("stress.dat", "sy", Function(x, y) -19 * (10 - y) + x)
+        Dim msgGiven As Boolean = False
+
+        Assert.True(SlopeUtils.LoadStressFile_DAT_ForEVNERA(ds, model.viewTemplate, ic, True, msgGiven))
+        Dim stress As Slope_DEF.DATFILESTRUCTURE = ds.slpSlope2D.DATFileStructure_Stress
+        Assert.Single(stress.AllStatesList)
+        Dim sy As Double
+        Assert.True(SlopeUtils.Get_NodeValueFromDAT_2D(ic, stress.AllStatesList(0).VariableLookupCache2D(stress.indexSy), 5, 5, sy))
+        Assert.Equal(-90.0, sy, 6)
+    End Sub
+
+    <Fact>
+    Public Sub FosMap_ExportsAPngWithTheLowestFactorInPurpleAndNoSolutionTransparent()
+        ' A 4 x 4 map: row 0 (bottom) holds the lowest factor 1.2 at column 1, the cell beside it has no solution.
+        Dim map As New SYMENIA.SVSFEModels.EvneRa.S3D.FosMapSurface With {.Width = 4, .Height = 4, .ContourSettings = New SYMENIA.SYMENIAEntities.GeometryNodeContourSettings}
+        map.FosMapValues = Enumerable.Repeat(2.0F, 16).ToArray()
+        map.FosMapValues(1) = 1.2F
+        map.FosMapValues(2) = 0.0F
+        Dim png As String = Path.Combine(Path.GetTempPath(), "fos-" & Guid.NewGuid().ToString("N") & ".png")
+
+        Assert.Equal(4, map.SaveColoredAsPngFile(png).Width)
+        Using bm As New Drawing.Bitmap(png)
+            Assert.Equal(Drawing.Color.Purple.ToArgb(), bm.GetPixel(1, 3).ToArgb())
+            Assert.Equal(0, bm.GetPixel(2, 3).A)
+            Assert.Equal(255, bm.GetPixel(0, 0).A)
+            Assert.NotEqual(Drawing.Color.Purple.ToArgb(), bm.GetPixel(0, 0).ToArgb())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CopyFEData_PutsTheModelSettingsIntoTheBackEnd()
+        Dim model = NewSlopeModel()
+        Dim ds = model.svFEModelDataSource
+        With ds.GlobalModelSettings.SlopeAnalysisSettings
+            .blnAnalysisMethodSelected(Constant.METHOD_INDEX.Bishop) = True ' beside Spencer, selected by default
+            .SlipSurfaceDirection = Constant.SLOPE_DIRECTION.Right_To_Left
+        End With
+        ds.InitialCondition(IC_VARIABLE_TYPE.EvneRa_PWP).ICType = INITIAL_CONDITION_TYPES.WATER_SURFACES
+        Dim be As New SYMENIA.EvneRa.BackEnd.SYMENIASlopeBackEndDataSource
+
+        SYMENIA.EvneRa.BackEnd.GeneralCode.CopyFEDataIntoBE(ds, be)
+
+        Assert.Equal("Bank", be.modelID)
+        Assert.Equal(Constant.SLOPE_DIRECTION.Right_To_Left, be.SlopeDirection)
+        Assert.Equal("Bishop,Spencer", String.Join(",", be.methodIndexList.ToArray()))
+        Assert.Equal(Constant.TotalMethodNumber, be.FOSAnalysisMethod.Count)
+        Assert.Same(ds.SoilInfoList, be.SoilInfoList)
+        Assert.Equal("m", be.unitLength)
+        ' The water table is copied, not shared.
+        Assert.Single(be.WaterTableLineList)
+        Assert.NotSame(ds.WaterTable2DInfoList(0), be.WaterTableLineList(0))
     End Sub
 
 End Class

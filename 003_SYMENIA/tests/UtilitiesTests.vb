@@ -81,8 +81,11 @@ Public Class UtilitiesTests
         Assert.Equal(suite.applications, back(0).applications)
     End Sub
 
-    <Fact(Skip:="Fails under Mono: not mended yet (solver is looked up beside Application.ExecutablePath, the SDK's testhost, not the test bin)")>
+    <Fact>
     Public Sub SlopeSolver_RunsThroughItsStandInAndReportsSuccess()
+        ' The program looks for its solver beside Application.ExecutablePath, here the test host: the stand-in goes there.
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PLAXISLESlopeStability.exe"),
+                  Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), "PLAXISLESlopeStability.exe"), True)
         ' The host sets the configuration first; the running check looks for solver windows through it.
         If GlobalSettings.SYMENIA_Config Is Nothing Then GlobalSettings.SYMENIA_Config = New SYMENIABaseClass.SYMENIAGlobalConfig
         Dim input As String = TempPath("slope.svm")

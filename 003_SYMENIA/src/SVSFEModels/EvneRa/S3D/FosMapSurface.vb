@@ -136,7 +136,7 @@ Namespace SVSFEModels.EvneRa.S3D
 
 				For col As Integer = 0 To Me.Width - 1
 					' Calculate the cell index for the point in the array
-					Dim cellIndex As Integer = row * Me.Height + col
+					Dim cellIndex As Integer = row * Me.Width + col
 
 					' Start assuming there is no solution
 					FosMapValues(cellIndex) = 0
@@ -309,7 +309,7 @@ Namespace SVSFEModels.EvneRa.S3D
 				Dim contourMap = Me.ContourSettings.GetColorMap()
 				For row As Integer = 0 To Me.Height - 1
 					For col As Integer = 0 To Me.Width - 1
-						Dim idx As Integer = row * Me.Height + col
+						Dim idx As Integer = row * Me.Width + col
 						Dim fosMapVal = FosMapValues(idx)
 						Dim pixelColor = contourMap.ContourColor(fosMapVal)
 						If fosMapVal = minVal Then
