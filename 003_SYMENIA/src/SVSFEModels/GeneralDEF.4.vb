@@ -205,7 +205,7 @@ Partial Public Class GeneralDEF
                     Return theValue * 86400
                 Case "mj/m^2/min"
                     Return theValue * 1440
-                Case "mk/m^2/hr"
+                Case "mj/m^2/hr"
                     Return theValue * 24
                 Case "mj/m^2/day"
                     Return theValue * 1

@@ -175,15 +175,15 @@ Public Class Consolidationd
         For i = 0 To ts.Surfaces(0).NX - 1
             For j = 0 To ts.Surfaces(0).NY - 1
                 Dim Z_thick As Double = ts.Surfaces(ts.Surfaces.Count - 1).Z(i, j) - ts.Surfaces(ts.Surfaces.Count - 2).Z(i, j)
-                If Z_thick > 0 Then
+                If Z_thick > 0 AndAlso _timeSteps.Count < _volumesAdded.Count Then
                     Dim consolidated_thickness As Double = Z_thick * Me._consolidationPercentages(0) / 100
                     ts.Surfaces(ts.Surfaces.Count - 1).Z(i, j) -= consolidated_thickness
                 End If
             Next j
         Next i
 
-        'consolidate existing underlying sediment surfaces
-        For m = ts.Surfaces.Count - 2 To 1 Step -1
+        'consolidate existing underlying sediment surfaces (the top layer too when no volume was added)
+        For m = ts.Surfaces.Count - If(_timeSteps.Count < _volumesAdded.Count, 2, 1) To 1 Step -1
 
             'm = surface number I'm consolidating to get from m to m + 1
 

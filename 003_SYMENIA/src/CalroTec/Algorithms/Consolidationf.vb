@@ -320,19 +320,19 @@ Namespace CalroTec.Algorithms
                 For y As Integer = 0 To tsX.Surfaces(0).NY - 1
                     Dim daTop As Single = tsX.Surfaces(tsX.Surfaces.Count - 1).Z(x, y) - tsX.Surfaces(tsX.Surfaces.Count - 2).Z(x, y)
                     ' Cells with no thickness in the top layer are left alone.
-                    If daTop <= 0 Then
+                    If daTop <= 0 OrElse _timeSteps.Count >= _volumesAdded.Count Then
                         Continue For
                     End If
-                    ' The top layer always settles by percentage 0. For example, a 2.0 thick cell
+                    ' A newly added top layer settles by percentage 0. For example, a 2.0 thick cell
                     ' at 10% drops by 0.2.
                     Dim vcTop As Single = daTop * _consolidationPercentages.Item(0) / 100
                     tsX.Surfaces(tsX.Surfaces.Count - 1).Z(x, y) -= vcTop
                 Next
             Next
 
-            ' Eat away at the previous consolidation layers.
+            ' Eat away at the previous consolidation layers (the top layer too when no material was added).
 
-            For issX As Integer = tsX.Surfaces.Count - 2 To 1 Step -1
+            For issX As Integer = tsX.Surfaces.Count - If(_timeSteps.Count < _volumesAdded.Count, 2, 1) To 1 Step -1
                 For x As Integer = 0 To tsX.Surfaces(0).NX - 1
                     For y As Integer = 0 To tsX.Surfaces(0).NY - 1
                         Dim da As Single = tsX.Surfaces(issX).Z(x, y) - tsX.Surfaces(issX - 1).Z(x, y)

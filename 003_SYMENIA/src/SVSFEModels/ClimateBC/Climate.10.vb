@@ -113,15 +113,15 @@ Namespace SVSFEModels.ClimateBC
                 x_output.Clear()
                 y_output.Clear()
                 Dim maxIndex As Integer
-                ' Repeat only widens the loop bound here. Each record is still read with
-                ' flagRepeat False.
+                Dim flagRepeat As Boolean = False
                 If Me.RepeatAllClimateData OrElse Me.RepeatEBCPotentialData Then
+                    flagRepeat = True
                     maxIndex = GetMaxVirtualEBCPotentialIndex(True)
                 Else
                     maxIndex = EBCPotentialDataList.Count - 1
                 End If
                 For i As Integer = 0 To maxIndex
-                    Dim ad As Climate.EBC_Potential_DATA = ReadVirtualEBCPotentialTableRecord(i, True, False)
+                    Dim ad As Climate.EBC_Potential_DATA = ReadVirtualEBCPotentialTableRecord(i, True, flagRepeat)
                     If i = 0 OrElse ad.Time <> CDbl(x_output(x_output.Count - 1)) Then
                         x_output.Add(ad.Time)
                         y_output.Add(ad.PE)

@@ -1,0 +1,135 @@
+Imports System.IO
+Imports System.Xml.Serialization
+Imports Xunit
+Imports SYMENIA.SVSFEModels
+Imports SYMENIA.SVSFEModels.ClimateBC
+Imports SYMENIA.SVSFEModels.ClimateBC.Snow
+
+Public Class ClimateTests
+
+    ' (time, value) pairs as a climate series
+    Private Shared Function Series(ParamArray tv() As Double) As List(Of Climate.PE_DATA)
+        Dim s As New List(Of Climate.PE_DATA)
+        For i As Integer = 0 To tv.Length - 1 Step 2
+            s.Add(New Climate.PE_DATA With {.time = tv(i), .value = tv(i + 1)})
+        Next
+        Return s
+    End Function
+
+    <Fact>
+    Public Sub PenmanPotentialEvaporationOfAClimateSeries()
+        Dim minPE, maxPE As Double
+        ' Lv per unit volume of water (MJ/m³), so PE comes out in m/day
+        Dim pe = Climate.CalEvapo_Penman(Series(0, 10, 10, 20), Series(0, 2, 10, 2), Series(0, 60, 10, 60), Series(0, 30, 10, 30),
+                                         Series(0, 0.5, 10, 0.5), Series(0, 0.2, 10, 0.2), Climate.RAD_OPTIONS.penman_approximation,
+                                         "m/s", "MJ/m^2/day", 2450, GeneralDEF.UNIT_TYPE.METRIC, "day", minPE, maxPE)
+        Assert.Equal(999, pe.Count)
+        Assert.Equal(5.0, pe(499).time, 12) ' air temperature 15 °C there
+        ' Penman (1948): (Δ·Rn + γ·Ea)/(Δ + γ), e_s(T) in mb from Lowe's polynomial, Δ its slope in kPa/°C
+        Dim es As Func(Of Double, Double) = Function(t) 6.107799961 + t * (0.4436518521 + t * (0.01428945805 + t * (0.0002650648471 + t * (0.000003031240396 + t * (0.00000002034080948 + t * 6.136820929E-11)))))
+        Dim delta As Double = 0.1 * (es(15.001) - es(14.999)) / 0.002, gamma As Double = 0.06733
+        Dim rs As Double = 0.95 * 30 * (0.18 + 0.55 * 0.5) / 2450
+        Dim rn As Double = 0.8 * rs - 0.00000000489920245344 / 2450 * 288.15 ^ 4 * (0.56 - 0.092 * Math.Sqrt(0.750061683 * es(15) * 0.6)) * (0.1 + 0.9 * 0.5)
+        Dim ea As Double = 0.35 * (1 + 0.146 * 7.2) * es(15) * 0.000750061683 * 0.4
+        Assert.Equal((delta * rn + gamma * ea) / (delta + gamma), pe(499).value, 9)
+        Assert.True(pe.All(Function(p) p.value >= minPE AndAlso p.value <= maxPE))
+        Assert.Equal(pe.Max(Function(p) p.value), maxPE)
+    End Sub
+
+    <Fact>
+    Public Sub ActualEvaporationDataOfAnOldModelIsReadAsThePotentialSeries()
+        ' an old climate data set held measured actual evaporation; it now loads as PE data with AE = PE
+        Dim xml As String = "<CBC><EBCType>Actual_Data</EBCType><EBC_Actual_Data_List>" &
+            "<EBC_Actual_Data><Time>0</Time><AE>0.002</AE></EBC_Actual_Data>" &
+            "<EBC_Actual_Data><Time>5</Time><AE>0.004</AE></EBC_Actual_Data></EBC_Actual_Data_List></CBC>"
+        Dim cbc = DirectCast(New XmlSerializer(GetType(Climate.CBC)).Deserialize(New StringReader(xml)), Climate.CBC)
+        Assert.Equal(Climate.ACTUAL_EVAP_METHOD.EqualsPE, cbc.CurrentActualEvapMethod)
+        Assert.Equal(Climate.POTENTIAL_EVAP_METHOD.Potential_Data, cbc.CurrentPotentialEvapMethod)
+        Dim t As New ArrayList, v As New ArrayList
+        Assert.True(cbc.ReadPotentialEvapData(t, v))
+        Assert.Equal({0.0, 5.0}, t.Cast(Of Double)())
+        Assert.Equal({0.002F, 0.004F}, v.Cast(Of Single)())
+    End Sub
+
+    <Fact>
+    Public Sub SnowCoverTakesThePrecipitationThatFallsAsSnow()
+        ' air temperature -4 → 4 °C over 4 days; rain from 2 °C up, snow at or below 0 °C, mixed between
+        Dim cbc As New Climate.CBC With {.FBCType = Climate.INTERPOLATION_METHOD.LINEAR, .CTType = Climate.INTERPOLATION_METHOD.LINEAR}
+        cbc.FBCDataList = New ArrayList From {New Climate.FBC_DATA With {.time = 0, .flux = 1}, New Climate.FBC_DATA With {.time = 1, .flux = 2},
+                                              New Climate.FBC_DATA With {.time = 2.5, .flux = 4}, New Climate.FBC_DATA With {.time = 3, .flux = 8}}
+        cbc.CTDataList = New ArrayList From {New Climate.CT_DATA With {.Time = 0, .Temperature = -4}, New Climate.CT_DATA With {.Time = 4, .Temperature = 4}}
+        cbc.SnowCover.MinRainTemperature = 2
+        cbc.SnowCover.MaxSnowTemperature = 0
+        Dim snow = cbc.SnowCover.SnowPrecipitationProperties
+        snow.CurrentMethod = SNOW_PRECIPITATION_METHOD.Precipitation_Air_Temperature_Based
+        ' at 2.5 days the air is at 1 °C: thermal quality 0.5 + 0.5·(1 − 2)/(0 − 2) = 0.75
+        Assert.Equal(1 + 2 + 0.75 * 4 + 0, snow.GetTotalSWE(cbc), 6)
+        Dim t As New List(Of Double), swe As New List(Of Double)
+        snow.ToDataList(t, swe, False)
+        Assert.Equal({0.0, 1.0, 2.5, 3.0}, t)
+        Assert.Equal({1.0, 2.0, 3.0, 0.0}, swe)
+    End Sub
+
+    <Fact>
+    Public Sub ExplicitSnowDepthRampsUpAroundTheWinterStart()
+        Dim fe As New SYMENIAFrontEndModelSource()
+        fe.GlobalModelSettings.ModelSettings.StartTime = 0
+        fe.GlobalModelSettings.ModelSettings.EndTime = 40
+        Dim cover As New HWangSnowCover With {.CurrentMethod = HWANG_SNOW_COVER_METHOD.Constant, .SnowDepthConstant = 0.5,
+            .ModelStartDate = New Date(2025, 10, 1), .WinterStart = New Date(2025, 11, 3), .SpringStart = New Date(2025, 4, 1)}
+        Dim day As New List(Of Double), depth As New List(Of Double)
+        Assert.True(cover.ToTimeDataList(fe, day, depth))
+        Assert.Equal(42, day.Count)
+        ' 3 November is model day 33; the 7-day transition runs from day 29.5 to 36.5
+        Assert.Equal(0.0, depth(29))
+        For d As Integer = 30 To 36
+            Assert.Equal(0.5 / 7 * (d - 29.5), depth(d), 6)
+        Next
+        Assert.Equal(0.5, depth(37))
+    End Sub
+
+    <Fact>
+    Public Sub DegreeDayMeltFactorFollowsTheYearlySine()
+        Dim fe As New SYMENIAFrontEndModelSource()
+        fe.GlobalModelSettings.ModelSettings.EndTime = 365
+        Dim melt As New DegreeDaySnowMelting With {.MinMeltFactorInYear = 0.001F, .MaxMeltFactorInYear = 0.003F}
+        Dim day As New List(Of Double), factor As New List(Of Double)
+        melt.ToMeltFactorDataList(fe, day, factor)
+        Assert.Equal(366, day.Count)
+        ' lowest on 21 January, highest half a year later
+        For d As Integer = 0 To 365
+            Assert.Equal(0.002 - 0.001 * Math.Cos(2 * Math.PI * (d - 21) / 365), factor(d), 6)
+        Next
+        Assert.Equal(21, factor.IndexOf(factor.Min()))
+    End Sub
+
+    <Fact>
+    Public Sub RepeatedNFactorSeriesFillsTheModelTime()
+        Dim cbc As New Climate.CBC With {.NFactorType = Climate.INTERPOLATION_METHOD.LINEAR, .RepeatNFactorData = True}
+        cbc.NFACTORDataList = New ArrayList From {New Climate.NFACTOR_DATA With {.Time = 0, .nfactor = 0.5F}, New Climate.NFACTOR_DATA With {.Time = 10, .nfactor = 1.0F},
+                                                  New Climate.NFACTOR_DATA With {.Time = 20, .nfactor = 0.5F}}
+        Dim settings As New SVSFEModelSettings()
+        settings.ModelSettings.EndTime = 45
+        cbc.ModelSettings = settings
+        Dim t As New ArrayList, n As New ArrayList
+        Assert.True(cbc.GetNFactorArrayList(t, n))
+        Assert.Equal({0.0, 10, 20, 30, 40, 50}, t.Cast(Of Double)())
+        Assert.Equal({0.5F, 1, 0.5F, 1, 0.5F, 1}, n.Cast(Of Single)())
+    End Sub
+
+    <Fact>
+    Public Sub RepeatedPotentialEvaporationSeriesRunsOnWithoutGoingBackInTime()
+        Dim cbc As New Climate.CBC With {.RepeatEBCPotentialData = True}
+        cbc.EBCPotentialDataList = New ArrayList From {New Climate.EBC_Potential_DATA With {.Time = 0, .PE = 2}, New Climate.EBC_Potential_DATA With {.Time = 10, .PE = 4},
+                                                       New Climate.EBC_Potential_DATA With {.Time = 20, .PE = 2}}
+        Dim settings As New SVSFEModelSettings()
+        settings.ModelSettings.EndTime = 45
+        cbc.ModelSettings = settings
+        Dim t As New ArrayList, pe As New ArrayList
+        Assert.True(cbc.GetPEArrayLists(t, pe))
+        ' the series used to drop back to (0, 0) after its first cycle
+        Assert.Equal({0.0, 10, 20, 30, 40, 50}, t.Cast(Of Double)())
+        Assert.Equal({2.0F, 4, 2, 4, 2, 4}, pe.Cast(Of Single)())
+    End Sub
+
+End Class
