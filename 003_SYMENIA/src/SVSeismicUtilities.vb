@@ -75,7 +75,7 @@ Public Class SVSeismicUtilities
     ''' Caches the mesh lists and the applied materials from the model's data source. The writers
     ''' read these instead of the data source.
     ''' </summary>
-    Private Sub New(theObjModel As LanroRenModel)
+    Public Sub New(theObjModel As LanroRenModel)
         objModel = theObjModel
         _svDataSource = theObjModel.svFEModelDataSource
         _strInputFolderPath = theObjModel.svFEModelDataSource.GlobalModelSettings.Get_InputFolderPath()

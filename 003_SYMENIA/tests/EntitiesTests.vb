@@ -72,6 +72,35 @@ Public Class EntitiesTests
     End Sub
 
     <Fact>
+    Public Sub ModelVolume_BetweenTwoSurfacesOverARegionHoldsTheVolumeBetweenThem()
+        ' Bottom z = x, top z = 20, region 2..6 x 1..9: 32 * (20 - 4) = 512.
+        Dim bottom As New GeometryNode(1, "bottom", GeometryNode.GEOMETRY_DATA_TYPE.MESH, TiltedSquare())
+        Dim top As New GeometryNode(2, "top", GeometryNode.GEOMETRY_DATA_TYPE.MESH, New Polygon3d From {
+            New Vector3d(0, 0, 20), New Vector3d(10, 0, 20), New Vector3d(10, 10, 20), New Vector3d(0, 0, 20), New Vector3d(10, 10, 20), New Vector3d(0, 10, 20)})
+        Dim region As New GeometryNode(3, "region", GeometryNode.GEOMETRY_DATA_TYPE.REGION, New Polygon3d From {
+            New Vector3d(2, 1, 0), New Vector3d(6, 1, 0), New Vector3d(6, 9, 0), New Vector3d(2, 9, 0)})
+        Dim vol As New ModelVolume(4, "volume")
+        For Each n In {bottom, top}
+            n.RebuildGeometryCache()
+            vol.Surfaces.Add(New GeometryNodeKeyData(n.Key) With {.GeometryNode = n})
+        Next
+        region.RebuildGeometryCache()
+        vol.Regions.Add(New GeometryNodeKeyData(region.Key) With {.GeometryNode = region})
+        Assert.True(vol.CanRecalculate)
+
+        ' What a recalculation of the volume does: clip the regions, then one block per layer and region.
+        SYMENIAUtilities.ModelGeometry.BuildClippedRegions(vol, Nothing)
+        Dim progress As New List(Of Integer)
+        vol.Data = CalroTec.Algorithms.VolumeCalculation.CalculateVolumeData(vol.Surfaces, New List(Of List(Of ModelVolumeClippedRegion)) From {vol.ClippedRegions}, vol.Regions,
+                                                         New List(Of Boolean), New SYMENIAUtilities.Miscelllaneous.CalculationProgressCallback(AddressOf progress.Add))
+        vol.RebuildGeometryCache()
+
+        Assert.Equal(512.0, vol.Data.Single().Volume, 3)
+        Dim bb As BoundingBox3d = vol.GetBoundingBox()
+        Assert.Equal({2.0, 6.0, 1.0, 9.0, 2.0, 20.0}, {bb.MinX, bb.MaxX, bb.MinY, bb.MaxY, bb.MinZ, bb.MaxZ}.Select(Function(v) Math.Round(v, 6)))
+    End Sub
+
+    <Fact>
     Public Sub Isosurfaces_OfAValueFieldLieOnTheLevel()
         ' One tetrahedron with h = x.
         Dim dat As String = TempFile("h.dat", "TITLE = ""h""", "VARIABLES = ""x"" ""y"" ""z"" ""h""",

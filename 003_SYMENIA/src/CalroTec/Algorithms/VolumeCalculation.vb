@@ -1045,23 +1045,25 @@ Public Class VolumeCalculation
                     ' to fill imBls.
                     Dim cib As Integer = blockcount - 1
                     blockcount -= 1
+                    ' The task runs after the loop has moved on: it takes this pass's layer and region.
+                    Dim sl As Integer = s, ibl As Integer = ib
 
                     tCnt.Add(Task.Factory.StartNew(
                             Sub()
 
-                                Dim r As ModelVolumeClippedRegion = clippedRegions(s)(ib)
+                                Dim r As ModelVolumeClippedRegion = clippedRegions(sl)(ibl)
                                 Dim vdb As ModelVolumeDataBlock = imBls(cib)
                                 ' The block below only decides whether the bottom is cropped, so
                                 ' its own task may still be running.
-                                Dim vdbBelow As ModelVolumeDataBlock = GetMergedData(cib, s)
+                                Dim vdbBelow As ModelVolumeDataBlock = GetMergedData(cib, sl)
 
                                 ' Blocks enter a bucket in task start order, which is not fixed,
                                 ' so a bucket's first block may vary between runs.
                                 SyncLock mergedData
-                                    mergedData(s * nonClippedRegions.Count + r.VolumeRegionIndex).Add(vdb)
+                                    mergedData(sl * nonClippedRegions.Count + r.VolumeRegionIndex).Add(vdb)
                                 End SyncLock
 
-                                CalculateLayerMesh(vdb, surfaces(s + 1), surfaces(s), r.Data, r.Holes, ib, vdbBelow)
+                                CalculateLayerMesh(vdb, surfaces(sl + 1), surfaces(sl), r.Data, r.Holes, ibl, vdbBelow)
                                 ' cpc is used here without a check, so it must not be Nothing.
                                 cpc.SetProgress((Interlocked.Increment(completedTasks) * 100) \ imBls.Count)
 
