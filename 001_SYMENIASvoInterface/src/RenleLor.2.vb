@@ -24,6 +24,9 @@ Partial Module RenleLor
     Function Main(args As String()) As Integer
         Application.EnableVisualStyles()
         GlobalSettings.SYMENIA_Config = New SYMENIAGlobalConfig()
+        ' The project database the dialogs and LoadModel read, opened as the manager opens it, which
+        ' makes its tables where the file is new.
+        SVManagerDBFunctions.SQLite = New SQLiteDBFunctions(GlobalSettings.SYMENIA_Config.ProjectDatabaseName, GlobalSettings.SYMENIA_SOFTWARE.SVMANAGER)
         ChangeUICultureToPRINOTECCulture()
         Try
             If args.Length > 1 Then

@@ -135,7 +135,7 @@ Public Class ImporterTests
         Assert.Equal(4.0, water.Polyline.pVertex(1).Y)
     End Sub
 
-    <Fact(Skip:="Hangs at times under Mono + Xvfb (passed 1 of 4 runs): cause not found yet")>
+    <Fact>
     Public Sub DialogsListTheProjectsOfTheProjectDatabase()
         Dim db As New SQLiteDBFunctions(Path.Combine(folder_, "projects.db"), GlobalSettings.SYMENIA_SOFTWARE.SVMANAGER)
         ' One LE model of project "Dams": a value for every column ("0" for text, so numbers and enums
@@ -161,6 +161,9 @@ Public Class ImporterTests
             cmd.ExecuteNonQuery()
         End Using
         SVManagerDBFunctions.SQLite = db
+        ' A control made on a thread without a message loop would install a WinForms context there,
+        ' and the runner's later awaits on that pool thread would post into it and wait forever.
+        System.Windows.Forms.WindowsFormsSynchronizationContext.AutoInstall = False
 
         Using load As New frmLoadFromRenleLorProject, save As New frmSaveToRenleLorProject
             load.Show()

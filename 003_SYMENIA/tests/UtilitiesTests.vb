@@ -4,6 +4,9 @@ Imports SYMENIA
 Imports SYMENIA.SYMENIAUtilities
 Imports Xunit
 
+' The program's settings, project database and converters are Shared: no tests side by side.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class UtilitiesTests
 
     Private Shared Function TempPath(name As String) As String

@@ -50,6 +50,8 @@ Public Class SliceExporter
 
         Dim parent As New Model.LanroRenModel()
         parent.Read(parentSvmPath)
+        ' the entity lookup is rebuilt after a load, as the program does on opening a model
+        parent.svFEModelDataSource.RebuildEntityLookupCache()
         For Each plane As SlipPlane In parent.svFEModelDataSource.SlipPlanes.GetEntitiesRecursive(Of SlipPlane)()
             For rotationIndex As Integer = 0 To plane.GetRotatedPlanes().Count - 1
                 Dim name As String = ChildName(plane.Key, rotationIndex)
@@ -60,6 +62,7 @@ Public Class SliceExporter
                 ' each child starts from a fresh copy of the parent, transformed in place
                 Dim child As New Model.LanroRenModel()
                 child.Read(parentSvmPath)
+                child.svFEModelDataSource.RebuildEntityLookupCache()
                 Dim transformer As New TransformInPlace(child, plane.Key, rotationIndex, childDir)
                 transformer.EnsureOutputPathExists()
                 transformer.Transform()

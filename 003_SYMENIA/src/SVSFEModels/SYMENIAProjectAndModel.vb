@@ -248,7 +248,7 @@ Namespace SVSFEModels
                 Dim currentProject As OneProject = Nothing
                 Dim currentModel As OneModel = Nothing
 
-                If ProjectTables IsNot Nothing OrElse ProjectTables.Rows.Count > 0 Then
+                If ProjectTables IsNot Nothing AndAlso ProjectTables.Rows.Count > 0 Then
                     For Each ProjectTable As DataRow In ProjectTables.Rows
                         Dim proGUID = New Guid(ProjectTable("Project_GUID").ToString)
                         If currentProject IsNot Nothing AndAlso currentProject.ProjectGUID = proGUID Then

@@ -218,7 +218,7 @@ Partial Public Class SYMENIAGlobalConfig
         Dim def As String = Application.UserAppDataPath()
         ' UserAppDataPath ends in a version folder. Dropping that last segment keeps the default
         ' database location the same across versions.
-        def = def.Substring(0, def.LastIndexOf("\"))
+        def = def.Substring(0, def.LastIndexOf(IO.Path.DirectorySeparatorChar))
 
         Return ReadRegistryKey(REGKEY_PROJECT_DATABASE_NAME, REGISTRY_ADMIN_BEHAVIOR.USER_WITH_ADMIN_DEFAULT, def & "\" & DB_FILENAME)
 

@@ -162,6 +162,8 @@ Public Module ModelGeometry
                 ConvertFromLegacy.EnsureModelVolumeExists(dataSource)
                 ConvertFromLegacy.BuildModelVolume(dataSource, updModifiedGeometry, False)
                 BuildClippedRegions(dataSource.ModelVolume, dataSource.RegionInfoList)
+                ' The composite top surface is the top surface as a mesh under its own key.
+                .CompositeTopSurface = .OriginalTopSurfaceEntity.ToMeshGn(SVSFEModels.SYMENIAFrontEndModelSource.COMPOSITE_TOP_SURFACE_KEY)
             End If
             ' Runs last so the box covers all geometry built above.
             .RecalculateBoundingBox(True)

@@ -228,7 +228,7 @@ Namespace CalroTec.Importers
                         ' Count contiguous blocks of spaces
                         If hasDelimeter Then
                             If afterChar = " " OrElse (c = " " AndAlso (afterChar = vbTab OrElse afterChar = ";" OrElse afterChar = "|" OrElse afterChar = "," OrElse afterChar = ".")) Then
-                                containsSpace = Math.Min(0, containsSpace - 1)
+                                containsSpace = Math.Max(0, containsSpace - 1)
                             End If
                         End If
                     End If

@@ -509,9 +509,9 @@ Namespace CalroTec.Importers
         _gridX.Clear()
         _gridX.Capacity = i_pts
         For ix As Int32 = 0 To i_pts - 1
-          ' X spacing is DeltaX / i_pts, so the last X falls short of MaxX. For example, MinX 0,
-          ' DeltaX 100 and 4 profiles give 0, 25, 50, 75.
-          _gridX.Add(cornerBounds.MinX + (ix - i_start) * cornerBounds.DeltaX / i_pts)
+          ' X spacing is DeltaX / (i_pts - 1), so the last X falls on MaxX. For example, MinX 0,
+          ' DeltaX 90 and 4 profiles give 0, 30, 60, 90.
+          _gridX.Add(cornerBounds.MinX + (ix - i_start) * cornerBounds.DeltaX / Math.Max(i_pts - 1, 1))
         Next
         Dim j_pts As Int32 = -1
         Dim rowSpan As Double
@@ -520,9 +520,9 @@ Namespace CalroTec.Importers
           ' puts both in the same units.
           rowSpan = cornerBounds.DeltaY / _deltaY * 3600
         Else
-          ' The +0.5 absorbs floating error before CInt. For example, 299.8 / 30 + 0.5 gives 10,
-          ' so j_pts is 11 rows.
-          rowSpan = cornerBounds.DeltaY / _deltaY + 0.5
+          ' CInt rounds to the nearest whole number, which absorbs floating error. For example,
+          ' 299.8 / 30 gives 10, so j_pts is 11 rows.
+          rowSpan = cornerBounds.DeltaY / _deltaY
         End If
         ' This comparison also rejects NaN, because every comparison with NaN is false.
         If Not (rowSpan >= 0 AndAlso rowSpan < fileLength) Then
@@ -539,7 +539,7 @@ Namespace CalroTec.Importers
         _gridY.Clear()
         _gridY.Capacity = j_pts
         For iy As Int32 = 0 To j_pts - 1
-          _gridY.Add(cornerBounds.MinY + (iy - j_start) * cornerBounds.DeltaY / j_pts)
+          _gridY.Add(cornerBounds.MinY + (iy - j_start) * cornerBounds.DeltaY / Math.Max(j_pts - 1, 1))
         Next
         _gridZ.Clear()
         ' Cells that no profile reaches keep 0, not NaN.

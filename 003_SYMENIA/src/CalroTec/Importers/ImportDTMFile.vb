@@ -250,7 +250,7 @@ Namespace CalroTec.Importers
                     Else
                         strOneLine = Trim(strOneLine.Substring(0, index))
                     End If
-                    If (Not File.Exists(Path.GetDirectoryName(filename) + "\" + strOneLine)) Then
+                    If (Not File.Exists(Path.Combine(Path.GetDirectoryName(filename), strOneLine))) Then
                         IsSupportedFormat = FILE_FORMAT.INVALID
                         Exit Function
                     End If
@@ -368,7 +368,7 @@ Namespace CalroTec.Importers
                 If (_stringFileName = "") Then
                     Dim strSTRfile = s(0)
                     If (_dtmFileName <> "") Then
-                        If (Not Path.IsPathRooted(s(0))) Then strSTRfile = Path.GetDirectoryName(_dtmFileName) + "\" + s(0)
+                        If (Not Path.IsPathRooted(s(0))) Then strSTRfile = Path.Combine(Path.GetDirectoryName(_dtmFileName), s(0))
                         If (Not File.Exists(strSTRfile)) Then strSTRfile = s(0) 'Just in case the filename was given as a relative path
                         If (Not File.Exists(strSTRfile)) Then Throw New IO.InvalidDataException($"Missing string file ""{s(0)}""")
                     End If

@@ -142,6 +142,7 @@ Public Class ImportGeoTIFF
         End Using
 
         RaiseEvent ImportComplete(True)
+        Return True
     End Function
 
     Public Sub Crop(bounds As BoundingBox2d)

@@ -358,8 +358,8 @@ Namespace CalroTec.Importers
             _rawData &= strOneLine.Substring(0, 72)
             _needMoreData = False
 
-            ' Now process this as it is the last line number
-            ProcessOneEntity()
+            ' Now process this as it is the last line number; the entry's number is that of its first line
+            ProcessOneEntity(sequence - 1)
           End If
         Case "P"c ' Parameter data section:
           ' Parameter data section entries can be one or many consecutive lines
@@ -395,7 +395,7 @@ Namespace CalroTec.Importers
       End Select
     End Sub
 
-    Private Sub ProcessOneEntity()
+    Private Sub ProcessOneEntity(ByVal sequenceNumber As Integer)
       Dim Layer As Entity = New Entity
       Dim [Type] As Integer = CInt(Trim(_rawData.Substring(0, 8)))
       Select Case [Type]
@@ -410,7 +410,7 @@ Namespace CalroTec.Importers
             .TransformationMatrixPointer = CInt(Trim(_rawData.Substring(48, 8)))
             .LabelDisplayAssociativity = CInt(Trim(_rawData.Substring(56, 8)))
             .StatusNumber = CInt(Trim(_rawData.Substring(64, 8)))
-            ' sequence number?
+            .SequenceNumber = sequenceNumber
             .LineWeightNumber = CInt(Trim(_rawData.Substring(80, 8)))
             .ColorNumber = CInt(Trim(_rawData.Substring(88, 8)))
             .ParameterLineCount = CInt(Trim(_rawData.Substring(96, 8)))
@@ -420,9 +420,9 @@ Namespace CalroTec.Importers
             .EntityLabel = Trim(_rawData.Substring(128, 8))
             .SubscriptNumber = CInt(Trim(_rawData.Substring(136, 8)))
           End With
-          ' Only LINE and POINT entries are kept. A second entry with the same pointer makes
-          ' Dictionary.Add throw.
-          _entities.Add(Layer.ParameterDataPointer, Layer)
+          ' Only LINE and POINT entries are kept, by directory entry number, which is the pointer
+          ' parameter lines carry in columns 65-72.
+          _entities.Add(Layer.SequenceNumber, Layer)
       End Select
     End Sub
 

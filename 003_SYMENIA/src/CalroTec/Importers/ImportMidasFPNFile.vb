@@ -403,7 +403,7 @@ Namespace CalroTec.Importers
                 Dim lineFields As String() = strOneLine.Split(New String() {","}, StringSplitOptions.RemoveEmptyEntries)
                 If lineFields.Length < 3 Then Throw New InvalidDataException("Invalid FPN file format - missing mesh set data {" & strOneLine & "}")
                 If Integer.TryParse(lineFields(1), _meshSetID) Then
-                    _meshSet = lineFields(2)
+                    _meshSet = Trim(lineFields(2))
                 Else
                     Throw New InvalidDataException("Invalid FPN file format - invalid mesh set ID {" & strOneLine & "}")
                 End If

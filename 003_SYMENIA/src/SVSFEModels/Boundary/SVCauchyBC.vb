@@ -32,11 +32,11 @@ Namespace SVSFEModels.Boundary
             ' create parts or fill in default BC types. Each part of the argument is compared
             ' against the matching part of this object.
             If _
-                bc._firstTypeBCs.HasSameSettingsAs(_firstTypeBCs) = False Then _
+                Not SameParts(bc._firstTypeBCs, _firstTypeBCs) Then _
                 Return False
 
             If _
-                bc._secondTypeBCs.HasSameSettingsAs(_secondTypeBCs) = False Then _
+                Not SameParts(bc._secondTypeBCs, _secondTypeBCs) Then _
                 Return False
 
             If _
@@ -49,7 +49,7 @@ Namespace SVSFEModels.Boundary
             If bc._transfCoeffExpr <> _transfCoeffExpr Then Return False
 
 
-            If bc._convectiveFlux.HasSameSettingsAs(_convectiveFlux) = False Then Return False
+            If Not SameParts(bc._convectiveFlux, _convectiveFlux) Then Return False
 
 
             If bc._climateBCIndex <> _climateBCIndex Then Return False
@@ -59,6 +59,12 @@ Namespace SVSFEModels.Boundary
             If bc._isCombinedFormat <> _isCombinedFormat Then Return False
 
             Return True
+        End Function
+
+        ' A part never read is still Nothing: two such parts match, and one matches no created part.
+        Private Shared Function SameParts(a As SVBCBasicData, b As SVBCBasicData) As Boolean
+            If a Is Nothing OrElse b Is Nothing Then Return a Is b
+            Return a.HasSameSettingsAs(b)
         End Function
 
         Public Sub New()

@@ -1927,6 +1927,8 @@ Namespace SVSFEModels
             Dim regions = New SYMENIA.CalroTec.Algorithms.ColumnSlicer(ds, plane, numColumns).CalculateRegions()
             ds.SystemType = GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION
             ds.RegionInfoList = New ArrayList(regions)
+            ' the 2D model gets its own slope data, as a new 2D model does
+            If ds.slpSlope2D Is Nothing Then ds.slpSlope2D = New EvneRa.S2D.Model.Slope2D()
             ds.RecalculateGeometry()
         End Sub
 

@@ -470,9 +470,43 @@ Public Class GSISoilExtractor
         GetGSISoilColor = returnColor
     End Function
 
+    ''' <summary>
+    ''' Links the material to the functions read by ExtractSoilsFnsInfo. The Hydraulic, Air and
+    ''' Thermal elements name their functions by ID in *FnNum attributes; the soil keeps the
+    ''' function's index in its list, or -1 when no function has that ID.
+    ''' </summary>
     Private Sub AssignFnsToSoilProperties(ByVal MaterialNode As XmlNode, ByRef targetSoil As GSISoil)
-
+        For Each [property] As XmlNode In MaterialNode.ChildNodes
+            If [property].Attributes Is Nothing Then Continue For
+            For Each param As XmlAttribute In [property].Attributes
+                Select Case [property].Name & "/" & param.Name
+                    Case "Hydraulic/KFnNum"
+                        targetSoil.Hydraulic(0) = GetFnIndex(HydKFnLayerInfo, param.Value)
+                        If targetSoil.Hydraulic(0) > -1 Then targetSoil.HydKFn = HydKFnLayerInfo(targetSoil.Hydraulic(0))
+                    Case "Hydraulic/VolWCFnNum"
+                        targetSoil.Hydraulic(1) = GetFnIndex(HydVolWCFnLayerInfo, param.Value)
+                        If targetSoil.Hydraulic(1) > -1 Then targetSoil.HydVolWCFn = HydVolWCFnLayerInfo(targetSoil.Hydraulic(1))
+                    Case "Air/KFnNum"
+                        targetSoil.Air = GetFnIndex(AirKFnLayerInfo, param.Value)
+                        If targetSoil.Air > -1 Then targetSoil.AirKFn = AirKFnLayerInfo(targetSoil.Air)
+                    Case "Thermal/KFnNum"
+                        targetSoil.Thermal(0) = GetFnIndex(ThermalKFnLayerInfo, param.Value)
+                    Case "Thermal/UnfrozenWCFnNum"
+                        targetSoil.Thermal(1) = GetFnIndex(ThermalUnfrWCFNLayerInfo, param.Value)
+                    Case "Thermal/VolSpecHeatFnNum"
+                        targetSoil.Thermal(2) = GetFnIndex(ThermalVolSpecHeatFnLayerInfo, param.Value)
+                    Case "Thermal/KFnTempNum"
+                        targetSoil.KFnTempNum = GetFnIndex(ThermalKFnTempLayerInfo, param.Value)
+                        If targetSoil.KFnTempNum > -1 Then targetSoil.KFnTemp = ThermalKFnTempLayerInfo(targetSoil.KFnTempNum)
+                End Select
+            Next
+        Next
     End Sub
+
+    Private Function GetFnIndex(ByVal soilFnList As List(Of GSISoilFn), ByVal fnNum As String) As Integer
+        If soilFnList Is Nothing OrElse Not Validator.ValidateNumber(fnNum) Then Return -1
+        Return soilFnList.FindIndex(Function(fn) fn.ID = CInt(fnNum))
+    End Function
 
     ''' <summary>
     ''' The major number of the FileInfo FileVersion attribute picks which attribute is read. For
@@ -481,7 +515,7 @@ Public Class GSISoilExtractor
     ''' </summary>
     Public Function IsUnitMetric() As Boolean
         Dim fileVerNode As XmlNode = xDoc.SelectSingleNode(FileVersionPath)
-        Dim fileVersion = fileVerNode.Attributes.Item("FileVersion").Value.Split(New String() {"."}, StringSplitOptions.RemoveEmptyEntries)
+        Dim fileVersion = fileVerNode.Attributes("FileVersion").Value.Split(New String() {"."}, StringSplitOptions.RemoveEmptyEntries)
         If CInt(fileVersion(0)) >= 9 Then
             Dim unitsInfoNode As XmlNode = xDoc.SelectSingleNode(UnitsInfoPath)
             ' From version 9 on, a missing node or a missing or empty UnitSystem counts as metric.

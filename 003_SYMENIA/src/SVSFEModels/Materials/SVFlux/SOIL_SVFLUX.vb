@@ -1016,7 +1016,7 @@ Namespace SVSFEModels.Materials.SVFlux
         ''' </summary>
         Public Function GetWriteOptionsSWCCEquation(theSolver As GlobalSettings.SOLVER) As List(Of WRITEOPTION)
             Dim listWriteOptions As New List(Of WRITEOPTION)
-            If theSolver = GlobalSettings.SOLVER.FE Then
+            If theSolver = GlobalSettings.SOLVER.FlexPDE Then
                 listWriteOptions.Add(WRITEOPTION.EQUATION)
                 If Me.SatConductivityMethod = Permeability.SEEP_SATURATED_K_METHOD.Constant OrElse Me.SatConductivityMethod = Permeability.SEEP_SATURATED_K_METHOD.Intrinsic Then
                     listWriteOptions.Add(WRITEOPTION.DATA)
@@ -1045,7 +1045,7 @@ Namespace SVSFEModels.Materials.SVFlux
         ''' </summary>
         Public Function GetWriteOptionsKUNSATEquation(theSolver As GlobalSettings.SOLVER) As List(Of WRITEOPTION)
             Dim listWriteOptions As New List(Of WRITEOPTION)
-            If theSolver = GlobalSettings.SOLVER.FE Then
+            If theSolver = GlobalSettings.SOLVER.FlexPDE Then
                 If permMethod <> Permeability.PERM_METHOD.PeltatraAndXing Then
                     listWriteOptions.Add(WRITEOPTION.EQUATION)
                 End If
@@ -1078,7 +1078,7 @@ Namespace SVSFEModels.Materials.SVFlux
         ''' </summary>
         Public Function GetWriteOptionsKSATEquation(theSolver As GlobalSettings.SOLVER) As List(Of WRITEOPTION)
             Dim listWriteOptions As New List(Of WRITEOPTION)
-            If theSolver = GlobalSettings.SOLVER.FE Then
+            If theSolver = GlobalSettings.SOLVER.FlexPDE Then
                 listWriteOptions.Add(WRITEOPTION.EQUATION)
             End If
             listWriteOptions.Add(WRITEOPTION.DATA)

@@ -1,0 +1,391 @@
+Imports System.Globalization
+Imports System.IO
+Imports System.Reflection
+Imports BitMiracle.LibTiff.Classic
+Imports SYMENIA.CalroTec.Geometry
+Imports SYMENIA.CalroTec.Importers
+Imports Xunit
+
+Public Class CalroTecImportTests
+
+    Private Shared Function TempDir() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "CalroTecImportTests_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Return dir
+    End Function
+
+    Private Shared Function TempFile(name As String, text As String) As String
+        Dim file As String = Path.Combine(TempDir(), name)
+        IO.File.WriteAllText(file, text.Replace("|", vbLf))
+        Return file
+    End Function
+
+    Private Shared Function Fmt(value As Double, width As Integer) As String
+        Return value.ToString("0.0###", CultureInfo.InvariantCulture).PadLeft(width)
+    End Function
+
+    <Fact>
+    Public Sub Dem_ImportReadsProfilesIntoAGrid()
+        ' USGS DEM: an 864-byte header record, then one profile per column (variable-length layout).
+        Dim header As Char() = New String(" "c, 864).ToCharArray()
+        Dim put = Sub(offset As Integer, text As String) text.CopyTo(0, header, offset, text.Length)
+        put(0, "test dem")
+        put(156, "     1")
+        For i = 0 To 14
+            put(168 + i * 24, Fmt(0, 24))
+        Next
+        put(528, "     2     2     4")
+        Dim corners = {100, 200, 100, 210, 120, 210, 120, 200}
+        For i = 0 To 7
+            put(546 + i * 24, Fmt(corners(i), 24))
+        Next
+        put(816, Fmt(10, 12) & Fmt(10, 12) & Fmt(0.5, 12) & "     1     3")
+        Dim data As New Text.StringBuilder("    ")
+        For p = 0 To 2
+            data.Append("     1" & (p + 1).ToString().PadLeft(6) & "     2     1" & Fmt(100 + 10 * p, 24) & Fmt(200, 24) & Fmt(0, 24) & Fmt(0, 24) & Fmt(0, 24))
+            data.Append((5 + 2 * p).ToString().PadLeft(6) & (6 + 2 * p).ToString().PadLeft(6))
+        Next
+        Dim file As String = TempFile("grid.dem", New String(header) & data.ToString())
+        Assert.Equal(FILE_FORMAT.VALID_SUPPORTED, ImportDEMGridFile.IsSupportedFormat(file))
+
+        Dim dem As New ImportDEMGridFile()
+        dem.Read(file)
+
+        Assert.Equal({100.0, 110.0, 120.0}, dem.GridX.ToArray())
+        Assert.Equal({200.0, 210.0}, dem.GridY.ToArray())
+        ' Elevations are counts of the Z resolution (0.5): profile 2 holds 7 and 8.
+        Assert.Equal(4.0, dem(1, 1).Z)
+        Assert.Equal(4.5, dem(2, 0).Z)
+        Assert.Equal(2.5, dem.BoundingBox.MinZ)
+    End Sub
+
+    <Fact>
+    Public Sub Dtm_ImportJoinsTheTriangleFileWithItsStringFile()
+        Dim dir As String = TempDir()
+        ' String file: id, Y, X, Z records; "0, 0, 0, 0" ends a string and the END record ends the file.
+        IO.File.WriteAllText(Path.Combine(dir, "pts.str"), "site, 01-Jan-2020, test,|0, 0, 0, 0, 0, 0, 0|1, 0, 0, 1|1, 0, 10, 2|1, 5, 10, 3|1, 5, 0, 4|0, 0, 0, 0|0, 0, 0, 0, END|".Replace("|", vbLf))
+        Dim file As String = Path.Combine(dir, "surface.dtm")
+        IO.File.WriteAllText(file, "pts.str,;algorithm=standard;fields=x,y,z|0, 0, 0, 0, END|OBJECT, 1,|TRISOLATION, 1, neighbours=no,validated=true,closed=no|1, 1, 2, 3|2, 1, 3, 4|END|".Replace("|", vbLf))
+
+        Dim dtm As New ImportDTMFile()
+        dtm.Read(file)
+
+        ' The end-of-string point (0, 0, 0) has no triangle and is dropped.
+        Assert.Equal(4, dtm.Vertices.Count)
+        Assert.True(dtm.Vertices(2).EquivalentTo(10, 5, 3, 9))
+        Assert.Equal({0, 1, 2, 0, 2, 3}, dtm.TriangleNodes.ToArray())
+        Assert.Single(dtm.Strings)
+        Assert.Equal(4.0, dtm.BoundingBox.MaxZ)
+    End Sub
+
+    <Fact>
+    Public Sub LandXml_ImportReadsEachSurfaceAsALayer()
+        Dim file As String = TempFile("surf.xml",
+            "<?xml version=""1.0""?><LandXML xmlns=""http://www.landxml.org/schema/LandXML-1.2"" date=""2020-01-02"" time=""03:04:05"">" &
+            "<Units><Imperial linearUnit=""foot""/></Units><Surfaces>" &
+            "<Surface name=""Ground""><Definition surfType=""TIN""><Pnts><P id=""10"">0 0 1</P><P id=""11"">0 10 2</P><P id=""12"">5 10 3</P><P id=""13"">5 0 4</P></Pnts>" &
+            "<Faces><F>10 11 12 13</F></Faces></Definition></Surface><Surface name=""Empty""/></Surfaces></LandXML>")
+        Assert.Equal(FILE_FORMAT.VALID_SUPPORTED, ImportLandXMLFile.IsSupportedFormat(file))
+
+        Dim xml As New ImportLandXMLFile()
+        xml.Read(file)
+
+        Assert.Equal(SYMENIA.SVSFEModels.GeneralDEF.UNIT_TYPE.IMPERIAL, xml.Units)
+        Assert.Equal(New Date(2020, 1, 2, 3, 4, 5), xml.FileDate)
+        Assert.Equal({"Ground", "Empty"}, xml.Layers.Select(Function(l) l.Name).ToArray())
+        Dim ground = xml.Layers(0)
+        ' Points are given northing first: "0 10 2" is X 10, Y 0.
+        Assert.True(ground.Vertices(1).EquivalentTo(10, 0, 2, 9))
+        ' The quadrilateral face is split along its first diagonal.
+        Assert.Equal({0, 1, 2, 0, 2, 3}, ground.TriangleNodes.ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub TetgenAndTriangle_ImportNodesWithFacesAndPolySegments()
+        Dim dir As String = TempDir()
+        Dim node As String = Path.Combine(dir, "mesh.node")
+        IO.File.WriteAllText(node, "# tetgen|4 3 0 0|1 0 0 0|2 1 0 0|3 0 1 0|4 0 0 2|".Replace("|", vbLf))
+        IO.File.WriteAllText(Path.Combine(dir, "mesh.face"), "3 1|1 1 2 3 7|2 1 2 4 8|3 2 3 4 7|".Replace("|", vbLf))
+
+        Dim tet As New ImportTetgenFile()
+        tet.Read(node)
+
+        Assert.True(tet.Is3D)
+        ' Faces gather by their boundary marker (the last column), one layer per marker.
+        Assert.Equal({"7", "8"}, tet.Layers.Select(Function(l) l.Name).ToArray())
+        Assert.Equal({0, 1, 2, 1, 2, 3}, tet.Layers(0).TriangleNodes.ToArray())
+        Assert.Equal(2.0, tet.Layers(1).Vertices(3).Z)
+
+        Dim poly As String = Path.Combine(dir, "outline.poly")
+        IO.File.WriteAllText(poly, "3 2 0 0|1 0 0|2 4 0|3 4 3|2 0|1 1 2|2 2 3|".Replace("|", vbLf))
+        Dim tri As New ImportTriangleFile()
+        tri.Read(poly)
+
+        Dim layer = tri.Layers.Single()
+        Assert.Equal(3, layer.Vertices.Count)
+        Assert.True(layer.Vertices(2).EquivalentTo(4, 3, 0, 9))
+        Assert.Equal({0, 1, 1, 2}, layer.SegmentNodes.ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub BoreholeCsvs_ImportCollarsLithologyAndSurveys()
+        Dim dir As String = TempDir()
+        Dim write = Function(name As String, text As String) As String
+                        IO.File.WriteAllText(Path.Combine(dir, name), text.Replace("|", vbLf))
+                        Return Path.Combine(dir, name)
+                    End Function
+        Dim headers As New ImportBoreholeHeaderCSVFile()
+        headers.Read(write("collars.csv", "HoleID,X,Y,Z,Length,WaterDepth|BH1,100,200,50.5,30,|BH2,110,205,49,25,3.5|"))
+        Dim lith As New ImportBoreholeLithologyCSVFile()
+        lith.Read(write("lith.csv", "HoleID,From,To,Lithology|BH1,0,4.5,Clay|BH1,4.5,30,Sand|"))
+        Dim survey As New ImportBoreholeSurveyCSVFile()
+        survey.Read(write("survey.csv", "HoleID,Distance,Azimuth,Dip|BH2,25,90,-60|"))
+
+        Assert.Equal({"BH1", "BH2"}, headers.Headers.Select(Function(h) h.HoleID).ToArray())
+        Assert.Equal(50.5, headers.Headers(0).Z)
+        Assert.True(Double.IsNaN(headers.Headers(0).WaterDepth))
+        Assert.Equal(3.5, headers.Headers(1).WaterDepth)
+        Assert.Equal({"Clay", "Sand"}, lith.Lithologies.Select(Function(l) l.Lithology).ToArray())
+        Assert.Equal(4.5, lith.Lithologies(1).PosFrom)
+        Assert.Equal(-60.0, survey.Surveys.Single().Dip)
+    End Sub
+
+    <Fact>
+    Public Sub ThreeDS_ImportReadsObjectVerticesAndFaces()
+        Dim file As String = Path.Combine(TempDir(), "box.3ds")
+        Using bw As New BinaryWriter(IO.File.Create(file))
+            Dim chunk = Sub(id As UShort, length As UInteger)
+                            bw.Write(id)
+                            bw.Write(length)
+                        End Sub
+            chunk(&H4D4D, 0)
+            chunk(&H2, 10) : bw.Write(3UI)   ' version chunk, skipped
+            chunk(&H3D3D, 0)
+            chunk(&H4000, 0) : bw.Write(Text.Encoding.ASCII.GetBytes("Box" & vbNullChar))
+            chunk(&H4100, 0)
+            chunk(&H4110, 44) : bw.Write(CUShort(3))
+            For Each v As Single In {0, 0, 1, 4, 0, 2, 0, 3, 3}
+                bw.Write(v)
+            Next
+            chunk(&H4120, 16) : bw.Write(CUShort(1))
+            For Each i As UShort In {0, 1, 2, 0}
+                bw.Write(i)
+            Next
+        End Using
+
+        Dim tds As New Import3DSFile()
+        tds.Read(file)
+
+        Dim layer = tds.Layers.Single()
+        Assert.Equal("Box", layer.Name)
+        Assert.Equal(3, layer.Vertices.Count)
+        Assert.Equal(4.0F, layer.Vertices(1).X)
+        Assert.Equal(3.0F, layer.Vertices(2).Z)
+        ' The face winding is reversed.
+        Assert.Equal({2, 1, 0}, layer.TriangleNodes.ToArray())
+    End Sub
+
+    Private Shared Function F8(ParamArray vals As Object()) As String
+        Return String.Concat(vals.Select(Function(v) v.ToString().PadLeft(8)))
+    End Function
+
+    Private Shared Function IgesLine(body As String, section As Char, sequence As Integer) As String
+        Return body.PadRight(72) & section & sequence.ToString().PadLeft(7)
+    End Function
+
+    <Fact>
+    Public Sub Iges_ImportReadsLineEntities()
+        Dim lines As New List(Of String) From {IgesLine("made for the test", "S"c, 1), IgesLine("1H,,1H;,4Htest;", "G"c, 1)}
+        For e = 0 To 1
+            lines.Add(IgesLine(F8(110, e + 1, 0, 0, 0, 0, 0, 0, "00000000"), "D"c, 2 * e + 1))
+            lines.Add(IgesLine(F8(110, 0, 0, 1, 0, "", "", "LINE", 0), "D"c, 2 * e + 2))
+        Next
+        ' Parameter lines carry their directory entry number (1 and 3) in columns 65-72.
+        lines.Add("110,0.,0.,0.,10.,5.,2.;".PadRight(64) & F8(1) & "P" & "1".PadLeft(7))
+        lines.Add("110,1D1,0.,0.,1D1,1D1,0.;".PadRight(64) & F8(3) & "P" & "2".PadLeft(7))
+        lines.Add(IgesLine("S      1G      1D      4P      2", "T"c, 1))
+        Dim file As String = Path.Combine(TempDir(), "lines.igs")
+        IO.File.WriteAllText(file, String.Join(vbLf, lines) & vbLf)
+
+        Dim iges As New ImportIGESFile()
+        iges.Read(file)
+
+        Assert.Equal(2, iges.LineData.Count)
+        Assert.True(iges.LineData(0)(1).EquivalentTo(10, 5, 2, 9))
+        Assert.True(iges.LineData(1)(0).EquivalentTo(10, 0, 0, 9))
+        Assert.True(iges.LineData(1)(1).EquivalentTo(10, 10, 0, 9))
+    End Sub
+
+    <Fact>
+    Public Sub GeoTiff_ImportReadsElevationsAndPlacesThemByTheModelTransform()
+        Dim file As String = Path.Combine(TempDir(), "dem.tif")
+        ' LibTiff writes the GeoTIFF tags only once they are registered; the importer reads them without.
+        Dim parent As Tiff.TiffExtendProc = Nothing
+        parent = Tiff.SetTagExtender(Sub(tif As Tiff)
+                                         tif.MergeFieldInfo({New TiffFieldInfo(TiffTag.GEOTIFF_MODELPIXELSCALETAG, -1, -1, TiffType.DOUBLE, FieldBit.Custom, False, True, "ModelPixelScale"),
+                                                             New TiffFieldInfo(TiffTag.GEOTIFF_MODELTIEPOINTTAG, -1, -1, TiffType.DOUBLE, FieldBit.Custom, False, True, "ModelTiepoint")}, 2)
+                                         parent?.Invoke(tif)
+                                     End Sub)
+        Using t As Tiff = Tiff.Open(file, "w")
+            t.SetField(TiffTag.IMAGEWIDTH, 3)
+            t.SetField(TiffTag.IMAGELENGTH, 2)
+            t.SetField(TiffTag.BITSPERSAMPLE, 32)
+            t.SetField(TiffTag.SAMPLESPERPIXEL, 1)
+            t.SetField(TiffTag.SAMPLEFORMAT, SampleFormat.IEEEFP)
+            t.SetField(TiffTag.PHOTOMETRIC, Photometric.MINISBLACK)
+            t.SetField(TiffTag.PLANARCONFIG, PlanarConfig.CONTIG)
+            t.SetField(TiffTag.ROWSPERSTRIP, 2)
+            t.SetField(TiffTag.GEOTIFF_MODELPIXELSCALETAG, 3, New Double() {10, 10, 0})
+            t.SetField(TiffTag.GEOTIFF_MODELTIEPOINTTAG, 6, New Double() {0, 0, 0, 5000, 8000, 0})
+            For row = 0 To 1
+                Dim values As Single() = {1 + 3 * row, 2 + 3 * row, If(row = 0, 3, Single.MinValue)}
+                Dim buf(11) As Byte
+                Buffer.BlockCopy(values, 0, buf, 0, 12)
+                t.WriteScanline(buf, row)
+            Next
+        End Using
+        Tiff.SetTagExtender(parent)
+
+        Dim geo As New ImportGeoTIFF()
+        Assert.True(geo.Read(file))
+        Dim pts As Polygon3d = geo.CalculateTransformedPoints()
+
+        Assert.False(geo.DataLikelyLatLong)
+        Assert.Equal(6, pts.Count)
+        Assert.Equal({1.0, 2.0, 3.0, 4.0, 5.0}, pts.Take(5).Select(Function(p) p.Z).ToArray())
+        ' Single.MinValue marks no data.
+        Assert.True(Double.IsNaN(pts(5).Z))
+        ' Columns step east and rows step south by the pixel scale, from near the tie point.
+        Assert.Equal(10.0, pts(1).X - pts(0).X, 9)
+        Assert.Equal(-10.0, pts(3).Y - pts(0).Y, 9)
+        Assert.InRange(pts(0).X, 4990.0, 5010.0)
+        Assert.InRange(pts(0).Y, 7990.0, 8010.0)
+    End Sub
+
+    <Fact>
+    Public Sub MidasFpn_ImportMakesATetraZonePerMeshSet()
+        Dim file As String = TempFile("model.fpn",
+            "$$ made for the test|VER, 2.0.0|UNIT, KN, M, SEC|PROJ, test|" &
+            "NODE, 1, 0, 0, 0, 1|NODE, 2, 2, 0, 0, 1|NODE, 3, 0, 3, 0, 2|NODE, 4, 0, 0, 4, 2|NODE, 9, 9, 9, 9, 9|" &
+            "TETRA, 1, 1, 1, 2, 3, 4|MSET, 1, Soil|MSETE, 1, 1|1|MSETN, 1, 4|4, 3, 2, 1|")
+        Assert.Equal(FILE_FORMAT.VALID_SUPPORTED, ImportMidasFPNFile.IsSupportedFormat(file))
+
+        Dim fpn As New ImportMidasFPNFile()
+        fpn.Read(file)
+
+        Assert.Equal("M", fpn.LengthUnit)
+        Dim zone As Zoned = fpn.Zones.Single()
+        Assert.Equal("Soil", zone.FullTitle)
+        Assert.Equal(4, zone.NodeCount)
+        Assert.Equal(1, zone.ElementCount)
+        ' Zone nodes follow the mesh set's node list (4, 3, 2, 1).
+        Assert.Equal({3, 2, 1, 0}, Enumerable.Range(0, 4).Select(Function(v) zone.Node(0, v)).ToArray())
+        Assert.Equal(4.0, zone.CoordinateZ(0))
+        ' Node 9 is in no mesh set and stays out of the bounds.
+        Assert.Equal(4.0, fpn.BoundingBox.MaxZ)
+        Assert.Equal(3.0, fpn.BoundingBox.MaxY)
+    End Sub
+
+    <Fact>
+    Public Sub Gsz_ReadAnalysisListsSlopeAnalysesAndUnits()
+        ' The model import (Read) is left out: on a minimal file its soil matching ends in a modal message box.
+        Dim file As String = Path.Combine(TempDir(), "model.gsz")
+        Using zip As New Ionic.Zip.ZipFile()
+            zip.AddEntry("model.xml", "<GSIData><FileInfo FileVersion=""8.2""/><Coordinates><EngCoords Units=""m"" TimeUnits=""Days""/></Coordinates>" &
+                         "<Analyses><Analysis><ID>3</ID><Name>Stage A</Name><Kind>SLOPE/W</Kind></Analysis>" &
+                         "<Analysis><ID>4</ID><Name>Stage B</Name><Kind>SLOPE/W</Kind></Analysis></Analyses></GSIData>")
+            zip.Save(file)
+        End Using
+
+        Dim units As SYMENIA.SVSFEModels.GeneralDEF.UNIT_TYPE
+        Dim timeUnit As String = Nothing
+        Dim analyses = ImportGSIFile.ReadAnalysis(file, units, timeUnit)
+
+        Assert.Equal({3, 4}, analyses.Keys.ToArray())
+        Assert.Equal("Stage B", analyses(4))
+        ' A version 8 file defaults to imperial; its EngCoords say metres and days.
+        Assert.Equal(SYMENIA.SVSFEModels.GeneralDEF.UNIT_TYPE.METRIC, units)
+        Assert.Equal("day", timeUnit)
+    End Sub
+
+    <Fact>
+    Public Sub Excel_GenericCsvReadsAnXlsxSheet()
+        Dim file As String = Path.Combine(TempDir(), "points.xlsx")
+        Dim cell = Function(ref As String, v As Object) If(TypeOf v Is String,
+            $"<c r=""{ref}"" t=""inlineStr""><is><t>{v}</t></is></c>", $"<c r=""{ref}""><v>{CDbl(v).ToString(CultureInfo.InvariantCulture)}</v></c>")
+        Dim rows = {New Object() {"X", "Y", "Z", "Value"}, New Object() {1.5, 2, 3, 10}, New Object() {4, 5, 6.25, 20}}
+        Dim sheet As New Text.StringBuilder("<worksheet xmlns=""http://schemas.openxmlformats.org/spreadsheetml/2006/main""><sheetData>")
+        For r = 0 To rows.Length - 1
+            sheet.Append($"<row r=""{r + 1}"">")
+            For c = 0 To 3
+                sheet.Append(cell(ChrW(AscW("A"c) + c) & (r + 1), rows(r)(c)))
+            Next
+            sheet.Append("</row>")
+        Next
+        sheet.Append("</sheetData></worksheet>")
+        Const rel As String = "http://schemas.openxmlformats.org/officeDocument/2006/relationships"
+        Using zip As New Ionic.Zip.ZipFile()
+            zip.AddEntry("[Content_Types].xml", "<Types xmlns=""http://schemas.openxmlformats.org/package/2006/content-types""><Default Extension=""rels"" ContentType=""application/vnd.openxmlformats-package.relationships+xml""/><Default Extension=""xml"" ContentType=""application/xml""/>" &
+                         "<Override PartName=""/xl/workbook.xml"" ContentType=""application/vnd.openxmlformats-officedocument.spreadsheetml.sheet.main+xml""/><Override PartName=""/xl/worksheets/sheet1.xml"" ContentType=""application/vnd.openxmlformats-officedocument.spreadsheetml.worksheet+xml""/></Types>")
+            zip.AddEntry("_rels/.rels", $"<Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Type=""{rel}/officeDocument"" Target=""xl/workbook.xml""/></Relationships>")
+            zip.AddEntry("xl/workbook.xml", $"<workbook xmlns=""http://schemas.openxmlformats.org/spreadsheetml/2006/main"" xmlns:r=""{rel}""><sheets><sheet name=""Sheet1"" sheetId=""1"" r:id=""rId1""/></sheets></workbook>")
+            zip.AddEntry("xl/_rels/workbook.xml.rels", $"<Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Type=""{rel}/worksheet"" Target=""worksheets/sheet1.xml""/></Relationships>")
+            zip.AddEntry("xl/worksheets/sheet1.xml", sheet.ToString())
+            zip.Save(file)
+        End Using
+        Dim config As New CsvImportConfig With {.Columns = New List(Of String) From {"X", "Y", "Z", "Value"}, .SkipFirstRows = 1}
+
+        Dim data = New GenericCsv(Of ImportArrayFile.Datum_3D_Point_With_Value)(file, config).Data
+
+        Assert.Equal(2, data.Count)
+        Assert.Equal({1.5, 2.0, 3.0, 10.0}, {data(0).X, data(0).Y, data(0).Z, data(0).Value})
+        Assert.Equal(6.25, data(1).Z)
+    End Sub
+
+    <Fact>
+    Public Sub ArrayImport_ReadsDelimitedRowsAndDetectsSeparators()
+        Dim array As New ImportArrayFile()
+        array.Read(TempFile("values.csv", "X,Y,Z,Value,Group|1,2,3,4.5,A|6,7,8,9,B|"))
+
+        Assert.Equal({"A", "B"}, array.Data.Select(Function(d) d.Group).ToArray())
+        Assert.Equal(4.5, array.Data(0).Value)
+        Assert.Equal(8.0, array.Data(1).Z)
+
+        Dim count As Integer, isNumeric As Boolean, separator As String = Nothing
+        ' Comma decimals with runs of spaces between the columns: the runs count once each.
+        Dim values = ImportArrayFile.ParseOneLine("1,5  2,5  3", count, isNumeric, separator)
+        Assert.Equal(" ", separator)
+        Assert.Equal({1.5, 2.5, 3.0}, values)
+        values = ImportArrayFile.ParseOneLine("1.5;""2,5"";x", count, isNumeric, separator)
+        Assert.Equal(";", separator)
+        Assert.False(isNumeric)
+        Assert.Equal(3, count)
+    End Sub
+
+    <Fact>
+    Public Sub Ksj_ImportIsRefusedWithoutLicenceAndItsTupleParserReadsAMeshBlock()
+        Const gml As String = "http://www.opengis.net/gml/3.2"
+        Dim file As String = TempFile("mesh.xml",
+            "<?xml version=""1.0""?><ksj:Dataset xmlns:ksj=""http://nlftp.mlit.go.jp/ksj/schemas/ksj-app"" xmlns:gml=""" & gml & """>" &
+            "<gml:DataBlock><gml:tupleList>|Land,10.5|Land,unknown|Land,12|Land,13|</gml:tupleList></gml:DataBlock></ksj:Dataset>")
+
+        Assert.Equal(FILE_FORMAT.VALID_NOT_SUPPORTED, ImportKSJFile.IsSupportedFormat(file))
+        Dim ksj As New ImportKSJFile()
+        Assert.Throws(Of InvalidDataException)(Sub() ksj.Read(file))
+        Assert.Empty(ksj.Vertices)
+
+        ' Behind the check: the tuple parser, on a 2 x 2 grid in mesh block (0, 0).
+        Dim nav = New Xml.XPath.XPathDocument(file).CreateNavigator()
+        nav.MoveToFirstChild()
+        nav.MoveToChild("DataBlock", gml)
+        Dim parse As MethodInfo = GetType(ImportKSJFile).GetMethods(BindingFlags.NonPublic Or BindingFlags.Instance).Single(Function(m) m.Name = "ProcessTupleList" AndAlso m.GetParameters().Length = 11)
+        parse.Invoke(ksj, {nav, 1, "unknown", New Vector2d(35, 139), New Vector2d(35.1, 139.1), 0, 1, 0, 1, 0, 0})
+
+        Assert.Equal(4, ksj.Vertices.Count)
+        Assert.Equal(10.5, ksj.Vertices(0).Z)
+        Assert.True(Double.IsNaN(ksj.Vertices(1).Z))
+        Assert.Equal(13.0, ksj.Vertices(3).Z)
+        ' Positions go through lat/long to UTM: the first tuple is the top row, so it lies north of the last.
+        Assert.True(ksj.Vertices(0).Y > ksj.Vertices(3).Y + 100)
+    End Sub
+End Class
