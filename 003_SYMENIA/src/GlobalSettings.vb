@@ -245,7 +245,6 @@ Public Class GlobalSettings
         SEISMIC = 3
         FEMWATER = 4
         NA = 5
-        SVFLUX = 6
         PRINOTEC = 7
         FEFLOW = 8
         FE = 9

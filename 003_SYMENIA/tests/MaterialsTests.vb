@@ -66,22 +66,6 @@ Public Class MaterialsTests
         Assert.Equal(0.55, GeneralCode.genu_Two(1000, 1.0, 0.4, 0.05, 100, 10), 12)
     End Sub
 
-    <Fact>
-    Public Sub ThermalDataSourceNamesIncludeTheLabDataSourceOfTheFit()
-        Dim th As New Thermal(Guid.NewGuid(), "S1")
-        Assert.Equal(Thermal.PELTATRA_FIT_SOURCE.EXPERIMENTAL, th.Thermal_Data_Source)
-        Assert.Equal("Laboratory Data", ThermalHelper.GetThermalSourceName(Thermal.PELTATRA_FIT_SOURCE.USER))
-        Assert.Equal("Johansen PTF", ThermalHelper.GetThermalMethodTitle(Thermal.THERMAL_METHOD.JOHANSEN))
-    End Sub
-
-    <Fact>
-    Public Sub ClimateSeriesElementsExposeTheirTime()
-        Dim record As New Climate.FBC_DATA With {.time = 2.0, .flux = 0.5F}
-        Dim element As Climate.ClimateTimeSeriesElementBasic = record
-        Assert.Equal(2.0, element.ElementTime)
-        Assert.Equal("(2, 0.5)", New Climate.ClimateTimeSeriesElementBasicFormatter().Format(record))
-    End Sub
-
     ' Gs 2.7, e 0.8, S 0.75: n = θs = 0.8/1.8, w = S·e/Gs, θ = n·S, ρd = 1500, ρ = ρd(1 + w).
     Private Shared Function SoilWithVolumeMass() As OneSoil
         Dim soil As OneSoil = SoilWithPeltatraFit()

@@ -340,7 +340,7 @@ Partial Public Class SYMENIAOutputSettings
 
         ' Only the SVFlux solver gets this default. Missing OutputSettings or an empty list is
         ' created first, and each call appends another record without checking for duplicates.
-        If svDatasource.CurrentSolver <> SOLVER.SVFlux Then Exit Sub
+        If svDatasource.CurrentSolver <> SOLVER.FlexPDE Then Exit Sub
 
         If svDatasource.OutputSettings Is Nothing Then
             svDatasource.OutputSettings = New SYMENIAOutputSettings()
@@ -379,7 +379,7 @@ Partial Public Class SYMENIAOutputSettings
 
         ' Only the SVFlux solver gets this default. Each call appends another legend record, and
         ' transient problems only display it while steady ones also save it.
-        If svDatasource.CurrentSolver <> SOLVER.SVFlux Then Exit Sub
+        If svDatasource.CurrentSolver <> SOLVER.FlexPDE Then Exit Sub
 
         If svDatasource.OutputSettings Is Nothing Then
             svDatasource.OutputSettings = New SYMENIAOutputSettings()

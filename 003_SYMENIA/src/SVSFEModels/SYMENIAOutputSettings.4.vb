@@ -44,11 +44,11 @@ Namespace SVSFEModels
                     ' solver-wide additions below append.
                     If svDataSource.CurrentSolver() = GlobalSettings.SOLVER.FEHM Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, svDataSource, "h,hp,uw,Sat,vwc,n,fluxr,fluxz", aryVars)
-                    ElseIf svDataSource.CurrentSolver() = GlobalSettings.SOLVER.SVFLUX Then
+                    ElseIf svDataSource.CurrentSolver() = GlobalSettings.SOLVER.FlexPDE Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, svDataSource, "h,hp,uw,kr,kz,fluxr,fluxz,vwc,vr,vz", aryVars)
                     End If
                 ElseIf svDataSource.SystemType = 0 Then
-                    If svDataSource.CurrentSolver() = GlobalSettings.SOLVER.SVFLUX Then
+                    If svDataSource.CurrentSolver() = GlobalSettings.SOLVER.FlexPDE Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, svDataSource, "h,hp,uw,ky,fluxy,vwc,vy", aryVars)
                     ElseIf svDataSource.CurrentSolver() = GlobalSettings.SOLVER.GP Then
                         If (svDataSource.HasCentrifugeAnalysis()) Then
@@ -60,7 +60,7 @@ Namespace SVSFEModels
                 ElseIf svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H Then
                     ' With a solver other than SVFLUX, nothing is added for ONE_DIMENSION_H. The
                     ' result may then be an empty string.
-                    If svDataSource.CurrentSolver() = GlobalSettings.SOLVER.SVFLUX Then
+                    If svDataSource.CurrentSolver() = GlobalSettings.SOLVER.FlexPDE Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, svDataSource, "h,hp,uw,kx,fluxx,vwc,vx", aryVars)
                     End If
                 Else
@@ -72,12 +72,12 @@ Namespace SVSFEModels
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, svDataSource, "h,hp,uw,kx,ky,fluxx,fluxy,vwc,vx,vy", aryVars)
                     End If
                 End If
-                If svDataSource.CurrentSolver() = GlobalSettings.SOLVER.SVFLUX OrElse svDataSource.CurrentSolver() = GlobalSettings.SOLVER.GP Then
+                If svDataSource.CurrentSolver() = GlobalSettings.SOLVER.FlexPDE OrElse svDataSource.CurrentSolver() = GlobalSettings.SOLVER.GP Then
                     ' The leading comma produces an empty first item, which Add_CSVVariable skips,
                     ' so only "Sat" is tried.
                     Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, svDataSource, ",Sat", aryVars)
                 End If
-                If svDataSource.CurrentSolver() = GlobalSettings.SOLVER.SVFLUX Then
+                If svDataSource.CurrentSolver() = GlobalSettings.SOLVER.FlexPDE Then
                     Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, svDataSource, ",um", aryVars)
                 End If
                 ' If no name passed validation, this field becomes an empty string rather than
