@@ -288,7 +288,7 @@ Public Class CalroTecImportTests
 
     <Fact>
     Public Sub Gsz_ReadAnalysisListsSlopeAnalysesAndUnits()
-        ' The model import (Read) is left out: on a minimal file its soil matching ends in a modal message box.
+        ' The model import (Read) is tested in FEModelTests, where the program's settings stand.
         Dim file As String = Path.Combine(TempDir(), "model.gsz")
         Using zip As New Ionic.Zip.ZipFile()
             zip.AddEntry("model.xml", "<GSIData><FileInfo FileVersion=""8.2""/><Coordinates><EngCoords Units=""m"" TimeUnits=""Days""/></Coordinates>" &
