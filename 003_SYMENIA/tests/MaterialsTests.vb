@@ -182,6 +182,25 @@ Public Class MaterialsTests
     End Sub
 
     <Fact>
+    Public Sub ShearStrengthAgainstSuctionGraphFollowsThePeltatraCurve()
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        soil.aSlopeSoil = New SVSFEModels.EvneRa.Common.Slope_Soil()
+        soil.SoilSettings_SVFlux.swccMethod = SWCC.SWCC_METHOD.PeltatraAndXing
+        With soil.aSlopeSoil.ShearBox
+            .Shear_Effective_Angle = 30 : .Shear_Effective_Cohesion = 10 : .Shear_Parameter = 1
+        End With
+        Dim data As New SYMENIAGraphDataD()
+        SVSFEModels.EvneRa.Common.ShearHelper.Digi_ShearSuction(100, soil, data, New SYMENIA.View.SYMENIAGraphTemplate(), Nothing)
+        ' τ = c' + σ·tanφ' + ψ·Θ^κ·tanφ' with Θ the Peltatra curve (0 at 10^6 kPa), κ = 1.
+        Dim x As List(Of Double) = data.GetASeriesX(0), y As List(Of Double) = data.GetASeriesY(0)
+        Assert.True(x.Count > 10)
+        Assert.Equal(1000000.0, x(x.Count - 1), 6)
+        For i As Integer = 0 To x.Count - 1
+            Assert.Equal(10 + (100 + x(i) * FX(x(i))) * Math.Tan(Math.PI / 6), y(i), 6)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub JohansenThermalConductivityMatchesItsLabPoints()
         Dim soil As OneSoil = SoilWithVolumeMass()
         soil.Thermal = New Thermal(soil.SoilGUID, "S") With {.Quartz_Content = 0.5, .Soil_State = "Natural", .Soil_Gradation = "Fine"}

@@ -87,11 +87,14 @@ Namespace SVSFEModels
 
         ''' <summary>
         ''' Fitted SWCC parameters of the given method in the order the equations take them:
-        ''' Peltatra and Xing a, n, m, hr; van Genuchten a, n, m; van Genuchten-Mualem a, n;
-        ''' Gardner a, n; Brooks and Corey AEV, lambda; Burdine a, n; Gitirana and Peltatra
-        ''' psi_b, a, psi_res, S_res; two-point AEV, AEV saturation, residual saturation, residual
-        ''' suction; bimodal a1, n1, m1, W, a2, n2, m2, hr. False when a needed parameter is
-        ''' missing.
+        ''' Peltatra and Xing a, n, m, hr, then 0 up to p12, the suction where the correction
+        ''' factor reaches 0 (the graph's maximum suction, genu_shear's hmax); van Genuchten a, n, m
+        ''' (FEHM van Genuchten alpha, n, 1 − 1/n, as Get_VG_FEHM);
+        ''' van Genuchten-Mualem a, n; Gardner a, n; Brooks and Corey AEV, lambda; Burdine a, n;
+        ''' Gitirana and Peltatra psi_b, a, psi_res, S_res; two-point AEV, AEV saturation, residual
+        ''' saturation, residual suction; bimodal a1, n1, m1, a2, n2, m2 (jfb, kfb, lfb), the
+        ''' weight W (FBS) and hr, as SWCC_Bi and Curve_Slope_BI take them. False when a needed
+        ''' parameter is missing.
         ''' </summary>
         Public Function Find_Param(ByVal theswccMethod As SWCC.SWCC_METHOD, ByVal aSoil As OneSoil, ByVal intStage As Integer, ByVal blnShowMsg As Boolean,
                                    ByRef p1 As Double, Optional ByRef p2 As Double = 0, Optional ByRef p3 As Double = 0, Optional ByRef p4 As Double = 0,
@@ -102,9 +105,15 @@ Namespace SVSFEModels
             Dim values As Double() = Nothing
             Select Case theswccMethod
                 Case SWCC.SWCC_METHOD.PeltatraAndXing
-                    If aSoil.SeepSoilFX IsNot Nothing Then values = {aSoil.SeepSoilFX.af, aSoil.SeepSoilFX.nf, aSoil.SeepSoilFX.mf, aSoil.SeepSoilFX.hr}
+                    If aSoil.SeepSoilFX IsNot Nothing Then
+                        Dim minSuction, maxSuction As Double
+                        Get_FitEstimationLimits(theswccMethod, aSoil.SoilUnit, aSoil, minSuction, maxSuction)
+                        values = {aSoil.SeepSoilFX.af, aSoil.SeepSoilFX.nf, aSoil.SeepSoilFX.mf, aSoil.SeepSoilFX.hr, 0, 0, 0, 0, 0, 0, 0, maxSuction}
+                    End If
                 Case SWCC.SWCC_METHOD.vanGenuchten
                     If aSoil.SeepSoilVG IsNot Nothing Then values = {aSoil.SeepSoilVG.avg, aSoil.SeepSoilVG.nvg, aSoil.SeepSoilVG.mvg}
+                Case SWCC.SWCC_METHOD.vanGenuchten_FEHM
+                    If aSoil.SeepSoilVGFEHM IsNot Nothing Then values = {aSoil.SeepSoilVGFEHM.avg, aSoil.SeepSoilVGFEHM.nvg, 1 - 1 / aSoil.SeepSoilVGFEHM.nvg}
                 Case SWCC.SWCC_METHOD.vanGenuchtenAndMualem
                     If aSoil.SeepSoilVGM IsNot Nothing Then values = {aSoil.SeepSoilVGM.am, aSoil.SeepSoilVGM.nm}
                 Case SWCC.SWCC_METHOD.Gardner
@@ -120,7 +129,7 @@ Namespace SVSFEModels
                 Case SWCC.SWCC_METHOD.PeltatraBimodal
                     If aSoil.SeepSoilFB IsNot Nothing Then
                         Dim hr As Double = If(aSoil.SoilUnit = GeneralDEF.UNIT_TYPE.IMPERIAL, ThermalHelper.THERM_HR_IMPERIAL, ThermalHelper.THERM_HR)
-                        values = {aSoil.SeepSoilFB.afb, aSoil.SeepSoilFB.nfb, aSoil.SeepSoilFB.mfb, aSoil.SeepSoilFB.FBS, aSoil.SeepSoilFB.jfb, aSoil.SeepSoilFB.kfb, aSoil.SeepSoilFB.lfb, hr}
+                        values = {aSoil.SeepSoilFB.afb, aSoil.SeepSoilFB.nfb, aSoil.SeepSoilFB.mfb, aSoil.SeepSoilFB.jfb, aSoil.SeepSoilFB.kfb, aSoil.SeepSoilFB.lfb, aSoil.SeepSoilFB.FBS, hr}
                     End If
             End Select
             If values Is Nothing Then
@@ -293,11 +302,12 @@ Namespace SVSFEModels
 
         ''' <summary>
         ''' Volumetric water content by SWCC method; the parameters are those Find_Param gives,
-        ''' followed by θr (or hr and hmax for Peltatra and Xing).
+        ''' followed by θr (or hr and hmax for Peltatra and Xing, and for the bimodal curve's first
+        ''' sub-curve, which its callers use to normalize SWCC_Bi).
         ''' </summary>
         Public Function genu_vwc(ByVal ms As Double, ByVal p1 As Double, ByVal p2 As Double, ByVal p3 As Double, ByVal p4 As Double, ByVal p5 As Double, ByVal theswccMethod As SWCC.SWCC_METHOD, ByVal thetaS As Double) As Double
             Select Case theswccMethod
-                Case SWCC.SWCC_METHOD.PeltatraAndXing
+                Case SWCC.SWCC_METHOD.PeltatraAndXing, SWCC.SWCC_METHOD.PeltatraBimodal
                     Return genu_1_vwc(ms, p1, p2, p3, p4, p5, thetaS)
                 Case SWCC.SWCC_METHOD.vanGenuchten
                     Return genu_2_vwc(ms, p1, p2, p3, p4, thetaS)
@@ -319,8 +329,8 @@ Namespace SVSFEModels
         ''' <summary>
         ''' Bimodal Peltatra water content: θs × (W·F(a1,n1,m1) + (1 − W)·F(a2,n2,m2)) × C(hr).
         ''' </summary>
-        Public Function SWCC_Bi(ByVal ms As Double, ByVal thetaS As Double, ByVal m2 As Double, ByVal a1 As Double, ByVal n1 As Double, ByVal m1 As Double,
-                                ByVal W As Double, ByVal a2 As Double, ByVal n2 As Double, ByVal hr As Double) As Double
+        Public Function SWCC_Bi(ByVal ms As Double, ByVal thetaS As Double, ByVal W As Double, ByVal a1 As Double, ByVal n1 As Double, ByVal m1 As Double,
+                                ByVal a2 As Double, ByVal n2 As Double, ByVal m2 As Double, ByVal hr As Double) As Double
             Dim hmax As Double = 1000000.0
             Dim f1 As Double = genu_1(ms, a1, n1, m1, hr, hmax)
             Dim f2 As Double = genu_1(ms, a2, n2, m2, hr, hmax)
@@ -531,7 +541,7 @@ Namespace SVSFEModels
 
         Public Function Curve_Slope_BI(ByVal ms As Double, ByVal thetaS As Double, ByVal W As Double, ByVal a1 As Double, ByVal n1 As Double, ByVal m1 As Double, ByVal a2 As Double, ByVal n2 As Double, ByVal m2 As Double) As Double
             Dim hr As Double = ThermalHelper.THERM_HR
-            Return -Deriv(Function(v) SWCC_Bi(v, thetaS, m2, a1, n1, m1, W, a2, n2, hr), ms)
+            Return -Deriv(Function(v) SWCC_Bi(v, thetaS, W, a1, n1, m1, a2, n2, m2, hr), ms)
         End Function
 
 #End Region
@@ -799,7 +809,7 @@ Namespace SVSFEModels
                                            ByVal hr As Double, ByVal W As Double) As Double
             Dim sum As Double = 0
             For i As Integer = 0 To Min(n, Min(wc.Count, ms.Count)) - 1
-                sum += (wc(i) - SWCC_Bi(ms(i), thetaS, lfb, afb, nfb, mfb, W, jfb, kfb, hr)) ^ 2
+                sum += (wc(i) - SWCC_Bi(ms(i), thetaS, W, afb, nfb, mfb, jfb, kfb, lfb, hr)) ^ 2
             Next
             Return sum
         End Function
