@@ -73,7 +73,7 @@ namespace Prinotec
             // stay exactly as written.
             return server_.CallListableMethod(listableParent_, "memberindex", start, -1, propertyName_) as PlxProxyProperty;
          }
-         return server_.CallListableMethod(listableParent_, "membersublist", start, end, propertyName_) as List<PlxProxyProperty>;
+         return server_.CallListableMethod(listableParent_, "membersublist", start, end, propertyName_) as List<object>;
       }
 
       /// <summary>
@@ -164,12 +164,12 @@ namespace Prinotec
       /// <param name="start">Start index</param>
       /// <param name="end">End index</param>
       /// <returns> List of values in given range </returns>
-      public List<PlxProxyProperty> this[int start, int end]
+      public List<dynamic> this[int start, int end]
       {
          get
          {
-            // The staged path returns whatever GetObjectsProperty returns through dynamic, which
-            // must convert to List<PlxProxyProperty> or the conversion fails at runtime.
+            // The unstaged path gives the property proxies, the staged path the values for the
+            // phase (held objects, or staged proxies of primitives).
             return phaseObject_ != null ?
                 GetStagedPropertiesForIndex_(start, end) :
                 GetPropertiesForIndex_(start, end);

@@ -409,6 +409,11 @@ namespace Prinotec
       }
 
       /// <summary>
+      /// Text for a single-quoted string of a request body: a \ or ' inside it after a \.
+      /// </summary>
+      private static string Escape_(string text) => text.Replace("\\", "\\\\").Replace("'", "\\'");
+
+      /// <summary>
       /// Request create(new), open or save environment action
       /// </summary>
       /// <param name="envName">Environment name</param>
@@ -416,9 +421,7 @@ namespace Prinotec
       /// <returns> Result enviroment status message </returns> 
       internal string RequestEnvironment(string envName, string fileName = "")
       {
-         // Values are pasted into single-quoted relaxed JSON with no escaping, so a quote inside a
-         // name or path changes the payload's structure.
-         var payload = "{action: {name: '" + envName + "', filename: '" + fileName + "'}}";
+         var payload = "{action: {name: '" + envName + "', filename: '" + Escape_(fileName) + "'}}";
          var response = SendRequest_("environment", payload);
 
          return response.ReasonPhrase;
@@ -446,7 +449,7 @@ namespace Prinotec
       /// <returns> Object data in JToken json object </returns>
       internal JToken RequestNamedObjects(params string[] objNames)
       {
-         var payload = "{action: {namedobjects: ['" + string.Join("', '", objNames) + "']}}";
+         var payload = "{action: {namedobjects: ['" + string.Join("', '", objNames.Select(Escape_)) + "']}}";
          var response = SendRequest_("namedobjects", payload);
 
          return JToken.Parse(response.Content.ReadAsStringAsync().Result);
@@ -497,7 +500,7 @@ namespace Prinotec
       /// <returns> List of Property Definition (guid, name) </returns>
       internal JToken RequestCommands(params string[] cmds)
       {
-         var inferCmds = $"'{string.Join("', '", cmds)}'";
+         var inferCmds = $"'{string.Join("', '", cmds.Select(Escape_))}'";
          var payload = $"{{action: {{commands: [{inferCmds}]}}}}";
 
          var response = SendRequest_("commands", payload);
@@ -565,7 +568,7 @@ namespace Prinotec
       /// <returns> List of suggested commands </returns>
       internal JToken RequestTokenizer(string command)
       {
-         var payload = "{action: {tokenize: ['" + command + "']}}";
+         var payload = "{action: {tokenize: ['" + Escape_(command) + "']}}";
          var response = SendRequest_("tokenizer", payload);
 
          return JToken.Parse(response.Content.ReadAsStringAsync().Result);

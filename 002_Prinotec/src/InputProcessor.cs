@@ -9,7 +9,8 @@ namespace Prinotec
     /// <summary>
     /// Turns a method call on a proxy into a command line of the server:
     /// <c>method arg ...</c> for the global object, <c>{guid}.method arg ...</c> for any other
-    /// object. Numbers are written in the invariant culture, text in double quotes, proxies by
+    /// object. Numbers are written in the invariant culture, text in double quotes (a " or \
+    /// inside it after a \), proxies by
     /// guid, points (X, Y and maybe Z) as <c>(x y z)</c>, lists item by item and null as the zero
     /// guid.
     /// </summary>
@@ -31,7 +32,7 @@ namespace Prinotec
             switch (arg)
             {
                 case null: return NULL_GUID;
-                case string text: return "\"" + text + "\"";
+                case string text: return "\"" + text.Replace("\\", "\\\\").Replace("\"", "\\\"") + "\"";
                 case bool flag: return flag ? "True" : "False";
                 case double number: return number.ToString("R", CultureInfo.InvariantCulture);
                 case float number: return number.ToString("R", CultureInfo.InvariantCulture);

@@ -25,7 +25,12 @@ namespace Prinotec
         /// </summary>
         public object Value
         {
-            get { return hasStagedValue_ ? stagedValue_ : server_.GetObjectProperty(owner_, propName_); }
+            get
+            {
+                var value = hasStagedValue_ ? stagedValue_ : server_.GetObjectProperty(owner_, propName_);
+                // A property of a staged object comes back as a staged proxy carrying the value.
+                return value is PlxProxyIPStaged staged ? staged.Value : value;
+            }
             set { server_.SetObjectProperty(this, value); }
         }
 

@@ -291,10 +291,13 @@ namespace Prinotec
             var properties = responseJson["properties"];
             if (properties != null)
             {
+                // The members of an object property are those of the object it holds now, and
+                // belong to that object, not to the property.
+                var propOwner = (owner as PlxProxyProperty)?.PlxType == "Object" ? ((PlxProxyProperty)owner).Value as PlxProxyObject : owner as PlxProxyObject;
                 foreach (var property_ in properties)
                 {
                     var property = (JProperty)property_;
-                    var proxy = CreateProxyObject_(properties[property.Name], property.Name, owner as PlxProxyObject) as PlxProxyObject;
+                    var proxy = CreateProxyObject_(properties[property.Name], property.Name, propOwner) as PlxProxyObject;
                     // Entries that do not become proxies, such as raw JSON values, are left out of
                     // the cache.
                     if (proxy != null)

@@ -139,6 +139,88 @@ namespace Prinotec.Tests
         }
 
         [Fact]
+        public void StagedListWidePropertiesOfEverySoil()
+        {
+            dynamic g = standIn_.Connect().GlobalObject;
+            g.polygon(P(0.0, 0.0), P(4.0, 0.0), P(4.0, 2.0));
+            g.polygon(P(0.0, 0.0), P(4.0, 2.0), P(0.0, 2.0));
+            var clay = g.soilmat("Identification", "Clay");
+            var sand = g.soilmat("Identification", "Sand");
+            var stage = g.phase(g.Phases[0]);
+            g.Soils.Material[stage][1] = sand;
+            g.Soils.Material[stage][0] = clay;
+            Assert.Same(sand, g.Soils.Material[stage][1]);
+            Assert.Equal(new object[] { clay, sand }, g.Soils.Material[stage][0, 2]);
+        }
+
+        [Fact]
+        public void PropertiesAnswerForTheirOwnObject()
+        {
+            dynamic g = standIn_.Connect().GlobalObject;
+            g.polygon(P(0.0, 0.0), P(4.0, 0.0), P(4.0, 2.0));
+            var clay = g.soilmat("Identification", "Clay");
+            var sand = g.soilmat("Identification", "Sand");
+            var soil = g.Soils[0];
+            soil.Material = clay;
+            Assert.Equal("Clay", soil.Material.Identification.Value);
+            soil.Material = sand;
+            Assert.Equal("Sand", soil.Material.Identification.Value);
+            Assert.Equal("Clay", clay.Identification.Value);
+            Assert.Equal("Clay", g.Materials[0].Identification.Value);
+        }
+
+        [Fact]
+        public void ObjectPropertyHoldingAnObjectTakesSet()
+        {
+            dynamic g = standIn_.Connect().GlobalObject;
+            g.polygon(P(0.0, 0.0), P(4.0, 0.0), P(4.0, 2.0));
+            var soil = g.Soils[0];
+            soil.Material = g.soilmat("Identification", "Clay");
+            soil.Material.set(g.soilmat("Identification", "Sand"));
+            Assert.Equal("Sand", soil.Material.Identification.Value);
+        }
+
+        [Fact]
+        public void TextOfAStagedObjectReadsAsText()
+        {
+            dynamic g = standIn_.Connect().GlobalObject;
+            g.polygon(P(0.0, 0.0), P(4.0, 0.0), P(4.0, 2.0));
+            Assert.Equal("Soil_1", g.Soils[0].Name.Value);
+        }
+
+        [Fact]
+        public void ListWidePropertiesIndexRangeAndSet()
+        {
+            dynamic g = standIn_.Connect().GlobalObject;
+            g.point(P(1.0, 10.0), P(2.0, 20.0), P(3.0, 30.0), P(4.0, 40.0));
+            Assert.Equal(3.0, g.Points.x[2].Value);
+            Assert.Equal(new[] { 2.0, 3.0 }, ((IEnumerable<object>)g.Points.x[1, 3]).Select(p => (double)((dynamic)p).Value));
+            g.Points.y[1] = 99.5;
+            Assert.Equal(99.5, g.Points[1].y.Value);
+        }
+
+        [Fact]
+        public void TextArrivesAsItWasGiven()
+        {
+            var server = standIn_.Connect();
+            dynamic g = server.GlobalObject;
+            var names = new[] { "Bob's clay", "12\" gravel", "Fill\\old" };
+            foreach (var name in names)
+                g.soilmat("Identification", name);
+            Assert.Equal(names, ((IEnumerable<object>)g.Materials.Identification.Value).Cast<string>());
+            g.Project.Title = "Bob's slope";
+            Assert.Equal("Bob's slope", g.Project.Title.Value);
+            server.CallAndHandleCommands("##~ it's 12\" \\ done");
+            Assert.Equal("##~ it's 12\" \\ done\n", g.Project.Comments.Value);
+            var folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "h002-" + Guid.NewGuid() + " it's")).FullName;
+            var file = folder + "\\b.json";
+            g.save(file);
+            Assert.Equal("OK", server.Open(file));
+            Assert.Equal(file, g.Project.Filename.Value);
+            Directory.Delete(folder, true);
+        }
+
+        [Fact]
         public void ListsGiveCountItemsAndSublists()
         {
             dynamic g = standIn_.Connect().GlobalObject;
@@ -199,8 +281,6 @@ namespace Prinotec.Tests
             Assert.Contains("Unknown object nobody", server.GetError(clear: false));
             Assert.Contains("Unknown object nobody", server.GetError());
             Assert.Equal("", server.GetError());
-            // A quote inside a file name breaks the request: the server answers 500 with a bug report.
-            Assert.Contains("exception class", Fails(() => server.Open("it's.json")).Message);
         }
 
         [Fact]

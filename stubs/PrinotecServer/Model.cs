@@ -177,6 +177,8 @@ namespace PrinotecServer
 
         private JObject PropData_(Prop prop) => new JObject { ["guid"] = prop.Guid, ["type"] = prop.Type, ["islistable"] = prop.Type == "List" };
 
+        private JObject MemberData_(Prop prop) => new JObject(PropData_(prop)) { ["ownerguid"] = prop.Owner };
+
         #endregion
 
         #region Queries
@@ -184,10 +186,11 @@ namespace PrinotecServer
         internal JObject Members(string guid)
         {
             var obj = Target_(guid);
+            // An object property that holds an object lists that object's members and its own set.
             if (obj != null)
                 return new JObject
                 {
-                    ["commands"] = new JArray(obj.Commands),
+                    ["commands"] = new JArray(s_.Props.ContainsKey(guid) ? obj.Commands.Append("set") : obj.Commands),
                     ["properties"] = new JObject(obj.Props.Select(p => new JProperty(p.Key, PropData_(s_.Props[p.Value]))))
                 };
             if (s_.Props.TryGetValue(guid, out var prop))
@@ -246,9 +249,9 @@ namespace PrinotecServer
                     case "count": reply["outputdata"] = items.Count; break;
                     case "index": reply["outputdata"] = ObjData(range[0]); break;
                     case "sublist": reply["outputdata"] = new JArray(range.Select(ObjData)); break;
-                    case "memberindex": reply["outputdata"] = new JObject { [names[0].ToString()] = PropData_(Prop_(range[0], names[0].ToString())) }; break;
+                    case "memberindex": reply["outputdata"] = new JObject { [names[0].ToString()] = MemberData_(Prop_(range[0], names[0].ToString())) }; break;
                     case "membersublist":
-                        reply["outputdata"] = new JObject { [names[0].ToString()] = new JArray(range.Select(o => PropData_(Prop_(o, names[0].ToString())))) }; break;
+                        reply["outputdata"] = new JObject { [names[0].ToString()] = new JArray(range.Select(o => MemberData_(Prop_(o, names[0].ToString())))) }; break;
                     default: throw new ScriptError("Unknown list method " + method);
                 }
             }

@@ -9,6 +9,8 @@ namespace PrinotecServer
     {
         private static readonly Regex NUMBER = new Regex(@"\G(\d+\.?\d*|\.\d+)([eE][-+]?\d+)?");
         private static readonly Regex NAME = new Regex(@"\G[A-Za-z_][A-Za-z0-9_]*");
+        // Text in double quotes; a backslash takes the character after it as it is (\" and \\).
+        private static readonly Regex TEXT = new Regex(@"\G""((?:[^""\\]|\\.)*)""");
 
         /// <summary>
         /// {"success", "errorpos", "tokens": [{"type", "position", "length", "value"}]}; an unknown
@@ -30,10 +32,9 @@ namespace PrinotecServer
                 {
                     type = "comment"; value = cmd.Substring(i); i = cmd.Length;
                 }
-                else if (c == '"' && cmd.IndexOf('"', i + 1) > 0)
+                else if (c == '"' && (m = TEXT.Match(cmd, i)).Success)
                 {
-                    int end = cmd.IndexOf('"', i + 1);
-                    type = "text"; value = cmd.Substring(i + 1, end - i - 1); i = end + 1;
+                    type = "text"; value = Regex.Replace(m.Groups[1].Value, @"\\(.)", "$1"); i += m.Length;
                 }
                 else if (c == '{' && cmd.IndexOf('}', i) > 0)
                 {
