@@ -24,8 +24,8 @@ Public Class CalroTecImportTests
         Return value.ToString("0.0###", CultureInfo.InvariantCulture).PadLeft(width)
     End Function
 
-    <Fact>
-    Public Sub Dem_ImportReadsProfilesIntoAGrid()
+    ''' <summary>A 3 x 2 USGS DEM with Z resolution 0.5; elevationUnits is 1 (feet) or 2 (metres).</summary>
+    Private Shared Function DemFile(elevationUnits As Integer) As String
         ' USGS DEM: an 864-byte header record, then one profile per column (variable-length layout).
         Dim header As Char() = New String(" "c, 864).ToCharArray()
         Dim put = Sub(offset As Integer, text As String) text.CopyTo(0, header, offset, text.Length)
@@ -34,7 +34,7 @@ Public Class CalroTecImportTests
         For i = 0 To 14
             put(168 + i * 24, Fmt(0, 24))
         Next
-        put(528, "     2     2     4")
+        put(528, "     2" & elevationUnits.ToString().PadLeft(6) & "     4")
         Dim corners = {100, 200, 100, 210, 120, 210, 120, 200}
         For i = 0 To 7
             put(546 + i * 24, Fmt(corners(i), 24))
@@ -45,7 +45,12 @@ Public Class CalroTecImportTests
             data.Append("     1" & (p + 1).ToString().PadLeft(6) & "     2     1" & Fmt(100 + 10 * p, 24) & Fmt(200, 24) & Fmt(0, 24) & Fmt(0, 24) & Fmt(0, 24))
             data.Append((5 + 2 * p).ToString().PadLeft(6) & (6 + 2 * p).ToString().PadLeft(6))
         Next
-        Dim file As String = TempFile("grid.dem", New String(header) & data.ToString())
+        Return TempFile("grid.dem", New String(header) & data.ToString())
+    End Function
+
+    <Fact>
+    Public Sub Dem_ImportReadsProfilesIntoAGrid()
+        Dim file As String = DemFile(2)
         Assert.Equal(FILE_FORMAT.VALID_SUPPORTED, ImportDEMGridFile.IsSupportedFormat(file))
 
         Dim dem As New ImportDEMGridFile()
@@ -193,19 +198,27 @@ Public Class CalroTecImportTests
         Return body.PadRight(72) & section & sequence.ToString().PadLeft(7)
     End Function
 
+    ''' <summary>An IGES file with one entity per parameter record, such as "110,0.,0.,0.,1.,1.,0.;".</summary>
+    Private Shared Function IgesFile(ParamArray records As String()) As String
+        Dim lines As New List(Of String) From {IgesLine("made for the test", "S"c, 1), IgesLine("1H,,1H;,4Htest;", "G"c, 1)}
+        For e = 0 To records.Length - 1
+            Dim type As Integer = CInt(records(e).Split(","c)(0))
+            lines.Add(IgesLine(F8(type, e + 1, 0, 0, 0, 0, 0, 0, "00000000"), "D"c, 2 * e + 1))
+            lines.Add(IgesLine(F8(type, 0, 0, 1, 0, "", "", "ENTITY", 0), "D"c, 2 * e + 2))
+        Next
+        ' Parameter lines carry their directory entry number (1, 3, ...) in columns 65-72.
+        For e = 0 To records.Length - 1
+            lines.Add(records(e).PadRight(64) & F8(2 * e + 1) & "P" & (e + 1).ToString().PadLeft(7))
+        Next
+        lines.Add(IgesLine("S      1G      1D" & (2 * records.Length).ToString().PadLeft(7) & "P" & records.Length.ToString().PadLeft(7), "T"c, 1))
+        Dim file As String = Path.Combine(TempDir(), "model.igs")
+        IO.File.WriteAllText(file, String.Join(vbLf, lines) & vbLf)
+        Return file
+    End Function
+
     <Fact>
     Public Sub Iges_ImportReadsLineEntities()
-        Dim lines As New List(Of String) From {IgesLine("made for the test", "S"c, 1), IgesLine("1H,,1H;,4Htest;", "G"c, 1)}
-        For e = 0 To 1
-            lines.Add(IgesLine(F8(110, e + 1, 0, 0, 0, 0, 0, 0, "00000000"), "D"c, 2 * e + 1))
-            lines.Add(IgesLine(F8(110, 0, 0, 1, 0, "", "", "LINE", 0), "D"c, 2 * e + 2))
-        Next
-        ' Parameter lines carry their directory entry number (1 and 3) in columns 65-72.
-        lines.Add("110,0.,0.,0.,10.,5.,2.;".PadRight(64) & F8(1) & "P" & "1".PadLeft(7))
-        lines.Add("110,1D1,0.,0.,1D1,1D1,0.;".PadRight(64) & F8(3) & "P" & "2".PadLeft(7))
-        lines.Add(IgesLine("S      1G      1D      4P      2", "T"c, 1))
-        Dim file As String = Path.Combine(TempDir(), "lines.igs")
-        IO.File.WriteAllText(file, String.Join(vbLf, lines) & vbLf)
+        Dim file As String = IgesFile("110,0.,0.,0.,10.,5.,2.;", "110,1D1,0.,0.,1D1,1D1,0.;")
 
         Dim iges As New ImportIGESFile()
         iges.Read(file)
@@ -216,9 +229,8 @@ Public Class CalroTecImportTests
         Assert.True(iges.LineData(1)(1).EquivalentTo(10, 10, 0, 9))
     End Sub
 
-    <Fact>
-    Public Sub GeoTiff_ImportReadsElevationsAndPlacesThemByTheModelTransform()
-        Dim file As String = Path.Combine(TempDir(), "dem.tif")
+    ''' <summary>A 3 x 2 float raster (1..5 and one no-data cell), with or without the GeoTIFF scale and tie point tags.</summary>
+    Private Shared Function TiffFile(file As String, geoTags As Boolean) As String
         ' LibTiff writes the GeoTIFF tags only once they are registered; the importer reads them without.
         Dim parent As Tiff.TiffExtendProc = Nothing
         parent = Tiff.SetTagExtender(Sub(tif As Tiff)
@@ -235,8 +247,10 @@ Public Class CalroTecImportTests
             t.SetField(TiffTag.PHOTOMETRIC, Photometric.MINISBLACK)
             t.SetField(TiffTag.PLANARCONFIG, PlanarConfig.CONTIG)
             t.SetField(TiffTag.ROWSPERSTRIP, 2)
-            t.SetField(TiffTag.GEOTIFF_MODELPIXELSCALETAG, 3, New Double() {10, 10, 0})
-            t.SetField(TiffTag.GEOTIFF_MODELTIEPOINTTAG, 6, New Double() {0, 0, 0, 5000, 8000, 0})
+            If geoTags Then
+                t.SetField(TiffTag.GEOTIFF_MODELPIXELSCALETAG, 3, New Double() {10, 10, 0})
+                t.SetField(TiffTag.GEOTIFF_MODELTIEPOINTTAG, 6, New Double() {0, 0, 0, 5000, 8000, 0})
+            End If
             For row = 0 To 1
                 Dim values As Single() = {1 + 3 * row, 2 + 3 * row, If(row = 0, 3, Single.MinValue)}
                 Dim buf(11) As Byte
@@ -245,6 +259,12 @@ Public Class CalroTecImportTests
             Next
         End Using
         Tiff.SetTagExtender(parent)
+        Return file
+    End Function
+
+    <Fact>
+    Public Sub GeoTiff_ImportReadsElevationsAndPlacesThemByTheModelTransform()
+        Dim file As String = TiffFile(Path.Combine(TempDir(), "dem.tif"), True)
 
         Dim geo As New ImportGeoTIFF()
         Assert.True(geo.Read(file))
@@ -308,16 +328,15 @@ Public Class CalroTecImportTests
         Assert.Equal("day", timeUnit)
     End Sub
 
-    <Fact>
-    Public Sub Excel_GenericCsvReadsAnXlsxSheet()
-        Dim file As String = Path.Combine(TempDir(), "points.xlsx")
-        Dim cell = Function(ref As String, v As Object) If(TypeOf v Is String,
-            $"<c r=""{ref}"" t=""inlineStr""><is><t>{v}</t></is></c>", $"<c r=""{ref}""><v>{CDbl(v).ToString(CultureInfo.InvariantCulture)}</v></c>")
-        Dim rows = {New Object() {"X", "Y", "Z", "Value"}, New Object() {1.5, 2, 3, 10}, New Object() {4, 5, 6.25, 20}}
+    ''' <summary>A one-sheet .xlsx; a String is a text cell, Nothing no cell, anything else a number.</summary>
+    Private Shared Function XlsxFile(rows As Object()()) As String
+        Dim file As String = Path.Combine(TempDir(), "sheet.xlsx")
+        Dim cell = Function(ref As String, v As Object) If(v Is Nothing, "", If(TypeOf v Is String,
+            $"<c r=""{ref}"" t=""inlineStr""><is><t>{v}</t></is></c>", $"<c r=""{ref}""><v>{CDbl(v).ToString(CultureInfo.InvariantCulture)}</v></c>"))
         Dim sheet As New Text.StringBuilder("<worksheet xmlns=""http://schemas.openxmlformats.org/spreadsheetml/2006/main""><sheetData>")
         For r = 0 To rows.Length - 1
             sheet.Append($"<row r=""{r + 1}"">")
-            For c = 0 To 3
+            For c = 0 To rows(r).Length - 1
                 sheet.Append(cell(ChrW(AscW("A"c) + c) & (r + 1), rows(r)(c)))
             Next
             sheet.Append("</row>")
@@ -333,6 +352,12 @@ Public Class CalroTecImportTests
             zip.AddEntry("xl/worksheets/sheet1.xml", sheet.ToString())
             zip.Save(file)
         End Using
+        Return file
+    End Function
+
+    <Fact>
+    Public Sub Excel_GenericCsvReadsAnXlsxSheet()
+        Dim file As String = XlsxFile({New Object() {"X", "Y", "Z", "Value"}, New Object() {1.5, 2, 3, 10}, New Object() {4, 5, 6.25, 20}})
         Dim config As New CsvImportConfig With {.Columns = New List(Of String) From {"X", "Y", "Z", "Value"}, .SkipFirstRows = 1}
 
         Dim data = New GenericCsv(Of ImportArrayFile.Datum_3D_Point_With_Value)(file, config).Data
@@ -387,5 +412,44 @@ Public Class CalroTecImportTests
         Assert.Equal(13.0, ksj.Vertices(3).Z)
         ' Positions go through lat/long to UTM: the first tuple is the top row, so it lies north of the last.
         Assert.True(ksj.Vertices(0).Y > ksj.Vertices(3).Y + 100)
+    End Sub
+
+    <Fact>
+    Public Sub Importers_ReadLayerColoursIgesPointsFeetWorldFilesAndExcelCells()
+        ' DXF: an entity with no colour of its own (ByLayer) takes its layer's colour from the layer table.
+        Dim dxf As New ImportDXFFile()
+        dxf.Read(TempFile("plan.dxf", "0|SECTION|2|TABLES|0|TABLE|2|LAYER|0|LAYER|2|Walls|62|3|0|ENDTAB|0|ENDSEC|" &
+                          "0|SECTION|2|ENTITIES|0|LINE|8|Walls|10|0|20|0|30|0|11|5|21|0|31|0|0|ENDSEC|0|EOF|"))
+        Assert.Equal({3}, dxf.Layers.Single(Function(l) l.BaseName = "Walls").ScatterColorIndexes.ToArray())
+
+        ' IGES: POINT entities (116) come back beside the LINE.
+        Dim iges As New ImportIGESFile()
+        iges.Read(IgesFile("116,1.,2.,3.,0;", "110,0.,0.,0.,10.,5.,2.;", "116,4.,5.,6.,0;"))
+        Assert.Single(iges.LineData)
+        Assert.Equal(2, iges.PointData.Count)
+        Assert.True(iges.PointData(1).Single().EquivalentTo(4, 5, 6, 9))
+
+        ' DEM with elevations in feet: 5 counts of 0.5 ft are 0.762 m.
+        Dim dem As New ImportDEMGridFile()
+        dem.Read(DemFile(1))
+        Assert.Equal(2.5 * 0.3048, dem(0, 0).Z, 9)
+
+        ' GeoTIFF placed by a north-up .tfw world file (E = -10): row 0 lies 10 north of row 1.
+        Dim tif As String = TiffFile(Path.Combine(TempDir(), "photo.tif"), False)
+        IO.File.WriteAllText(Path.ChangeExtension(tif, ".tfw"), "10|0|0|-10|5000|8000|".Replace("|", vbLf))
+        Dim geo As New ImportGeoTIFF()
+        Assert.True(geo.Read(tif))
+        Dim pts As Polygon3d = geo.CalculateTransformedPoints()
+        Assert.Equal(10.0, pts(0).Y - pts(3).Y, 9)
+
+        ' Excel: number cells go into Integer fields, a blank cell into a Double field is NaN, and a
+        ' cell that does not convert is a FormatException.
+        Dim config As New CsvImportConfig With {.Columns = New List(Of String) From {"ID", "PosX", "PosY", "NumFrom", "NumTo"}, .SkipFirstRows = 1}
+        Dim header = New Object() {"ID", "X", "Y", "From", "To"}
+        Dim row = New GenericCsv(Of SYMENIAEntities.CTSampleGroup.CsvProxy)(XlsxFile({header, New Object() {"BH1", 100.5, Nothing, 3, 7}}), config).Data.Single()
+        Assert.Equal({3, 7}, {row.NumFrom, row.NumTo})
+        Assert.Equal(100.5, row.X)
+        Assert.True(Double.IsNaN(row.Y))
+        Assert.Throws(Of FormatException)(Function() New GenericCsv(Of SYMENIAEntities.CTSampleGroup.CsvProxy)(XlsxFile({header, New Object() {"BH1", 1, 2, "three", 7}}), config))
     End Sub
 End Class

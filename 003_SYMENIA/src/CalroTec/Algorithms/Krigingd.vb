@@ -45,6 +45,7 @@ Namespace CalroTec.Algorithms
     Private _grid As New Gridd                                       'G1 (M_WH+1) volume grids in XY dimension
     Private _offsetbb As BoundingBox3d
     Private _scatterData As DoubleKDTree2D
+    Private _scatterShifted As Polygon3d
 
 #End Region
 
@@ -605,6 +606,7 @@ Namespace CalroTec.Algorithms
       ' Moving coordinates near zero keeps drift powers such as x² and xy small in the solve.
       RemoveLargeOffsets(scatterSorted, True)
       RemoveLargeOffsets(_grid, True)
+      _scatterShifted = scatterSorted
       ' Calculate here the kd-tree of the scatter points:
       _scatterData = New DoubleKDTree2D()
       For i As Integer = 0 To scatterSorted.Count - 1
@@ -631,7 +633,7 @@ Namespace CalroTec.Algorithms
       End Select
       Select Case _pointSelection
         Case KRIGGING_POINT_SELECTION.ALL
-          _grid.Z(i, j) = CalculateSinglePoint(p, _scatter, drift)
+          _grid.Z(i, j) = CalculateSinglePoint(p, _scatterShifted, drift)
         Case KRIGGING_POINT_SELECTION.NEAREST_N
           ' FindKNearest returns flat x, y, z triples; NEAREST_NEIGHBOR asks for a single point.
           Dim data As List(Of Double) = _scatterData.FindKNearest(_grid.X(i), _grid.Y(j), CInt(IIf(_gridInterpolationMethod = GRID_INTERPOLATION_METHOD.NEAREST_NEIGHBOR, 1, _numPoints)))

@@ -147,49 +147,13 @@ Namespace CalroTec.Importers
 
                     ' An empty ID marks a column to skip.
                     If Not String.IsNullOrEmpty(id) Then
-                        Dim val As String = arr(x)
                         ' An ID that is not a visible tagged field of T throws
                         ' KeyNotFoundException.
                         Dim field As Field = idToField(id)
-                        val = val.Trim()
                         Dim fName As String = field.FieldInfo.Name
                         Dim fiMember As FieldInfo = tSub.GetField(fName, BindFlags) 'the old way was to use our methods, now we just use good ol FieldInfo
-                        Dim setWithoutConversion As Boolean = False
                         Try
-                            Dim rawVal As String = arr(x)
-
-                            ' Double fields get extra handling. A blank cell becomes NaN. The
-                            ' configured separator is swapped for the current culture's separator,
-                            ' so "12,5" becomes "12.5" under a "." culture. With AllowDateTime, a
-                            ' date such as 1899-12-31 is stored as OADate 1.0.
-                            If fiMember.FieldType Is GetType(Double) Then 'Add this so that dates will get in as a Double with a value of OADate
-                                If String.IsNullOrWhiteSpace(rawVal) Then
-                                    fiMember.SetValue(obj, Double.NaN)
-                                    setWithoutConversion = True
-                                Else
-                                    Dim regionalDecimalSeparator As String = Application.CurrentCulture.NumberFormat.NumberDecimalSeparator
-                                    If _config.DecimalSeparator <> regionalDecimalSeparator Then
-                                        rawVal = rawVal.Replace(_config.DecimalSeparator, regionalDecimalSeparator)
-                                    End If
-                                    If field.Attrs.AllowDateTime Then 'Tx M3 files contain the actual timestamp in mm/dd/yyyy hh:mm:ss[ XM] format
-                                        Try
-                                            Dim dtVal As Date = Convert.ToDateTime(rawVal)
-                                            fiMember.SetValue(obj, dtVal.ToOADate())
-                                            setWithoutConversion = True
-                                        Catch fex As FormatException
-                                            'Try it as a numeric
-                                        End Try
-                                    End If
-                                End If
-                            End If
-                            ' The blank test uses the trimmed value, but rawVal is converted
-                            ' untrimmed. Blank cells in non-Double fields keep T's default value.
-                            If Not setWithoutConversion AndAlso Not String.IsNullOrEmpty(val) Then
-                                ' ChangeType parses with the current culture. That is why the
-                                ' separator swap above must run first.
-                                Dim newVal As Object = Convert.ChangeType(rawVal, fiMember.FieldType)
-                                fiMember.SetValue(obj, newVal)
-                            End If
+                            SetFromText(obj, fiMember, field, arr(x))
                         Catch fex As FormatException
                             ' Data is cleared before the error propagates.
                             _outData = Nothing
@@ -199,6 +163,46 @@ Namespace CalroTec.Importers
                 Next
                 _outData.Add(obj)
             Loop
+        End Sub
+
+        ''' <summary>
+        ''' Sets one field of obj from the text of a cell, as read from a CSV line or an Excel sheet.
+        ''' </summary>
+        Private Sub SetFromText(obj As T, fiMember As FieldInfo, field As Field, rawVal As String)
+            Dim val As String = rawVal.Trim()
+            Dim setWithoutConversion As Boolean = False
+            ' Double fields get extra handling. A blank cell becomes NaN. The
+            ' configured separator is swapped for the current culture's separator,
+            ' so "12,5" becomes "12.5" under a "." culture. With AllowDateTime, a
+            ' date such as 1899-12-31 is stored as OADate 1.0.
+            If fiMember.FieldType Is GetType(Double) Then 'Add this so that dates will get in as a Double with a value of OADate
+                If String.IsNullOrWhiteSpace(rawVal) Then
+                    fiMember.SetValue(obj, Double.NaN)
+                    setWithoutConversion = True
+                Else
+                    Dim regionalDecimalSeparator As String = Application.CurrentCulture.NumberFormat.NumberDecimalSeparator
+                    If _config.DecimalSeparator <> regionalDecimalSeparator Then
+                        rawVal = rawVal.Replace(_config.DecimalSeparator, regionalDecimalSeparator)
+                    End If
+                    If field.Attrs.AllowDateTime Then 'Tx M3 files contain the actual timestamp in mm/dd/yyyy hh:mm:ss[ XM] format
+                        Try
+                            Dim dtVal As Date = Convert.ToDateTime(rawVal)
+                            fiMember.SetValue(obj, dtVal.ToOADate())
+                            setWithoutConversion = True
+                        Catch fex As FormatException
+                            'Try it as a numeric
+                        End Try
+                    End If
+                End If
+            End If
+            ' The blank test uses the trimmed value, but rawVal is converted
+            ' untrimmed. Blank cells in non-Double fields keep T's default value.
+            If Not setWithoutConversion AndAlso Not String.IsNullOrEmpty(val) Then
+                ' ChangeType parses with the current culture. That is why the
+                ' separator swap above must run first.
+                Dim newVal As Object = Convert.ChangeType(rawVal, fiMember.FieldType)
+                fiMember.SetValue(obj, newVal)
+            End If
         End Sub
 
         Private Sub ReadXLS(fs As FileStream, idToField As Dictionary(Of String, Field))
@@ -225,11 +229,10 @@ Namespace CalroTec.Importers
                             Dim fName As String = field.FieldInfo.Name
                             Dim fiMember As FieldInfo = tSub.GetField(fName, BindFlags)
                             Try
-                                If fiMember.FieldType Is GetType(Double) AndAlso field.Attrs.AllowDateTime Then
-                                End If
-                                ' The cell value is assigned as the reader returns it, with no
-                                ' conversion, trimming or NaN substitution.
-                                fiMember.SetValue(obj, reader.GetValue(x))
+                                ' A cell is converted from its text, as ReadCSV converts a CSV cell.
+                                ' A number keeps all its digits and a blank cell is "".
+                                Dim cell As Object = reader.GetValue(x)
+                                SetFromText(obj, fiMember, field, If(TypeOf cell Is Double, CDbl(cell).ToString("R"), Convert.ToString(cell)))
                             Catch fex As FormatException
                                 _outData = Nothing
                                 Throw New FormatException($"Could not parse an Excel cell to the required format:{vbCrLf}'{reader.GetValue(x)}' to {fiMember.FieldType.ToString()}")

@@ -614,7 +614,7 @@ Namespace CalroTec.Importers
                   _gridZ(id) = Double.NaN
                 Else
                   If _elevationUnits = ImportDEMGridFile.UNITS.FEET Then
-                    _gridZ(id) = iElev * _deltaZ / 0.3048F
+                    _gridZ(id) = iElev * _deltaZ * 0.3048
                   Else
                     _gridZ(id) = iElev * _deltaZ
                   End If

@@ -1847,12 +1847,12 @@ Namespace CalroTec.Importers
             'Entity (not ByLayer or ByBlock)
             'CECOLOR variable (not ByLayer)
             'CLAYER variable derived value
-            If _systemColorNumber = 256 AndAlso _layerTables.ContainsKey(storageLayer.Name) Then
-                colorNumber = _layerTables.Item(storageLayer.Name).ColorNumber
+            If _systemColorNumber = 256 AndAlso _layerTables.ContainsKey(storageLayer.BaseName) Then
+                colorNumber = _layerTables.Item(storageLayer.BaseName).ColorNumber
             ElseIf _entityColorNumber <> -1 Then
                 colorNumber = _entityColorNumber
-            ElseIf _layerTables.ContainsKey(storageLayer.Name) Then
-                colorNumber = _layerTables.Item(storageLayer.Name).ColorNumber
+            ElseIf _layerTables.ContainsKey(storageLayer.BaseName) Then
+                colorNumber = _layerTables.Item(storageLayer.BaseName).ColorNumber
             Else
                 colorNumber = 0
             End If

@@ -322,7 +322,7 @@ Public Class ImportGeoTIFF
             If vals(1) <> 0 OrElse vals(2) <> 0 Then Return False
 
             _scaleX = vals(0)
-            _scaleY = -vals(3)
+            _scaleY = vals(3)
 
             'Note: offset is lower left corner of first cell, 
             'but this reads it as the center coords...

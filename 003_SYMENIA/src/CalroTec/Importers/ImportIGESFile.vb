@@ -435,16 +435,19 @@ Namespace CalroTec.Importers
       Select Case CInt(struct(0))
         Case IGES_OBJECT_TYPE.LINE, IGES_OBJECT_TYPE.POINT
           Dim entry As Entity = Nothing
-          ' Only LINE entities produce geometry here. POINT data and pointers with no stored
-          ' entity are ignored.
-          If _entities.TryGetValue(_rawDataPDPtr, entry) AndAlso entry.Type = IGES_OBJECT_TYPE.LINE Then
-            ' Create a polyline with two vertices
-            _lineData.Add(New Polygon3d())
-            Dim poly As Polygon3d = _lineData(_lineData.Count - 1)
+          ' Pointers with no stored entity are ignored.
+          If _entities.TryGetValue(_rawDataPDPtr, entry) Then
+            ' A LINE makes a polyline with two vertices, a POINT a polygon with one
+            Dim poly As New Polygon3d()
             ' IGES writes double precision exponents with D, as in 1.5D2 = 150, and Double.Parse
-            ' only accepts E. The six values are x1, y1, z1, x2, y2, z2.
+            ' only accepts E. The values are x1, y1, z1 (and for a LINE x2, y2, z2).
             poly.Add(New Vector3d(Double.Parse(struct(1).Replace("D", "E")), Double.Parse(struct(2).Replace("D", "E")), Double.Parse(struct(3).Replace("D", "E"))))
-            poly.Add(New Vector3d(Double.Parse(struct(4).Replace("D", "E")), Double.Parse(struct(5).Replace("D", "E")), Double.Parse(struct(6).Replace("D", "E"))))
+            If entry.Type = IGES_OBJECT_TYPE.LINE Then
+              poly.Add(New Vector3d(Double.Parse(struct(4).Replace("D", "E")), Double.Parse(struct(5).Replace("D", "E")), Double.Parse(struct(6).Replace("D", "E"))))
+              _lineData.Add(poly)
+            Else
+              _pointData.Add(poly)
+            End If
           End If
       End Select
     End Sub
