@@ -195,7 +195,7 @@ removeKey:
                 'Selected project and model
                 Dim userModels = ProjectDic(aProjectID).
                         Select(Function(id) ModelDic.Item(id)).
-                        Where(Function(m) Not m.FilePathAndName.StartsWith(Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments)))
+                        Where(Function(m) Not IsInPublicFolder(m.FilePathAndName))
                 Dim writeableModels = userModels.
                         Where(Function(m) Not m.DistributionModel)
                 ' writeableModels is a subset of userModels, so this is true only when the project
@@ -215,7 +215,7 @@ removeKey:
             If ModelDic IsNot Nothing AndAlso ProjectDic IsNot Nothing Then
                 'All user project and models
                 Dim userModels = ModelDic.
-                        Where(Function(m) Not m.Value.FilePathAndName.StartsWith(Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments)))
+                        Where(Function(m) Not IsInPublicFolder(m.Value.FilePathAndName))
 
                 'Writable models available?
                 Dim writeableModels = ModelDic.
@@ -233,14 +233,23 @@ removeKey:
             Return ""    'Found none
         End Function
 
+        ''' <summary>
+        ''' A model under the public documents folder is a public one. Where that folder is unknown
+        ''' (Mono gives ""), no model is.
+        ''' </summary>
+        Private Shared Function IsInPublicFolder(filePath As String) As Boolean
+            Dim publicFolder As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments)
+            Return publicFolder <> "" AndAlso filePath.StartsWith(publicFolder)
+        End Function
+
         Public Function GetLatestProjectPath(strProjectID As String) As String
             If ProjectDic?.ContainsKey(strProjectID) = True Then
                 ' project and models
                 Dim userModels = ProjectDic.Item(strProjectID).Select(Function(id) ModelDic.Item(id))
                 Dim userModelWritables = userModels.
-                        Where(Function(m) Not m.FilePathAndName.StartsWith(Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments))).
+                        Where(Function(m) Not IsInPublicFolder(m.FilePathAndName)).
                         Where(Function(m) Not m.DistributionModel)
-                Dim selectableModels = If(userModelWritables.Count > 0, userModelWritables, userModels.Where(Function(m) Not m.FilePathAndName.StartsWith(Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments))))
+                Dim selectableModels = If(userModelWritables.Count > 0, userModelWritables, userModels.Where(Function(m) Not IsInPublicFolder(m.FilePathAndName)))
                 ' The minimum of the negated ModifyDate picks the most recently modified model.
                 ' Nothing is returned when no model is outside CommonDocuments.
                 Dim aModel = If(selectableModels.Count <> 0, selectableModels.WhereMinimized(Function(id) -id.ModifyDate.ToOADate, Double.MaxValue), Nothing)

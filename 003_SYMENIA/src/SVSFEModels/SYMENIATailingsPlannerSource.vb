@@ -57,7 +57,7 @@ Public Class SYMENIATailingsPlannerSource
     Private _currentFrame As Integer = 0
     Private _timePerFrame As Double = 1
 
-    <Serializable()>
+    <Serializable(), Xml.Serialization.XmlType("TailingsPlannerSETTLEMENT_APPROACH")>
     Public Enum SETTLEMENT_APPROACH
         NONE
         SETTLEMENT_RATE
@@ -75,7 +75,7 @@ Public Class SYMENIATailingsPlannerSource
     Private _transitionPoint As Double
     'Consolidation specific propeties
     Private _includeConsolidation As Boolean
-    <Serializable()>
+    <Serializable(), Xml.Serialization.XmlType("TailingsPlannerConsolidationApproachType")>
     Public Enum ConsolidationApproachType
         INSTANTANEOUS_FILLING
         UPDATED_FILLING
@@ -111,7 +111,7 @@ Public Class SYMENIATailingsPlannerSource
     Private _initialVoidRatio As Double = -1
 
     'Model Location Properties
-    <Serializable()>
+    <Serializable(), Xml.Serialization.XmlType("TailingsPlannerMODEL_LOCATION_TYPE")>
     Public Enum MODEL_LOCATION_TYPE
         DEEPEST_ELEVATION
         USER_DEFINED
@@ -783,6 +783,7 @@ Public Class SYMENIATailingsPlannerSource
     ''' <summary>
     ''' Fields declared with Dim in a structure are Public.
     ''' </summary>
+    <Xml.Serialization.XmlType("TailingsPlannerVolumeVsHeightData")>
     Public Structure VolumeVsHeightData
         Dim vol As Double
         Dim height As Double
@@ -794,6 +795,7 @@ Public Class SYMENIATailingsPlannerSource
         End Sub
     End Structure
 
+    <Xml.Serialization.XmlArrayItem("SolutionPoint")>
     Public Property SolutionPoints() As List(Of SolutionPoint)        'used to save solutions at different time steps.
         Get
             Return _solutionPoints
@@ -1107,6 +1109,7 @@ Public Class SYMENIATailingsPlannerSource
 
     'Volume vs Height Graph
     Private _volumeHeightData As New List(Of VolumeVsHeightData)
+    <Xml.Serialization.XmlArrayItem("VolumeVsHeightData")>
     Public Property VolumeHeightData() As List(Of VolumeVsHeightData)
         Get
             Return _volumeHeightData
@@ -1770,7 +1773,7 @@ Public Class SYMENIATailingsPlannerSource
     ''' Volumes and masses start as NaN until they are set. _notSaved starts True, so a newly built
     ''' or freshly deserialized point reports NeedsSaving until MarkAsSaved runs.
     ''' </summary>
-    <Serializable()>
+    <Serializable(), Xml.Serialization.XmlType("TailingsPlannerSolutionPoint")>
     Public Class SolutionPoint
         '*************************************************************
         ' Private

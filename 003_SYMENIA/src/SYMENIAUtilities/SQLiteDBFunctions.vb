@@ -324,14 +324,13 @@ Public Class SQLiteDBFunctions
         SQLconnect.Close()
     End Sub
     ''' <summary>
-    ''' Replace ' to ''.out to // 
+    ''' Replace ' to ''.
     ''' </summary>
     ''' <param name="keyWord"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function sqliteEscape(keyWord As String) As String
 
-        keyWord = keyWord.Replace("/", "//")
         keyWord = keyWord.Replace("'", "''")
 
         Return keyWord

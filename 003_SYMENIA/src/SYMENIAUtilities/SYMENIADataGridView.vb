@@ -2080,7 +2080,7 @@ Namespace SYMENIAUtilities
                             If GetPastableColumnCount(DataGridView1) <= newRowArray.Count Then
                                 Dim tmpCellValue As Object
                                 Dim columnCount As Integer = GetPastableColumnCount(DataGridView1)
-                                Dim aValues(columnCount) As Object
+                                Dim aValues(columnCount - 1) As Object
                                 Dim boolEmptyData As Boolean = True
                                 For i = 0 To columnCount - 1
                                     tmpCellValue = newRowArray.Item(i)
