@@ -9,7 +9,7 @@ Imports SYMENIA.Model
 Imports SYMENIA.NetApi
 
 <Assembly: InternalsVisibleTo("SYMENIASvoInterface.Tests")>
-<Assembly: Reflection.AssemblyFileVersion("7.1.0.0")>
+<Assembly: Reflection.AssemblyFileVersion("21.1.0.0")>
 
 Partial Module RenleLor
 

@@ -3,7 +3,7 @@ Option Strict On
 Option Compare Binary
 Imports System.IO
 Imports System.Text.RegularExpressions
-<Assembly: Reflection.AssemblyFileVersion("7.1.0.0")>
+<Assembly: Reflection.AssemblyFileVersion("21.1.0.0")>
 
 
 ''' <summary>
