@@ -28,6 +28,27 @@ Partial Module RenleLor
         ' makes its tables where the file is new.
         SVManagerDBFunctions.SQLite = New SQLiteDBFunctions(GlobalSettings.SYMENIA_Config.ProjectDatabaseName, GlobalSettings.SYMENIA_SOFTWARE.SVMANAGER)
         ChangeUICultureToPRINOTECCulture()
+        ' The words of the messages and the question the API shows.
+        With Plax
+            .PRINOTECProjectNotEmpty = My.Resources.ModelImporterStrings.PRINOTECProjectNotEmpty
+            .TimeUnitNotSupported = My.Resources.ModelImporterStrings.TimeUnitNotSupported
+            .WarningString = My.Resources.ModelImporterStrings.WarningWord
+            .ErrorString = My.Resources.ModelImporterStrings.ErrorWord
+            .InfoString = My.Resources.ModelImporterStrings.InfoWord
+            .ConversionNotCopied = My.Resources.ModelImporterStrings.ConversionNotCopied
+            .ConversionNoAlternativeForModel = My.Resources.ModelImporterStrings.ConversionNoAlternativeForModel
+            .ConversionNotAllParametersIncludedUnsaturated = My.Resources.ModelImporterStrings.ConversionNotAllParametersIncludedUnsaturated
+            .ConversionTotalStressApproachUndrained = My.Resources.ModelImporterStrings.ConversionTotalStressApproachUndrained
+            .ConversionTotalStressApproachUndrainedTopLayer = My.Resources.ModelImporterStrings.ConversionTotalStressApproachUndrainedTopLayer
+            .ConversionTotalStressApproachSHANSEP = My.Resources.ModelImporterStrings.ConversionTotalStressApproachSHANSEP
+            .ConversionFrictionalUndrained = My.Resources.ModelImporterStrings.ConversionFrictionalUndrained
+            .ConversionHoekBrown = My.Resources.ModelImporterStrings.ConversionHoekBrown
+            .ConversionGeogrid = My.Resources.ModelImporterStrings.ConversionGeogrid
+            .ConversionN2NAnchor = My.Resources.ModelImporterStrings.ConversionN2NAnchor
+            .ConversionEmbeddedBeam = My.Resources.ModelImporterStrings.ConversionEmbeddedBeam
+            .ConversionGeogridMat = My.Resources.ModelImporterStrings.ConversionGeogridMat
+            .ConversionN2NAnchorMat = My.Resources.ModelImporterStrings.ConversionN2NAnchorMat
+        End With
         Try
             If args.Length > 1 Then
                 Dim server = args(1).Split(":"c)
@@ -52,7 +73,8 @@ Partial Module RenleLor
                     Return 2
             End Select
             results.ForEach(AddressOf Console.WriteLine)
-            Return If(results.Any(Function(line) line.StartsWith("FAIL") OrElse line.StartsWith("ABORT") OrElse line.StartsWith("3D")), 1, 0)
+            Return If(results.Any(Function(line) line.StartsWith("FAIL") OrElse line.StartsWith("ABORT") OrElse line.StartsWith("3D") OrElse
+                                             line.StartsWith("ERROR", StringComparison.OrdinalIgnoreCase)), 1, 0)
         Catch ex As Exception
             Console.Error.WriteLine(ex.Message)
             Return 1
@@ -102,14 +124,14 @@ Partial Module RenleLor
         Next
 
         For Each line As OneFeature In If(ds.WaterTable2DInfoList, New ArrayList)
-            Plax.SetPrinotecWaterTable(ToPolygon2d(line.Polyline), False)
+            If Not Plax.SetPrinotecWaterTable(ToPolygon2d(line.Polyline), False) Then results.Add(Plax.ErrorString.ToUpper() + ": " + My.Resources.ModelImporterStrings.WaterLineRefused)
         Next
         For Each line As OneFeature In If(ds.WaterTable2DInfoList_Final, New ArrayList)
-            Plax.SetPrinotecWaterTable(ToPolygon2d(line.Polyline), True)
+            If Not Plax.SetPrinotecWaterTable(ToPolygon2d(line.Polyline), True) Then results.Add(Plax.ErrorString.ToUpper() + ": " + My.Resources.ModelImporterStrings.WaterLineRefused)
         Next
         For i = 0 To If(ds.Piezoline2DInfoList Is Nothing, 0, ds.Piezoline2DInfoList.Count) - 1
             Dim line = DirectCast(ds.Piezoline2DInfoList(i), OneFeature)
-            Plax.SetPrinotecPiezometricLine(ToPolygon2d(line.Polyline), (i + 1).ToString())
+            If Not Plax.SetPrinotecPiezometricLine(ToPolygon2d(line.Polyline), (i + 1).ToString()) Then results.Add(Plax.ErrorString.ToUpper() + ": " + My.Resources.ModelImporterStrings.WaterLineRefused)
         Next
 
         Dim slope = ds.slpSlope2D
@@ -140,7 +162,7 @@ Partial Module RenleLor
         Next
 
         Plax.SetupForAnalysis()
-        Plax.Calculate()
+        If Not Plax.Calculate() Then results.Add(Plax.ErrorString.ToUpper() + ": " + My.Resources.ModelImporterStrings.CalculationRefused)
         If Not Plax.SaveProject(Path.GetDirectoryName(Path.GetFullPath(fileName)) & Path.DirectorySeparatorChar, Path.GetFileNameWithoutExtension(fileName)) Then
             results.Add("FAIL")
         End If
@@ -176,6 +198,8 @@ Partial Module RenleLor
         results.AddRange(Plax.CreateRenleLorWaterTable(model))
         results.AddRange(Plax.CreateRenleLorSlopePointLoads(ds))
         results.AddRange(Plax.CreateRenleLorSlopeDistributedLoads(ds))
+        ' Supports find their regions among the region entities the rebuild makes.
+        Recalculate(model)
         results.AddRange(Plax.CreateRenleLorSupports(model))
 
         Generate2DModel(model, fileName)

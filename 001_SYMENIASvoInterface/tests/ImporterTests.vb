@@ -135,6 +135,131 @@ Public Class ImporterTests
         Assert.Equal(4.0, water.Polyline.pVertex(1).Y)
     End Sub
 
+    ''' <summary>
+    ''' A new stand-in project: Clay under Sand on two polygons, a water level, a geogrid, a
+    ''' node-to-node anchor and a fixed-end anchor.
+    ''' </summary>
+    Private Sub TwoSoilProject()
+        Dim g = standIn_.Project(empty:=True)
+        Dim clay = g.soilmat("Identification", "Clay", "gammaUnsat", 17.5, "phi", 22.0, "cref", 12.0)
+        Dim sand = g.soilmat("Identification", "Sand", "gammaUnsat", 19.0, "phi", 34.0, "cref", 1.0)
+        g.polygon(New Polygon2d From {P(0, 0), P(40, 0), P(40, 6), P(0, 6)})
+        g.polygon(New Polygon2d From {P(0, 6), P(40, 6), P(40, 10), P(15, 10), P(0, 16)})
+        g.Soils(0).Material = clay
+        g.Soils(1).Material = sand
+        g.waterlevel(New Polygon2d From {P(0, 12), P(20, 8), P(40, 7)})
+        g.geogrid(P(0, 6), P(30, 6))(3).Material = g.geogridmat("Identification", "Grid", "EA1", 40.0)
+        Dim anchor = g.anchormat("Identification", "Anchor", "FMaxTens", 150.0, "Lspacing", 2.0)
+        g.n2nanchor(P(20, 10), P(10, 8))(3).Material = anchor
+        Dim fixedEnd = g.fixedendanchor(P(40, 8))(1)
+        fixedEnd.Direction_x = -3.0
+        fixedEnd.Direction_y = -1.0
+        fixedEnd.Material = anchor
+    End Sub
+
+    Private Shared Function PointAt(point As Object) As (Double, Double)
+        Return (CDbl(point.x.Value), CDbl(point.y.Value))
+    End Function
+
+    <Fact>
+    Public Sub ProjectGoesThroughLeModelIntoNewProjectWithSoilsAndSupports()
+        TwoSoilProject()
+        Dim file = Path.Combine(folder_, "TwoSoils.svm")
+        Assert.Empty(RenleLor.ImportFromPrinotec(file, ""))
+        standIn_.Project(empty:=True)
+
+        Assert.Empty(RenleLor.ExportToPrinotec(file))
+
+        Dim g = standIn_.Project()
+        Assert.Equal(2, CInt(g.Polygons.Count))
+        For Each soil In {(Name:="Clay", Phi:=22.0, C:=12.0, Gamma:=17.5), (Name:="Sand", Phi:=34.0, C:=1.0, Gamma:=19.0)}
+            Dim material = Enumerable.Range(0, CInt(g.Materials.Count)).Select(Function(i) g.Materials(i)).Single(Function(m) CStr(m.Identification.Value) = soil.Name)
+            Assert.Equal((soil.Phi, soil.C, soil.Gamma), (CDbl(material.phi.Value), CDbl(material.cref.Value), CDbl(material.gammaUnsat.Value)))
+        Next
+        Assert.Equal(1, CInt(g.UserWaterLevels.Count))
+        Assert.Equal({(0.0, 6.0), (30.0, 6.0)}, {PointAt(g.Geogrids(0).Parent.First), PointAt(g.Geogrids(0).Parent.Second)})
+        Assert.Equal({(20.0, 10.0), (10.0, 8.0)}, {PointAt(g.NodeToNodeAnchors(0).Parent.First), PointAt(g.NodeToNodeAnchors(0).Parent.Second)})
+        Dim fixedEnd = g.FixedEndAnchors(0)
+        Assert.Equal({(40.0, 8.0), (-3.0, -1.0)}, {PointAt(fixedEnd.Parent), (CDbl(fixedEnd.Direction_x.Value), CDbl(fixedEnd.Direction_y.Value))})
+    End Sub
+
+    <Fact>
+    Public Sub DistributedLoadComesOutWithMagnitudeAndAngle()
+        Dim g = standIn_.Project(empty:=True)
+        g.polygon(New Polygon2d From {P(0, 0), P(20, 0), P(20, 10), P(0, 10)})
+        g.Soils(0).Material = g.soilmat("Identification", "Fill", "gammaUnsat", 20.0, "phi", 30.0, "cref", 5.0)
+        g.lineload(P(5, 10), P(15, 10), "qx_start", 3.0, "qy_start", -4.0, "qx_end", 3.0, "qy_end", -4.0)
+        Dim file = Path.Combine(folder_, "Load.svm")
+
+        Assert.Empty(RenleLor.ImportFromPrinotec(file, ""))
+
+        Dim model As New LanroRenModel
+        RenleLor.LoadModel(file, model)
+        Dim load = model.svFEModelDataSource.slpSlope2D.DistributedLoadList.Single()
+        Assert.Equal((5.0, 5.0, -53.13), (load.MagnitudeOfSP, load.MagnitudeOfEP, Math.Round(load.Anglefrom, 2)))
+    End Sub
+
+    <Fact>
+    Public Sub ProgramStartWordsItsMessagesAndEndsWithOneOnAnError()
+        ' A model in a time unit PRINOTEC has not, with a soil of no strength model, sent into a
+        ' project that is not empty.
+        Dim model As LanroRenModel = Nothing
+        Dim file = Path.Combine(folder_, "Peat.svm")
+        RenleLor.CreateNew2DEvneRaModel(model, Constant.SLOPE_DIRECTION.Left_To_Right, GeneralDEF.UNIT_TYPE.METRIC, file, "", False)
+        Dim ds = model.svFEModelDataSource
+        ds.GlobalModelSettings.UnitS.time = "yr"
+        Dim soil As New OneSoil(ds) With {.SoilIndex = ds.GetUniqueIndexID(), .SoilName = "Peat"}
+        ds.SoilInfoList.Add(soil)
+        Dim region As New OneRegion With {.RegionName = "Bog", .RegionSoilIndex = soil.SoilIndex}
+        Dim outline As New OneRegionPolygon(ds)
+        For Each xy In {(0.0, 0.0), (10.0, 0.0), (10.0, 2.0), (0.0, 2.0)}
+            outline.AppendPoint(ds, xy.Item1, xy.Item2)
+        Next
+        region.PolygonList.Add(outline)
+        ds.RegionInfoList.Add(region)
+        RenleLor.Generate2DModel(model, file)
+        standIn_.Project(empty:=True).polygon(New Polygon2d From {P(0, 0), P(5, 0), P(0, 5)})
+
+        ' The dialog gets the file as Browse would give it; the question is answered Yes.
+        Dim question As String = Nothing
+        Dim answer As EventHandler =
+            Sub()
+                For Each form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form)().ToList()
+                    If TypeOf form Is frmLoadFromRenleLorProject Then
+                        form.GetType().GetField("_fileName", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(form, file)
+                        form.DialogResult = System.Windows.Forms.DialogResult.OK
+                    ElseIf form.Text = "Warning" Then
+                        question = CStr(form.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form))
+                        form.DialogResult = System.Windows.Forms.DialogResult.Yes
+                    End If
+                Next
+            End Sub
+        Dim output As New StringWriter, standardOutput = Console.Out
+        AddHandler System.Windows.Forms.Application.Idle, answer
+        Console.SetOut(output)
+        Dim exitCode As Integer
+        Try
+            exitCode = RenleLor.Main({"toprinotec", "localhost:" & standIn_.Port})
+        Finally
+            Console.SetOut(standardOutput)
+            RemoveHandler System.Windows.Forms.Application.Idle, answer
+        End Try
+
+        Assert.Equal(1, exitCode)
+        Assert.Equal("The open PRINOTEC project is not empty. Replace it with a new project?", question)
+        Assert.Contains("ERROR: The time unit yr is not supported by PRINOTEC", output.ToString())
+        Assert.Contains("INFO: the strength model has no PRINOTEC counterpart; Mohr-Coulomb with the soil's cohesion and friction angle is used - Peat", output.ToString())
+    End Sub
+
+    <Fact>
+    Public Sub RefusedWaterLineGivesFalse()
+        standIn_.Project(empty:=True)
+        Assert.Equal("OK", RenleLor.Plax.SessionNew())
+
+        ' The server wants two points at least.
+        Assert.False(RenleLor.Plax.SetPrinotecWaterTable(New Polygon2d From {P(0, 5)}, False))
+    End Sub
+
     <Fact>
     Public Sub DialogsListTheProjectsOfTheProjectDatabase()
         Dim db As New SQLiteDBFunctions(Path.Combine(folder_, "projects.db"), GlobalSettings.SYMENIA_SOFTWARE.SVMANAGER)

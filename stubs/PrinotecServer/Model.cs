@@ -492,6 +492,9 @@ namespace PrinotecServer
                         : NewObj_("EmbeddedBeam", "EmbeddedBeams", ("Parent", "Object", line.Guid), ("Material", "Object", null),
                             ("Behaviour", "Text", "Pile"), ("Connection", "Text", "Rigid"));
                     Pairs_(structure, args, 2);
+                    if (method == "lineload") // a line load's magnitudes follow from its components
+                        foreach (var end in new[] { "start", "end" })
+                            Set_(Prop_(structure, "q_" + end), Math.Sqrt(Math.Pow((double)Prop_(structure, "qx_" + end).Value, 2) + Math.Pow((double)Prop_(structure, "qy_" + end).Value, 2)));
                     return new List<Obj> { first, second, line, structure };
                 case "connection":
                     var joined = Flatten_(args).OfType<Obj>().Where(o => STRUCTURES.Contains(o.Type)).ToList();

@@ -981,19 +981,23 @@ Public Class PrinotecDotNet_API
     ''' the line as the initial or final water table.
     ''' </summary>
     Public Function SetPrinotecWaterTable(line As Polygon2d, blnFinalWt As Boolean) As Boolean
-        _gInput.gotoflow()
-        _gInput.gotostages()
+        Try
+            _gInput.gotoflow()
+            _gInput.gotostages()
 
-        Using (CultureInfo.InvariantCulture.AsCurrentCulture())
-            Dim waterLine = _gInput.waterlevel(line)
-            If blnFinalWt Then
-                waterLine.Name = "Final_WaterTable"
-            Else
-                waterLine.Name = "Initial_WaterTable"
-            End If
+            Using (CultureInfo.InvariantCulture.AsCurrentCulture())
+                Dim waterLine = _gInput.waterlevel(line)
+                If blnFinalWt Then
+                    waterLine.Name = "Final_WaterTable"
+                Else
+                    waterLine.Name = "Initial_WaterTable"
+                End If
 
-        End Using
-        Return True
+            End Using
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
 
     ''' <summary>
@@ -1102,14 +1106,18 @@ Public Class PrinotecDotNet_API
     ''' "PiezometricLine_2".
     ''' </summary>
     Public Function SetPrinotecPiezometricLine(line As Polygon2d, piezoNumber As String) As Boolean
-        _gInput.gotoflow()
-        _gInput.gotostages()
+        Try
+            _gInput.gotoflow()
+            _gInput.gotostages()
 
-        Using (CultureInfo.InvariantCulture.AsCurrentCulture())
-            Dim waterLine = _gInput.waterlevel(line)
-            waterLine.Name = "PiezometricLine_" & piezoNumber
-        End Using
-        Return True
+            Using (CultureInfo.InvariantCulture.AsCurrentCulture())
+                Dim waterLine = _gInput.waterlevel(line)
+                waterLine.Name = "PiezometricLine_" & piezoNumber
+            End Using
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
 
     Public Function SetupForAnalysis() As Boolean
@@ -1142,9 +1150,13 @@ Public Class PrinotecDotNet_API
     End Function
 
     Public Function Calculate() As Boolean
-        _gInput.GoToMesh()
-        _gInput.calculate()
-        Return True
+        Try
+            _gInput.GoToMesh()
+            _gInput.calculate()
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
 
 #End Region
@@ -1220,10 +1232,10 @@ Public Class PrinotecDotNet_API
                         material.SoilSettings_General.Cohesion = curMaterial.cref.value
                         If curMaterial.SoilModel.Value = 2 Then
                             material.MaterialStrengthIndex = Constant.MATERIAL_STRENGTH_INDEX.Mohr_Coulomb
+                            MaterialStrength.InitializeMaterial(material, datasource.GlobalModelSettings.UnitType)
                             material.aSlopeSoil.MaterialStrength.MorhCoulomb.c = material.SoilSettings_General.Cohesion
                             material.aSlopeSoil.MaterialStrength.MorhCoulomb.Phai = material.SoilSettings_General.FrictionAngle
                         End If
-                        MaterialStrength.InitializeMaterial(material, datasource.GlobalModelSettings.UnitType)
                         material.FillColorName = SOIL_COLOR.CUSTOM_COLOR
                         ' The server colour is a Win32 colour value (red in the low byte);
                         ' FromWin32 converts it, so 255 becomes pure red.
@@ -1548,11 +1560,11 @@ Public Class PrinotecDotNet_API
                     Fy_E = CDbl(qx.qy_end.value)
 
                     If Fx_S <> 0 Then
-                        startAngle = Math.Atan2(Math.Abs(Fx_S), Math.Abs(Fy_S)) * 180 / Math.PI
+                        startAngle = Math.Atan2(Math.Abs(Fy_S), Math.Abs(Fx_S)) * 180 / Math.PI
 
                     End If
                     If Fx_E <> 0 Then
-                        endAngle = Math.Atan2(Math.Abs(Fx_E), Math.Abs(Fy_E)) * 180 / Math.PI
+                        endAngle = Math.Atan2(Math.Abs(Fy_E), Math.Abs(Fx_E)) * 180 / Math.PI
                     End If
 
                     Dim name = qx.Name.value
