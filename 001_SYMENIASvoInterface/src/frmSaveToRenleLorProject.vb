@@ -89,6 +89,7 @@ Public Class frmSaveToRenleLorProject
             Else
                 btnSaveAs.Visible = False
                 txtFileName.Visible = True
+                _project = cboProject.Text
                 ' An empty name, or a model ID already listed for this project in the database,
                 ' clears the path so that OK stays disabled.
                 If String.IsNullOrEmpty(txtFileName.Text) Then

@@ -41,6 +41,7 @@ Public Class SaveDialogTests
                 save.cboProject.SelectedItem = "Dam 'A'"
                 save.txtFileName.Text = "Crest"
                 Assert.Equal(Path.Combine(folder_, "DamA", "Crest", "Crest.svm"), save.GetSelectedFileName())
+                Assert.Equal("Dam 'A'", save.GetSelectedProject())
             End Using
         Finally
             db.Close()
