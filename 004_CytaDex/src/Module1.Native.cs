@@ -59,6 +59,16 @@ internal partial class Module1
         return GCHandle.FromIntPtr(*(IntPtr*)p).Target;
     }
 
+    /// <summary>
+    /// Attached(p), keeping owner (whose finalizer frees p) alive until the object is in hand.
+    /// </summary>
+    static internal unsafe object Attached(void* p, object owner)
+    {
+        object managed = Attached(p);
+        GC.KeepAlive(owner);
+        return managed;
+    }
+
     static internal unsafe void Detach(void* p)
     {
         if (p != null && *(IntPtr*)p != IntPtr.Zero)

@@ -1,6 +1,8 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Runtime.CompilerServices;
+using System.Threading.Tasks;
 using SYMENIA.CalroTec.Geometry;
 using SYMENIA.ManagedGeometry;
 using SYMENIA.NativeAlgorithms;
@@ -163,6 +165,81 @@ namespace CytaDex.Tests
                 Assert.Equal(20, kriging.CalculateSinglePoint(0, 0, 10), 6);
                 Assert.Equal(15, kriging.CalculateSinglePoint(0, 0, 5), 6);
             }
+        }
+
+        [Fact]
+        public void FreshIndexesAnswerParallelCallersAsOneThreadDoes()
+        {
+            // a 150 x 150 grid of unit squares, two triangles each, with z = x + y; each index is
+            // first queried from 8 threads at once
+            const int n = 150;
+            var boxes = new List<Tuple<Vec3, Vec3, int>>();
+            var cache = new ElevationCache(0, n, 0, n);
+            var kriging = new Kriging3d(n, 0, Semivariogram.Spherical, PointSelection.NearestPoints);
+            for (int i = 0; i < n; i++)
+            {
+                kriging.SetDataPoint(i, i, 0, i);
+                for (int j = 0; j < n; j++)
+                {
+                    boxes.Add(Tuple.Create(new Vec3(i, j, 0), new Vec3(i + 1, j + 1, 1), i * n + j));
+                    cache.AddTriangle(new Vec3d(i, j, i + j), new Vec3d(i + 1, j, i + j + 1), new Vec3d(i + 1, j + 1, i + j + 2), 0);
+                    cache.AddTriangle(new Vec3d(i, j, i + j), new Vec3d(i + 1, j + 1, i + j + 2), new Vec3d(i, j + 1, i + j + 1), 0);
+                }
+            }
+            var tree = new RTree(boxes);
+            int wrong = 0;
+            Parallel.For(0, 640, new ParallelOptions { MaxDegreeOfParallelism = 8 }, k =>
+            {
+                double x = k % 149 + 0.25, y = k * 7 % 149 + 0.5;
+                if (tree.BlockAt(new Vec3(x, y, 0.5)) != (int)x * n + (int)y) System.Threading.Interlocked.Increment(ref wrong);
+                if (Math.Abs(cache.GetElevationAtPoint(x, y, 1e-6) - (x + y)) > 1e-9) System.Threading.Interlocked.Increment(ref wrong);
+                if (Math.Abs(kriging.CalculateSinglePoint(Math.Floor(x), 0) - Math.Floor(x)) > 1e-9) System.Threading.Interlocked.Increment(ref wrong);
+            });
+            Assert.Equal(0, wrong);
+        }
+
+        [Fact]
+        public void KrigingWithQuadraticDriftIsTheSameAtFarOffCoordinates()
+        {
+            // 25 points on a 5 x 5 grid, 10 apart, near the origin and moved to (512000, 6120000)
+            double Value(int i) => 100 + 3 * (i % 5) + (i / 5) * (i / 5) + 7 * Math.Sin(i);
+            double[] AtCentre(double dx, double dy, List<double> back)
+            {
+                using (var kriging = new Kriging3d(25, 2, Semivariogram.Spherical, PointSelection.All))
+                {
+                    for (int i = 0; i < 25; i++) kriging.SetDataPoint(i, dx + i % 5 * 10, dy + i / 5 * 10, Value(i));
+                    kriging.Cache();
+                    for (int i = 0; i < 25; i++) back.Add(kriging.CalculateSinglePoint(dx + i % 5 * 10, dy + i / 5 * 10));
+                    return new[] { kriging.CalculateSinglePoint(dx + 20, dy + 20), kriging.CalculateSinglePoint(dx + 13, dy + 27) };
+                }
+            }
+            var near = new List<double>();
+            var far = new List<double>();
+            double[] expected = AtCentre(0, 0, near), moved = AtCentre(512000, 6120000, far);
+            Assert.Equal(expected[0], moved[0], 7);
+            Assert.Equal(expected[1], moved[1], 7);
+            for (int i = 0; i < 25; i++) Assert.Equal(Value(i), far[i], 7);
+        }
+
+        [Fact]
+        public void DroppedCachesAreCollected()
+        {
+            GC.Collect();
+            GC.WaitForPendingFinalizers();
+            long before = GC.GetTotalMemory(true);
+            // 20 caches of 20 000 triangles, each some 20 MB while held, none disposed
+            for (int k = 0; k < 20; k++) DropCache();
+            GC.Collect();
+            GC.WaitForPendingFinalizers();
+            Assert.InRange(GC.GetTotalMemory(true) - before, long.MinValue, 20_000_000);
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private static void DropCache()
+        {
+            var cache = new ElevationCache(0, 100, 0, 100);
+            for (int i = 0; i < 20000; i++) cache.AddTriangle(new Vec3d(i % 100, i / 100, 0), new Vec3d(i % 100 + 1, i / 100, 1), new Vec3d(i % 100, i / 100 + 1, 2), i);
+            Assert.Equal(0.5, cache.GetElevationAtPoint(0.25, 0.125, 1e-6), 12);
         }
     }
 }

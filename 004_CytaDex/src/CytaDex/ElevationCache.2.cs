@@ -8,7 +8,7 @@ namespace CytaDex
     /// </summary>
     public unsafe partial class ElevationCache
     {
-        private CellLookup Triangles => (CellLookup)Module1.Attached(_quadtree);
+        private CellLookup Triangles => (CellLookup)Module1.Attached(_quadtree, this);
 
         /// <summary>
         /// The bounds are those of the triangles to come; the lookup grid is fitted to the

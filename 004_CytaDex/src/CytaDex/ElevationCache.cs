@@ -65,6 +65,11 @@ namespace CytaDex
             }
         }
 
+        ~ElevationCache()
+        {
+            Dispose(false);
+        }
+
         //
         // Summary:
         //     Performs application-defined tasks associated with freeing, releasing, or resetting

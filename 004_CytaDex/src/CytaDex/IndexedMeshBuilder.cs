@@ -67,6 +67,11 @@ namespace CytaDex
             }
         }
 
+        ~IndexedMeshBuilder()
+        {
+            Dispose(false);
+        }
+
         //
         // Summary:
         //     Performs application-defined tasks associated with freeing, releasing, or resetting

@@ -71,6 +71,11 @@ namespace CytaDex
             }
         }
 
+        ~IndexedMeshBuilderContour()
+        {
+            Dispose(false);
+        }
+
         //
         // Summary:
         //     Performs application-defined tasks associated with freeing, releasing, or resetting

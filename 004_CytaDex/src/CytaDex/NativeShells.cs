@@ -82,7 +82,7 @@ namespace SYMENIA.NativeAlgorithms
 
     public unsafe partial class FitPlane
     {
-        private Vec3[] Points => (Vec3[])Module1.Attached(_leastSquares);
+        private Vec3[] Points => (Vec3[])Module1.Attached(_leastSquares, this);
 
         public void SetPoint(int index, double x, double y, double z)
         {

@@ -110,7 +110,7 @@ namespace CytaDex
 
         private List<int> Query(Func<Box, bool> meets)
         {
-            if (_nodes == null) Build();
+            lock (_boxes) if (_nodes == null) Build();
             var hits = new List<int>();
             if (_nodes.Count == 0) return hits;
             var stack = new Stack<int>();
@@ -141,7 +141,7 @@ namespace CytaDex
         /// </summary>
         private int[] Nearest(Vec3 point, int numNearest)
         {
-            if (_nodes == null) Build();
+            lock (_boxes) if (_nodes == null) Build();
             var best = new List<KeyValuePair<double, int>>();
             if (_nodes.Count > 0 && numNearest > 0) Nearest(0, point, numNearest, best);
             return best.ConvertAll(p => _boxes[p.Value].Value).ToArray();

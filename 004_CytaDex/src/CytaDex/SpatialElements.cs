@@ -22,27 +22,30 @@ namespace CytaDex
             Shapes.Add(vertices);
         }
 
-        private CellLookup _plan;
+        private volatile CellLookup _plan;
 
         /// <summary>
         /// The indices of the triangles whose plan boxes may meet the box min..max in plan.
         /// </summary>
         public IEnumerable<int> TrianglesNear(Vec2 min, Vec2 max)
         {
-            if (_plan == null || _plan.Count != Shapes.Count)
+            CellLookup plan = _plan;
+            if (plan == null || plan.Count != Shapes.Count)
             {
-                _plan = new CellLookup(2);
+                // filled before it is published, for callers on other threads
+                plan = new CellLookup(2);
                 for (int e = 0; e < Shapes.Count; e++)
                 {
                     Vec3[] s = Shapes[e];
                     // segments and points get an empty stand-in so the indices stay aligned
                     double[] corners = s.Length == 3 ? new[] { s[0].X, s[0].Y, s[1].X, s[1].Y, s[2].X, s[2].Y } : new[] { s[0].X, s[0].Y };
-                    _plan.Add(corners, null, e);
+                    plan.Add(corners, null, e);
                 }
+                _plan = plan;
             }
             var centre = new[] { (min.X + max.X) / 2, (min.Y + max.Y) / 2 };
             double reach = Math.Max(max.X - min.X, max.Y - min.Y) / 2;
-            foreach (int item in _plan.Near(centre, reach))
+            foreach (int item in plan.Near(centre, reach))
             {
                 if (Shapes[item].Length == 3) yield return item;
             }

@@ -8,7 +8,7 @@ namespace CytaDex
     /// </summary>
     public partial class TetrahedronLerpCache
     {
-        private unsafe CellLookup Tetrahedra => (CellLookup)Module1.Attached(_octree);
+        private unsafe CellLookup Tetrahedra => (CellLookup)Module1.Attached(_octree, this);
 
         public unsafe TetrahedronLerpCache(double minX, double maxX, double minY, double maxY, double minZ, double maxZ)
         {

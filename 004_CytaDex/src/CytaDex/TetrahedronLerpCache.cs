@@ -49,6 +49,11 @@ namespace CytaDex
             }
         }
 
+        ~TetrahedronLerpCache()
+        {
+            Dispose(false);
+        }
+
         public void Dispose()
         {
             Dispose(true);

@@ -94,6 +94,11 @@ namespace CytaDex
             Destruct();
 		}
 
+        ~TextFileReader()
+        {
+            Dispose(false);
+        }
+
 		public void Dispose()
         {
 	        Dispose(true);
@@ -261,6 +266,13 @@ namespace CytaDex
         protected virtual void Dispose([System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool disposing) {
             Destruct();
 		}
+
+        ~TextFileWriter()
+        {
+            // the encryptor may be finalized already: text still buffered by Write is dropped
+            _currentLine = null;
+            Dispose(false);
+        }
 
 		public void Dispose()
         {

@@ -109,7 +109,7 @@ namespace CytaDex
         {
             var found = new HashSet<int>();
             if (_corners.Count == 0) return found;
-            if (_grid == null) Build();
+            lock (_corners) if (_grid == null) Build();
             var lo = new double[_dims];
             var hi = new double[_dims];
             for (int d = 0; d < _dims; d++)

@@ -30,7 +30,7 @@ namespace CytaDex
         /// </summary>
         public unsafe List<double> FindVerticalIntersections(double x, double y)
         {
-            var lookup = (CellLookup)Module1.Attached(_quadtree);
+            var lookup = (CellLookup)Module1.Attached(_quadtree, this);
             var found = new List<double>();
             foreach (int item in lookup.Near(new[] { x, y }, 0.0))
             {

@@ -37,6 +37,11 @@ namespace CytaDex
             }
         }
 
+        ~VolumeMeshQueryCache()
+        {
+            Dispose(false);
+        }
+
         public void Dispose()
         {
             Dispose(true);

@@ -78,6 +78,11 @@ namespace SYMENIA.NativeAlgorithms
             }
         }
 
+        ~FitPlane()
+        {
+            Dispose(false);
+        }
+
         //
         // Summary:
         //     Performs application-defined tasks associated with freeing, releasing, or resetting

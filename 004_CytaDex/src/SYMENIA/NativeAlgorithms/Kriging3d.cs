@@ -75,6 +75,11 @@ namespace SYMENIA.NativeAlgorithms
             }
         }
 
+        ~Kriging3d()
+        {
+            Dispose(false);
+        }
+
         //
         // Summary:
         //     Performs application-defined tasks associated with freeing, releasing, or resetting

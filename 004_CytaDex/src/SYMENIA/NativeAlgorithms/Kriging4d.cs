@@ -77,6 +77,11 @@ namespace SYMENIA.NativeAlgorithms
             }
         }
 
+        ~Kriging4d()
+        {
+            Dispose(false);
+        }
+
         //
         // Summary:
         //     Performs application-defined tasks associated with freeing, releasing, or resetting

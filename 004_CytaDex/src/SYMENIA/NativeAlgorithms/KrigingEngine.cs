@@ -38,7 +38,10 @@ namespace SYMENIA.NativeAlgorithms
         private readonly PointSelection _selection;
         private readonly double[][] _points;
         private readonly double[] _values;
-        private CytaDex.KdIndex _index;
+        private volatile CytaDex.KdIndex _index;
+        // the lowest data coordinates, taken off before the drift terms are formed (as Krigingd
+        // removes large offsets), so far-off coordinates keep their precision
+        private double[] _origin;
 
         public int NumNearestPoints = 8;
         public double Range = 1.0;
@@ -67,15 +70,22 @@ namespace SYMENIA.NativeAlgorithms
         }
 
         /// <summary>
-        /// Builds the point index for the nearest, octant and radius selections.
+        /// Builds the point index for the nearest, octant and radius selections, published
+        /// only once built, for callers on other threads.
         /// </summary>
         public void Cache()
         {
-            _index = new CytaDex.KdIndex(_dims);
+            var index = new CytaDex.KdIndex(_dims);
+            var origin = new double[_dims];
+            for (int d = 0; d < _dims; d++) origin[d] = double.MaxValue;
             for (int i = 0; i < _points.Length; i++)
             {
-                if (_points[i] != null) _index.Insert(_points[i], i);
+                if (_points[i] == null) continue;
+                index.Insert(_points[i], i);
+                for (int d = 0; d < _dims; d++) origin[d] = Math.Min(origin[d], _points[i][d]);
             }
+            _origin = origin;
+            _index = index;
         }
 
         private double Distance(double[] a, double[] b)
@@ -178,10 +188,10 @@ namespace SYMENIA.NativeAlgorithms
             return terms;
         }
 
-        private static double Term(double[] term, double[] p)
+        private double Term(double[] term, double[] p)
         {
             double v = 1.0;
-            foreach (double d in term) v *= p[(int)d];
+            foreach (double d in term) v *= p[(int)d] - _origin[(int)d];
             return v;
         }
 
@@ -302,7 +312,7 @@ namespace SYMENIA.NativeAlgorithms
 
     public partial class Kriging3d
     {
-        private unsafe KrigingEngine Engine => (KrigingEngine)Module1.Attached(_kriging);
+        private unsafe KrigingEngine Engine => (KrigingEngine)Module1.Attached(_kriging, this);
 
         public int NumNearestPoints { get => Engine.NumNearestPoints; set => Engine.NumNearestPoints = value; }
         public double Range { get => Engine.Range; set => Engine.Range = value; }
@@ -326,7 +336,7 @@ namespace SYMENIA.NativeAlgorithms
 
     public partial class Kriging4d
     {
-        private unsafe KrigingEngine Engine => (KrigingEngine)Module1.Attached(_kriging);
+        private unsafe KrigingEngine Engine => (KrigingEngine)Module1.Attached(_kriging, this);
 
         public int NumNearestPoints { get => Engine.NumNearestPoints; set => Engine.NumNearestPoints = value; }
         public double Range { get => Engine.Range; set => Engine.Range = value; }
