@@ -1,6 +1,6 @@
 // Stand-in for the Triangle library's managed entry point (TriangleLibrary.Triangulate), written from its caller
-// CalroTec/Algorithms/Triangulation/TriangleInterfacer.vb. The triangulation is CytaDex's (NetTopologySuite's
-// conforming Delaunay). Switches read: p (the segments are constraints; without c, what lies outside them and the
+// CalroTec/Algorithms/Triangulation/TriangleInterfacer.vb. The triangulation is CytaDex's (constrained
+// Delaunay). Switches read: p (the segments are constraints; without c, what lies outside them and the
 // holes are removed), c (keep the convex hull), q[angle] and a[area] (refine by adding points), Y (no points added).
 // The others (z, B, Q, j, S, u) change nothing here: indexes are zero-based and nothing is printed.
 using System;
