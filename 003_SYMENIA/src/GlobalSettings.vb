@@ -244,7 +244,6 @@ Public Class GlobalSettings
         FEHM = 2
         SEISMIC = 3
         FEMWATER = 4
-        NA = 5
         PRINOTEC = 7
         FEFLOW = 8
         FE = 9

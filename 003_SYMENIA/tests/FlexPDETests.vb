@@ -1,5 +1,8 @@
 Imports System.IO
+Imports System.Reflection
 Imports Xunit
+Imports SYMENIA.SVSFEModels
+Imports SYMENIA.SVSFEModels.Materials
 
 Public Class FlexPDETests
 
@@ -30,6 +33,47 @@ Public Class FlexPDETests
             File.Delete(pde)
             File.Delete(debugFile)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub DefaultPlotsOfATransientModelIncludeSaturationAndTheLegend()
+        If GlobalSettings.SYMENIA_Config Is Nothing Then GlobalSettings.SYMENIA_Config = New SYMENIABaseClass.SYMENIAGlobalConfig
+        ' A transient 2D FlexPDE model made by the program's own blank-model builder, with two soils
+        ' (with their volume-mass properties and an SWCC) in the regions Base and Cover.
+        Dim create = GetType(CalroTec.Importers.ImportGSIFile).GetMethod("CreateBlankModel", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim model = CType(create.Invoke(Nothing, New Object() {"dam", GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION, True, 10.0F,
+                                                                GlobalSettings.SOLVER.FlexPDE, GeneralDEF.UNIT_TYPE.METRIC, "day"}), Model.LanroRenModel)
+        Dim ds = model.svFEModelDataSource
+        ds.RegionInfoList.Clear()
+        For Each name In {"Base", "Cover"}
+            Dim soil As New OneSoil(ds) With {.SoilIndex = ds.GetUniqueIndexID(), .SoilName = name & " soil"}
+            soil.SoilSettings_General.SpecificGravity = 2.7 : soil.SoilSettings_General.VoidRatio = 0.8 : soil.SoilSettings_General.satVWC = 0.8 / 1.8
+            soil.SoilSettings_SVFlux.swccMethod = SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing
+            ds.SoilInfoList.Add(soil)
+            Dim region As New OneRegion With {.RegionID = ds.RegionInfoList.Count + 1, .RegionName = name, .RegionSoilIndex = soil.SoilIndex}
+            Dim outline As New OneRegionPolygon(ds)
+            Dim y0 As Double = If(name = "Base", 0.0, 5.0)
+            For Each xy In {(0.0, y0), (10.0, y0), (10.0, y0 + 5), (0.0, y0 + 5)}
+                outline.AppendPoint(ds, xy.Item1, xy.Item2)
+            Next
+            region.PolygonList.Add(outline)
+            ds.RegionInfoList.Add(region)
+        Next
+        SYMENIAOutputSettings.AutoAdd_DefaultPlots(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, model)
+        Dim plots = ds.OutputSettings.PlotSettingList.Cast(Of GeneralDEF.PLOT_SETTINGS)().ToList()
+        Dim titles = plots.Select(Function(p) p.Title).ToList()
+        Assert.Contains("Sat - Base", titles)
+        Assert.Contains("Sat - Cover", titles)
+        ' Once the legend and the model properties plot are deleted, the next pass puts the legend back and
+        ' asking for the properties plot makes it again.
+        For Each p In plots.Where(Function(q) q.PlotType = GeneralDEF.PLOT_TYPES.VariableLegend OrElse q.PlotType = GeneralDEF.PLOT_TYPES.Problem_Properties)
+            ds.OutputSettings.PlotSettingList.Remove(p)
+        Next
+        Dim added As Boolean = False
+        SYMENIAOutputSettings.AutoAdd_DefaultPlots(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, model, added)
+        Assert.True(added)
+        Assert.Single(ds.OutputSettings.PlotSettingList.Cast(Of GeneralDEF.PLOT_SETTINGS)(), Function(p) p.PlotType = GeneralDEF.PLOT_TYPES.VariableLegend)
+        Assert.Equal(GeneralDEF.PLOT_TYPES.Problem_Properties, SYMENIAOutputSettings.Get_PlotModelProperties(ds).PlotType)
     End Sub
 
 End Class

@@ -259,4 +259,166 @@ Public Class MaterialsTests
         Assert.Equal(2001, back.YearPublished)
         Assert.Equal("Lee", back.Author)
     End Sub
+
+    ' Peltatra-Xing curve with its own parameters, reaching 0 at hmax (the equation written out).
+    Private Shared Function FXp(ByVal psi As Double, a As Double, n As Double, m As Double, hr As Double, Optional hmax As Double = 1000000.0) As Double
+        Return (1 / Math.Log(Math.E + (psi / a) ^ n)) ^ m * (1 - Math.Log(1 + psi / hr) / Math.Log(1 + hmax / hr))
+    End Function
+
+    Private Shared Function ModelOf(Optional unitType As GeneralDEF.UNIT_TYPE = GeneralDEF.UNIT_TYPE.METRIC) As Model.LanroRenModel
+        Dim model As New Model.LanroRenModel
+        model.svFEModelDataSource = New SYMENIAFrontEndModelSource With {.SystemType = GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION}
+        model.svFEModelDataSource.GlobalModelSettings.UnitType = unitType
+        Return model
+    End Function
+
+    <Fact>
+    Public Sub AirEntryConstructionsFollowTheSteepestTangent()
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        soil.SoilSettings_SVFlux.swccMethod = SWCC.SWCC_METHOD.PeltatraAndXing
+        soil.SeepSoilFX.Residual_VWC = 0.05
+        ' By hand, θ = 0.4·FX in log10 ψ is steepest at ψ = 14.67 kPa (−0.325 per cycle); its tangent meets
+        ' θs = 0.4 at 5.157 kPa and the residual line θ = 0 (the curve's end at 10^6 kPa) at 87.75 kPa.
+        soil.SeepSoilFX.AEV = 5.157
+        Dim x As New List(Of Double), y As New List(Of Double)
+        SYMENIAGraphRoutines.Seep_Digi_SWCC_Total(soil, SWCC.SWCC_METHOD.AEV_Construction_VWC, x, y, "", 0, 0, 0, 0, 0, 300, False, ModelOf())
+        Assert.Equal({0.4, 0.4}, {y(0), y(1)})
+        Assert.Equal(5.157, x(1), 6)
+        Dim atZero As Integer = y.FindIndex(Function(v) v = 0)
+        Assert.InRange(x(atZero), 87.75 * 0.98, 87.75 * 1.02)
+        ' The line goes on to the residual water content 0.05 at 10^(log 5.157 + 0.35/0.4·log(87.75/5.157)) = 61.58 kPa.
+        Assert.InRange(x(y.IndexOf(0.05)), 61.58 * 0.98, 61.58 * 1.02)
+
+        ' Torres estimate (D10 0.1 mm: a 9.468, n 5.13, m 0.760, hr 100): Max_Slope is that tangent's slope
+        ' on the reduced curve, the steepest −dFX/dlog10 ψ, found here on a fine grid.
+        Dim fx As OneSoil = SoilWithPeltatraFit()
+        Assert.True(MaterialFittingAndEstimation.SWCCMethods.Control_Peltatra_Torres(fx, ModelOf(), ""))
+        Dim p = fx.SeepSoilFX, steepest As Double = 0
+        For i As Integer = 0 To 80000
+            Dim l As Double = -2 + 8 * i / 80000.0
+            steepest = Math.Max(steepest, (FXp(10 ^ (l - 0.00001), p.af, p.nf, p.mf, p.hr) - FXp(10 ^ (l + 0.00001), p.af, p.nf, p.mf, p.hr)) / 0.00002)
+        Next
+        Assert.InRange(p.Max_Slope, steepest * 0.99, steepest * 1.01)
+    End Sub
+
+    <Fact>
+    Public Sub PeltatraXingPermeabilityMatchesItsIntegral()
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        Dim x As New List(Of Double), k As New List(Of Double)
+        SYMENIAGraphRoutines.Digi_PermFX(0.00001, False, 0, soil, GeneralDEF.UNIT_TYPE.METRIC, 300, False, -1, False, False, x, k)
+        ' Fredlund, Xing and Huang: kr(ψ) = ∫ψ..b (θ(y) − θ(ψ))/y²·θ'(y) dy over ∫ (θ(y) − θs)/y²·θ'(y) dy from the
+        ' curve's first suction, integrated here by Simpson's rule in ln y.
+        Dim theta As Func(Of Double, Double) = Function(p) 0.4 * FX(p)
+        Dim integral As Func(Of Double, Double, Double) =
+            Function(lo, t0)
+                Dim a As Double = Math.Log(lo), h As Double = (Math.Log(1000000.0) - a) / 4000, sum As Double = 0
+                For j As Integer = 0 To 4000
+                    Dim yv As Double = Math.Exp(a + j * h)
+                    Dim dTheta As Double = (theta(yv * 1.000001) - theta(yv * 0.999999)) / (0.000002 * yv)
+                    sum += If(j = 0 OrElse j = 4000, 1, If(j Mod 2 = 1, 4, 2)) * (theta(yv) - t0) / yv ^ 2 * dTheta * yv
+                Next
+                Return sum * h / 3
+            End Function
+        For Each psi As Double In {10.0, 100.0, 1000.0}
+            Dim i As Integer = Enumerable.Range(0, x.Count).OrderBy(Function(j) Math.Abs(Math.Log(x(j) / psi))).First()
+            Dim expected As Double = 0.00001 * integral(x(i), theta(x(i))) / integral(x(0), 0.4)
+            Assert.InRange(k(i), expected * 0.99, expected * 1.01)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ImperialSoilCurvesFollowTheirOwnEquations()
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        soil.SoilUnit = GeneralDEF.UNIT_TYPE.IMPERIAL
+        soil.SeepSoilFX.af = 200 : soil.SeepSoilFX.hr = ThermalHelper.THERM_HR_IMPERIAL
+        soil.SoilSettings_SVFlux.swccMethod = SWCC.SWCC_METHOD.PeltatraAndXing
+        Dim x As New List(Of Double), y As New List(Of Double)
+        SYMENIAGraphRoutines.Seep_Digi_SWCC_Total(soil, SWCC.SWCC_METHOD.PeltatraAndXing, x, y, "", 0, 0, 0, 0, 0, 100, False, ModelOf(GeneralDEF.UNIT_TYPE.IMPERIAL))
+        Assert.Equal(100, x.Count)
+        For i As Integer = 0 To x.Count - 1
+            Assert.Equal(0.4 * ThermalHelper.genu_1(x(i), 200, 2, 1, ThermalHelper.THERM_HR_IMPERIAL, GeneralDEF.UNIT_TYPE.IMPERIAL), y(i), 10)
+        Next
+        ' Bimodal W 0.6 of (200 psf, 3, 1) and 0.4 of (20000 psf, 2, 1), both ending at 10^6 kPa in psf.
+        With soil.SeepSoilFB
+            .afb = 200 : .nfb = 3 : .mfb = 1 : .jfb = 20000 : .kfb = 2 : .lfb = 1 : .FBS = 0.6
+        End With
+        SYMENIAGraphRoutines.Seep_Digi_SWCC_Total(soil, SWCC.SWCC_METHOD.PeltatraBimodal, x, y, "", 0, 0, 0, 0, 0, 100, False, ModelOf(GeneralDEF.UNIT_TYPE.IMPERIAL))
+        Dim hmax As Double = 1000000.0 * 20.885
+        For i As Integer = 0 To x.Count - 1
+            Assert.Equal(0.4 * (0.6 * FXp(x(i), 200, 3, 1, 62655, hmax) + 0.4 * FXp(x(i), 20000, 2, 1, 62655, hmax)), y(i), 5)
+        Next
+        ' Torres estimate of an imperial soil: its wilting point is its curve at 1500 kPa = 31327.5 psf.
+        Assert.True(MaterialFittingAndEstimation.SWCCMethods.Control_Peltatra_Torres(soil, ModelOf(GeneralDEF.UNIT_TYPE.IMPERIAL), ""))
+        Dim p = soil.SeepSoilFX
+        Assert.Equal(0.4 * FXp(31327.5, p.af, p.nf, p.mf, p.hr, hmax), p.Wilting_point, 4)
+    End Sub
+
+    <Fact>
+    Public Sub JohansenConductivityOfGitiranaBimodalAndLinearSoils()
+        Dim soil As OneSoil = SoilWithVolumeMass()
+        soil.Thermal = New Thermal(soil.SoilGUID, "S") With {.Quartz_Content = 0.5, .Soil_State = "Natural", .Soil_Gradation = "Fine"}
+        Dim n As Double = 0.8 / 1.8
+        Dim lSat As Double = 0.57 ^ n * (7.7 ^ 0.5 * 2 ^ 0.5) ^ (1 - n)
+        Dim lDry As Double = (0.137 * 1500 + 64.7) / (2700 - 0.947 * 1500)
+        soil.SeepSoilGF.Yb = 5 : soil.SeepSoilGF.agg = 0.02 : soil.SeepSoilGF.Yres = 500 : soil.SeepSoilGF.Sres = 0.1
+        With soil.SeepSoilFB
+            .afb = 2 : .nfb = 3 : .mfb = 1 : .jfb = 200 : .kfb = 2 : .lfb = 1 : .FBS = 0.6
+        End With
+        ' Linear: lab points (1, 0.40), (100, 0.20), (10^4, 0.05), straight in log10 ψ between them.
+        soil.SoilData.VoledUserSuction = New List(Of Double) From {100, 1, 10000}
+        soil.SoilData.VoledWater_Content = New List(Of Double) From {0.2, 0.4, 0.05}
+        Dim thetaS As Double = soil.SoilSettings_General.satVWC
+        Dim linear As Func(Of Double, Double) = Function(p) If(p <= 1, 0.4, If(p <= 100, 0.4 - 0.1 * Math.Log10(p), If(p <= 10000, 0.2 - 0.075 * (Math.Log10(p) - 2), 0.05))) / thetaS
+        Dim reduced As New Dictionary(Of SWCC.SWCC_METHOD, Func(Of Double, Double)) From {
+            {SWCC.SWCC_METHOD.GitiranaAndPeltatra, Function(p) GeneralCode.genu_15_vwc(p, 5, 0.02, 500, 0.1, 1)},
+            {SWCC.SWCC_METHOD.PeltatraBimodal, Function(p) 0.6 * FXp(p, 2, 3, 1, 3000) + 0.4 * FXp(p, 200, 2, 1, 3000)},
+            {SWCC.SWCC_METHOD.Linear, linear}}
+        For Each curve In reduced
+            soil.Thermal.Johansen_Fit_Type = curve.Key
+            Dim p1, p2, p3, p4 As Double
+            If curve.Key <> SWCC.SWCC_METHOD.Linear Then Assert.True(GeneralCode.Find_Param(curve.Key, soil, -1, False, p1, p2, p3, p4))
+            Dim x As New List(Of Double), y As New List(Of Double)
+            Assert.True(ThermalHelper.Digi_Thermal(p1, p2, p3, p4, x, y, soil) > 10)
+            Dim checkedPoints As Integer = 0
+            For i As Integer = 0 To x.Count - 1
+                If curve.Value(x(i)) < 0.1 Then Continue For
+                Assert.Equal((lSat - lDry) * (Math.Log10(curve.Value(x(i))) + 1) + lDry, y(i), 6)
+                checkedPoints += 1
+            Next
+            Assert.True(checkedPoints > 10, curve.Key.ToString())
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub BlackUnfrozenCurveOfAVanGenuchtenSoilKeepsItsResidual()
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        soil.SeepSoilVG.avg = 0.1 : soil.SeepSoilVG.nvg = 2 : soil.SeepSoilVG.mvg = 0.5 : soil.SeepSoilVG.Residual_VWC = 0.05
+        soil.UnfrozenWaterContent = New UnfrozenWaterContent(soil.SoilGUID, "S") With {.Unfrozen_Parameter = 1110}
+        If soil.UnfrozenWaterContent.Unfrozen_Black_PTF Is Nothing Then soil.UnfrozenWaterContent.Unfrozen_Black_PTF = New UnfrozenWaterBlack()
+        soil.UnfrozenWaterContent.Unfrozen_Black_PTF.Unfrozen_Fit_Type = SWCC.SWCC_METHOD.vanGenuchten
+        ' θ = θr + (θs − θr)/(1 + (a·1110|T|)^n)^m with θr 0.05.
+        Dim temps As New List(Of Double) From {-0.01, -0.05, -0.2, -1, -5}
+        soil.SoilData.frocTemperature = temps : soil.SoilData.frowTemperature = temps
+        soil.SoilData.frocUnfrozen_VWC = temps.ConvertAll(Function(t) 0.05 + 0.35 / (1 + (0.1 * 1110 * -t) ^ 2) ^ 0.5)
+        soil.SoilData.frowUnfrozen_VWC = soil.SoilData.frocUnfrozen_VWC
+        Assert.True(MaterialFittingAndEstimation.Unfrozen.Control_Unfrozen_Estimation(soil))
+        Assert.InRange(soil.UnfrozenWaterContent.Unfrozen_Black_PTF.Unfrozen_Estimated_Cooling_Error, 0.999, 1.0)
+    End Sub
+
+    <Fact>
+    Public Sub RawlsEstimateGivesAirEntryAndSlope()
+        Dim soil As OneSoil = SoilWithVolumeMass()
+        With soil.GrainsizeDistribution
+            .USDA_Percent_Clay = 0.2 : .USDA_Percent_Silt = 0.3 : .USDA_Percent_Sand = 0.5 : .USDA_Percent_Coarse = 0 : .Percent_Organic = 0.01
+        End With
+        Assert.True(MaterialFittingAndEstimation.SWCCMethods.Calc_SWCC_ESTIMATION(soil, Nothing, SWCCEstimation.SWCC_ESTIMATION.RAWLS_PTF))
+        Dim r = soil.SeepSWCCEstimationR
+        ' Brooks and Corey from Rawls and Brakensiek: the reduced curve is 1 up to hb and falls at
+        ' (1 − θr)·λ·ln 10 per log cycle just beyond it, so the tangent gives the AEV hb and that slope.
+        Dim hb As Double = r.Rawls_Bubbling_Press.Value, lambda As Double = r.Rawls_Lambda.Value
+        Dim pSand As Double = 50, pClay As Double = 20, por As Double = soil.SoilSettings_General.satVWC
+        Dim thetaR As Double = -0.018 + 0.0009 * pSand + 0.005 * pClay + 0.029 * por - 0.0002 * pClay ^ 2 - 0.001 * pSand * por - 0.0002 * pClay ^ 2 * por ^ 2 + 0.0003 * pClay ^ 2 * por - 0.002 * por ^ 2 * pClay
+        Assert.InRange(r.Rawls_AEV.Value, hb * 0.98, hb * 1.02)
+        Assert.InRange(r.Rawls_Max_Slope.Value, (1 - thetaR) * lambda * Math.Log(10) * 0.9, (1 - thetaR) * lambda * Math.Log(10))
+    End Sub
 End Class

@@ -1371,6 +1371,8 @@ Namespace SVSFEModels
             Dim minSuction, maxSuction As Double
             Dim isLog As Boolean = True
             GeneralCode.Get_FitEstimationLimits(theswccMethod, unitType, aSoil, minSuction, maxSuction, 0, isLog)
+            ' The Peltatra correction factor reaches 0 at 10^6 kPa, in the units the suctions are in.
+            Dim hmax As Double = If(unitType = GeneralDEF.UNIT_TYPE.IMPERIAL, GeneralDEF.UNITS.ConvertUnits("stress", False, 1000000.0), 1000000.0)
             If nPts < 2 Then nPts = GRAPH_PROPERTIES.Digitized_Points
             If minSuction <= 0 Then isLog = False
             For i As Integer = 0 To nPts - 1
@@ -1382,9 +1384,9 @@ Namespace SVSFEModels
                 End If
                 Dim vwc As Double
                 If theswccMethod = SWCC.SWCC_METHOD.PeltatraBimodal Then
-                    vwc = GeneralCode.SWCC_Bi(ms, thetaS, p8, p1, p2, p3, p5, p6, p7, p4)
+                    vwc = GeneralCode.SWCC_Bi(ms, thetaS, p8, p1, p2, p3, p5, p6, p7, p4, unitType)
                 Else
-                    vwc = GeneralCode.genu_vwc(ms, p1, p2, p3, p4, 1000000.0, theswccMethod, thetaS)
+                    vwc = GeneralCode.genu_vwc(ms, p1, p2, p3, p4, hmax, theswccMethod, thetaS)
                 End If
                 x_values.Add(ms)
                 y_values.Add(vwc)

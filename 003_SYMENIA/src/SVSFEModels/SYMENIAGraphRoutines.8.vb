@@ -422,7 +422,7 @@ Partial Public Class SYMENIAGraphRoutines
                     'residual vwc not needed as used residual suction
                     yslope = GeneralCode.Curve_4_Slope(i, Theta_S, p1, p2, p3)
                 Case Materials.SVFlux.SWCC.SWCC_METHOD.PeltatraBimodal
-                    yslope = GeneralCode.Curve_Slope_BI(i, Theta_S, s, p1, p2, p3, j, K, l)
+                    yslope = GeneralCode.Curve_Slope_BI(i, Theta_S, s, p1, p2, p3, j, K, l, unitType)
 
                 Case Materials.SVFlux.SWCC.SWCC_METHOD.GitiranaAndPeltatra
                     yslope = GeneralCode.Curve_8_Slope(i, p1, p2, p3, p4)

@@ -116,7 +116,7 @@ Namespace SVSFEModels
                         Dim m_2 As Double
                         Dim C_2 As Double
                         If GeneralCode.Find_Param(SWCC.SWCC_METHOD.PeltatraBimodal, aSoil, -1, False, a_1, n_1, m_1, sub_1_theta_s, a_2, n_2, m_2, C_2) Then
-                            theVWC = GeneralCode.SWCC_Bi(SA, thetas, m_2, a_1, n_1, m_1, sub_1_theta_s, a_2, n_2, C_2)
+                            theVWC = GeneralCode.SWCC_Bi(SA, thetas, m_2, a_1, n_1, m_1, sub_1_theta_s, a_2, n_2, C_2, aSoil.SoilUnit)
                             theStorage = GeneralCode.Curve_1_Slope(SA, thetas, a_1, n_1, m_1, C_2, SA_Min)
                             Return True
                         End If

@@ -771,15 +771,15 @@ SkipCalibrationCheck:
                 Case Materials.SVFlux.Permeability.PERM_METHOD.ModifiedCampbell
                     kr = (vwc(i) / thetaS) ^ aSoil.SeepPermeabilityMcamp.p
                 Case Materials.SVFlux.Permeability.PERM_METHOD.PeltatraAndXing
-                    ' Peltatra and Xing: integral of (θ(y) − θ(ψ))·θ'(y)/y from ψ to the dry end,
+                    ' Peltatra and Xing: integral of (θ(y) − θ(ψ))·θ'(y)/y² from ψ to the dry end,
                     ' over the same integral of (θ(y) − θs).
                     Dim num As Double = 0, den As Double = 0
                     For j As Integer = 0 To n - 2
                         Dim dTheta As Double = vwc(j) - vwc(j + 1)
                         Dim thetaMid As Double = 0.5 * (vwc(j) + vwc(j + 1))
                         Dim psiMid As Double = 0.5 * (suction(j) + suction(j + 1))
-                        If j >= i Then num += (vwc(i) - thetaMid) * dTheta / psiMid
-                        den += (thetaS - thetaMid) * dTheta / psiMid
+                        If j >= i Then num += (vwc(i) - thetaMid) * dTheta / psiMid ^ 2
+                        den += (thetaS - thetaMid) * dTheta / psiMid ^ 2
                     Next
                     kr = If(den > 0, num / den, 0)
                 Case Else

@@ -296,9 +296,9 @@ Partial Public Class SYMENIAOutputSettings
 
     Public Shared Function Add_PlotVarLegend(ByRef svDataSource As SYMENIAFrontEndModelSource) As Boolean
 
-        ' Only SVFLUX models get a variable legend. The result is True only when a legend was
+        ' Only FlexPDE models get a variable legend. The result is True only when a legend was
         ' actually added, which is how AutoAdd_DefaultPlots decides to raise blnPlotsAdded.
-        If svDataSource.CurrentSolver <> GlobalSettings.SYMENIA_SOFTWARE.SVFLUX Then Return False
+        If svDataSource.CurrentSolver <> GlobalSettings.SOLVER.FlexPDE Then Return False
 
         For index As Integer = 0 To svDataSource.OutputSettings.PlotSettingList.Count - 1
             Dim aPlot As PLOT_SETTINGS = svDataSource.OutputSettings.PlotSettingList.Item(index)
@@ -334,14 +334,14 @@ Partial Public Class SYMENIAOutputSettings
         'does not exist
         Add_PlotModelProperties(svDataSource)
         ' This returns the last list entry after the add call. Add_PlotModelProperties adds
-        ' nothing when the current solver is not SVFLUX.
+        ' nothing when the current solver is not FlexPDE.
         Return svDataSource.OutputSettings.PlotSettingList.Item(svDataSource.OutputSettings.PlotSettingList.Count - 1)
 
     End Function
 
     Public Shared Sub Add_PlotModelProperties(svDataSource As SYMENIAFrontEndModelSource)
 
-        If svDataSource.CurrentSolver <> GlobalSettings.SYMENIA_SOFTWARE.SVFLUX Then Exit Sub
+        If svDataSource.CurrentSolver <> GlobalSettings.SOLVER.FlexPDE Then Exit Sub
 
         For index As Integer = 0 To svDataSource.OutputSettings.PlotSettingList.Count - 1
             Dim aPlot As PLOT_SETTINGS = svDataSource.OutputSettings.PlotSettingList.Item(index)

@@ -1076,8 +1076,8 @@ Namespace SVSFEModels
 							Return False
 						End If
 					End If
-				ElseIf objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.NA Then
-					' With solver NA, history plots leave out the variables GetVariableIsInitial
+				ElseIf objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.FlexPDE Then
+					' With FlexPDE, history plots leave out the variables GetVariableIsInitial
 					' flags.
 					If theTypeIndex = GeneralDEF.PLOT_INDEX.HISTORY AndAlso GetVariableIsInitial(thesoftwareID, strVar) Then Return False
 				End If
@@ -1114,8 +1114,8 @@ Namespace SVSFEModels
 					For Each aVariable In theIndicesDict.Values
 						If Check_aVariable(thesoftwareID, objSYMENIAModel.svFEModelDataSource, aVariable.Variable_Viewed, False, False, "", "") Then
 							' Each variable carries one flag per solver: Fehm for FEHM, SVCore for
-							' GP and FlexPDE for NA. Any other solver adds nothing.
-							If (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.FEHM AndAlso aVariable.Fehm = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.GP AndAlso aVariable.SVCore = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.NA AndAlso aVariable.FlexPDE = True) Then
+							' GP and FlexPDE for FlexPDE. Any other solver adds nothing.
+							If (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.FEHM AndAlso aVariable.Fehm = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.GP AndAlso aVariable.SVCore = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.FlexPDE AndAlso aVariable.FlexPDE = True) Then
 								If CheckVariableSelectionType(thesoftwareID, objSYMENIAModel, theTypeIndex, thePlotType, theVariableSelectionType, aVariable.Variable_Viewed) Then
 									theVars.Add(aVariable.Variable_Viewed)
 									If Not IsNothing(theDescs) Then theDescs.Add(aVariable.Description)
@@ -1131,7 +1131,7 @@ Namespace SVSFEModels
 
 					For Each aVariable In theIndicesDict.Values
 						If Check_aVariable(thesoftwareID, objSYMENIAModel.svFEModelDataSource, aVariable.Variable_Viewed, False, False, "", "") Then
-							If (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.FEHM AndAlso aVariable.Fehm = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.GP AndAlso aVariable.SVCore = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.NA AndAlso aVariable.FlexPDE = True) Then
+							If (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.FEHM AndAlso aVariable.Fehm = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.GP AndAlso aVariable.SVCore = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.FlexPDE AndAlso aVariable.FlexPDE = True) Then
 								If CheckVariableSelectionType(thesoftwareID, objSYMENIAModel, theTypeIndex, thePlotType, theVariableSelectionType, aVariable.Variable_Viewed) Then
 									theVars.Add(aVariable.Variable_Viewed)
 									If Not IsNothing(theDescs) Then theDescs.Add(aVariable.Description)
@@ -1147,7 +1147,7 @@ Namespace SVSFEModels
 
 					For Each aVariable In theIndicesDict.Values
 						If Check_aVariable(thesoftwareID, objSYMENIAModel.svFEModelDataSource, aVariable.Variable_Viewed, False, False, "", "") Then
-							If (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.FEHM AndAlso aVariable.Fehm = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.GP AndAlso aVariable.SVCore = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.NA AndAlso aVariable.FlexPDE = True) Then
+							If (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.FEHM AndAlso aVariable.Fehm = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.GP AndAlso aVariable.SVCore = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.FlexPDE AndAlso aVariable.FlexPDE = True) Then
 								If CheckVariableSelectionType(thesoftwareID, objSYMENIAModel, theTypeIndex, thePlotType, theVariableSelectionType, aVariable.Variable_Viewed) Then
 									' SVFlux variables flagged RequiredHeat are left out unless
 									' SVHeat is coupled into the model.
@@ -1167,7 +1167,7 @@ Namespace SVSFEModels
 
 					For Each aVariable In theIndicesDict.Values
 						If Check_aVariable(thesoftwareID, objSYMENIAModel.svFEModelDataSource, aVariable.Variable_Viewed, False, False, "", "") Then
-							If (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.FEHM AndAlso aVariable.Fehm = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.GP AndAlso aVariable.SVCore = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.NA AndAlso aVariable.FlexPDE = True) Then
+							If (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.FEHM AndAlso aVariable.Fehm = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.GP AndAlso aVariable.SVCore = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.FlexPDE AndAlso aVariable.FlexPDE = True) Then
 								If CheckVariableSelectionType(thesoftwareID, objSYMENIAModel, theTypeIndex, thePlotType, theVariableSelectionType, aVariable.Variable_Viewed) Then
 									theVars.Add(aVariable.Variable_Viewed)
 									If Not IsNothing(theDescs) Then theDescs.Add(aVariable.Description)
@@ -1183,7 +1183,7 @@ Namespace SVSFEModels
 
 					For Each aVariable In theIndicesDict.Values
 						If Check_aVariable(thesoftwareID, objSYMENIAModel.svFEModelDataSource, aVariable.Variable_Viewed, False, False, "", "") Then
-							If (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.FEHM AndAlso aVariable.Fehm = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.GP AndAlso aVariable.SVCore = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.NA AndAlso aVariable.FlexPDE = True) Then
+							If (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.FEHM AndAlso aVariable.Fehm = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.GP AndAlso aVariable.SVCore = True) OrElse (objSYMENIAModel.SelectedSolver = GlobalSettings.SOLVER.FlexPDE AndAlso aVariable.FlexPDE = True) Then
 								If CheckVariableSelectionType(thesoftwareID, objSYMENIAModel, theTypeIndex, thePlotType, theVariableSelectionType, aVariable.Variable_Viewed) Then
 									theVars.Add(aVariable.Variable_Viewed)
 									If Not IsNothing(theDescs) Then theDescs.Add(aVariable.Description)

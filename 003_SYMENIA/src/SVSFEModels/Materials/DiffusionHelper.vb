@@ -259,6 +259,8 @@ Namespace SVSFEModels.Materials
       suc_res = p3
      Case SYMENIA.SVSFEModels.Materials.SVFlux.SWCC.SWCC_METHOD.Gardner
       suc_res = p3
+     Case SYMENIA.SVSFEModels.Materials.SVFlux.SWCC.SWCC_METHOD.GitiranaAndPeltatra, SYMENIA.SVSFEModels.Materials.SVFlux.SWCC.SWCC_METHOD.PeltatraBimodal, SYMENIA.SVSFEModels.Materials.SVFlux.SWCC.SWCC_METHOD.Linear
+      ' genu reads these curves whole; suc_res follows the suction below.
      Case Else
       MessageBox.Show("Not support selected SWCC Fitting method.")
     End Select
@@ -276,7 +278,7 @@ Namespace SVSFEModels.Materials
      suc_res = suction
     End If
 
-    nc = GeneralCode.genu(suc_res, p1, p2, p3, p4, nc_max, swccMethod) * Theta_S 'changed total suction to matric suction
+    nc = GeneralCode.genu(suc_res, p1, p2, p3, p4, nc_max, swccMethod, aSoil) * Theta_S 'changed total suction to matric suction
 
     ' The normalisation needs both water contents to be positive. Otherwise nc_plot keeps its
     ' value from an earlier pass, which is 0 on the first pass.

@@ -327,11 +327,12 @@ Namespace SVSFEModels
         End Function
 
         ''' <summary>
-        ''' Bimodal Peltatra water content: θs × (W·F(a1,n1,m1) + (1 − W)·F(a2,n2,m2)) × C(hr).
+        ''' Bimodal Peltatra water content: θs × (W·F(a1,n1,m1) + (1 − W)·F(a2,n2,m2)) × C(hr),
+        ''' C reaching 0 at 10^6 kPa in the given units.
         ''' </summary>
         Public Function SWCC_Bi(ByVal ms As Double, ByVal thetaS As Double, ByVal W As Double, ByVal a1 As Double, ByVal n1 As Double, ByVal m1 As Double,
-                                ByVal a2 As Double, ByVal n2 As Double, ByVal m2 As Double, ByVal hr As Double) As Double
-            Dim hmax As Double = 1000000.0
+                                ByVal a2 As Double, ByVal n2 As Double, ByVal m2 As Double, ByVal hr As Double, Optional ByVal unitType As GeneralDEF.UNIT_TYPE = GeneralDEF.UNIT_TYPE.METRIC) As Double
+            Dim hmax As Double = If(unitType = GeneralDEF.UNIT_TYPE.IMPERIAL, GeneralDEF.UNITS.ConvertUnits("stress", False, 1000000.0), 1000000.0)
             Dim f1 As Double = genu_1(ms, a1, n1, m1, hr, hmax)
             Dim f2 As Double = genu_1(ms, a2, n2, m2, hr, hmax)
             Return thetaS * (W * f1 + (1 - W) * f2)
@@ -340,9 +341,13 @@ Namespace SVSFEModels
         ''' <summary>
         ''' Reduced (normalized) water content used by the SWCC curve fits, by method. p4 is hr and
         ''' p5 the suction at zero water content for Peltatra and Xing; for the other methods p4 is
-        ''' the reduced residual water content.
+        ''' the reduced residual water content. Gitirana and Peltatra takes the parameters in
+        ''' Find_Param's order. With the soil given, the bimodal curve is the soil's own (SWCC_Bi)
+        ''' and the linear curve the one through its laboratory points (Digi_SWCC_Linear); without
+        ''' it, the bimodal fit's sub-curve a, n, m, hr, hmax.
         ''' </summary>
-        Public Function genu(ByVal ms As Double, ByVal p1 As Double, ByVal p2 As Double, ByVal p3 As Double, ByVal p4 As Double, ByVal p5 As Double, ByVal theswccMethod As SWCC.SWCC_METHOD) As Double
+        Public Function genu(ByVal ms As Double, ByVal p1 As Double, ByVal p2 As Double, ByVal p3 As Double, ByVal p4 As Double, ByVal p5 As Double, ByVal theswccMethod As SWCC.SWCC_METHOD,
+                             Optional ByVal aSoil As OneSoil = Nothing) As Double
             Select Case theswccMethod
                 Case SWCC.SWCC_METHOD.PeltatraAndXing, SWCC.SWCC_METHOD.PEF
                     Return genu_1(ms, p1, p2, p3, p4, p5)
@@ -356,10 +361,21 @@ Namespace SVSFEModels
                     Return genu_5_vwc(ms, p1, p2, p4, 1)
                 Case SWCC.SWCC_METHOD.BrooksAndCorey
                     Return genu_12(ms, p1, p2, p3)
-                Case Else
-                    MessageBox.Show(GlobalSettings.Language.Translate("WrongCurveIndex", Nothing, Nothing, Nothing, Nothing, Nothing), "genu", MessageBoxButtons.OK, MessageBoxIcon.Hand)
-                    Return 0
+                Case SWCC.SWCC_METHOD.GitiranaAndPeltatra
+                    Return genu_15(ms, p1, p3, p4, p2)
+                Case SWCC.SWCC_METHOD.PeltatraBimodal
+                    Dim a1, n1, m1, a2, n2, m2, W, hr As Double
+                    If aSoil IsNot Nothing AndAlso Find_Param(theswccMethod, aSoil, -1, False, a1, n1, m1, a2, n2, m2, W, hr) Then Return SWCC_Bi(ms, 1, W, a1, n1, m1, a2, n2, m2, hr, aSoil.SoilUnit)
+                    Return genu_1(ms, p1, p2, p3, p4, p5)
+                Case SWCC.SWCC_METHOD.Linear
+                    If aSoil IsNot Nothing AndAlso aSoil.SoilData IsNot Nothing AndAlso aSoil.SoilData.VoledUserSuction IsNot Nothing AndAlso aSoil.SoilData.VoledWater_Content IsNot Nothing AndAlso aSoil.SoilSettings_General.satVWC > 0 Then
+                        Dim x As List(Of Double) = Nothing, y As List(Of Double) = Nothing
+                        Dim n As Integer = SYMENIAGraphRoutines.Digi_SWCC_Linear(aSoil, aSoil.SoilData.VoledUserSuction, aSoil.SoilData.VoledWater_Content, x, y)
+                        Return InterpolateOnCurve(n, x, y, ms, True) / aSoil.SoilSettings_General.satVWC
+                    End If
             End Select
+            MessageBox.Show(GlobalSettings.Language.Translate("WrongCurveIndex", Nothing, Nothing, Nothing, Nothing, Nothing), "genu", MessageBoxButtons.OK, MessageBoxIcon.Hand)
+            Return 0
         End Function
 
         ''' <summary>Negative derivative of genu with respect to p1 (the fit moves against it).</summary>
@@ -539,9 +555,9 @@ Namespace SVSFEModels
             Return -Deriv(Function(v) genu_15_vwc(v, psiB, a, psiRes, sRes, 1.0), ms)
         End Function
 
-        Public Function Curve_Slope_BI(ByVal ms As Double, ByVal thetaS As Double, ByVal W As Double, ByVal a1 As Double, ByVal n1 As Double, ByVal m1 As Double, ByVal a2 As Double, ByVal n2 As Double, ByVal m2 As Double) As Double
-            Dim hr As Double = ThermalHelper.THERM_HR
-            Return -Deriv(Function(v) SWCC_Bi(v, thetaS, W, a1, n1, m1, a2, n2, m2, hr), ms)
+        Public Function Curve_Slope_BI(ByVal ms As Double, ByVal thetaS As Double, ByVal W As Double, ByVal a1 As Double, ByVal n1 As Double, ByVal m1 As Double, ByVal a2 As Double, ByVal n2 As Double, ByVal m2 As Double, Optional ByVal unitType As GeneralDEF.UNIT_TYPE = GeneralDEF.UNIT_TYPE.METRIC) As Double
+            Dim hr As Double = If(unitType = GeneralDEF.UNIT_TYPE.IMPERIAL, ThermalHelper.THERM_HR_IMPERIAL, ThermalHelper.THERM_HR)
+            Return -Deriv(Function(v) SWCC_Bi(v, thetaS, W, a1, n1, m1, a2, n2, m2, hr, unitType), ms)
         End Function
 
 #End Region
@@ -763,8 +779,8 @@ Namespace SVSFEModels
         ''' <summary>
         ''' Air entry construction on a digitized curve (x suction, y water content): the tangent
         ''' at the steepest point in log10(suction) meets the saturated line y(max) at the air entry
-        ''' value and the residual line y(min) at the residual suction. False with fewer than 3
-        ''' points or a flat curve.
+        ''' value and the residual line y(min) at the residual suction; IntersectPoint is that
+        ''' residual point, the tangent's other end. False with fewer than 3 points or a flat curve.
         ''' </summary>
         Public Function Determine_AirEntry_Generic(ByVal n As Integer, ByVal x As List(Of Double), ByVal y As List(Of Double), ByRef AEV As Double,
                                                    ByRef residualSuction As Double, ByRef residualVWC As Double, ByRef maxSlope As Double,
@@ -795,8 +811,8 @@ Namespace SVSFEModels
             residualVWC = yMin
             maxSlope = Abs(bestSlope)
             IntersectPoint = New CalroTec.Geometry.SIMPLE_2D_POINT_D()
-            IntersectPoint.X = AEV
-            IntersectPoint.Y = yMax
+            IntersectPoint.X = residualSuction
+            IntersectPoint.Y = residualVWC
             Return True
         End Function
 
@@ -985,7 +1001,7 @@ Namespace SVSFEModels
                 Select Case theswccMethod
                     Case SWCC.SWCC_METHOD.PeltatraAndXing : calc = genu_1_vwc(psi, p(0), p(1), p(2), p(3), hmax, thetaS)
                     Case SWCC.SWCC_METHOD.vanGenuchten : calc = genu_2_vwc(psi, p(0), p(1), p(2), thetaR, thetaS)
-                    Case SWCC.SWCC_METHOD.PeltatraBimodal : calc = SWCC_Bi(psi, thetaS, p(6), p(0), p(1), p(2), p(3), p(4), p(5), p(7))
+                    Case SWCC.SWCC_METHOD.PeltatraBimodal : calc = SWCC_Bi(psi, thetaS, p(6), p(0), p(1), p(2), p(3), p(4), p(5), p(7), aSoil.SoilUnit)
                     Case SWCC.SWCC_METHOD.GitiranaAndPeltatra : calc = genu_15_vwc(psi, p(0), p(1), p(2), p(3), thetaS)
                     Case Else : calc = genu_vwc(psi, p(0), p(1), thetaR, 0, 0, theswccMethod, thetaS)
                 End Select
@@ -1417,38 +1433,53 @@ Namespace SVSFEModels
 
 #Region "SWCC points from fitted parameters"
 
-        ''' <summary>Digitized Peltatra and Xing curve (log-spaced suctions from 0.01 to 10^6) for the tangent constructions.</summary>
-        Private Sub DigitizeFX(ByVal a As Double, ByVal n As Double, ByVal m As Double, ByVal hr As Double, ByVal xs As List(Of Double), ByVal ys As List(Of Double))
+        ''' <summary>
+        ''' Digitized Peltatra and Xing curve (log-spaced suctions from 0.01 to sig, the suction
+        ''' where it reaches 0, in the caller's units) for the tangent constructions.
+        ''' </summary>
+        Private Sub DigitizeFX(ByVal a As Double, ByVal n As Double, ByVal m As Double, ByVal hr As Double, ByVal sig As Double, ByVal xs As List(Of Double), ByVal ys As List(Of Double))
             For i As Integer = 0 To 400
-                Dim psi As Double = 10 ^ (-2 + 8.0 * i / 400)
+                Dim psi As Double = 10 ^ (-2 + (Log10(sig) + 2) * i / 400)
                 xs.Add(psi)
-                ys.Add(genu_1(psi, a, n, m, hr, 1000000.0))
+                ys.Add(genu_1(psi, a, n, m, hr, sig))
             Next
         End Sub
 
         ''' <summary>Residual volumetric water content of a Peltatra and Xing curve (tangent construction).</summary>
         Public Function Determine_Theta_r(ByVal satVWC As Double, ByVal a As Double, ByVal n As Double, ByVal m As Double, ByVal hr As Double, ByVal sig As Double, Optional ByVal title As String = "") As Double
             Dim xs As New List(Of Double), ys As New List(Of Double)
-            DigitizeFX(a, n, m, hr, xs, ys)
+            DigitizeFX(a, n, m, hr, sig, xs, ys)
             Dim aev, resSuction, resVWC, slope As Double
             If Not Determine_AirEntry_Generic(xs.Count, xs, ys, aev, resSuction, resVWC, slope) Then Return 0
-            Return satVWC * genu_1(resSuction, a, n, m, hr, 1000000.0)
+            Return satVWC * genu_1(resSuction, a, n, m, hr, sig)
         End Function
 
-        ''' <summary>Air entry value of a Peltatra and Xing curve (tangent construction).</summary>
+        ''' <summary>
+        ''' Air entry value of a Peltatra and Xing curve (tangent construction); mseopt receives
+        ''' the tangent's slope (reduced water content per log10 cycle), sngError the reduced
+        ''' residual water content and nPts the number of points digitized.
+        ''' </summary>
         Public Function Determine_AirEntry(ByVal a As Double, ByVal n As Double, ByVal m As Double, ByVal hr As Double, ByVal sig As Double,
-                                           Optional ByVal mseopt As Object = Nothing, Optional ByVal sngError As Object = Nothing, Optional ByVal nPts As Object = Nothing,
+                                           Optional ByRef mseopt As Double = 0, Optional ByRef sngError As Double = 0, Optional ByRef nPts As Integer = 0,
                                            Optional ByVal aSoil As OneSoil = Nothing, Optional ByVal title As String = "") As Double
             Dim xs As New List(Of Double), ys As New List(Of Double)
-            DigitizeFX(a, n, m, hr, xs, ys)
+            DigitizeFX(a, n, m, hr, sig, xs, ys)
+            nPts = xs.Count
             Dim aev, resSuction, resVWC, slope As Double
             If Not Determine_AirEntry_Generic(xs.Count, xs, ys, aev, resSuction, resVWC, slope) Then Return 0
+            mseopt = slope
+            sngError = resVWC
             Return aev
         End Function
 
-        ''' <summary>Volumetric water content of a Peltatra and Xing curve at 1500 kPa (wilting point).</summary>
-        Public Function Determine_WiltingPoint(ByVal satVWC As Double, ByVal a As Double, ByVal n As Double, ByVal m As Double, ByVal hr As Double, ByVal sig As Double) As Double
-            Return satVWC * genu_1(1500.0, a, n, m, hr, 1000000.0)
+        ''' <summary>
+        ''' Volumetric water content of a Peltatra and Xing curve reaching 0 at sig, at 1500 kPa
+        ''' (wilting point; in psf for imperial units).
+        ''' </summary>
+        Public Function Determine_WiltingPoint(ByVal satVWC As Double, ByVal a As Double, ByVal n As Double, ByVal m As Double, ByVal hr As Double, ByVal sig As Double,
+                                               Optional ByVal unitType As GeneralDEF.UNIT_TYPE = GeneralDEF.UNIT_TYPE.METRIC) As Double
+            Dim wp As Double = If(unitType = GeneralDEF.UNIT_TYPE.IMPERIAL, GeneralDEF.UNITS.ConvertUnits("stress", False, 1500.0), 1500.0)
+            Return satVWC * genu_1(wp, a, n, m, hr, sig)
         End Function
 
         ''' <summary>Reduced Gitirana and Peltatra curve (psi_b, psi_res, S_res, a) fitted by Curve_Fit_15.</summary>

@@ -432,7 +432,7 @@ Namespace SVSFEModels.Materials
 
                 Dim rPorosity = dict("porosity")
 
-                Dim rWater_Cont As Double
+                Dim rWater_Cont As Double = dict("watercontent")
                 Dim rBubbling_Pressure As Double
                 Dim rLambda As Double
                 Dim rResidual_VWC As Double

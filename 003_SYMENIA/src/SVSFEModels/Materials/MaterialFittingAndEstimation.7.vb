@@ -146,7 +146,7 @@ Namespace SVSFEModels.Materials
                           wp_live, nPts, True, nIterations, dblAEV, dblResidual_VWC, aSoil)
                     ' The wilting point comes from the final parameters and pWC, after the stored
                     ' fit is complete.
-                    aSoil.SeepSoilFX.Wilting_point = Determine_WiltingPoint(aSoil.SoilSettings_General.satVWC, aStart, tmpAEV, slopeDeriv, tmpGTD, pWC)
+                    aSoil.SeepSoilFX.Wilting_point = Determine_WiltingPoint(aSoil.SoilSettings_General.satVWC, aStart, tmpAEV, slopeDeriv, tmpGTD, pWC, objSYMENIAModel.svFEModelDataSource.GlobalModelSettings.UnitType)
                 Else
                     Return 0
                 End If

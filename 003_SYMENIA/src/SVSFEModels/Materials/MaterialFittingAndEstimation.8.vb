@@ -440,7 +440,7 @@ Namespace SVSFEModels.Materials
 
                     ' Uses the same parameters and sig as the residual, and is written after
                     ' Put_Peltatra.
-                    Dim wpCalc As Double = Determine_WiltingPoint(aSoil.SoilSettings_General.satVWC, af, nf, mf, aDefault_HP, sig)
+                    Dim wpCalc As Double = Determine_WiltingPoint(aSoil.SoilSettings_General.satVWC, af, nf, mf, aDefault_HP, sig, unit_type)
                     aSoil.SeepSoilFX.Wilting_point = wpCalc
 
                     Return True
@@ -581,7 +581,7 @@ Namespace SVSFEModels.Materials
 
                     Put_Peltatra(True, af, nf, mf, aDefault_HP, aResidual_VWC, Double.MinValue, True, mref, aAirEntry, mseopt, aSoil)
 
-                    Dim wpCalc As Double = Determine_WiltingPoint(aSoil.SoilSettings_General.satVWC, af, nf, mf, aDefault_HP, sig)
+                    Dim wpCalc As Double = Determine_WiltingPoint(aSoil.SoilSettings_General.satVWC, af, nf, mf, aDefault_HP, sig, unit_type)
                     aSoil.SeepSoilFX.Wilting_point = wpCalc
 
                     Return True

@@ -493,7 +493,7 @@ Public Class ThermalHelper
         ' num starts at 1 and stops below 100, so at most 99 points are produced whatever
         ' nMaxSteps is.
         While (curSuction <= fMax And num < 100)
-            coea = GeneralCode.genu(curSuction, p1, p2, p3, p4, fMax, curSoil.Thermal.Johansen_Fit_Type)
+            coea = GeneralCode.genu(curSuction, p1, p2, p3, p4, fMax, curSoil.Thermal.Johansen_Fit_Type, curSoil)
 
             ' Below 0.1 the curve runs straight in log suction, from the last point computed at
             ' 0.1 or above to dLambdaDry at fMax. This needs such an earlier point: if the first

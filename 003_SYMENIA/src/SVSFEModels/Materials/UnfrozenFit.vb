@@ -43,11 +43,17 @@ Namespace SVSFEModels.Materials
             If curSoil Is Nothing OrElse curSoil.UnfrozenWaterContent Is Nothing OrElse curSoil.UnfrozenWaterContent.Unfrozen_Black_PTF Is Nothing Then Return 0
             Dim swccMethod As SVFlux.SWCC.SWCC_METHOD = curSoil.UnfrozenWaterContent.Unfrozen_Black_PTF.Unfrozen_Fit_Type
             Dim pParam As Double = curSoil.UnfrozenWaterContent.Unfrozen_Parameter
-            Dim thetaS, p1, p2, p3, p4 As Double
+            Dim thetaS, thetaR, p1, p2, p3, p4 As Double
             If Not GeneralCode.Get_Theta_S(curSoil, False, thetaS) OrElse Not GeneralCode.Find_Param(swccMethod, curSoil, -1, False, p1, p2, p3, p4) OrElse pParam <= 0 Then
                 ErrMessage = "SWCC fit parameters are missing for " & curSoil.SoilName
                 Return 0
             End If
+            ' genu_vwc takes θr after the method's parameters: fourth for van Genuchten, third for the two-parameter curves.
+            GeneralCode.Get_ResidualVWC(swccMethod, curSoil, False, -1, False, thetaR)
+            Select Case swccMethod
+                Case SVFlux.SWCC.SWCC_METHOD.vanGenuchten : p4 = thetaR
+                Case SVFlux.SWCC.SWCC_METHOD.vanGenuchtenAndMualem, SVFlux.SWCC.SWCC_METHOD.Burdine, SVFlux.SWCC.SWCC_METHOD.Gardner, SVFlux.SWCC.SWCC_METHOD.BrooksAndCorey : p3 = thetaR
+            End Select
             Dim n As Integer = SYMENIAGraphRoutines.GRAPH_PROPERTIES.CurveFit_Points
             Dim lMin As Double = Math.Log10(SYMENIAGraphRoutines.GRAPH_PROPERTIES.Suction_Min)
             Dim lMax As Double = Math.Log10(SYMENIAGraphRoutines.GRAPH_PROPERTIES.Suction_Max)

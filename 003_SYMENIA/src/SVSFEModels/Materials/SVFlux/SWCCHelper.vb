@@ -547,7 +547,7 @@ Namespace SVSFEModels.Materials.SVFlux
                         sat_term = aSoil.SoilSettings_General.satVWC
 
                         vwc_calced = genu_vwc(lVWC, d_a, d_n, d_m, theta_s, higherLimitVWC_Calc, SWCC.SWCC_METHOD.PeltatraBimodal, sat_term)
-                        CalculateSaturation_SWCCFB = SWCC_Bi(suction, sat_term, weight, d_a, d_n, d_m, w_a, w_n, w_m, theta_s) / vwc_calced
+                        CalculateSaturation_SWCCFB = SWCC_Bi(suction, sat_term, weight, d_a, d_n, d_m, w_a, w_n, w_m, theta_s, unitType) / vwc_calced
                     End If
                 End If
             End If

@@ -139,7 +139,7 @@ Namespace SVSFEModels.Materials.SVHeat
                         ' This check uses the soil's own SWCC method rather than theswccMethod, so
                         ' a bimodal soil takes this path whatever method is passed.
                         If currentSoil.SoilSettings_SVFlux.swccMethod = SVFlux.SWCC.SWCC_METHOD.PeltatraBimodal Then
-                            result = GeneralCode.SWCC_Bi(suction, thetaS, param7, param1, param2, param3, param4, param5, param6, param8)
+                            result = GeneralCode.SWCC_Bi(suction, thetaS, param7, param1, param2, param3, param4, param5, param6, param8, currentSoil.SoilUnit)
                         Else
                             Select Case theswccMethod
                                 Case SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing
