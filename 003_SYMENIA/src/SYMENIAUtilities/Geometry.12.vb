@@ -201,15 +201,16 @@ Namespace SYMENIAUtilities
         End Function
 
         ''' <summary>
-        ''' True when some region other than skipRegionIndex holds the point. boxList holds one
-        ''' plan bounding box per region (same index) for a quick reject; a shorter list skips it.
+        ''' True when some region other than skipRegionIndex holds the point, its edges included (a
+        ''' probe along a shared edge lies on them). boxList holds one plan bounding box per region
+        ''' (same index) for a quick reject; a shorter list skips it.
         ''' </summary>
         Public Shared Function PointInsideRegions(systemType As SYSTEM_TYPE, RegionInfoList As ArrayList, x As Double, y As Double, boxList As List(Of BoundingBox2d), skipRegionIndex As Integer, surfaceIndex As Integer) As Boolean
             For r As Integer = 0 To RegionInfoList.Count - 1
                 If r = skipRegionIndex Then Continue For
                 If boxList IsNot Nothing AndAlso r < boxList.Count AndAlso
                    (x < boxList(r).MinX OrElse x > boxList(r).MaxX OrElse y < boxList(r).MinY OrElse y > boxList(r).MaxY) Then Continue For
-                If PointInsideCurrentRegion(systemType, RegionInfoList, r, surfaceIndex, x, y) Then Return True
+                If PointInsideCurrentRegion(systemType, RegionInfoList, r, surfaceIndex, x, y, True) Then Return True
             Next
             Return False
         End Function

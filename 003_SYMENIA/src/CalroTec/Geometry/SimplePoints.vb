@@ -63,6 +63,32 @@ Namespace CalroTec.Geometry
         <XmlAttribute> Public X As Double
         <XmlAttribute> Public Y As Double
         <XmlIgnore> Public SELECTED As Boolean
+        ''' <summary>
+        ''' Older model files hold a point as child elements x, y (and z, Key): these read them and
+        ''' are never written.
+        ''' </summary>
+        <XmlElement("x")> Public Property ElementX As Double
+            Get
+                Return X
+            End Get
+            Set(value As Double)
+                X = value
+            End Set
+        End Property
+        <XmlElement("y")> Public Property ElementY As Double
+            Get
+                Return Y
+            End Get
+            Set(value As Double)
+                Y = value
+            End Set
+        End Property
+        Public Function ShouldSerializeElementX() As Boolean
+            Return False
+        End Function
+        Public Function ShouldSerializeElementY() As Boolean
+            Return False
+        End Function
 
         Public Sub New(x As Double, y As Double)
             Me.X = x

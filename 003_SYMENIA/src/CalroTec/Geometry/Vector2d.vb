@@ -225,6 +225,52 @@ Public Class Vector2d
         End Set
     End Property
 
+    ''' <summary>
+    ''' Older model files hold a point as child elements x, y, z and Key: these read them (z has no
+    ''' place here) and are never written.
+    ''' </summary>
+    <XmlElement("x")>
+    Public Property ElementX As Double
+        Get
+            Return X
+        End Get
+        Set(ByVal value As Double)
+            X = value
+        End Set
+    End Property
+
+    <XmlElement("y")>
+    Public Property ElementY As Double
+        Get
+            Return Y
+        End Get
+        Set(ByVal value As Double)
+            Y = value
+        End Set
+    End Property
+
+    <XmlElement("Key")>
+    Public Property ElementKey As String
+        Get
+            Return XMLKey
+        End Get
+        Set(ByVal value As String)
+            XMLKey = value
+        End Set
+    End Property
+
+    Public Function ShouldSerializeElementX() As Boolean
+        Return False
+    End Function
+
+    Public Function ShouldSerializeElementY() As Boolean
+        Return False
+    End Function
+
+    Public Function ShouldSerializeElementKey() As Boolean
+        Return False
+    End Function
+
     <XmlIgnore>
     Public Property Selected() As Boolean
         Get
