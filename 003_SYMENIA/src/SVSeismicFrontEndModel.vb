@@ -320,6 +320,7 @@ Public Class SVSeismicFrontEndModel
 
 			Dim exportAcuMesh As New SVCommon.Exporters.ExportDATFile(updateTitle, acuMeshDATFile.Zones)
 			exportAcuMesh.Write(acuMeshDATFileName)
+			Return True
 
 		End If
 

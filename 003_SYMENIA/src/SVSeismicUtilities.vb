@@ -308,6 +308,8 @@ Public Class SVSeismicUtilities
         ' The force values of each node come from its boundary conditions; nodes without force
         ' are left out.
         For i As Integer = 1 To nodeList.Count
+            ' GetSeismicFreedomPoint sets a force only where a code carries one, so each node starts from none.
+            Dx = 0 : Dy = 0 : Dz = 0
             GetSeismicFreedomPoint(SVDataSource, nodeList(i - 1), Ix, Iy, Iz, Dx, Dy, Dz, blnIsNRBoundary)
             If Dx <> 0 OrElse Dy <> 0 OrElse Dz <> 0 Then
                 loadNodes.Add(i)

@@ -5,38 +5,69 @@ Imports SYMENIA.SVSFEModels
 
 Public Class SeismicTests
 
-    <Fact>
-    Public Sub WritesTheSolverInputOfASmallModelAndRunsTheSolverStandIn()
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "SeismicTests_" & Guid.NewGuid().ToString("N"))
-        ' A 2D square of two triangles in one region of one soil.
+    ' A 10 x 5 seismic model of one region (outline corners keyed) on one soil, meshed into 7 nodes: the four corners and
+    ' the two bottom and top midpoints on the outline, the centre inside; six triangles around the centre. A dynamic
+    ' force Fx = 7 acts on the corner (10,5), node 4.
+    Private Shared Function NewModel(dir As String) As Model.LanroRenModel
         Dim fe As New SYMENIAFrontEndModelSource With {.SystemType = GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION}
+        fe.ModelProcessDetailsList.Add(GlobalSettings.SYMENIA_SOFTWARE.SVSEISMIC)
+        fe.GlobalModelSettings = New SVSFEModelSettings(fe.ModelProcessDetailsList)
         fe.GlobalModelSettings.Result_Files_Path = dir & "\"
         fe.GlobalModelSettings.ModelSettings.G0 = 10
-        Dim soil As New Materials.OneSoil(Guid.NewGuid()) With {.SoilIndex = 7}
-        fe.SoilInfoList.Add(soil)
-        fe.RegionInfoList.Add(New OneRegion With {.RegionID = 1, .RegionName = "Clay", .RegionSoilIndex = 7})
+        fe.SoilInfoList.Add(New Materials.OneSoil(Guid.NewGuid()) With {.SoilIndex = 7})
+        Dim region As New OneRegion With {.RegionID = 1, .RegionName = "Clay", .RegionSoilIndex = 7}
+        Dim outline As New OneRegionPolygon(fe)
+        For Each xy In {(0.0, 0.0), (10.0, 0.0), (10.0, 5.0), (0.0, 5.0)}
+            outline.AppendPoint(fe, xy.Item1, xy.Item2)
+        Next
+        region.PolygonList.Add(outline)
+        fe.RegionInfoList.Add(region)
+        Dim force As New GeneralDEF.BC_SEISMIC With {.BC_X_P = SVSBCSettings.BC_TYPE_SVSeismic.DYNAMIC_FORCE, .BCForce_X_P = 7}
+        force.AppliedPointSurfaceIDs.Add(0)
+        force.AppliedPointPointIDs.Add(outline.pVertex(2).Key)
+        fe.SVSEISMIC_BCs = New List(Of GeneralDEF.BC_SEISMIC) From {force}
         fe.obsaLorSource = New MeshingSource
-        fe.obsaLorSource.nodesList = {(0.0, 0.0), (10.0, 0.0), (10.0, 5.0), (0.0, 5.0)}.Select(Function(p) New MeshDEF.NODE_INFO With {.x = p.Item1, .y = p.Item2}).ToList()
-        fe.obsaLorSource.eleList = New List(Of MeshDEF.ELE_INFO) From {New MeshDEF.ELE_INFO With {.IDs = {0, 1, 2}}, New MeshDEF.ELE_INFO With {.IDs = {0, 2, 3}}}
+        fe.obsaLorSource.nodesList = {(0.0, 0.0), (5.0, 0.0), (10.0, 0.0), (10.0, 5.0), (5.0, 5.0), (0.0, 5.0), (5.0, 2.5)}.Select(
+            Function(p) New MeshDEF.NODE_INFO With {.x = p.Item1, .y = p.Item2, .boundMark = If(p.Item2 = 2.5, 0, 1)}).ToList()
+        fe.obsaLorSource.eleList = Enumerable.Range(0, 6).Select(Function(i) New MeshDEF.ELE_INFO With {.IDs = {i, (i + 1) Mod 6, 6}}).ToList()
         Dim ids(0, 1) As List(Of Integer)
-        ids(0, 1) = New List(Of Integer) From {0, 1}
+        ids(0, 1) = Enumerable.Range(0, 6).ToList()
         fe.obsaLorSource.regionEleIDs = ids
         fe.SVSeismicSettings = New SVSeismic.Model.TalbeNoettings
         fe.SVSeismicSettings.SeismicForceList.Add(New SVSeismic.Model.SVSeismicForce With {.Index = 0, .Duration = 1, .UnitCoefficient = 9.81,
             .Times = New List(Of Double) From {0, 0.5, 1}, .Values = New List(Of Double) From {0.5, -0.5, 0}})
-        Dim model As New Model.LanroRenModel With {.svFEModelDataSource = fe}
+        Return New Model.LanroRenModel With {.svFEModelDataSource = fe}
+    End Function
 
-        ' The mesh file, written encrypted into the input folder and read back through the same manager.
+    ' The mesh file as the solver reads it, written encrypted into the input folder and read back through the same manager.
+    Private Shared Function WriteMesh(model As Model.LanroRenModel, dir As String) As List(Of String)
         Directory.CreateDirectory(Path.Combine(dir, "input"))
         Dim efm As New CytaDex.EncryptedFilesManager("seismic", Nothing, Nothing, Path.Combine(dir, "input"))
         Assert.True(New SVSeismicUtilities(model).Write_FEM3D_Mesh(model, efm, dir))
-        Dim mesh As List(Of String) = efm.GetTextFileReader("FEM3D_Mesh").ReadAllLines()
-        Assert.Equal("4" & vbTab & "2" & vbTab & "0" & vbTab & "2" & vbTab & "3", mesh(mesh.IndexOf("#NP," & vbTab & "NE08," & vbTab & "Ne04," & vbTab & "nDIM(2/4)," & vbTab & "ifTextOut  (nDIM=4:Soil-Water Coupled)") + 1))
-        Assert.Contains("3" & vbTab & "10" & vbTab & "5" & vbTab & "0", mesh)
-        Assert.Contains("2" & vbTab & "1" & vbTab & "1" & vbTab & "1" & vbTab & "3" & vbTab & "4", mesh)
+        Return efm.GetTextFileReader("FEM3D_Mesh").ReadAllLines()
+    End Function
+
+    <Fact>
+    Public Sub WritesAPointLoadOnItsOwnNodeOnly()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "SeismicTests_" & Guid.NewGuid().ToString("N"))
+        Dim mesh As List(Of String) = WriteMesh(NewModel(dir), dir)
+        Dim loads As Integer = mesh.IndexOf("#nLoad;" & vbTab & "Node," & vbTab & "Fx," & vbTab & "Fy," & vbTab & "Fz")
+        Assert.Equal({"1", "4" & vbTab & "7" & vbTab & "0" & vbTab & "0", "#nSLAVE;" & vbTab & "nodSLAVE," & vbTab & "nodMaster"}, mesh.Skip(loads + 1).Take(3))
+    End Sub
+
+    <Fact>
+    Public Sub WritesTheSolverInputOfASmallModelRunsTheSolverStandInAndRendersItsResult()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "SeismicTests_" & Guid.NewGuid().ToString("N"))
+        Dim model As Model.LanroRenModel = NewModel(dir)
+        Assert.True(SYMENIAOutputSettings.Add_AcuMeshDAT(model.svFEModelDataSource))
+        Dim mesh As List(Of String) = WriteMesh(model, dir)
+        Assert.Equal("7" & vbTab & "6" & vbTab & "0" & vbTab & "2" & vbTab & "3", mesh(mesh.IndexOf("#NP," & vbTab & "NE08," & vbTab & "Ne04," & vbTab & "nDIM(2/4)," & vbTab & "ifTextOut  (nDIM=4:Soil-Water Coupled)") + 1))
+        Assert.Contains("4" & vbTab & "10" & vbTab & "5" & vbTab & "0", mesh)
+        Assert.Contains("2" & vbTab & "1" & vbTab & "1" & vbTab & "2" & vbTab & "3" & vbTab & "7", mesh)
         Assert.Equal("Clay", mesh(mesh.Count - 2))
 
-        ' The solver's text inputs, then the solver (its stand-in beside the tests) on them.
+        ' The solver's text inputs, the mesh handed to it where the general controls name it, then the solver (its
+        ' stand-in beside the tests) on them, and the render of its result.
         Dim seismic As New TalbeNo.SeismicAnalysisModel
         With seismic.DynamicProjectControls
             .ProjectName = "quake" : .ProjectPath = dir : .ProjectExecutePath = dir
@@ -48,12 +79,20 @@ Public Class SeismicTests
         Assert.True(seismic.WriteSeismicMotionsAndMultipliers(model))
         Assert.Contains("Clay, LE, 20000, 0.3, 20, 2", File.ReadAllLines(Path.Combine(dir, "input", "quake.dsm")))
         Assert.Contains("1, 0, 4.905", File.ReadAllLines(Path.Combine(dir, "input", "quake.dbf")))
+        File.WriteAllLines(Path.Combine(dir, "input", "quake.msh2d"), mesh)
 
         Assert.True(File.Exists(seismic.DynamicProjectControls.SeismicExecutablePath & "\SeismicAnalysisApp.exe"))
         Dim run As Task(Of Boolean) = Task.Run(Function() seismic.RunSeismicAnalysisWithTrace())
         Assert.True(run.Wait(60000) AndAlso run.Result)
         Assert.True(SYMENIAUtilities.Miscelllaneous.CheckModelResultFile(Path.Combine(dir, "quake.svm"), dir, GlobalSettings.SYMENIA_SOFTWARE.SVSEISMIC, GlobalSettings.SOLVER.SEISMIC))
-        Assert.Contains("Input files: 4", File.ReadAllLines(Path.Combine(dir, "output", "quake.log")))
+        Assert.Contains("Input files: 3", File.ReadAllLines(Path.Combine(dir, "output", "quake.log")))
+
+        Assert.True(New SVSeismicFrontEndModel().SeismicAcuMeshRender(model, dir))
+        Dim dat As New CalroTec.Importers.ImportAcuMeshDATFile(0)
+        dat.Read(Path.Combine(dir, "output", SYMENIAOutputSettings.GetAcumeshDATPlotTitle(model.svFEModelDataSource) & ".dat"), Nothing, Nothing)
+        Dim zone = dat.Zones.Single()
+        Assert.Equal({7, 6}, {zone.NodeCount, zone.ElementCount})
+        Assert.Equal("10 5 0", String.Join(" ", {"X", "Y", "totd"}.Select(Function(v) zone.Datum(3, zone.Variables.IndexOf(v)))))
     End Sub
 
 End Class
