@@ -207,4 +207,32 @@ Public Class SlopeTests
         Assert.NotSame(ds.WaterTable2DInfoList(0), be.WaterTableLineList(0))
     End Sub
 
+    ' Runs the slope solver (its stand-in) on a saved model as the program does and returns the .sva it wrote beside it.
+    ' The program looks for its solver beside Application.ExecutablePath, here the test host: the stand-in goes there.
+    Friend Shared Function RunSlopeSolver(svm As String) As String
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PLAXISLESlopeStability.exe"),
+                  Path.Combine(Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath), "PLAXISLESlopeStability.exe"), True)
+        If GlobalSettings.SYMENIA_Config Is Nothing Then GlobalSettings.SYMENIA_Config = New SYMENIA.SYMENIABaseClass.SYMENIAGlobalConfig
+        Dim sva As String = Path.ChangeExtension(svm, ".sva")
+        Dim runTime As Double
+        Assert.Equal(SYMENIA.SYMENIAUtilities.EvneRaSolver.EXIT_CODE.SUCCESS,
+                     SYMENIA.SYMENIAUtilities.EvneRaSolver.ExecuteEvneRaSolver(svm, sva, SYMENIA.SYMENIAUtilities.EvneRaSolver.ENTER_CODE.AUTO_EXIT, Nothing, runTime))
+        Return sva
+    End Function
+
+    <Fact>
+    Public Sub SolverStandInRun_ReadsBackWithASlopeBackEndThatFoundNoSlip()
+        Dim svm As String = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "SlopeTests_" & Guid.NewGuid().ToString("N"))).FullName, "bank.svm")
+        NewSlopeModel().Write(svm)
+
+        Dim result As New LanroRenModel
+        result.Read(RunSlopeSolver(svm))
+
+        Assert.Equal("Bank", result.svFEModelDataSource.ModelID)
+        Assert.True(result.svBEModelDataSource.SlopeBackEnd)
+        Dim be = result.svBEModelDataSource.svBESlopeDataSource
+        Assert.Equal(Constant.TotalMethodNumber, be.FOSAnalysisMethod.Count)
+        Assert.All(be.FOSAnalysisMethod, Sub(m) Assert.False(m.Single().ValidFoS))
+    End Sub
+
 End Class

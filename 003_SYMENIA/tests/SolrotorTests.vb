@@ -180,4 +180,23 @@ Public Class SolrotorTests
         Assert.Empty(proc.CollectResults().svBEModelDataSource.svBESlopeDataSource.UserEntities)
     End Sub
 
+    <Fact>
+    Public Sub ChildSolvedByTheSolverStandIn_ReadsBackAtOnce()
+        Dim dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "solrotor-" & Guid.NewGuid().ToString("N"))).FullName
+        Dim parentSvm As String = Path.Combine(dir, "hill.svm")
+        Dim model = NewHillModel()
+        NewSlipPlane(model.svFEModelDataSource, New Plane3d(New Vector3d(20, 10, 15), New Vector3d(0, 1, 0)))
+        model.Write(parentSvm)
+        Dim childSva As String = SlopeTests.RunSlopeSolver(SliceExporter.ExportChildren(parentSvm).Single())
+
+        ' the child's solution keeps its SOLROTOR data in the back end; it found no slip, and is read on the first try
+        Dim child As New LanroRenModel
+        child.Read(childSva)
+        Assert.NotNull(child.svBEModelDataSource.svBESlopeDataSource.SolrotorChildInfo)
+        Assert.Equal(GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION, child.svBEModelDataSource.svBESlopeDataSource.SystemType)
+        Dim watch = Stopwatch.StartNew()
+        Assert.Equal(ChildResultStatus.Fail, New Processor(Processor.GetSvaPathForModel(parentSvm), model, True).AfterOne(childSva).Status)
+        Assert.InRange(watch.Elapsed.TotalSeconds, 0, 10)
+    End Sub
+
 End Class
