@@ -45,4 +45,22 @@ Public Class SensorNetTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ASessionOfTwentyRequestsIsAnsweredThroughout()
+        Using service As New SensorService.SensorServiceStandIn()
+            service.Users("key-1") = "alice"
+            service.AddReading("S1", "el_water", New Date(2024, 1, 1), 95.5)
+            service.Start()
+            Using net As New SenseMetrics("key-1") With {.Host = service.Host, .Port = service.Port}
+                net.Connect().Wait()
+                Assert.Equal("alice", net.Authenticate().Result)
+                For i As Integer = 2 To 20
+                    Dim data = net.GetData("S1", "el_water", "m", New Date(2024, 1, 1), New Date(2024, 1, 31))
+                    Assert.True(data.Wait(10000), "request " & i & " unanswered")
+                    Assert.Equal("S1", data.Result.Single().sensorId)
+                Next
+            End Using
+        End Using
+    End Sub
+
 End Class

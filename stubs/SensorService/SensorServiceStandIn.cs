@@ -67,12 +67,13 @@ namespace SensorService
             try
             {
                 using (var stream = c.GetStream())
-                using (var reader = new JsonTextReader(new StreamReader(stream, new UTF8Encoding(false))) { SupportMultipleContent = true })
+                using (var reader = new StreamReader(stream, new UTF8Encoding(false)))
                 using (var writer = new StreamWriter(stream, new UTF8Encoding(false)) { AutoFlush = true })
                 {
-                    while (reader.Read())
+                    string request;
+                    while ((request = NextRequest(reader)) != null)
                     {
-                        var req = JObject.Load(reader);
+                        var req = JObject.Parse(request);
                         int id = (int?)req["id"] ?? 0;
                         string method = (string)req["method"];
                         var p = req["params"] as JObject ?? new JObject();
@@ -154,6 +155,32 @@ namespace SensorService
             }
             catch (IOException) { }
             catch (ObjectDisposedException) { }
+        }
+
+        /// <summary>
+        /// The next request object of the stream, read a character at a time up to its closing brace (braces inside
+        /// strings not counted), so nothing waits for input beyond the request; null when the stream ends first.
+        /// </summary>
+        private static string NextRequest(StreamReader reader)
+        {
+            var text = new StringBuilder();
+            int depth = 0, ch;
+            bool inString = false, escaped = false;
+            while ((ch = reader.Read()) >= 0)
+            {
+                if (depth == 0 && ch != '{') continue;
+                text.Append((char)ch);
+                if (inString)
+                {
+                    if (escaped) escaped = false;
+                    else if (ch == '\\') escaped = true;
+                    else if (ch == '"') inString = false;
+                }
+                else if (ch == '"') inString = true;
+                else if (ch == '{') depth++;
+                else if (ch == '}' && --depth == 0) return text.ToString();
+            }
+            return null;
         }
 
         public void Dispose()
