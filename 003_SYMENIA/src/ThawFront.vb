@@ -429,7 +429,7 @@ Public Class ThawFronts
                 th_outer_index = i
                 th_inner_index = 0
                 _xTime.Add(Data(i).timeStamp)
-                _yThawDepth.Add(Data(i).ThawPointList(Data(i).ThawPointList.Count - 1))
+                _yThawDepth.Add(Data(i).ThawPointList(th_inner_index))
                 Exit For
             End If
         Next

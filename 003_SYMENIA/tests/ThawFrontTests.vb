@@ -30,4 +30,30 @@ Public Class ThawFrontTests
         Assert.Equal({(1.0, 7.5), (2.0, 5.5), (3.0, 3.5)}, curve)
     End Sub
 
+    <Fact>
+    Public Sub TwoFrontsPerStepGiveTwoCurvesThroughTheirOwnCrossings()
+        Dim basePath As String = Path.Combine(Path.GetTempPath(), "thaw-" & Guid.NewGuid().ToString("N"))
+        ' step n: frozen between a lower front 3 - (n - 1) / 2 and an upper front 7.5 - (n - 1) / 2, thawed above and below
+        For n As Integer = 1 To 3
+            Dim lower As Double = 3 - (n - 1) / 2, upper As Double = 7.5 - (n - 1) / 2
+            Dim lines As New List(Of String) From {"Time: " & n, "{", "}"}
+            For d As Integer = 0 To 10
+                lines.Add((d + 1) & " " & Math.Max(lower - d, d - upper).ToString(Globalization.CultureInfo.InvariantCulture) & " 0 " & d)
+            Next
+            File.WriteAllLines(basePath & "_" & n & ".txt", lines)
+        Next
+
+        ' steps an hour apart, so a crossing's nearest neighbour is the next step's on the same front
+        Dim tf As New ThawFronts() With {.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V, .StartTime = 1, .FinalTime = 3, .ThawTemp = 0.0, .timeUnit = "hr"}
+        tf.TopCoord = 10
+        tf.BottomCoord = 0
+        tf.PathToDataFile = basePath
+        tf.DetThawFront()
+
+        Dim curves = tf.ThawContour.Select(Function(c) String.Join(" ", c.xTime.Zip(c.yThawDepth, Function(t, d) $"({t},{Math.Round(d, 3)})").Distinct())).ToList()
+        Assert.Equal(2, curves.Count)
+        Assert.Contains("(1,3) (2,2.5) (3,2)", curves)
+        Assert.Contains("(1,7.5) (2,7) (3,6.5)", curves)
+    End Sub
+
 End Class
