@@ -54,4 +54,28 @@ Public Class SoilDbTests
         Assert.Equal({0.5}, readBack.SoilData.ComtVoid_Ratio)
     End Sub
 
+    <Fact>
+    Public Sub SoilSummaryReportsTheLaboratoryKsatAndTheLabPointCounts()
+        NewDatabase()
+        Dim db As DBController = DBController.Instance
+        Dim soil As New OneSoil(Guid.NewGuid()) With {.SoilID = "Till"}
+        soil.SoilSettings_SVFlux.ksatUser = 0.0000025
+        Assert.True(db.addSoilSample(soil))
+        ' as the program saves a soil: both permeability rows, then the SWCC and ksat lab points
+        Assert.True(db.DBModify(SQLprovider.InsertSaturatedPermeability(soil, False)))
+        Assert.True(db.DBModify(SQLprovider.UpdatedSaturatedKsat(soil, False)))
+        Assert.True(db.DBModify(SQLprovider.InsertUnSaturatedKsat(soil, False)))
+        For Each p In {(1.0, 0.4), (10.0, 0.35), (100.0, 0.2)}
+            Assert.True(db.DBModify(SQLprovider.insertSWCCLabDataVWC(soil.SoilGUID, soil.SoilID, p.Item1, p.Item2, False)))
+        Next
+        For Each p In {(1.0, 0.0000025), (100.0, 0.0000001)}
+            Assert.True(db.DBModify(SQLprovider.insertPermLabData(soil.SoilGUID, soil.SoilID, p.Item1, p.Item2, False)))
+        Next
+
+        Dim summary As New SoilInterested(soil.SoilGUID, soil.SoilID, "USDA")
+
+        Assert.Equal({0.0000025, 3, 2}, {summary.ksat, summary.SWCCPoint, summary.ksatPoint})
+        Assert.True(summary.k)
+    End Sub
+
 End Class

@@ -186,8 +186,20 @@ Public Class DBController
         Return DBSelect(SQLprovider.countKsatPoint(sGUID))
     End Function
 
+    ''' <summary>
+    ''' The unsaturated permeability row, with the laboratory ksat (kept with the saturated
+    ''' permeability) that its callers read beside it.
+    ''' </summary>
     Public Function GetUnSaturatedPermeability(sGUID As Guid) As DataTable
-        Return DBSelect(SQLprovider.GetUnSaturatedPermeability(sGUID))
+        Dim dt As DataTable = DBSelect(SQLprovider.GetUnSaturatedPermeability(sGUID))
+        Dim k As DataTable = DBSelectWith("SELECT Laboratory_ksat FROM SV5_Permeability_k WHERE SoilGUID = @p0;", sGUID.ToByteArray())
+        If dt IsNot Nothing AndAlso k IsNot Nothing AndAlso Not dt.Columns.Contains("Laboratory_ksat") Then
+            dt.Columns.Add("Laboratory_ksat", GetType(Object))
+            For Each row As DataRow In dt.Rows
+                row("Laboratory_ksat") = If(k.Rows.Count > 0, k.Rows(0)(0), DBNull.Value)
+            Next
+        End If
+        Return dt
     End Function
 #End Region
 
