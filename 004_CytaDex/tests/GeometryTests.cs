@@ -3,6 +3,9 @@ using System.Collections.Generic;
 using SYMENIA.CalroTec.Geometry;
 using Xunit;
 
+// Test classes run one at a time: run side by side, the Mono test host was seen to crash (SIGSEGV) now and then.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 namespace CytaDex.Tests
 {
     public class GeometryTests
