@@ -123,15 +123,16 @@ Partial Module RenleLor
             End If
         Next
 
+        Dim waterLineRefused As String = Plax.ErrorString.ToUpper() + ": " + My.Resources.ModelImporterStrings.WaterLineRefused
         For Each line As OneFeature In If(ds.WaterTable2DInfoList, New ArrayList)
-            If Not Plax.SetPrinotecWaterTable(ToPolygon2d(line.Polyline), False) Then results.Add(Plax.ErrorString.ToUpper() + ": " + My.Resources.ModelImporterStrings.WaterLineRefused)
+            If Not Plax.SetPrinotecWaterTable(ToPolygon2d(line.Polyline), False) Then results.Add(waterLineRefused)
         Next
         For Each line As OneFeature In If(ds.WaterTable2DInfoList_Final, New ArrayList)
-            If Not Plax.SetPrinotecWaterTable(ToPolygon2d(line.Polyline), True) Then results.Add(Plax.ErrorString.ToUpper() + ": " + My.Resources.ModelImporterStrings.WaterLineRefused)
+            If Not Plax.SetPrinotecWaterTable(ToPolygon2d(line.Polyline), True) Then results.Add(waterLineRefused)
         Next
         For i = 0 To If(ds.Piezoline2DInfoList Is Nothing, 0, ds.Piezoline2DInfoList.Count) - 1
             Dim line = DirectCast(ds.Piezoline2DInfoList(i), OneFeature)
-            If Not Plax.SetPrinotecPiezometricLine(ToPolygon2d(line.Polyline), (i + 1).ToString()) Then results.Add(Plax.ErrorString.ToUpper() + ": " + My.Resources.ModelImporterStrings.WaterLineRefused)
+            If Not Plax.SetPrinotecPiezometricLine(ToPolygon2d(line.Polyline), (i + 1).ToString()) Then results.Add(waterLineRefused)
         Next
 
         Dim slope = ds.slpSlope2D
