@@ -376,7 +376,7 @@ Public Class MaterialsTests
         For Each curve In reduced
             soil.Thermal.Johansen_Fit_Type = curve.Key
             Dim p1, p2, p3, p4 As Double
-            If curve.Key <> SWCC.SWCC_METHOD.Linear Then Assert.True(GeneralCode.Find_Param(curve.Key, soil, -1, False, p1, p2, p3, p4))
+            Assert.True(GeneralCode.Find_Param(curve.Key, soil, -1, False, p1, p2, p3, p4))
             Dim x As New List(Of Double), y As New List(Of Double)
             Assert.True(ThermalHelper.Digi_Thermal(p1, p2, p3, p4, x, y, soil) > 10)
             Dim checkedPoints As Integer = 0
@@ -386,6 +386,40 @@ Public Class MaterialsTests
                 checkedPoints += 1
             Next
             Assert.True(checkedPoints > 10, curve.Key.ToString())
+        Next
+        ' The Johansen PTF graph of the Linear soil draws.
+        Assert.True(ThermalHelper.Digi_Thermal_Total(soil, New SYMENIAGraphDataD(), New SYMENIA.View.SYMENIAGraphTemplate(), Nothing, ThermalHelper.THERMAL_GRAPH.JOHANSEN_PTF) > 10)
+    End Sub
+
+    <Fact>
+    Public Sub CrushedSoilJohansenCurveFallsToTheCrushedRockDryConductivity()
+        Dim soil As OneSoil = SoilWithVolumeMass()
+        soil.SoilSettings_General.satVWC = 0.4
+        soil.Thermal = New Thermal(soil.SoilGUID, "S") With {.Quartz_Content = 0.5, .Soil_State = "Crushed", .Soil_Gradation = "Fine"}
+        Dim lSat, lS, lDry As Double
+        ThermalHelper.Calc_Thermal(lSat, lS, lDry, soil)
+        Assert.Equal(0.039 * 0.4 ^ -2.2, lDry, 9)
+        Dim x As New List(Of Double), y As New List(Of Double)
+        ThermalHelper.Digi_Thermal(0.1, 2, 1, 3000, x, y, soil)
+        Assert.Equal(lSat, y(0), 2)
+        Assert.InRange(y(y.Count - 1), lDry, 0.5 * lSat)
+        For i As Integer = 1 To y.Count - 1
+            Assert.True(y(i) <= y(i - 1) + 0.000000001)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub LeongAndRahardjoConductivityOfAGardnerSoilUsesItsResidualWaterContent()
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        soil.SeepSoilG.ag = 0.01 : soil.SeepSoilG.ng = 2 : soil.SeepSoilG.Residual_VWC = 0.05
+        soil.SeepPermeabilityLeong.p = 3
+        Dim x As New List(Of Double), k As New List(Of Double)
+        Dim legend As String = "", marker, line, color, gallery As Integer
+        Assert.True(SYMENIAGraphRoutines.Seep_Digi_Perm_Total(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, soil, Permeability.PERM_METHOD.LeongAndRahardjo, SWCC.SWCC_METHOD.Gardner,
+                                                             0.001, False, 0, x, k, legend, marker, line, color, gallery, 100, False, ModelOf().svFEModelDataSource) > 10)
+        ' θ = θr + (θs − θr)/(1 + a·ψ^n), so Se = 1/(1 + a·ψ^n) and k = ksat·Se^p.
+        For i As Integer = 0 To x.Count - 1
+            Assert.Equal(0.001 * (1 / (1 + 0.01 * x(i) ^ 2)) ^ 3, k(i), 12)
         Next
     End Sub
 

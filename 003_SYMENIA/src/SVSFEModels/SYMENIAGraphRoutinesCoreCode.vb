@@ -742,7 +742,12 @@ SkipCalibrationCheck:
         If Not GeneralCode.Get_Theta_S(aSoil, blnShowMsg, thetaS) OrElse Not GeneralCode.Find_Param(theSWCCMethod, aSoil, stage, blnShowMsg, p1, p2, p3, p4) Then Return 0
         GeneralCode.Get_ResidualVWC(theSWCCMethod, aSoil, blnCheckCalibration, stage, False, thetaR)
         Dim suction As New List(Of Double), vwc As New List(Of Double)
-        Dim n As Integer = Digi_SWCC(unitType, aSoil, thetaS, p1, p2, p3, If(theSWCCMethod = Materials.SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing, p4, thetaR), theSWCCMethod, nPts, suction, vwc, mayIncorrectUnitType, Double.MinValue, Double.MinValue, Double.MinValue, Double.MinValue)
+        ' θr goes where each curve reads it (genu_vwc): van Genuchten the 4th, these four the 3rd.
+        Select Case theSWCCMethod
+            Case Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchten : p4 = thetaR
+            Case Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchtenAndMualem, Materials.SVFlux.SWCC.SWCC_METHOD.Burdine, Materials.SVFlux.SWCC.SWCC_METHOD.Gardner, Materials.SVFlux.SWCC.SWCC_METHOD.BrooksAndCorey : p3 = thetaR
+        End Select
+        Dim n As Integer = Digi_SWCC(unitType, aSoil, thetaS, p1, p2, p3, p4, theSWCCMethod, nPts, suction, vwc, mayIncorrectUnitType, Double.MinValue, Double.MinValue, Double.MinValue, Double.MinValue)
         If n < 2 Then Return 0
         ' Mualem: running integral of dθ/ψ from dry to wet, over the whole curve.
         Dim integ(n - 1) As Double

@@ -93,6 +93,7 @@ Namespace CalroTec.Algorithms
         ''' only after Initialize, and MemberCopy does not carry it over.
         ''' </summary>
         Private _scatterData As KDNode(Of Single)
+        Private _scatterShifted As Polygon3f
 
 #End Region       'Members
 
@@ -729,6 +730,7 @@ Namespace CalroTec.Algorithms
             Me._offsetbb = New BoundingBox3f(Me._grid)
             RemoveLargeOffsets(scatterSorted, True)
             RemoveLargeOffsets(Me._grid, True)
+            Me._scatterShifted = scatterSorted
 
             'Initialize the search tree with push_back scatter points
             Me._scatterData = New KDNode(Of Single)({scatterSorted(0).X, scatterSorted(0).Y}, scatterSorted(0).Z, 0.0005)
@@ -769,7 +771,7 @@ Namespace CalroTec.Algorithms
                 Case KRIGGING_POINT_SELECTION.ALL
                     'Kriggin with all scatterpoints
                     'Get the interpolated value
-                    Me._grid.Z(i, j) = CalculateSinglePoint(gridPoint, Me._scatter, order)
+                    Me._grid.Z(i, j) = CalculateSinglePoint(gridPoint, Me._scatterShifted, order)
                 Case KRIGGING_POINT_SELECTION.NEAREST_N
                     'Kriggin with the nearest n scatterpoints
                     'Compile the polygon of K-nearest neighbors (looking at the KD-Tree)

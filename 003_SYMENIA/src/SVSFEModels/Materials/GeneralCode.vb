@@ -126,6 +126,9 @@ Namespace SVSFEModels
                     If aSoil.SeepSoilGF IsNot Nothing Then values = {aSoil.SeepSoilGF.Yb, aSoil.SeepSoilGF.agg, aSoil.SeepSoilGF.Yres, aSoil.SeepSoilGF.Sres}
                 Case SWCC.SWCC_METHOD.Peltatra2PointMethod
                     If aSoil.SeepSoilF2PM IsNot Nothing Then values = {aSoil.SeepSoilF2PM.AEV, aSoil.SeepSoilF2PM.AEVSaturation, aSoil.SeepSoilF2PM.ResidualSat, aSoil.SeepSoilF2PM.ResidualSuction}
+                Case SWCC.SWCC_METHOD.Linear
+                    ' The curve runs through the laboratory points: no fit parameters.
+                    If aSoil.SeepSoilL IsNot Nothing Then values = New Double() {}
                 Case SWCC.SWCC_METHOD.PeltatraBimodal
                     If aSoil.SeepSoilFB IsNot Nothing Then
                         Dim hr As Double = If(aSoil.SoilUnit = GeneralDEF.UNIT_TYPE.IMPERIAL, ThermalHelper.THERM_HR_IMPERIAL, ThermalHelper.THERM_HR)

@@ -435,8 +435,8 @@ Public Class ThermalHelper
             ' denominator reaches zero near 2851 kg/m³ and is negative above that.
             dLambdaDry = (0.137 * dryDensityLocal + 64.7) / (2700 - 0.947 * dryDensityLocal)
         Else
-            ' For example, satVwc 0.4 gives 0.39 × 0.4^-2.2 ≈ 2.93. A satVwc of 0 gives infinity.
-            dLambdaDry = 0.39 * satVwc ^ -2.2
+            ' Crushed rock: for example, satVwc 0.4 gives 0.039 × 0.4^-2.2 ≈ 0.29. A satVwc of 0 gives infinity.
+            dLambdaDry = 0.039 * satVwc ^ -2.2
         End If
     End Sub
 
