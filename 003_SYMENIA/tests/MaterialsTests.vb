@@ -409,7 +409,7 @@ Public Class MaterialsTests
     End Sub
 
     <Fact>
-    Public Sub LeongAndRahardjoConductivityOfAGardnerSoilUsesItsResidualWaterContent()
+    Public Sub LeongAndRahardjoConductivityUsesTheResidualWaterContentOfGardnerAndLinearSoils()
         Dim soil As OneSoil = SoilWithPeltatraFit()
         soil.SeepSoilG.ag = 0.01 : soil.SeepSoilG.ng = 2 : soil.SeepSoilG.Residual_VWC = 0.05
         soil.SeepPermeabilityLeong.p = 3
@@ -420,6 +420,16 @@ Public Class MaterialsTests
         ' θ = θr + (θs − θr)/(1 + a·ψ^n), so Se = 1/(1 + a·ψ^n) and k = ksat·Se^p.
         For i As Integer = 0 To x.Count - 1
             Assert.Equal(0.001 * (1 / (1 + 0.01 * x(i) ^ 2)) ^ 3, k(i), 12)
+        Next
+        ' Linear: θ through the lab points (1, 0.40), (100, 0.20), (10^4, 0.05), straight in log10 ψ; θr 0.02.
+        soil.SoilData.VoledUserSuction = New List(Of Double) From {100, 1, 10000}
+        soil.SoilData.VoledWater_Content = New List(Of Double) From {0.2, 0.4, 0.05}
+        soil.SeepSoilL.Residual_VWC = 0.02
+        Assert.True(SYMENIAGraphRoutines.Seep_Digi_Perm_Total(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, soil, Permeability.PERM_METHOD.LeongAndRahardjo, SWCC.SWCC_METHOD.Linear,
+                                                             0.001, False, 0, x, k, legend, marker, line, color, gallery, 100, False, ModelOf().svFEModelDataSource) > 10)
+        For i As Integer = 0 To x.Count - 1
+            Dim theta As Double = If(x(i) <= 100, 0.4 - 0.1 * Math.Log10(x(i)), 0.2 - 0.075 * (Math.Log10(x(i)) - 2))
+            Assert.Equal(0.001 * ((theta - 0.02) / 0.38) ^ 3, k(i), 9)
         Next
     End Sub
 

@@ -1366,6 +1366,11 @@ Namespace SVSFEModels
                                          ByVal mayIncorrectUnitType As Boolean, ByVal p5 As Double, ByVal p6 As Double, ByVal p7 As Double, ByVal p8 As Double) As Integer
             If x_values Is Nothing Then x_values = New List(Of Double) Else x_values.Clear()
             If y_values Is Nothing Then y_values = New List(Of Double) Else y_values.Clear()
+            ' A Linear SWCC has no fit parameters: its curve runs through the soil's laboratory points.
+            If theswccMethod = SWCC.SWCC_METHOD.Linear Then
+                If aSoil Is Nothing OrElse aSoil.SoilData.VoledUserSuction Is Nothing OrElse aSoil.SoilData.VoledWater_Content Is Nothing Then Return 0
+                Return Digi_SWCC_Linear(aSoil, aSoil.SoilData.VoledUserSuction, aSoil.SoilData.VoledWater_Content, x_values, y_values)
+            End If
             ' The unit type handed in may not be the soil's own one: the soil's unit then sets the range.
             If mayIncorrectUnitType AndAlso aSoil IsNot Nothing Then unitType = aSoil.SoilUnit
             Dim minSuction, maxSuction As Double
