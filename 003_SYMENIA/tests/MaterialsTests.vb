@@ -409,7 +409,7 @@ Public Class MaterialsTests
     End Sub
 
     <Fact>
-    Public Sub LeongAndRahardjoConductivityUsesTheResidualWaterContentOfGardnerAndLinearSoils()
+    Public Sub LeongAndRahardjoConductivityOfGardnerLinearAndBimodalSoils()
         Dim soil As OneSoil = SoilWithPeltatraFit()
         soil.SeepSoilG.ag = 0.01 : soil.SeepSoilG.ng = 2 : soil.SeepSoilG.Residual_VWC = 0.05
         soil.SeepPermeabilityLeong.p = 3
@@ -430,6 +430,15 @@ Public Class MaterialsTests
         For i As Integer = 0 To x.Count - 1
             Dim theta As Double = If(x(i) <= 100, 0.4 - 0.1 * Math.Log10(x(i)), 0.2 - 0.075 * (Math.Log10(x(i)) - 2))
             Assert.Equal(0.001 * ((theta - 0.02) / 0.38) ^ 3, k(i), 9)
+        Next
+        ' Bimodal: θ = θs·(W·F(a1, n1, m1) + (1 − W)·F(a2, n2, m2)), hr 3000; θr 0.
+        With soil.SeepSoilFB
+            .afb = 2 : .nfb = 3 : .mfb = 1 : .jfb = 200 : .kfb = 2 : .lfb = 1 : .FBS = 0.6 : .Residual_VWC = 0
+        End With
+        Assert.True(SYMENIAGraphRoutines.Seep_Digi_Perm_Total(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, soil, Permeability.PERM_METHOD.LeongAndRahardjo, SWCC.SWCC_METHOD.PeltatraBimodal,
+                                                             0.001, False, 0, x, k, legend, marker, line, color, gallery, 100, False, ModelOf().svFEModelDataSource) > 10)
+        For i As Integer = 0 To x.Count - 1
+            Assert.Equal(0.001 * (0.6 * FXp(x(i), 2, 3, 1, 3000) + 0.4 * FXp(x(i), 200, 2, 1, 3000)) ^ 3, k(i), 12)
         Next
     End Sub
 

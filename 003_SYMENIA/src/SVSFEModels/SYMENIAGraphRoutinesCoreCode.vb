@@ -737,9 +737,9 @@ SkipCalibrationCheck:
                                             ByVal unitType As GeneralDEF.UNIT_TYPE, ByVal nPts As Integer, ByVal blnCheckCalibration As Boolean, ByVal intStage As Integer,
                                             ByVal blnShowMsg As Boolean, ByVal mayIncorrectUnitType As Boolean, ByRef x_values As List(Of Double), ByRef y_values As List(Of Double),
                                             ByVal unitWeight As Double, ByVal gravitationalConst As Double) As Integer
-        Dim thetaS, thetaR, p1, p2, p3, p4 As Double
+        Dim thetaS, thetaR, p1, p2, p3, p4, p5, p6, p7, p8 As Double
         Dim stage As Integer = If(blnCheckCalibration, intStage, -1)
-        If Not GeneralCode.Get_Theta_S(aSoil, blnShowMsg, thetaS) OrElse Not GeneralCode.Find_Param(theSWCCMethod, aSoil, stage, blnShowMsg, p1, p2, p3, p4) Then Return 0
+        If Not GeneralCode.Get_Theta_S(aSoil, blnShowMsg, thetaS) OrElse Not GeneralCode.Find_Param(theSWCCMethod, aSoil, stage, blnShowMsg, p1, p2, p3, p4, p5, p6, p7, p8) Then Return 0
         GeneralCode.Get_ResidualVWC(theSWCCMethod, aSoil, blnCheckCalibration, stage, False, thetaR)
         Dim suction As New List(Of Double), vwc As New List(Of Double)
         ' θr goes where each curve reads it (genu_vwc): van Genuchten the 4th, these four the 3rd.
@@ -747,7 +747,11 @@ SkipCalibrationCheck:
             Case Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchten : p4 = thetaR
             Case Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchtenAndMualem, Materials.SVFlux.SWCC.SWCC_METHOD.Burdine, Materials.SVFlux.SWCC.SWCC_METHOD.Gardner, Materials.SVFlux.SWCC.SWCC_METHOD.BrooksAndCorey : p3 = thetaR
         End Select
-        Dim n As Integer = Digi_SWCC(unitType, aSoil, thetaS, p1, p2, p3, p4, theSWCCMethod, nPts, suction, vwc, mayIncorrectUnitType, Double.MinValue, Double.MinValue, Double.MinValue, Double.MinValue)
+        ' Digi_SWCC takes the bimodal curve as a1, n1, m1, hr, then a2, n2, m2, W.
+        If theSWCCMethod = Materials.SVFlux.SWCC.SWCC_METHOD.PeltatraBimodal Then
+            Dim a2 As Double = p4 : p4 = p8 : p8 = p7 : p7 = p6 : p6 = p5 : p5 = a2
+        End If
+        Dim n As Integer = Digi_SWCC(unitType, aSoil, thetaS, p1, p2, p3, p4, theSWCCMethod, nPts, suction, vwc, mayIncorrectUnitType, p5, p6, p7, p8)
         If n < 2 Then Return 0
         ' Mualem: running integral of dθ/ψ from dry to wet, over the whole curve.
         Dim integ(n - 1) As Double
