@@ -413,33 +413,29 @@ Public Class MaterialsTests
         Dim soil As OneSoil = SoilWithPeltatraFit()
         soil.SeepSoilG.ag = 0.01 : soil.SeepSoilG.ng = 2 : soil.SeepSoilG.Residual_VWC = 0.05
         soil.SeepPermeabilityLeong.p = 3
-        Dim x As New List(Of Double), k As New List(Of Double)
-        Dim legend As String = "", marker, line, color, gallery As Integer
-        Assert.True(SYMENIAGraphRoutines.Seep_Digi_Perm_Total(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, soil, Permeability.PERM_METHOD.LeongAndRahardjo, SWCC.SWCC_METHOD.Gardner,
-                                                             0.001, False, 0, x, k, legend, marker, line, color, gallery, 100, False, ModelOf().svFEModelDataSource) > 10)
-        ' θ = θr + (θs − θr)/(1 + a·ψ^n), so Se = 1/(1 + a·ψ^n) and k = ksat·Se^p.
-        For i As Integer = 0 To x.Count - 1
-            Assert.Equal(0.001 * (1 / (1 + 0.01 * x(i) ^ 2)) ^ 3, k(i), 12)
-        Next
+        ' Leong and Rahardjo from the soil's curve of the given method: every point is ksat·Se(ψ)^p.
+        Dim check As Action(Of SWCC.SWCC_METHOD, Func(Of Double, Double), Integer) =
+            Sub(method, se, places)
+                Dim x As New List(Of Double), k As New List(Of Double)
+                Dim legend As String = "", marker, line, color, gallery As Integer
+                Assert.True(SYMENIAGraphRoutines.Seep_Digi_Perm_Total(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, soil, Permeability.PERM_METHOD.LeongAndRahardjo, method,
+                                                                     0.001, False, 0, x, k, legend, marker, line, color, gallery, 100, False, ModelOf().svFEModelDataSource) > 10)
+                For i As Integer = 0 To x.Count - 1
+                    Assert.Equal(0.001 * se(x(i)) ^ 3, k(i), places)
+                Next
+            End Sub
+        ' θ = θr + (θs − θr)/(1 + a·ψ^n), so Se = 1/(1 + a·ψ^n).
+        check(SWCC.SWCC_METHOD.Gardner, Function(p) 1 / (1 + 0.01 * p ^ 2), 12)
         ' Linear: θ through the lab points (1, 0.40), (100, 0.20), (10^4, 0.05), straight in log10 ψ; θr 0.02.
         soil.SoilData.VoledUserSuction = New List(Of Double) From {100, 1, 10000}
         soil.SoilData.VoledWater_Content = New List(Of Double) From {0.2, 0.4, 0.05}
         soil.SeepSoilL.Residual_VWC = 0.02
-        Assert.True(SYMENIAGraphRoutines.Seep_Digi_Perm_Total(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, soil, Permeability.PERM_METHOD.LeongAndRahardjo, SWCC.SWCC_METHOD.Linear,
-                                                             0.001, False, 0, x, k, legend, marker, line, color, gallery, 100, False, ModelOf().svFEModelDataSource) > 10)
-        For i As Integer = 0 To x.Count - 1
-            Dim theta As Double = If(x(i) <= 100, 0.4 - 0.1 * Math.Log10(x(i)), 0.2 - 0.075 * (Math.Log10(x(i)) - 2))
-            Assert.Equal(0.001 * ((theta - 0.02) / 0.38) ^ 3, k(i), 9)
-        Next
+        check(SWCC.SWCC_METHOD.Linear, Function(p) (If(p <= 100, 0.4 - 0.1 * Math.Log10(p), 0.2 - 0.075 * (Math.Log10(p) - 2)) - 0.02) / 0.38, 9)
         ' Bimodal: θ = θs·(W·F(a1, n1, m1) + (1 − W)·F(a2, n2, m2)), hr 3000; θr 0.
         With soil.SeepSoilFB
             .afb = 2 : .nfb = 3 : .mfb = 1 : .jfb = 200 : .kfb = 2 : .lfb = 1 : .FBS = 0.6 : .Residual_VWC = 0
         End With
-        Assert.True(SYMENIAGraphRoutines.Seep_Digi_Perm_Total(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, soil, Permeability.PERM_METHOD.LeongAndRahardjo, SWCC.SWCC_METHOD.PeltatraBimodal,
-                                                             0.001, False, 0, x, k, legend, marker, line, color, gallery, 100, False, ModelOf().svFEModelDataSource) > 10)
-        For i As Integer = 0 To x.Count - 1
-            Assert.Equal(0.001 * (0.6 * FXp(x(i), 2, 3, 1, 3000) + 0.4 * FXp(x(i), 200, 2, 1, 3000)) ^ 3, k(i), 12)
-        Next
+        check(SWCC.SWCC_METHOD.PeltatraBimodal, Function(p) 0.6 * FXp(p, 2, 3, 1, 3000) + 0.4 * FXp(p, 200, 2, 1, 3000), 12)
     End Sub
 
     <Fact>
