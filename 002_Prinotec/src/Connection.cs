@@ -347,11 +347,11 @@ namespace Prinotec
                   if (exceptionType.Contains("Original call stack"))
                   {
                      lastCallStackWasThreads = true;
-                     // Appending "\r\n" before the split makes sure there is a second element to
-                     // read even when the text has no ": ".
+                     // Appending "\r\n" before the split keeps the line ending on the value. When the
+                     // text has no ": ", the matched value is kept.
                      var cleanEx = (exceptionType.Replace("Original call stack", "") + "\r\n").Split(new string[] { ": " }, 2, StringSplitOptions.None);
                      exceptionType = cleanEx[0];
-                     exceptionValue = cleanEx[1];
+                     exceptionValue = cleanEx.Length > 1 ? cleanEx[1] : exceptionValue;
                   }
 
                   errorIndicator.Add($"{exceptionType}\t:\t{exceptionValue}");
