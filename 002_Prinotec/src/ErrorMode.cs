@@ -108,9 +108,9 @@ namespace Prinotec
       {
          get
          {
-            // With no modifiers this is false, so an ErrorMode with only "precondition" clears the
+            // With no modifiers this is true, so an ErrorMode with only "precondition" clears the
             // server stack unless "noclear" is also given.
-            return Modifiers != null && !Modifiers.Contains("noclear");
+            return Modifiers == null || !Modifiers.Contains("noclear");
          }
       }
 
