@@ -93,8 +93,8 @@ namespace Prinotec
             return;
          }
 
-         // Saving before any post has been logged throws, because the store is still null.
-         File.WriteAllText(filePath, jsonHttpData_.ToString());
+         // Before any post has been logged the store is still null, and an empty log is written.
+         File.WriteAllText(filePath, (jsonHttpData_ ?? new JObject()).ToString());
       }
 
       /// <summary>
