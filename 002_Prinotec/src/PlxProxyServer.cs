@@ -413,8 +413,8 @@ namespace Prinotec
         /// <returns>Server answer </returns>
         internal object CallListableMethod(IPlxProxyListable listableObj, string methodName, int startIndex = -1, int endIndex = -1, string propertyName = "")
         {
-            // The parts are joined with no separator, so the unset indexes appear as "-1-1".
-            var key = listableObj.Guid + methodName + startIndex.ToString() + endIndex.ToString() + propertyName;
+            // The indexes are set apart by spaces, so the unset indexes appear as " -1 -1 ".
+            var key = listableObj.Guid + methodName + " " + startIndex.ToString() + " " + endIndex.ToString() + " " + propertyName;
             return GetWithCache_(
                 key,
                 listablesCache_,

@@ -233,6 +233,10 @@ namespace Prinotec.Tests
             Assert.Equal(4.0, points.x[2].Value);
             Assert.Equal(3, ((IEnumerable<object>)Enumerable.Cast<object>(points)).Count());
             Assert.Contains("Index out of range", Fails(() => { var _ = points[3]; }).Message);
+            for (var i = 3; i < 112; i++)
+                g.point(P(2.0 * i, 1.0));
+            Assert.Equal(111, ((List<PlxProxyObject>)points[1, 112]).Count);
+            Assert.Equal(22.0, ((dynamic)((List<PlxProxyObject>)points[11, 12]).Single()).x.Value);
         }
 
         [Fact]
