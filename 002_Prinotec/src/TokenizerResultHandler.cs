@@ -44,11 +44,11 @@ namespace Prinotec
 
             // A response without a success field makes this read throw.
             if (self_.success) return;
-            // Lowers the stored errorpos by one, and the message subtracts one more, so a server
-            // errorpos of 5 is stored as 4 and reported as 3.
+            // Lowers the stored errorpos by one, so a server errorpos of 5 is stored and
+            // reported as 4.
             dynamicMembers_["errorpos"] = (long) dynamicMembers_["errorpos"] - 1;
             dynamicMembers_["error"] =
-                "Unrecognized token at position " + (self_.errorpos - 1);
+                "Unrecognized token at position " + self_.errorpos;
         }
 
         public List<TokenBase> PartialTokens { get; }

@@ -299,7 +299,7 @@ namespace Prinotec.Tests
             Assert.Equal(17, tokens[6].EndPosition);
             dynamic bad = standIn_.Connect().Tokenize("point $");
             Assert.False(bad.success);
-            Assert.Equal("Unrecognized token at position 5", bad.error);
+            Assert.Equal("Unrecognized token at position 6", bad.error);
             Assert.Single((List<TokenBase>)bad.PartialTokens);
             Fails(() => { var _ = bad.Tokens; });
         }
