@@ -10,6 +10,7 @@ namespace CytaDex
     public unsafe class MeshNode : IDisposable
     {
         MeshNodeInternalBase* _meshNodeInternal;
+        int _allocatedSize;
 
         public MeshNode(int numTriangles, int numVertices, [MarshalAs(UnmanagedType.U1)] bool outlineSegments)
         {
@@ -32,6 +33,7 @@ namespace CytaDex
                 }
             }
             _meshNodeInternal = (MeshNodeInternalBase*)created;
+            _allocatedSize = 264;
             KeepAlive(this);
         }
         public MeshNode(int numTriangles)
@@ -53,6 +55,7 @@ namespace CytaDex
                 }
             }
             _meshNodeInternal = (MeshNodeInternalBase*)created;
+            _allocatedSize = 216;
             KeepAlive(this);
         }
 
@@ -89,7 +92,7 @@ namespace CytaDex
                 // Finalize runs before delete. Nulling the field afterwards makes a second Dispose
                 // a no-op.
                 MeshNodeInternalBase_finalize(localInternal);
-                delete(localInternal, 216);
+                delete(localInternal, _allocatedSize);
                 _meshNodeInternal = null;
             }
 
