@@ -73,7 +73,7 @@ Namespace CalroTec.Geometry
                 If Normal.Z = 1 Then
                     result = New Vector3d(1, 0, 0)
                 Else
-                    result = New Vector3d(Normal.Y, -Normal.X, Normal.Z)
+                    result = New Vector3d(Normal.Y, -Normal.X, 0)
                 End If
                 Return result
             End Get

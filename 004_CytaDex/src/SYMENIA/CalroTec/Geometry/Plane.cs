@@ -134,7 +134,7 @@ namespace SYMENIA.CalroTec.Geometry
 			Vec3 result = default(Vec3);
 			result.X = normal.Y;
 			result.Y = 0.0 - normal.X;
-			result.Z = z;
+			result.Z = 0.0;
 			return result;
 		}
 
