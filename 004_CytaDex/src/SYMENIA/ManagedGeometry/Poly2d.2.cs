@@ -20,10 +20,5 @@ namespace SYMENIA.ManagedGeometry
         public double get_X(int index) => _data->data[index * 2];
 
         public double get_Y(int index) => _data->data[index * 2 + 1];
-
-        /// <summary>
-        /// The Y of point index, the member GetBoundingBox pairs with get_X.
-        /// </summary>
-        public double this[int index] => get_Y(index);
     }
 }

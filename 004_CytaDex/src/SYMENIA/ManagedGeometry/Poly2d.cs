@@ -40,7 +40,7 @@ namespace SYMENIA.ManagedGeometry
            var box = new AABB2d();
             for (int i = 0; i < *((int*)_data) / 2; i++) 
             {
-                box.Combine(get_X(i), this[i]);
+                box.Combine(get_X(i), get_Y(i));
             }
             KeepAlive(this);
             return box;    
