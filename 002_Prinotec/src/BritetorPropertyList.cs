@@ -86,9 +86,9 @@ namespace Prinotec
          // This fetches all owners in one request through the parent's range indexer, without
          // using ownersCache_.
          var owners = listableParent_[0, listableParent_.Count].ToArray();
-         var getFunc = server_.GetObjectsProperty(owners, propertyName_, phaseObject_);
+         var values = server_.GetObjectsProperty(owners, propertyName_, phaseObject_);
 
-         return getFunc.Select(property =>
+         return values.Select(property =>
          {
             // Staged properties are unwrapped to their values. Everything else is returned as it
             // is.
@@ -142,19 +142,19 @@ namespace Prinotec
          }
          set
          {
-            var propType = new List<dynamic>();
-            propType.Add(value);
+            var args = new List<dynamic>();
+            args.Add(value);
             if (phaseObject_ != null)
             {
                // With a phase set the argument order becomes (phase, value). Without one it is
                // just (value).
-               propType.Insert(0, phaseObject_);
+               args.Insert(0, phaseObject_);
             }
 
             // The setter looks up the property object through the unstaged path even when a phase
             // is set. The phase goes only into the arguments.
             PlxProxyProperty prop = GetPropertiesForIndex_(index);
-            server_.SetObjectProperty(prop, propType.ToArray());
+            server_.SetObjectProperty(prop, args.ToArray());
          }
       }
 
