@@ -9,9 +9,9 @@ namespace Prinotec
         {
             if (string.IsNullOrEmpty(s))
                 return string.Empty;
-            var a = s.ToCharArray();
-            a[0] = char.ToUpper(a[0]);
-            return new string(a);
+            var chars = s.ToCharArray();
+            chars[0] = char.ToUpper(chars[0]);
+            return new string(chars);
         }
  
         /// <summary>
@@ -23,9 +23,9 @@ namespace Prinotec
             var tokenType = tokenData["type"].ToString();
             // An unknown type resolves to no class and makes CreateInstance throw; the class needs
             // a constructor taking the token's JSON.
-            var tempClass = Activator.CreateInstance(Type.GetType("Prinotec.Token" + FirstLetterToUpperCaseOrConvertNullToEmptyString_(tokenType))
+            var token = Activator.CreateInstance(Type.GetType("Prinotec.Token" + FirstLetterToUpperCaseOrConvertNullToEmptyString_(tokenType))
                 , tokenData);
-            return (TokenBase)tempClass;
+            return (TokenBase)token;
         }
     }
 }
