@@ -294,9 +294,9 @@ namespace Prinotec
                 // The members of an object property are those of the object it holds now, and
                 // belong to that object, not to the property.
                 var propOwner = (owner as PlxProxyProperty)?.PlxType == "Object" ? ((PlxProxyProperty)owner).Value as PlxProxyObject : owner as PlxProxyObject;
-                foreach (var property_ in properties)
+                foreach (var item in properties)
                 {
-                    var property = (JProperty)property_;
+                    var property = (JProperty)item;
                     var proxy = CreateProxyObject_(properties[property.Name], property.Name, propOwner) as PlxProxyObject;
                     // Entries that do not become proxies, such as raw JSON values, are left out of
                     // the cache.

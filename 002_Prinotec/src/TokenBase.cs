@@ -18,9 +18,9 @@ namespace Prinotec
         {
             self_ = this;
             DynamicMembers = new Dictionary<string, object>();
-            foreach (var data_ in rawData)
+            foreach (var item in rawData)
             {
-                var data = (JProperty)data_;
+                var data = (JProperty)item;
                 var value = data.Value;
                 if (data.Name == "position")
                 {
