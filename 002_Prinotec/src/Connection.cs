@@ -500,8 +500,8 @@ namespace Prinotec
       /// <returns> List of Property Definition (guid, name) </returns>
       internal JToken RequestCommands(params string[] cmds)
       {
-         var inferCmds = $"'{string.Join("', '", cmds.Select(Escape_))}'";
-         var payload = $"{{action: {{commands: [{inferCmds}]}}}}";
+         var quotedCmds = $"'{string.Join("', '", cmds.Select(Escape_))}'";
+         var payload = $"{{action: {{commands: [{quotedCmds}]}}}}";
 
          var response = SendRequest_("commands", payload);
 

@@ -105,10 +105,10 @@ namespace Prinotec
             if (returnedValues.HasValues)
                 return returnedValues;
 
-            var outputString = cmdFeedback["extrainfo"];
-            if (outputString != null)
+            var extraInfo = cmdFeedback["extrainfo"];
+            if (extraInfo != null)
             {
-                var outputStr = outputString.ToString();
+                var outputStr = extraInfo.ToString();
                 if (outputStr != string.Empty)
                     return outputStr;
             }
