@@ -25,7 +25,7 @@ namespace CytaDex
                 // The quadtree's internals are destroyed before its memory is freed; the reverse
                 // order would work on freed memory.
                 Module1.DestroyElevationQuadtree(quadtree);
-                Module1.delete((void*)quadtree, 176uL);
+                Module1.delete(quadtree, 176uL);
                 _quadtree = null;
             }
             // Keeps this object reachable until the native calls above have returned.
@@ -77,7 +77,7 @@ namespace CytaDex
         public void Dispose()
         {
             this.Dispose(true);
-            System.GC.SuppressFinalize((object)this);
+            System.GC.SuppressFinalize(this);
         }
     }
 

@@ -24,7 +24,7 @@ namespace CytaDex
                 // The children are freed through the root first; the root itself is freed by the
                 // delete that follows.
                 Module1.DestroyPoint3TreeChildren((Point3TreeNode*)octree);
-                Module1.delete((void*)octree, 56uL);
+                Module1.delete(octree, 56uL);
                 _octree = null;
             }
             GC.KeepAlive(this);
@@ -79,7 +79,7 @@ namespace CytaDex
         public void Dispose()
         {
             this.Dispose(true);
-            System.GC.SuppressFinalize((object)this);
+            System.GC.SuppressFinalize(this);
         }
     }
 }

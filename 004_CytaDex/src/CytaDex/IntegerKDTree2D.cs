@@ -37,7 +37,7 @@ namespace CytaDex
         public void Dispose()
         {
             this.Dispose(true);
-            System.GC.SuppressFinalize((object)this);
+            System.GC.SuppressFinalize(this);
         }
     }
 }

@@ -23,7 +23,7 @@ namespace CytaDex
                 // The quadtree is deinitialized before its memory is freed; the reverse order
                 // would deinitialize freed memory.
                 Module1.DeinitializeSegmentQuadtree(quadtree);
-                Module1.delete((void*)quadtree, 176uL);
+                Module1.delete(quadtree, 176uL);
                 _quadtree = null;
             }
             System.GC.KeepAlive(this);
@@ -49,7 +49,7 @@ namespace CytaDex
         public void Dispose()
         {
             this.Dispose(true);
-            System.GC.SuppressFinalize((object)this);
+            System.GC.SuppressFinalize(this);
         }
     }
 }

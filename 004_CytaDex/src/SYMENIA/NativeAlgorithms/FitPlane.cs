@@ -35,7 +35,7 @@ namespace SYMENIA.NativeAlgorithms
             {
                 if (!flag)
                 {
-                    Module1.delete((void*)intPtr, 56uL);
+                    Module1.delete(intPtr, 56uL);
                 }
             }
             _leastSquares = intPtr2;
@@ -90,7 +90,7 @@ namespace SYMENIA.NativeAlgorithms
         public void Dispose()
         {
             this.Dispose(true);
-            System.GC.SuppressFinalize((object)this);
+            System.GC.SuppressFinalize(this);
         }
     }
 }

@@ -31,7 +31,7 @@ namespace SYMENIA.NativeAlgorithms
             {
                 if (!flag)
                 {
-                    Module1.delete((void*)intPtr, 168uL);
+                    Module1.delete(intPtr, 168uL);
                 }
             }
             _kriging = intPtr2;
@@ -50,7 +50,7 @@ namespace SYMENIA.NativeAlgorithms
             {
                 Module1.UninitKriging3d(kriging);
                 // This size must stay equal to the 168 passed to @new in the constructor.
-                Module1.delete((void*)kriging, 168uL);
+                Module1.delete(kriging, 168uL);
                 _kriging = null;
             }
             System.GC.KeepAlive(this);
@@ -87,7 +87,7 @@ namespace SYMENIA.NativeAlgorithms
         public void Dispose()
         {
             this.Dispose(true);
-            System.GC.SuppressFinalize((object)this);
+            System.GC.SuppressFinalize(this);
         }
     }
 }

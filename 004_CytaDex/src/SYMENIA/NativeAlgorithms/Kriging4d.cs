@@ -33,7 +33,7 @@ namespace SYMENIA.NativeAlgorithms
             {
                 if (!flag)
                 {
-                    Module1.delete((void*)intPtr, 184uL);
+                    Module1.delete(intPtr, 184uL);
                 }
             }
             _kriging = intPtr2;
@@ -52,7 +52,7 @@ namespace SYMENIA.NativeAlgorithms
             {
                 Module1.UninitKriging4d(kriging);
                 // This size must stay equal to the 184 passed to @new in the constructor.
-                Module1.delete((void*)kriging, 184uL);
+                Module1.delete(kriging, 184uL);
                 _kriging = null;
             }
             System.GC.KeepAlive(this);
@@ -89,7 +89,7 @@ namespace SYMENIA.NativeAlgorithms
         public void Dispose()
         {
             this.Dispose(true);
-            System.GC.SuppressFinalize((object)this);
+            System.GC.SuppressFinalize(this);
         }
     }
 }

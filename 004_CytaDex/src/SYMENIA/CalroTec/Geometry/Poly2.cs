@@ -15,7 +15,7 @@ namespace SYMENIA.CalroTec.Geometry
 		}
 
 		public Poly2(Poly2 other)
-			: base((Points2)other)
+			: base(other)
 		{
 		}
 

@@ -16,7 +16,7 @@ namespace SYMENIA.CalroTec.Geometry
 		}
 
 		public Poly3(Poly3 other)
-			: base((Points3)other)
+			: base(other)
 		{
 		}
 

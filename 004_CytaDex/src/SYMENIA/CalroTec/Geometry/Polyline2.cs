@@ -15,7 +15,7 @@ namespace SYMENIA.CalroTec.Geometry
 		}
 
 		public Polyline2(Polyline2 other)
-			: base((Points2)other)
+			: base(other)
 		{
 		}
 

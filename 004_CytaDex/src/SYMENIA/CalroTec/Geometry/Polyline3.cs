@@ -20,7 +20,7 @@ namespace SYMENIA.CalroTec.Geometry
 		}
 
 		public Polyline3(Polyline3 other)
-			: base((Points3)other)
+			: base(other)
 		{
 		}
 
