@@ -12,12 +12,11 @@ namespace CytaDex
         /// </summary>
         private unsafe void ReleaseNative()
         {
-            GridNodeInternal* ptr = _gridNodeInternal;
-            if (ptr != null)
+            GridNodeInternal* gridNode = _gridNodeInternal;
+            if (gridNode != null)
             {
-                GridNodeInternal* o = ptr;
-                Module1.DestroyGridNodeInternal(o);
-                Module1.delete(o, 264);
+                Module1.DestroyGridNodeInternal(gridNode);
+                Module1.delete(gridNode, 264);
                 _gridNodeInternal = null;
             }
             GC.KeepAlive(this);

@@ -12,14 +12,13 @@ namespace CytaDex
         /// </summary>
         private unsafe void ReleaseNative()
         {
-            Octree* ptr = _octree;
-            if (ptr != null)
+            Octree* octree = _octree;
+            if (octree != null)
             {
-                Octree* o = ptr;
                 // Native teardown runs before the memory is freed. Reversing the two would touch
                 // released memory.
-                Module1.DestroyOctree(o);
-                Module1.delete(o, 192);
+                Module1.DestroyOctree(octree);
+                Module1.delete(octree, 192);
                 _octree = null;
             }
             // Keeps this wrapper reachable until the release above completes.

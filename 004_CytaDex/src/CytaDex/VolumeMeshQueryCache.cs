@@ -12,12 +12,11 @@ namespace CytaDex
         /// </summary>
         private unsafe void ReleaseNative()
         {
-            ElevationQuadtree* ptr = _quadtree;
-            if (ptr != null)
+            ElevationQuadtree* quadtree = _quadtree;
+            if (quadtree != null)
             {
-                ElevationQuadtree* o = ptr;
-                Module1.DestroyElevationQuadtree(o);
-                Module1.delete(o, 176);
+                Module1.DestroyElevationQuadtree(quadtree);
+                Module1.delete(quadtree, 176);
                 _quadtree = null;
             }
             GC.KeepAlive(this);

@@ -13,12 +13,11 @@ namespace SYMENIA.ManagedGeometry
 
         private unsafe void ReleaseNative()
         {
-            IndexData* ptr = _data;
-            if (ptr != null)
+            IndexData* data = _data;
+            if (data != null)
             {
-                IndexData* o = ptr;
-                Module1.DestroyIndexData(o);
-                Module1.delete(o, 24);
+                Module1.DestroyIndexData(data);
+                Module1.delete(data, 24);
                 _data = null;
             }
             GC.KeepAlive(this);

@@ -13,32 +13,32 @@ namespace SYMENIA.NativeAlgorithms
         /// </summary>
         public unsafe FitPlane(int numPoints, Vec3 bbDelta)
         {
-            LeastSquaresNative* intPtr = (LeastSquaresNative*)Module1.@new(56uL);
+            LeastSquaresNative* memory = (LeastSquaresNative*)Module1.@new(56uL);
             // Stays false only if ConstructLeastSquares throws, and then the raw allocation is
             // freed.
-            bool flag = false;
-            LeastSquaresNative* intPtr2;
+            bool constructed = false;
+            LeastSquaresNative* leastSquares;
             int functionIndex;
             try
             {
-                if (intPtr != null)
+                if (memory != null)
                 {
-                    intPtr2 = Module1.ConstructLeastSquares(intPtr, numPoints);
+                    leastSquares = Module1.ConstructLeastSquares(memory, numPoints);
                 }
                 else
                 {
-                    intPtr2 = null;
+                    leastSquares = null;
                 }
-                flag = true;
+                constructed = true;
             }
             finally
             {
-                if (!flag)
+                if (!constructed)
                 {
-                    Module1.delete(intPtr, 56uL);
+                    Module1.delete(memory, 56uL);
                 }
             }
-            _leastSquares = intPtr2;
+            _leastSquares = leastSquares;
             double z;
             double x;
             double y;

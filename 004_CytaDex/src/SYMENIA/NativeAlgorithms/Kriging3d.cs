@@ -9,32 +9,32 @@ namespace SYMENIA.NativeAlgorithms
         /// </summary>
         public unsafe Kriging3d(int numPoints, int driftOrder, Semivariogram semivariogram, PointSelection pointSelection)
         {
-            KrigingNative3d* intPtr = (KrigingNative3d*)Module1.@new(168uL);
+            KrigingNative3d* memory = (KrigingNative3d*)Module1.@new(168uL);
             // Set only once construction returns; if the constructor throws, the finally block
             // frees the raw allocation.
-            bool flag = false;
-            KrigingNative3d* intPtr2;
+            bool constructed = false;
+            KrigingNative3d* kriging;
             try
             {
-                if (intPtr != null)
+                if (memory != null)
                 {
-                    intPtr2 = Module1.ConstructKriging3d(intPtr, numPoints, driftOrder, (KrigingNative3d.Semivariogram)semivariogram, (KrigingNative3d.PointSelection)pointSelection);
+                    kriging = Module1.ConstructKriging3d(memory, numPoints, driftOrder, (KrigingNative3d.Semivariogram)semivariogram, (KrigingNative3d.PointSelection)pointSelection);
                 }
                 else
                 {
                     // When @new returns null, _kriging stays null and Dispose does nothing.
-                    intPtr2 = null;
+                    kriging = null;
                 }
-                flag = true;
+                constructed = true;
             }
             finally
             {
-                if (!flag)
+                if (!constructed)
                 {
-                    Module1.delete(intPtr, 168uL);
+                    Module1.delete(memory, 168uL);
                 }
             }
-            _kriging = intPtr2;
+            _kriging = kriging;
             System.GC.KeepAlive(this);
         }
 

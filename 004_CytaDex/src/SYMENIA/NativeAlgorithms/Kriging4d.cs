@@ -11,32 +11,32 @@ namespace SYMENIA.NativeAlgorithms
         /// </summary>
         public unsafe Kriging4d(int numPoints, int driftOrder, Semivariogram semivariogram, PointSelection pointSelection)
         {
-            KrigingNative4d* intPtr = (KrigingNative4d*)Module1.@new(184uL);
+            KrigingNative4d* memory = (KrigingNative4d*)Module1.@new(184uL);
             // Set only once construction returns; if the constructor throws, the finally block
             // frees the raw allocation.
-            bool flag = false;
-            KrigingNative4d* intPtr2;
+            bool constructed = false;
+            KrigingNative4d* kriging;
             try
             {
-                if (intPtr != null)
+                if (memory != null)
                 {
-                    intPtr2 = Module1.ConstructKriging4d(intPtr, numPoints, driftOrder, (KrigingNative4d.Semivariogram)semivariogram, (KrigingNative4d.PointSelection)pointSelection);
+                    kriging = Module1.ConstructKriging4d(memory, numPoints, driftOrder, (KrigingNative4d.Semivariogram)semivariogram, (KrigingNative4d.PointSelection)pointSelection);
                 }
                 else
                 {
                     // When @new returns null, _kriging stays null and Dispose does nothing.
-                    intPtr2 = null;
+                    kriging = null;
                 }
-                flag = true;
+                constructed = true;
             }
             finally
             {
-                if (!flag)
+                if (!constructed)
                 {
-                    Module1.delete(intPtr, 184uL);
+                    Module1.delete(memory, 184uL);
                 }
             }
-            _kriging = intPtr2;
+            _kriging = kriging;
             System.GC.KeepAlive(this);
         }
 
