@@ -34,17 +34,8 @@ namespace CytaDex
 
         public void AddTriangle(Vec3d p0, Vec3d p1, Vec3d p2, int id)
         {
-            double item = p2.Z;
-            double item2 = p2.Y;
-            double item3 = p2.X;
-            double item4 = p1.Z;
-            double item5 = p1.Y;
-            double item6 = p1.X;
-            double item7 = p0.Z;
-            double item8 = p0.Y;
-            double item9 = p0.X;
             // The argument order is x, y, z for p0, then for p1, then for p2, and id last.
-            AddTriangle(item9, item8, item7, item6, item5, item4, item3, item2, item, id);
+            AddTriangle(p0.X, p0.Y, p0.Z, p1.X, p1.Y, p1.Z, p2.X, p2.Y, p2.Z, id);
         }
 
         public void AddTriangle(ref SYMENIA.CalroTec.Geometry.Vec3 p0, ref SYMENIA.CalroTec.Geometry.Vec3 p1, ref SYMENIA.CalroTec.Geometry.Vec3 p2, int id)

@@ -73,11 +73,11 @@ namespace CytaDex
         public int GetNumBadOutputTriangles()
         {
             // The count starts at 0 and is returned unchanged.
-            int num = 0;
+            int count = 0;
             
 
 
-            return num;
+            return count;
         }
 
 

@@ -216,11 +216,7 @@ namespace SYMENIA.ManagedGeometry
 
 		public void Combine(Vec4d v)
 		{
-			double w = v.W;
-			double z = v.Z;
-			double y = v.Y;
-			double x = v.X;
-			Combine(x, y, z, w);
+			Combine(v.X, v.Y, v.Z, v.W);
 		}
 	}
 }

@@ -18,16 +18,16 @@ namespace SYMENIA.CalroTec.Geometry
 		public bool IntersectsWithSegment(ref LineSegment2 other, ref Vec2 intersectPoint, ref bool isEndPoint, double endPointTolerance)
 		{
 			isEndPoint = false;
-			double x = StartPoint.X;
-			double y = StartPoint.Y;
+			double x1 = StartPoint.X;
+			double y1 = StartPoint.Y;
 			double x2 = EndPoint.X;
 			double y2 = EndPoint.Y;
 			double x3 = other.StartPoint.X;
 			double y3 = other.StartPoint.Y;
 			double x4 = other.EndPoint.X;
 			double y4 = other.EndPoint.Y;
-			double dx1 = x2 - x;
-			double dy1 = y2 - y;
+			double dx1 = x2 - x1;
+			double dy1 = y2 - y1;
 			double dx2 = x4 - x3;
 			double dy2 = y4 - y3;
 			// Zero means the segments are parallel or collinear; below 1E-10 they share a point
@@ -43,28 +43,28 @@ namespace SYMENIA.CalroTec.Geometry
 					isEndPoint = true;
 					return true;
 				}
-				if ((x == x3 && y == y3) || (x == x4 && y == y4))
+				if ((x1 == x3 && y1 == y3) || (x1 == x4 && y1 == y4))
 				{
-					intersectPoint.X = x;
-					intersectPoint.Y = y;
+					intersectPoint.X = x1;
+					intersectPoint.Y = y1;
 					isEndPoint = true;
 					return true;
 				}
 				return false;
 			}
-			double offsetY = y - y3;
-			double offsetX = x - x3;
+			double offsetY = y1 - y3;
+			double offsetX = x1 - x3;
 			// t1 and t2 are fractions along this and other; 0..1 means inside the segment.
 			double t1 = (offsetY * dx2 - offsetX * dy2) / denominator;
 			double t2 = (offsetY * dx1 - offsetX * dy1) / denominator;
-			intersectPoint.X = dx1 * t1 + x;
-			intersectPoint.Y = dy1 * t1 + y;
+			intersectPoint.X = dx1 * t1 + x1;
+			intersectPoint.Y = dy1 * t1 + y1;
 			// Later checks override earlier ones, so when endpoints lie within tolerance of each
 			// other the point snaps to the last match, other.EndPoint first.
-			if (Math.Abs(intersectPoint.X - x) < endPointTolerance && Math.Abs(intersectPoint.Y - y) < endPointTolerance)
+			if (Math.Abs(intersectPoint.X - x1) < endPointTolerance && Math.Abs(intersectPoint.Y - y1) < endPointTolerance)
 			{
-				intersectPoint.X = x;
-				intersectPoint.Y = y;
+				intersectPoint.X = x1;
+				intersectPoint.Y = y1;
 				isEndPoint = true;
 			}
 			if (Math.Abs(intersectPoint.X - x2) < endPointTolerance && Math.Abs(intersectPoint.Y - y2) < endPointTolerance)
@@ -100,15 +100,13 @@ namespace SYMENIA.CalroTec.Geometry
 
 		public double Slope()
 		{
-			double x = EndPoint.X;
-			double x2 = StartPoint.X;
 			// Vertical segments report positive infinity, even when the segment goes downward or
 			// has zero length.
-			if (x == x2)
+			if (EndPoint.X == StartPoint.X)
 			{
 				return double.PositiveInfinity;
 			}
-			return (EndPoint.Y - StartPoint.Y) / (x - x2);
+			return (EndPoint.Y - StartPoint.Y) / (EndPoint.X - StartPoint.X);
 		}
 	}
 }

@@ -77,11 +77,11 @@ namespace SYMENIA.CalroTec.Geometry
 				X = 0.0 - direction.Y,
 				Y = direction.X
 			};
-			double num = perpendicular.Length();
+			double length = perpendicular.Length();
 			Vec3 normal = new Vec3
 			{
-				X = perpendicular.X / num,
-				Y = perpendicular.Y / num,
+				X = perpendicular.X / length,
+				Y = perpendicular.Y / length,
 				Z = 0.0
 			};
 			Vec3 point = new Vec3
@@ -95,9 +95,8 @@ namespace SYMENIA.CalroTec.Geometry
 
 		public double GetD()
 		{
-			ref Vec3 reference = ref normal;
 			// D = -(normal·point), e.g. normal (0,0,1) at point (0,0,5) gives -5.
-			return 0.0 - (point.Y * reference.Y + point.X * reference.X + point.Z * reference.Z);
+			return 0.0 - (point.Y * normal.Y + point.X * normal.X + point.Z * normal.Z);
 		}
 
 		public void UpdateD(double value)
@@ -120,9 +119,8 @@ namespace SYMENIA.CalroTec.Geometry
 
 		public Vec3 Right()
 		{
-			double z = normal.Z;
 			// Near-upward normals use the X axis; otherwise the vector returned is not normalized.
-			if (z > 0.999)
+			if (normal.Z > 0.999)
 			{
 				return new Vec3
 				{
@@ -144,26 +142,17 @@ namespace SYMENIA.CalroTec.Geometry
 		/// </summary>
 		public double CalcZ(double x, double y)
 		{
-			double x2 = normal.X;
-			double y2 = normal.Y;
-			double z = normal.Z;
-			return (0.0 - GetD() - x2 * x - y2 * y) / z;
+			return (0.0 - GetD() - normal.X * x - normal.Y * y) / normal.Z;
 		}
 
 		public double CalcY(double x, double z)
 		{
-			double x2 = normal.X;
-			double z2 = normal.Z;
-			double y = normal.Y;
-			return (0.0 - GetD() - x2 * x - z2 * z) / y;
+			return (0.0 - GetD() - normal.X * x - normal.Z * z) / normal.Y;
 		}
 
 		public double CalcX(double y, double z)
 		{
-			double y2 = normal.Y;
-			double z2 = normal.Z;
-			double x = normal.X;
-			return (0.0 - GetD() - y2 * y - z2 * z) / x;
+			return (0.0 - GetD() - normal.Y * y - normal.Z * z) / normal.X;
 		}
 
 		/// <summary>
@@ -171,18 +160,12 @@ namespace SYMENIA.CalroTec.Geometry
 		/// </summary>
 		public double DistanceTo(ref Vec3 point)
 		{
-			double x = normal.X;
-			double y = normal.Y;
-			double z = normal.Z;
-			return Math.Abs(GetD() + (point.Y * y + point.X * x + point.Z * z));
+			return Math.Abs(GetD() + (point.Y * normal.Y + point.X * normal.X + point.Z * normal.Z));
 		}
 
 		public double DistanceToSigned(ref Vec3 point)
 		{
-			double x = normal.X;
-			double y = normal.Y;
-			double z = normal.Z;
-			return GetD() + (point.Y * y + point.X * x + point.Z * z);
+			return GetD() + (point.Y * normal.Y + point.X * normal.X + point.Z * normal.Z);
 		}
 
 		/// <summary>
@@ -191,60 +174,47 @@ namespace SYMENIA.CalroTec.Geometry
 		/// </summary>
 		public Mat4 GetTransformToLocalCoords()
 		{
-			Vec3 vec = new Vec3
+			Vec3 horizontal = new Vec3
 			{
 				X = normal.X,
 				Y = normal.Y,
 				Z = 0.0
 			};
-			double num = vec.Length();
-			Vec3 vec2 = new Vec3
+			double horizontalLength = horizontal.Length();
+			Vec3 zAxis = new Vec3
 			{
-				X = vec.X / num,
-				Y = vec.Y / num,
-				Z = vec.Z / num
+				X = horizontal.X / horizontalLength,
+				Y = horizontal.Y / horizontalLength,
+				Z = horizontal.Z / horizontalLength
 			};
-			Vec3 vec3 = new Vec3
+			Vec3 yAxis = new Vec3
 			{
 				X = 0.0,
 				Y = 0.0,
 				Z = 1.0
 			};
-			double z = vec3.Z;
-			double y = vec2.Y;
-			double y2 = vec3.Y;
-			double z2 = vec2.Z;
-			Vec3 vec4 = default(Vec3);
-			vec4.X = y * z - z2 * y2;
-			double x = vec3.X;
-			double x2 = vec2.X;
-			vec4.Y = x * z2 - x2 * z;
-			vec4.Z = x2 * y2 - x * y;
-			Vec3 vec5 = vec4;
-			double length = vec5.Length();
-			Vec3 vec6 = vec5;
-			Vec3 vec7 = new Vec3
+			Vec3 cross = default(Vec3);
+			cross.X = zAxis.Y * yAxis.Z - zAxis.Z * yAxis.Y;
+			cross.Y = yAxis.X * zAxis.Z - zAxis.X * yAxis.Z;
+			cross.Z = zAxis.X * yAxis.Y - yAxis.X * zAxis.Y;
+			double length = cross.Length();
+			Vec3 xAxis = new Vec3
 			{
-				X = vec6.X / length,
-				Y = vec6.Y / length,
-				Z = vec6.Z / length
+				X = cross.X / length,
+				Y = cross.Y / length,
+				Z = cross.Z / length
 			};
-			double num2;
-			double num3;
+			double offset;
 			// Offset divides by the larger horizontal normal component to limit division error.
 			if (Math.Abs(normal.X) > Math.Abs(normal.Y))
 			{
-				num2 = GetD();
-				double x3 = normal.X;
-				num3 = num2 * x2 / x3;
+				offset = GetD() * zAxis.X / normal.X;
 			}
 			else
 			{
-				num2 = GetD();
-				double y3 = normal.Y;
-				num3 = num2 * y / y3;
+				offset = GetD() * zAxis.Y / normal.Y;
 			}
-			return new Mat4(vec7.X, vec7.Y, vec7.Z, 0.0, x, y2, z, 0.0, x2, y, z2, num3, 0.0, 0.0, 0.0, 1.0);
+			return new Mat4(xAxis.X, xAxis.Y, xAxis.Z, 0.0, yAxis.X, yAxis.Y, yAxis.Z, 0.0, zAxis.X, zAxis.Y, zAxis.Z, offset, 0.0, 0.0, 0.0, 1.0);
 		}
 	}
 }
