@@ -338,11 +338,10 @@ internal partial class Module1
             }
             else
             {
-                double length = delta.Length();
                 Vec3 direction = new Vec3();
-                direction.X = delta.X / length;
-                direction.Y = delta.Y / length;
-                direction.Z = delta.Z / length;
+                direction.X = delta.X / segmentLength;
+                direction.Y = delta.Y / segmentLength;
+                direction.Z = delta.Z / segmentLength;
                 double remainingOnSegment = segmentLength - distanceOnSegment;
                 double remainingToSample = interval - distanceSinceSample;
                 // Each step stops at whichever comes first, the segment end or the next sample.
@@ -429,10 +428,9 @@ internal partial class Module1
             }
             else
             {
-                double length = delta.Length();
                 Vec2 direction = new Vec2();
-                direction.X = delta.X / length;
-                direction.Y = delta.Y / length;
+                direction.X = delta.X / segmentLength;
+                direction.Y = delta.Y / segmentLength;
                 double remainingOnSegment = segmentLength - distanceOnSegment;
                 double remainingToSample = interval - distanceSinceSample;
                 double step = Math.Min(remainingOnSegment, remainingToSample);

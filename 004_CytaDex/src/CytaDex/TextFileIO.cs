@@ -347,10 +347,8 @@ namespace CytaDex
                 _files.Add(filename, aes.IV);
             }
 
-            SortedDictionary<string, byte[]> files = _files;
-
             // The name is joined with a backslash, so _path "out" and "a.txt" give "out\a.txt".
-            return new TextFileWriter(_path + "\\" + filename, _symmetricKey, files[filename]);
+            return new TextFileWriter(_path + "\\" + filename, _symmetricKey, _files[filename]);
         }
 
 
@@ -371,9 +369,7 @@ namespace CytaDex
                 return null;
             }
 
-            SortedDictionary<string, byte[]> files = _files;
-
-            return new TextFileReader(_path + "\\" + filename, _symmetricKey, files[filename]);
+            return new TextFileReader(_path + "\\" + filename, _symmetricKey, _files[filename]);
         }
 
 

@@ -39,16 +39,13 @@ namespace SYMENIA.NativeAlgorithms
                 }
             }
             _leastSquares = leastSquares;
-            double z;
-            double x;
-            double y;
             // For example, bbDelta (10, 8, 0.5) gives 2 and (10, 0.5, 8) gives 1. A tie for
             // smallest, as in (5, 1, 1), falls through to 0.
-            if ((z = bbDelta.Z) < (x = bbDelta.X) && z < (y = bbDelta.Y))
+            if (bbDelta.Z < bbDelta.X && bbDelta.Z < bbDelta.Y)
             {
                 functionIndex = 2;
             }
-            else if ((y = bbDelta.Y) < x && y < z)
+            else if (bbDelta.Y < bbDelta.X && bbDelta.Y < bbDelta.Z)
             {
                 functionIndex = 1;
             }
