@@ -94,7 +94,7 @@ internal partial class Module1
         b->maxY = maxY;
     }
 
-    static internal unsafe void bjn(CytaDex.ju* b, double minX, double maxX, double minY, double maxY, double minZ, double maxZ, double minW, double maxW)
+    static internal unsafe void SetMinMax(CytaDex.ju* b, double minX, double maxX, double minY, double maxY, double minZ, double maxZ, double minW, double maxW)
     {
         b->minX = minX;
         b->maxX = maxX;
@@ -148,21 +148,21 @@ internal partial class Module1
         d->count += values.Length;
     }
 
-    static internal unsafe void bgv(std.NativeBlock64* target, std.NativeBlock64* source)
+    static internal unsafe void CopyBlock64(std.NativeBlock64* target, std.NativeBlock64* source)
     {
         *target = *source;
     }
 
-    static internal unsafe void bgw(std.NativeBlockRef* block)
+    static internal unsafe void ReleaseBlockRef(std.NativeBlockRef* block)
     {
     }
 
-    static internal unsafe void bhj(std.NativeBuffer64* target, std.NativeBuffer64* source)
+    static internal unsafe void CopyBuffer64(std.NativeBuffer64* target, std.NativeBuffer64* source)
     {
         *target = *source;
     }
 
-    static internal unsafe void bhk(std.NativeBufferRef* buffer)
+    static internal unsafe void ReleaseBufferRef(std.NativeBufferRef* buffer)
     {
     }
 }

@@ -12,18 +12,18 @@ internal partial class Module1
     /// </summary>
     static internal unsafe double* MinDoublePointer(double* _Left, double* _Right)
     {
-        double* __retval;
+        double* smaller;
 
         if ((*_Right < *_Left))
         {
-            __retval = _Right;
+            smaller = _Right;
         }
         else
         {
-            __retval = _Left;
+            smaller = _Left;
         }
 
-        return __retval;
+        return smaller;
     }
 
     /// <summary>
@@ -31,18 +31,18 @@ internal partial class Module1
     /// </summary>
     static internal unsafe double* MaxDoublePointer(double* _Left, double* _Right)
     {
-        double* __retval;
+        double* larger;
 
         if ((*_Left < *_Right))
         {
-            __retval = _Right;
+            larger = _Right;
         }
         else
         {
-            __retval = _Left;
+            larger = _Left;
         }
 
-        return __retval;
+        return larger;
     }
 
     static internal long MaxInt64Value()

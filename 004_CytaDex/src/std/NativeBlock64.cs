@@ -20,14 +20,14 @@ namespace std
 			// A null target skips the copy.
 			if (target != null)
 			{
-				Module1.bgv(target, source);
+				Module1.CopyBlock64(target, source);
 			}
 		}
 
 		public static unsafe void Release(NativeBlock64* block)
 		{
 			// The pointer is passed on unchecked, including when it is null.
-			Module1.bgw((NativeBlockRef*)block);
+			Module1.ReleaseBlockRef((NativeBlockRef*)block);
 		}
 	}
 }

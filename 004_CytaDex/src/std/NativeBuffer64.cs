@@ -20,14 +20,14 @@ namespace std
 			// The native copy runs only for a non-null target. The source is passed as given.
 			if (target != null)
 			{
-				Module1.bhj(target, source);
+				Module1.CopyBuffer64(target, source);
 			}
 		}
 
 		public static unsafe void ReleaseBuffer(NativeBuffer64* buffer)
 		{
 			// No null check here; the pointer is cast and handed straight to the native call.
-			Module1.bhk((NativeBufferRef*)buffer);
+			Module1.ReleaseBufferRef((NativeBufferRef*)buffer);
 		}
 	}
 }

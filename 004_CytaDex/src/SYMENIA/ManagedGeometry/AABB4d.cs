@@ -148,7 +148,7 @@ namespace SYMENIA.ManagedGeometry
 		/// </summary>
 		public unsafe CytaDex.ju* ToNative(CytaDex.ju* a)
 		{
-			Module1.bjn(a, _minX, _maxX, _minY, _maxY, _minZ, _maxZ, _minW, _maxW);
+			Module1.SetMinMax(a, _minX, _maxX, _minY, _maxY, _minZ, _maxZ, _minW, _maxW);
 			return a;
 		}
 
