@@ -148,7 +148,7 @@ namespace SYMENIA.ManagedGeometry
 		/// </summary>
 		public unsafe CytaDex.ju* ToNative(CytaDex.ju* a)
 		{
-			Module1.bjn(a, _minX, _maxX, _minY, _maxY, _minZ, _maxZ, _minW, _maxW);
+			Module1.SetMinMax(a, _minX, _maxX, _minY, _maxY, _minZ, _maxZ, _minW, _maxW);
 			return a;
 		}
 
@@ -216,11 +216,7 @@ namespace SYMENIA.ManagedGeometry
 
 		public void Combine(Vec4d v)
 		{
-			double w = v.W;
-			double z = v.Z;
-			double y = v.Y;
-			double x = v.X;
-			Combine(x, y, z, w);
+			Combine(v.X, v.Y, v.Z, v.W);
 		}
 	}
 }

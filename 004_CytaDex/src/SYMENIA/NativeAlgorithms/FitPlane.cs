@@ -13,42 +13,39 @@ namespace SYMENIA.NativeAlgorithms
         /// </summary>
         public unsafe FitPlane(int numPoints, Vec3 bbDelta)
         {
-            LeastSquaresNative* intPtr = (LeastSquaresNative*)Module1.@new(56uL);
+            LeastSquaresNative* memory = (LeastSquaresNative*)Module1.@new(56uL);
             // Stays false only if ConstructLeastSquares throws, and then the raw allocation is
             // freed.
-            bool flag = false;
-            LeastSquaresNative* intPtr2;
+            bool constructed = false;
+            LeastSquaresNative* leastSquares;
             int functionIndex;
             try
             {
-                if (intPtr != null)
+                if (memory != null)
                 {
-                    intPtr2 = Module1.ConstructLeastSquares(intPtr, numPoints);
+                    leastSquares = Module1.ConstructLeastSquares(memory, numPoints);
                 }
                 else
                 {
-                    intPtr2 = null;
+                    leastSquares = null;
                 }
-                flag = true;
+                constructed = true;
             }
             finally
             {
-                if (!flag)
+                if (!constructed)
                 {
-                    Module1.delete((void*)intPtr, 56uL);
+                    Module1.delete(memory, 56uL);
                 }
             }
-            _leastSquares = intPtr2;
-            double z;
-            double x;
-            double y;
+            _leastSquares = leastSquares;
             // For example, bbDelta (10, 8, 0.5) gives 2 and (10, 0.5, 8) gives 1. A tie for
             // smallest, as in (5, 1, 1), falls through to 0.
-            if ((z = bbDelta.Z) < (x = bbDelta.X) && z < (y = bbDelta.Y))
+            if (bbDelta.Z < bbDelta.X && bbDelta.Z < bbDelta.Y)
             {
                 functionIndex = 2;
             }
-            else if ((y = bbDelta.Y) < x && y < z)
+            else if (bbDelta.Y < bbDelta.X && bbDelta.Y < bbDelta.Z)
             {
                 functionIndex = 1;
             }
@@ -90,7 +87,7 @@ namespace SYMENIA.NativeAlgorithms
         public void Dispose()
         {
             this.Dispose(true);
-            System.GC.SuppressFinalize((object)this);
+            System.GC.SuppressFinalize(this);
         }
     }
 }

@@ -11,32 +11,32 @@ namespace SYMENIA.NativeAlgorithms
         /// </summary>
         public unsafe Kriging4d(int numPoints, int driftOrder, Semivariogram semivariogram, PointSelection pointSelection)
         {
-            KrigingNative4d* intPtr = (KrigingNative4d*)Module1.@new(184uL);
+            KrigingNative4d* memory = (KrigingNative4d*)Module1.@new(184uL);
             // Set only once construction returns; if the constructor throws, the finally block
             // frees the raw allocation.
-            bool flag = false;
-            KrigingNative4d* intPtr2;
+            bool constructed = false;
+            KrigingNative4d* kriging;
             try
             {
-                if (intPtr != null)
+                if (memory != null)
                 {
-                    intPtr2 = Module1.ConstructKriging4d(intPtr, numPoints, driftOrder, (KrigingNative4d.Semivariogram)semivariogram, (KrigingNative4d.PointSelection)pointSelection);
+                    kriging = Module1.ConstructKriging4d(memory, numPoints, driftOrder, (KrigingNative4d.Semivariogram)semivariogram, (KrigingNative4d.PointSelection)pointSelection);
                 }
                 else
                 {
                     // When @new returns null, _kriging stays null and Dispose does nothing.
-                    intPtr2 = null;
+                    kriging = null;
                 }
-                flag = true;
+                constructed = true;
             }
             finally
             {
-                if (!flag)
+                if (!constructed)
                 {
-                    Module1.delete((void*)intPtr, 184uL);
+                    Module1.delete(memory, 184uL);
                 }
             }
-            _kriging = intPtr2;
+            _kriging = kriging;
             System.GC.KeepAlive(this);
         }
 
@@ -52,7 +52,7 @@ namespace SYMENIA.NativeAlgorithms
             {
                 Module1.UninitKriging4d(kriging);
                 // This size must stay equal to the 184 passed to @new in the constructor.
-                Module1.delete((void*)kriging, 184uL);
+                Module1.delete(kriging, 184uL);
                 _kriging = null;
             }
             System.GC.KeepAlive(this);
@@ -89,7 +89,7 @@ namespace SYMENIA.NativeAlgorithms
         public void Dispose()
         {
             this.Dispose(true);
-            System.GC.SuppressFinalize((object)this);
+            System.GC.SuppressFinalize(this);
         }
     }
 }
