@@ -193,34 +193,34 @@ Public Class OneFeature : Implements ICloneable
 
         'remove any vertices that might be outside the bounding box
         Dim n As Integer = 10000
-        Dim flag As Boolean = False
+        Dim pointDeleted As Boolean = False
         Do
-            flag = False
+            pointDeleted = False
             For i As Integer = 0 To Me._polyline.nVertex - 2
                 ' A vertex is dropped only when it and the next one both lie left of MinX, so the
                 ' last outside vertex stays and the line still reaches the box edge. The scan
                 ' restarts after each deletion because the indices shift.
                 If Me._polyline.pVertex(i).X < bb.MinX AndAlso Me._polyline.pVertex(i + 1).X < bb.MinX Then
                     Me._polyline.DeletePoint(i)
-                    flag = True
+                    pointDeleted = True
                     Exit For
                 End If
             Next
             n -= 1
-        Loop While flag AndAlso n > 0
+        Loop While pointDeleted AndAlso n > 0
         Do
-            flag = False
+            pointDeleted = False
             For i As Integer = Me._polyline.nVertex - 1 To 1 Step -1
                 ' This mirrors the left trim, scanning from the end. The outermost vertex beyond
                 ' MaxX is kept and any further ones are dropped.
                 If Me._polyline.pVertex(i).X > bb.MaxX AndAlso Me._polyline.pVertex(i - 1).X > bb.MaxX Then
                     Me._polyline.DeletePoint(i)
-                    flag = True
+                    pointDeleted = True
                     Exit For
                 End If
             Next
             n -= 1
-        Loop While flag AndAlso n > 0
+        Loop While pointDeleted AndAlso n > 0
 
     End Sub
 

@@ -371,9 +371,9 @@ Namespace EvneRa.BackEnd
         End Property
 
         Public Function GetContourLevelsAsList() As List(Of Double)
-            Dim num As Integer = Me._levelValues.GetLength(0)
+            Dim levelCount As Integer = Me._levelValues.GetLength(0)
             Dim contourLevels As New List(Of Double)
-            For cIndex = 0 To num - 1 Step 1
+            For cIndex = 0 To levelCount - 1 Step 1
                 ' Rounding to 6 significant digits strips floating-point noise, e.g.
                 ' 0.30000000000000004 becomes 0.3.
                 contourLevels.Add(SVCommon.Algorithms.Miscellaneous.RoundSignificantDigits(_levelValues(cIndex), 6))
@@ -436,9 +436,9 @@ Namespace EvneRa.BackEnd
 
         Private Sub UpdateContourValues(min As Double, max As Double)
             Me._levelValues = New Double(Me._numLevels - 1) {}
-            For num As Integer = 0 To Me._numLevels - 1
+            For levelIndex As Integer = 0 To Me._numLevels - 1
                 ' _numLevels must be above 1, because 1 gives 0/0 and fills the level with NaN.
-                Me._levelValues(num) = min + num * (max - min) / (Me._numLevels - 1)
+                Me._levelValues(levelIndex) = min + levelIndex * (max - min) / (Me._numLevels - 1)
             Next
         End Sub
     End Class

@@ -611,14 +611,14 @@ Namespace SVSFEModels.Materials
 
             ' now create compression
             xval = xmin
-            Dim num As Integer = 0
+            Dim pointCount As Integer = 0
             Do While xval <= xmax
                 ' Points are appended, not replaced. Unlike Digi_TwoSlope, this method neither
                 ' creates nor clears xary and yary, so the caller must pass existing, empty lists.
                 yval = GeneralCode.genu_c(xval, a, N, m, hr, unitType) * eo
                 xary.Add(xval)
                 yary.Add(yval)
-                num += 1
+                pointCount += 1
 
                 ' step the xval
                 If xval = xmax Then Exit Do
@@ -636,7 +636,7 @@ Namespace SVSFEModels.Materials
             Loop
 
             ' return success
-            Return num
+            Return pointCount
 
         End Function
 
@@ -691,7 +691,7 @@ Namespace SVSFEModels.Materials
             ' now create compression
             xval = xmin
             ' The count returned covers only kept points and matches the lengths of xary and yary.
-            Dim num As Integer = 0
+            Dim pointCount As Integer = 0
             Do While xval <= xmax
                 yval = GeneralCode.genu_Two(xval, eo, Cc, Cs, PP, PS)
 
@@ -701,7 +701,7 @@ Namespace SVSFEModels.Materials
                     ' with negative void ratio are dropped.
                     xary.Add(10 ^ (Math.Log10(xval) - fShift))
                     yary.Add(yval)
-                    num += 1
+                    pointCount += 1
                 End If
 
                 ' step the xval
@@ -718,7 +718,7 @@ Namespace SVSFEModels.Materials
             Loop
 
             ' return success
-            Return num
+            Return pointCount
 
         End Function
 

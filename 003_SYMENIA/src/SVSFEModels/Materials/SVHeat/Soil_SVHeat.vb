@@ -516,14 +516,14 @@ Namespace SVSFEModels.Materials.SVHeat
         ''' </summary>
         ''' <returns>True if it is valid. Otherwise, return false</returns>
         Public Function Validate(materialName As String) As Boolean
-            Dim flag As Boolean = True
+            Dim isValid As Boolean = True
             ' Every validator is always called, even after one fails. The result is False if any
             ' of them fails.
-            If Not ThermalCondProperties.Validate(materialName) Then flag = False
-            If Not SoilHCProperties.Validate(materialName) Then flag = False
-            If Not SoilSFCCProperties.Validate(materialName, Nothing) Then flag = False
-            If Not SoilPermReductProperties.Validate(materialName) Then flag = False
-            Return flag
+            If Not ThermalCondProperties.Validate(materialName) Then isValid = False
+            If Not SoilHCProperties.Validate(materialName) Then isValid = False
+            If Not SoilSFCCProperties.Validate(materialName, Nothing) Then isValid = False
+            If Not SoilPermReductProperties.Validate(materialName) Then isValid = False
+            Return isValid
         End Function
 
         ''' <summary>
