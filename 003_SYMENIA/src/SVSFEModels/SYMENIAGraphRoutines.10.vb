@@ -151,7 +151,7 @@ Namespace SVSFEModels
                                                 Optional ByVal currentTimestep As Integer = -1, Optional ByVal currentStateNumber As Integer = -1,
                                                  Optional ByVal currentRegionIndex As Integer = -1, Optional ByVal currentLayerName As String = "",
                               Optional ByRef TeList As List(Of Double) = Nothing, Optional ByRef UsatList As List(Of Double) = Nothing) As Integer
-            Dim num As Integer = 0
+            Dim pointCount As Integer = 0
             Dim j As Integer = 0
             Dim nPoints As Integer = 0
             Dim dRSquared As Double
@@ -172,7 +172,7 @@ Namespace SVSFEModels
                     If currentSoil.SoilSettings_SVHeat.ThermalCondProperties.DataBasedConductivity.IsChangedWithTemperature Then
                         currentSoil.SoilSettings_SVHeat.ThermalCondProperties.DataBasedConductivity.ToDataList(x_values, y_values)
                     End If
-                    num = y_values.Count
+                    pointCount = y_values.Count
                     sLegend = "Thermal Conductivity Data"
                     FitNum = 2
                 Case HEAT_GRAPH_TYPE.UnfrozenSaturationData  ' Unfrozen Saturation Data Display
@@ -181,7 +181,7 @@ Namespace SVSFEModels
                         ' soil's stored lists.
                         x_values = New List(Of Double)(currentSoil.SoilData.USATUserTemp)
                         y_values = New List(Of Double)(currentSoil.SoilData.USATWater_Content)
-                        num = x_values.Count
+                        pointCount = x_values.Count
                     End If
                     sLegend = "Unfrozen Saturation Data"
                 Case HEAT_GRAPH_TYPE.UnfrozenSaturationm2i
@@ -190,14 +190,14 @@ Namespace SVSFEModels
                     If (currentSoil.SoilData.USATUserTemp IsNot Nothing) AndAlso (currentSoil.SoilData.USATWater_Content IsNot Nothing) Then
                         temporaryList1 = New List(Of Double)(currentSoil.SoilData.USATUserTemp)
                         temporaryList2 = New List(Of Double)(currentSoil.SoilData.USATWater_Content)
-                        num = temporaryList1.Count
+                        pointCount = temporaryList1.Count
                     End If
 
-                    If num > 0 Then
-                        ' num goes in ByRef and Fill_Derivative_Array resets it, so afterwards it
+                    If pointCount > 0 Then
+                        ' pointCount goes in ByRef and Fill_Derivative_Array resets it, so afterwards it
                         ' holds the number of derivative points (one fewer than the lab points),
                         ' or 0 with a warning when there is only one lab point.
-                        Fill_Derivative_Array(temporaryList1, temporaryList2, num, x_values, y_values)
+                        Fill_Derivative_Array(temporaryList1, temporaryList2, pointCount, x_values, y_values)
                     End If
                     sLegend = "m2i"
                 Case HEAT_GRAPH_TYPE.UnfrozenWaterContentData  ' Unfrozen Water Content Data Display
@@ -205,12 +205,12 @@ Namespace SVSFEModels
                     If (currentSoil.SoilData.USATUserTemp IsNot Nothing) AndAlso (currentSoil.SoilData.USATWater_Content IsNot Nothing) Then
                         x_values = New List(Of Double)(currentSoil.SoilData.USATUserTemp)
                         y_values = New List(Of Double)(currentSoil.SoilData.USATWater_Content)
-                        num = x_values.Count
+                        pointCount = x_values.Count
 
                         For j = 0 To y_values.Count - 1
                             ' Saturation times Vwc gives water content. For example, 0.5 with Vwc
                             ' 0.4 gives 0.2.
-                            y_values(j) = CDbl(y_values(j)) * VolumetricWaterContent
+                            y_values(j) = y_values(j) * VolumetricWaterContent
                         Next
                     End If
                     sLegend = "Unfrozen Water Content Data"
@@ -221,19 +221,19 @@ Namespace SVSFEModels
                     x_values = New List(Of Double)()
                     y_values = New List(Of Double)()
                     Heat_Conductivity_curve(currentSoil, objSYMENIAModel, x_values, y_values, nPoints, sLegend, nMarker, nLine, nColor)
-                    num = x_values.Count
+                    pointCount = x_values.Count
                 Case HEAT_GRAPH_TYPE.UnfrozenWaterContent
                     nPoints = Math.Max(nPoints, 100)
                     x_values = New List(Of Double)()
                     y_values = New List(Of Double)()
                     Heat_SFCC_curve(currentSoil, objSYMENIAModel, x_values, y_values, nPoints, sLegend, nMarker, nLine, nColor, objSYMENIAModel.svFEModelDataSource.GlobalModelSettings.ModelSettings.PW)
-                    num = x_values.Count
+                    pointCount = x_values.Count
                 Case HEAT_GRAPH_TYPE.VHC
                     nPoints = Math.Max(nPoints, 100)
                     x_values = New List(Of Double)()
                     y_values = New List(Of Double)()
                     Heat_VHC_curve(currentSoil, objSYMENIAModel, x_values, y_values, nPoints, sLegend, nMarker, nLine, nColor)
-                    num = x_values.Count
+                    pointCount = x_values.Count
 
                 Case HEAT_GRAPH_TYPE.UnfrozenSaturationm2iData
                     '  Do nothing.  No Digitized data
@@ -243,8 +243,8 @@ Namespace SVSFEModels
                     ' Heat_Solver_Data replaces TeList and UsatList, and Heat_Graph passes them
                     ' ByRef. Later curves in the same Heat_Graph loop therefore see these solver
                     ' values, which changes their marker and their R² input.
-                    num = Heat_Solver_Data(theHeatGraphType, sLegend, nMarker, nLine, nColor, objSYMENIAModel, currentTimestep, currentStateNumber, currentRegionIndex, currentLayerName, TeList, UsatList)
-                    If num > 0 Then
+                    pointCount = Heat_Solver_Data(theHeatGraphType, sLegend, nMarker, nLine, nColor, objSYMENIAModel, currentTimestep, currentStateNumber, currentRegionIndex, currentLayerName, TeList, UsatList)
+                    If pointCount > 0 Then
                         x_values = New List(Of Double)(TeList)
                         y_values = New List(Of Double)(UsatList)
                     End If
@@ -260,7 +260,7 @@ Namespace SVSFEModels
                     RSquared = String.Format("{0:F4}", dRSquared)
                 End If
             End If
-            Return num
+            Return pointCount
         End Function
 
         ''' <summary>

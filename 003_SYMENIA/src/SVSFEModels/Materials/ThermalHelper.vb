@@ -450,7 +450,7 @@ Public Class ThermalHelper
         Dim dLambdaSat As Double
         Dim dLambdaDry As Double
         Dim curSuction As Double
-        Dim num As Integer
+        Dim pointNumber As Integer
         Dim pf As Double
         Dim coeb As Double
         Dim coea As Double
@@ -488,11 +488,11 @@ Public Class ThermalHelper
         curSuction = fMin
 
         'Gets first substantive datapoint
-        num = 1
+        pointNumber = 1
 
-        ' num starts at 1 and stops below 100, so at most 99 points are produced whatever
+        ' pointNumber starts at 1 and stops below 100, so at most 99 points are produced whatever
         ' nMaxSteps is.
-        While (curSuction <= fMax And num < 100)
+        While (curSuction <= fMax And pointNumber < 100)
             coea = GeneralCode.genu(curSuction, p1, p2, p3, p4, fMax, curSoil.Thermal.Johansen_Fit_Type, curSoil)
 
             ' Below 0.1 the curve runs straight in log suction, from the last point computed at
@@ -526,7 +526,7 @@ Public Class ThermalHelper
                 y_values.Add(overlambdaCur)
             End If
 
-            num = num + 1
+            pointNumber = pointNumber + 1
             If curSuction = fMax Then Exit While
 
             If bCurve Then
@@ -555,7 +555,7 @@ Public Class ThermalHelper
 
         Dim bCurve As Boolean
         Dim nMaxSteps As Integer
-        Dim num As Integer
+        Dim pointCount As Integer
 
         x_values.Clear()
         y_values.Clear()
@@ -569,7 +569,7 @@ Public Class ThermalHelper
         End If
 
         ms = fmin
-        num = 0
+        pointCount = 0
 
         thermHr = THERM_HR
         If aSoil.SoilUnit = GeneralDEF.UNIT_TYPE.IMPERIAL Then
@@ -590,7 +590,7 @@ Public Class ThermalHelper
             End If
 
             x_values.Add(ms)
-            num = num + 1
+            pointCount = pointCount + 1
 
             If ms = fmax Then Exit While
 
@@ -618,7 +618,7 @@ Public Class ThermalHelper
         Dim inp3 As Double
         Dim inp4 As Double
 
-        Dim num As Integer
+        Dim result As Integer
         Dim dLambdaSat As Double
         Dim fMinTherm As Double
         Dim dLambdaS As Double
@@ -647,7 +647,7 @@ Public Class ThermalHelper
                     Return -1 'Failed, need to delete Graph
                 End If
 
-                ' num is not set in this branch, so the function returns 0 whatever the point
+                ' result is not set in this branch, so the function returns 0 whatever the point
                 ' count.
                 x_values.AddRange(aSoil.SoilData.theeSuction)
                 y_values.AddRange(aSoil.SoilData.theeThermal_Conductivity)
@@ -670,7 +670,7 @@ Public Class ThermalHelper
 
                 Call Predict_Quartz(aSoil.Thermal.Quartz_Content, aSoil)
                 Call ThermalHelper.Calc_Thermal(dLambdaSat, dLambdaS, dLambdaDry, aSoil)
-                num = Digi_Thermal(inp1, inp2, inp3, inp4, x_values, y_values, aSoil)
+                result = Digi_Thermal(inp1, inp2, inp3, inp4, x_values, y_values, aSoil)
 
                 theTemplate.AddSeriesDefinition(GraphColorType.Thermal, GraphSymbolType.Thermal, SYMENIAGraphTemplate.SERIES_DISPLAY_TYPE.LINE, SYMENIAGraphTemplate.SERIES_COLOR_SOURCE.CONTOUR_COLOR)
                 theTemplate.AddSeriesLabel("Johansen PTF", SYMENIAGraphTemplate.SERIES_LABEL_LOCATION.HEAD, True)
@@ -690,14 +690,14 @@ Public Class ThermalHelper
                 inp1 = aSoil.Thermal.at
                 inp2 = aSoil.Thermal.nt
                 inp3 = aSoil.Thermal.mt
-                num = Digi_Thermal_Fit(dLambdaSat, fMinTherm, inp1, inp2, inp3, x_values, y_values, aSoil)
+                result = Digi_Thermal_Fit(dLambdaSat, fMinTherm, inp1, inp2, inp3, x_values, y_values, aSoil)
 
                 theTemplate.AddSeriesDefinition(GraphColorType.Thermal, GraphSymbolType.Thermal, SYMENIAGraphTemplate.SERIES_DISPLAY_TYPE.LINE, SYMENIAGraphTemplate.SERIES_COLOR_SOURCE.CONTOUR_COLOR)
                 theTemplate.AddSeriesLabel("Modified Peltatra Fit", SYMENIAGraphTemplate.SERIES_LABEL_LOCATION.HEAD, True)
                 theData.AddASeries(x_values, y_values)
         End Select
 
-        Return num
+        Return result
     End Function
 
 #Region "Thermal Plot"
