@@ -849,16 +849,16 @@ Namespace SVSFEModels
                 End If
 
                 ' CInt rounds to the nearest integer, with halves going to even. For example,
-                ' length 10 with spacing 3 gives 3.33, so num = 3 and points fall at 0, 3.33, 6.67
+                ' length 10 with spacing 3 gives 3.33, so segmentCount = 3 and points fall at 0, 3.33, 6.67
                 ' and 10. LineMeshSpacing must be positive: dividing by 0 gives an infinite
                 ' quotient, and CInt then throws OverflowException.
-                Dim num As Integer = CInt(length / Me.LineMeshSpacing)
-                For j = 0 To num
+                Dim segmentCount As Integer = CInt(length / Me.LineMeshSpacing)
+                For j = 0 To segmentCount
                     Dim avp As New Vector3d
-                    avp.X = p1.X + (p2.X - p1.X) * j / num
-                    avp.Y = p1.Y + (p2.Y - p1.Y) * j / num
+                    avp.X = p1.X + (p2.X - p1.X) * j / segmentCount
+                    avp.Y = p1.Y + (p2.Y - p1.Y) * j / segmentCount
                     ' In 2D Z is not assigned, so the point keeps whatever Z a new Vector3d has.
-                    If (is3D) Then avp.Z = p1.Z + (p2.Z - p1.Z) * j / num
+                    If (is3D) Then avp.Z = p1.Z + (p2.Z - p1.Z) * j / segmentCount
                     pointsForMesh.Add(avp)
                 Next j
 

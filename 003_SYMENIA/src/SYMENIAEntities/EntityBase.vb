@@ -496,12 +496,12 @@ Namespace SYMENIAEntities
         ''' <remarks></remarks>
         Public ReadOnly Property NumSelectedValues(ByVal selectionMode As SVSFEModels.GeneralDEF.SelectionMode) As Integer
             Get
-                Dim num As Integer = 0
+                Dim selectedCount As Integer = 0
                 ' Cost grows with the number of selectable values, because every index is visited.
                 For index As Integer = 0 To Me.NumSelectableValues(selectionMode) - 1
-                    If Me.Selected(selectionMode, index) Then num += 1
+                    If Me.Selected(selectionMode, index) Then selectedCount += 1
                 Next
-                Return num
+                Return selectedCount
             End Get
         End Property
 

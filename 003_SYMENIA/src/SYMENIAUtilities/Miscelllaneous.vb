@@ -932,16 +932,16 @@ Do_Return:
             End While
 
             ' if there are no digits at the end of the file name, append "1"
-            Dim num As Integer
+            Dim trailingNumber As Integer
             If i = maxFileName Then
-                num = 0
+                trailingNumber = 0
             Else
                 ' The whole trailing digit run is parsed, so leading zeros are lost: "tank009"
                 ' gives "tank10". Runs beyond the Int32 range overflow.
-                num = CInt(strFileName.Substring(i + 1))
+                trailingNumber = CInt(strFileName.Substring(i + 1))
             End If
             ' A name with no trailing digits gets 1 added to it, so "tank" gives "tank1".
-            IncrementFileNameEx = strFileName.Substring(0, i + 1) + CStr((num + 1)) + strExt
+            IncrementFileNameEx = strFileName.Substring(0, i + 1) + CStr((trailingNumber + 1)) + strExt
         End Function
 
         ' Given the filename, increment it such that: tank0 becomes tank1, 

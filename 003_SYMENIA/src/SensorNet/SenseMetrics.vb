@@ -565,12 +565,12 @@ Namespace SensorNet
                 If recvBufReader.EndOfStream Then
                     recvBuf.Position = 0
                     recvBuf.SetLength(0)
-                    Dim num As Integer = Await netStream.ReadAsync(recvPacket, 0, recvPacket.Length)
-                    If num = 0 Then
+                    Dim bytesRead As Integer = Await netStream.ReadAsync(recvPacket, 0, recvPacket.Length)
+                    If bytesRead = 0 Then
                         Throw New SocketException(10054)
                     End If
-                    recvBuf.Write(recvPacket, 0, num)
-                    recvBuf.Position -= num
+                    recvBuf.Write(recvPacket, 0, bytesRead)
+                    recvBuf.Position -= bytesRead
                     recvBufReader.DiscardBufferedData()
                 End If
 
