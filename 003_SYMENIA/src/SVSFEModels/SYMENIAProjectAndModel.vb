@@ -12,9 +12,9 @@ Namespace SVSFEModels
         Implements ICloneable
 
         Public Function Clone() As Object Implements ICloneable.Clone
-            Dim obj1 = New SYMENIAProjectAndModel()
-            obj1.MemberCopy(Me)
-            Return obj1
+            Dim copy = New SYMENIAProjectAndModel()
+            copy.MemberCopy(Me)
+            Return copy
         End Function
 
         ''' <summary>

@@ -1621,19 +1621,19 @@ Public Class SYMENIATailingsPlannerSource
         Dim maxtmpz As Double = Double.MinValue
         ' CurrentFrame is used directly as an index into SolutionPoints, so it must be within
         ' range.
-        Dim array1(,) As Double = SolutionPoints(CurrentFrame).TopLayerElevations
-        Dim array2(,) As Double = array1
+        Dim currentTops(,) As Double = SolutionPoints(CurrentFrame).TopLayerElevations
+        Dim firstFrameTops(,) As Double = currentTops
         If Me.CurrentFrame > 0 Then
-            array2 = SolutionPoints(0).TopLayerElevations
+            firstFrameTops = SolutionPoints(0).TopLayerElevations
         End If
 
-        For indexX As Integer = 0 To array1.GetUpperBound(0)
-            For indexY As Integer = 0 To array1.GetUpperBound(1)
-                If array1(indexX, indexY) < mintmpz Then
-                    mintmpz = array1(indexX, indexY)
+        For indexX As Integer = 0 To currentTops.GetUpperBound(0)
+            For indexY As Integer = 0 To currentTops.GetUpperBound(1)
+                If currentTops(indexX, indexY) < mintmpz Then
+                    mintmpz = currentTops(indexX, indexY)
                 End If
-                If (array1(indexX, indexY) > maxtmpz AndAlso CurrentFrame > 0 AndAlso array1(indexX, indexY) <> array2(indexX, indexY)) Then
-                    maxtmpz = array1(indexX, indexY)
+                If (currentTops(indexX, indexY) > maxtmpz AndAlso CurrentFrame > 0 AndAlso currentTops(indexX, indexY) <> firstFrameTops(indexX, indexY)) Then
+                    maxtmpz = currentTops(indexX, indexY)
                 End If
             Next
         Next

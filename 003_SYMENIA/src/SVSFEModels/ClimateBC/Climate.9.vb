@@ -383,7 +383,7 @@ Namespace SVSFEModels.ClimateBC
                 Dim previousCT, nextCT As CT_MINMAX_DATA
                 Dim d, x, s As Double
                 Dim width As Single
-                Dim num1 As Integer = 50
+                Dim sampleCount As Integer = 50
 
                 If Me.CTMinMaxDataList.Count = 0 Then Return False
                 Dim virtualMaxDetailedCTIndex = Me.GetMaxVirtualCTDetailedIndex(True)
@@ -526,15 +526,15 @@ Namespace SVSFEModels.ClimateBC
                         Dim firstTime, firstValue As Single
                         ' dt = d / 50. With width 0.25, d = 0.5 and the samples run from Time +
                         ' 0.25 to Time + 0.74 in steps of 0.01.
-                        dt = d / num1
+                        dt = d / sampleCount
                         Dim j As Integer
-                        For j = 0 To num1 - 1
+                        For j = 0 To sampleCount - 1
                             firstTime = thiscurrentCT.Time + x + dt * j
                             x_values.Add(firstTime)
                             ' The value starts at the minimum for j = 0, reaches the maximum at j
                             ' = 25 and falls back towards the minimum. j stops at 49, so the
                             ' minimum is not repeated at the end.
-                            firstValue = minTemperatureOffset + (maxTemperatureOffset - minTemperatureOffset) * Math.Sin(Math.PI / num1 * j)
+                            firstValue = minTemperatureOffset + (maxTemperatureOffset - minTemperatureOffset) * Math.Sin(Math.PI / sampleCount * j)
                             y_values.Add(firstValue)
                         Next
                     End If

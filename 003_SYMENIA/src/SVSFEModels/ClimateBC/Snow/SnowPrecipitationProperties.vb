@@ -547,19 +547,19 @@ Namespace SVSFEModels.ClimateBC.Snow
         End If
 
         If preciseIndex <> -1 AndAlso nextIndex <> -1 Then
-            Dim obj1 As AirTemperatureRecord = airTemperatureData.Item(preciseIndex)
-            Dim obj2 As AirTemperatureRecord = airTemperatureData.Item(nextIndex)
-            Return obj1.Temperature.Value + (obj2.Temperature.Value - obj1.Temperature.Value) / (obj2.Time.Value - obj1.Time.Value) * (timeOfPrecipitation - obj1.Time.Value)
+            Dim preciseRecord As AirTemperatureRecord = airTemperatureData.Item(preciseIndex)
+            Dim nextRecord As AirTemperatureRecord = airTemperatureData.Item(nextIndex)
+            Return preciseRecord.Temperature.Value + (nextRecord.Temperature.Value - preciseRecord.Temperature.Value) / (nextRecord.Time.Value - preciseRecord.Time.Value) * (timeOfPrecipitation - preciseRecord.Time.Value)
         ElseIf prevIndex <> -1 AndAlso nextIndex = -1 Then
-            Dim obj1 As AirTemperatureRecord = airTemperatureData.Item(preciseIndex)
-            Dim obj2 As AirTemperatureRecord = airTemperatureData.Item(prevIndex)
-            Return obj1.Temperature.Value + (obj1.Temperature.Value - obj2.Temperature.Value) / (obj1.Time.Value - obj2.Time.Value) * (timeOfPrecipitation - obj1.Time.Value)
+            Dim preciseRecord As AirTemperatureRecord = airTemperatureData.Item(preciseIndex)
+            Dim prevRecord As AirTemperatureRecord = airTemperatureData.Item(prevIndex)
+            Return preciseRecord.Temperature.Value + (preciseRecord.Temperature.Value - prevRecord.Temperature.Value) / (preciseRecord.Time.Value - prevRecord.Time.Value) * (timeOfPrecipitation - preciseRecord.Time.Value)
         ElseIf preciseIndex <> -1 AndAlso prevIndex = -1 AndAlso nextIndex = -1 Then
             Throw New InvalidExpressionException("Air temperature is not available for precipitation time: " & timeOfPrecipitation)
         ElseIf airTemperatureData.Count >= 2 Then
-            Dim obj1 As AirTemperatureRecord = airTemperatureData.Item(0)
-            Dim obj2 As AirTemperatureRecord = airTemperatureData.Item(1)
-            Return obj1.Temperature.Value + (obj2.Temperature.Value - obj1.Temperature.Value) / (obj2.Time.Value - obj1.Time.Value) * (timeOfPrecipitation - obj1.Time.Value)
+            Dim firstRecord As AirTemperatureRecord = airTemperatureData.Item(0)
+            Dim secondRecord As AirTemperatureRecord = airTemperatureData.Item(1)
+            Return firstRecord.Temperature.Value + (secondRecord.Temperature.Value - firstRecord.Temperature.Value) / (secondRecord.Time.Value - firstRecord.Time.Value) * (timeOfPrecipitation - firstRecord.Time.Value)
         Else
             Return Nothing
         End If
