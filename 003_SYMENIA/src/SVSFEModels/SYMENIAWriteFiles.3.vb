@@ -50,23 +50,23 @@ Partial Public Class SYMENIAWriteFiles
                 sw.WriteLine("Data")
                 sw.WriteLine()
 
-                Dim str3 As String
-                str3 = ""
+                Dim strYValues As String
+                strYValues = ""
                 intCount = 0
                 For i = 0 To x_values.Count - 1
                     intCount = intCount + 1
 
                     ' y_values is indexed with the positions of x_values, so it must hold at least
                     ' as many items as x_values.
-                    str3 = str3 & y_values.Item(i) & " "
+                    strYValues = strYValues & y_values.Item(i) & " "
 
                     If intCount = 10 Then
-                        sw.WriteLine(str3)
-                        str3 = ""
+                        sw.WriteLine(strYValues)
+                        strYValues = ""
                         intCount = 0
                     End If
                 Next
-                sw.WriteLine(str3)
+                sw.WriteLine(strYValues)
 
                 Return True
             Else
@@ -213,21 +213,21 @@ Partial Public Class SYMENIAWriteFiles
                 sw.WriteLine("Data")
                 sw.WriteLine()
 
-                Dim str3 As String
-                str3 = ""
+                Dim strYValues As String
+                strYValues = ""
                 intCount = 0
                 For i = 0 To x_values.Count - 1
                     intCount = intCount + 1
 
-                    str3 = str3 & CStr(y_values.Item(i)) & " "
+                    strYValues = strYValues & CStr(y_values.Item(i)) & " "
 
                     If intCount = 10 Then
-                        sw.WriteLine(str3)
-                        str3 = ""
+                        sw.WriteLine(strYValues)
+                        strYValues = ""
                         intCount = 0
                     End If
                 Next
-                sw.WriteLine(str3)
+                sw.WriteLine(strYValues)
 
                 Return True
             Else
@@ -330,21 +330,21 @@ Partial Public Class SYMENIAWriteFiles
                 sw.WriteLine("Data")
                 sw.WriteLine()
 
-                Dim str3 As String
-                str3 = ""
+                Dim strYValues As String
+                strYValues = ""
                 intCount = 0
                 For i = 0 To X_Vals.Count - 1
                     intCount = intCount + 1
 
-                    str3 = str3 & Y_Vals(i) & " "
+                    strYValues = strYValues & Y_Vals(i) & " "
 
                     If intCount = 10 Then
-                        sw.WriteLine(str3)
-                        str3 = ""
+                        sw.WriteLine(strYValues)
+                        strYValues = ""
                         intCount = 0
                     End If
                 Next
-                sw.WriteLine(str3)
+                sw.WriteLine(strYValues)
 
                 Return True
             Else
@@ -445,26 +445,26 @@ Partial Public Class SYMENIAWriteFiles
                 sw.WriteLine("Data")
                 sw.WriteLine()
 
-                Dim str3 As String
-                str3 = ""
+                Dim strYValues As String
+                strYValues = ""
                 intCount = 0
                 For i = 0 To X_Vals.Count - 1
                     intCount = intCount + 1
                     If CBC.ApplyCTOffset Then
                         ' Every value gets MaxCTOffset when offsets are on. There is no separate
                         ' minimum offset in this single-series file.
-                        str3 = str3 & (Y_Vals(i) + CBC.MaxCTOffset) & " "
+                        strYValues = strYValues & (Y_Vals(i) + CBC.MaxCTOffset) & " "
                     Else
-                        str3 = str3 & Y_Vals(i) & " "
+                        strYValues = strYValues & Y_Vals(i) & " "
                     End If
 
                     If intCount = 10 Then
-                        sw.WriteLine(str3)
-                        str3 = ""
+                        sw.WriteLine(strYValues)
+                        strYValues = ""
                         intCount = 0
                     End If
                 Next
-                sw.WriteLine(str3)
+                sw.WriteLine(strYValues)
 
                 Return True
             Else
@@ -578,8 +578,8 @@ Partial Public Class SYMENIAWriteFiles
                 sw.WriteLine("Data")
                 sw.WriteLine()
 
-                Dim str3 As String
-                str3 = ""
+                Dim strYValues As String
+                strYValues = ""
                 intCount = 0
                 For i = 0 To Y_Vals.Count - 1
                     intCount = intCount + 1
@@ -588,22 +588,22 @@ Partial Public Class SYMENIAWriteFiles
                         If intMinMax = 0 Then
                             ' Values pass through CSng here, so the file holds them at single
                             ' precision even if the record carried more.
-                            str3 = str3 & (CSng(Y_Vals(i)) + CBC.MinCTOffset) & " "
+                            strYValues = strYValues & (CSng(Y_Vals(i)) + CBC.MinCTOffset) & " "
                         Else
-                            str3 = str3 & (CSng(Y_Vals(i)) + CBC.MaxCTOffset) & " "
+                            strYValues = strYValues & (CSng(Y_Vals(i)) + CBC.MaxCTOffset) & " "
                         End If
 
                     Else
-                        str3 = str3 & CSng(Y_Vals(i)) & " "
+                        strYValues = strYValues & CSng(Y_Vals(i)) & " "
 
                     End If
                     If intCount = 10 Then
-                        sw.WriteLine(str3)
-                        str3 = ""
+                        sw.WriteLine(strYValues)
+                        strYValues = ""
                         intCount = 0
                     End If
                 Next
-                sw.WriteLine(str3)
+                sw.WriteLine(strYValues)
 
                 Return True
             Else
@@ -701,8 +701,8 @@ Partial Public Class SYMENIAWriteFiles
                 sw.WriteLine("Data")
                 sw.WriteLine()
 
-                Dim str3 As String
-                str3 = ""
+                Dim strYValues As String
+                strYValues = ""
                 intCount = 0
                 For i = 0 To X_Vals.Count - 1
                     intCount = intCount + 1
@@ -710,18 +710,18 @@ Partial Public Class SYMENIAWriteFiles
                         ' The offset is added in percent before the division, so 80 with
                         ' MaxRHOffset 5 is written as 0.85. Without the offset, 85 is written as
                         ' 0.85.
-                        str3 = str3 & ((Y_Vals(i) + CBC.MaxRHOffset) / 100) & " "
+                        strYValues = strYValues & ((Y_Vals(i) + CBC.MaxRHOffset) / 100) & " "
                     Else
-                        str3 = str3 & (Y_Vals(i) / 100) & " "
+                        strYValues = strYValues & (Y_Vals(i) / 100) & " "
                     End If
 
                     If intCount = 10 Then
-                        sw.WriteLine(str3)
-                        str3 = ""
+                        sw.WriteLine(strYValues)
+                        strYValues = ""
                         intCount = 0
                     End If
                 Next
-                sw.WriteLine(str3)
+                sw.WriteLine(strYValues)
 
                 Return True
             Else

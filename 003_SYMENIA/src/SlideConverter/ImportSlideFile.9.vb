@@ -60,14 +60,14 @@ Namespace SlideConverter
             out.Numbers = New List(Of String)
             out.Vertices = New List(Of String)
             out.Ids = New List(Of String)
-            Dim num1 As String() = {"vertices:"}
-            Dim num2 As String() = {"id:"}
+            Dim verticesSplitter As String() = {"vertices:"}
+            Dim idSplitter As String() = {"id:"}
             For i As Integer = 0 To lines.Count - 1
                 ' The split is case-sensitive, so the keyword must appear in lower case. ToLower
                 ' only applies to the extracted value.
-                Dim number As String = lines(i).Split(num1, StringSplitOptions.None)(0).Trim.ToLower
-                Dim vertex As String = lines(i).Split(num1, StringSplitOptions.None)(1).Split(num2, StringSplitOptions.None)(0).Trim.ToLower.Split("[")(1).Split("]")(0)
-                Dim id As String = lines(i).Split(num2, StringSplitOptions.None)(1).Trim.ToLower
+                Dim number As String = lines(i).Split(verticesSplitter, StringSplitOptions.None)(0).Trim.ToLower
+                Dim vertex As String = lines(i).Split(verticesSplitter, StringSplitOptions.None)(1).Split(idSplitter, StringSplitOptions.None)(0).Trim.ToLower.Split("[")(1).Split("]")(0)
+                Dim id As String = lines(i).Split(idSplitter, StringSplitOptions.None)(1).Trim.ToLower
                 out.Numbers.Add(number)
                 out.Vertices.Add(vertex)
                 out.Ids.Add(id)
@@ -95,34 +95,34 @@ Namespace SlideConverter
 
             ' Each field is taken as the text between its own key and the next key. This assumes
             ' the order type, x1, y1, x2, y2, angle, load, load2, stage2, design_standard_option.
-            Dim num0 As String() = {"type:"}
-            Dim num1 As String() = {"x1:"}
-            Dim num2 As String() = {"y1:"}
-            Dim num3 As String() = {"x2:"}
-            Dim num4 As String() = {"y2:"}
-            Dim num5 As String() = {"angle:"}
+            Dim typeSplitter As String() = {"type:"}
+            Dim x1Splitter As String() = {"x1:"}
+            Dim y1Splitter As String() = {"y1:"}
+            Dim x2Splitter As String() = {"x2:"}
+            Dim y2Splitter As String() = {"y2:"}
+            Dim angleSplitter As String() = {"angle:"}
             ' "load:" does not occur inside "load2:", so splitting on it finds only the first load
             ' value.
-            Dim num6 As String() = {"load:"}
-            Dim num6_5 As String() = {"load2:"}
-            Dim num7 As String() = {"stage2:"}
-            Dim num8 As String() = {"design_standard_option:"}
+            Dim loadSplitter As String() = {"load:"}
+            Dim load2Splitter As String() = {"load2:"}
+            Dim stage2Splitter As String() = {"stage2:"}
+            Dim designStandardOptionSplitter As String() = {"design_standard_option:"}
             For i As Integer = 0 To lines.Count - 1
-                Dim number As String = lines(i).Split(num0, StringSplitOptions.None)(0).Trim.ToLower
-                Dim type As String = lines(i).Split(num0, StringSplitOptions.None)(1).Split(num1, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
-                Dim x1 As String = lines(i).Split(num1, StringSplitOptions.None)(1).Split(num2, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
+                Dim number As String = lines(i).Split(typeSplitter, StringSplitOptions.None)(0).Trim.ToLower
+                Dim type As String = lines(i).Split(typeSplitter, StringSplitOptions.None)(1).Split(x1Splitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
+                Dim x1 As String = lines(i).Split(x1Splitter, StringSplitOptions.None)(1).Split(y1Splitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
                 Dim y1 As String
                 Dim x2 As String
                 Dim y2 As String
                 Dim load As String
                 Dim load2 As String
-                Dim angle As String = lines(i).Split(num5, StringSplitOptions.None)(1).Split(num6, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
-                Dim stage2 As String = lines(i).Split(num7, StringSplitOptions.None)(1).Split(num8, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
+                Dim angle As String = lines(i).Split(angleSplitter, StringSplitOptions.None)(1).Split(loadSplitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
+                Dim stage2 As String = lines(i).Split(stage2Splitter, StringSplitOptions.None)(1).Split(designStandardOptionSplitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
                 Dim design_standard_option As String
                 ' design_standard_option is optional. When it is absent, the split leaves a single
                 ' part and the value defaults to "0".
-                If lines(i).Split(num7, StringSplitOptions.None)(1).Split(num8, StringSplitOptions.None).Length = 2 Then
-                    design_standard_option = lines(i).Split(num7, StringSplitOptions.None)(1).Split(num8, StringSplitOptions.None)(1).Trim.TrimStart(":").ToLower
+                If lines(i).Split(stage2Splitter, StringSplitOptions.None)(1).Split(designStandardOptionSplitter, StringSplitOptions.None).Length = 2 Then
+                    design_standard_option = lines(i).Split(stage2Splitter, StringSplitOptions.None)(1).Split(designStandardOptionSplitter, StringSplitOptions.None)(1).Trim.TrimStart(":").ToLower
                 Else
                     design_standard_option = "0"
                 End If
@@ -132,11 +132,11 @@ Namespace SlideConverter
                 ' Only the last character of the type text is tested, so both "0" and "10" take
                 ' the two-point branch with x2, y2 and load2.
                 If type(type.Length - 1) = "0" Then
-                    y1 = lines(i).Split(num2, StringSplitOptions.None)(1).Split(num3, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
-                    x2 = lines(i).Split(num3, StringSplitOptions.None)(1).Split(num4, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
-                    y2 = lines(i).Split(num4, StringSplitOptions.None)(1).Split(num5, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
-                    load = lines(i).Split(num6, StringSplitOptions.None)(1).Split(num6_5, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
-                    load2 = lines(i).Split(num6_5, StringSplitOptions.None)(1).Split(num7, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
+                    y1 = lines(i).Split(y1Splitter, StringSplitOptions.None)(1).Split(x2Splitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
+                    x2 = lines(i).Split(x2Splitter, StringSplitOptions.None)(1).Split(y2Splitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
+                    y2 = lines(i).Split(y2Splitter, StringSplitOptions.None)(1).Split(angleSplitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
+                    load = lines(i).Split(loadSplitter, StringSplitOptions.None)(1).Split(load2Splitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
+                    load2 = lines(i).Split(load2Splitter, StringSplitOptions.None)(1).Split(stage2Splitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
                     out.Y1s.Add(Double.Parse(y1))
                     out.X2s.Add(Double.Parse(x2))
                     out.Y2s.Add(Double.Parse(y2))
@@ -145,8 +145,8 @@ Namespace SlideConverter
                 Else
                     ' A line that is not a two-point load has no x2, y2 or load2. Here y1 ends at
                     ' "angle:" and load ends at "stage2:".
-                    y1 = lines(i).Split(num2, StringSplitOptions.None)(1).Split(num5, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
-                    load = lines(i).Split(num6, StringSplitOptions.None)(1).Split(num7, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
+                    y1 = lines(i).Split(y1Splitter, StringSplitOptions.None)(1).Split(angleSplitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
+                    load = lines(i).Split(loadSplitter, StringSplitOptions.None)(1).Split(stage2Splitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
                     out.Y1s.Add(Double.Parse(y1))
                     ' Zeros keep X2s, Y2s and load2 the same length as the other lists.
                     out.X2s.Add(0.0)
@@ -166,10 +166,10 @@ Namespace SlideConverter
             Dim out As New SlideBlocks.slideSurfaces
             out.Numbers = New List(Of String)
             out.vertices = New List(Of String)
-            Dim num1 As String() = {"vertices:"}
+            Dim verticesSplitter As String() = {"vertices:"}
             For i As Integer = 0 To lines.Count - 1
-                Dim number As String = lines(i).Split(num1, StringSplitOptions.None)(0).Trim.ToLower
-                Dim vertices As String = lines(i).Split(num1, StringSplitOptions.None)(1).Trim.ToLower.Split("[")(1).Split("]")(0)
+                Dim number As String = lines(i).Split(verticesSplitter, StringSplitOptions.None)(0).Trim.ToLower
+                Dim vertices As String = lines(i).Split(verticesSplitter, StringSplitOptions.None)(1).Trim.ToLower.Split("[")(1).Split("]")(0)
                 out.Numbers.Add(number)
                 out.vertices.Add(vertices)
             Next

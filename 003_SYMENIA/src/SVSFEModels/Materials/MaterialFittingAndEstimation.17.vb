@@ -361,7 +361,7 @@ Namespace SVSFEModels.Materials
                 Static BJk(3, 3) As Double, Bjm(3) As Double
                 Dim a1 As Double, b1 As Double, c1 As Double
 
-                Dim num As Double
+                Dim gradientSum As Double
                 Dim a2 As Double, b2 As Double, c2 As Double
                 Dim i As Integer, j As Integer, k1 As Integer, m1 As Integer
                 Dim norm_gmn As Double, dotmn As Double, sum_sq As Double
@@ -399,7 +399,7 @@ Namespace SVSFEModels.Materials
                     c1 = c1 + (wc(i) - GeneralCode.genu_d(ms(i), p1, p2, p3, p4)) * GeneralCode.pm_d(ms(i), p1, p2, p3, p4)
                 Next
                 a1 = 2 * a1 : b1 = 2 * b1 : c1 = 2 * c1
-                num = Math.Abs(a1) + Math.Abs(b1) + Math.Abs(c1)
+                gradientSum = Math.Abs(a1) + Math.Abs(b1) + Math.Abs(c1)
 
                 If a1 <> 0 Then
                     ' The diagonal start is sized so a step with delta = 1 moves each parameter by
@@ -427,7 +427,7 @@ Namespace SVSFEModels.Materials
                 ' Thresh1 and Thresh2 are never assigned and stay 0. The loop therefore ends only
                 ' when the gradient sum or squared error is exactly zero, or after nMaxIterations
                 ' passes.
-                Do While (num > Thresh1 And sum_sq > Thresh2 And k1 < nMaxIterations)
+                Do While (gradientSum > Thresh1 And sum_sq > Thresh2 And k1 < nMaxIterations)
                     k1 = k1 + 1
                     Bjm(0) = -BJk(0, 0) * a1 - BJk(0, 1) * b1 - BJk(0, 2) * c1
                     Bjm(1) = -BJk(1, 0) * a1 - BJk(1, 1) * b1 - BJk(1, 2) * c1
@@ -505,7 +505,7 @@ Namespace SVSFEModels.Materials
                     dgnorm = Math.Sqrt((a2 - a1) * (a2 - a1) + (b2 - b1) * (b2 - b1) + (c2 - c1) * (c2 - c1))
 
                     a1 = a2 : b1 = b2 : c1 = c2
-                    num = Math.Abs(a1) + Math.Abs(b1) + Math.Abs(c1)
+                    gradientSum = Math.Abs(a1) + Math.Abs(b1) + Math.Abs(c1)
                     If gnorm = 0 Or dgnorm = 0 Then
                         R2 = dotmn / 1.0E-20
                     Else
