@@ -1193,15 +1193,15 @@ Namespace CalroTec.Geometry
             ' Minimums round down and maximums round up, so the box only grows and still encloses
             ' everything it did. Example: X 1.2..3.7 becomes 1..4, and -1.2 rounds down to -2. An
             ' empty axis stays empty because the setters reject its rounded sentinels.
-            MinX = CDbl(Math.Floor(MinX))
-            MinY = CDbl(Math.Floor(MinY))
-            MinZ = CDbl(Math.Floor(MinZ))
-            MinW = CDbl(Math.Floor(MinW))
+            MinX = Math.Floor(MinX)
+            MinY = Math.Floor(MinY)
+            MinZ = Math.Floor(MinZ)
+            MinW = Math.Floor(MinW)
 
-            MaxX = CDbl(Math.Ceiling(MaxX))
-            MaxY = CDbl(Math.Ceiling(MaxY))
-            MaxZ = CDbl(Math.Ceiling(MaxZ))
-            MaxW = CDbl(Math.Ceiling(MaxW))
+            MaxX = Math.Ceiling(MaxX)
+            MaxY = Math.Ceiling(MaxY)
+            MaxZ = Math.Ceiling(MaxZ)
+            MaxW = Math.Ceiling(MaxW)
         End Sub
 
         'Maintain coordinate within sensible value

@@ -332,7 +332,7 @@ Public Class Vector2d
 #Region " System Function "
 
     Public Function Values() As Double()
-        Dim result As Double() = {CDbl(_x), CDbl(_y)}
+        Dim result As Double() = {_x, _y}
         Return result
     End Function
 
@@ -412,7 +412,7 @@ Public Class Vector2d
     ''' -1 is the line x = 1, and point (4,2) lies 3 from it.
     ''' </summary>
     Public Overloads Function DistanceToLine(ByVal A As Double, ByVal B As Double, ByVal C As Double) As Double
-        Return Math.Abs(A * _x + B * _y + C) / CDbl(Math.Sqrt(A * A + B * B))
+        Return Math.Abs(A * _x + B * _y + C) / Math.Sqrt(A * A + B * B)
     End Function
 
     ''' <summary>
@@ -460,13 +460,13 @@ Public Class Vector2d
     End Function
     Public Function Angle(ByVal x As Double, ByVal y As Double) As Double
         ' // Compute the Angle from a point
-        Dim result As Double = CDbl((Math.Atan2(y, x) - Math.Atan2(_y, _x)))
+        Dim result As Double = Math.Atan2(y, x) - Math.Atan2(_y, _x)
 
-        While result > CDbl(Math.PI)
-            result -= CDbl((2 * Math.PI))
+        While result > Math.PI
+            result -= 2 * Math.PI
         End While
         While result < -Math.PI
-            result += CDbl((2 * Math.PI))
+            result += 2 * Math.PI
         End While
 
         Return result
@@ -672,11 +672,11 @@ Public Class Vector2d
     ''' ToRectangular reads the same layout. Example: (0,2) becomes (2, π/2).
     ''' </summary>
     Public Function ToPolar() As Vector2d
-        Return New Vector2d(CDbl((Math.Sqrt(_x * _x + _y * _y))), CDbl((Math.Atan2(_y, _x))))
+        Return New Vector2d(Math.Sqrt(_x * _x + _y * _y), Math.Atan2(_y, _x))
     End Function
 
     Public Function ToRectangular() As Vector2d
-        Return New Vector2d(_x * CDbl(Math.Cos(_y)), _x * CDbl(Math.Sin(_y)))
+        Return New Vector2d(_x * Math.Cos(_y), _x * Math.Sin(_y))
     End Function
 
 #End Region
@@ -885,7 +885,7 @@ Public Class Vector2d
     End Function
 
     Private Function DistSq(p0x As Double, p0y As Double, p1x As Double, p1y As Double) As Double
-        Return CDbl((p1x - p0x) * (p1x - p0x) + (p1y - p0y) * (p1y - p0y))
+        Return (p1x - p0x) * (p1x - p0x) + (p1y - p0y) * (p1y - p0y)
     End Function
 
     ' // Helper function to determine if point is in triangle
@@ -930,12 +930,12 @@ Public Class Vector2d
                                     ByVal p2x As Double, ByVal p2y As Double,
                                     ByRef u As Double, ByRef v As Double)
 
-        Dim v0x As Double = CDbl((p2x - p0x))
-        Dim v0y As Double = CDbl((p2y - p0y))
-        Dim v1x As Double = CDbl((p1x - p0x))
-        Dim v1y As Double = CDbl((p1y - p0y))
-        Dim v2x As Double = CDbl((X - p0x))
-        Dim v2y As Double = CDbl((Y - p0y))
+        Dim v0x As Double = p2x - p0x
+        Dim v0y As Double = p2y - p0y
+        Dim v1x As Double = p1x - p0x
+        Dim v1y As Double = p1y - p0y
+        Dim v2x As Double = X - p0x
+        Dim v2y As Double = Y - p0y
 
 
         Dim dot00 As Double = v0x * v0x + v0y * v0y
@@ -945,8 +945,8 @@ Public Class Vector2d
         Dim dot12 As Double = v1x * v2x + v1y * v2y
 
         Dim invDenom As Double = dot00 * dot11 - dot01 * dot01
-        u = (CDbl(((dot11 * dot02 - dot01 * dot12) / invDenom)))
-        v = (CDbl(((dot00 * dot12 - dot01 * dot02) / invDenom)))
+        u = (dot11 * dot02 - dot01 * dot12) / invDenom
+        v = (dot00 * dot12 - dot01 * dot02) / invDenom
     End Sub
 
     Private Sub IsInsideTriangleHelper(ByVal p0 As Vector2d, ByVal p1 As Vector2d, ByVal p2 As Vector2d, ByRef u As Double, ByRef v As Double)

@@ -380,7 +380,7 @@ Namespace CalroTec.Geometry
       If d = 0.0 Then d = 1.0E-25
       ' A zero vector therefore comes back as zero rather than NaN. The result has the invalid
       ' key.
-      Return New Vector4d(CDbl(Me._x / d), CDbl(Me._y / d), CDbl(Me._z / d), CDbl(Me._w / d))
+      Return New Vector4d(Me._x / d, Me._y / d, Me._z / d, Me._w / d)
     End Function
 
     Public Function DistanceTo(ByVal p As Vector4d) As Double
