@@ -508,16 +508,16 @@ Label:          Dim aList As New ArrayList(aLine.Split("="c))
                 If IsNothing(aPoint) Then
                     currDist = -1
                 Else
-                    currDist = CDbl(Math.Sqrt(Math.Pow(CDbl(tempList(1)) - aPoint.X, 2) + Math.Pow(CDbl(tempList(2)) - aPoint.Y, 2)))
+                    currDist = Math.Sqrt(Math.Pow(CDbl(tempList(1)) - aPoint.X, 2) + Math.Pow(CDbl(tempList(2)) - aPoint.Y, 2))
                 End If
             ElseIf aPlot.X1 = aPlot.X2 Then
                 ' A vertical line is measured from its lower Y end, so distance grows upward
                 ' whatever the order of the ends. For example, Y1 = 10, Y2 = 0 and a point at (X1,
                 ' 4) give 4.
-                currDist = CDbl(Math.Sqrt(Math.Pow(CDbl(tempList(1)) - aPlot.X1.Value, 2) + Math.Pow(CDbl(tempList(2)) - Math.Min(aPlot.Y1.Value, aPlot.Y2.Value), 2)))
+                currDist = Math.Sqrt(Math.Pow(CDbl(tempList(1)) - aPlot.X1.Value, 2) + Math.Pow(CDbl(tempList(2)) - Math.Min(aPlot.Y1.Value, aPlot.Y2.Value), 2))
             Else
                 ' Plane distance from (X1, Y1); for example, start (0, 0) and point (3, 4) give 5.
-                currDist = CDbl(Math.Sqrt(Math.Pow(CDbl(tempList(1)) - aPlot.X1.Value, 2) + Math.Pow(CDbl(tempList(2)) - aPlot.Y1.Value, 2)))
+                currDist = Math.Sqrt(Math.Pow(CDbl(tempList(1)) - aPlot.X1.Value, 2) + Math.Pow(CDbl(tempList(2)) - aPlot.Y1.Value, 2))
             End If
         ElseIf SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
             If aPlot.PlotType = PLOT_TYPES.Review_Boundary Then
@@ -529,7 +529,7 @@ Label:          Dim aList As New ArrayList(aLine.Split("="c))
                 ' The point's plan distance from the start is mapped to the same fraction of the
                 ' 3D line, and the 3D length to that spot is returned. For example, a line from
                 ' (0,0,0) to (3,4,12) with the point at (3,4) gives fraction 1 and a result of 13.
-                Dim totalDist As Double = CDbl(Math.Sqrt(Math.Pow(aPlot.X2.Value - aPlot.X1.Value, 2) + Math.Pow(aPlot.Y2.Value - aPlot.Y1.Value, 2)))
+                Dim totalDist As Double = Math.Sqrt(Math.Pow(aPlot.X2.Value - aPlot.X1.Value, 2) + Math.Pow(aPlot.Y2.Value - aPlot.Y1.Value, 2))
                 Dim blDist As Double = Math.Sqrt(Math.Pow(aPlot.X1.Value - CDbl(tempList(1)), 2) + Math.Pow(aPlot.Y1.Value - CDbl(tempList(2)), 2))
 
                 Dim objVector3d As New Vector3d
@@ -544,7 +544,7 @@ Label:          Dim aList As New ArrayList(aLine.Split("="c))
                     objVector3d.Y = aPlot.Y1.Value + ((aPlot.Y2.Value - aPlot.Y1.Value) * blDist / totalDist)
                     objVector3d.Z = aPlot.Z1.Value + ((aPlot.Z2.Value - aPlot.Z1.Value) * blDist / totalDist)
                 End If
-                currDist = CDbl(Math.Sqrt(Math.Pow(aPlot.X1.Value - objVector3d.X, 2) + Math.Pow(aPlot.Y1.Value - objVector3d.Y, 2) + Math.Pow(aPlot.Z1.Value - objVector3d.Z, 2)))
+                currDist = Math.Sqrt(Math.Pow(aPlot.X1.Value - objVector3d.X, 2) + Math.Pow(aPlot.Y1.Value - objVector3d.Y, 2) + Math.Pow(aPlot.Z1.Value - objVector3d.Z, 2))
             End If
 
         ElseIf Not IsNumeric(tempList(1)) Then

@@ -198,7 +198,7 @@ Partial Public Class MaterialFittingAndEstimation
                     ' e = fitB2 - Cc*log10(stress) reaches zero. For fitB2 = 2.0 and Cc = 0.5 it
                     ' gives 10^4 = 10000. A very small Cc overflows to Infinity, which is capped
                     ' to Double.MaxValue below.
-                    maxCS = CDbl(Math.Exp(-fitB2 * Math.Log(10) / -(fitCc)))
+                    maxCS = Math.Exp(-fitB2 * Math.Log(10) / -(fitCc))
                     If maxCS < Double.MaxValue Then
                         fMaxStress = maxCS
                     Else
