@@ -182,7 +182,7 @@ Partial Module RenleLor
         If model.svFEModelDataSource.ContouredTopSurfaceRegionEntity Is Nothing Then
             ' Inside the initializer, .Key is the new node's own key, so the name becomes
             ' "ContouredTopSurfaceRegion60021".
-            Dim GeoEntity = New SYMENIAEntities.GeometryNode(60021,
+            Dim GeoEntity = New SYMENIAEntities.GeometryNode(SYMENIAFrontEndModelSource.CONTOURED_TOP_SURFACE_REGION_KEY,
                                                                      "",
                                                                      New SYMENIA.CalroTec.Geometry.Polygon3d,
                                                                      New List(Of Integer)) With {
@@ -211,7 +211,7 @@ Partial Module RenleLor
         For i As Integer = 0 To model.svFEModelDataSource.SurfaceInfoList.Count - 1
             ' Surface region keys run from 54001 upward, one per surface. Three surfaces give
             ' 54001, 54002 and 54003, named "ContouredSurfaceRegion54001" and so on.
-            Dim GeoEntity = New SYMENIAEntities.GeometryNode(54000 + i + 1,
+            Dim GeoEntity = New SYMENIAEntities.GeometryNode(SYMENIAFrontEndModelSource.CONTOURED_SURFACE_REGIONS_KEY_BASE + i + 1,
                                                                      "",
                                                                      New SYMENIA.CalroTec.Geometry.Polygon3d,
                                                                      New List(Of Integer)) With {
@@ -251,7 +251,7 @@ Partial Module RenleLor
 
         ' Cache the Top and create if required.  
         If svSource.ContouredTopSurfaceRegionEntity Is Nothing Then
-            Dim GeoEntity = New SYMENIAEntities.GeometryNode(60021,
+            Dim GeoEntity = New SYMENIAEntities.GeometryNode(SYMENIAFrontEndModelSource.CONTOURED_TOP_SURFACE_REGION_KEY,
                                                                      "",
                                                                      New SYMENIA.CalroTec.Geometry.Polygon3d,
                                                                      New List(Of Integer)) With {
@@ -277,142 +277,142 @@ Partial Module RenleLor
 
         ' Populate our structured grouping for surfaces, water table
         If svSource.SurfaceEntities Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60001, "Surfaces"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.SURFACE_COLLECTION_KEY, "Surfaces"))
         Else
             svSource.SurfaceEntities.Clear()
         End If
         If svSource.WaterTableEntities Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60002, "Water Tables"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.WATER_TABLE_COLLECTION_KEY, "Water Tables"))
         Else
             svSource.WaterTableEntities.Clear()
         End If
         If svSource.FluxSectionEntities Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60017, "Flux Sections"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.FLUX_SECTION_COLLECTION_KEY, "Flux Sections"))
         Else
             svSource.FluxSectionEntities.Clear()
         End If
         If svSource.BlockSearchEntities Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60018, "Block Searchs"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.BLOCK_SEARCH_COLLECTION_KEY, "Block Searchs"))
         Else
             svSource.BlockSearchEntities.Clear()
         End If
         If svSource.PlotsEntites Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60025, "Plots"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.PLOT_COLLECTION_KEY, "Plots"))
         Else
             svSource.PlotsEntites.Clear()
         End If
         If svSource.PiezometricSurfaces Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60003, "Piezometric Surfaces"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.PIEZOMETRIC_SURFACE_COLLECTION_KEY, "Piezometric Surfaces"))
         Else
             svSource.PiezometricSurfaces.Clear()
         End If
-        If svSource.EntityFromKey(60004) Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60004, "Region Boundaries"))
+        If svSource.EntityFromKey(SYMENIAFrontEndModelSource.REGION_BOUNDARY_COLLECTION_KEY) Is Nothing Then
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.REGION_BOUNDARY_COLLECTION_KEY, "Region Boundaries"))
         Else
             ' DirectCast throws InvalidCastException if the entity under key 60004 is not a
             ' GroupingEntity.
-            DirectCast(svSource.EntityFromKey(60004), SYMENIAEntities.GroupingEntity).Collection.Clear()
+            DirectCast(svSource.EntityFromKey(SYMENIAFrontEndModelSource.REGION_BOUNDARY_COLLECTION_KEY), SYMENIAEntities.GroupingEntity).Collection.Clear()
         End If
         ' From here on, most groups are only created when missing and never cleared, so their
         ' existing contents survive. The exceptions are Temp FoS Grid Parts, Internal
         ' Boundaries, Crease Lines, Mesh Lines and Region Unions, which are also emptied.
         If svSource.SlopeSurfaceEntities Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60005, "Slope Surfaces"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.SLOPE_SURFACE_COLLECTION_KEY, "Slope Surfaces"))
         End If
         If svSource.BackEndSlices Is Nothing Then
             ' Backend slices go into ExternalUserEntities1. Site photos, slip planes, material
             ' meshes, bedding guides and scatter data go into UserEntities. Everything else
             ' goes into InternalEntities.
-            svSource.ExternalUserEntities1.Add(New SYMENIAEntities.GroupingEntity(60006, "Backend Slices"))
+            svSource.ExternalUserEntities1.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.BACKEND_SLICE_COLLECTION_KEY, "Backend Slices"))
         End If
         If (svSource.SitePhotos Is Nothing) Then
-            svSource.UserEntities.Add(New SYMENIAEntities.GroupingEntity(60008, "Site Photos"))
+            svSource.UserEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.SITE_PHOTO_COLLECTION_KEY, "Site Photos"))
         End If
         If (svSource.SlipPlanes Is Nothing) Then
-            svSource.UserEntities.Add(New SYMENIAEntities.GroupingEntity(60011, "Slip Planes"))
+            svSource.UserEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.SLIP_PLANES_COLLECTION_KEY, "Slip Planes"))
         End If
         If (svSource.MaterialMeshes Is Nothing) Then
-            svSource.UserEntities.Add(New SYMENIAEntities.GroupingEntity(60023, "Material Meshes"))
+            svSource.UserEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.MATERIAL_MESH_COLLECTION_KEY, "Material Meshes"))
         End If
 
         If (svSource.BeddingGuides Is Nothing) Then
-            svSource.UserEntities.Add(New SYMENIAEntities.GroupingEntity(60036, "Bedding Guides"))
+            svSource.UserEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.BEDDING_COLLECTION_KEY, "Bedding Guides"))
         End If
 
         If (svSource.BeddingsVis Is Nothing) Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60037, "Beddings"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.BEDDING_VIS_COLLECTION_KEY, "Beddings"))
         End If
 
         If (svSource.ScatterDataEntities Is Nothing) Then
-            svSource.UserEntities.Add(New SYMENIAEntities.GroupingEntity(60035, "Scatter Data"))
+            svSource.UserEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.SCATTER_DATA_COLLECTION_KEY, "Scatter Data"))
         End If
 
         If svSource.SlopeReinforcements Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60016, "Slope Reinforcements"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.SLOPE_REINFORCEMENTS_COLLECTION_KEY, "Slope Reinforcements"))
         End If
 
         If svSource.SpecifiedSlips2D Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60022, "Specified Slip Surfaces"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.SPECIFIED_SLIPS2D_KEY, "Specified Slip Surfaces"))
         End If
 
         If svSource.ExternalLoads Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60024, "External Loads"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.EXTERNAL_LOADS_KEY, "External Loads"))
         End If
 
         If svSource.TempFoSGridParts Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60020, "Temp FoS Grid Parts"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.TEMP_FOS_GRIDS_KEY, "Temp FoS Grid Parts"))
         Else
             svSource.TempFoSGridParts.Clear()
         End If
 
         If svSource.InternalBoundaryEntities Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60012, "Internal Boundaries"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.INTERNAL_BOUNDARY_COLLECTION_KEY, "Internal Boundaries"))
         Else
             svSource.InternalBoundaryEntities.Clear()
         End If
 
         If svSource.CreaseLineEntities Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60013, "Crease Lines"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.CREASE_LINE_COLLECTION_KEY, "Crease Lines"))
         Else
             svSource.CreaseLineEntities.Clear()
         End If
 
         If svSource.MeshLineEntities Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60014, "Mesh Lines"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.MESH_LINE_COLLECTION_KEY, "Mesh Lines"))
         Else
             svSource.MeshLineEntities.Clear()
         End If
 
         If svSource.RiverEntities Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60026, "Rivers"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.RIVER_COLLECTION_KEY, "Rivers"))
         End If
 
         If svSource.TunnelEntities Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60027, "Tunnels"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.TUNNEL_COLLECTION_KEY, "Tunnels"))
         End If
 
         If svSource.WellEntities Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60028, "Wells"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.WELL_COLLECTION_KEY, "Wells"))
         End If
 
         If svSource.GeoProMeshes Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(50004, "GeoPro Meshes"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.GEOPRO_MESH_COLLECTION_KEY, "GeoPro Meshes"))
         End If
 
         If svSource.FoSBandEntities Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60038, "FoS Bands"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.FOS_BAND_COLLECTION_KEY, "FoS Bands"))
         End If
 
         If svSource.TensionCrackEntities Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60032, "Tension Cracks"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.TENSION_CRACK_COLLECTION_KEY, "Tension Cracks"))
         End If
 
         If svSource.TensionCrackTextureEntities Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60015, "Tension Crack Textures"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.TENSION_CRACK_TEXTURE_COLLECTION_KEY, "Tension Crack Textures"))
         End If
 
         If svSource.UnionRegionEntities Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60030, "Region Unions"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.UNION_REGIONS_COLLECTION_KEY, "Region Unions"))
         Else
             svSource.UnionRegionEntities.Clear()
         End If
@@ -426,13 +426,13 @@ Partial Module RenleLor
         Dim svSource As SYMENIAFrontEndModelSource = model.svFEModelDataSource
 
         If svSource.OriginalRegionEntities Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60000, "Original Regions"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.ORIGINAL_REGIONS_COLLECTION_KEY, "Original Regions"))
         Else
             svSource.OriginalRegionEntities.Clear()
         End If
 
         If svSource.ContouredSurfaceRegionEntities Is Nothing Then
-            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(60019, "Contoured Surface Regions"))
+            svSource.InternalEntities.Add(New SYMENIAEntities.GroupingEntity(SYMENIAFrontEndModelSource.CONTOURED_SURFACE_REGION_COLLECTION_KEY, "Contoured Surface Regions"))
         Else
             svSource.ContouredSurfaceRegionEntities.Clear()
         End If
@@ -585,8 +585,8 @@ Partial Module RenleLor
         Dim lookupKeyList As List(Of Integer)
         If (model.svFEModelDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION) Then
             lookupKeyList = New List(Of Integer) From {
-                50000,
-                50002
+                SYMENIAFrontEndModelSource.MODEL_KEY,
+                SYMENIAFrontEndModelSource.CRITICAL_MASS_KEY
             }
 
             ' Add the backend clipper if it already exists.
@@ -615,7 +615,7 @@ Partial Module RenleLor
                 ' region and without updated surface entities.
                 If surfaceAreaBoundary IsNot Nothing AndAlso surfaceAreaBoundary.Count > 0 Then
                     Dim geomEntity = New GeometryNode(
-                                60029,
+                                SYMENIAFrontEndModelSource.DEFAULT_REGION_KEY,
                                 "DefaultRegion",
                                 GeometryNode.GEOMETRY_DATA_TYPE.REGION,
                                 Nothing)
