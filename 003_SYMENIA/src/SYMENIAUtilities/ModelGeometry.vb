@@ -127,11 +127,11 @@ Public Module ModelGeometry
 
     Public Sub BuildMinimumModelGeomEntities(dataSource As SVSFEModels.SYMENIAFrontEndModelSource)
         With dataSource
-            .InternalEntities.Add(New GroupingEntity(60001, "Surfaces"))
-            .InternalEntities.Add(New GroupingEntity(60002, "Water Tables"))
-            .InternalEntities.Add(New GroupingEntity(60003, "Piezometric Surfaces"))
-            .InternalEntities.Add(New GroupingEntity(60005, "Slope Surfaces"))
-            .InternalEntities.Add(New GroupingEntity(60000, "Original Regions"))
+            .InternalEntities.Add(New GroupingEntity(SVSFEModels.SYMENIAFrontEndModelSource.SURFACE_COLLECTION_KEY, "Surfaces"))
+            .InternalEntities.Add(New GroupingEntity(SVSFEModels.SYMENIAFrontEndModelSource.WATER_TABLE_COLLECTION_KEY, "Water Tables"))
+            .InternalEntities.Add(New GroupingEntity(SVSFEModels.SYMENIAFrontEndModelSource.PIEZOMETRIC_SURFACE_COLLECTION_KEY, "Piezometric Surfaces"))
+            .InternalEntities.Add(New GroupingEntity(SVSFEModels.SYMENIAFrontEndModelSource.SLOPE_SURFACE_COLLECTION_KEY, "Slope Surfaces"))
+            .InternalEntities.Add(New GroupingEntity(SVSFEModels.SYMENIAFrontEndModelSource.ORIGINAL_REGIONS_COLLECTION_KEY, "Original Regions"))
 
             Dim newFound As Boolean = True
             ' The Boundaries grouping is matched by name among the user entities, so an existing
@@ -142,7 +142,7 @@ Public Module ModelGeometry
                 End If
             Next
             If newFound Then
-                .UserEntities.Add(New GroupingEntity(60043, "Boundaries"))
+                .UserEntities.Add(New GroupingEntity(SVSFEModels.SYMENIAFrontEndModelSource.BOUNDARIES_COLLECTION_KEY, "Boundaries"))
             End If
 
             ' Rebuilt after the groupings are added so the cache includes them.

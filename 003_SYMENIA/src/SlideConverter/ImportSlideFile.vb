@@ -26,7 +26,7 @@ Partial Public Class ImportSlideFile
         myModel.svFEModelDataSource.GlobalModelSettings.RebuildFeatureKeywordList(myModel.svFEModelDataSource)
         MyXML.SelectSingleNode("/SVSXMLModel/SYMENIA_Front_End_Model/Model_Configurations/ModelSettings/Features").InnerText = myModel.svFEModelDataSource.GlobalModelSettings.ModelSettings.Features
         ' create the original regions
-        myModel.svFEModelDataSource.InternalEntities.Add(New SYMENIA.SYMENIAEntities.GroupingEntity(60000, "Original Regions")) ' create the main RegionGroup
+        myModel.svFEModelDataSource.InternalEntities.Add(New SYMENIA.SYMENIAEntities.GroupingEntity(SYMENIA.SVSFEModels.SYMENIAFrontEndModelSource.ORIGINAL_REGIONS_COLLECTION_KEY, "Original Regions")) ' create the main RegionGroup
         ' The cache is rebuilt after adding the group so lookups can find the new entity.
         myModel.svFEModelDataSource.RebuildEntityLookupCache()
 
