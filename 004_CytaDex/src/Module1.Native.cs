@@ -94,7 +94,7 @@ internal partial class Module1
         b->maxY = maxY;
     }
 
-    static internal unsafe void SetMinMax(CytaDex.ju* b, double minX, double maxX, double minY, double maxY, double minZ, double maxZ, double minW, double maxW)
+    static internal unsafe void SetMinMax(CytaDex.NativeBox4d* b, double minX, double maxX, double minY, double maxY, double minZ, double maxZ, double minW, double maxW)
     {
         b->minX = minX;
         b->maxX = maxX;
@@ -179,7 +179,7 @@ namespace CytaDex
         public double minX, maxX, minY, maxY;
     }
 
-    public struct ju
+    public struct NativeBox4d
     {
         public double minX, maxX, minY, maxY, minZ, maxZ, minW, maxW;
     }
@@ -198,7 +198,7 @@ namespace CytaDex
     /// <summary>
     /// A caching transform: a row-major 4x4 matrix.
     /// </summary>
-    public unsafe struct ba
+    public unsafe struct NativeMatrix4x4
     {
         public fixed double m[16];
     }
@@ -206,7 +206,7 @@ namespace CytaDex
     /// <summary>
     /// A normal transform: a row-major 3x3 matrix.
     /// </summary>
-    public unsafe struct br
+    public unsafe struct NativeMatrix3x3
     {
         public fixed double m[9];
     }

@@ -522,47 +522,47 @@ internal partial class Module1
 
     static internal int GetMaxEncodedSize(Points3 obj)
     {
-        return CytaDex.Serialization.kd.MaxEncodedSize(obj);
+        return CytaDex.Serialization.Points3Codec.MaxEncodedSize(obj);
     }
 
     static internal unsafe byte* EncodePoints(Points3 obj, byte* buf)
     {
-        return CytaDex.Serialization.kd.Encode(obj, buf);
+        return CytaDex.Serialization.Points3Codec.Encode(obj, buf);
     }
 
     static internal unsafe void DecodePoints(Points3 obj, byte* buf, int count)
     {
-        CytaDex.Serialization.kd.Decode(obj, buf, count);
+        CytaDex.Serialization.Points3Codec.Decode(obj, buf, count);
     }
 
     static internal int GetMaxEncodedSize(Points2 obj)
     {
-        return CytaDex.Serialization.ke.MaxEncodedSize(obj);
+        return CytaDex.Serialization.Points2Codec.MaxEncodedSize(obj);
     }
 
     static internal unsafe byte* EncodePoints(Points2 obj, byte* buf)
     {
-        return CytaDex.Serialization.ke.Encode(obj, buf);
+        return CytaDex.Serialization.Points2Codec.Encode(obj, buf);
     }
 
     static internal unsafe void DecodePoints(Points2 obj, byte* buf, int count)
     {
-        CytaDex.Serialization.ke.Decode(obj, buf, count);
+        CytaDex.Serialization.Points2Codec.Decode(obj, buf, count);
     }
 
     static internal int GetMaxEncodedSize(Points1 obj)
     {
-        return CytaDex.Serialization.kf.MaxEncodedSize(obj);
+        return CytaDex.Serialization.Points1Codec.MaxEncodedSize(obj);
     }
 
     static internal unsafe byte* EncodePoints(Points1 obj, byte* buf)
     {
-        return CytaDex.Serialization.kf.Encode(obj, buf);
+        return CytaDex.Serialization.Points1Codec.Encode(obj, buf);
     }
 
     static internal unsafe void DecodePoints(Points1 obj, byte* buf, int count)
     {
-        CytaDex.Serialization.kf.Decode(obj, buf, count);
+        CytaDex.Serialization.Points1Codec.Decode(obj, buf, count);
     }
 
     /// <summary>

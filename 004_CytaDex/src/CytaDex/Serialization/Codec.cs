@@ -75,7 +75,7 @@ namespace CytaDex.Serialization
 	/// <summary>
 	/// Encoder of Points3: X, Y, Z per point as doubles with full precision, else as floats.
 	/// </summary>
-	public static class kd
+	public static class Points3Codec
 	{
 		public static int MaxEncodedSize(Points3 obj)
 		{
@@ -86,9 +86,9 @@ namespace CytaDex.Serialization
 		{
 			foreach (Vec3 p in obj.P)
 			{
-				buf = ke.Put(buf, p.X, obj.SerializeFullPrecision);
-				buf = ke.Put(buf, p.Y, obj.SerializeFullPrecision);
-				buf = ke.Put(buf, p.Z, obj.SerializeFullPrecision);
+				buf = Points2Codec.Put(buf, p.X, obj.SerializeFullPrecision);
+				buf = Points2Codec.Put(buf, p.Y, obj.SerializeFullPrecision);
+				buf = Points2Codec.Put(buf, p.Z, obj.SerializeFullPrecision);
 			}
 			return buf;
 		}
@@ -98,17 +98,17 @@ namespace CytaDex.Serialization
 			obj.P = new Vec3[count];
 			for (int i = 0; i < count; i++)
 			{
-				obj.P[i].X = ke.Get(ref buf, obj.SerializeFullPrecision);
-				obj.P[i].Y = ke.Get(ref buf, obj.SerializeFullPrecision);
-				obj.P[i].Z = ke.Get(ref buf, obj.SerializeFullPrecision);
+				obj.P[i].X = Points2Codec.Get(ref buf, obj.SerializeFullPrecision);
+				obj.P[i].Y = Points2Codec.Get(ref buf, obj.SerializeFullPrecision);
+				obj.P[i].Z = Points2Codec.Get(ref buf, obj.SerializeFullPrecision);
 			}
 		}
 	}
 
 	/// <summary>
-	/// Encoder of Points2, laid out as kd without Z.
+	/// Encoder of Points2, laid out as Points3Codec without Z.
 	/// </summary>
-	public static class ke
+	public static class Points2Codec
 	{
 		internal static unsafe byte* Put(byte* buf, double value, bool fullPrecision)
 		{
@@ -166,7 +166,7 @@ namespace CytaDex.Serialization
 	/// <summary>
 	/// Encoder of Points1, one value per item.
 	/// </summary>
-	public static class kf
+	public static class Points1Codec
 	{
 		public static int MaxEncodedSize(Points1 obj)
 		{
@@ -177,7 +177,7 @@ namespace CytaDex.Serialization
 		{
 			foreach (double v in obj.V)
 			{
-				buf = ke.Put(buf, v, obj.SerializeFullPrecision);
+				buf = Points2Codec.Put(buf, v, obj.SerializeFullPrecision);
 			}
 			return buf;
 		}
@@ -187,7 +187,7 @@ namespace CytaDex.Serialization
 			obj.V = new double[count];
 			for (int i = 0; i < count; i++)
 			{
-				obj.V[i] = ke.Get(ref buf, obj.SerializeFullPrecision);
+				obj.V[i] = Points2Codec.Get(ref buf, obj.SerializeFullPrecision);
 			}
 		}
 	}

@@ -4,9 +4,9 @@ namespace SYMENIA.GFX
 {
 internal class ThreadHelper
 {
-	private unsafe CytaDex.ba* cachingTransform;
+	private unsafe CytaDex.NativeMatrix4x4* cachingTransform;
 
-	private unsafe CytaDex.br* normalTransform;
+	private unsafe CytaDex.NativeMatrix3x3* normalTransform;
 
 	/// <summary>
 	/// Passed through unchanged to the mesh job.
@@ -20,7 +20,7 @@ internal class ThreadHelper
 	/// <summary>
 	/// Stores raw native pointers unowned; the caller must keep them valid while the job runs.
 	/// </summary>
-	public unsafe ThreadHelper(CytaDex.ba* cachingTransform, CytaDex.br* normalTransform, float smoothingFactor, MeshIntermediateCache meshRef, nativeData_t* nativeData)
+	public unsafe ThreadHelper(CytaDex.NativeMatrix4x4* cachingTransform, CytaDex.NativeMatrix3x3* normalTransform, float smoothingFactor, MeshIntermediateCache meshRef, nativeData_t* nativeData)
 		{
 			this.cachingTransform = cachingTransform;
 			this.normalTransform = normalTransform;

@@ -146,7 +146,7 @@ namespace SYMENIA.ManagedGeometry
 		/// <summary>
 		/// Fills the caller-supplied native buffer and returns the same pointer for chaining.
 		/// </summary>
-		public unsafe CytaDex.ju* ToNative(CytaDex.ju* a)
+		public unsafe CytaDex.NativeBox4d* ToNative(CytaDex.NativeBox4d* a)
 		{
 			Module1.SetMinMax(a, _minX, _maxX, _minY, _maxY, _minZ, _maxZ, _minW, _maxW);
 			return a;
