@@ -4,7 +4,7 @@ Namespace CalroTec.Algorithms
 ''' LookupKey returns the index of the first key registered that equals the one passed, and
 ''' registers a new key under the next index. Safe to call from several threads.
 ''' </summary>
-Public Class bi(Of T)
+Public Class KeyIndexer(Of T)
     Private ReadOnly _equals As Func(Of T, T, Boolean)
     Private ReadOnly _keys As New List(Of T)
 

@@ -659,7 +659,7 @@ Partial Public Class Miscellaneous
 
         Next
 
-        Dim pointIndexer As New bi(Of Integer)(
+        Dim pointIndexer As New KeyIndexer(Of Integer)(
         Function(index1 As Integer, index2 As Integer) As Boolean
 
             Return allPoints(index1).Equals(allPoints(index2))
@@ -701,7 +701,7 @@ Partial Public Class Miscellaneous
         ' All point lists must be complete before the second stage starts. A failing task makes
         ' WaitAll throw an AggregateException.
         System.Threading.Tasks.Task.WaitAll(tasks.ToArray())
-        Dim pointIndexer2 As New bi(Of Integer)(
+        Dim pointIndexer2 As New KeyIndexer(Of Integer)(
         Function(index1 As Integer, index2 As Integer) As Boolean
             Return allMesns(index1).Equals(allMesns(index2))
         End Function
