@@ -200,6 +200,29 @@ Public Class ImporterTests
     End Sub
 
     <Fact>
+    Public Sub LoadsKeepTheirDirectionBothWays()
+        Dim g = standIn_.Project(empty:=True)
+        g.polygon(New Polygon2d From {P(0, 0), P(20, 0), P(20, 10), P(0, 10)})
+        g.Soils(0).Material = g.soilmat("Identification", "Fill", "gammaUnsat", 20.0, "phi", 30.0, "cref", 5.0)
+        g.pointload(P(5, 10), "Fx", -3.0, "Fy", -4.0)
+        g.pointload(P(10, 10), "Fx", -3.0, "Fy", 4.0)
+        g.lineload(P(12, 10), P(18, 10), "qx_start", -4.0, "qy_start", 3.0, "qx_end", -4.0, "qy_end", 3.0)
+        Dim file = Path.Combine(folder_, "Loads.svm")
+        Assert.Empty(RenleLor.ImportFromPrinotec(file, ""))
+
+        Dim model As New LanroRenModel
+        RenleLor.LoadModel(file, model)
+        Dim slope = model.svFEModelDataSource.slpSlope2D
+        Assert.Equal({-126.87, 126.87, 143.13}, slope.LineLoadList.Select(Function(l) Math.Round(l.Anglefrom, 2)).Append(Math.Round(slope.DistributedLoadList.Single().Anglefrom, 2)))
+        standIn_.Project(empty:=True)
+        Assert.Empty(RenleLor.ExportToPrinotec(file))
+
+        g = standIn_.Project()
+        Assert.Equal({(-3.0, -4.0), (-3.0, 4.0)}, {0, 1}.Select(Function(i) (Math.Round(CDbl(g.PointLoads(i).Fx.Value), 6), Math.Round(CDbl(g.PointLoads(i).Fy.Value), 6))))
+        Assert.Equal((-4.0, 3.0), (Math.Round(CDbl(g.LineLoads(0).qx_start.Value), 6), Math.Round(CDbl(g.LineLoads(0).qy_start.Value), 6)))
+    End Sub
+
+    <Fact>
     Public Sub ProgramStartWordsItsMessagesAndEndsWithOneOnAnError()
         ' A model in a time unit PRINOTEC has not, with a soil of no strength model, sent into a
         ' project that is not empty.

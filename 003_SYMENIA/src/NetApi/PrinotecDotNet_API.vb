@@ -1498,13 +1498,13 @@ Public Class PrinotecDotNet_API
 
                     If Fy < 0 Then
                         If Fx < 0 Then
-                            pointAngle = -(pointAngle + 90)
+                            pointAngle = -(180 - pointAngle)
                         Else
                             pointAngle = -(pointAngle)
                         End If
                     ElseIf Fy > 0 Then
                         If Fx < 0 Then
-                            pointAngle = pointAngle + 90
+                            pointAngle = 180 - pointAngle
                         End If
                     Else
                         ' A purely horizontal load gets 0 for +x and 180 for -x. A zero load keeps
@@ -1610,13 +1610,13 @@ Public Class PrinotecDotNet_API
 
                     If Fy_S < 0 Then
                         If Fx_S < 0 Then
-                            startAngle = -(startAngle + 90)
+                            startAngle = -(180 - startAngle)
                         Else
                             startAngle = -(startAngle)
                         End If
                     ElseIf Fy_S > 0 Then
                         If Fx_S < 0 Then
-                            startAngle = startAngle + 90
+                            startAngle = 180 - startAngle
                         End If
                     Else
                         If Fx_S < 0 Then
