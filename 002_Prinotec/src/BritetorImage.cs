@@ -58,15 +58,10 @@ namespace Prinotec
             throw new Exception("JSON for image must contain \"data\" property.");
          }
 
-         // The "data" text is turned into bytes as ASCII and decoded as an image as it stands,
-         // with no base64 decoding.
-         using (var ms = new MemoryStream(Encoding.ASCII.GetBytes(data.ToString())))
-         {
-            // The returned image is created from a stream that is disposed when this block ends.
-            // GDI+ images usually need their source stream kept open, so Save and Bytes may fail
-            // later.
-            return new PlxImage(Image.FromStream(ms));
-         }
+         // The "data" text is the image's bytes in base64. The stream is left open: the image
+         // reads it again for Save and Bytes.
+         var ms = new MemoryStream(Convert.FromBase64String(data.ToString()));
+         return new PlxImage(Image.FromStream(ms));
       }
 
       /// <summary>

@@ -338,6 +338,21 @@ namespace Prinotec.Tests
             File.Delete(log);
             File.Delete(json);
         }
+
+        [Fact]
+        public void ImageReplyDecodesAndKeepsItsData()
+        {
+            var png = new MemoryStream();
+            new System.Drawing.Bitmap(4, 3).Save(png, System.Drawing.Imaging.ImageFormat.Png);
+            var image = PlxImage.CreateImage(new JObject { ["ContentType"] = "image/png", ["data"] = Convert.ToBase64String(png.ToArray()) });
+            Assert.Equal((4, 3), (image.Image.Width, image.Image.Height));
+            var file = Path.Combine(Path.GetTempPath(), "h002-" + Guid.NewGuid() + ".png");
+            image.Save(file);
+            var saved = new System.Drawing.Bitmap(new MemoryStream(File.ReadAllBytes(file)));
+            var bytes = new System.Drawing.Bitmap(new MemoryStream(image.Bytes));
+            Assert.Equal((4, 3, 4, 3), (saved.Width, saved.Height, bytes.Width, bytes.Height));
+            File.Delete(file);
+        }
     }
 
     public class EncryptionTests : IClassFixture<SecretStandIn>
