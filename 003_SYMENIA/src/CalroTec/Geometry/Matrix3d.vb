@@ -625,7 +625,7 @@ Namespace CalroTec.Geometry
                 If f > 0.0 Then ' Vectors parallel
                     m = Identity()
                 Else ' // Vectors antiparallel
-                    m = New Matrix3d(1.0, 0.0, 0.0, 0.0, -1.0, 0.0, 0.0, 0.0, 1.0)
+                    m = New Matrix3d(1.0, 0.0, 0.0, 0.0, -1.0, 0.0, 0.0, 0.0, -1.0)
                 End If
                 Return m
             End If

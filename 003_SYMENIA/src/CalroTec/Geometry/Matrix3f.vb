@@ -553,7 +553,7 @@ Public Class Matrix3f
                                         -cross.Y, cross.X, 0)
 
         ' we have sin and cos now (NOT theta and we don't need it!)
-        rot = Identity() + crossMatrix + crossMatrix * crossMatrix * (1 - cos) / sin
+        rot = Identity() + crossMatrix + crossMatrix * crossMatrix * (1 - cos) / (sin * sin)
 
         Return rot
     End Function
