@@ -59,7 +59,7 @@ Namespace CalroTec.Geometry
         End Property
         <Xml.Serialization.XmlIgnore> Public ReadOnly Property Dip As Double
             Get
-                Return -Asin(Math.Abs(Normal.Z)).ToDegreesFromRadians - 90
+                Return 90 - Asin(Math.Abs(Normal.Z)).ToDegreesFromRadians
             End Get
         End Property
         <Xml.Serialization.XmlIgnore> Public ReadOnly Property DipDirection As Double
