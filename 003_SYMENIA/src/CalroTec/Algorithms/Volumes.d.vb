@@ -1422,7 +1422,7 @@ Public Class Volumesd
                                     totalResult.BottomSurfaceArea += b0
                                 End If
                             ElseIf topElevation >= p00.Z AndAlso topElevation >= p01.Z AndAlso topElevation >= p10.Z Then
-                                Dim zm As Double = Math.Max(Math.Max(p00.Z, p01.Z), p10.Z)
+                                Dim zm As Double = topElevation
                                 Dim a0 As Double, b0 As Double, z0 As Double
 
                                 TriangleClippedArea(p00, p01, p10, polygon, a0, b0, z0)
@@ -1506,7 +1506,7 @@ Public Class Volumesd
                                     totalResult.BottomSurfaceArea += b0
                                 End If
                             ElseIf topElevation >= p01.Z AndAlso topElevation >= p10.Z AndAlso topElevation >= p11.Z Then
-                                Dim zm As Double = Math.Max(Math.Max(p01.Z, p10.Z), p11.Z)
+                                Dim zm As Double = topElevation
                                 Dim a0 As Double, b0 As Double, z0 As Double
                                 TriangleClippedArea(p01, p10, p11, polygon, a0, b0, z0)
 
@@ -1870,8 +1870,8 @@ Public Class Volumesd
                                     totalResult.BottomArea += a0
                                     totalResult.BottomSurfaceArea += a0
                                 End If
-                            ElseIf p10.Z >= bottomElevation AndAlso p01.Z >= bottomElevation AndAlso p10.Z >= bottomElevation Then
-                                Dim zm As Double = Math.Min(Math.Min(p00.Z, p01.Z), p10.Z)
+                            ElseIf p00.Z >= bottomElevation AndAlso p01.Z >= bottomElevation AndAlso p10.Z >= bottomElevation Then
+                                Dim zm As Double = bottomElevation
                                 Dim a0 As Double, b0 As Double, z0 As Double
 
                                 TriangleClippedArea(p00, p01, p10, polygon, a0, b0, z0)
@@ -1953,7 +1953,7 @@ Public Class Volumesd
                                     totalResult.BottomSurfaceArea += a0
                                 End If
                             ElseIf p01.Z >= bottomElevation AndAlso p10.Z >= bottomElevation AndAlso p11.Z >= bottomElevation Then
-                                Dim zm As Double = Math.Min(Math.Min(p01.Z, p10.Z), p11.Z)
+                                Dim zm As Double = bottomElevation
                                 Dim a0 As Double, b0 As Double, z0 As Double
                                 TriangleClippedArea(p01, p10, p11, polygon, a0, b0, z0)
 

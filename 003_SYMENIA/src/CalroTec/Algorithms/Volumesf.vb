@@ -1204,7 +1204,7 @@ Namespace CalroTec.Algorithms
                                         result.BottomSurfaceArea += surfaceArea1
                                     End If
                                 ElseIf topElevation >= p0.Z AndAlso topElevation >= p1.Z AndAlso topElevation >= p2.Z Then
-                                    Dim maxZ2 As Single = Math.Max(Math.Max(p0.Z, p1.Z), p2.Z)
+                                    Dim maxZ2 As Single = topElevation
 
                                     Dim area1 As Single, surfaceArea1 As Single, centroid1 As Single
                                     TriangleClippedArea(p0, p1, p2,
@@ -1312,7 +1312,7 @@ Namespace CalroTec.Algorithms
                                         result.BottomSurfaceArea += surfaceArea1
                                     End If
                                 ElseIf topElevation >= p1.Z AndAlso topElevation >= p2.Z AndAlso topElevation >= p3.Z Then
-                                    Dim maxZ2 As Single = Math.Max(Math.Max(p1.Z, p2.Z), p3.Z)
+                                    Dim maxZ2 As Single = topElevation
 
                                     Dim area1 As Single, surfaceArea1 As Single, centroid1 As Single
                                     TriangleClippedArea(p1, p2, p3,
@@ -1721,9 +1721,9 @@ Namespace CalroTec.Algorithms
                                     End If
                                 ElseIf p0.Z >= bottomElevation AndAlso p1.Z >= bottomElevation AndAlso p2.Z >= bottomElevation Then
                                     ' With no crossing pair, the triangle counts whole when all
-                                    ' three corners are at or above bottomElevation. Its own
-                                    ' lowest corner, minZ2, serves as the base.
-                                    Dim minZ2 As Single = Math.Min(Math.Min(p0.Z, p1.Z), p2.Z)
+                                    ' three corners are at or above bottomElevation, which
+                                    ' serves as the base.
+                                    Dim minZ2 As Single = bottomElevation
 
                                     Dim area1 As Single, surfaceArea1 As Single, centroid1 As Single
                                     TriangleClippedArea(p0, p1, p2,
@@ -1830,7 +1830,7 @@ Namespace CalroTec.Algorithms
                                         result.BottomSurfaceArea += area1
                                     End If
                                 ElseIf p1.Z >= bottomElevation AndAlso p2.Z >= bottomElevation AndAlso p3.Z >= bottomElevation Then
-                                    Dim minZ2 As Single = Math.Min(Math.Min(p1.Z, p2.Z), p3.Z)
+                                    Dim minZ2 As Single = bottomElevation
 
                                     Dim area1 As Single, surfaceArea1 As Single, centroid1 As Single
                                     TriangleClippedArea(p1, p2, p3,
