@@ -374,6 +374,8 @@ Namespace CalroTec.Importers
                 ' reading or raising any event.
                 Dim ival As UInt32 = br.ReadUInt32
                 data.Position = 0
+                ' An ESRI header may be written in any case, so "NCOL" reads as "ncol".
+                If (ival Or &H20202020UI) = FORMAT_GENERIC_BIN Then ival = FORMAT_GENERIC_BIN
 
                 Select Case ival
                     Case FORMAT_DSAA_BIN, FORMAT_GENERIC_BIN
@@ -401,6 +403,7 @@ Namespace CalroTec.Importers
                 br = New BinaryReader(New FileStream(filename, FileMode.Open, FileAccess.Read))
                 Dim ival As UInt32 = br.ReadUInt32
                 br.BaseStream.Position = 0
+                If (ival Or &H20202020UI) = FORMAT_GENERIC_BIN Then ival = FORMAT_GENERIC_BIN
 
                 Select Case ival
                     Case FORMAT_DSAA_BIN, FORMAT_GENERIC_BIN
@@ -601,7 +604,7 @@ Namespace CalroTec.Importers
                     Case 3 ' ignore min and max z
                 End Select
                 Me._DSAALineNumber += 1
-            ElseIf strOneLine.StartsWith("ncols") Then
+            ElseIf strOneLine.StartsWith("ncols", StringComparison.OrdinalIgnoreCase) Then
                 Dim val As Integer = 0
                 ' Substring skips the keyword. Integer.TryParse with default styles accepts the
                 ' whitespace that follows it.
@@ -621,7 +624,7 @@ Namespace CalroTec.Importers
                 While Me._gridZ.Count < val * Me._gridY.Count
                     Me._gridZ.Add(0)
                 End While
-            ElseIf strOneLine.StartsWith("nrows") Then
+            ElseIf strOneLine.StartsWith("nrows", StringComparison.OrdinalIgnoreCase) Then
                 Dim val As Integer = 0
                 If Not Integer.TryParse(strOneLine.Substring(5), val) Then
                     Throw New System.IO.InvalidDataException("Badly formed control data {" & strOneLine & "}")
@@ -637,19 +640,19 @@ Namespace CalroTec.Importers
                 While Me._gridZ.Count < Me._gridX.Count * val
                     Me._gridZ.Add(0)
                 End While
-            ElseIf strOneLine.StartsWith("xllcorner") Then
+            ElseIf strOneLine.StartsWith("xllcorner", StringComparison.OrdinalIgnoreCase) Then
                 If Not Double.TryParse(strOneLine.Substring(9), Me._xllcorner) Then
                     Throw New System.IO.InvalidDataException("Badly formed control data {" & strOneLine & "}")
                 End If
-            ElseIf strOneLine.StartsWith("yllcorner") Then
+            ElseIf strOneLine.StartsWith("yllcorner", StringComparison.OrdinalIgnoreCase) Then
                 If Not Double.TryParse(strOneLine.Substring(9), Me._yllcorner) Then
                     Throw New System.IO.InvalidDataException("Badly formed control data {" & strOneLine & "}")
                 End If
-            ElseIf strOneLine.StartsWith("cellsize") Then
+            ElseIf strOneLine.StartsWith("cellsize", StringComparison.OrdinalIgnoreCase) Then
                 If Not Double.TryParse(strOneLine.Substring(8), Me._cellsize) Then
                     Throw New System.IO.InvalidDataException("Badly formed control data {" & strOneLine & "}")
                 End If
-            ElseIf strOneLine.StartsWith("NODATA_value") Then
+            ElseIf strOneLine.StartsWith("NODATA_value", StringComparison.OrdinalIgnoreCase) Then
                 If Not Double.TryParse(strOneLine.Substring(12), Me._NODATA_value) Then
                     Throw New System.IO.InvalidDataException("Badly formed control data {" & strOneLine & "}")
                 End If
