@@ -1747,22 +1747,22 @@ Namespace CalroTec.Importers
                             Throw New System.IO.InvalidDataException("Missing polyface mesh vertex index #1 in DXF file")
                         Else
                             ' This converts the one-based index to zero-based. 1 becomes 0, and a
-                            ' negative index such as -2 becomes -3.
-                            _polyfaceIndex1 -= 1
+                            ' negative index (invisible edge) such as -2 becomes 1.
+                            _polyfaceIndex1 = Math.Abs(_polyfaceIndex1) - 1
                         End If
                     Case 72
                         If Not Integer.TryParse(strOneLine, _polyfaceIndex2) Then
                             Abort = True
                             Throw New System.IO.InvalidDataException("Missing polyface mesh vertex index #2 in DXF file")
                         Else
-                            _polyfaceIndex2 -= 1
+                            _polyfaceIndex2 = Math.Abs(_polyfaceIndex2) - 1
                         End If
                     Case 73
                         If Not Integer.TryParse(strOneLine, _polyfaceIndex3) Then
                             Abort = True
                             Throw New System.IO.InvalidDataException("Missing polyface mesh vertex index #3 in DXF file")
                         Else
-                            _polyfaceIndex3 -= 1
+                            _polyfaceIndex3 = Math.Abs(_polyfaceIndex3) - 1
                         End If
                     Case 74
                         If _fileState = FileState.POLYLINE_VERTEX_ENTITY Then
