@@ -382,11 +382,10 @@ Namespace CalroTec.Importers
                                 Dim multiPoint = CType(shape, Catfood.Shapefile.ShapeMultiPointZ)
                                 Dim shpLayer As New Layer With {.Type = SHP_OBJECT_TYPE.POINT, .Name = "Shape " & shape.RecordNumber}
                                 For Each point In multiPoint.Points
-                                    Dim p1 = New Vector3d(point.X, point.Y, contourLevel)
+                                    Dim p1 = New Vector3d(point.X, point.Y, point.Z)
                                     shpLayer.Data.Add(p1)
                                 Next
                                 _layers.Add(shpLayer)
-                                _contourLevelUsed = True
                             Case Catfood.Shapefile.ShapeType.Polygon
                                 Dim polygon = CType(shape, Catfood.Shapefile.ShapePolygon)
                                 Dim partNum = -1
