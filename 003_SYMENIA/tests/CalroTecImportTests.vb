@@ -452,4 +452,50 @@ Public Class CalroTecImportTests
         Assert.True(Double.IsNaN(row.Y))
         Assert.Throws(Of FormatException)(Function() New GenericCsv(Of SYMENIAEntities.CTSampleGroup.CsvProxy)(XlsxFile({header, New Object() {"BH1", 1, 2, "three", 7}}), config))
     End Sub
+
+    <Fact>
+    Public Sub EsriGrid_UpperCaseHeaderReadsTheSameGridAsLowerCase()
+        Dim text As String = "ncols 3|nrows 2|xllcorner 100|yllcorner 200|cellsize 10|NODATA_value -9999|1 2 3|4 -9999 6|"
+        Dim lower As New ImportESRIGridFile()
+        lower.Read(TempFile("lower.asc", text))
+        Dim upperFile As String = TempFile("upper.asc", text.ToUpperInvariant())
+        Assert.Equal(FILE_FORMAT.VALID_SUPPORTED, ImportESRIGridFile.IsSupportedFormat(upperFile))
+
+        Dim upper As New ImportESRIGridFile()
+        upper.Read(upperFile)
+
+        Assert.Equal({105.0, 115.0, 125.0}, upper.GridX.ToArray())
+        Assert.Equal(lower.GridY, upper.GridY)
+        Assert.Equal(lower.GridZ, upper.GridZ)
+    End Sub
+
+    <Fact>
+    Public Sub Dxf_PolyfaceFaceWithAnInvisibleEdgeKeepsItsVertexIndex()
+        Dim vertex As String = "0|VERTEX|8|M|10|{0}|20|{1}|30|0|70|192|"
+        Dim file As String = TempFile("mesh.dxf", "0|SECTION|2|ENTITIES|0|POLYLINE|8|M|66|1|70|64|" &
+                                      String.Format(vertex, 0, 0) & String.Format(vertex, 1, 0) & String.Format(vertex, 1, 1) & String.Format(vertex, 0, 1) &
+                                      "0|VERTEX|8|M|10|0|20|0|30|0|70|128|71|1|72|2|73|-3|" &
+                                      "0|VERTEX|8|M|10|0|20|0|30|0|70|128|71|1|72|3|73|4|0|SEQEND|8|M|0|ENDSEC|0|EOF|")
+        Dim dxf As New ImportDXFFile()
+        dxf.Read(file)
+        dxf.FindObjects()
+
+        ' Group 73 of -3 is vertex 3 with its edge hidden.
+        Assert.Equal({0, 1, 2, 0, 2, 3}, dxf.MeshIndexes.Single(Function(m) m IsNot Nothing).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub Shapefile_MultiPointZKeepsTheZOfEachPoint()
+        Dim file As String = Path.Combine(TempDir(), "multi.shp")
+        Dim gf As New NetTopologySuite.Geometries.GeometryFactory()
+        Dim points = gf.CreateMultiPointFromCoords({New NetTopologySuite.Geometries.CoordinateZ(1, 2, 10), New NetTopologySuite.Geometries.CoordinateZ(3, 4, 20)})
+        Dim attributes As New NetTopologySuite.Features.AttributesTable()
+        attributes.Add("name", "m")
+        NetTopologySuite.IO.Esri.Shapefile.WriteAllFeatures({New NetTopologySuite.Features.Feature(points, attributes)}, file)
+
+        Dim shp As New ImportSHPFile()
+        shp.Read(file)
+
+        Assert.Equal({10.0, 20.0}, shp.Layers.Single(Function(l) l.Data.Count = 2).Data.Select(Function(v) v.Z).ToArray())
+    End Sub
 End Class
