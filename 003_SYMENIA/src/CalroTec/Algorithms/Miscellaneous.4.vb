@@ -328,8 +328,8 @@ Partial Public Class Miscellaneous
 
             newTriangle = New Polygon3d
             newTriangle.Add((triangle(1) + triangle(2)) / 2.0)
-            newTriangle.Add(triangle(1))
             newTriangle.Add(triangle(2))
+            newTriangle.Add(triangle(0))
             BuildQuadTreeHelper(quadtree, depth, tolerance, newTriangle, allowVerticalTriangles)
             Return
         End If
