@@ -210,4 +210,33 @@ Public Class EntitiesTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Measurement_Length3DAndFlybyPickUseTheModelGeometry()
+        ' A plan canvas draped on z = 3y: local (0,0,0)-(3,4,0) lies on the model at (0,0,0)-(3,4,12).
+        Dim drape As New GeometryNode(1, "drape", GeometryNode.GEOMETRY_DATA_TYPE.MESH, New Polygon3d From {
+            New Vector3d(0, 0, 0), New Vector3d(10, 0, 0), New Vector3d(10, 10, 30), New Vector3d(0, 0, 0), New Vector3d(10, 10, 30), New Vector3d(0, 10, 30)})
+        drape.RebuildGeometryCache()
+        Dim canvas As New ArtCanvas(2, "plan", New ArtCanvasPlanView(), GlobalSettings.SYMENIA_SOFTWARE.NULL) With {.CachedGeometryNode = drape}
+        Dim m As New Measurement(3, "m", canvas.Key) With {.CanvasCache = canvas, .LocalPoints = New Polygon3d From {New Vector3d(0, 0, 0), New Vector3d(3, 4, 0)}}
+        m.RebuildGeometryCache()
+        Assert.Equal(12.0, m.ZDelta_3D, 6)
+        Assert.Equal(13.0, m.Length_3D, 6)
+
+        ' A flyby picked on its path line midway between its two points gives the segment's t.
+        Dim fly As New CameraFlyby(4, "fly")
+        For Each x In {0.0, 10.0}
+            fly.Positions.Add(New CameraFlyby.CameraPosition With {.position = New Vector3d(x, 0, 0), .eulerAngles = New Vector3d(0, 0, 0)})
+        Next
+        fly.Paths.Add(New CameraFlyby.CameraPath With {.startHandle = New Vector3d(0, 0, 0), .endHandle = New Vector3d(10, 0, 0), .numSubdividions = 1})
+        fly.RebuildGeometryCache()
+        ' A box frustum x 4.5..5.5, y and z -0.5..0.5, seen from above.
+        Dim frustum As New Mat4(2, 0, 0, -10, 0, 2, 0, 0, 0, 0, 2, 0, 0, 0, 0, 1)
+        Dim origin As New Vec3(5, 0, 10)
+        Dim config As New EntityBase.RayTraceQueryConfig With {.selectionMode = SVSFEModels.GeneralDEF.SelectionMode.LineSegments}
+        Dim segT As Double = fly.QueryRayTraceCache(config, origin, New Vec3(0, 0, -1), frustum).Item1
+        Assert.True(segT >= 0)
+        config.selectionMode = SVSFEModels.GeneralDEF.SelectionMode.EntireObject
+        Assert.Equal(segT, fly.QueryRayTraceCache(config, origin, New Vec3(0, 0, -1), frustum).Item1)
+    End Sub
+
 End Class

@@ -241,9 +241,9 @@ Namespace SYMENIAEntities
                 Case SelectionMode.EntireObject
                     Dim segHit As GeometryTree.ManagedResult = Me.segmentsTree.TraceFrustumSingle(origin, frustum)
                     Dim pointHit As PointTree.ManagedResult = Me.pointsTree.TraceFrustumSingle(origin, frustum)
-                    ' The segment hit wins only when it is non-negative and no farther than the
-                    ' point hit. Otherwise the point hit's t is returned as is.
-                    Return New ValueTuple(Of Double, Integer, EntityBase)(If(segHit.t >= 0 AndAlso segHit.t <= pointHit.t, segHit.t, pointHit.t), 0, Me)
+                    ' The nearer non-negative hit wins; the segment hit also wins a tie or a
+                    ' missed point. Otherwise the point hit's t is returned as is.
+                    Return New ValueTuple(Of Double, Integer, EntityBase)(If(segHit.t >= 0 AndAlso (pointHit.t < 0 OrElse segHit.t <= pointHit.t), segHit.t, pointHit.t), 0, Me)
                 Case SelectionMode.LineSegments
                     Dim result As GeometryTree.ManagedResult = Me.segmentsTree.TraceFrustumSingle(origin, frustum)
                     Return New ValueTuple(Of Double, Integer, EntityBase)(result.t, CInt(result.id), Me)

@@ -780,7 +780,7 @@ Namespace SYMENIAEntities
         <Xml.Serialization.XmlIgnore()>
         Public ReadOnly Property Length_3D() As Double
             Get
-                Return Math.Round(LocalPoints(0).DistanceTo(LocalPoints(1)), 9)
+                Return Math.Round(ModelPointsCache(0).DistanceTo(ModelPointsCache(1)), 9)
             End Get
         End Property
 
