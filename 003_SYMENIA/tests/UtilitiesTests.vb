@@ -172,4 +172,18 @@ Public Class UtilitiesTests
         Assert.Equal(5, back.viewTemplate.AllLineViewTemplates.ItemByKey(View.LanroRenTemplate.RIVER_KEY).LineStroke.LineWeight)
     End Sub
 
+    <Fact>
+    Public Sub Grid_PastedTabTextRoundsEveryColumnUnlessTheLastIsSpared()
+        For Each spareLast In {False, True}
+            Using grid As New DataGridView()
+                grid.Columns.Add("x", "X")
+                grid.Columns.Add("y", "Y")
+                grid.AllowUserToAddRows = False
+                Clipboard.SetText("1.23456" & vbTab & "2.34567" & vbCrLf)
+                Assert.True(SYMENIADataGridView.HandlePaste(grid, 2, spareLast, True))
+                Assert.Equal({1.23, If(spareLast, 2.34567, 2.35)}, {CDbl(grid.Rows(0).Cells(0).Value), CDbl(grid.Rows(0).Cells(1).Value)})
+            End Using
+        Next
+    End Sub
+
 End Class

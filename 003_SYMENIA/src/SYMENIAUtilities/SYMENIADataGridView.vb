@@ -2090,9 +2090,9 @@ Namespace SYMENIAUtilities
                                     If CStr(tmpCellValue) <> "" Then
                                         If Double.TryParse(tmpCellValue.ToString, tmpDouble) Then
                                             aValues(i) = tmpDouble
-                                            ' Only the last pastable column is rounded in this
-                                            ' parser. The earlier columns keep full precision.
-                                            If blnApplyRounding AndAlso nDigits <= 15 AndAlso i = columnCount - 1 AndAlso Not doNotRoundLastField Then aValues(i) = Math.Round(tmpDouble, nDigits)
+                                            ' Every column is rounded, except the last one when
+                                            ' doNotRoundLastField is set.
+                                            If blnApplyRounding AndAlso nDigits <= 15 AndAlso (i < columnCount - 1 OrElse Not doNotRoundLastField) Then aValues(i) = Math.Round(tmpDouble, nDigits)
                                         Else
                                             aValues(i) = tmpCellValue.ToString
                                         End If
