@@ -452,4 +452,21 @@ Public Class CalroTecImportTests
         Assert.True(Double.IsNaN(row.Y))
         Assert.Throws(Of FormatException)(Function() New GenericCsv(Of SYMENIAEntities.CTSampleGroup.CsvProxy)(XlsxFile({header, New Object() {"BH1", 1, 2, "three", 7}}), config))
     End Sub
+
+    <Fact>
+    Public Sub Dxf_LinesJoinIntoChainsOfTheirOwnColour()
+        ' Two touching LINEs of colour 1 and two of colour 2 make one chain per colour.
+        Dim lines As String = ""
+        For Each l In {(0, 1, 1), (1, 2, 1), (10, 11, 2), (11, 12, 2)}
+            lines &= $"0|LINE|8|L|62|{l.Item3}|10|{l.Item1}|20|0|30|0|11|{l.Item2}|21|0|31|0|"
+        Next
+        Dim dxf As New ImportDXFFile()
+        dxf.Read(TempFile("lines.dxf", "0|SECTION|2|ENTITIES|" & lines & "0|ENDSEC|0|EOF|"))
+        dxf.FindObjects()
+        Dim chains = dxf.LineData.Single()
+        Assert.Equal(2, chains.Count)
+        Assert.Equal({0.0, 1.0, 2.0}, chains(0).Select(Function(p) p.X))
+        Assert.Equal({10.0, 11.0, 12.0}, chains(1).Select(Function(p) p.X))
+        Assert.Equal({1, 2}, dxf.LineColors.Single())
+    End Sub
 End Class

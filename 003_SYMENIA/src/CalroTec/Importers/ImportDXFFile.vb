@@ -753,14 +753,14 @@ Namespace CalroTec.Importers
 
                         Case DXF_OBJECT_TYPE.LINE
                             Dim linePolygon As System.Collections.Generic.List(Of Polygon3d) = _lineData.Item(_lineData.Count - 1)
-                            ' A new line joins the first chain that passes the colour check and
+                            ' A new line joins the first chain of its own colour that
                             ' shares an end point within EquivalentTo tolerance 3, without
                             ' repeating the shared vertex. With chain A-B-C, a line A-D or D-A
                             ' gives D-A-B-C, and C-D or D-C gives A-B-C-D. Chains are never joined
                             ' to each other afterwards.
                             For sublayer As Integer = 0 To linePolygon.Count - 1
                                 Dim linePolygon3d As Polygon3d = linePolygon.Item(sublayer)
-                                If linePolygon3d.Count > 0 AndAlso dxfLayer.ScatterColorIndexes.Item(sublayer) = dxfLayer.ScatterColorIndexes.Item(index) Then
+                                If linePolygon3d.Count > 0 AndAlso _lineColors.Item(_lineColors.Count - 1).Item(sublayer) = dxfLayer.ScatterColorIndexes.Item(index) Then
                                     If linePolygon3d.Item(0).EquivalentTo(CType(dxfLayer.Scatters.Item(index), System.Collections.Generic.List(Of Vector3d)).Item(0), 3) Then
                                         Dim section As System.Collections.Generic.List(Of Vector3d) = dxfLayer.Scatters.Item(index).GetRange(1, dxfLayer.Scatters.Item(index).Count - 1)
                                         section.Reverse()
