@@ -417,9 +417,9 @@ Public Class ThermalHelper
         Dim QC As Double = curSoil.Thermal.Quartz_Content
 
         ' Geometric mean weighted by QC. For example, QC = 0.5 gives √7.7 × √2 ≈ 3.92. The second
-        ' base switches from 3 to 2 at QC = 0.2, so the result jumps there, from about 3.62 to
-        ' 2.62.
-        If QC >= 0.2 Then
+        ' base switches from 3 to 2 above QC = 0.2, so QC = 0.2 gives about 3.62 and just above it
+        ' the result drops to about 2.62.
+        If QC > 0.2 Then
             dLambdaS = 7.7 ^ QC * 2 ^ (1 - QC)
         Else
             dLambdaS = 7.7 ^ QC * 3 ^ (1 - QC)
@@ -442,8 +442,7 @@ Public Class ThermalHelper
 
     ''' <summary>
     ''' Returns -1 for missing inputs, leaving the lists untouched. Returns 0 when the suction range
-    ''' is unavailable. Otherwise returns the index of the last point, which is one less than the
-    ''' point count that Digi_Thermal_Fit returns.
+    ''' is unavailable. Otherwise returns the point count, as Digi_Thermal_Fit does.
     ''' </summary>
     Public Shared Function Digi_Thermal(ByVal p1 As Double, ByVal p2 As Double, ByVal p3 As Double, ByVal p4 As Double, ByRef x_values As List(Of Double), ByRef y_values As List(Of Double), ByRef curSoil As OneSoil) As Integer
         Dim dLambdaS As Double
@@ -490,9 +489,7 @@ Public Class ThermalHelper
         'Gets first substantive datapoint
         pointNumber = 1
 
-        ' pointNumber starts at 1 and stops below 100, so at most 99 points are produced whatever
-        ' nMaxSteps is.
-        While (curSuction <= fMax And pointNumber < 100)
+        While (curSuction <= fMax)
             coea = GeneralCode.genu(curSuction, p1, p2, p3, p4, fMax, curSoil.Thermal.Johansen_Fit_Type, curSoil)
 
             ' Below 0.1 the curve runs straight in log suction, from the last point computed at
@@ -541,12 +538,12 @@ Public Class ThermalHelper
         End While
 
 
-        Return x_values.Count - 1
+        Return x_values.Count
     End Function
 
     ''' <summary>
-    ''' Unlike Digi_Thermal, the lists are cleared before the range check, aSoil is not checked for
-    ''' Nothing, there is no point cap, and the return value is the point count.
+    ''' Unlike Digi_Thermal, the lists are cleared before the range check, and aSoil is not checked
+    ''' for Nothing.
     ''' </summary>
     Public Shared Function Digi_Thermal_Fit(ByVal dLambdaSat As Double, ByVal fMinTherm As Double, ByVal p1 As Double, ByVal p2 As Double, ByVal p3 As Double, ByRef x_values As List(Of Double), ByRef y_values As List(Of Double), ByVal aSoil As OneSoil) As Integer
         Dim coef As Double
