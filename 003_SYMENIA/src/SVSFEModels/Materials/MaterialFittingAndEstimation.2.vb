@@ -527,9 +527,9 @@ Partial Public Class MaterialFittingAndEstimation
                                 sum0 = sum0 + (yValues(i) - yValues(i - 1)) / dx
                             End If
                         Next i
-                        ' Adds 1.5 times the first fraction divided by the diameter at the highest
-                        ' index, the same term as in case 3.
-                        sum0 = sum0 + 1.5 * yValues(0) / xValues(ndat - 1)
+                        ' Adds 1.5 times the first fraction divided by the first diameter, the
+                        ' same term as in case 3.
+                        sum0 = sum0 + 1.5 * yValues(0) / xValues(0)
                         ' There is no positive check here, unlike cases 2 and 3, so a zero sum
                         ' gives a Double infinity instead of 0.
                         Result = 1.0 / sum0
@@ -560,7 +560,7 @@ Partial Public Class MaterialFittingAndEstimation
                                 sum0 = sum0 + slope * Log(xValues(i) / xValues(i - 1))
                             End If
                         Next i
-                        sum0 = sum0 + 1.5 * yValues(0) / xValues(ndat - 1)
+                        sum0 = sum0 + 1.5 * yValues(0) / xValues(0)
                         If sum0 > 0.0 Then Result = 1.0 / sum0
                 End Select
             End If

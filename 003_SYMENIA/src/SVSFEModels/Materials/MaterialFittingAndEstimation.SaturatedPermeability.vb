@@ -362,9 +362,9 @@ Namespace SVSFEModels.Materials
                                 End If
                             Next i
 
-                            ' Adds 1.5 times the passing at the finest size divided by the largest
+                            ' Adds 1.5 times the passing at the finest size divided by the finest
                             ' diameter.
-                            dSum = dSum + 1.5 * arrApproxPassing(0) / arrApproxDiameter(nSize - 1)
+                            dSum = dSum + 1.5 * arrApproxPassing(0) / arrApproxDiameter(0)
 
                             Return 1.0 / dSum
 
@@ -398,7 +398,7 @@ Namespace SVSFEModels.Materials
                                 End If
                             Next j
 
-                            dSum = dSum + 1.5 * arrApproxPassing(0) / arrApproxDiameter(nSize - 1)
+                            dSum = dSum + 1.5 * arrApproxPassing(0) / arrApproxDiameter(0)
 
                             If (dSum > 0.0) Then
                                 Return 1.0 / dSum
