@@ -582,7 +582,7 @@ Public Class Shrinkage_SWCC_Fit
             If SoilSuction(i) <= 0.0 Then SoilSuction(i) = minSuction
             x = a * SoilSuction(i)
             temp = ((1 - x ^ (n * m) * (1 + x ^ n) ^ (-m)) ^ 2) /
-            ((1 + x ^ n) ^ m / 2)
+            ((1 + x ^ n) ^ (m / 2))
             HydrauConductivity.Add(Ksat * temp)
         Next i
     End Sub
@@ -601,7 +601,7 @@ Public Class Shrinkage_SWCC_Fit
             If SoilSuction(i) <= 0.0 Then SoilSuction(i) = minSuction
             x = a * SoilSuction(i)
             temp = ((1 - x ^ (n * m) * (1 + x ^ n) ^ (-m)) ^ 2) /
-            ((1 + x ^ n) ^ m / 2)
+            ((1 + x ^ n) ^ (m / 2))
             HydrauConductivity.Add(Ksat * temp)
         Next i
     End Sub
