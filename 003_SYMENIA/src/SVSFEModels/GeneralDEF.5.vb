@@ -114,7 +114,7 @@ Partial Public Class GeneralDEF
                     Return (theValue * dblNum / dblFromLengthDTUM ^ 2 / ConvertTime(strFromTime, strToTime, 1))
 
                 Case "flux"
-                    Return (theValue * dblFromLengthDTUM ^ 3 * ConvertTime(strFromTime, strToTime, 1))
+                    Return (theValue * dblFromLengthDTUM ^ 3 / ConvertTime(strFromTime, strToTime, 1))
 
                 Case "fluxperarea"
                     ' The meaning of this quantity depends on the product. CHEMFLUX uses a mass
@@ -167,7 +167,7 @@ Partial Public Class GeneralDEF
                     Else
                         dblNum = 0.0009477999992668629
                     End If
-                    Return (theValue * dblNum / dblFromLengthDTUM ^ 2 * ConvertTime(strFromTime, strToTime, 1))
+                    Return (theValue * dblNum / (dblFromLengthDTUM ^ 2 * ConvertTime(strFromTime, strToTime, 1)))
                 Case "radiation"
                     If intToUnits = intFromUnits Then
                         dblNum = 1

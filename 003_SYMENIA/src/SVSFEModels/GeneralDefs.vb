@@ -525,7 +525,7 @@ Namespace SVSFEModels
                         Result = sngValue * convPG / (lenConversion ^ 2) / ConvertTime(strFromTime, strToTime, 1)
                     Case "flux"
                         'm3/s/m ->  ft3/s/ft
-                        Result = sngValue * CSng(lenConversion ^ 3) * ConvertTime(strFromTime, strToTime, 1)
+                        Result = sngValue * CSng(lenConversion ^ 3) / ConvertTime(strFromTime, strToTime, 1)
                     Case "fluxperarea"
                         'kg/s/m2 -> lb/s/ft2 'or moles to mass depending on software and units being linked to volume flux
                         If softwareID = GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX Then
@@ -619,10 +619,7 @@ Namespace SVSFEModels
                             End If
                         End If
 
-                        ' ^ binds before / and *, and / and * run left to right, so the time
-                        ' factor here multiplies the result rather than dividing it as it does in
-                        ' the other rate cases.
-                        Result = sngValue * convPG / lenConversion ^ 2 * ConvertTime(strFromTime, strToTime, 1)
+                        Result = sngValue * convPG / (lenConversion ^ 2 * ConvertTime(strFromTime, strToTime, 1))
                     Case "radiation"
                         If intToUnits = intFromUnits Then
                             convPG = 1.0#
