@@ -209,16 +209,69 @@ Public Class MaterialsTests
         Dim n As Double = 0.8 / 1.8
         Dim lSat As Double = 0.57 ^ n * (7.7 ^ 0.5 * 2 ^ 0.5) ^ (1 - n)
         Dim lDry As Double = (0.137 * 1500 + 64.7) / (2700 - 0.947 * 1500)
-        soil.SoilData.theeSuction = New List(Of Double) From {0.1, 1, 3}
+        soil.SoilData.theeSuction = New List(Of Double) From {0.1, 1, 3, 10, 30}
         soil.SoilData.theeThermal_Conductivity = soil.SoilData.theeSuction.ConvertAll(Function(p) (lSat - lDry) * (Math.Log10(FX(p)) + 1) + lDry)
         MaterialFittingAndEstimation.Thermal.Control_Thermal(soil)
         Assert.True(soil.Thermal.Johansen_Predicted)
+        Assert.InRange(soil.Thermal.Johansen_Error, 0.999, 1.0)
         Dim x As New List(Of Double), y As New List(Of Double)
-        ThermalHelper.Digi_Thermal(10, 2, 1, 3000, x, y, soil)
+        ' The curve runs to 10^6 kPa and the count of its points comes back.
+        Assert.Equal(ThermalHelper.Digi_Thermal(10, 2, 1, 3000, x, y, soil), x.Count)
         Assert.True(x.Count > 50)
+        Assert.Equal(1000000.0, x(x.Count - 1), 6)
+        Assert.Equal(lDry, y(y.Count - 1), 9)
         For i As Integer = 0 To x.Count - 1
+            If FX(x(i)) < 0.1 Then Continue For
             Assert.Equal((lSat - lDry) * (Math.Log10(FX(x(i))) + 1) + lDry, y(i), 9)
         Next
+        ' Quartz content 0.2 still takes the base 3 of other minerals: λs = 7.7^0.2·3^0.8.
+        soil.Thermal.Quartz_Content = 0.2
+        Dim lS As Double
+        ThermalHelper.Calc_Thermal(lSat, lS, lDry, soil)
+        Assert.Equal(7.7 ^ 0.2 * 3 ^ 0.8, lS, 12)
+    End Sub
+
+    <Fact>
+    Public Sub KozenyAndZamarinEffectiveDiameterTakeTheFinestFractionOverTheFinestSize()
+        Dim soil As OneSoil = SoilWithVolumeMass()
+        soil.GrainsizeDistribution.DataType = "Measured" : soil.GrainsizeDistribution.Grainsize_Stats = "Data"
+        Dim d() As Double = {0.075, 0.3, 2.0, 4.75}, w() As Double = {0.05, 0.3, 0.5, 1.0}
+        For i As Integer = 0 To 3
+            soil.GrainsizeDistribution.GSDataset.Add(New GrainsizeData(soil.SoilGUID, "S") With {.DataType = "Measured", .ParticleDiameter = d(i), .PercentPassing = w(i)})
+        Next
+        ' 1/De = Σ ΔW·(1/d(i−1) + 1/d(i))/2 + 3/2·W1/d1, d1 the finest size: De 0.274 mm.
+        Dim n As Double = 0.8 / 1.8, newB As Double = 0.59035626 - 0.021360228 + 0.000025638215 - 0.0000036569639 - 0.000000040382952
+        soil.SoilSettings_SVFlux.SatKMethod = Permeability.SEEP_SATURATED_K_METHOD.KOZENY
+        Assert.True(MaterialFittingAndEstimation.SaturatedPermeability.SaturatedKsatEstimation(soil))
+        Assert.Equal(0.2744, soil.SeepSaturatedK.de, 4)
+        Assert.Equal(7.94 * n ^ 3 / (1 - n) ^ 2 * newB * soil.SeepSaturatedK.de ^ 2 / 100, soil.SeepSaturatedK.Kozeny_ksat.Value, 12)
+        ' Zamarin: ΔW·ln(d(i)/d(i−1))/(d(i) − d(i−1)) per step, the same finest term; the grain-size statistics agree.
+        Dim z As Double = 0.25 * Math.Log(4) / 0.225 + 0.2 * Math.Log(2 / 0.3) / 1.7 + 0.5 * Math.Log(4.75 / 2) / 2.75 + 1.5 * 0.05 / 0.075
+        soil.SoilSettings_SVFlux.SatKMethod = Permeability.SEEP_SATURATED_K_METHOD.ZAMARIN
+        Assert.True(MaterialFittingAndEstimation.SaturatedPermeability.SaturatedKsatEstimation(soil))
+        Assert.Equal(1 / z, soil.SeepSaturatedK.de, 9)
+        Assert.True(MaterialFittingAndEstimation.GrainsizeDistributionMethods.CalPercentagesAndStats(soil.GrainsizeDistribution, GeneralDEF.UNIT_TYPE.METRIC))
+        Assert.Equal(1 / z, soil.GrainsizeDistribution.Effective_Grain_Diameter, 6)
+    End Sub
+
+    <Fact>
+    Public Sub ShrinkageFitVanGenuchtenConductivityStartsAtKsat()
+        Dim soil As OneSoil = SoilWithVolumeMass()
+        soil.Shrinkage = New Shrinkage(soil.SoilGUID, "S")
+        With soil.Shrinkage.Shrinkage_Hyperbolic_Fit
+            .Ash = 0.5 : .Bsh = 0.2 : .Csh = 3
+        End With
+        soil.SoilSettings_SVFlux.swccMethod = SWCC.SWCC_METHOD.vanGenuchten
+        ' Gravimetric water contents on a van Genuchten curve a 0.01, n 2, m 0.5 from 0.75·0.8/2.7.
+        soil.SoilData.VoledUserSuction = New List(Of Double) From {1, 3, 10, 30, 100, 300, 1000, 3000, 10000}
+        soil.SoilData.GravWater_Content = soil.SoilData.VoledUserSuction.ConvertAll(Function(p) 0.6 / 2.7 / (1 + (0.01 * p) ^ 2) ^ 0.5)
+        soil.SoilData.VoledWater_Content = New List(Of Double)
+        Dim fit As New Shrinkage_SWCC_Fit()
+        fit.SetSoil(soil, ModelOf())
+        Assert.True(fit.GetIsFitting())
+        Dim s As List(Of Double) = fit.GetSoilSuctionHydrau(), k As List(Of Double) = fit.GetHydrauConductivity()
+        Assert.InRange(s(0), 0.01, 0.011)
+        Assert.InRange(k(0), 0.999, 1.0)
     End Sub
 
     <Fact>

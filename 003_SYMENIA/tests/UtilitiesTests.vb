@@ -172,4 +172,13 @@ Public Class UtilitiesTests
         Assert.Equal(5, back.viewTemplate.AllLineViewTemplates.ItemByKey(View.LanroRenTemplate.RIVER_KEY).LineStroke.LineWeight)
     End Sub
 
+    <Fact>
+    Public Sub UnitsWithTime_TsbAndFluxPerSecondBecomePerDay()
+        ' Both overloads divide by the time factor, as "radiation" does: 1 per second is 86400 per day.
+        For Each parameter As String In {"tsb", "flux", "radiation"}
+            Assert.Equal(86400.0, SVSFEModels.GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, parameter, 1, 1, "s", "day", 1.0), 3)
+            Assert.Equal(86400.0, CDbl(SVSFEModels.GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, parameter, 1, 1, "s", "day", 1.0F)), 0)
+        Next
+    End Sub
+
 End Class
