@@ -452,14 +452,14 @@ Namespace SVSFEModels.EvneRa.Common
                     Next
                 End If
 
-                ' With blnDisp True this returns the smallest positive force factor; otherwise it
-                ' returns the largest.
+                ' With blnDisp True this returns the largest force factor; otherwise it returns
+                ' the smallest positive one.
                 If blnDisp Then
-                    Get_CenterGridMinFoS_Force_3D.bjs = minFoS
-                    Get_CenterGridMinFoS_Force_3D.SlipSurfaceIndex = minIndex
-                Else
                     Get_CenterGridMinFoS_Force_3D.bjs = maxFoS
                     Get_CenterGridMinFoS_Force_3D.SlipSurfaceIndex = maxIndex
+                Else
+                    Get_CenterGridMinFoS_Force_3D.bjs = minFoS
+                    Get_CenterGridMinFoS_Force_3D.SlipSurfaceIndex = minIndex
                 End If
 
             End Function
