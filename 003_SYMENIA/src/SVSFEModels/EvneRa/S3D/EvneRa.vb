@@ -247,9 +247,10 @@ Public Module SlopeUtils
 
         ElseIf combinatorial = Common.AnalysisSettings.CombinatorialSlipModes.One Then
             Dim ir = subIndex \ (numBeds + 1) - 1 'crossBedIndex
-            ' Only groups numWedges + 1 to numWedges + numSurfaces select a general surface.
+            ' Only groups numWedges + 1 to numWedges + numSurfaces select a general surface;
+            ' the wedge offset is stripped to get the surface index.
             If ir >= numWedges AndAlso ir < numWedges + numSurfaces Then
-                surfacesEnabledFlag(ir) = True
+                surfacesEnabledFlag(ir - numWedges) = True
             End If
         Else
             surfacesEnabledFlag = New Model.SlipEnabledFlags(True)
