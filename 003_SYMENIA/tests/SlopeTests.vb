@@ -235,4 +235,38 @@ Public Class SlopeTests
         Assert.All(be.FOSAnalysisMethod, Sub(m) Assert.False(m.Single().ValidFoS))
     End Sub
 
+    <Fact>
+    Public Sub Grid3D_ForceMethodCentreGivesTheSmallestFactorLikeTheMomentTwin()
+        Dim grid As New Slope_DEF.FoS_Grid_3D
+        grid.Initialize_FoS_Grid(New Slope_DEF.Grid_3D With {.PointNumX = 1, .PointNumY = 1, .PointNumZ = 1}, New Slope_DEF.TanPlane With {.DivNum = 3})
+        Dim fs() As Double = {1.2, 1.5, 2.0}
+        For i As Integer = 0 To 2
+            grid.FoS_F(0, 0, 0, i) = fs(i)
+            grid.FoS_M(0, 0, 0, i) = fs(i)
+            grid.SlipSurfaceIndex(0, 0, 0, i) = i
+        Next
+        Dim be As New SYMENIA.EvneRa.BackEnd.SYMENIASlopeBackEndDataSource
+        Dim r As Slope_DEF.FoS_Rmin
+        For Each m In {Constant.METHOD_INDEX.Janbu, Constant.METHOD_INDEX.Bishop}
+            Assert.True(be.Get_CenterGridMinFoS_3D(grid, m, False, 0, 0, 0, r, False))
+            Assert.Equal(1.2, r.bjs, 6)
+            Assert.Equal(0, r.SlipSurfaceIndex)
+            be.Get_CenterGridMinFoS_3D(grid, m, True, 0, 0, 0, r, False)
+            Assert.Equal(2.0, r.bjs, 6)
+            Assert.Equal(2, r.SlipSurfaceIndex)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Slip3D_ModeOneWithAWedgeEnablesTheGeneralSurfaceOfItsGroup()
+        ' 1 wedge, 2 general surfaces, no beddings: group 1 is the wedge, groups 2 and 3 the surfaces 0 and 1.
+        For Each g In {2, 3}
+            Dim slip As New Slope_DEF.OneSlipSurface_3D With {.SubIndex = g}
+            slip.SetEnabledFlags(0, 1, 2, AnalysisSettings.CombinatorialSlipModes.One)
+            Assert.Equal(g = 2, slip.EnabledWeakSurfs(0))
+            Assert.Equal(g = 3, slip.EnabledWeakSurfs(1))
+            Assert.False(slip.EnabledWedges(0))
+        Next
+    End Sub
+
 End Class
