@@ -2816,9 +2816,9 @@ ContinueSearch:
 
                 If foundE = False Then
                     If lastArea1 <= p1iArea AndAlso lastArea1 <= p1i11Area Then
-                        xs = xit1
-                        ys = yit1
-                        FoundS = True
+                        xe = xit1
+                        ye = yit1
+                        foundE = True
                     Else
                         If p1iArea <= p1i11Area Then
                             xe = xMax
