@@ -246,8 +246,7 @@ Namespace SVSFEModels.Materials
    nc_index = 1
    xValues.Clear()
    yValues.Clear()
-   ' The ik counter caps the curve at 99 points whatever nc_num is.
-   Do While suction <= nc_max And ik < 100 'predict the VWC for any suction of between 1 to 1000.000 kPa
+   Do While suction <= nc_max And ik < 1000 'predict the VWC for any suction of between 1 to 1000.000 kPa
     Select Case swccMethod
      Case SYMENIA.SVSFEModels.Materials.SVFlux.SWCC.SWCC_METHOD.PeltatraAndXing
       suc_res = p4
