@@ -178,10 +178,9 @@ Namespace SVSFEModels
                             bcEndTime = If(Me.EndTime = Double.MinValue, svDataSource.GlobalModelSettings.ModelSettings.EndTime, Me.EndTime)
                         Else
                             ' Under FEHM, unset times fall back to the SVChem FEHM start and end
-                            ' times instead of the model start and end times. The sentinel
-                            ' compared here is not the one used in the other branch.
-                            bcStartTime = If(Me.StartTime = -3.4028234663852886E+38, svDataSource.GlobalModelSettings.ModelSettings.SVChemFehmStartTime, Me.StartTime)
-                            bcEndTime = If(Me.EndTime = -3.4028234663852886E+38, svDataSource.GlobalModelSettings.ModelSettings.SVChemFehmEndTime, Me.EndTime)
+                            ' times instead of the model start and end times.
+                            bcStartTime = If(Me.StartTime = Double.MinValue, svDataSource.GlobalModelSettings.ModelSettings.SVChemFehmStartTime, Me.StartTime)
+                            bcEndTime = If(Me.EndTime = Double.MinValue, svDataSource.GlobalModelSettings.ModelSettings.SVChemFehmEndTime, Me.EndTime)
                         End If
                         ' With no material name, the whole text is empty, so the time range is
                         ' hidden as well.
