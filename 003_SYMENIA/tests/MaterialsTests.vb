@@ -470,4 +470,14 @@ Public Class MaterialsTests
         Assert.InRange(r.Rawls_AEV.Value, hb * 0.98, hb * 1.02)
         Assert.InRange(r.Rawls_Max_Slope.Value, (1 - thetaR) * lambda * Math.Log(10) * 0.9, (1 - thetaR) * lambda * Math.Log(10))
     End Sub
+
+    <Fact>
+    Public Sub PredictedDiffusionCurveRunsOverTheWholeSuctionRangeLikeItsTwin()
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        Dim x As New List(Of Double), y As New List(Of Double)
+        Assert.Equal(301, DiffusionHelper.Digi_Diffu(soil, 0.4, 10, 2, 1, x, y))
+        Assert.Equal(1000000.0, x.Last())
+        Assert.Equal(302, DiffusionHelper.Digi_Diffu_Predict(soil, 0.4, 0.05, 10, 2, 1, 3000, 2, 0.1, 0.00001, SWCC.SWCC_METHOD.PeltatraAndXing, x, y))
+        Assert.Equal(1000000.0, x.Last())
+    End Sub
 End Class

@@ -269,4 +269,26 @@ Public Class SlopeTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub DiscretePointWaterTable_LeftToRightFindsBothEndsOnTheGround()
+        ' Ground edge (0,10)-(20,0); two mesh triangles contour at level 0 to (2,1)-(6,6)-(12,4).
+        Dim model = NewSlopeModel()
+        Dim ds = model.svFEModelDataSource
+        Dim ic As INITIAL_CONDITIONS = ds.InitialCondition(IC_VARIABLE_TYPE.EvneRa_PWP)
+        ic.ICType = INITIAL_CONDITION_TYPES.DISCRETE_POINTS
+        ic.ICVariable = IC_VARIABLE.PWP
+        ds.EdgeList = New List(Of GeneralDEF.Edge) From {New GeneralDEF.Edge With {.Point1 = New SIMPLE_2D_POINT_D(0, 10), .Point2 = New SIMPLE_2D_POINT_D(20, 0)}}
+        ds.GroundSurfaceEdgeList = New List(Of Integer) From {1}
+        ds.slpSlope2D.DiscretePoints = New Slope_DEF.DiscretePoints With {.nVertex = 3,
+            .pVertex = {New SIMPLE_3D_POINT_D(2, 1, 0), New SIMPLE_3D_POINT_D(6, 6, 0), New SIMPLE_3D_POINT_D(12, 4, 1)},
+            .MeshCoordinates = New Polygon2d(New Double(,) {{2, 6, 2, 6, 12, 12}, {1, 6, 6, 6, 4, 6}}),
+            .MeshPointValues = New List(Of Double) From {0, 0, 1, 0, 0, 1}}
+
+        SlopeUtils.Check_PWP(ds, model.viewTemplate)
+        ' Start (2,1) and end (12,4), each drawn out level to the model side.
+        Dim line As List(Of Double) = ds.slpSlope2D.InterWTLineSegments
+        Assert.Equal({0.0, 1.0, 2.0, 1.0}, line.Take(4))
+        Assert.Equal({12.0, 4.0, 20.0, 4.0}, line.Skip(line.Count - 4))
+    End Sub
+
 End Class
