@@ -70,9 +70,8 @@ Namespace SVSFEModels.Materials
                             oneSoil.Classification.AASHTO_SoilGroup = "A-6b"
                             oneSoil.Classification.AASHTO_Classified = True
                         End If
-                        ' This test runs after the PI branches and replaces any group they set
-                        ' whenever the liquid limit is above 0.4.
-                        If oneSoil.Classification.Liquid_Limit > 0.4 Then
+                        ' A-7 takes a liquid limit above 0.4 with PI of 0.11 or more.
+                        If oneSoil.Classification.Liquid_Limit > 0.4 AndAlso oneSoil.Classification.Plasticity_Index >= 0.11 Then
                             ' With LL 0.50 the limit is 0.20: PI 0.18 gives A-7-5 and PI 0.25
                             ' gives A-7-6.
                             If oneSoil.Classification.Plasticity_Index <= oneSoil.Classification.Liquid_Limit - 0.3 Then
