@@ -470,4 +470,21 @@ Public Class MaterialsTests
         Assert.InRange(r.Rawls_AEV.Value, hb * 0.98, hb * 1.02)
         Assert.InRange(r.Rawls_Max_Slope.Value, (1 - thetaR) * lambda * Math.Log(10) * 0.9, (1 - thetaR) * lambda * Math.Log(10))
     End Sub
+
+    ' Read from "Data": P200 = silt + clay, P40 = P200 + sand/2, P10 = P200 + sand.
+    Private Shared Function AASHTOGroup(silt As Double, clay As Double, sand As Double, ll As Double, pl As Double) As String
+        Dim soil As New OneSoil(Guid.NewGuid()) With {.Classification = New Classification() With {.Liquid_Limit = ll, .Plastic_Limit = pl}}
+        soil.GrainsizeDistribution = New GrainsizeDistribution() With {.Grainsize_Stats = "Data", .AASHTO_Percent_Silt = silt,
+            .AASHTO_Percent_Clay = clay, .AASHTO_Percent_Sand = sand, .AASHTO_Percent_Coarse = 1 - silt - clay - sand}
+        MaterialFittingAndEstimation.ClassificationMethods.AASHTO_Classify(soil)
+        Return soil.Classification.AASHTO_SoilGroup
+    End Function
+
+    <Fact>
+    Public Sub AASHTOGroupIsTheFirstMatchOfTheTable()
+        Assert.Equal("A-5", AASHTOGroup(0.4, 0.3, 0.3, 0.45, 0.37)) ' LL 0.45, PI 0.08
+        Assert.Equal("A-7-6", AASHTOGroup(0.4, 0.3, 0.3, 0.5, 0.25)) ' LL 0.5, PI 0.25
+        Assert.Equal("A-1a", AASHTOGroup(0.03, 0.02, 0.3, 0.2, 0.2)) ' P10 0.35, P40 0.2, P200 0.05, PI 0
+        Assert.Equal("A-3", AASHTOGroup(0.03, 0.02, 0.95, 0.2, 0.2)) ' P40 0.525, P200 0.05
+    End Sub
 End Class

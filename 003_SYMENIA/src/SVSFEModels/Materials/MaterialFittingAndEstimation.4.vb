@@ -87,25 +87,24 @@ Namespace SVSFEModels.Materials
                     End If
 
                 Else ' Soil-Group A-1 to A-3
-                    ' These blocks are not exclusive. Each later block that matches overwrites the
-                    ' earlier result, so the last matching group is kept and reordering them
-                    ' changes the outcome.
+                    ' The table is read left to right: the first matching group is kept and the
+                    ' blocks after it are skipped.
                     If P10 <= 0.5 AndAlso P40 <= 0.3 AndAlso P200 <= 0.15 AndAlso oneSoil.Classification.Plasticity_Index <= 0.06 Then
                         oneSoil.Classification.AASHTO_Texture = "Stone fragments, gravel and sand"
                         oneSoil.Classification.AASHTO_SoilGroup = "A-1a"
                         oneSoil.Classification.AASHTO_Classified = True
                     End If
-                    If P40 <= 0.5 AndAlso P200 <= 0.25 AndAlso oneSoil.Classification.Plasticity_Index <= 0.06 Then
+                    If Not oneSoil.Classification.AASHTO_Classified AndAlso P40 <= 0.5 AndAlso P200 <= 0.25 AndAlso oneSoil.Classification.Plasticity_Index <= 0.06 Then
                         oneSoil.Classification.AASHTO_Texture = "Stone fragments, gravel and sand"
                         oneSoil.Classification.AASHTO_SoilGroup = "A-1b"
                         oneSoil.Classification.AASHTO_Classified = True
                     End If
-                    If P40 > 0.5 AndAlso P200 <= 0.1 Then
+                    If Not oneSoil.Classification.AASHTO_Classified AndAlso P40 > 0.5 AndAlso P200 <= 0.1 Then
                         oneSoil.Classification.AASHTO_Texture = "Fine sand"
                         oneSoil.Classification.AASHTO_SoilGroup = "A-3"
                         oneSoil.Classification.AASHTO_Classified = True
                     End If
-                    If P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index <= 0.06 Then
+                    If Not oneSoil.Classification.AASHTO_Classified AndAlso P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index <= 0.06 Then
                         ' This is a sum of three fractions, so it can exceed 1.
                         If P10 + P40 + P200 >= 0.5 Then
                             oneSoil.Classification.AASHTO_Texture = "Sand"
@@ -113,28 +112,28 @@ Namespace SVSFEModels.Materials
                             oneSoil.Classification.AASHTO_Classified = True
                         End If
                     End If
-                    If P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index <= 0.1 Then
+                    If Not oneSoil.Classification.AASHTO_Classified AndAlso P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index <= 0.1 Then
                         If oneSoil.Classification.Liquid_Limit <= 0.4 Then
                             oneSoil.Classification.AASHTO_Texture = "Silty or clayey gravel and sand"
                             oneSoil.Classification.AASHTO_SoilGroup = "A-2-4"
                             oneSoil.Classification.AASHTO_Classified = True
                         End If
                     End If
-                    If P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index <= 0.1 Then
+                    If Not oneSoil.Classification.AASHTO_Classified AndAlso P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index <= 0.1 Then
                         If oneSoil.Classification.Liquid_Limit > 0.4 Then
                             oneSoil.Classification.AASHTO_Texture = "Silty or clayey gravel and sand"
                             oneSoil.Classification.AASHTO_SoilGroup = "A-2-5"
                             oneSoil.Classification.AASHTO_Classified = True
                         End If
                     End If
-                    If P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index > 0.1 Then
+                    If Not oneSoil.Classification.AASHTO_Classified AndAlso P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index > 0.1 Then
                         If oneSoil.Classification.Liquid_Limit <= 0.4 Then
                             oneSoil.Classification.AASHTO_Texture = "Silty or clayey gravel and sand"
                             oneSoil.Classification.AASHTO_SoilGroup = "A-2-6"
                             oneSoil.Classification.AASHTO_Classified = True
                         End If
                     End If
-                    If P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index > 0.1 Then
+                    If Not oneSoil.Classification.AASHTO_Classified AndAlso P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index > 0.1 Then
                         If oneSoil.Classification.Liquid_Limit > 0.4 Then
                             oneSoil.Classification.AASHTO_Texture = "Silty or clayey gravel and sand"
                             oneSoil.Classification.AASHTO_SoilGroup = "A-2-7"
