@@ -487,4 +487,26 @@ Public Class MaterialsTests
         Assert.Equal("A-1a", AASHTOGroup(0.03, 0.02, 0.3, 0.2, 0.2)) ' P10 0.35, P40 0.2, P200 0.05, PI 0
         Assert.Equal("A-3", AASHTOGroup(0.03, 0.02, 0.95, 0.2, 0.2)) ' P40 0.525, P200 0.05
     End Sub
+
+    <Fact>
+    Public Sub VereeckenAlphaIsTheSameInImperialUnitsAndDrawsTheEstimatedCurve()
+        Dim metric As OneSoil = SoilWithVolumeMass(), imperial As OneSoil = SoilWithVolumeMass()
+        imperial.SoilUnit = GeneralDEF.UNIT_TYPE.IMPERIAL
+        imperial.SoilSettings_General.TotalDensity /= 16.01849937438965 : imperial.SoilSettings_General.DryDensity /= 16.01849937438965
+        For Each soil In {metric, imperial}
+            With soil.GrainsizeDistribution
+                .USDA_Percent_Clay = 0.2 : .USDA_Percent_Silt = 0.3 : .USDA_Percent_Sand = 0.5 : .USDA_Percent_Coarse = 0 : .Percent_Organic = 0.01
+            End With
+            Assert.True(MaterialFittingAndEstimation.SWCCMethods.Calc_SWCC_ESTIMATION(soil, Nothing, SWCCEstimation.SWCC_ESTIMATION.VEREECKEN_PTF))
+        Next
+        Dim v = metric.SeepSWCCEstimationV
+        ' The imperial alpha is stored in 1/psf.
+        Assert.Equal(1.0, GeneralDEF.UNITS.ConvertUnits("inversestress", True, imperial.SeepSWCCEstimationV.Vereecken_avg.Value) / v.Vereecken_avg.Value, 5)
+        ' The estimated curve is the van Genuchten curve of that alpha (soil density 1833 kg/m3).
+        Dim x As New List(Of Double), y As New List(Of Double), xv As New List(Of Double), yv As New List(Of Double)
+        Assert.True(SWCCEstimation.Digi_SWCC_ESTIMATION(metric, SWCCEstimation.SWCC_ESTIMATION.VEREECKEN_PTF, x, y, "GWC") > 10)
+        SWCCEstimation.Digi_SWCC(metric.SoilSettings_General.WaterContent.Value, v.Vereecken_avg.Value, v.Vereecken_nvg.Value, 1, v.Vereecken_Residual_WC.Value,
+                                 SWCC.SWCC_METHOD.vanGenuchten, xv, yv, GeneralDEF.UNIT_TYPE.METRIC)
+        Assert.Equal(yv, y)
+    End Sub
 End Class

@@ -1062,7 +1062,7 @@ Namespace SVSFEModels.Materials.SVFlux
 
 
             If unitType = GeneralDEF.UNIT_TYPE.IMPERIAL Then 'bulk density in g/cm^3 or lb/ft^3
-                pt = GeneralDEF.UNITS.ConvertUnits("stress", True, pt)
+                pt = GeneralDEF.UNITS.ConvertUnits("density", True, pt)
             End If
             ' Dividing by 1000 turns kg/m^3 into g/cm^3; for example, 1600 becomes 1.6.
             SD = pt / 1000.0   'To convert to kg/m^3 from g/cm^3
@@ -1565,6 +1565,7 @@ Namespace SVSFEModels.Materials.SVFlux
                         Exit Function
                     End If
                     VWC = volumeMassProps.Item("watercontent")
+                    pt = volumeMassProps.Item("totaldensity")
                     pcoarse = oneSoil.GrainsizeDistribution.USDA_Percent_Coarse
                     pSand = oneSoil.GrainsizeDistribution.USDA_Percent_Sand
                     pSilt = oneSoil.GrainsizeDistribution.USDA_Percent_Silt
