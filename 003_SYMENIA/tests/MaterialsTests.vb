@@ -509,4 +509,19 @@ Public Class MaterialsTests
                                  SWCC.SWCC_METHOD.vanGenuchten, xv, yv, GeneralDEF.UNIT_TYPE.METRIC)
         Assert.Equal(yv, y)
     End Sub
+
+    <Fact>
+    Public Sub TailingsMineralSpecificGravityUsesThatOfTheBitumen()
+        Dim soil As New OneSoil(Guid.NewGuid())
+        With soil.SoilSettings_General
+            .SpecificGravity = 2.6 : .VoidRatio = 0.8 : .satVWC = 0.8 / 1.8 : .WaterContent = 0.25 : .Saturation = 0.25 * 2.6 / 0.8 : .SolidContent = 0.8
+        End With
+        Dim tailings As New Bitumen() With {.isBitumenContent = True, .BitumenContent = 0.05, .isSandFineRatio = True, .SandFineRatio = 4,
+            .isSpecificGravitySand = True, .SpecificGravitySand = 2.65, .isSpecificGravityFine = True, .SpecificGravityFine = 2.7, .isTotalMass = True, .TotalMass = 1000}
+        tailings.CalculateTailings(soil)
+        Assert.True(tailings.calSuccessTailings)
+        ' Gm = 1 / ((b/(1 - b) + 1)/Gs - b/((1 - b)·Gb)) with Gb 1.8401: between its sand 2.65 and fines 2.7.
+        Assert.Equal(1.8401, tailings.SpecificGravityBitumen, 4)
+        Assert.Equal(2.6578, tailings.SpecificGravityMineral, 4)
+    End Sub
 End Class

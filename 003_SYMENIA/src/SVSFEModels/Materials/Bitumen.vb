@@ -820,7 +820,7 @@ Namespace SVSFEModels.Materials
             Dim rho_b As Double = b * gammad / (1 - n - rho_d * (sd / rho_sd + f / rho_f))
             Dim Gb As Double = rho_b / gammaw
             Dim efb As Double = e * Gfb / (Gs * fb)
-            Dim Gm As Double = 1 / ((b / (1 - b) + 1) / Gs - b / ((1 - b) * rho_b))
+            Dim Gm As Double = 1 / ((b / (1 - b) + 1) / Gs - b / ((1 - b) * Gb))
             Dim rho_m As Double = Gm * gammaw
 
             Dim Ms As Double = M * sc
