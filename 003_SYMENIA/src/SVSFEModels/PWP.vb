@@ -299,9 +299,8 @@ ProcessToCalculation:
                     If aOneRegion.RegionLayer_WaterPiezoType IsNot Nothing AndAlso baseSoilSurfaceIndex <> -1 AndAlso
                         aOneRegion.RegionLayer_WaterPiezoType.Count > baseSoilSurfaceIndex AndAlso
                         aOneRegion.RegionLayer_WaterPiezoType(baseSoilSurfaceIndex) = GeneralDEF.PIEZOLINE_TYPE.WATER_TABLE Then
-                        ' The water table path always takes the first water table, whatever number
-                        ' the layer holds.
-                        intPiezoIndex = 0
+                        ' The layer's water table number is 1-based.
+                        intPiezoIndex = aOneRegion.RegionLayer_WaterPiezoNumber(baseSoilSurfaceIndex) - 1
                         aGeometryNode = CType(objSYMENIAModel.svFEModelDataSource.WaterTableEntities(intPiezoIndex), Global.SYMENIA.SYMENIAEntities.GeometryNode)
                         groundY = objSYMENIAModel.svFEModelDataSource.GetElevationForOnePointAtOneSurface(aGeometryNode, objSYMENIAModel.svFEModelDataSource.WaterTable3DInfoList(intPiezoIndex).SurfaceConstant, x, y, 0.0, blnForceReCalculate)
                     End If
