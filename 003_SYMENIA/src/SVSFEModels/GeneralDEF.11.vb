@@ -115,14 +115,14 @@ Partial Public Class GeneralDEF
         End Property
         <XmlIgnore> Public Property BC_Y_S As Byte
             Get
-                ' For the Y segment axis, 45 is kept as well as 0 and 81 to 83. Old 10 becomes 82,
-                ' old 44 becomes 83, and anything else becomes 81. Reading rewrites the field.
-                If Me._BC_Y_S = 0 OrElse Me._BC_Y_S = 81 OrElse Me._BC_Y_S = 82 OrElse Me._BC_Y_S = 83 OrElse Me._BC_Y_S = 45 Then
+                ' 0 and 81 to 83 are kept. Old 10 becomes 82, old 44 or 45 becomes 83, and
+                ' anything else becomes 81. Reading rewrites the field.
+                If Me._BC_Y_S = 0 OrElse Me._BC_Y_S = 81 OrElse Me._BC_Y_S = 82 OrElse Me._BC_Y_S = 83 Then
 
                 ElseIf Me._BC_Y_S = 10 Then
                     Me._BC_Y_S = 82
 
-                ElseIf Me._BC_Y_S = 44 Then
+                ElseIf Me._BC_Y_S = 44 OrElse Me._BC_Y_S = 45 Then
                     Me._BC_Y_S = 83
 
                 Else
