@@ -90,9 +90,7 @@ Partial Public Class SYMENIAGraphRoutines
         SnStep = (maxSn - minSn) / n_pt
         Suction = minSn
         nCount = 1
-        ' nCount starts at 1 and must stay below 100, so this curve never has more than 99 points,
-        ' whatever n_pt is.
-        Do While Suction <= maxSn And nCount < 100
+        Do While Suction <= maxSn
             ' Worked value: C = 2, vr = 1 and suction 2 give 2 * 2^3 / (1 + 1) = 8.
             KeMax = C * ((Suction) ^ 3) / (1 + vr)
             x_values.Add(Suction)
