@@ -144,4 +144,14 @@ Public Class ProjectDatabaseTests
         Assert.Equal(SYMENIATailingsPlannerSource.ConsolidationApproachType.UPDATED_FILLING, back.svProjectDataSource.ConsolidationApproach)
     End Sub
 
+    <Fact>
+    Public Sub TailingsPrecipitationVolume_HoldsEachFluxUntilTheNextRecord()
+        Dim source As New SYMENIATailingsPlannerSource() With {.IncludePrecipitation = True}
+        source.PrecipitationDataList.Add(New SYMENIATailingsPlannerSource.PRECIPITATION_DATA With {.time = 0, .flux = 2})
+        source.PrecipitationDataList.Add(New SYMENIATailingsPlannerSource.PRECIPITATION_DATA With {.time = 10, .flux = 3})
+        ' Flux 2 from 0 to 10, then 3: vol(0, 5) + vol(5, 15) = vol(0, 15).
+        Assert.Equal((25.0, 10.0, 10.0, 35.0), (source.GetPrecipitationVolume(5, 15), source.GetPrecipitationVolume(5, 10),
+                                              source.GetPrecipitationVolume(0, 5), source.GetPrecipitationVolume(0, 15)))
+    End Sub
+
 End Class

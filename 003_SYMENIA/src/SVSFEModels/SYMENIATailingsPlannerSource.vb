@@ -1332,7 +1332,7 @@ Public Class SYMENIATailingsPlannerSource
     ''' <summary>
     ''' Integrates a step function: each record's flux holds from its time until the next record's
     ''' time. Example: records (0, 2) and (10, 3), window 5 to 15. A (15, 0) end record is added,
-    ''' then (5, 3) is inserted before (10, 3). The total is (10-5)*3 + (15-10)*3 = 30.
+    ''' then (5, 2) is inserted before (10, 3). The total is (10-5)*2 + (15-10)*3 = 25.
     ''' </summary>
     Public Function GetPrecipitationVolume(ByVal startTime As Double, ByVal endTime As Double) As Double
         ' Returns 0 when precipitation is switched off or there are no records, whatever the
@@ -1371,13 +1371,13 @@ Public Class SYMENIATailingsPlannerSource
             times.Add(activePrecipitationDataList(i).time)
         Next
 
-        ' A startTime that falls between records is split in with the flux of the first record
-        ' after it, not the one before it.
+        ' A startTime that falls between records is split in with the flux of the record before
+        ' it, which holds until the next record.
         If Not times.Contains(startTime) Then
             For i = 0 To activePrecipitationDataList.Count - 1
                 If activePrecipitationDataList(i).time > startTime Then
                     tmp.time = startTime
-                    tmp.flux = activePrecipitationDataList(i).flux
+                    tmp.flux = activePrecipitationDataList(i - 1).flux
                     activePrecipitationDataList.Insert(i, tmp)
                     Exit For
                 End If
