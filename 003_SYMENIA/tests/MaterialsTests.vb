@@ -533,4 +533,58 @@ Public Class MaterialsTests
         Assert.Equal(302, DiffusionHelper.Digi_Diffu_Predict(soil, 0.4, 0.05, 10, 2, 1, 3000, 2, 0.1, 0.00001, SWCC.SWCC_METHOD.PeltatraAndXing, x, y))
         Assert.Equal(1000000.0, x.Last())
     End Sub
+
+    ' Read from "Data": P200 = silt + clay, P40 = P200 + sand/2, P10 = P200 + sand.
+    Private Shared Function AASHTOGroup(silt As Double, clay As Double, sand As Double, ll As Double, pl As Double) As String
+        Dim soil As New OneSoil(Guid.NewGuid()) With {.Classification = New Classification() With {.Liquid_Limit = ll, .Plastic_Limit = pl}}
+        soil.GrainsizeDistribution = New GrainsizeDistribution() With {.Grainsize_Stats = "Data", .AASHTO_Percent_Silt = silt,
+            .AASHTO_Percent_Clay = clay, .AASHTO_Percent_Sand = sand, .AASHTO_Percent_Coarse = 1 - silt - clay - sand}
+        MaterialFittingAndEstimation.ClassificationMethods.AASHTO_Classify(soil)
+        Return soil.Classification.AASHTO_SoilGroup
+    End Function
+
+    <Fact>
+    Public Sub AASHTOGroupIsTheFirstMatchOfTheTable()
+        Assert.Equal("A-5", AASHTOGroup(0.4, 0.3, 0.3, 0.45, 0.37)) ' LL 0.45, PI 0.08
+        Assert.Equal("A-7-6", AASHTOGroup(0.4, 0.3, 0.3, 0.5, 0.25)) ' LL 0.5, PI 0.25
+        Assert.Equal("A-1a", AASHTOGroup(0.03, 0.02, 0.3, 0.2, 0.2)) ' P10 0.35, P40 0.2, P200 0.05, PI 0
+        Assert.Equal("A-3", AASHTOGroup(0.03, 0.02, 0.95, 0.2, 0.2)) ' P40 0.525, P200 0.05
+    End Sub
+
+    <Fact>
+    Public Sub VereeckenAlphaIsTheSameInImperialUnitsAndDrawsTheEstimatedCurve()
+        Dim metric As OneSoil = SoilWithVolumeMass(), imperial As OneSoil = SoilWithVolumeMass()
+        imperial.SoilUnit = GeneralDEF.UNIT_TYPE.IMPERIAL
+        imperial.SoilSettings_General.TotalDensity /= 16.01849937438965 : imperial.SoilSettings_General.DryDensity /= 16.01849937438965
+        For Each soil In {metric, imperial}
+            With soil.GrainsizeDistribution
+                .USDA_Percent_Clay = 0.2 : .USDA_Percent_Silt = 0.3 : .USDA_Percent_Sand = 0.5 : .USDA_Percent_Coarse = 0 : .Percent_Organic = 0.01
+            End With
+            Assert.True(MaterialFittingAndEstimation.SWCCMethods.Calc_SWCC_ESTIMATION(soil, Nothing, SWCCEstimation.SWCC_ESTIMATION.VEREECKEN_PTF))
+        Next
+        Dim v = metric.SeepSWCCEstimationV
+        ' The imperial alpha is stored in 1/psf.
+        Assert.Equal(1.0, GeneralDEF.UNITS.ConvertUnits("inversestress", True, imperial.SeepSWCCEstimationV.Vereecken_avg.Value) / v.Vereecken_avg.Value, 5)
+        ' The estimated curve is the van Genuchten curve of that alpha (soil density 1833 kg/m3).
+        Dim x As New List(Of Double), y As New List(Of Double), xv As New List(Of Double), yv As New List(Of Double)
+        Assert.True(SWCCEstimation.Digi_SWCC_ESTIMATION(metric, SWCCEstimation.SWCC_ESTIMATION.VEREECKEN_PTF, x, y, "GWC") > 10)
+        SWCCEstimation.Digi_SWCC(metric.SoilSettings_General.WaterContent.Value, v.Vereecken_avg.Value, v.Vereecken_nvg.Value, 1, v.Vereecken_Residual_WC.Value,
+                                 SWCC.SWCC_METHOD.vanGenuchten, xv, yv, GeneralDEF.UNIT_TYPE.METRIC)
+        Assert.Equal(yv, y)
+    End Sub
+
+    <Fact>
+    Public Sub TailingsMineralSpecificGravityUsesThatOfTheBitumen()
+        Dim soil As New OneSoil(Guid.NewGuid())
+        With soil.SoilSettings_General
+            .SpecificGravity = 2.6 : .VoidRatio = 0.8 : .satVWC = 0.8 / 1.8 : .WaterContent = 0.25 : .Saturation = 0.25 * 2.6 / 0.8 : .SolidContent = 0.8
+        End With
+        Dim tailings As New Bitumen() With {.isBitumenContent = True, .BitumenContent = 0.05, .isSandFineRatio = True, .SandFineRatio = 4,
+            .isSpecificGravitySand = True, .SpecificGravitySand = 2.65, .isSpecificGravityFine = True, .SpecificGravityFine = 2.7, .isTotalMass = True, .TotalMass = 1000}
+        tailings.CalculateTailings(soil)
+        Assert.True(tailings.calSuccessTailings)
+        ' Gm = 1 / ((b/(1 - b) + 1)/Gs - b/((1 - b)·Gb)) with Gb 1.8401: between its sand 2.65 and fines 2.7.
+        Assert.Equal(1.8401, tailings.SpecificGravityBitumen, 4)
+        Assert.Equal(2.6578, tailings.SpecificGravityMineral, 4)
+    End Sub
 End Class

@@ -70,9 +70,8 @@ Namespace SVSFEModels.Materials
                             oneSoil.Classification.AASHTO_SoilGroup = "A-6b"
                             oneSoil.Classification.AASHTO_Classified = True
                         End If
-                        ' This test runs after the PI branches and replaces any group they set
-                        ' whenever the liquid limit is above 0.4.
-                        If oneSoil.Classification.Liquid_Limit > 0.4 Then
+                        ' A-7 takes a liquid limit above 0.4 with PI of 0.11 or more.
+                        If oneSoil.Classification.Liquid_Limit > 0.4 AndAlso oneSoil.Classification.Plasticity_Index >= 0.11 Then
                             ' With LL 0.50 the limit is 0.20: PI 0.18 gives A-7-5 and PI 0.25
                             ' gives A-7-6.
                             If oneSoil.Classification.Plasticity_Index <= oneSoil.Classification.Liquid_Limit - 0.3 Then
@@ -88,25 +87,24 @@ Namespace SVSFEModels.Materials
                     End If
 
                 Else ' Soil-Group A-1 to A-3
-                    ' These blocks are not exclusive. Each later block that matches overwrites the
-                    ' earlier result, so the last matching group is kept and reordering them
-                    ' changes the outcome.
+                    ' The table is read left to right: the first matching group is kept and the
+                    ' blocks after it are skipped.
                     If P10 <= 0.5 AndAlso P40 <= 0.3 AndAlso P200 <= 0.15 AndAlso oneSoil.Classification.Plasticity_Index <= 0.06 Then
                         oneSoil.Classification.AASHTO_Texture = "Stone fragments, gravel and sand"
                         oneSoil.Classification.AASHTO_SoilGroup = "A-1a"
                         oneSoil.Classification.AASHTO_Classified = True
                     End If
-                    If P40 <= 0.5 AndAlso P200 <= 0.25 AndAlso oneSoil.Classification.Plasticity_Index <= 0.06 Then
+                    If Not oneSoil.Classification.AASHTO_Classified AndAlso P40 <= 0.5 AndAlso P200 <= 0.25 AndAlso oneSoil.Classification.Plasticity_Index <= 0.06 Then
                         oneSoil.Classification.AASHTO_Texture = "Stone fragments, gravel and sand"
                         oneSoil.Classification.AASHTO_SoilGroup = "A-1b"
                         oneSoil.Classification.AASHTO_Classified = True
                     End If
-                    If P40 > 0.5 AndAlso P200 <= 0.1 Then
+                    If Not oneSoil.Classification.AASHTO_Classified AndAlso P40 > 0.5 AndAlso P200 <= 0.1 Then
                         oneSoil.Classification.AASHTO_Texture = "Fine sand"
                         oneSoil.Classification.AASHTO_SoilGroup = "A-3"
                         oneSoil.Classification.AASHTO_Classified = True
                     End If
-                    If P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index <= 0.06 Then
+                    If Not oneSoil.Classification.AASHTO_Classified AndAlso P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index <= 0.06 Then
                         ' This is a sum of three fractions, so it can exceed 1.
                         If P10 + P40 + P200 >= 0.5 Then
                             oneSoil.Classification.AASHTO_Texture = "Sand"
@@ -114,28 +112,28 @@ Namespace SVSFEModels.Materials
                             oneSoil.Classification.AASHTO_Classified = True
                         End If
                     End If
-                    If P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index <= 0.1 Then
+                    If Not oneSoil.Classification.AASHTO_Classified AndAlso P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index <= 0.1 Then
                         If oneSoil.Classification.Liquid_Limit <= 0.4 Then
                             oneSoil.Classification.AASHTO_Texture = "Silty or clayey gravel and sand"
                             oneSoil.Classification.AASHTO_SoilGroup = "A-2-4"
                             oneSoil.Classification.AASHTO_Classified = True
                         End If
                     End If
-                    If P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index <= 0.1 Then
+                    If Not oneSoil.Classification.AASHTO_Classified AndAlso P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index <= 0.1 Then
                         If oneSoil.Classification.Liquid_Limit > 0.4 Then
                             oneSoil.Classification.AASHTO_Texture = "Silty or clayey gravel and sand"
                             oneSoil.Classification.AASHTO_SoilGroup = "A-2-5"
                             oneSoil.Classification.AASHTO_Classified = True
                         End If
                     End If
-                    If P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index > 0.1 Then
+                    If Not oneSoil.Classification.AASHTO_Classified AndAlso P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index > 0.1 Then
                         If oneSoil.Classification.Liquid_Limit <= 0.4 Then
                             oneSoil.Classification.AASHTO_Texture = "Silty or clayey gravel and sand"
                             oneSoil.Classification.AASHTO_SoilGroup = "A-2-6"
                             oneSoil.Classification.AASHTO_Classified = True
                         End If
                     End If
-                    If P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index > 0.1 Then
+                    If Not oneSoil.Classification.AASHTO_Classified AndAlso P200 <= 0.35 AndAlso oneSoil.Classification.Plasticity_Index > 0.1 Then
                         If oneSoil.Classification.Liquid_Limit > 0.4 Then
                             oneSoil.Classification.AASHTO_Texture = "Silty or clayey gravel and sand"
                             oneSoil.Classification.AASHTO_SoilGroup = "A-2-7"
