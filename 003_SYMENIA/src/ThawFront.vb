@@ -467,6 +467,8 @@ Public Class ThawFronts
                             'The current time vector is <= 0
                             If (Math.Abs(d_time) <= 0 AndAlso th_outer_index > 0) Then
                                 d_time = (Data(th_outer_index).timeStamp - Data(th_outer_index - 1).timeStamp) / timelength     'Use the step to the previous time instead.
+                            ElseIf (Math.Abs(d_time) <= 0) Then
+                                d_time = (Data(th_outer_index + 1).timeStamp - Data(th_outer_index).timeStamp) / timelength     'At the first step use the step to the next time.
                             End If
                             'Dimension vector
                             Dim Vector_Dis As Double = Math.Pow(Math.Pow(d_time, 2) + Math.Pow(d_depth, 2), 0.5)

@@ -43,17 +43,19 @@ Public Class ThawFrontTests
             File.WriteAllLines(basePath & "_" & n & ".txt", lines)
         Next
 
-        ' steps an hour apart, so a crossing's nearest neighbour is the next step's on the same front
-        Dim tf As New ThawFronts() With {.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V, .StartTime = 1, .FinalTime = 3, .ThawTemp = 0.0, .timeUnit = "hr"}
-        tf.TopCoord = 10
-        tf.BottomCoord = 0
-        tf.PathToDataFile = basePath
-        tf.DetThawFront()
+        ' steps an hour or a day apart; either way a crossing's nearest neighbour is the next step's on the same front
+        For Each unit As String In {"hr", "day"}
+            Dim tf As New ThawFronts() With {.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V, .StartTime = 1, .FinalTime = 3, .ThawTemp = 0.0, .timeUnit = unit}
+            tf.TopCoord = 10
+            tf.BottomCoord = 0
+            tf.PathToDataFile = basePath
+            tf.DetThawFront()
 
-        Dim curves = tf.ThawContour.Select(Function(c) String.Join(" ", c.xTime.Zip(c.yThawDepth, Function(t, d) $"({t},{Math.Round(d, 3)})").Distinct())).ToList()
-        Assert.Equal(2, curves.Count)
-        Assert.Contains("(1,3) (2,2.5) (3,2)", curves)
-        Assert.Contains("(1,7.5) (2,7) (3,6.5)", curves)
+            Dim curves = tf.ThawContour.Select(Function(c) String.Join(" ", c.xTime.Zip(c.yThawDepth, Function(t, d) $"({t},{Math.Round(d, 3)})").Distinct())).ToList()
+            Assert.Equal(2, curves.Count)
+            Assert.Contains("(1,3) (2,2.5) (3,2)", curves)
+            Assert.Contains("(1,7.5) (2,7) (3,6.5)", curves)
+        Next
     End Sub
 
 End Class
