@@ -57,6 +57,17 @@ Public Class EntitiesTests
     End Sub
 
     <Fact>
+    Public Sub GridElevation_JustOutsideEitherEdgeSnapsToTheEdgeCell()
+        ' nodes 0, 10, 20, 30 on both axes, z = 100 + x
+        Dim nodes As New List(Of Double) From {0, 10, 20, 30}
+        Dim gn As New GeometryNode(3, "grid", nodes, New List(Of Double)(nodes), (From y In nodes From x In nodes Select 100 + x).ToList())
+        gn.RebuildGeometryCache()
+        Assert.Equal(100.0, gn.GetInterpolatedElevation(-0.5, 15), 6)
+        Assert.Equal(130.0, gn.GetInterpolatedElevation(30.5, 15), 6)
+        Assert.Equal(115.0, gn.GetInterpolatedElevation(15, 30.5), 6)
+    End Sub
+
+    <Fact>
     Public Sub ModelSlice_CutsASurfaceAlongItsPlane()
         Dim gn As New GeometryNode(1, "tilted", GeometryNode.GEOMETRY_DATA_TYPE.MESH, TiltedSquare())
         gn.RebuildGeometryCache()

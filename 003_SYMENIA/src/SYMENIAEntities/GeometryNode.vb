@@ -1680,12 +1680,12 @@ Namespace SYMENIAEntities
                             End If
                         End While
                         ' If x lies in no interval, it snaps to the first or last cell only when
-                        ' IsWithinTolerance with 3 accepts it against the node tested here.
+                        ' IsWithinTolerance with 3 accepts it against the first or last node.
                         ' Otherwise there is no elevation and NaN is returned.
                         If Not found Then
                             If x.IsWithinTolerance(.Item(0), 3) Then
                                 ix = 0
-                            ElseIf x.IsWithinTolerance(.Item(.Count - 2), 3) Then
+                            ElseIf x.IsWithinTolerance(.Item(.Count - 1), 3) Then
                                 ix = .Count - 2
                             Else
                                 Return Double.NaN
@@ -1713,7 +1713,7 @@ Namespace SYMENIAEntities
                         If Not found Then
                             If y.IsWithinTolerance(.Item(0), 3) Then
                                 iy = 0
-                            ElseIf y.IsWithinTolerance(.Item(.Count - 2), 3) Then
+                            ElseIf y.IsWithinTolerance(.Item(.Count - 1), 3) Then
                                 iy = .Count - 2
                             Else
                                 Return Double.NaN
