@@ -85,6 +85,15 @@ Public Class UtilitiesTests
     End Sub
 
     <Fact>
+    Public Sub Settings_ProjectOrderAndCountColumnWidthsAreReadFromTheirOwnKeys()
+        Dim config As New SYMENIABaseClass.SYMENIAGlobalConfig
+        config.projectOrderColumnWidth = 120
+        config.projectCountColumnWidth = 40
+        Assert.Equal(120, config.projectOrderColumnWidth)
+        Assert.Equal(40, config.projectCountColumnWidth)
+    End Sub
+
+    <Fact>
     Public Sub SlopeSolver_RunsThroughItsStandInAndReportsSuccess()
         ' The program looks for its solver beside Application.ExecutablePath, here the test host: the stand-in goes there.
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PLAXISLESlopeStability.exe"),

@@ -662,9 +662,7 @@ Partial Public Class SYMENIAGlobalConfig
 
     Private Function ReadRegistryKeyProjectOrderColumnWidth() As Integer
 
-        ' This reads REGKEY_PROJECT_COUNT_COLUMN_WIDTH, the same key as the count column reader
-        ' above, so the two return the same value.
-        Return ReadRegistryKeyAsInteger(REGKEY_PROJECT_COUNT_COLUMN_WIDTH, REGISTRY_ADMIN_BEHAVIOR.USER_WITH_ADMIN_DEFAULT, 0)
+        Return ReadRegistryKeyAsInteger(REGKEY_PROJECT_ORDER_COLUMN_WIDTH, REGISTRY_ADMIN_BEHAVIOR.USER_WITH_ADMIN_DEFAULT, 0)
 
     End Function
 
