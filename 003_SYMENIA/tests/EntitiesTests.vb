@@ -68,6 +68,25 @@ Public Class EntitiesTests
     End Sub
 
     <Fact>
+    Public Sub VisibilityBox_HiddenEntityShownByAnySliceWhateverTheSlicesOrder()
+        For Each specifiedFirst In {False, True}
+            Dim c As New EntityCollection
+            For Each e In {(3, 0.0, False), (7, 100.0, True)}
+                Dim gn As New GeometryNode(e.Item1, "n", GeometryNode.GEOMETRY_DATA_TYPE.MESH,
+                                           New Polygon3d From {New Vector3d(e.Item2, 0, 0), New Vector3d(e.Item2 + 1, 0, 0), New Vector3d(e.Item2, 1, 0)}) With {.Visible = e.Item3}
+                gn.RebuildGeometryCache()
+                c.Add(gn)
+            Next
+            Dim everything As New ModelSlice(8, "all", ModelSlice.SliceType.YZPlane) With {.Visible = True}
+            Dim specified As New ModelSlice(9, "7", ModelSlice.SliceType.YZPlane) With {.Visible = True,
+                .SliceInstruction = ModelSlice.SliceInstructionType.Specified, .LayerKeys = New List(Of Integer) From {7}}
+            c.AddRange(If(specifiedFirst, {specified, everything}, {everything, specified}))
+            c.RecalculateBoundingBox()
+            Assert.Equal({0.0, 101.0}, {c.VisibilityBoundingBox.MinX, c.VisibilityBoundingBox.MaxX})
+        Next
+    End Sub
+
+    <Fact>
     Public Sub ModelSlice_CutsASurfaceAlongItsPlane()
         Dim gn As New GeometryNode(1, "tilted", GeometryNode.GEOMETRY_DATA_TYPE.MESH, TiltedSquare())
         gn.RebuildGeometryCache()

@@ -524,14 +524,13 @@ Namespace SYMENIAEntities
 
                             ' Visible model slices can show a hidden entity again. An Everything slice
                             ' shows it; a Specified slice shows it only if its key is among the
-                            ' layer keys. Each slice overwrites the result, so the last slice
-                            ' wins. Example: slices Everything then Specified {7} leave key 3 hidden.
+                            ' layer keys. Any slice that shows it counts, whatever the slices' order.
                             If showEntity = False Then
                                 For Each ms As ModelSlice In allModelSlices
                                     If ms.SliceInstruction = ModelSlice.SliceInstructionType.Everything Then
                                         showEntity = True
                                     ElseIf ms.SliceInstruction = ModelSlice.SliceInstructionType.Specified Then
-                                        showEntity = allLayerKeys.ContainsKey(entity.Key)
+                                        showEntity = showEntity OrElse allLayerKeys.ContainsKey(entity.Key)
                                     End If
                                 Next
                             End If
