@@ -132,4 +132,18 @@ Public Class ClimateTests
         Assert.Equal({2.0F, 4, 2, 4, 2, 4}, pe.Cast(Of Single)())
     End Sub
 
+    <Fact>
+    Public Sub NetRadiationSeriesRepeatsWithRepeatAllClimateData()
+        Dim cbc As New Climate.CBC With {.RepeatAllClimateData = True}
+        cbc.QNDataList = New ArrayList From {New Climate.QN_DATA With {.Time = 0, .Radiation = 2}, New Climate.QN_DATA With {.Time = 10, .Radiation = 4},
+                                             New Climate.QN_DATA With {.Time = 20, .Radiation = 2}}
+        Dim settings As New SVSFEModelSettings()
+        settings.ModelSettings.EndTime = 45
+        cbc.ModelSettings = settings
+        Dim t As New ArrayList, qn As New ArrayList
+        Assert.True(cbc.GetQNArrayList(t, qn))
+        Assert.Equal({0.0, 10, 20, 30, 40, 50}, t.Cast(Of Double)())
+        Assert.Equal({2.0F, 4, 2, 4, 2, 4}, qn.Cast(Of Single)())
+    End Sub
+
 End Class

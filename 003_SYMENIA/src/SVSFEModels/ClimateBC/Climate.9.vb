@@ -624,7 +624,7 @@ Namespace SVSFEModels.ClimateBC
                 End If
 
                 For i As Integer = 0 To nMax
-                    Dim currentQNData As QN_DATA = Me.ReadVirtualQNTableRecord(i, True, Me.RepeatQNData)
+                    Dim currentQNData As QN_DATA = Me.ReadVirtualQNTableRecord(i, True, Me.RepeatAllClimateData OrElse Me.RepeatQNData)
 
                     If i = 0 OrElse Not currentQNData.Time = CDbl(x_output(x_output.Count - 1)) Then
                         x_output.Add(currentQNData.Time)
