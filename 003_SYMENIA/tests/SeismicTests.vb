@@ -95,4 +95,15 @@ Public Class SeismicTests
         Assert.Equal("10 5 0", String.Join(" ", {"X", "Y", "totd"}.Select(Function(v) zone.Datum(3, zone.Variables.IndexOf(v)))))
     End Sub
 
+    <Fact>
+    Public Sub HarmonicDynamicLoadHasTheAngleTwoPiFrequencyTime()
+        Dim load As New SVSeismic.Model.SVSeismicDynamicLoad With {.Amplitude = 1, .Frequency = 1, .Function_Duration = 1, .Time_increment = 0.125}
+        Assert.True(SVSeismic.Model.SVSeismicDynamicLoadHelper.CalcLoadValues(load))
+        Assert.Equal({0.25, 0.5, 0.75}, {load.TimeList(2), load.TimeList(4), load.TimeList(6)})
+        Assert.Equal({1.0, 0.0, -1.0}, {load.LoadList(2), load.LoadList(4), load.LoadList(6)}.Select(Function(v) Math.Round(v, 9)))
+        load.Trigonometric_Function = SVSeismic.Model.SVSeismicDynamicLoad.SEISMIC_DYNAMIC_LOAD_FUNCTION.COS
+        Assert.True(SVSeismic.Model.SVSeismicDynamicLoadHelper.CalcLoadValues(load))
+        Assert.Equal({1.0, -1.0}, {load.LoadList(0), load.LoadList(4)}.Select(Function(v) Math.Round(v, 9)))
+    End Sub
+
 End Class

@@ -771,12 +771,12 @@ Public Class SVSeismicDynamicLoadHelper
                 aTimeValue = I * aLoad.Time_increment
                 aLoad.TimeList.Add(aTimeValue)
                 If (aLoad.Trigonometric_Function = SVSeismicDynamicLoad.SEISMIC_DYNAMIC_LOAD_FUNCTION.SIN) Then
-                    ' The angle is time / Frequency * 2, in radians. For example, Amplitude 2,
-                    ' Frequency 0.5 and time 0.25 give 2 * sin(1.0), about 1.683.
-                    aLoadValue = aLoad.Amplitude * Math.Sin(aTimeValue * (1.0 / aLoad.Frequency) * 2.0)
+                    ' The angle is 2 * pi * Frequency * time, in radians. For example, Amplitude 2,
+                    ' Frequency 0.5 and time 0.5 give 2 * sin(pi / 2) = 2.
+                    aLoadValue = aLoad.Amplitude * Math.Sin(2.0 * Math.PI * aLoad.Frequency * aTimeValue)
                     aLoad.LoadList.Add(aLoadValue)
                 ElseIf (aLoad.Trigonometric_Function = SVSeismicDynamicLoad.SEISMIC_DYNAMIC_LOAD_FUNCTION.COS) Then
-                    aLoadValue = aLoad.Amplitude * Math.Cos(aTimeValue * (1.0 / aLoad.Frequency) * 2.0)
+                    aLoadValue = aLoad.Amplitude * Math.Cos(2.0 * Math.PI * aLoad.Frequency * aTimeValue)
                     aLoad.LoadList.Add(aLoadValue)
                 End If
             Next
