@@ -57,6 +57,36 @@ Public Class EntitiesTests
     End Sub
 
     <Fact>
+    Public Sub GridElevation_JustOutsideEitherEdgeSnapsToTheEdgeCell()
+        ' nodes 0, 10, 20, 30 on both axes, z = 100 + x
+        Dim nodes As New List(Of Double) From {0, 10, 20, 30}
+        Dim gn As New GeometryNode(3, "grid", nodes, New List(Of Double)(nodes), (From y In nodes From x In nodes Select 100 + x).ToList())
+        gn.RebuildGeometryCache()
+        Assert.Equal(100.0, gn.GetInterpolatedElevation(-0.5, 15), 6)
+        Assert.Equal(130.0, gn.GetInterpolatedElevation(30.5, 15), 6)
+        Assert.Equal(115.0, gn.GetInterpolatedElevation(15, 30.5), 6)
+    End Sub
+
+    <Fact>
+    Public Sub VisibilityBox_HiddenEntityShownByAnySliceWhateverTheSlicesOrder()
+        For Each specifiedFirst In {False, True}
+            Dim c As New EntityCollection
+            For Each e In {(3, 0.0, False), (7, 100.0, True)}
+                Dim gn As New GeometryNode(e.Item1, "n", GeometryNode.GEOMETRY_DATA_TYPE.MESH,
+                                           New Polygon3d From {New Vector3d(e.Item2, 0, 0), New Vector3d(e.Item2 + 1, 0, 0), New Vector3d(e.Item2, 1, 0)}) With {.Visible = e.Item3}
+                gn.RebuildGeometryCache()
+                c.Add(gn)
+            Next
+            Dim everything As New ModelSlice(8, "all", ModelSlice.SliceType.YZPlane) With {.Visible = True}
+            Dim specified As New ModelSlice(9, "7", ModelSlice.SliceType.YZPlane) With {.Visible = True,
+                .SliceInstruction = ModelSlice.SliceInstructionType.Specified, .LayerKeys = New List(Of Integer) From {7}}
+            c.AddRange(If(specifiedFirst, {specified, everything}, {everything, specified}))
+            c.RecalculateBoundingBox()
+            Assert.Equal({0.0, 101.0}, {c.VisibilityBoundingBox.MinX, c.VisibilityBoundingBox.MaxX})
+        Next
+    End Sub
+
+    <Fact>
     Public Sub ModelSlice_CutsASurfaceAlongItsPlane()
         Dim gn As New GeometryNode(1, "tilted", GeometryNode.GEOMETRY_DATA_TYPE.MESH, TiltedSquare())
         gn.RebuildGeometryCache()
