@@ -512,8 +512,8 @@ ProcessToCalculation:
         Next i
 
         For i = nContr To nContr - 1 + polynomialOrder
-            For j = 1 To nContr - 1 + polynomialOrder
-                a(i, j) = a(1, j)
+            For j = 0 To nContr - 1 + polynomialOrder
+                a(i, j) = a(j, i)
             Next j
             For j = i To nContr - 1 + polynomialOrder
                 a(i, j) = 0.0
