@@ -210,4 +210,11 @@ Public Class EntitiesTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub DeviatoricStrain_2DEquals3DWithNoZStrain()
+        Assert.Equal(0.001333, SVSBEMesh.SecondaryVariableCalculations.edev_2D(0.002, 0, 0), 6)
+        Assert.Equal(SVSBEMesh.SecondaryVariableCalculations.edev_3D(0.002, -0.001, 0, 0.0005, 0, 0),
+                     SVSBEMesh.SecondaryVariableCalculations.edev_2D(0.002, -0.001, 0.0005), 12)
+    End Sub
+
 End Class

@@ -2532,11 +2532,11 @@ Public Class SecondaryVariableCalculations
     End Function
 
     ''' <summary>
-    ''' Example ex = 0.002, ey = 0, exy = 0: sqrt(0.000004 + 0.000004) / 1.4142 = 0.002.
+    ''' Example ex = 0.002, ey = 0, exy = 0: 0.4714 * sqrt(0.000004 + 0.000004) = 0.001333.
     ''' </summary>
     Public Shared Function edev_2D(ByVal ex As Double, ByVal ey As Double, ByVal exy As Double) As Double
 
-        Return Math.Sqrt((ex - ey) ^ 2 + ex ^ 2 + ey ^ 2 + 1.5 * exy ^ 2) / Math.Sqrt(2)
+        Return Math.Sqrt(2) / 3 * Math.Sqrt((ex - ey) ^ 2 + ex ^ 2 + ey ^ 2 + 1.5 * exy ^ 2)
 
     End Function
 
