@@ -649,11 +649,11 @@ Namespace CalroTec.Geometry
         Return New Vector3f((_x + p1._x + p2._x) / 3, (_y + p1._y + p2._y) / 3, (_z + p1._z + p2._z) / 3)
     End Function
     Public Function GetNormalForTriangle(ByVal p1 As Vector3f, ByVal p2 As Vector3f) As Vector3f
-        ' The order (p2 - this) × (p1 - this) fixes the direction: (0,0,0), (1,0,0), (0,1,0) gives
-        ' (0, 0, -1). A degenerate triangle gives (0, 0, 0) through Normalize.
+        ' The order (p1 - this) × (p2 - this) fixes the direction: (0,0,0), (1,0,0), (0,1,0) gives
+        ' (0, 0, 1). A degenerate triangle gives (0, 0, 0) through Normalize.
         Dim c As Vector3f = p2 - Me
         Dim a As Vector3f = p1 - Me
-        Return (c.Cross(a)).Normalize()
+        Return (a.Cross(c)).Normalize()
     End Function
     'Gen Vertical
     Public Function GetZValueFromRectangle(ByVal q As Vector2f, ByVal p1 As Vector3f, ByVal p2 As Vector3f, ByVal p3 As Vector3f) As Single
