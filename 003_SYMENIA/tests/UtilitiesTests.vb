@@ -172,4 +172,14 @@ Public Class UtilitiesTests
         Assert.Equal(5, back.viewTemplate.AllLineViewTemplates.ItemByKey(View.LanroRenTemplate.RIVER_KEY).LineStroke.LineWeight)
     End Sub
 
+    <Fact>
+    Public Sub ContourLabelAndHeaderElement_ReadAsWritten()
+        ' A contour step of exactly 10 shows one decimal, as any step above it.
+        Assert.Equal("12345.6", Miscelllaneous.FormatContourData(12345.6, 10.0))
+        ' The last element of a header has no terminating ";".
+        Dim header As String = "id=144ac;path=xml/utility/test2.xml;type=""text/xml"""
+        Assert.Equal("xml/utility/test2.xml", SVSRESTClient.GetElementFromHeader(header, "path"))
+        Assert.Equal("""text/xml""", SVSRESTClient.GetElementFromHeader(header, "type"))
+    End Sub
+
 End Class

@@ -1553,7 +1553,7 @@ Do_Return:
         Public Shared Function FormatContourData(ByVal value As Double, ByVal delta As Double) As String
 
             ' A finer step shows more decimals. For example, 12.3456 with step 0.5 shows "12.346".
-            If (delta > 10) Then
+            If (delta >= 10) Then
                 FormatContourData = String.Format("{0:0.#}", (value))
             ElseIf (delta >= 1 And delta < 10) Then
                 FormatContourData = String.Format("{0:0.##}", (value))
@@ -1568,7 +1568,7 @@ Do_Return:
             ElseIf (delta >= 0.00001 And delta < 0.0001) Then
                 FormatContourData = String.Format("{0:0.#######}", (value))
             Else
-                ' A step that is zero, negative, NaN, below 0.00001 or exactly 10 falls to four
+                ' A step that is zero, negative, NaN or below 0.00001 falls to four
                 ' significant digits, so 12345.6 shows "1.235E+04".
                 FormatContourData = String.Format("{0:G4}", (value))
             End If
@@ -1593,8 +1593,7 @@ Do_Return:
                 FormatContourData = String.Format("{0:0.#######}", (value))
 
             Else
-                ' This overload treats a step of exactly 10 as one decimal. Otherwise it follows
-                ' the same bands as the Double version.
+                ' This overload follows the same bands as the Double version.
                 FormatContourData = String.Format("{0:G4}", (value))
             End If
 

@@ -214,7 +214,7 @@ Public Class SVSRESTClient
     Public Shared Function GetElementFromHeader(header As String, name As String) As String
         ' Matches the first occurrence of name anywhere, even inside another value. It returns the
         ' text from one character past the name up to the next ";". The value keeps its quotes,
-        ' and the last element yields "" because no ";" follows it.
+        ' and the last element, which no ";" follows, runs to the end of the header.
         header = Trim(header)
         Dim start As Integer = header.IndexOf(name)
         If start >= 0 Then
@@ -222,11 +222,10 @@ Public Class SVSRESTClient
             Dim endIndex As Integer = header.IndexOf(";",
                                                          start + name.Length + 1)
             'The last element have no terminating semicolumn
-            If endIndex >= 0 Then
-                ' For a="x";b="y" and name "a": start is 0, the value begins at 2 and ";" is at 5,
-                ' so the length is 3 and the result is "x" with its quotes.
-                Return header.Substring(start + name.Length + 1, endIndex - start - name.Length - 1)
-            End If
+            If endIndex < 0 Then endIndex = header.Length
+            ' For a="x";b="y" and name "a": start is 0, the value begins at 2 and ";" is at 5,
+            ' so the length is 3 and the result is "x" with its quotes.
+            Return header.Substring(start + name.Length + 1, endIndex - start - name.Length - 1)
         End If
         Return ""
     End Function
