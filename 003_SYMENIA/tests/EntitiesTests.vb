@@ -1,5 +1,6 @@
 Imports System.Drawing
 Imports System.IO
+Imports BitMiracle.LibTiff.Classic
 Imports SYMENIA
 Imports SYMENIA.CalroTec.Geometry
 Imports SYMENIA.CalroTec.Importers
@@ -215,6 +216,41 @@ Public Class EntitiesTests
         Assert.Equal(0.001333, SVSBEMesh.SecondaryVariableCalculations.edev_2D(0.002, 0, 0), 6)
         Assert.Equal(SVSBEMesh.SecondaryVariableCalculations.edev_3D(0.002, -0.001, 0, 0.0005, 0, 0),
                      SVSBEMesh.SecondaryVariableCalculations.edev_2D(0.002, -0.001, 0.0005), 12)
+    End Sub
+
+
+    <Fact>
+    Public Sub SitePhoto_GeoTiffTiePointPlacesThePhotoAsItsWorldFile()
+        ' 100 x 50 photo, 2 units a pixel, top-left pixel centre at (500, 1000): the world file gives
+        ' the upright rectangle (500, 902)-(700, 1002), and the GeoTIFF tags must give the same.
+        Dim tif As String = TempFile("b.tif")
+        Dim dir As String = Path.GetDirectoryName(tif)
+        File.WriteAllLines(dir & "\a.pgw", {"2", "0", "0", "-2", "500", "1000"})
+        ' LibTiff writes the GeoTIFF tags only once they are registered.
+        Dim parent As Tiff.TiffExtendProc = Nothing
+        parent = Tiff.SetTagExtender(Sub(t As Tiff)
+                                         t.MergeFieldInfo({New TiffFieldInfo(TiffTag.GEOTIFF_MODELPIXELSCALETAG, -1, -1, TiffType.DOUBLE, FieldBit.Custom, False, True, "ModelPixelScale"),
+                                                           New TiffFieldInfo(TiffTag.GEOTIFF_MODELTIEPOINTTAG, -1, -1, TiffType.DOUBLE, FieldBit.Custom, False, True, "ModelTiepoint")}, 2)
+                                         parent?.Invoke(t)
+                                     End Sub)
+        Using t As Tiff = Tiff.Open(tif, "w")
+            t.SetField(TiffTag.IMAGEWIDTH, 1)
+            t.SetField(TiffTag.IMAGELENGTH, 1)
+            t.SetField(TiffTag.BITSPERSAMPLE, 8)
+            t.SetField(TiffTag.GEOTIFF_MODELPIXELSCALETAG, 3, New Double() {2, 2, 0})
+            t.SetField(TiffTag.GEOTIFF_MODELTIEPOINTTAG, 6, New Double() {0, 0, 0, 500, 1000, 0})
+            t.WriteScanline(New Byte() {0}, 0)
+        End Using
+        Tiff.SetTagExtender(parent)
+
+        For Each file As String In {Path.Combine(dir, "a.png"), tif}
+            Dim photo As New SitePhoto With {.FileName = file, .ImageWidth = 100, .ImageHeight = 50}
+            photo.TryLoadWorldFile()
+            For Each c In {(photo.BottomLeft, 500.0, 902.0), (photo.TopRight, 700.0, 1002.0), (photo.TopLeft, 500.0, 1002.0)}
+                Assert.Equal(c.Item2, c.Item1.X, 6)
+                Assert.Equal(c.Item3, c.Item1.Y, 6)
+            Next
+        Next
     End Sub
 
 End Class

@@ -464,7 +464,8 @@ Namespace SYMENIAEntities
 
         ''' <summary>
         ''' Returns False when the file has no GeoTIFF transform, letting the caller fall back to a
-        ''' .tfw file. The mapping has no rotation: photo (0,0) maps to the offset.
+        ''' .tfw file. The mapping has no rotation: as with the .tfw, the top-left pixel centre
+        ''' (photo (0, H-1)) maps to the offset plus half a pixel.
         ''' </summary>
         Private Function TryLoadTransformFromGeoTiff() As Boolean
             Dim transform As ImportGeoTIFF.Transform? = ImportGeoTIFF.ReadTransformHeaders(_fileName)
@@ -477,15 +478,15 @@ Namespace SYMENIAEntities
             End If
 
             _photoX1 = 0
-            _photoY1 = 0
+            _photoY1 = ImageHeight - 1
             _photoX2 = ImageWidth - 1
-            _photoY2 = ImageHeight - 1
+            _photoY2 = 0
 
-            ' Example: OffsetX 500, ScaleX 2 and width 100 give WorldX2 = 700.
-            _worldX1 = unwrappedTransform.OffsetX
-            _worldY1 = unwrappedTransform.OffsetY
-            _worldX2 = unwrappedTransform.OffsetX + ImageWidth * unwrappedTransform.ScaleX
-            _worldY2 = unwrappedTransform.OffsetY + ImageHeight * unwrappedTransform.ScaleY
+            ' Example: OffsetX 499, ScaleX 2 and width 100 give WorldX1 = 500, WorldX2 = 698.
+            _worldX1 = unwrappedTransform.OffsetX + unwrappedTransform.ScaleX / 2
+            _worldY1 = unwrappedTransform.OffsetY + unwrappedTransform.ScaleY / 2
+            _worldX2 = _worldX1 + (ImageWidth - 1) * unwrappedTransform.ScaleX
+            _worldY2 = _worldY1 + (ImageHeight - 1) * unwrappedTransform.ScaleY
 
             Return True
         End Function
