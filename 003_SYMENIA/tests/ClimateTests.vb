@@ -132,4 +132,18 @@ Public Class ClimateTests
         Assert.Equal({2.0F, 4, 2, 4, 2, 4}, pe.Cast(Of Single)())
     End Sub
 
+    <Fact>
+    Public Sub WindMinMaxSineCurveRunsAlongTheRecordTimes()
+        Dim cbc As New Climate.CBC With {.WindType = Climate.INTERPOLATION_METHOD.SIN_FUNCTION}
+        cbc.WindMinMaxDataList = New ArrayList
+        For Each time As Double In {100.0, 101.0, 102.0}
+            cbc.WindMinMaxDataList.Add(New Climate.Wind_MINMAX_DATA With {.Time = time, .MinWind = 2, .MaxWind = 6})
+        Next
+        Dim t As New ArrayList, w As New ArrayList
+        Assert.True(cbc.ReadWindMinMaxTableData(t, w))
+        ' Each record's daily curve starts just after its own time, as the QN and temperature curves do.
+        Assert.Equal(100.001, CDbl(t(0)), 6)
+        Assert.Equal(102.001, CDbl(t(t.Count - 50)), 6)
+    End Sub
+
 End Class

@@ -650,9 +650,8 @@ Namespace SVSFEModels.ClimateBC
                 ElseIf WindType = INTERPOLATION_METHOD.SIN_FUNCTION Then
                     Dim d_step As Double = d_angle / ndiv
                     For ii As Integer = 0 To ndiv - 1
-                        ' x is measured from the record index i, not from its Time, so each record
-                        ' covers one unit of x, starting at i + WEb.
-                        Dim t_val As Double = i + WEb + d_step * ii
+                        ' x is measured from the record's Time, starting at Time + WEb.
+                        Dim t_val As Double = windData_min.Time + WEb + d_step * ii
                         x_values.Add(t_val)
                         ' Evaluates min + A(1 - cos(2π·phase)) with A = (max - min) / 2. With min
                         ' 2 and max 6, A is 2: phase 0 gives 2, and phase 0.5 gives 6. The phase
