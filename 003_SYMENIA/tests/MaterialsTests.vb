@@ -470,4 +470,24 @@ Public Class MaterialsTests
         Assert.InRange(r.Rawls_AEV.Value, hb * 0.98, hb * 1.02)
         Assert.InRange(r.Rawls_Max_Slope.Value, (1 - thetaR) * lambda * Math.Log(10) * 0.9, (1 - thetaR) * lambda * Math.Log(10))
     End Sub
+
+    <Fact>
+    Public Sub EvaporationConstructionWithNoResidualWaterContentEndsAtTheLastFittedPoint()
+        ' The AEV construction above, as Evap_Construction of a curve entered by hand (no refit), no residual VWC.
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        soil.SoilSettings_SVFlux.swccMethod = SWCC.SWCC_METHOD.PeltatraAndXing
+        soil.SeepSoilFX.AEV = 5.157
+        soil.SeepSoilFX.Source = SWCCEstimation.SWCC_ESTIMATION.USER_INPUT
+        Dim x As New List(Of Double), y As New List(Of Double)
+        ' A failure is shown in a message box; this timer closes it so the test fails rather than waits.
+        Using closer As New Windows.Forms.Timer With {.Interval = 200}
+            AddHandler closer.Tick, Sub() Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().ToList().ForEach(Sub(f) f.Close())
+            closer.Start()
+            SYMENIAGraphRoutines.Seep_Digi_SWCC_Total(soil, SWCC.SWCC_METHOD.Evap_Construction, x, y, "", 0, 0, 0, 0, 0, 300, False, ModelOf())
+        End Using
+        Assert.Equal(x.Count, y.Count)
+        ' The line ends where it meets the curve's last water content, about 0 at 87.75 kPa.
+        Assert.InRange(x.Last(), 87.75 * 0.98, 87.75 * 1.02)
+        Assert.Equal(0.0, y.Last(), 3)
+    End Sub
 End Class

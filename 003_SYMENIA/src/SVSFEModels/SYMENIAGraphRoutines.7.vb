@@ -703,9 +703,9 @@ Namespace SVSFEModels
                                             x_values.Add(phis.Item(phis.Count - 1))
                                             y_values.Add(vwcs.Item(vwcs.Count - 1))
                                         ElseIf suct_r > 0 Then
+                                            suct_r = 10 ^ ((vwcs.Item(vwcs.Count - 1) - ordinate) / slope_It)
                                             x_values.Add(suct_r)
-
-                                            suct_r = (vwcs.Item(vwcs.Count - 1) - ordinate) / slope_It
+                                            y_values.Add(vwcs.Item(vwcs.Count - 1))
                                         End If
 
                                     Else
