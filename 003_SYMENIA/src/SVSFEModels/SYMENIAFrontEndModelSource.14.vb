@@ -48,12 +48,12 @@ Namespace SVSFEModels
             Dim tmpWidth1DValue As Double = GlobalModelSettings.ModelSettings.Width1DP
 
             ' With both legacy flags set, the stored values are absolute coordinates. They become
-            ' fractions of the model extent along the 1D axis: Y for 2D, X for 1D-H. Example: MinY
+            ' fractions of the model extent along the 1D axis: Y for 1D-V, X for 1D-H. Example: MinY
             ' 10, MaxY 110, center 60 and width 20 give 0.5 and 0.2.
             If GlobalModelSettings.ModelSettings.IsCenter1DLegacyValid AndAlso GlobalModelSettings.ModelSettings.IsWidth1DLegacyValid Then
                 Dim bbox As SYMENIA.CalroTec.Geometry.BoundingBox3d = ModelGeometricBoundingBox
                 Select Case SystemType
-                    Case GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION
+                    Case GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V
                         tmpCenter1DValue = (GlobalModelSettings.ModelSettings.Center1DP - bbox.MinY) / (bbox.MaxY - bbox.MinY)
                         tmpWidth1DValue = GlobalModelSettings.ModelSettings.Width1DP / (bbox.MaxY - bbox.MinY)
 
