@@ -27,7 +27,7 @@ Partial Public Class GeneralDEF
                     ' When both systems are the same, converting m to m gives a length factor of
                     ' 1, so only the time units change the value.
                     strFromLength = "m" : strToLength = "m"
-                ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.USCS Then
+                ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.SI Then
                     dblFromLengthDTUM = 0.30480000376701355 : strFromLength = "ft" : strToLength = "m"
                 Else
                     strFromLength = "m" : strToLength = "ft"
@@ -44,7 +44,7 @@ Partial Public Class GeneralDEF
                 Case "convection"
                     If intToUnits = intFromUnits Then
                         dblNum = 1 : dblDen = 1
-                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.USCS Then
+                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.SI Then
                         ' dblNum is the energy factor and dblDen the temperature-degree factor.
                         ' Each pair in the two branches must stay reciprocal, for example 1055.056
                         ' × 0.0009478 ≈ 1.0 and 5/9 × 1.8 = 1, so a round trip returns the
@@ -58,7 +58,7 @@ Partial Public Class GeneralDEF
                 Case "emit"
                     If intToUnits = intFromUnits Then
                         dblNum = 1 : dblDen = 1
-                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.USCS Then
+                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.SI Then
                         dblNum = 1055.0560302734375 : dblDen = 1
                     Else
                         dblNum = 0.0009477999992668629 : dblDen = 1
@@ -68,7 +68,7 @@ Partial Public Class GeneralDEF
                 Case "conductivity"
                     If intToUnits = intFromUnits Then
                         dblNum = 1 : dblDen = 1
-                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.USCS Then
+                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.SI Then
                         dblNum = 1055.0560302734375 : dblDen = 0.5555555555555556
                     Else
                         dblNum = 0.0009477999992668629 : dblDen = 1.8
@@ -78,7 +78,7 @@ Partial Public Class GeneralDEF
                 Case "performance"
                     If intToUnits = intFromUnits Then
                         dblNum = 1 : dblDen = 1
-                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.USCS Then
+                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.SI Then
                         dblNum = 1055.0560302734375 : dblDen = 0.5555555555555556
                     Else
                         dblNum = 0.0009477999992668629 : dblDen = 1.8
@@ -94,7 +94,7 @@ Partial Public Class GeneralDEF
                 Case "kvt"
                     If intToUnits = intFromUnits Then
                         dblNum = 1
-                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.USCS Then
+                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.SI Then
                         dblNum = 0.5555555555555556
                     Else
                         dblNum = 1.8
@@ -104,7 +104,7 @@ Partial Public Class GeneralDEF
                 Case "massflux"
                     If intToUnits = intFromUnits Then
                         dblNum = 1
-                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.USCS Then
+                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.SI Then
                         ' The mass factors 0.4536 and 2.2046 are reciprocals (0.4536 × 2.2046 ≈
                         ' 1.0), and the same pair is used for massflux, dv and viscosity.
                         dblNum = 0.4535999894142151
@@ -123,7 +123,7 @@ Partial Public Class GeneralDEF
                     If softwareID = GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX Then
                         If intToUnits = intFromUnits Then
                             dblNum = 1
-                        ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.USCS Then
+                        ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.SI Then
                             dblNum = 453.5999755859375
                         Else
                             dblNum = 0.0022045900113880634
@@ -136,7 +136,7 @@ Partial Public Class GeneralDEF
                     ElseIf softwareID = GlobalSettings.SYMENIA_SOFTWARE.SVHEAT Then
                         If intToUnits = intFromUnits Then
                             dblNum = 1
-                        ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.USCS Then
+                        ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.SI Then
                             dblNum = 1055.0560302734375
                         Else
                             dblNum = 0.0009477999992668629
@@ -149,7 +149,7 @@ Partial Public Class GeneralDEF
                 Case "heatsink"
                     If intToUnits = intFromUnits Then
                         dblNum = 1
-                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.USCS Then
+                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.SI Then
                         dblNum = 1055.0560302734375
                     Else
                         dblNum = 0.0009477999992668629
@@ -162,7 +162,7 @@ Partial Public Class GeneralDEF
                 Case "tsb"
                     If intToUnits = intFromUnits Then
                         dblNum = 1
-                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.USCS Then
+                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.SI Then
                         dblNum = 1055.0560302734375
                     Else
                         dblNum = 0.0009477999992668629
@@ -171,7 +171,7 @@ Partial Public Class GeneralDEF
                 Case "radiation"
                     If intToUnits = intFromUnits Then
                         dblNum = 1
-                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.USCS Then
+                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.SI Then
                         dblNum = 1055.0560302734375
                     Else
                         dblNum = 0.0009477999992668629
@@ -181,7 +181,7 @@ Partial Public Class GeneralDEF
                 Case "dv"
                     If intToUnits = intFromUnits Then
                         dblNum = 1 : dblDen = 1
-                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.USCS Then
+                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.SI Then
                         ' dblNum is set here but only dblDen enters the result below. Its
                         ' force-factor pair 0.004448 × 224.8 ≈ 1.0 is reciprocal.
                         dblNum = 0.4535999894142151 : dblDen = 0.004448221530765295
@@ -193,7 +193,7 @@ Partial Public Class GeneralDEF
                 Case "resistanceperarea"
                     If intToUnits = intFromUnits Then
                         dblNum = 1 : dblDen = 1
-                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.USCS Then
+                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.SI Then
                         dblNum = 1055.0560302734375 : dblDen = 0.5555555555555556
                     Else
                         dblNum = 0.0009477999992668629 : dblDen = 1.8
@@ -207,7 +207,7 @@ Partial Public Class GeneralDEF
 
                     If intToUnits = intFromUnits Then
                         dblNum = 1
-                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.USCS Then
+                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.SI Then
                         dblNum = 0.4535999894142151
                     Else
                         dblNum = 2.204590082168579
@@ -233,7 +233,7 @@ Partial Public Class GeneralDEF
                 Case "meltfactor"
                     If intToUnits = intFromUnits Then
                         dblNum = 1 : dblDen = 1
-                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.USCS Then
+                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.SI Then
                         dblNum = 0.5555555555555556
                     Else
                         dblNum = 1.8
