@@ -1292,7 +1292,7 @@ Public Class OneRegion
     End Sub
     Public Sub ChangeMaterialForOneLayerOnAllStages(svDataSource As SYMENIAFrontEndModelSource, oldSoilIndex As Integer, newSoilIndex As Integer, layerIndex As Integer)
         If (svDataSource.CurrentSolver <> SOLVER.GP OrElse GlobalSettings.SoftwareID = SYMENIA_SOFTWARE.EVNERA) Then
-            Me.ChangeMaterialForOneLayerOnOneStage(svDataSource, oldSoilIndex, newSoilIndex, -1, -1)
+            Me.ChangeMaterialForOneLayerOnOneStage(svDataSource, oldSoilIndex, newSoilIndex, layerIndex, -1)
         Else
             If (Me.LayerStageSettings IsNot Nothing) AndAlso (Me.LayerStageSettings.Count > layerIndex) Then
                 For stageIndex As Integer = 0 To Me.LayerStageSettings(layerIndex).Count - 1

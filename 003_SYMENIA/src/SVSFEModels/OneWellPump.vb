@@ -1013,10 +1013,10 @@ Public Class OneWellPump
 						End If
 						aZ = Me.Y - Me.Elevation
 					End If
-					' The screen then spans from Elevation up to the head, so in 3D Length and
-					' Depth come out equal.
+					' The screen then spans from Elevation up to the head, so Length and Depth
+					' come out equal.
 					Me.Length = aZ
-					Me.Depth = Me.Z - Me.Elevation
+					Me.Depth = aZ
 					Me.BottomElevation = Me.Elevation
 
 				ElseIf (Me.InputType = WELL_INPUT_TYPE.BY_SURFACE) Then

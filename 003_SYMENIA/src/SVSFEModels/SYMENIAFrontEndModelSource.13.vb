@@ -559,9 +559,8 @@ Partial Public Class SYMENIAFrontEndModelSource
 
     Private Sub SYMENIAValidate_RunTime()
         'make sure to check if running 2D model right now
-        If CurrentSolver <> GlobalSettings.SOLVER.None AndAlso Not HasEvneRa Then 'ZERO% chance we came from an EvneRa3D model 
-            ' Cleared only when a solver is chosen and the model has no EvneRa. With no solver
-            ' chosen, the FlexPDE time survives.
+        If CurrentSolver <> GlobalSettings.SOLVER.FlexPDE AndAlso Not HasEvneRa Then 'ZERO% chance we came from an EvneRa3D model 
+            ' Cleared only when FlexPDE is not the current solver and the model has no EvneRa.
             FlexPDETotalRunTime = -1
             FlexPDEDateExecuted = Nothing
         End If
@@ -810,15 +809,15 @@ Partial Public Class SYMENIAFrontEndModelSource
             For Each sP In GlobalModelSettings.SolidModelSettings.boltPropertyList
                 sP.ID -= minIndex
             Next
+            ' Both bolt geometries are shifted after this reset, so with no bolt properties they
+            ' are left unchanged.
+            If minIndex = Integer.MaxValue Then minIndex = 0
             If GlobalModelSettings.SolidModelSettings.boltGeomList IsNot Nothing Then
                 For Each sP In GlobalModelSettings.SolidModelSettings.boltGeomList
                     sP.PropertyID -= minIndex
                 Next
             End If
 
-            If minIndex = Integer.MaxValue Then minIndex = 0
-            ' The 3D bolt geometry is shifted after the reset above, so with no bolt properties it
-            ' is left unchanged.
             If GlobalModelSettings.SolidModelSettings.boltGeom3DList IsNot Nothing Then
                 For Each sP In GlobalModelSettings.SolidModelSettings.boltGeom3DList
                     sP.PropertyID -= minIndex

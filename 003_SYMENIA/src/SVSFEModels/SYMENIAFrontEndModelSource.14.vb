@@ -633,7 +633,7 @@ Namespace SVSFEModels
                     '  add the polygon.
                     originalRegionData.AddPolygon(i * 10, i, layerDeterminedRegion.RegionID, layerDeterminedRegion.RegionName, 0)
 
-                    If SystemType = GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION OrElse SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H Then
+                    If SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V OrElse SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H Then
                         SYMENIAValidate_FixExtra1DPolygonPoints(polygon)
                     End If
 

@@ -122,12 +122,12 @@ Namespace SVSFEModels
                 ' if point i and the last point are at the same location
                 ' region (ii) = last
                 ' atMatch(last) = i
-                If ((SystemType = GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION _
+                If ((SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V _
                     AndAlso aPolygon.pVertex(ii).Y = aPolygon.pVertex(first).Y) _
                     OrElse (SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H _
                     AndAlso aPolygon.pVertex(ii).X = aPolygon.pVertex(first).X)) Then
 
-                    ' In plane strain vertices are compared by Y, in one-dimensional horizontal by
+                    ' In one-dimensional vertical vertices are compared by Y, in one-dimensional horizontal by
                     ' X. A match with the current back-end vertex pairs the two indices both ways,
                     ' and the back end moves one step toward the front.
                     matchPoints(ii) = first
@@ -135,7 +135,7 @@ Namespace SVSFEModels
                     first -= 1
                 Else
                     If first > 0 Then
-                        If ((SystemType = GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION _
+                        If ((SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V _
                              AndAlso aPolygon.pVertex(ii).Y = aPolygon.pVertex(first - 1).Y) _
                              OrElse (SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H _
                              AndAlso aPolygon.pVertex(ii).X = aPolygon.pVertex(first - 1).X)) Then
@@ -152,11 +152,11 @@ Namespace SVSFEModels
                         End If
                     End If
                     ' When the next front vertex pairs with the current back end, this vertex has
-                    ' no partner and is marked -2 for removal. Example in plane strain with Y = 0,
+                    ' no partner and is marked -2 for removal. Example in one-dimensional vertical with Y = 0,
                     ' 5, 10, 10, 0: the vertex at Y = 5 becomes -2, every other vertex is paired,
                     ' and nVertex drops from 5 to 4.
                     If (ii < aPolygon.pVertex.Length - 1) AndAlso _
-                        ((SystemType = GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION _
+                        ((SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V _
                             AndAlso aPolygon.pVertex(ii + 1).Y = aPolygon.pVertex(first).Y) _
                             OrElse (SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H _
                             AndAlso aPolygon.pVertex(ii + 1).X = aPolygon.pVertex(first).X)) Then

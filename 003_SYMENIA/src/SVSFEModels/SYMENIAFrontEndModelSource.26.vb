@@ -248,10 +248,11 @@ Namespace SVSFEModels
 
 
             For i = 0 To keys.Count - 1
+                Dim key As Integer = keys(i)
                 mechanicalPointBCs.Add(FindAllSolidPointBCs(keys(i), False))
                 ' Only solid BCs that reference this segment's key count as on
                 ' this segment. Other solid BCs found on the point are ignored.
-                mechanicalSegmentBCs.Add(mechanicalPointBCs(i).Where(Function(solidBC) solidBC.ContainsReferenceSegment2D(keys(i))))
+                mechanicalSegmentBCs.Add(mechanicalPointBCs(i).Where(Function(solidBC) solidBC.ContainsReferenceSegment2D(key)))
             Next
 
             Dim seismicPointBCs As New List(Of IEnumerable(Of GeneralDEF.BC_SEISMIC))
@@ -259,10 +260,11 @@ Namespace SVSFEModels
 
 
             For i = 0 To keys.Count - 1
+                Dim key As Integer = keys(i)
                 seismicPointBCs.Add(FindAllSeismicPointBCs(keys(i), False))
-                ' For seismic BCs the segment match is on the BC's own Key, not on a
-                ' reference-segment key.
-                seismicSegmentBCs.Add(seismicPointBCs(i).Where(Function(seismicBC) seismicBC.Key = keys(i)))
+                ' As for solid BCs, only seismic BCs that reference this segment's key
+                ' count as on this segment.
+                seismicSegmentBCs.Add(seismicPointBCs(i).Where(Function(seismicBC) seismicBC.ContainsReferenceSegment2D(key)))
             Next
 
 

@@ -580,7 +580,7 @@ Namespace SVSFEModels
                                     Dim sameSoil As Boolean = True
                                     For ii = 0 To currentRegion.RegionLayerSoilIndex.Count - 1
                                         If previousRegion.RegionLayerSoilIndex.Count <= ii OrElse currentRegion.RegionLayerSoilIndex(ii) <> previousRegion.RegionLayerSoilIndex(ii) Then
-                                            sameSoil = True
+                                            sameSoil = False
                                         End If
                                     Next
                                     If isOverlaped = False AndAlso sameSoil Then

@@ -281,8 +281,8 @@ Partial Public Class SYMENIAFrontEndModelSource
                 If atet.Value.Count = 1 Then
                     newKeys.Add(cPolygon.InsertPoint(Me, vertexNumber, atet.Value(0).X, atet.Value(0).Y))
                 Else
-                    'here we want to insert the vertices in order of closest distance to the point of insertion (vertex behind the insertion point)
-                    For Each akihito As SIMPLE_2D_POINT_D In atet.Value.OrderBy(Function(pKey As SIMPLE_2D_POINT_D) Math.Sqrt((pKey.X - cPolygon.pVertex(vertexNumber - 1).X) ^ 2 + (pKey.Y - cPolygon.pVertex(vertexNumber - 1).Y) ^ 2))
+                    'each point goes in ahead of the last one, so insert them in order of closest distance to the edge's end vertex (vertex at the insertion point)
+                    For Each akihito As SIMPLE_2D_POINT_D In atet.Value.OrderBy(Function(pKey As SIMPLE_2D_POINT_D) Math.Sqrt((pKey.X - cPolygon.pVertex(vertexNumber).X) ^ 2 + (pKey.Y - cPolygon.pVertex(vertexNumber).Y) ^ 2))
                         newKeys.Add(cPolygon.InsertPoint(Me, vertexNumber, akihito.X, akihito.Y))
                     Next
                 End If

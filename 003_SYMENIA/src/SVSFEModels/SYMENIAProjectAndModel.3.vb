@@ -358,7 +358,7 @@ removeKey:
         Public Function GetOneModel(strProjectID As String, ModelGUID As Guid, ByRef theModel As OneModel) As Boolean
             Dim models = ModelDic.Where(Function(kvp) kvp.Value.ProjectID = strProjectID AndAlso kvp.Key = ModelGUID)?.Select(Function(kvp) kvp.Value)
             If models IsNot Nothing AndAlso models.Count > 0 Then
-                Dim aModel = models(0)
+                theModel = models(0)
                 Return True
             End If
             Return False

@@ -392,8 +392,8 @@ Public Class SYMENIATailingsPlannerSource
                         .GlobalModelSettings.SolidModelSettings = New SVSolid.SolidModelSettings
                     End If
                     .GlobalModelSettings.SolidModelSettings.CurrentConsolidationFormulation = CONSOLIDATION_FORMULATION.GENERAL
-                    ' Always True here, independent of LargeStrainConsolidation.
-                    .GlobalModelSettings.SolidModelSettings.LargeStrain = True
+                    ' Copied from LargeStrainConsolidation at this moment, like the line below.
+                    .GlobalModelSettings.SolidModelSettings.LargeStrain = Me.LargeStrainConsolidation
                     ' Copied at this moment, so later changes to
                     ' ConsolidationSaturationFormulation do not reach these settings until this
                     ' setter runs again.
