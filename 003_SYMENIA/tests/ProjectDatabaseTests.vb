@@ -154,4 +154,23 @@ Public Class ProjectDatabaseTests
                                               source.GetPrecipitationVolume(0, 5), source.GetPrecipitationVolume(0, 15)))
     End Sub
 
+    <Fact>
+    Public Sub TailingsConsolidation_TakesThePlannersLargeStrainSetting()
+        Dim source As New SYMENIATailingsPlannerSource() With {.LargeStrainConsolidation = False, .IncludeConsolidation = True}
+        Assert.False(source.LanroRenGlobalModelData.svFEModelDataSource.GlobalModelSettings.SolidModelSettings.LargeStrain)
+    End Sub
+
+    <Fact>
+    Public Sub ModelOfAProject_IsHandedBackByItsGuid()
+        WithProjectDatabase(
+            Sub(file)
+                Dim pm As New SYMENIAProjectAndModel
+                Assert.True(pm.ReadProjectModelFromDB())
+                Dim crest As Guid = pm.ModelDic.Single(Function(kvp) kvp.Value.ModelID = "Crest").Key
+                Dim found As SYMENIAProjectAndModel.OneModel = Nothing
+                Assert.True(pm.GetOneModel("Dam 'A'", crest, found))
+                Assert.Equal("Crest", found?.ModelID)
+            End Sub)
+    End Sub
+
 End Class
