@@ -106,4 +106,13 @@ Public Class SeismicTests
         Assert.Equal({1.0, -1.0}, {load.LoadList(0), load.LoadList(4)}.Select(Function(v) Math.Round(v, 9)))
     End Sub
 
+    <Fact>
+    Public Sub Mesh3D_HexahedraHaveEightNodesAndNodesThreeFreedoms()
+        Assert.Equal(8, New TalbeNo.SeismicElemIndex(TalbeNo.BaseElemType.Hex_N8).GlobalNodalIndexes.Length)
+        Dim mesh As New TalbeNo.SeismicMeshDataManager3D
+        mesh.ElemNodes.AddRange(Enumerable.Range(0, 100).Select(Function(i) New TalbeNo.SeismicNode3d(i, 0, 0)))
+        mesh.ObjectUpdate()
+        Assert.Equal({3, 300}, {mesh.NumSingleNodalFreedoms, mesh.NumGlobalNodalFreedoms})
+    End Sub
+
 End Class

@@ -214,4 +214,95 @@ Public Class UtilitiesTests
         Assert.Equal("""text/xml""", SVSRESTClient.GetElementFromHeader(header, "type"))
     End Sub
 
+    <Fact>
+    Public Sub SecondaryVariable_DirectionCosinesOfThe3DPrincipalStresses()
+        ' sx 30, sy 20, sz 10 without shear: s1 lies along x and s3 along z.
+        Dim lookup = SVSBEMesh.SecondaryVariableCalculations.BuildVariableIndexLookupTable(New List(Of String) From {"sx", "sy", "sz", "sxy", "syz", "sxz"})
+        For Each name As String In {"thetx1", "thetz3"}
+            Assert.Equal(1.0, SVSBEMesh.SecondaryVariableCalculations.CalculateSecondaryVarValue(name, lookup, {30.0, 20.0, 10.0, 0.0, 0.0, 0.0},
+                         SVSFEModels.GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION, SVSFEModels.GeneralDEF.UNIT_TYPE.METRIC, False, 9.807F, True, False), 6)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ValueBlanking_ComparesWithTheReferenceVariableAtTheSameNode()
+        Dim dat As String = TempPath("h.dat")
+        File.WriteAllLines(dat, {"TITLE = ""h""", "VARIABLES = ""x"" ""y"" ""h"" ""href""", "ZONE T=""Region 1"", N=3, E=1, ZONETYPE=FETRIANGLE, DATAPACKING=POINT",
+                                 "0 0 1 0", "1 0 5 6", "0 1 10 20", "1 2 3"})
+        Dim model As New Model.LanroRenModel
+        model.svFEModelDataSource = New SVSFEModels.SYMENIAFrontEndModelSource With {.SystemType = SVSFEModels.GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION}
+        model.svFEModelDataSource.ExternalUserEntities1 = New SYMENIAEntities.EntityCollection
+        Assert.True(New SVSBEMesh.BEMeshDataFileLoader(model).ReadDataFile(model.svFEModelDataSource, dat, New List(Of String), False))
+        Dim be As SVSBEMesh.SVSBEMeshDataSource = model.svBEModelDataSource.svBEMeshDataSource
+
+        ' The rule h >= href.
+        be.ValueBlankingSettings.ShowValueBlanking = True
+        be.ValueBlankingSettings.LayerInfoList.Add(New SVSBEMesh.LayerSettingStructures.VALUE_BLANKING With {
+            .active = True, .variable = be.GetVariableIndex("h"), .compareCondition = 1, .variableIndex = be.GetVariableIndex("href")})
+        be.RecalculateAllStates(model.svFEModelDataSource.FEAStates)
+        Dim zone = DirectCast(model.svFEModelDataSource.FEAState(0)(0), SYMENIAEntities.ZoneNode).Zone
+        Assert.Equal({True, False, False}, Enumerable.Range(0, 3).Select(Function(k) zone.IsDatumBlanked(k)))
+    End Sub
+
+    <Fact>
+    Public Sub ParticleTracking_DefaultMaxSpacingIsHalfTheMeanExtent()
+        Dim settings As New SVSBEMesh.LayerParticleTrackingSettings
+        settings.Initialize(True, New List(Of String), {0.0, 10.0, 0.0, 6.0}, Nothing, 0, 1, -1)
+        Assert.Equal(4.0, settings.max_spacing, 9)
+    End Sub
+
+    <Fact>
+    Public Sub CadAxis_FromCornersKeepsItsTypeAndTitlesAYAxisHalfwayUp()
+        Dim axis As New SVSCAD.CADAxisSettings(0, -20, 100, 40, 1)
+        Assert.Equal(1, axis.axisType)
+        Assert.Equal({0.0F, 10.0F}, {axis.TitleX0, axis.TitleY0})
+    End Sub
+
+    <Fact>
+    Public Sub DataSummary_SplitsAYearModelIntoYears()
+        Dim csv As String = TempPath("data_summary.csv")
+        File.WriteAllLines(csv, {"<Time>,<TPRF>", "(yr),(m^3)", "1,10", "2,25", "3,45"})
+        Dim plots As New SVSBEMesh.AcuMeshPlotManager("yr", "m^3", "m^3/yr", csv, New SVSFEModels.GeneralDEF.PLOT_SETTINGS, Nothing) With {
+            .SelectedDatePeriod = ReportUtils.DatePeriodType.yearly}
+        Assert.Equal({10.0, 15.0, 20.0}, plots.GetPeriodicalDataSummary(Nothing).OrderBy(Function(m) m.DatePeriod).Select(Function(m) m.Precipitation))
+    End Sub
+
+    <Fact>
+    Public Sub ModelResult_FlexPDEResultsAreTheFilesOfTheOutputFolder()
+        Dim model As String = TempPath("model.svm")
+        File.WriteAllText(model, "<SVSXMLModel/>")
+        Dim output As String = Path.Combine(Path.GetDirectoryName(model), "output")
+        Directory.CreateDirectory(output)
+        Assert.False(Miscelllaneous.CheckModelResultFile(model, Path.GetDirectoryName(model), GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, GlobalSettings.SOLVER.FlexPDE))
+        File.WriteAllText(Path.Combine(output, "model.dat"), "")
+        Assert.True(Miscelllaneous.CheckModelResultFile(model, Path.GetDirectoryName(model), GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, GlobalSettings.SOLVER.FlexPDE))
+    End Sub
+
+    <Fact>
+    Public Sub EscapeSequences_CloudQuotesAreBackslashed()
+        Assert.Equal("Till \""A\"" \'B\'", Miscelllaneous.ConvertEscapeSequences(True, "Till ""A"" 'B'"))
+    End Sub
+
+    <Fact>
+    Public Sub SoilFillColor_SoilsOfOnePairGetTheirOwnBlend()
+        ' 9 and 15 (21 and 27) share the pair 3 and 4 but lie at different steps of the blend.
+        For Each soils In {(9, 15), (21, 27)}
+            Assert.NotEqual(Miscelllaneous.GetSoilFillColor(soils.Item1, SVSFEModels.GeneralDEF.COLOR_SCHEME.GREY),
+                            Miscelllaneous.GetSoilFillColor(soils.Item2, SVSFEModels.GeneralDEF.COLOR_SCHEME.GREY))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Grid_PastedChmTableSparesOnlyTheLastOfSevenColumns()
+        Using grid As New DataGridView()
+            For i As Integer = 1 To 7
+                grid.Columns.Add("c" & i, "C" & i)
+            Next
+            grid.AllowUserToAddRows = False
+            Clipboard.SetText(String.Join(vbCrLf, {"1.11111", "2.22222", "3.33333", "4.44444", "5.55555", "6.78912", "7.12345", " ", ""}))
+            Assert.True(SYMENIADataGridView.HandlePaste(grid, 2, True, True))
+            Assert.Equal({6.79, 7.12345}, {CDbl(grid.Rows(0).Cells(5).Value), CDbl(grid.Rows(0).Cells(6).Value)})
+        End Using
+    End Sub
+
 End Class

@@ -473,8 +473,7 @@ Public Class AcuMeshPlotManager
         If Me.SelectedDatePeriod = ReportUtils.DatePeriodType.monthly Then
             endDate = ReportUtils.GetDatePeriod(time, Me._timeUnit, ReportUtils.DatePeriodType.monthly)
         ElseIf (Me.SelectedDatePeriod = ReportUtils.DatePeriodType.yearly) Then
-            ' The yearly period is computed from time alone; the time unit is not passed.
-            endDate = ReportUtils.GetYearsForDays(time)
+            endDate = ReportUtils.GetDatePeriod(time, Me._timeUnit, ReportUtils.DatePeriodType.yearly)
         End If
         Return endDate
     End Function

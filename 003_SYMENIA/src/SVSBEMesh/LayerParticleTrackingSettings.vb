@@ -327,10 +327,10 @@ Namespace SVSBEMesh
 
             Dim iTemp As Double
             ' Mean of the x and y extents, reading problemMinMax as (xmin, xmax, ymin, ymax).
-            ' Example: x 0..10 and y 0..6 give 8, so max 16, min 0.08 and default 0.2.
+            ' Example: x 0..10 and y 0..6 give 8, so max 4, min 0.08 and default 0.2.
             iTemp = ((problemMinMax(1) - problemMinMax(0)) + (problemMinMax(3) - problemMinMax(2))) / 2.0
 
-            max_spacing = iTemp * 2.0
+            max_spacing = iTemp / 2.0
             min_spacing = iTemp / 100.0
             spacing = iTemp / 40.0
             use_entity = 0

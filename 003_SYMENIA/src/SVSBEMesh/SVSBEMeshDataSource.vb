@@ -334,17 +334,13 @@ Namespace SVSBEMesh
                                         If layerInfo.isConstant Then
                                             blanking = z.Datum(k, layerInfo.variable) >= layerInfo.contantValue
                                         Else
-                                            ' For a non-constant threshold the reference is the
-                                            ' same variable read at node position variableIndex of
-                                            ' this zone, so variableIndex must be below
-                                            ' z.NodeCount for every zone.
-                                            blanking = z.Datum(k, layerInfo.variable) >= z.Datum(layerInfo.variableIndex, layerInfo.variable)
+                                            blanking = z.Datum(k, layerInfo.variable) >= z.Datum(k, layerInfo.variableIndex)
                                         End If
                                     Else
                                         If layerInfo.isConstant Then
                                             blanking = z.Datum(k, layerInfo.variable) <= layerInfo.contantValue
                                         Else
-                                            blanking = z.Datum(k, layerInfo.variable) <= z.Datum(layerInfo.variableIndex, layerInfo.variable)
+                                            blanking = z.Datum(k, layerInfo.variable) <= z.Datum(k, layerInfo.variableIndex)
                                         End If
                                     End If
 

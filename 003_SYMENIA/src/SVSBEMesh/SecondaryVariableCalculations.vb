@@ -1455,7 +1455,7 @@ Public Class SecondaryVariableCalculations
                             sh1 = principlestress(variableIndexLookupTable, sourceVariables, SECONDARYVARIABLES.S1EFF, theSystemType, gww, hasTotalStressAnalysis, hasCentrifugeAnalysis, sxeff, syeff, szeff, txy, tzx, tyz)
                         End If
 
-                        Return PSDirectionCosine_3D("s1", theVariable.ToString().ToLower(), sh1, sxeff, syeff, szeff, txy, tyz, tzx)
+                        Return PSDirectionCosine_3D("s1", theVariable.ToString().ToLower().Substring(0, 5), sh1, sxeff, syeff, szeff, txy, tyz, tzx)
                     End If
                 Else
                     Return (0.0)
@@ -1473,7 +1473,7 @@ Public Class SecondaryVariableCalculations
                             sh2 = principlestress(variableIndexLookupTable, sourceVariables, SECONDARYVARIABLES.S2EFF, theSystemType, gww, hasTotalStressAnalysis, hasCentrifugeAnalysis, sxeff, syeff, szeff, txy, tzx, tyz)
                         End If
 
-                        Return PSDirectionCosine_3D("s2", theVariable.ToString().ToLower(), sh2, sxeff, syeff, szeff, txy, tyz, tzx)
+                        Return PSDirectionCosine_3D("s2", theVariable.ToString().ToLower().Substring(0, 5), sh2, sxeff, syeff, szeff, txy, tyz, tzx)
                     End If
                 Else
                     Return (0.0)
@@ -1491,7 +1491,7 @@ Public Class SecondaryVariableCalculations
                             sh3 = principlestress(variableIndexLookupTable, sourceVariables, SECONDARYVARIABLES.S3EFF, theSystemType, gww, hasTotalStressAnalysis, hasCentrifugeAnalysis, sxeff, syeff, szeff, txy, tzx, tyz)
                         End If
 
-                        Return PSDirectionCosine_3D("s3", theVariable.ToString().ToLower(), sh3, sxeff, syeff, szeff, txy, tyz, tzx)
+                        Return PSDirectionCosine_3D("s3", theVariable.ToString().ToLower().Substring(0, 5), sh3, sxeff, syeff, szeff, txy, tyz, tzx)
                     End If
                 Else
                     Return (0.0)

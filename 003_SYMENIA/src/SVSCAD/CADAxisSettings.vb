@@ -198,9 +198,8 @@ Namespace SVSCAD
         End Sub
 
         ''' <summary>
-        ''' Coordinates come in as x0, y0, x1, y1, unlike the array constructor. theType is not
-        ''' stored in axisType, which stays 0, so TitleX0 and TitleY0 treat the result as an x axis
-        ''' whatever theType was. ExtraLength is 0 here and 50 in the array constructor.
+        ''' Coordinates come in as x0, y0, x1, y1, unlike the array constructor. ExtraLength is 0
+        ''' here and 50 in the array constructor.
         ''' </summary>
         Public Sub New(ByVal x00 As Single, ByVal y00 As Single, ByVal x01 As Single, ByVal y01 As Single, ByVal theType As Integer)
             'Parameter theType: 0 is x, 1 is y
@@ -212,6 +211,7 @@ Namespace SVSCAD
             newY0 = dblY0
             newX1 = dblX1
             newY1 = dblY1
+            axisType = theType
             'Set axis title and other settings
             Select Case theType
                 Case 0

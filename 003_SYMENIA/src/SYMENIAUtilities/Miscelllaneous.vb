@@ -727,10 +727,10 @@ Namespace SYMENIAUtilities
                     Dim z2(3) As Integer
 
                     ' Higher indices blend two neighbouring pivots. Index mod 6 picks the pair,
-                    ' and CInt(index / 6) picks how far along the blend goes. CInt rounds half to
-                    ' even, so 9 / 6 = 1.5 gives 2.
+                    ' and the whole quotient index \ 6 picks how far along the blend goes, so 9
+                    ' gives 1 and 15 gives 2.
                     nr_color = totalSoils Mod 6
-                    nr_val = CInt(totalSoils / 6)
+                    nr_val = totalSoils \ 6
 
                     ' to prevent purple and brown next to each other
                     Select Case nr_color
@@ -3253,7 +3253,7 @@ Do_Return:
                 ' steps are not doubled again.
                 [input] = [input].Replace("\", "\\")
                 [input] = [input].Replace("'", "\'")
-                [input] = [input].Replace("""", " \ """) ' to Json quote string: \"
+                [input] = [input].Replace("""", "\""") ' to Json quote string: \"
             Else
                 ' The non-cloud form escapes a single quote by doubling it, as in an SQL string
                 ' literal.
@@ -3396,7 +3396,7 @@ Do_Return:
                     If Not Directory.Exists(outputFilePathAndName) Then
                         Return False
                     End If
-                    Dim DirInfo As New DirectoryInfo(Path.GetDirectoryName(outputFilePathAndName))
+                    Dim DirInfo As New DirectoryInfo(outputFilePathAndName)
                     Return DirInfo.GetFiles.Length > 0  'The files in the output folder
                 Case SOLVER.GP, SOLVER.FEHM
                     outputFilePathAndName = Path.Combine(ModelOutputFolder, "output", "ProcessFinished.txt")

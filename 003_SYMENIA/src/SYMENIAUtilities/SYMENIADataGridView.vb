@@ -1970,7 +1970,7 @@ Namespace SYMENIAUtilities
                                         End If
                                         If Double.TryParse(newRowArray.GetValue(5).ToString, tmpDouble) Then
                                             aValues(5) = CType(newRowArray.GetValue(5), Double)
-                                            If blnApplyRounding AndAlso nDigits <= 15 AndAlso Not doNotRoundLastField Then aValues(5) = Math.Round(CType(newRowArray.GetValue(5), Double), nDigits)
+                                            If blnApplyRounding AndAlso nDigits <= 15 Then aValues(5) = Math.Round(CType(newRowArray.GetValue(5), Double), nDigits)
                                         Else
                                             aValues(5) = newRowArray.GetValue(5).ToString
                                         End If

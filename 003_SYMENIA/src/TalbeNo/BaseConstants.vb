@@ -54,8 +54,7 @@ Namespace TalbeNo
         ''' <param name="t"></param>
         ''' <returns></returns>
         Public Shared Function GetElemNumOfNodes(t As BaseElemType) As Integer
-            ' Types without a case return 0, Hex_N8 among them, which leaves SeismicElemIndex with
-            ' empty node arrays.
+            ' Types without a case return 0, which leaves SeismicElemIndex with empty node arrays.
             GetElemNumOfNodes = 0
 
             Select Case t
@@ -69,6 +68,8 @@ Namespace TalbeNo
                     GetElemNumOfNodes = 8
                 Case BaseElemType.Ted_N4 ' 3D Element
                     GetElemNumOfNodes = 4
+                Case BaseElemType.Hex_N8
+                    GetElemNumOfNodes = 8
                 Case Else
             End Select
         End Function

@@ -22,7 +22,7 @@ Namespace TalbeNo
         Private m_elemIndex As New List(Of SeismicElemIndex)    'list Of mesh elements
 
 
-        Private m_singleNodalFreedoms As Integer  '=2 for 2D
+        Private m_singleNodalFreedoms As Integer  '=3 for 3D
 
         Private m_globalNodalFreedoms As Integer
 
@@ -108,9 +108,9 @@ Namespace TalbeNo
         ''' Quickie for maintaining integrity between the GUI tree heirarchy and current data sets
         ''' </summary>
         Public Sub ObjectUpdate()
-            ' Also fixed at 2 per node here, e.g. 100 nodes give 200 global freedoms. Call this
-            ' after the node list changes.
-            m_singleNodalFreedoms = 2
+            ' 3 per node, e.g. 100 nodes give 300 global freedoms. Call this after the node list
+            ' changes.
+            m_singleNodalFreedoms = BaseConstants.SingleNodalDOFs3d
             m_globalNodalFreedoms = m_singleNodalFreedoms * m_elemNodes.Count
         End Sub
 
