@@ -95,9 +95,7 @@ Partial Public Class Miscellaneous
         Dim s As Double = X11 / D
 
         Dim A2B As Double = Math.Sqrt(((l00.X - l01.X) * (l00.X - l01.X)) + ((l00.Y - l01.Y) * (l00.Y - l01.Y)))
-        ' This overload uses a far tighter tolerance than the others, so near-end hits the other
-        ' overloads accept can be rejected here.
-        Dim tolerance As Double = 0.0000000011    ' The tolerance to avoid external intersection. XY in meters.
+        Dim tolerance As Double = 0.0011    ' The tolerance to avoid external intersection. XY in meters.
         If t < -tolerance / A2B OrElse t > 1 + tolerance / A2B Then Return Nothing
 
         Dim C2D As Double = Math.Sqrt(((l10.X - l11.X) * (l10.X - l11.X)) + ((l10.Y - l11.Y) * (l10.Y - l11.Y)))

@@ -291,7 +291,7 @@ Namespace CalroTec.Importers
                             'do nothing
                         Case Else
                             'ignore
-                            For j As UInteger = 0 To newlength - 7UI
+                            For j As UInteger = 7UI To newlength
                                 ' Runs newlength - 6 times, skipping the payload after the 6-byte
                                 ' header. A 20-byte chunk skips 14 bytes.
                                 br.ReadByte()

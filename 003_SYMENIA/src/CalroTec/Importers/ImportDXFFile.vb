@@ -954,7 +954,7 @@ Namespace CalroTec.Importers
                     ' The binary signature is compared case-insensitively; the AC test below is
                     ' case-sensitive.
                     Select Case header_string.ToUpper
-                        Case FORMAT_BINARY
+                        Case FORMAT_BINARY.ToUpper
                             Result = FILE_FORMAT.VALID_NOT_SUPPORTED
                             Return Result
                     End Select
@@ -1489,6 +1489,7 @@ Namespace CalroTec.Importers
                             If _inEntitiesSection OrElse _inBlocksSection Then
                                 _fileState = FileState.LWPOLYLINE_ENTITY
                                 _data = New Polygon3d
+                                _point1.Z = 0.0
                                 _isTransformNeeded = False
                             End If
                         End If
@@ -1633,8 +1634,8 @@ Namespace CalroTec.Importers
                             Throw New System.IO.InvalidDataException("Missing Y coordinate in DXF file")
                         Else
                             ' A lightweight polyline vertex is added when its Y arrives, using the
-                            ' X from the preceding group 10 and the Z last read, for example from
-                            ' group 38. Group 10 must therefore come before group 20 for each
+                            ' X from the preceding group 10 and the elevation from group 38 (0 when
+                            ' absent). Group 10 must therefore come before group 20 for each
                             ' vertex.
                             If _fileState = FileState.LWPOLYLINE_ENTITY Then
                                 _data.Add(New Vector3d(_point1))
@@ -1820,7 +1821,7 @@ Namespace CalroTec.Importers
         Private Shared Function ArbitraryAxis(ByVal zAxis As Vector3d) As Matrix3d
             ' This is 1/64.
             Const NUM_64 As Double = 0.015625
-            zAxis.Normalize()
+            zAxis = zAxis.Normalize()
 
             Dim Ax As Vector3d = New Vector3d(0.0, 1.0, 0.0)
             Dim Aw As Vector3d = New Vector3d(0.0, 0.0, 1.0)
