@@ -227,10 +227,8 @@ Namespace SYMENIAEntities
                 ' Recalculate bounding box from borehole geometry
                 internalBoundingBox = New BoundingBox3d()
 
-                ' The bounding box is built from the layer points rather than from every line
-                ' vertex.
                 For Each lineSeg In Segments
-                    internalBoundingBox.Combine(LithoPoints)
+                    internalBoundingBox.Combine(lineSeg.line)
                 Next
 
                 ' Add a little margin to get a decent view

@@ -136,7 +136,7 @@ Public Module ConvertFromLegacy
         Dim showSoilMaterial As Boolean = False
         Dim vIndex As Integer
         If FEDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
-            For sInd As Integer = 0 To FEDataSource.SurfaceInfoList.Count - 1
+            For sInd As Integer = 0 To FEDataSource.SurfaceInfoList.Count - 2
                 ' In 3D the material is shown if the region is included in any layer; in 2D only
                 ' layer 0 is checked.
                 showSoilMaterial = showSoilMaterial OrElse RegionStageIncluded(FEDataSource, region.RegionID - 1, sInd, -1)
@@ -827,10 +827,10 @@ Public Module ConvertFromLegacy
                 geomNode.RebuildGeometryCache()
                 Return geomNode
             Case GeneralDEF.SURFACE_DEFINITION_OPTIONS.RELATIVE
-                ' Only a direct self-reference and IDs from Count upward are rejected. The ID
+                ' Only a direct self-reference and IDs above Count are rejected. The ID
                 ' counts from 1, and the referenced surface may itself be RELATIVE, in which case
                 ' it is followed further.
-                If surface.RelativeSurfaceID = surface.SurfaceID OrElse surface.RelativeSurfaceID >= FEDataSource.SurfaceInfoList.Count Then
+                If surface.RelativeSurfaceID = surface.SurfaceID OrElse surface.RelativeSurfaceID > FEDataSource.SurfaceInfoList.Count Then
                     Return Nothing
                 Else
                     ' The entity takes the referenced surface's name, colour and visibility, but

@@ -2395,7 +2395,7 @@ Namespace SYMENIAEntities
         Private Shared Function TestFileTypeKSJAndLandXML(ByVal fileName As String, ByRef fileFormat As FILE_FORMAT) As GEOMETRY_FILE_TYPE
             Dim ff1 As FILE_FORMAT = ImportKSJFile.IsSupportedFormat(fileName)
             Dim ff2 As FILE_FORMAT = ImportLandXMLFile.IsSupportedFormat(fileName)
-            If ff1 = FILE_FORMAT.INVALID OrElse ff1 = FILE_FORMAT.VALID_NOT_SUPPORTED Then
+            If ff1 = FILE_FORMAT.VALID_SUPPORTED OrElse ff1 = FILE_FORMAT.VALID_NOT_SUPPORTED Then
                 fileFormat = ff1 : Return GEOMETRY_FILE_TYPE.KSJ
             Else
                 fileFormat = ff2 : Return GEOMETRY_FILE_TYPE.LAND_XML

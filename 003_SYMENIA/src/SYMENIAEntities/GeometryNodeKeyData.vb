@@ -107,7 +107,7 @@ Namespace SYMENIAEntities
             If l Is r Then Return True
             If l Is Nothing OrElse r Is Nothing Then Return False
 
-            If l.Key < 0 AndAlso r.Key < 0 AndAlso l.Constant = r.Constant OrElse l.Key = r.Key Then Return True
+            If l.Key < 0 AndAlso r.Key < 0 AndAlso l.Constant = r.Constant OrElse l.Key >= 0 AndAlso l.Key = r.Key Then Return True
 
             Return False
         End Operator

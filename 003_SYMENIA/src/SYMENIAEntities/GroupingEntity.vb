@@ -155,8 +155,7 @@ Namespace SYMENIAEntities
         Public Overrides Sub RemoveParentInformation()
             MyBase.RemoveParentInformation()
             If _collection IsNot Nothing Then
-                ' Clears the children's unsaved state along with the parent information.
-                _collection.MarkAsSaved()
+                _collection.RemoveParentInformation()
             End If
         End Sub
 
