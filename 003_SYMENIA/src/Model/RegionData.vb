@@ -176,14 +176,13 @@ Public Class RegionData
                     mainPolygon.Add(Polygons.Item(0).Item(i))
                 End If
             Else
-                ' After a hole, scanning resumes past the closing repeat and also skips the vertex
-                ' after it.
+                ' After a hole, scanning resumes at the vertex after the closing repeat.
                 hole = GetHole(i, index)
                 holes.Add(hole)
                 hole = New Geometry.Polygon2d
 
                 'Jump to the next
-                i = index + 1
+                i = index
             End If
         Next
         POLYGONS_EXTRACTED = True

@@ -93,7 +93,8 @@ Namespace SVSFEModels
               If zVal.isSet = 1 Then
                 If zVal.Z > _defaultMaxMin(n, 0) Then
                   _defaultMaxMin(n, 0) = zVal.Z
-                ElseIf zVal.Z < _defaultMaxMin(n, 1) Then
+                End If
+                If zVal.Z < _defaultMaxMin(n, 1) Then
                   _defaultMaxMin(n, 1) = zVal.Z
                 End If
               End If
