@@ -515,4 +515,43 @@ Public Class CalroTecImportTests
         Assert.Equal({10.0, 11.0, 12.0}, chains(1).Select(Function(p) p.X))
         Assert.Equal({1, 2}, dxf.LineColors.Single())
     End Sub
+
+    <Fact>
+    Public Sub Dxf_BinaryHeaderIsNotSupportedAndLwPolylineTakesItsOwnElevationAlongItsExtrusion()
+        Assert.Equal(FILE_FORMAT.VALID_NOT_SUPPORTED, ImportDXFFile.IsSupportedFormat(TempFile("bin.dxf", "AutoCAD Binary DXF" & vbCr & "|" & ChrW(26))))
+
+        ' A POINT at Z 50, an LWPOLYLINE without group 38, and one at elevation 5 along extrusion (0,0,2).
+        Dim dxf As New ImportDXFFile()
+        dxf.Read(TempFile("lw.dxf", "0|SECTION|2|ENTITIES|0|POINT|8|L|10|0|20|0|30|50|" &
+                                   "0|LWPOLYLINE|8|L|90|2|10|0|20|0|10|1|20|0|" &
+                                   "0|LWPOLYLINE|8|L|90|2|38|5|10|0|20|0|10|1|20|0|210|0|220|0|230|2|0|ENDSEC|0|EOF|"))
+        Dim scatters = dxf.Layers.Single().Scatters
+        Assert.Equal({0.0, 0.0}, scatters(1).Select(Function(v) v.Z).ToArray())
+        Assert.Equal({5.0, 5.0}, scatters(2).Select(Function(v) Math.Round(v.Z, 9)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub ThreeDS_ChunkWithNoPayloadIsSkipped()
+        Dim file As String = Path.Combine(TempDir(), "empty.3ds")
+        Using bw As New BinaryWriter(IO.File.Create(file))
+            Dim chunk = Sub(id As UShort, length As UInteger)
+                            bw.Write(id)
+                            bw.Write(length)
+                        End Sub
+            chunk(&H4D4D, 0)
+            chunk(&H3D3D, 0)
+            chunk(&H4000, 0) : bw.Write(Text.Encoding.ASCII.GetBytes("Box" & vbNullChar))
+            chunk(&H4010, 6)   ' an empty chunk: the 6-byte header alone
+            chunk(&H4100, 0)
+            chunk(&H4110, 44) : bw.Write(CUShort(3))
+            For Each v As Single In {0, 0, 1, 4, 0, 2, 0, 3, 3}
+                bw.Write(v)
+            Next
+        End Using
+
+        Dim tds As New Import3DSFile()
+        tds.Read(file)
+
+        Assert.Equal(3, tds.Layers.Single().Vertices.Count)
+    End Sub
 End Class

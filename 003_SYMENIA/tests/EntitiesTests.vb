@@ -312,4 +312,63 @@ Public Class EntitiesTests
         Next
     End Sub
 
+
+    <Fact>
+    Public Sub XmlAutoDetect_TellsLandXmlFromJpgis()
+        Dim fmt As FILE_FORMAT
+        Dim land As String = TempFile("land.xml", "<?xml version=""1.0""?><LandXML xmlns=""http://www.landxml.org/schema/LandXML-1.2""></LandXML>")
+        Assert.Equal(GeometryNode.GEOMETRY_FILE_TYPE.LAND_XML, GeometryNode.TestFileType(land, GeometryNode.GEOMETRY_FILE_TYPE.AUTO_DETECT, fmt))
+        Assert.Equal(FILE_FORMAT.VALID_SUPPORTED, fmt)
+        Dim jpgis As String = TempFile("ksj.xml", "<?xml version=""1.0""?><Dataset xmlns:gml=""http://www.opengis.net/gml/3.2""></Dataset>")
+        Assert.Equal(GeometryNode.GEOMETRY_FILE_TYPE.KSJ, GeometryNode.TestFileType(jpgis, GeometryNode.GEOMETRY_FILE_TYPE.AUTO_DETECT, fmt))
+        Assert.Equal(FILE_FORMAT.VALID_SUPPORTED, fmt)
+    End Sub
+
+    <Fact>
+    Public Sub LegacySurfaces_RelativeToTheTopIsBuiltAndARegionExcavatedInEveryLayerIsHidden()
+        Dim fe As New SVSFEModels.SYMENIAFrontEndModelSource With {.SystemType = SVSFEModels.GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION}
+        fe.SurfaceInfoList.Add(New SVSFEModels.OneSurface(fe) With {.SurfaceID = 1, .SurfaceOption = SVSFEModels.GeneralDEF.SURFACE_DEFINITION_OPTIONS.RELATIVE, .RelativeSurfaceID = 2})
+        fe.SurfaceInfoList.Add(New SVSFEModels.OneSurface(fe) With {.SurfaceID = 2, .SurfaceOption = SVSFEModels.GeneralDEF.SURFACE_DEFINITION_OPTIONS.CONSTANT, .SurfaceConstant = 100})
+        Dim node As GeometryNode = ConvertFromLegacy.GeometryNodeFromSurface(fe, New BoundingBox3d(0, 10, 0, 10, 0, 100), fe.SurfaceInfoList(0), "Geometry", True)
+        Assert.Equal(100.0, node.Points(0).Z)
+
+        ' Three surfaces hold layers 0 and 1; the region is excavated in both at the first stage.
+        fe.SurfaceInfoList.Add(New SVSFEModels.OneSurface(fe) With {.SurfaceID = 3, .SurfaceOption = SVSFEModels.GeneralDEF.SURFACE_DEFINITION_OPTIONS.CONSTANT, .SurfaceConstant = 200})
+        Dim rgn As New SVSFEModels.OneRegion With {.RegionID = 1, .LimitedLayers = New List(Of Boolean) From {True, True}}
+        rgn.LayerStageSettings = New List(Of List(Of SVSFEModels.GeneralDEF.REGION_STAGE_SETTINGS)) From {
+            New List(Of SVSFEModels.GeneralDEF.REGION_STAGE_SETTINGS) From {New SVSFEModels.GeneralDEF.REGION_STAGE_SETTINGS With {.blnExcavated = True}},
+            New List(Of SVSFEModels.GeneralDEF.REGION_STAGE_SETTINGS) From {New SVSFEModels.GeneralDEF.REGION_STAGE_SETTINGS With {.blnExcavated = True}}}
+        fe.RegionInfoList.Add(rgn)
+        Assert.False(ConvertFromLegacy.BuildRegionEntity(fe, New Polygon3d From {New Vector3d(0, 0, 0), New Vector3d(1, 0, 0), New Vector3d(0, 1, 0)}, rgn, True).Visible)
+    End Sub
+
+    <Fact>
+    Public Sub Borehole_BoundsHoldTheWholeSurveyedPath()
+        ' 50 m heading north at 45 degrees down, then 50 m back south: the path reaches Y 35.36.
+        Dim survey As New List(Of Borehole.PolarSegment) From {New Borehole.PolarSegment With {.distance = 0, .azimuth = 0, .dip = -45},
+                                                               New Borehole.PolarSegment With {.distance = 50, .azimuth = 180, .dip = -45}}
+        Dim litho As New List(Of Borehole.LithoSegment) From {New Borehole.LithoSegment With {.fromDistance = 0, .toDistance = 100, .layerName = "Till"}}
+        Dim hole As New Borehole(1, "BH1", New Vector3d(0, 0, 0), survey, litho, 100)
+        hole.RebuildGeometryCache()
+        ' Bounds take a 3 m margin.
+        Assert.Equal(50 * Math.Sqrt(0.5) + 3, hole.BoundingBox.MaxY, 3)
+    End Sub
+
+    <Fact>
+    Public Sub KeyDataEquality_ComparesConstantsByValue()
+        Assert.False(New GeometryNodeKeyData(10.0) = New GeometryNodeKeyData(20.0))
+        Assert.True(New GeometryNodeKeyData(10.0) = New GeometryNodeKeyData(10.0))
+    End Sub
+
+    <Fact>
+    Public Sub Group_RemoveParentInformationClearsTheChildrensParentAndKeepsTheirEdits()
+        Dim group As New GroupingEntity(1, "Group")
+        Dim child As New GeometryNode(2, "child", GeometryNode.GEOMETRY_DATA_TYPE.POLYGON, New Polygon3d)
+        group.Collection.Add(child)
+        child.MarkAsSaved()
+        child.Name = "edited"
+        group.RemoveParentInformation()
+        Assert.Null(child.Parent)
+        Assert.True(child.NeedsSaving())
+    End Sub
 End Class
