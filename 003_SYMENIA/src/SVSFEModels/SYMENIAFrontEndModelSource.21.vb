@@ -213,7 +213,7 @@ Namespace SVSFEModels
 
             If GlobalModelSettings.UnitS.time <> "day" Then
                 If aCBC.CTType = SVSFEModels.ClimateBC.Climate.INTERPOLATION_METHOD.SIN_FUNCTION OrElse aCBC.CTType = SVSFEModels.ClimateBC.Climate.INTERPOLATION_METHOD.SMOOTH_COS_FUNCTION Then
-                    aCBC.CTType = SVSFEModels.ClimateBC.Climate.INTERPOLATION_METHOD.SMOOTH_COS_FUNCTION
+                    aCBC.CTType = SVSFEModels.ClimateBC.Climate.INTERPOLATION_METHOD.CONSTANT
                 End If
 
                 If aCBC.RHAType = SVSFEModels.ClimateBC.Climate.INTERPOLATION_METHOD.SIN_FUNCTION OrElse aCBC.RHAType = SVSFEModels.ClimateBC.Climate.INTERPOLATION_METHOD.SMOOTH_COS_FUNCTION Then

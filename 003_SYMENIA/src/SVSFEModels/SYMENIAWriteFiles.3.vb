@@ -526,9 +526,9 @@ Partial Public Class SYMENIAWriteFiles
                 Dim Y_Vals As New ArrayList
 
                 Dim blnUseCBCWhenRepeatingOptionSpecified As Boolean = False
-                ' The repeat decision for this series follows the FBC repeat flags, unlike the
-                ' other climate tables, which use their own CT, RH or N-factor flag.
-                If CBC.RepeatAllClimateData OrElse CBC.RepeatFBCData OrElse CBC.RepeatFBCDailyData Then
+                ' The repeat decision for this series follows its own CT min/max repeat flag, as
+                ' the other climate tables use their own CT, RH or N-factor flag.
+                If CBC.RepeatAllClimateData OrElse CBC.RepeatCTMinMaxData Then
                     blnUseCBCWhenRepeatingOptionSpecified = True
                 End If
 

@@ -642,24 +642,18 @@ Namespace SVSFEModels.ClimateBC
             Next
         End Function
 
-        ''' <summary>
-        ''' This getter returns ForSVHeat. Callers get that field's value under this name.
-        ''' </summary>
         Public Shared Function GetEBCVariableSVFlux(ByVal strVariableName As String) As Boolean
             For Each aEBCVariable As EBC_VARIABLE In EBCVariableList
                 If aEBCVariable.Variable.ToLower = strVariableName.ToLower Then
-                    Return aEBCVariable.ForSVHeat
+                    Return aEBCVariable.ForSVFlux
                 End If
             Next
         End Function
 
-        ''' <summary>
-        ''' This getter returns ForSVFlux. Callers get that field's value under this name.
-        ''' </summary>
         Public Shared Function GetEBCVariableSVHeat(ByVal strVariableName As String) As Boolean
             For Each aEBCVariable As EBC_VARIABLE In EBCVariableList
                 If aEBCVariable.Variable.ToLower = strVariableName.ToLower Then
-                    Return aEBCVariable.ForSVFlux
+                    Return aEBCVariable.ForSVHeat
                 End If
             Next
         End Function

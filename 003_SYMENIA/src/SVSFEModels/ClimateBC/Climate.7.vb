@@ -368,6 +368,7 @@ Namespace SVSFEModels.ClimateBC
                 fbc.IEnd = Me.IEnd
                 fbc.DailyTolerance = Me._DailyTolerance
                 fbc.PrecSTEPTolerance = Me._PrecSTEPTolerance
+                fbc.TDiscretization = Me.TDiscretization
                 fbc.ApplyRunoff = Me.ApplyRunoff
                 fbc.RCF = Me.RCF
                 fbc.TransitionWidth = Me.TransitionWidth

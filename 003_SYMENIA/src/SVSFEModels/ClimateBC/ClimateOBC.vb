@@ -352,7 +352,7 @@ Namespace SVSFEModels.ClimateBC
 
                 If WindDataList.Count = 0 Then Return False
 
-                maxVirtualIndex = GetMaxVirtualWindIndex()
+                maxVirtualIndex = GetMaxVirtualWindIndex(flagNewMethod:=True)
                 If i > maxVirtualIndex Then Return False
 
                 windData = ReadVirtualWindTableRecord(i, flagNewMethod:=True, flagRepeat:=flagRepeat)
@@ -385,7 +385,7 @@ Namespace SVSFEModels.ClimateBC
                         x_values.Add(windData.Time)
                         y_values.Add(w)
                     ElseIf (i = maxVirtualIndex) Then
-                        windData_prev = ReadVirtualWindTableRecord(i - 1, flagNewMethod:=True, flagRepeat:=False)
+                        windData_prev = ReadVirtualWindTableRecord(i - 1, flagNewMethod:=True, flagRepeat:=flagRepeat)
                         ' The last record gets only the left half of a ramp, 5% of the gap back
                         ' from its Time. With times 10 and 20, deltat is 0.5, so the points are
                         ' 19.5 and 20.
@@ -405,8 +405,8 @@ Namespace SVSFEModels.ClimateBC
 
 
                     Else
-                        windData_prev = ReadVirtualWindTableRecord(i - 1, flagNewMethod:=True, flagRepeat:=False)
-                        windData_next = ReadVirtualWindTableRecord(i + 1, flagNewMethod:=True, flagRepeat:=False)
+                        windData_prev = ReadVirtualWindTableRecord(i - 1, flagNewMethod:=True, flagRepeat:=flagRepeat)
+                        windData_next = ReadVirtualWindTableRecord(i + 1, flagNewMethod:=True, flagRepeat:=flagRepeat)
                         If (windData.Time - windData_prev.Time) < (windData_next.Time - windData.Time) Then
                             ' The ramp's half-width is 5% of the shorter neighbouring gap, which
                             ' keeps the ramps of adjacent records from overlapping. With times 0,
@@ -806,7 +806,7 @@ Namespace SVSFEModels.ClimateBC
                     If (i = 0) Then
                         x_values.Add(qnData.Time)
                         y_values.Add(qn)
-                    ElseIf (i = QNDataList.Count - 1) Then
+                    ElseIf (i = maxVirtualIndex) Then
                         qnData_prev = ReadVirtualQNTableRecord(i - 1, flagNewMethod:=True, flagRepeat:=flagRepeat)
                         deltat = (qnData.Time - qnData_prev.Time) / 10 / 2
                         x_values.Add(qnData.Time - deltat)
@@ -1003,10 +1003,10 @@ Namespace SVSFEModels.ClimateBC
                 End If
                 qn_average = (qn_max + qn_min) / 2
 
-                ' A record whose min is not strictly below its max returns False. The caller then
-                ' stops the whole series, leaving the points added so far in place. Equal min and
-                ' max count as a failure. preTime has already moved on to this record.
-                If Not (qn_min < qn_max) Then Return False
+                ' A record whose min exceeds its max returns False. The caller then stops the
+                ' whole series, leaving the points added so far in place. Equal min and max are
+                ' accepted. preTime has already moved on to this record.
+                If qn_min > qn_max Then Return False
 
                 ' Only AVERAGE and SIN_FUNCTION produce points. Any other QNType adds nothing and
                 ' still returns True.

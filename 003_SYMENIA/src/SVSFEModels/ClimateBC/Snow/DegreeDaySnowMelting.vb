@@ -403,12 +403,8 @@ Public Class DegreeDaySnowMelting
         ' The Expression method is not range-checked and always passes.
         Return True
     End Function
-    ''' <summary>
-    ''' The lower bound is exclusive here, unlike the other range checks. At a limit of 0, a factor
-    ''' of 0 fails this check but passes the constant check.
-    ''' </summary>
     Public Function CheckMeltFactorRange(ByVal svDataSource As SYMENIAFrontEndModelSource, ByVal mfactor As Double) As Boolean
-        Return (mfactor <= GetMaxMeltingFactorLimit(svDataSource) AndAlso mfactor > GetMinMeltingFactorLimit(svDataSource))
+        Return (mfactor <= GetMaxMeltingFactorLimit(svDataSource) AndAlso mfactor >= GetMinMeltingFactorLimit(svDataSource))
     End Function
 
     ''' <summary>

@@ -156,12 +156,12 @@ Namespace SVSFEModels.ClimateBC.Snow
     End Function
 
     ''' <summary>
-    ''' Sums fluxes: the raw events for linear data, the derived list for the air temperature
-    ''' method, and 0 for every other method, including step data.
+    ''' Sums fluxes: the raw events for linear or step data, the derived list for the air
+    ''' temperature method, and 0 for every other method.
     ''' </summary>
     Public Function GetTotalSWE() As Double
         Dim totalSWE As Double = 0
-        If CurrentMethod = SNOW_PRECIPITATION_METHOD.Linear_Time_Data Then
+        If CurrentMethod = SNOW_PRECIPITATION_METHOD.Linear_Time_Data OrElse CurrentMethod = SNOW_PRECIPITATION_METHOD.Step_Time_Data Then
             For Each snowPrecipitation In SnowEventData
                 totalSWE += snowPrecipitation.Flux.Value
             Next
