@@ -160,4 +160,136 @@ Public Class ClimateTests
         Assert.Equal(102.001, CDbl(t(t.Count - 50)), 6)
     End Sub
 
+    <Fact>
+    Public Sub CTMinMaxTableFileRepeatsOnTheTemperatureRepeatFlag()
+        Dim fe As New SYMENIAFrontEndModelSource()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "ClimateTests_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(folder, "input"))
+        fe.GlobalModelSettings.Result_Files_Path = folder & "\"
+        fe.GlobalModelSettings.ModelSettings.EndTime = 45
+        Dim cbc As New Climate.CBC With {.CBCIndex = 7, .ModelSettings = fe.GlobalModelSettings, .RepeatFBCData = True}
+        cbc.CTMinMaxDataList = New ArrayList
+        For k As Integer = 0 To 2
+            cbc.CTMinMaxDataList.Add(New Climate.CT_MINMAX_DATA With {.Time = 10 * k, .MinTemp = 1 + k, .MaxTemp = 5 + k})
+        Next
+        fe.GlobalModelSettings.CBCList = New ArrayList From {cbc}
+        Dim file As String = Path.Combine(folder, "input", "ct.tbd")
+        ' the precipitation repeat flag leaves the temperature series as it is
+        Assert.True(SYMENIAWriteFiles.Write_CTDetailedTableFile(fe, 7, "ct.tbd", 0, "t", "s"))
+        Assert.Equal({"t 3", "0 10 20 ", "", "Data", "", "1 2 3 "}, IO.File.ReadAllLines(file))
+        cbc.RepeatFBCData = False
+        cbc.RepeatCTMinMaxData = True
+        Assert.True(SYMENIAWriteFiles.Write_CTDetailedTableFile(fe, 7, "ct.tbd", 0, "t", "s"))
+        Assert.Equal({"t 6", "0 10 20 30 40 50 ", "", "Data", "", "1 2 1 2 1 2 "}, IO.File.ReadAllLines(file))
+    End Sub
+
+    <Fact>
+    Public Sub GPMaximumIncrementLimitSetsTheMinimumToAHundredthOfIt()
+        Dim fe As New SYMENIAFrontEndModelSource() With {.TransientProblem = True}
+        fe.SetCurrentSolver(GlobalSettings.SOLVER.GP)
+        Dim gp = fe.GlobalModelSettings.GPSolverSettings
+        gp.MaximumTimeIncrement = 1
+        gp.InitialTimeIncrement = 0.5
+        gp.MinimumTimeIncrement = 0.1
+        ' the user answers Yes to the offer to reduce the increments
+        Using answer As New Windows.Forms.Timer With {.Interval = 200}
+            AddHandler answer.Tick, Sub() Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().ToList().ForEach(Sub(f) f.DialogResult = Windows.Forms.DialogResult.Yes)
+            answer.Start()
+            Climate.Set_MaxTimeInc(fe, 0.005, "TR_whenClimateBCApplied")
+        End Using
+        Assert.Equal(0.005, gp.MaximumTimeIncrement)
+        Assert.Equal(0.0005, gp.InitialTimeIncrement, 12)
+        Assert.Equal(0.00005, gp.MinimumTimeIncrement, 12)
+    End Sub
+
+    <Fact>
+    Public Sub SaturationVapourPressureIsAnSVFluxVariableOnly()
+        Assert.True(Climate.GetEBCVariableSVFlux("uvsat"))
+        Assert.False(Climate.GetEBCVariableSVHeat("uvsat"))
+    End Sub
+
+    <Fact>
+    Public Sub NetRadiationRecordWithEqualMinAndMaxIsRead()
+        Dim cbc As New Climate.CBC With {.QNType = Climate.INTERPOLATION_METHOD.AVERAGE}
+        cbc.QNDetailedDataList = New ArrayList From {New Climate.QN_MINMAX_DATA With {.Time = 0, .MinRadiation = 100, .MaxRadiation = 300},
+                                                     New Climate.QN_MINMAX_DATA With {.Time = 1, .MinRadiation = 200, .MaxRadiation = 200},
+                                                     New Climate.QN_MINMAX_DATA With {.Time = 2, .MinRadiation = 100, .MaxRadiation = 300}}
+        Dim t As New ArrayList, qn As New ArrayList
+        Assert.True(cbc.ReadQNDetailedTableData(t, qn))
+        Assert.Equal({0.0, 0.95, 1.05, 1.95, 2.0}, t.Cast(Of Double)())
+        Assert.Equal({200.0F, 200, 200, 200, 200}, qn.Cast(Of Single)())
+    End Sub
+
+    <Fact>
+    Public Sub RepeatedWindAndNetRadiationSeriesRunOnToTheModelEnd()
+        Dim settings As New SVSFEModelSettings()
+        settings.ModelSettings.EndTime = 10
+        Dim cbc As New Climate.CBC With {.ModelSettings = settings, .RepeatAllClimateData = True, .WindType = Climate.INTERPOLATION_METHOD.LINEAR, .RHAType = Climate.INTERPOLATION_METHOD.LINEAR}
+        cbc.WindDataList = New ArrayList
+        cbc.RHADataList = New ArrayList
+        For k As Integer = 0 To 4
+            cbc.WindDataList.Add(New Climate.Wind_DATA With {.Time = k / 2, .Wind = k + 1})
+            cbc.RHADataList.Add(New Climate.RHA_DATA With {.Time = k / 2, .RHA = k + 1})
+        Next
+        Dim t As New ArrayList, w As New ArrayList, rt As New ArrayList, rh As New ArrayList
+        Assert.True(cbc.ReadWindTableData(t, w))
+        Assert.True(cbc.ReadRHATableData(rt, rh))
+        Assert.Equal(rt.Cast(Of Double)(), t.Cast(Of Double)())
+        ' step records (0, 1) (10, 2) (20, 3) (30, 4) (40, 5) to end 100
+        settings.ModelSettings.EndTime = 100
+        cbc.WindType = Climate.INTERPOLATION_METHOD.STEP_FUNCTION
+        cbc.QNType = Climate.INTERPOLATION_METHOD.STEP_FUNCTION
+        cbc.QNDataList = New ArrayList
+        For k As Integer = 0 To 4
+            cbc.WindDataList(k) = New Climate.Wind_DATA With {.Time = 10 * k, .Wind = k + 1}
+            cbc.QNDataList.Add(New Climate.QN_DATA With {.Time = 10 * k, .Radiation = k + 1})
+        Next
+        For Each qn As Boolean In {False, True}
+            t.Clear() : w.Clear()
+            Assert.True(If(qn, cbc.ReadQNTableData(t, w), cbc.ReadWindTableData(t, w)))
+            Assert.Equal({39.5, 40.5}, {CDbl(t(7)), CDbl(t(8))})
+            Assert.Equal({4.0F, 1.0F}, {CSng(w(7)), CSng(w(8))})
+            Assert.Equal((100.0, 2.5F), (CDbl(t(t.Count - 1)), CSng(w(w.Count - 1))))
+            Assert.Equal(t.Cast(Of Double)().OrderBy(Function(x) x), t.Cast(Of Double)())
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub PrecipitationTimeDiscretizationSurvivesACloneSet()
+        Dim cbc As New Climate.CBC With {.TDiscretization = 0.1F}
+        Dim saved As New Climate.CBC.CloneContainerSet(cbc)
+        cbc.TDiscretization = 0.5F
+        cbc.SetFromCloneSet(saved)
+        Assert.Equal(0.1F, cbc.TDiscretization)
+    End Sub
+
+    <Fact>
+    Public Sub MeltFactorAtTheMinimumLimitIsInRange()
+        Dim fe As New SYMENIAFrontEndModelSource()
+        Dim melt As New DegreeDaySnowMelting()
+        Assert.True(melt.CheckMeltFactorRange(fe, melt.GetMinMeltingFactorLimit(fe)))
+        Assert.False(melt.CheckMeltFactorRange(fe, -0.001))
+    End Sub
+
+    <Fact>
+    Public Sub TotalSnowWaterEquivalentOfStepEvents()
+        Dim snow As New SnowPrecipitationProperties()
+        For k As Integer = 0 To 2
+            snow.AddSnowEvent(k, k + 1)
+        Next
+        snow.CurrentMethod = SNOW_PRECIPITATION_METHOD.Step_Time_Data
+        Assert.Equal(6.0, snow.GetTotalSWE())
+    End Sub
+
+    <Fact>
+    Public Sub DailyCurvesFallBackToConstantInAnHourModel()
+        Dim fe As New SYMENIAFrontEndModelSource()
+        fe.GlobalModelSettings.UnitS.time = "hour"
+        For Each method In {Climate.INTERPOLATION_METHOD.SIN_FUNCTION, Climate.INTERPOLATION_METHOD.SMOOTH_COS_FUNCTION}
+            Dim cbc As New Climate.CBC With {.CBCIndex = 1, .CTType = method, .RHAType = method, .QNType = method}
+            fe.SYMENIAValidate_ClimateOptions_One(cbc)
+            Assert.Equal({Climate.INTERPOLATION_METHOD.CONSTANT, Climate.INTERPOLATION_METHOD.CONSTANT, Climate.INTERPOLATION_METHOD.CONSTANT}, {cbc.CTType, cbc.RHAType, cbc.QNType})
+        Next
+    End Sub
+
 End Class

@@ -582,12 +582,11 @@ Namespace SVSFEModels.ClimateBC
                         End If
                         If bDoTimeStepMaxChange Then
                             svDataSource.GlobalModelSettings.GPSolverSettings.MaximumTimeIncrement = TimeLimit
-                            ' With a single global setting, both the initial and the minimum
-                            ' increments drop to a tenth of the limit. With TimeLimit 0.005 both
-                            ' become 0.0005, so the minimum ends up equal to the initial
-                            ' increment.
+                            ' With a single global setting, as per stage, the initial increment
+                            ' drops to a tenth of the limit and the minimum to a hundredth. With
+                            ' TimeLimit 0.005 these become 0.0005 and 0.00005.
                             If svDataSource.GlobalModelSettings.GPSolverSettings.InitialTimeIncrement > svDataSource.GlobalModelSettings.GPSolverSettings.MaximumTimeIncrement Then svDataSource.GlobalModelSettings.GPSolverSettings.InitialTimeIncrement = TimeLimit * FREEZINGPOINTCUTOFF_METRIC
-                            If svDataSource.GlobalModelSettings.GPSolverSettings.MinimumTimeIncrement > svDataSource.GlobalModelSettings.GPSolverSettings.InitialTimeIncrement Then svDataSource.GlobalModelSettings.GPSolverSettings.MinimumTimeIncrement = TimeLimit * FREEZINGPOINTCUTOFF_METRIC
+                            If svDataSource.GlobalModelSettings.GPSolverSettings.MinimumTimeIncrement > svDataSource.GlobalModelSettings.GPSolverSettings.InitialTimeIncrement Then svDataSource.GlobalModelSettings.GPSolverSettings.MinimumTimeIncrement = TimeLimit * 0.01
                         End If
                     End If
                 End If
