@@ -677,7 +677,7 @@ Partial Public Class SYMENIAGraphRoutines
         Graph.Uniform_Axis = False
         _aa_Graph_list.Add(Graph)
 
-        Graph.Graph_ID = 14
+        Graph.Graph_ID = 18
         Graph.Description = "Compression plot of void ratio"
         Graph.Title = "Compression"
         Graph.Title_Size = 14

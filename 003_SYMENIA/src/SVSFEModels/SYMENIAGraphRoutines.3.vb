@@ -1056,7 +1056,7 @@ Partial Public Class SYMENIAGraphRoutines
                 nLegendPosition = aa_Graph_buffer.Legend_Placement
                 xLog = aa_Graph_buffer.X_Log
                 yLog = aa_Graph_buffer.Y_Log
-                sFootnote = aa_Graph_buffer.Title
+                sFootnote = aa_Graph_buffer.Footnote
                 XLabelUnits = aa_Graph_buffer.X_Label_Units
                 YLabelUnits = aa_Graph_buffer.Y_Label_Units
                 Return True

@@ -34,12 +34,13 @@ Partial Public Class SYMENIAGraphRoutines
         sTitle = ""
         SLabel = ""
         nLabelLocation = 0
-        ' The scan runs from the end, so the most recently stored series for this graph is
-        ' returned. If none matches, False is returned with the title and label cleared and the
+        ' The scan runs forward and returns the nSeriesIndex-th (1-based) series stored for this
+        ' graph. If none matches, False is returned with the title and label cleared and the
         ' location set to 0. The other ByRef values keep what the caller had.
-        For nIndex As Integer = aa_Graph_Series_list.Count - 1 To 0 Step -1
+        For nIndex As Integer = 0 To aa_Graph_Series_list.Count - 1
             a_Graph_Series = aa_Graph_Series_list(nIndex)
-            If a_Graph_Series.Graph_ID = nGraphIndex Then
+            If a_Graph_Series.Graph_ID = nGraphIndex Then nSeriesIndex -= 1
+            If a_Graph_Series.Graph_ID = nGraphIndex AndAlso nSeriesIndex = 0 Then
                 sTitle = a_Graph_Series.Legend
                 nLineType = a_Graph_Series.Line_Type
                 nSymbolType = a_Graph_Series.Symbol_Type
@@ -61,7 +62,7 @@ Partial Public Class SYMENIAGraphRoutines
             If a_Graph.Graph_ID = nGraphIndex Then
                 xAutomatic = a_Graph.X_Scale_Automatic
                 yAutomatic = a_Graph.Y_Scale_Automatic
-                nUniform = a_Graph.X_Scale_Automatic
+                nUniform = a_Graph.Uniform_Axis
                 sXLabelFormat = a_Graph.X_Label_Format
                 sYLabelFormat = a_Graph.Y_Label_Format
                 xMinimum = a_Graph.X_Scale_Minimum
@@ -235,7 +236,7 @@ Partial Public Class SYMENIAGraphRoutines
             objGraph.MajorDivZ = zMajorDiv
             objGraph.MinorDivX = xMinorDiv
             objGraph.MinorDivY = yMinorDiv
-            objGraph.MajorDivZ = zMinorDiv
+            objGraph.MinorDivZ = zMinorDiv
             objGraph.AutomaticX = xAutomatic
             objGraph.AutomaticY = yAutomatic
             objGraph.AutomaticZ = zAutomatic
