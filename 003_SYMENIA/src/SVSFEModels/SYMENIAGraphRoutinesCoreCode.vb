@@ -661,11 +661,11 @@ SkipCalibrationCheck:
                                 AEV = aSoil.SeepSoilF2PM.AEV
                             End If
                         Case Materials.SVFlux.SWCC.SWCC_METHOD.BrooksAndCorey
-                            If Not aSoil.SeepSoilB.IsAEVValid Then
+                            If Not aSoil.SeepSoilBC.IsAEVValid Then
                                 MessageBox.Show("AEV value is not valid, Peltatra AEV line cannot be displayed.", "Peltatra AEV Check", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                                 Return 0
                             Else
-                                AEV = aSoil.SeepSoilB.AEV
+                                AEV = aSoil.SeepSoilBC.AEV
                             End If
                         Case Else
 
