@@ -345,7 +345,7 @@ Namespace SVSFEModels
 
 
                                 If tRes = True Then
-                                    nCnt = Digi_SWCC(unitType, aSoil, vwc_multiplier, m_value, n_value, c_value, d_value, SWCC.SWCC_METHOD.Gardner, nPts, phis, vwcs, mayIncorrectUnitType, Double.MinValue, Double.MinValue, Double.MinValue, Double.MinValue)
+                                    nCnt = Digi_SWCC(unitType, aSoil, vwc_multiplier, m_value, n_value, theta_s, 0, SWCC.SWCC_METHOD.Gardner, nPts, phis, vwcs, mayIncorrectUnitType, Double.MinValue, Double.MinValue, Double.MinValue, Double.MinValue)
                                 End If
 
 
@@ -1256,11 +1256,11 @@ Namespace SVSFEModels
                                 y_values.Add(zz_USER_SWCC * a_value)
 
                                 ' The end suction depends on the stress unit string. It is
-                                ' 1,000,000 for kPa and 10,000,000 for psf.
+                                ' 1,000,000 for kPa and the same 10^6 kPa in psf, 2.088*10^7.
                                 If unitsstring.ToLower() = "kpa" Then
                                     x_values.Add(1000000)
                                 ElseIf unitsstring.ToLower() = "psf" Then
-                                    x_values.Add(10000000)
+                                    x_values.Add(2.088 * 10 ^ 7)
                                 End If
                                 y_values.Add(0.0#)
                                 nCnt = 4
