@@ -488,11 +488,11 @@ Namespace SVSFEModels
                     y_values.Add(CDbl(currentSoil.SoilData.USATWater_Content(0) * volumetricWaterContent))
 
                     ' Yields exactly nPoints values: the leading point, then lab points 0 to
-                    ' Count-2 (so lab point 0 appears twice), then TeMax repeated. For example,
-                    ' with 5 lab points and nPoints 100 that is 1 + 4 + 95. The last lab
-                    ' temperature is never plotted; its water content is plotted at TeMax instead.
+                    ' Count-1 (so lab point 0 appears twice), then TeMax repeated. For example,
+                    ' with 5 lab points and nPoints 100 that is 1 + 5 + 94. The last lab water
+                    ' content is carried on to TeMax.
                     For i = 0 To nPoints - 2
-                        If (i < currentSoil.SoilData.USATUserTemp.Count - 1) Then
+                        If (i < currentSoil.SoilData.USATUserTemp.Count) Then
                             x_values.Add(CDbl(currentSoil.SoilData.USATUserTemp(i)))
                             y_values.Add(CDbl(currentSoil.SoilData.USATWater_Content(i) * volumetricWaterContent))
                         Else
