@@ -154,10 +154,9 @@ Partial Public Class SYMENIAGraphRoutines
         Get_VoidRatioGraphStressLimits(theSoilModelType, unitType, aSoil, dLim1, dLim2)
 
         ' The step is fixed in log space, so each sample multiplies stress by exp(datainc). For
-        ' example, dLim2 = 1e7 and nPts = 100 give datainc = ln(1e9)/100 ≈ 0.207, a factor of
-        ' about 1.23 per step. Starting from 0.001, that takes about 113 samples to reach 1e7, so
-        ' the count depends on dLim1 as well and is not exactly nPts.
-        Dim datainc As Double = (System.Math.Log(dLim2) - System.Math.Log(0.01)) / nPts
+        ' example, dLim1 = 0.001, dLim2 = 1e7 and nPts = 100 give datainc = ln(1e10)/100 ≈ 0.230,
+        ' a factor of about 1.26 per step, so nPts + 1 stresses are sampled from dLim1 to dLim2.
+        Dim datainc As Double = (System.Math.Log(dLim2) - System.Math.Log(dLim1)) / nPts
         Dim sigma_eff As Double = dLim1
         Dim vr As Double
         ' The caller's lists are replaced, not appended to, so anything already in them is lost.
