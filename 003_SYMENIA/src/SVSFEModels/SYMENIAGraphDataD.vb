@@ -165,25 +165,31 @@ Namespace SVSFEModels
             CalcMinMaxZ(Z)
         End Sub
         ''' <summary>
-        ''' The range is reset inside the loop for each series. After the loop, MinX..MaxZ hold the
-        ''' range of the last series that has data for that axis. With no series, the old values
-        ''' stay as they were.
+        ''' The range is reset at the first series. After the loop, MinX..MaxZ hold the range over
+        ''' all series that have data for that axis. With no series, the old values stay as they
+        ''' were.
         ''' </summary>
         Public Sub CalcMinMax()
             For k As Integer = 0 To SeriesCount() - 1
                 If (SeriesX.Count > 0 AndAlso k < SeriesX.Count) Then
-                    _MinX = Double.MaxValue
-                    _MaxX = Double.MinValue
+                    If k = 0 Then
+                        _MinX = Double.MaxValue
+                        _MaxX = Double.MinValue
+                    End If
                     CalcMinMaxX(SeriesX.Item(k))
                 End If
                 If (SeriesY.Count > 0 AndAlso k < SeriesY.Count) Then
-                    _MinY = Double.MaxValue
-                    _MaxY = Double.MinValue
+                    If k = 0 Then
+                        _MinY = Double.MaxValue
+                        _MaxY = Double.MinValue
+                    End If
                     CalcMinMaxY(SeriesY.Item(k))
                 End If
                 If (SeriesZ.Count > 0 AndAlso k < SeriesZ.Count) Then
-                    _MinZ = Double.MaxValue
-                    _MaxZ = Double.MinValue
+                    If k = 0 Then
+                        _MinZ = Double.MaxValue
+                        _MaxZ = Double.MinValue
+                    End If
                     CalcMinMaxZ(SeriesZ.Item(k))
                 End If
             Next k
