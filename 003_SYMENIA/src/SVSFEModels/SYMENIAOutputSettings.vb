@@ -271,7 +271,7 @@ Partial Public Class SYMENIAOutputSettings
         FSVar.One_DY = False
         FSVar.Two_D = False
         FSVar.Plan = False
-        FSVar.Axisymmetric = False
+        FSVar.Axisymmetric = True
         FSVar.ThreeD_Extruded = True
         FSVar.ThreeD_Surface = False
         FSVar.CreateAsAxisymmetric = False
