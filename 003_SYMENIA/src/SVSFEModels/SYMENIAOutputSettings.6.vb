@@ -98,8 +98,8 @@ Partial Public Class SYMENIAOutputSettings
                         ' Initial-state and vwc contours exist only for transient models.
                         If (objSYMENIAModel.svFEModelDataSource.TransientProblem) Then
                             If Not AddDefaultPlot(softwareID, objSYMENIAModel, GeneralDEF.PLOT_INDEX.CONTOUR, "XZ " & SVFlux.SeepVariables.GetVariableDescription("uw0"), "uw0", "y", , , blnMsg) Then Exit Sub
-                            If Not AddDefaultPlot(softwareID, objSYMENIAModel, GeneralDEF.PLOT_INDEX.CONTOUR, "YZ h0", "h0", "x", , , blnMsg) Then Exit Sub
-                            If Not AddDefaultPlot(softwareID, objSYMENIAModel, GeneralDEF.PLOT_INDEX.CONTOUR, "XZ " & SVFlux.SeepVariables.GetVariableDescription("uw0"), "uw0", "y", , , blnMsg) Then Exit Sub
+                            If Not AddDefaultPlot(softwareID, objSYMENIAModel, GeneralDEF.PLOT_INDEX.CONTOUR, "YZ " & SVFlux.SeepVariables.GetVariableDescription("uw0"), "uw0", "x", , , blnMsg) Then Exit Sub
+                            If Not AddDefaultPlot(softwareID, objSYMENIAModel, GeneralDEF.PLOT_INDEX.CONTOUR, "XZ h0", "h0", "y", , , blnMsg) Then Exit Sub
                             If Not AddDefaultPlot(softwareID, objSYMENIAModel, GeneralDEF.PLOT_INDEX.CONTOUR, "YZ h0", "h0", "x", , , blnMsg) Then Exit Sub
                             If Not AddDefaultPlot(softwareID, objSYMENIAModel, GeneralDEF.PLOT_INDEX.CONTOUR, "XZ vwc", "vwc", "y", , , blnMsg) Then Exit Sub
                             If Not AddDefaultPlot(softwareID, objSYMENIAModel, GeneralDEF.PLOT_INDEX.CONTOUR, "YZ vwc", "vwc", "x", , , blnMsg) Then Exit Sub
