@@ -1766,8 +1766,7 @@ Public Class SolidVariables
     End Sub
 
     ''' <summary>
-    ''' Initial total secondary stress. Only s20 differs from the rest: it sets no dimension that
-    ''' IsValid_ForSystem accepts.
+    ''' Initial total secondary stress. s20, the intermediate principal stress, is 3D only.
     ''' </summary>
     Private Shared Sub GenerateVariables_initialtotalsecondarystress()
 
@@ -1861,9 +1860,8 @@ Public Class SolidVariables
         tmpVar.Category = "Secondary Stress"
         tmpVar.Description = "initial total int principle stress"
         tmpVar.Variable_Viewed = "s20"
-        ' Three_D is already False by default, so s20 is rejected for vertical 1D, 2D and 3D like
-        ' sr0.
-        tmpVar.Three_D = False
+        ' The intermediate principal stress exists only in 3D, as for s2, e20 and s2eff0.
+        tmpVar.Three_D = True
 
         tmpVar.Contour = True
         tmpVar.Elevation = True
