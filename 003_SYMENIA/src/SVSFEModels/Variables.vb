@@ -208,7 +208,8 @@ Namespace SVSFEModels
 		''' <summary>
 		''' "Deformed " is prepended only to x, y, z and r. The offset and m-suffixed names have
 		''' fixed texts, and module descriptions are returned unchanged. For x, 3D and PLAN_2D say X
-		''' and other system types say Horizontal. Only 3D calls y the Y Coordinate.
+		''' and other system types say Horizontal. For y, 3D and PLAN_2D say Y and the others say
+		''' Vertical.
 		''' </summary>
 		Private Shared Function GetVariableDescription(softwareID As GlobalSettings.SYMENIA_SOFTWARE, System As GeneralDEF.SYSTEM_TYPE, strVariable As String, Optional theSolidModelSettings As SVSolid.SolidModelSettings = Nothing) As String
 			Dim theDescription As String = ""
@@ -224,7 +225,7 @@ Namespace SVSFEModels
 					GetVariableDescription = theDescription & "Horizontal Coordinate"
 				End If
 			ElseIf strVariable.ToLower() = "y" Then
-				If System = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+				If System = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION OrElse System = GeneralDEF.SYSTEM_TYPE.PLAN_2D Then
 					GetVariableDescription = theDescription & "Y Coordinate"
 				Else
 					GetVariableDescription = theDescription & "Vertical Coordinate"
