@@ -1885,7 +1885,7 @@ Namespace SVSFEModels.ChemFlux
             oneDEF.Variable_Index = 108
             oneDEF.Description = "RZ Gas Diffusion Flux"
             oneDEF.Category = "Contaminant Flow"
-            oneDEF.Variable_Viewed = "gasDiffFluxR,gaaDiffFluxZ"
+            oneDEF.Variable_Viewed = "gasDiffFluxR,gasDiffFluxZ"
             oneDEF.Axisymmetric = True
             oneDEF.Vector = True
             oneDEF.IsGasDiffusionRequired = True
