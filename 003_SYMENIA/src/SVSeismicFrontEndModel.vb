@@ -312,9 +312,8 @@ Public Class SVSeismicFrontEndModel
 				ElseIf lengthPosition > 0 Then
 					updateTitle = updateTitle.Substring(0, lengthPosition + 1 + LengthUnitName.Length) + updateLengthUnit + " " + TimeUnitName + updateTimeUnit
 				Else
-					' When no tag exists, the title's last character is replaced by the two
-					' unit tags.
-					updateTitle = updateTitle.Substring(0, updateTitle.Length - 1) + " " + LengthUnitName + updateLengthUnit + " " + TimeUnitName + updateTimeUnit
+					' When no tag exists, the two unit tags are appended to the title.
+					updateTitle = updateTitle + " " + LengthUnitName + updateLengthUnit + " " + TimeUnitName + updateTimeUnit
 				End If
 			End If
 
