@@ -607,4 +607,62 @@ Public Class MaterialsTests
         Assert.InRange(x.Last(), 87.75 * 0.98, 87.75 * 1.02)
         Assert.Equal(0.0, y.Last(), 3)
     End Sub
+    <Fact>
+    Public Sub AirEntryLinesAndCurveEndsFollowTheSoilsOwnFit()
+        ' The Peltatra AEV line of a Brooks-Corey soil stands at its AEV 10, not at the Burdine fit's 99.
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        soil.SoilSettings_SVFlux.swccMethod = SWCC.SWCC_METHOD.BrooksAndCorey
+        soil.SeepSoilBC.AEV = 10 : soil.SeepSoilB.AEV = 99
+        Dim x As New List(Of Double), y As New List(Of Double), legend As String = "", n1, n2, n3, n4 As Integer
+        Assert.Equal(2, SYMENIAGraphRoutines.Seep_Digi_Perm_Total(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, soil, Permeability.PERM_METHOD.PeltatraAEV_Vertical, SWCC.SWCC_METHOD.BrooksAndCorey,
+                                                                0.00001, False, 0.0000000001, x, y, legend, n1, n2, n3, n4, 100, False, ModelOf().svFEModelDataSource))
+        Assert.Equal({10.0, 10.0}, x)
+        ' Gardner a 0.01, n 2, θs 0.4, θr 0.05: the AEV construction ends on the curve at 10^6 kPa, θ = θr + (θs − θr)/(1 + a·10^12).
+        soil.SoilSettings_SVFlux.swccMethod = SWCC.SWCC_METHOD.Gardner
+        soil.SeepSoilG.ag = 0.01 : soil.SeepSoilG.ng = 2 : soil.SeepSoilG.Residual_VWC = 0.05 : soil.SeepSoilG.AEV = 3
+        SYMENIAGraphRoutines.Seep_Digi_SWCC_Total(soil, SWCC.SWCC_METHOD.AEV_Construction_VWC, x, y, "", 0, 0, 0, 0, 0, 300, False, ModelOf())
+        Assert.Equal(1000000.0, x.Last(), 3)
+        Assert.Equal(0.05 + 0.35 / (1 + 0.01 * 1000000000000.0), y.Last(), 9)
+        ' The two-point equation curve of an imperial model ends at 10^6 kPa = 2.088·10^7 psf.
+        soil.SoilSettings_SVFlux.swccMethod = SWCC.SWCC_METHOD.Peltatra2PointMethod
+        With soil.SeepSoilF2PM
+            .AEV = 100 : .ResidualSat = 0.1 : .ResidualSuction = 10000 : .Write_Option = WRITEOPTION.EQUATION
+        End With
+        SYMENIAGraphRoutines.Seep_Digi_SWCC_Total(soil, SWCC.SWCC_METHOD.Peltatra2PointMethod, x, y, "", 0, 0, 0, 0, 0, 300, False, ModelOf(GeneralDEF.UNIT_TYPE.IMPERIAL))
+        Assert.Equal((20880000.0, 0.0), (x.Last(), y.Last()))
+    End Sub
+
+    <Fact>
+    Public Sub VoidRatioCurveTakesNPtsStepsFromItsLowerStressLimit()
+        ' e = 2·σ^-0.01 stays above 0.2 from 0.001 to 10^7 kPa: 100 steps give 101 points.
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        soil.SoilSettings_SD_Power_Function = New SVSolid.SOIL_SD_Power_Equation With {.Ap = 2, .Bp = -0.01, .Lim_p = 0.001}
+        Dim x As New List(Of Double), y As New List(Of Double)
+        Assert.Equal(101, SYMENIAGraphRoutines.Digi_VoidRatio(GeneralDEF.UNIT_TYPE.METRIC, soil, SVSolid.MODEL_THEORY.POWER_FUNCTION, 100, x, y))
+        Assert.Equal((0.001, 10000000.0), (x.First(), x.Last()))
+    End Sub
+
+    <Fact>
+    Public Sub LabUnfrozenWaterContentCurveKeepsItsLastLabPoint()
+        ' A results file whose temperatures run from -10 to 5 °C.
+        Dim dat As String = IO.Path.Combine(IO.Path.GetTempPath(), "sfcc_" & Guid.NewGuid().ToString("N") & ".dat")
+        IO.File.WriteAllLines(dat, {"TITLE = ""frost""", "VARIABLES = ""x"" ""y"" ""te""", "ZONE T=""Region 1"", N=3, E=1, ZONETYPE=FETRIANGLE, DATAPACKING=POINT", "0 0 -10", "1 0 5", "0 1 0", "1 2 3"})
+        Dim model As Model.LanroRenModel = ModelOf()
+        model.svFEModelDataSource.ExternalUserEntities1 = New SYMENIAEntities.EntityCollection
+        Assert.True(New SVSBEMesh.BEMeshDataFileLoader(model).ReadDataFile(model.svFEModelDataSource, dat, New List(Of String), False))
+        model.svBEModelDataSource.CurrentMacroLayerName = SVSCAD.CADMacroLayers.MACRO_LAYER_TYPE.BE_DATA
+        model.svBEModelDataSource.CurrentState(0) = 1
+        ' Lab unfrozen saturation 0.1 at -5 °C up to 1 at 0 °C, of a VWC of 0.4.
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        soil.SoilSettings_SVHeat = New SVHeat.SOIL_SVHEAT(0.4)
+        soil.SoilSettings_SVHeat.SoilSFCCProperties.SFCCMethod = SVHeat.SFCC_METHOD.LaboratoryData
+        soil.SoilData.USATUserTemp = New List(Of Double) From {-5, -2, 0}
+        soil.SoilData.USATWater_Content = New List(Of Double) From {0.1, 0.5, 1}
+        Dim x As New List(Of Double), y As New List(Of Double), legend As String = "", n1, n2, n3 As Integer
+        Assert.True(SYMENIAGraphRoutines.Heat_SFCC_curve(soil, model, x, y, 100, legend, n1, n2, n3, 9.81))
+        Assert.Equal(100, x.Count)
+        Assert.Equal(0.4, y(x.IndexOf(0.0)), 9)
+        Assert.Equal((5.0, 0.4), (x.Last(), y.Last()))
+    End Sub
+
 End Class

@@ -106,4 +106,19 @@ Public Class SeismicTests
         Assert.Equal({1.0, -1.0}, {load.LoadList(0), load.LoadList(4)}.Select(Function(v) Math.Round(v, 9)))
     End Sub
 
+    <Fact>
+    Public Sub RenderedResultTitleWithoutUnitTagsKeepsItsLastCharacter()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "SeismicTests_" & Guid.NewGuid().ToString("N"))
+        Dim model As Model.LanroRenModel = NewModel(dir)
+        Assert.True(SYMENIAOutputSettings.Add_AcuMeshDAT(model.svFEModelDataSource))
+        Dim dat As String = Path.Combine(dir, "output", SYMENIAOutputSettings.GetAcumeshDATPlotTitle(model.svFEModelDataSource) & ".dat")
+        Directory.CreateDirectory(Path.GetDirectoryName(dat))
+        File.WriteAllLines(dat, {"TITLE=""Quake""", "VARIABLES=""Xm"",""Ym"",""Ux"",""Uy""", "ZONE T=""Clay"", N=3, E=1, ZONETYPE=FETRIANGLE, DATAPACKING=POINT, SOLUTIONTIME=0",
+                                 "0 0 0 0", "10 0 0 0", "10 5 3 4", "1 2 3"})
+        Assert.True(New SVSeismicFrontEndModel().SeismicAcuMeshRender(model, dir))
+        Dim back As New CalroTec.Importers.ImportAcuMeshDATFile(0)
+        back.Read(dat, Nothing, Nothing)
+        Assert.Equal("Quake lengthunit:m timeunit:" & model.svFEModelDataSource.GlobalModelSettings.UnitS.time, back.Title)
+    End Sub
+
 End Class
