@@ -661,6 +661,7 @@ Public Class MaterialsTests
         Dim x As New List(Of Double), y As New List(Of Double), legend As String = "", n1, n2, n3 As Integer
         Assert.True(SYMENIAGraphRoutines.Heat_SFCC_curve(soil, model, x, y, 100, legend, n1, n2, n3, 9.81))
         Assert.Equal(100, x.Count)
+        Assert.Contains(0.0, x)
         Assert.Equal(0.4, y(x.IndexOf(0.0)), 9)
         Assert.Equal((5.0, 0.4), (x.Last(), y.Last()))
     End Sub
