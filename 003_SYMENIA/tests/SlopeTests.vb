@@ -291,4 +291,78 @@ Public Class SlopeTests
         Assert.Equal({12.0, 4.0, 20.0, 4.0}, line.Skip(line.Count - 4))
     End Sub
 
+    <Fact>
+    Public Sub ResultSummary3D_TangentPlaneIsTheLowestPointAndProjectedAreaIsSquared()
+        Dim ds = NewSlopeModel().svFEModelDataSource
+        ds.slpSlope3D = New SYMENIA.SVSFEModels.EvneRa.S3D.Model.Slope3D()
+        Dim mass As New SYMENIA.SVSFEModels.EvneRa.S3D.Model.SlidingMass3D With {.MFFoS = New Slope_DEF.MF_FoS With {.ValidFoS = True},
+            .AxisPoint = New SIMPLE_3D_POINT_D(0, 0, 100), .Ellipzoid = New Slope_DEF.Ellipsoid With {.z0 = 100, .rx = 10, .ry = 15, .rz = 5}}
+        Dim be As New SYMENIA.EvneRa.BackEnd.SYMENIASlopeBackEndDataSource With {.unitLength = "m"}
+        Dim items, values, units As List(Of String)
+
+        SYMENIA.EvneRa.BackEnd.GeneralCode.GetResultSummary(ds, be, Nothing, mass, items, values, units)
+
+        Assert.Equal(" 95.000", values(items.IndexOf("Tangent Plane Elevation")))
+        Assert.Equal("m^2", units(items.IndexOf("Projected Failure Surface Area")))
+    End Sub
+
+    <Fact>
+    Public Sub SarmaNonVerticalSlice_LeftShearArrowSitsWhereTheLeftNormalArrowEnds()
+        ' slice 0..6 with vertical sides 0..10: the arrows stand a fifteenth of the width off the side
+        Dim slice As New SYMENIA.SVSFEModels.EvneRa.S2D.Model.Slice2D With {.topleftGroundY = 10,
+            .Sarma_Slice = New SYMENIA.SVSFEModels.EvneRa.S2D.Model.NV_Slice With {.topRightXi_1 = 6, .bottomRightXi_1 = 6}}
+        Dim normal, shear As Slope_DEF.LINE_2D
+        SYMENIA.EvneRa.BackEnd.GeneralCode.GetSliceLeftNormalLine(slice, Constant.SLOPE_DIRECTION.Left_To_Right, normal)
+        SYMENIA.EvneRa.BackEnd.GeneralCode.GetSliceLeftShearLine(slice, Constant.SLOPE_DIRECTION.Left_To_Right, shear)
+        Assert.Equal(-0.4, normal.pe.X, 6)
+        Assert.Equal(-0.4, shear.pe.X, 6)
+    End Sub
+
+    <Fact>
+    Public Sub TensionCrack_KeepsACrossingOfTheGroundOnAnAxis()
+        ' the bank lies under the ground at y = 0; the crack line (5,2)-(5,-3) enters it at (5,0)
+        Dim ds = NewSlopeModel().svFEModelDataSource
+        Dim outline As New OneRegionPolygon(ds)
+        For Each xy In {(0.0, -10.0), (20.0, -10.0), (20.0, 0.0), (0.0, 0.0)}
+            outline.AppendPoint(ds, xy.Item1, xy.Item2)
+        Next
+        DirectCast(ds.RegionInfoList(0), OneRegion).PolygonList(0) = outline
+        ds.EdgeList = New List(Of GeneralDEF.Edge) From {New GeneralDEF.Edge With {.Point1 = New SIMPLE_2D_POINT_D(0, 0), .Point2 = New SIMPLE_2D_POINT_D(20, 0)}}
+        ds.GroundSurfaceEdgeList = New List(Of Integer) From {1}
+        Dim crack As New Slope_DEF.TensionCrack
+        crack.AddOneLine(ds, 2, New Double(,) {{5, 5}, {2, -3}}, 0)
+        Assert.Equal("(5,0) (5,-3)", String.Join(" ", crack.pVertex.Select(Function(p) $"({p.X},{p.Y})")))
+    End Sub
+
+    <Fact>
+    Public Sub TotalSelectedMethods_CountsSafeAndSarmaNonVertical()
+        Dim settings As New AnalysisSettings ' Spencer is selected by default
+        settings.blnAnalysisMethodSelected(Constant.METHOD_INDEX.SAFE) = True
+        Assert.Equal(2, settings.TotalSelectedMethods())
+        settings.blnAnalysisMethodSelected(Constant.METHOD_INDEX.Sarma_NV) = True
+        Assert.Equal(3, settings.TotalSelectedMethods())
+    End Sub
+
+    <Fact>
+    Public Sub BartonBandisDefault_GivesTheSameStrengthInEitherUnitSystem()
+        ' 100 kPa is 2088.54 psf; the default joint gives 100 tan(60) = 173.2 kPa
+        For Each u In {(GeneralDEF.UNIT_TYPE.METRIC, 1.0), (GeneralDEF.UNIT_TYPE.IMPERIAL, 20.8854)}
+            Dim soil As New OneSoil(Guid.NewGuid()) With {.MaterialStrengthIndex = Constant.MATERIAL_STRENGTH_INDEX.Barton_Bandis, .aSlopeSoil = New Slope_Soil}
+            MaterialStrength.InitializeMaterial(soil, u.Item1)
+            Assert.Equal(173.2, MaterialStrengthHelper.BartinBandisFormula(soil.aSlopeSoil.MaterialStrength.BartonBandis, 100 * u.Item2) / u.Item2, 1)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub PowerCurve1_TakesRuAsARandomVariableLikePowerCurve2()
+        Dim software = SYMENIA.GlobalSettings.SoftwareID
+        SYMENIA.GlobalSettings.SoftwareID = SYMENIA.GlobalSettings.SYMENIA_SOFTWARE.EVNERA
+        Try
+            Dim soil As New OneSoil(Guid.NewGuid()) With {.MaterialStrengthIndex = Constant.MATERIAL_STRENGTH_INDEX.Power_Curve_1, .ProbStatData = New GeneralDEF.PROB_STAT_DATA}
+            Assert.True(Constant.Valid_Random_Variables(soil, Constant.PROBABILITY_INDEX.Ru, 1))
+        Finally
+            SYMENIA.GlobalSettings.SoftwareID = software
+        End Try
+    End Sub
+
 End Class

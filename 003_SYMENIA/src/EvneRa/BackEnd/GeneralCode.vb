@@ -727,7 +727,7 @@ Public Module GeneralCode
         Dim ylt As Double = aSlice.topleftGroundY
         ' ps.Y is worked out before ps.X, because ps.X leans the line along the left side angle
         ' using the vertical offset.
-        aLine2D.pe.X = xl - (xr - xl) / 12
+        aLine2D.pe.X = xl - (xr - xl) / 15
         If slopeDirection = SVSFEModels.EvneRa.Common.Constant.SLOPE_DIRECTION.Right_To_Left Then
             aLine2D.pe.Y = (ylb + ylt) / 2 - (ylt - ylb) / 100
             aLine2D.ps.Y = ylb + (ylt - ylb) / 50
@@ -1690,7 +1690,7 @@ Public Module GeneralCode
                 ' Projected area is the active column count times one column's plan size; for
                 ' example, 120 columns of 0.5 by 0.5 give 30.
                 valueList.Add(String.Format("{0:G3}", mass3D.ActiveColumns.Count * svFEDataSource.slpSlope3D.dx * svFEDataSource.slpSlope3D.dy))
-                unitList.Add(unitLength)
+                unitList.Add(unitLength & "^2")
 
                 ' An undefined centroid hides this row.
                 If Not Double.IsNaN(mass3D.Centroid.X) AndAlso Not Double.IsNaN(mass3D.Centroid.Y) Then
@@ -1751,7 +1751,7 @@ Public Module GeneralCode
                     unitList.Add(unitLength)
 
                     itemList.Add("Tangent Plane Elevation")
-                    valueList.Add(" " & String.Format("{0:F3}", mass3D.Ellipzoid.z0 - mass3D.Ellipzoid.rx))
+                    valueList.Add(" " & String.Format("{0:F3}", mass3D.Ellipzoid.z0 - mass3D.Ellipzoid.rz))
                     unitList.Add(unitLength)
                 End If
 

@@ -345,9 +345,8 @@ Namespace SVSFEModels.EvneRa.Common
 
         Public Function TotalSelectedMethods() As Integer
             Dim tempNumber As Integer = 0
-            ' The last three entries are not counted in this loop. Optimize is counted separately
-            ' below.
-            For i As Integer = 0 To Constant.TotalMethodNumber - 3 Step 1
+            ' Every method entry is counted in this loop. Optimize is counted separately below.
+            For i As Integer = 0 To Constant.TotalMethodNumber - 1 Step 1
                 If Me.blnAnalysisMethodSelected(i) Then
                     tempNumber += 1
                 End If
@@ -368,8 +367,7 @@ Namespace SVSFEModels.EvneRa.Common
             Dim iIndex As Integer
             Dim vIndex As Integer
 
-            ' Unlike TotalSelectedMethods, this scans the whole array, including the last three
-            ' entries.
+            ' Like TotalSelectedMethods, this scans the whole array, Optimize included.
             For iIndex = 0 To Constant.TotalMethodNumber Step 1
                 If Me.blnAnalysisMethodSelected(iIndex) Then
                     If methodIndex = iIndex Then

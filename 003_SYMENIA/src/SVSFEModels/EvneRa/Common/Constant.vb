@@ -1331,11 +1331,11 @@ Public Class Constant
                       varIndex = PROBABILITY_INDEX.FU_phi OrElse
                    varIndex = PROBABILITY_INDEX.Ru Then _
                    Return Valid_Random_Variables_For_Each_Case(aSoil, varIndex, theCase)
-            ' Power_Curve_1 lists no Ru, unlike Power_Curve_2, so Ru is rejected for this model.
             Case MATERIAL_STRENGTH_INDEX.Power_Curve_1
                 If varIndex = PROBABILITY_INDEX.PC1_a OrElse
                    varIndex = PROBABILITY_INDEX.PC1_b OrElse
-                   varIndex = PROBABILITY_INDEX.PC1_c Then _
+                   varIndex = PROBABILITY_INDEX.PC1_c OrElse
+                   varIndex = PROBABILITY_INDEX.Ru Then _
                    Return Valid_Random_Variables_For_Each_Case(aSoil, varIndex, theCase)
             Case MATERIAL_STRENGTH_INDEX.Power_Curve_2
                 If varIndex = PROBABILITY_INDEX.PC2_a OrElse

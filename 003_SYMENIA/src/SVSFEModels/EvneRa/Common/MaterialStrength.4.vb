@@ -639,7 +639,7 @@ Namespace SVSFEModels.EvneRa.Common
                 If unitType = GeneralDEF.UNIT_TYPE.METRIC Then
                     JCS = 100000.0
                 Else
-                    JCS = 2088.54
+                    JCS = 2088540.0
                 End If
             End Sub
         End Structure

@@ -412,9 +412,8 @@ Partial Public Class Slope_DEF
                 '1 node inside and 1 outside line
                 If Not afPoint AndAlso bfPoint Then
                     interesectionPoint = SYMENIAUtilities.Geometry.LinePolygonIntersection_EvneRa(svDataSource, aPoint, bPoint, afPoint, bfPoint)
-                    ' A returned point with X or Y equal to zero is not added, so an intersection
-                    ' lying on either axis is dropped.
-                    If interesectionPoint.X <> 0 AndAlso interesectionPoint.Y <> 0 Then PostPoints.Add(interesectionPoint)
+                    ' A returned (0,0) means no crossing and is not added.
+                    If interesectionPoint.X <> 0 OrElse interesectionPoint.Y <> 0 Then PostPoints.Add(interesectionPoint)
                     PostPoints.Add(bPoint)
                     '2 nodes inside a region
                 ElseIf afPoint AndAlso bfPoint Then
@@ -430,7 +429,7 @@ Partial Public Class Slope_DEF
                         PostPoints.Add(aPoint)
                     End If
                     interesectionPoint = SYMENIAUtilities.Geometry.LinePolygonIntersection_EvneRa(svDataSource, aPoint, bPoint, afPoint, bfPoint)
-                    If interesectionPoint.X <> 0 AndAlso interesectionPoint.Y <> 0 Then PostPoints.Add(interesectionPoint)
+                    If interesectionPoint.X <> 0 OrElse interesectionPoint.Y <> 0 Then PostPoints.Add(interesectionPoint)
                 ElseIf Not afPoint AndAlso Not bfPoint Then
                     'check if intersected with non marterial line
                     For regionKey = 0 To svDataSource.GroundSurfaceEdgeList.Count - 1
