@@ -109,9 +109,10 @@ zipArch = New ZipArchive(solrotorParentStream, ZipArchiveMode.Read, True)
                     ' Zip entry names are matched case-sensitively, so both extension spellings
                     ' are tried.
                     If svaEntry Is Nothing Then svaEntry = zipArch.GetEntry($"{child.Name}.sva")
-                    Dim solrotorStream As Stream = If(svaEntry Is Nothing, File.OpenRead($"{child.Name}/{child.Name}.SVA"), svaEntry.Open())
+                    Dim childSva As String = Path.Combine(child.FullName, $"{child.Name}.SVA")
+                    Dim solrotorStream As Stream = If(svaEntry Is Nothing, File.OpenRead(childSva), svaEntry.Open())
                     Dim res = New Model.LanroRenModel
-                    res.Read("", solrotorStream)
+                    res.Read(childSva, solrotorStream)
                     ' Children whose model has no critical masses are skipped and get no CSV
                     ' entry. If(…, True) treats a null anywhere in the chain as empty.
                     If If(res?.svBEModelDataSource?.svBESlopeDataSource?.CriticalMass3DList.IsNullOrEmpty(), True) Then
@@ -180,9 +181,9 @@ sw As New StreamWriter(entryStream)
                     Dim trialSlipReader As New TrialSlipReader(trialsStream)
                     ' A trials file that fails to read is skipped without creating an entry.
                     If Not trialSlipReader.Read() Then Continue For
-                    ' Matching is by substring, so the first result whose file name contains the
-                    ' child name is used. If none matches, an exception is thrown.
-                    Dim solrotorEntity = resultEnts.First(Function(e) e.SliceFileName.Contains(child.Name))
+                    ' The result whose slice file name is the child name is used. If none matches,
+                    ' an exception is thrown.
+                    Dim solrotorEntity = resultEnts.First(Function(e) e.SliceFileName = child.Name)
                     Using entryStream As Stream = outZip.CreateEntry($"{child.Name}-trials.csv", CompressionLevel.Fastest).Open(),
                         sw As New StreamWriter(entryStream)
                         ' The index keeps counting across all 3D and 2D groups, so it is unique
