@@ -94,5 +94,18 @@ namespace CytaDex.Tests
             Assert.Equal(new[] { 0, 1, 2, 3, 4, 5 }, a.Inds);
             Assert.Equal(6, a.Points.Count);
         }
+
+        [Fact]
+        public void RotationsTakeDegreesClockwiseAsVector2dRotate()
+        {
+            // (1,0) turned -90 degrees about the origin, as the callers back-rotate by -RotationAngle
+            Vec2 p = new Vec2(1, 0).GetRotated(new Vec2(0, 0), -90);
+            Assert.Equal(0, p.X, 12);
+            Assert.Equal(1, p.Y, 12);
+            Vec3 q = new Vec3(3, 2, 7).GetRotatedZ(new Vec2(2, 2), -90);
+            Assert.Equal(2, q.X, 12);
+            Assert.Equal(3, q.Y, 12);
+            Assert.Equal(7, q.Z);
+        }
     }
 }

@@ -42,15 +42,15 @@ namespace SYMENIA.CalroTec.Geometry
 		}
 
 		/// <summary>
-		/// Rotated about origin by angle (radians, counter-clockwise).
+		/// Rotated about origin by angle (degrees, clockwise), as Vector2d.Rotate.
 		/// </summary>
 		public Vec2 GetRotated(Vec2 origin, double angle)
 		{
-			double c = Math.Cos(angle);
-			double s = Math.Sin(angle);
+			double c = Math.Cos(angle * Math.PI / 180.0);
+			double s = Math.Sin(angle * Math.PI / 180.0);
 			double dx = X - origin.X;
 			double dy = Y - origin.Y;
-			return new Vec2(origin.X + dx * c - dy * s, origin.Y + dx * s + dy * c);
+			return new Vec2(origin.X + dx * c + dy * s, origin.Y - dx * s + dy * c);
 		}
 
 		public double DistanceTo(ref Vec2 other)

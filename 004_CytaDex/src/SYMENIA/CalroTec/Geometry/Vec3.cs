@@ -88,16 +88,16 @@ namespace SYMENIA.CalroTec.Geometry
 		}
 
 		/// <summary>
-		/// Rotates the point about the vertical axis through origin by angle (radians, counter-clockwise
-		/// seen from above); Z is kept.
+		/// Rotates the point about the vertical axis through origin by angle (degrees, clockwise seen
+		/// from above, as Vector2d.Rotate); Z is kept.
 		/// </summary>
 		public Vec3 GetRotatedZ(Vec2 origin, double angle)
 		{
-			double c = Math.Cos(angle);
-			double s = Math.Sin(angle);
+			double c = Math.Cos(angle * Math.PI / 180.0);
+			double s = Math.Sin(angle * Math.PI / 180.0);
 			double dx = X - origin.X;
 			double dy = Y - origin.Y;
-			return new Vec3(origin.X + dx * c - dy * s, origin.Y + dx * s + dy * c, Z);
+			return new Vec3(origin.X + dx * c + dy * s, origin.Y - dx * s + dy * c, Z);
 		}
 
 		/// <summary>
