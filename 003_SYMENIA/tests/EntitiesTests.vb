@@ -312,4 +312,19 @@ Public Class EntitiesTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub MaterialMesh_PointInsideAClosedBoxIsInside()
+        ' box 0..1 x 0..1 x 2..5, twelve triangles
+        Dim pts As New Polygon3d
+        For Each z In {2.0, 5.0}
+            pts.AddRange({New Vector3d(0, 0, z), New Vector3d(1, 0, z), New Vector3d(1, 1, z), New Vector3d(0, 1, z)})
+        Next
+        Dim box As New MaterialMesh(5)
+        box.GetMeshFromGeometryNode(New GeometryNode(1, "box", pts, New List(Of Integer) From {
+            0, 2, 1, 0, 3, 2, 4, 5, 6, 4, 6, 7, 0, 1, 5, 0, 5, 4, 1, 2, 6, 1, 6, 5, 2, 3, 7, 2, 7, 6, 3, 0, 4, 3, 4, 7}))
+        Assert.True(box.PointInside(0.3, 0.4, 3))
+        Assert.False(box.PointInside(0.3, 0.4, 1))
+        Assert.False(box.PointInside(0.3, 0.4, 6))
+    End Sub
+
 End Class

@@ -233,4 +233,13 @@ Public Class SolrotorTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub PolygonLimits2D_MainRotationIsTheUnrotatedPlane()
+        ' 2D, three rotations (-6, 0, +6 degrees): the main one is the middle; the plane at the origin strikes along x
+        Dim ent As New SlipPlane(1, New Plane3d(New Vector3d(0, 0, 0), New Vector3d(0, 1, 0))) With {.SlopeLimitMode = SlipPlane.SlopeLimitsModes.Polygon, .NumRotationAngles = 3}
+        ent.PolygonLimits = New Polygon2d(New Double(,) {{-10, 30, 30, -10}, {-1, -1, 1, 1}})
+        Assert.Equal({10.0, 30.0}, {Math.Round(ent.LimitsForMainRotation.LeftWidth, 6), Math.Round(ent.LimitsForMainRotation.RightWidth, 6)})
+        Assert.Equal(1.65, New EntryExit().EffectiveGap(ent, False), 6)
+    End Sub
+
 End Class

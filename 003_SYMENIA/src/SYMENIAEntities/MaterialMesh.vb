@@ -129,9 +129,10 @@ Namespace SYMENIAEntities
                 End If
             End If
 
-            ' Each crossing at or below z flips the state, with a 1 mm tolerance, and the first
-            ' crossing above z ends the walk. For example, crossings 10 then 20 with z = 15: 10
-            ' flips the state to inside, then 20 returns True.
+            ' The crossings are walked lowest first. Each crossing at or below z flips the state,
+            ' with a 1 mm tolerance, and the first crossing above z ends the walk. For example,
+            ' crossings 10 then 20 with z = 15: 10 flips the state to inside, then 20 returns True.
+            list.Reverse()
             For Each linez As Double In list
                 If linez <= z + 0.001 Then
                     inside = Not inside

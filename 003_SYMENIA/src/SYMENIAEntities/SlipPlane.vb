@@ -295,7 +295,7 @@ Public Class SlipPlane
             Else
                 ' Automatic orientation leaves one entry, hence index 0. Otherwise the middle
                 ' index is used, e.g. 5 angles -> 2, which is the 0° rotation.
-                Dim rotInd As Integer = If(_automaticOrientation, 0, NumRotationAngles \ 2)
+                Dim rotInd As Integer = If(EffectiveAutomaticOrientation, 0, NumRotationAngles \ 2)
                 Return _limitsFromPoly(rotInd)
             End If
         End Get
