@@ -365,4 +365,17 @@ Public Class SlopeTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub NodeValueFromDat3D_JustOutsideTheMeshRetriesAtTheWideTolerance()
+        ' one tetrahedron with value x; the model box is 10 wide, so the wide tolerance is 0.1
+        Dim ds = NewSlopeModel().svFEModelDataSource
+        ds.BoundingBox = New BoundingBox3d(0, 10, 0, 10, 0, 10)
+        Using cache As New CytaDex.TetrahedronLerpCache(0, 10, 0, 10, 0, 10)
+            cache.AddTetrahedron(0, 0, 0, 0, 10, 0, 0, 10, 0, 10, 0, 0, 0, 0, 10, 0, 1)
+            Dim value As Double
+            Assert.True(SlopeUtils.Get_NodeValueFromDAT_3D(ds, ds.InitialCondition(IC_VARIABLE_TYPE.EvneRa_PWP), cache, 3, 3, -0.05, value))
+            Assert.Equal(3.0, value, 6)
+        End Using
+    End Sub
+
 End Class

@@ -1896,9 +1896,9 @@ Public Module SlopeUtils
         If cache IsNot Nothing Then value = cache.GetValueAtPoint(x, y, z, 0.001, closestDistance)
 
         wideTolerance = minModelDelta * 0.01
-        ' The wider retry runs only when the nearest element lies within the wide tolerance. When
-        ' it lies farther, the function returns True with value still NaN.
-        If Double.IsNaN(value) AndAlso closestDistance < wideTolerance Then
+        ' Retries at the wide tolerance when 0.001 finds nothing. Throws when blnMsg is True;
+        ' otherwise returns False.
+        If Double.IsNaN(value) Then
             If cache IsNot Nothing Then value = cache.GetValueAtPoint(x, y, z, wideTolerance, closestDistance)
             If Double.IsNaN(value) Then
                 If blnMsg = True Then
