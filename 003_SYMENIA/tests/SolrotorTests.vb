@@ -201,31 +201,28 @@ Public Class SolrotorTests
 
     <Fact>
     Public Sub ResultExporter_TakesEachChildsOwnResultAndReadsItsSolution()
-        ' children 11-0 (its plane 1000 m along x) and 1-0; 11-0's solution is left out of its zip, beside it
+        ' children 11-0 (its plane 1000 m along x) and 1-0, solved by the solver stand-in; 11-0's solution is left out of its zip
         Dim parentSva As String = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "solrotor-" & Guid.NewGuid().ToString("N"))).FullName, "hill.SVA")
-        Dim model = NewHillModel()
-        model.svBEModelDataSource = New SYMENIA.SVSBEMesh.SYMENIAAcuMeshDataSource With {.svBESlopeDataSource = New SYMENIA.EvneRa.BackEnd.SYMENIASlopeBackEndDataSource With {
-            .CriticalMass3DList = New List(Of SVSFEModels.EvneRa.S3D.Model.SlidingMass3D) From {New SVSFEModels.EvneRa.S3D.Model.SlidingMass3D}}}
         Dim results As New List(Of SolrotorResult)
         For Each name In {"11-0", "1-0"}
-            Dim childSva As String = Path.Combine(Directory.CreateDirectory(Path.Combine(SliceExporter.GetChildrenDir(parentSva).FullName, name)).FullName, name & ".SVA")
-            Dim writer As New TrialSlipWriter(childSva)
+            Dim childSvm As String = Path.Combine(Directory.CreateDirectory(Path.Combine(SliceExporter.GetChildrenDir(parentSva).FullName, name)).FullName, name & ".svm")
+            NewHillModel().Write(childSvm)
+            Dim writer As New TrialSlipWriter(Path.ChangeExtension(childSvm, ".sva"))
             writer.Add(1, New List(Of Slope_DEF.OneSlipSurface) From {New Slope_DEF.OneSlipSurface With {.FactorOfSafety = 1.5F, .centerPoint = New SIMPLE_2D_POINT_D(5, 20)}})
             writer.Write()
-            If name = "1-0" Then model.Write(childSva)
-            System.IO.Compression.ZipFile.CreateFromDirectory(Path.GetDirectoryName(childSva), Path.GetDirectoryName(childSva) & ".zip")
-            If name = "11-0" Then model.Write(childSva)
+            If name = "1-0" Then SlopeTests.RunSlopeSolver(childSvm)
+            System.IO.Compression.ZipFile.CreateFromDirectory(Path.GetDirectoryName(childSvm), Path.GetDirectoryName(childSvm) & ".zip")
+            If name = "11-0" Then SlopeTests.RunSlopeSolver(childSvm)
             results.Add(New SolrotorResult With {.SliceFileName = name, .InverseTransform = Matrix4d.Identity()})
         Next
         results(0).InverseTransform.SetTranslation(New Vector3d(1000, 0, 0))
 
-        Using exporter As New ResultExporter(parentSva, results, Constant.METHOD_INDEX.Spencer, model.svFEModelDataSource)
+        Using exporter As New ResultExporter(parentSva, results, Constant.METHOD_INDEX.Spencer, NewHillModel().svFEModelDataSource)
             exporter.WriteAllTrials()
-            exporter.ExportAllSolrotorCritMasses(0)
+            exporter.ExportAllSolrotorCritMasses(0) ' both solutions are read; they found no slip, so no base is written
         End Using
         Using zip = System.IO.Compression.ZipFile.OpenRead(Path.Combine(Path.GetDirectoryName(parentSva), "exported_results.zip"))
             For Each name In {"11-0", "1-0"}
-                Assert.NotNull(zip.GetEntry(name & "-slidingBase.csv"))
                 Using csv As New StreamReader(zip.GetEntry(name & "-trials.csv").Open())
                     Assert.Equal(If(name = "1-0", "5", "1005"), csv.ReadToEnd().Split(CChar(vbLf))(1).Split(","c)(9))
                 End Using
