@@ -199,4 +199,44 @@ Public Class SolrotorTests
         Assert.InRange(watch.Elapsed.TotalSeconds, 0, 10)
     End Sub
 
+    <Fact>
+    Public Sub ResultExporter_TakesEachChildsOwnResultAndReadsItsSolution()
+        ' children 11-0 (its plane 1000 m along x) and 1-0, solved by the solver stand-in; 11-0's solution is left out of its zip
+        Dim parentSva As String = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "solrotor-" & Guid.NewGuid().ToString("N"))).FullName, "hill.SVA")
+        Dim results As New List(Of SolrotorResult)
+        For Each name In {"11-0", "1-0"}
+            Dim childSvm As String = Path.Combine(Directory.CreateDirectory(Path.Combine(SliceExporter.GetChildrenDir(parentSva).FullName, name)).FullName, name & ".svm")
+            NewHillModel().Write(childSvm)
+            Dim writer As New TrialSlipWriter(Path.ChangeExtension(childSvm, ".sva"))
+            writer.Add(1, New List(Of Slope_DEF.OneSlipSurface) From {New Slope_DEF.OneSlipSurface With {.FactorOfSafety = 1.5F, .centerPoint = New SIMPLE_2D_POINT_D(5, 20)}})
+            writer.Write()
+            If name = "1-0" Then SlopeTests.RunSlopeSolver(childSvm)
+            System.IO.Compression.ZipFile.CreateFromDirectory(Path.GetDirectoryName(childSvm), Path.GetDirectoryName(childSvm) & ".zip")
+            If name = "11-0" Then SlopeTests.RunSlopeSolver(childSvm)
+            results.Add(New SolrotorResult With {.SliceFileName = name, .InverseTransform = Matrix4d.Identity()})
+        Next
+        results(0).InverseTransform.SetTranslation(New Vector3d(1000, 0, 0))
+
+        Using exporter As New ResultExporter(parentSva, results, Constant.METHOD_INDEX.Spencer, NewHillModel().svFEModelDataSource)
+            exporter.WriteAllTrials()
+            exporter.ExportAllSolrotorCritMasses(0) ' both solutions are read; they found no slip, so no base is written
+        End Using
+        Using zip = System.IO.Compression.ZipFile.OpenRead(Path.Combine(Path.GetDirectoryName(parentSva), "exported_results.zip"))
+            For Each name In {"11-0", "1-0"}
+                Using csv As New StreamReader(zip.GetEntry(name & "-trials.csv").Open())
+                    Assert.Equal(If(name = "1-0", "5", "1005"), csv.ReadToEnd().Split(CChar(vbLf))(1).Split(","c)(9))
+                End Using
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PolygonLimits2D_MainRotationIsTheUnrotatedPlane()
+        ' 2D, three rotations (-6, 0, +6 degrees): the main one is the middle; the plane at the origin strikes along x
+        Dim ent As New SlipPlane(1, New Plane3d(New Vector3d(0, 0, 0), New Vector3d(0, 1, 0))) With {.SlopeLimitMode = SlipPlane.SlopeLimitsModes.Polygon, .NumRotationAngles = 3}
+        ent.PolygonLimits = New Polygon2d(New Double(,) {{-10, 30, 30, -10}, {-1, -1, 1, 1}})
+        Assert.Equal({10.0, 30.0}, {Math.Round(ent.LimitsForMainRotation.LeftWidth, 6), Math.Round(ent.LimitsForMainRotation.RightWidth, 6)})
+        Assert.Equal(1.65, New EntryExit().EffectiveGap(ent, False), 6)
+    End Sub
+
 End Class
