@@ -103,7 +103,7 @@ Partial Public Class SQLprovider
                   ",afb = " & SYMENIAUtilities.Miscelllaneous.ConvertDoubleToString(aSoil.SeepSoilFB.afb) &
                   ",nfb = " & SYMENIAUtilities.Miscelllaneous.ConvertDoubleToString(aSoil.SeepSoilFB.nfb) &
                   ",mfb = " & SYMENIAUtilities.Miscelllaneous.ConvertDoubleToString(aSoil.SeepSoilFB.mfb) &
-                  ",jfb = " & SYMENIAUtilities.Miscelllaneous.ConvertDoubleToString(aSoil.SeepSoilFB.afb) &
+                  ",jfb = " & SYMENIAUtilities.Miscelllaneous.ConvertDoubleToString(aSoil.SeepSoilFB.jfb) &
                   ",kfb = " & SYMENIAUtilities.Miscelllaneous.ConvertDoubleToString(aSoil.SeepSoilFB.kfb) &
                   ",lfb = " & SYMENIAUtilities.Miscelllaneous.ConvertDoubleToString(aSoil.SeepSoilFB.lfb) & ","
         End If
@@ -304,7 +304,7 @@ Partial Public Class SQLprovider
                         ",afb = " & SYMENIAUtilities.Miscelllaneous.ConvertDoubleToString(FB.afb) &
                         ",nfb = " & SYMENIAUtilities.Miscelllaneous.ConvertDoubleToString(FB.nfb) &
                         ",mfb = " & SYMENIAUtilities.Miscelllaneous.ConvertDoubleToString(FB.mfb) &
-                        ",jfb = " & SYMENIAUtilities.Miscelllaneous.ConvertDoubleToString(FB.afb) &
+                        ",jfb = " & SYMENIAUtilities.Miscelllaneous.ConvertDoubleToString(FB.jfb) &
                         ",kfb = " & SYMENIAUtilities.Miscelllaneous.ConvertDoubleToString(FB.kfb) &
                         ",lfb = " & SYMENIAUtilities.Miscelllaneous.ConvertDoubleToString(FB.lfb) &
                     " WHERE" & " SoilGUID=" & SYMENIAUtilities.Miscelllaneous.ConvertGUIDToSql(sGUID, isSVCloud) & ";"

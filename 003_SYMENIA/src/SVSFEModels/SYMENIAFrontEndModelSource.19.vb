@@ -349,7 +349,7 @@ Partial Public Class SYMENIAFrontEndModelSource
             If Not aSoil.SeepSaturatedK.IsHazensksatValid Then aSoil.SeepSaturatedK.Hazens_ksat = kmin
             If Not aSoil.SeepSaturatedK.IsKozenyCarmanksatValid Then aSoil.SeepSaturatedK.Kozeny_Carman_ksat = kmin
             If Not aSoil.SeepSaturatedK.IsRawls1983ksatValid Then aSoil.SeepSaturatedK.Rawls_1983_ksat = kmin
-            If Not aSoil.SeepSaturatedK.IsRawls1993ksatValid Then aSoil.SeepSaturatedK.Rawls_1983_ksat = kmin
+            If Not aSoil.SeepSaturatedK.IsRawls1993ksatValid Then aSoil.SeepSaturatedK.Rawls_1993_ksat = kmin
             If Not aSoil.SeepSaturatedK.IsSlichterksatValid Then aSoil.SeepSaturatedK.Slichter_ksat = kmin
             If Not aSoil.SeepSaturatedK.IsTerzaghiksatValid Then aSoil.SeepSaturatedK.Terzaghi_ksat = kmin
             If Not aSoil.SeepSaturatedK.IsKozenyksatValid Then aSoil.SeepSaturatedK.Kozeny_ksat = kmin

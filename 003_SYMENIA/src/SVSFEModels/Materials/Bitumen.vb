@@ -367,6 +367,9 @@ Namespace SVSFEModels.Materials
                 ' lb/ft³ to kg/m³. For example, 100 lb/ft³ becomes about 1601.8 kg/m³.
                 mCore_Input.rho = oneSoil.SoilSettings_General.TotalDensity.Value * 16.01849937438965
                 mCore_Input.rho_d = oneSoil.SoilSettings_General.DryDensity.Value * 16.01849937438965 'kg/m3
+            Else
+                mCore_Input.rho = oneSoil.SoilSettings_General.TotalDensity.GetValueOrDefault()
+                mCore_Input.rho_d = oneSoil.SoilSettings_General.DryDensity.GetValueOrDefault()
             End If
 
             mCore.b = Me.BitumenContent

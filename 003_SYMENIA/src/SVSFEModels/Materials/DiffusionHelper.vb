@@ -279,9 +279,9 @@ Namespace SVSFEModels.Materials
 
     nc = GeneralCode.genu(suc_res, p1, p2, p3, p4, nc_max, swccMethod, aSoil) * Theta_S 'changed total suction to matric suction
 
-    ' The normalisation needs both water contents to be positive. Otherwise nc_plot keeps its
-    ' value from an earlier pass, which is 0 on the first pass.
-    If Theta_S > 0 And Theta_r > 0 Then
+    ' The normalisation needs a positive saturated and a non-negative residual water content
+    ' (0 for the fits other than Peltatra and Xing). Otherwise nc_plot keeps its earlier value.
+    If Theta_S > 0 And Theta_r >= 0 Then
      nc_plot = Math.Abs((nc - Theta_r) / (Theta_S - Theta_r))
     End If
 

@@ -76,8 +76,8 @@ Partial Public Class MaterialFittingAndEstimation
                     Dtemp_unfrozen.AddRange(curSoil.SoilData.frowTemperature)
                     Dtemp_unfrozen_VWC.AddRange(curSoil.SoilData.frowUnfrozen_VWC)
                     UnfrozenTotal = Dtemp_unfrozen.Count
-                ElseIf (curSoil.UnfrozenWaterContent.Unfrozen_Warming_Fit.Warming_Data_Source = UnfrozenWaterContent.UNFROZEN_SOURCE.BLACK_COOLING_PTF) Then
-                    ' A warming fit estimated from a transfer function uses the warming variant.
+                ElseIf (curSoil.UnfrozenWaterContent.Unfrozen_Warming_Fit.Warming_Data_Source = UnfrozenWaterContent.UNFROZEN_SOURCE.BLACK_WARMING_PTF) Then
+                    ' A warming fit from the Black warming PTF source digitizes that warming curve.
                     UnfrozenTotal = UnfrozenFit.Digi_Unfrozen_Total(curSoil, SVHeat.SFCC_METHOD.BLACK_WARMING_PTF, Dtemp_unfrozen, Dtemp_unfrozen_VWC, ErrMessage, Iterations, ErrAFC, ErrNFC, DigiResult1, DigiResult2, DigiResult3)
                 End If
             End If

@@ -314,7 +314,7 @@ Partial Public Class MaterialFittingAndEstimation
                             If xLower < xUpper Then
                                 m = (yUpper - yLower) / (Log10(xUpper) - Log10(xLower))
                                 b = yUpper - m * Log10(xUpper)
-                                D5 = (m * Log10(0.005)) + b
+                                D5 = (m * Log10(fpAASHTOClaySiltBreak)) + b
                                 If D5 < 0 Then D5 = 0
                             End If
                         End If
@@ -358,14 +358,14 @@ Partial Public Class MaterialFittingAndEstimation
                                 If xLower < xUpper Then
                                     m = (yUpper - yLower) / (Log10(xUpper) - Log10(xLower))
                                     b = yUpper - m * Log10(xUpper)
-                                    D95 = (m * Log10(4.75)) + b
+                                    D95 = (m * Log10(fpAASHTOGravelBreak)) + b
                                     If D95 < 0 Then D95 = 0
                                 End If
                             End If
                         End If
                     Next
                     For i = 0 To nPoints - 1
-                        If xValues(i) > fpUSCSGravelBreak Then
+                        If xValues(i) > fpAASHTOGravelBreak Then
                             xLower = xValues(i)
                             yLower = yValues(i)
 

@@ -157,11 +157,11 @@ Namespace SVSFEModels.Materials
                     oneSoil.Classification.AASHTO_GroupIndex = IIf(AASHTO_GroupIndex > 0.0, AASHTO_GroupIndex, 0)
                 Else
                     ' Limits are scaled to percent first. With P200 0.50, LL 0.45 and PI 0.15: a =
-                    ' 15, b = 5, c = 15*(0.2+1.125) = 19.875, d*e = 0.35*5 = 1.75, giving about
-                    ' 21.6.
+                    ' 15, b = 5, c = 15*(0.2+0.025) = 3.375, d*e = 0.35*5 = 1.75, giving about
+                    ' 5.1.
                     Dim a = P200 * 100.0 - 35.0
                     Dim b = oneSoil.Classification.Liquid_Limit * 100.0 - 40.0
-                    Dim c As Double = a * (0.2 + 0.225 * b)
+                    Dim c As Double = a * (0.2 + 0.005 * b)
                     Dim d = 0.01 * ((P200 * 100.0) - 15.0)
                     Dim e = oneSoil.Classification.Plasticity_Index * 100.0 - 10.0
                     AASHTO_GroupIndex = c + d * e

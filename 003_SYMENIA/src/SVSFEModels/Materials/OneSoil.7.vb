@@ -157,7 +157,7 @@ Namespace SVSFEModels.Materials
                         GrainsizeDistribution.AASHTO_Percent_Silt = DBController.convertDBNumberAsDouble(dataList("g.AASHTO_Percent_Silt"))
                         GrainsizeDistribution.AASHTO_Percent_Sand = DBController.convertDBNumberAsDouble(dataList("g.AASHTO_Percent_Sand"))
                         GrainsizeDistribution.AASHTO_Percent_Coarse = DBController.convertDBNumberAsDouble(dataList("g.AASHTO_Percent_Coarse"))
-                        GrainsizeDistribution.CalculateUSCSPercentageTotal()
+                        GrainsizeDistribution.CalculateAASHTOPercentageTotal()
                         GrainsizeDistribution.Percent_Organic = DBController.convertDBNumberAsDouble(dataList("g.Percent_Organic"))
                         ' Any Percent_Organic that IsValidDouble rejects is stored as 0.0, so
                         ' later code sees zero organic content instead of the converted value. No
@@ -484,8 +484,8 @@ Namespace SVSFEModels.Materials
                         SeepSWCCEstimationT.Tyler_Predicted = DBController.convertDBBoolean(dataList("sw.Tyler_Predicted"))
                         SeepSWCCEstimationT.Tyler_Alpha = DBController.convertDBDouble(dataList("sw.Tyler_Alpha"))
                         SeepSWCCEstimationT.Tyler_Error = DBController.convertDBDouble(dataList("sw.Tyler_Error"))
-                        SeepSWCCEstimationT.Tyler_AEV = DBController.convertDBDouble(dataList("sw.Vereecken_mvg"))
-                        SeepSWCCEstimationT.Tyler_Max_Slope = DBController.convertDBDouble(dataList("sw.Vereecken_Residual_WC"))
+                        SeepSWCCEstimationT.Tyler_AEV = DBController.convertDBDouble(dataList("sw.Tyler_AEV"))
+                        SeepSWCCEstimationT.Tyler_Max_Slope = DBController.convertDBDouble(dataList("sw.Tyler_Max_Slope"))
                         If SeepSWCCEstimationA Is Nothing Then SeepSWCCEstimationA = New SVFlux.SWCCEstimation.SWCC_ESTIMATION_A
                         SeepSWCCEstimationA.Aubertin_Predicted = DBController.convertDBBoolean(dataList("sw.Aubertin_Predicted"))
                         SeepSWCCEstimationA.Aubertin_Error = DBController.convertDBDouble(dataList("sw.Aubertin_Error"))
@@ -880,10 +880,10 @@ Namespace SVSFEModels.Materials
 
                         'make sure guid is set if shearbox made before the mat is assigned a guid   
                         If aSlopeSoil.ShearTriaxial.SoilGUID = Nothing OrElse aSlopeSoil.ShearTriaxial.SoilGUID = Guid.Empty Then
-                            ' A triaxial object with no GUID takes this soil's GUID. One that
-                            ' already has a GUID keeps it unchanged.
+                            ' A triaxial object with no GUID takes this soil's GUID and ID. One
+                            ' that already has a GUID keeps it unchanged.
                             aSlopeSoil.ShearTriaxial.SoilGUID = SoilGUID
-                            aSlopeSoil.ShearBox.Soil_ID = SoilID
+                            aSlopeSoil.ShearTriaxial.Soil_ID = SoilID
                         End If
                         aSlopeSoil.ShearTriaxial.Triaxial_Test_Method = DBController.convertDBString(dataList("ts.Triaxial_Test_Method"))
                         aSlopeSoil.ShearTriaxial.Triaxial_Technician = DBController.convertDBString(dataList("ts.Triaxial_Technician"))

@@ -1022,7 +1022,7 @@ Namespace SVSFEModels.Materials.SVFlux
                 hb = ((9.81 * hb)) / 100 * 20.885F
             End If
             ' ** from meters of water to centimeters of water								
-            Lambda = Math.Exp(-0.784 + (0.018 * pSand) - (1.062 * fPorosity) - (0.00005 * (pSand ^ 2.0)) - (0.003 * (pClay ^ 2.0)) + (1.111 * (fPorosity ^ 2.0)) - ((0.031 * pSand) * fPorosity) + ((0.003 * (pSand ^ 2.0)) * (fPorosity ^ 2.0)) - ((0.006 * (pClay ^ 2.0)) * (fPorosity ^ 2.0)) - ((0.000002 * (pSand ^ 2.0)) * pClay) + ((0.008 * (pClay ^ 2.0)) * fPorosity) - ((0.007 * (fPorosity ^ 2.0)) * pClay))
+            Lambda = Math.Exp(-0.784 + (0.018 * pSand) - (1.062 * fPorosity) - (0.00005 * (pSand ^ 2.0)) - (0.003 * (pClay ^ 2.0)) + (1.111 * (fPorosity ^ 2.0)) - ((0.031 * pSand) * fPorosity) + ((0.0003 * (pSand ^ 2.0)) * (fPorosity ^ 2.0)) - ((0.006 * (pClay ^ 2.0)) * (fPorosity ^ 2.0)) - ((0.000002 * (pSand ^ 2.0)) * pClay) + ((0.008 * (pClay ^ 2.0)) * fPorosity) - ((0.007 * (fPorosity ^ 2.0)) * pClay))
             ' ** Note: Rawls et al. (1978 , 1982) seem to have based this equation								
             'on soil water retention ** measurements made in suctions of about 								
             'hb: ** 60 - 70 mm of water (i.e residual suction heads). These authors								
