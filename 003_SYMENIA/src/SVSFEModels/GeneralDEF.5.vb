@@ -156,7 +156,14 @@ Partial Public Class GeneralDEF
                     End If
                     Return (theValue * dblNum / dblFromLengthDTUM ^ 3 / ConvertTime(strFromTime, strToTime, 1))
                 Case "airsink"
-                    Return (theValue * dblFromLengthDTUM ^ 3 / ConvertTime(strFromTime, strToTime, 1))
+                    If intToUnits = intFromUnits Then
+                        dblNum = 1
+                    ElseIf intToUnits = GlobalSettings.UNITS_SYSTEM.SI Then
+                        dblNum = 0.4535999894142151
+                    Else
+                        dblNum = 2.204590082168579
+                    End If
+                    Return (theValue * dblNum / dblFromLengthDTUM ^ 3 / ConvertTime(strFromTime, strToTime, 1))
                 Case "unitsink"
                     Return (theValue / ConvertTime(strFromTime, strToTime, 1))
                 Case "tsb"

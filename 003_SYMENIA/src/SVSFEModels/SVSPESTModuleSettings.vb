@@ -1053,13 +1053,13 @@ Namespace SVSFEModels
         End Function
 
         ''' <summary>
-        ''' Imperial temperatures go through the temperature conversion; other unit types pass
-        ''' through unchanged.
+        ''' Imperial temperatures (°F) are converted to the °C FEHM works in; other unit types
+        ''' pass through unchanged.
         ''' </summary>
         Private Function CalculateFehmTemperature(ByVal aPlot As GeneralDEF.PLOT_SETTINGS) As Single
             Dim test = aPlot.PestObservedValue
             If svDataSource.GlobalModelSettings.UnitType = GeneralDEF.UNIT_TYPE.IMPERIAL Then
-                test = GeneralDEF.UNITS.ConvertUnits("temperature", False, test)
+                test = GeneralDEF.UNITS.ConvertUnits("temperature", True, test)
             End If
 
             Return test

@@ -398,7 +398,7 @@ Namespace SVSFEModels
             varLocal.variableName = "avg"
             varLocal.description = "van Genuchten a"
             varLocal.available = True
-            varLocal.UnitType = "inversstress"
+            varLocal.UnitType = "inversestress"
             varLocal.ForSWCC = True
             varLocal.SWCCMethod = Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchten
             _LocalVariableStageableList.Add(varLocal)

@@ -1737,7 +1737,7 @@ Namespace SVSFEModels.Materials.SVFlux
                     Dim k_yolo As Double = 0.000000123 ' m / s
                     ' The ksat presets are given in m/s and converted to the model's unit type and
                     ' time unit, so ds must be set for YOLO, GUELPH and SUPERSITION.
-                    k_yolo = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, "HC", ds.GlobalModelSettings.UnitType, 1, "s", ds.GlobalModelSettings.UnitS.time, k_yolo, "", "")
+                    k_yolo = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, "HC", 1, ds.GlobalModelSettings.UnitType, "s", ds.GlobalModelSettings.UnitS.time, k_yolo, "", "")
                     asoil.SoilSettings_SVFlux.ksatUser = k_yolo
                     asoil.SeepSoilFX.swcc_fit = True
 
@@ -1748,7 +1748,7 @@ Namespace SVSFEModels.Materials.SVFlux
                     asoil.SeepSoilFX.hr = 300
                     asoil.SoilSettings_General.satVWC = 0.52
                     Dim k_guelph As Double = 0.000003917 ' m / s
-                    k_guelph = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, "HC", ds.GlobalModelSettings.UnitType, 1, "s", ds.GlobalModelSettings.UnitS.time, k_guelph, "", "")
+                    k_guelph = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, "HC", 1, ds.GlobalModelSettings.UnitType, "s", ds.GlobalModelSettings.UnitS.time, k_guelph, "", "")
                     asoil.SoilSettings_SVFlux.ksatUser = k_guelph
                     asoil.SeepSoilFX.swcc_fit = True
 
@@ -1766,7 +1766,7 @@ Namespace SVSFEModels.Materials.SVFlux
                     asoil.SeepSoilFX.mf = 0.45
                     asoil.SeepSoilFX.hr = 300
                     Dim k_superstition As Double = 0.0000183 ' m / s
-                    k_superstition = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, "HC", ds.GlobalModelSettings.UnitType, 1, "s", ds.GlobalModelSettings.UnitS.time, k_superstition, "", "")
+                    k_superstition = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, "HC", 1, ds.GlobalModelSettings.UnitType, "s", ds.GlobalModelSettings.UnitS.time, k_superstition, "", "")
                     asoil.SoilSettings_SVFlux.ksatUser = k_superstition
                     asoil.SeepSoilFX.swcc_fit = True
 
