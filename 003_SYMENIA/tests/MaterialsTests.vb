@@ -607,4 +607,101 @@ Public Class MaterialsTests
         Assert.InRange(x.Last(), 87.75 * 0.98, 87.75 * 1.02)
         Assert.Equal(0.0, y.Last(), 3)
     End Sub
+
+    <Fact>
+    Public Sub AASHTOGroupIndexFollowsTheGroupIndexFormula()
+        ' P200 0.50, LL 0.45, PI 0.15: (50 − 35)(0.2 + 0.005·5) + 0.01(50 − 15)(15 − 10) = 5.125, stored as 5.
+        Dim soil As New OneSoil(Guid.NewGuid()) With {.Classification = New Classification() With {.Liquid_Limit = 0.45, .Plastic_Limit = 0.3}}
+        soil.GrainsizeDistribution = New GrainsizeDistribution() With {.Grainsize_Stats = "Data", .AASHTO_Percent_Silt = 0.3,
+            .AASHTO_Percent_Clay = 0.2, .AASHTO_Percent_Sand = 0.3, .AASHTO_Percent_Coarse = 0.2}
+        MaterialFittingAndEstimation.ClassificationMethods.AASHTO_Classify(soil)
+        Assert.Equal(5, soil.Classification.AASHTO_GroupIndex)
+    End Sub
+
+    <Fact>
+    Public Sub RawlsBrooksCoreyLambdaOfASand()
+        ' Rawls and Brakensiek: sand 90 %, clay 5 %, porosity 0.40 give λ = 0.5227.
+        Dim hb, lambda, thetaR As Double
+        Assert.True(SWCCEstimation.Digi_Rawls(0.9, 0.05, 0.4, hb, lambda, thetaR, GeneralDEF.UNIT_TYPE.METRIC))
+        Assert.Equal(0.5227, lambda, 4)
+    End Sub
+
+    <Fact>
+    Public Sub LoadingASoilKeepsItsRawls1983KsatAndFillsTheMissing1993One()
+        Dim ds As SYMENIAFrontEndModelSource = ModelOf().svFEModelDataSource
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        soil.SeepSaturatedK.Rawls_1983_ksat = 0.000025
+        ds.SYMENIAValidate_Materials_One(soil)
+        Assert.Equal(0.000025, soil.SeepSaturatedK.Rawls_1983_ksat.Value, 12)
+        Assert.Equal(Permeability.DefaultkMin(ds.GlobalModelSettings.UnitType, ds.GlobalModelSettings.UnitS.time), soil.SeepSaturatedK.Rawls_1993_ksat.Value, 15)
+    End Sub
+
+    <Fact>
+    Public Sub PredictedDiffusionWithNoResidualWaterContentFollowsTheNormalisedCurve()
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        Dim x As New List(Of Double), y As New List(Of Double)
+        DiffusionHelper.Digi_Diffu_Predict(soil, 0.4, 0, 10, 2, 1, 3000, 2, 0.1, 0.00001, SWCC.SWCC_METHOD.PeltatraAndXing, x, y)
+        ' De = (Θ^p + (1 − Θ)·Cf)·Ds, Θ = θ/θs the Peltatra curve: Ds at the wet end.
+        Assert.Equal(0.00001, y(0), 8)
+        For i As Integer = 0 To x.Count - 1
+            If x(i) < 3000 Then Assert.Equal((FX(x(i)) ^ 2 + (1 - FX(x(i))) * 0.1) * 0.00001, y(i), 12)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub TailingsFineSpecificGravityOfAMetricSoilUsesItsDensities()
+        Dim soil As New OneSoil(Guid.NewGuid())
+        With soil.SoilSettings_General
+            .SpecificGravity = 2.6 : .VoidRatio = 0.8 : .satVWC = 0.8 / 1.8 : .WaterContent = 0.25 : .Saturation = 0.25 * 2.6 / 0.8 : .SolidContent = 0.8
+            .DryDensity = 2600 / 1.8 : .TotalDensity = 2600 / 1.8 * 1.25
+        End With
+        ' Key 12ac: b, f, Gsd and Gb given; Gf fills the solid volume left by sand and bitumen.
+        Dim tailings As New Bitumen() With {.isBitumenContent = True, .BitumenContent = 0.05, .isFineContent = True, .FineContent = 0.15,
+            .isSpecificGravitySand = True, .SpecificGravitySand = 2.65, .isSpecificGravityBitumen = True, .SpecificGravityBitumen = 1.8401}
+        tailings.CalculateTailings(soil)
+        Assert.True(tailings.calSuccessTailings)
+        Assert.Equal(2.7, tailings.SpecificGravityFine, 3)
+        Assert.Equal(2.6578, tailings.SpecificGravityMineral, 4)
+    End Sub
+
+    <Fact>
+    Public Sub AASHTOPercentagesOfMeasuredPointsTakeTheAASHTOBreaks()
+        Dim soil As OneSoil = SoilWithVolumeMass()
+        soil.GrainsizeDistribution.DataType = "Measured" : soil.GrainsizeDistribution.Grainsize_Stats = "Data"
+        ' Points on F = (log10 d + 3)/5.5, d in mm: clay passes 0.002 mm, the #10 sieve is 2 mm.
+        Dim F As Func(Of Double, Double) = Function(d) (Math.Log10(d) + 3) / 5.5
+        For Each d As Double In {0.001, 0.0015, 0.003, 0.01, 0.075, 0.3, 1.0, 3.0, 10.0, 100.0}
+            soil.GrainsizeDistribution.GSDataset.Add(New GrainsizeData(soil.SoilGUID, "S") With {.DataType = "Measured", .ParticleDiameter = d, .PercentPassing = F(d)})
+        Next
+        Assert.True(SequenceCalculation.CalcGrainsize(soil, GeneralDEF.UNIT_TYPE.METRIC))
+        Assert.Equal(F(0.002), soil.GrainsizeDistribution.AASHTO_Percent_Clay, 4)
+        Assert.Equal(F(2.0), New Classification().AASHTO_Pass10(soil.GrainsizeDistribution), 4)
+    End Sub
+
+    <Fact>
+    Public Sub UnfrozenWarmingFitOfTheBlackWarmingEstimateFitsLikeTheCoolingOne()
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        soil.UnfrozenWaterContent = New UnfrozenWaterContent(soil.SoilGUID, "S") With {.Unfrozen_Parameter = 1110}
+        soil.UnfrozenWaterContent.Unfrozen_Black_PTF.Unfrozen_Fit_Type = SWCC.SWCC_METHOD.PeltatraAndXing
+        soil.UnfrozenWaterContent.Unfrozen_Cooling_Fit.Cooling_Data_Source = UnfrozenWaterContent.UNFROZEN_SOURCE.BLACK_COOLING_PTF
+        soil.UnfrozenWaterContent.Unfrozen_Warming_Fit.Warming_Data_Source = UnfrozenWaterContent.UNFROZEN_SOURCE.BLACK_WARMING_PTF
+        For Each method In {SVHeat.SFCC_METHOD.COOLING_FIT, SVHeat.SFCC_METHOD.WARMING_FIT}
+            soil.UnfrozenWaterContent.Unfrozen_Fit_Method = method
+            Assert.True(MaterialFittingAndEstimation.Unfrozen.Control_Unfrozen_Fit(soil), method.ToString())
+        Next
+        Assert.True(soil.UnfrozenWaterContent.Unfrozen_Warming_Fit.Warming_Fit)
+    End Sub
+
+    <Fact>
+    Public Sub PresetKsatIsGivenInTheModelUnitsAndTime()
+        ' Yolo light clay: 1.23e-7 m/s, in an imperial model in days 1.23e-7 × 3.28084 × 86400 ft/day.
+        For Each m In {(GeneralDEF.UNIT_TYPE.IMPERIAL, "day", 0.000000123 * 3.28084 * 86400), (GeneralDEF.UNIT_TYPE.METRIC, "s", 0.000000123)}
+            Dim soil As OneSoil = SoilWithPeltatraFit()
+            soil.SeepSoilFX.Source = SWCCEstimation.SWCC_ESTIMATION.YOLO
+            Dim ds As SYMENIAFrontEndModelSource = ModelOf(m.Item1).svFEModelDataSource
+            ds.GlobalModelSettings.UnitS.time = m.Item2
+            SWCCEstimation.SetSWCCFXPresetFittingValues(soil, ds)
+            Assert.Equal(1.0, soil.SoilSettings_SVFlux.ksatUser / m.Item3, 5)
+        Next
+    End Sub
 End Class

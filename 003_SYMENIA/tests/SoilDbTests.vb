@@ -78,4 +78,52 @@ Public Class SoilDbTests
         Assert.True(summary.k)
     End Sub
 
+    <Fact>
+    Public Sub SavedSwccFitsAndEstimatesLoadBackIntoTheirOwnColumns()
+        NewDatabase()
+        Dim soil As New OneSoil(Guid.NewGuid()) With {.SoilID = "Sand"}
+        Assert.True(DBController.Instance.addSoilSample(soil))
+        soil.SeepSoilFB.afb = 1.5 : soil.SeepSoilFB.jfb = 7.25
+        soil.SeepSWCCEstimationT.Tyler_AEV = 12.5 : soil.SeepSWCCEstimationT.Tyler_Max_Slope = 0.3
+        Assert.True(SVSFEModels.GeneralCode.InsertMaterialSWCCIntoDB(soil))
+        ' The saved row (the only one) as the soil query gives it to the loader: "sw.Column" → value.
+        Dim load As Func(Of OneSoil) =
+            Function()
+                Dim t As DataTable = DBController.Instance.DBSelect("SELECT * FROM SV5_SWCC")
+                Dim row As New Dictionary(Of String, String) From {{"s.Saturated", "0"}}
+                For Each col As DataColumn In t.Columns
+                    row("sw." & col.ColumnName) = If(IsDBNull(t.Rows(0)(col)), Nothing, Convert.ToString(t.Rows(0)(col), Globalization.CultureInfo.InvariantCulture))
+                Next
+                Dim back As New OneSoil(soil.SoilGUID)
+                back.LoadOneMaterialGeneralInfoFromCloud(row)
+                Return back
+            End Function
+        Dim loaded As OneSoil = load()
+        Assert.Equal((1.5, 7.25, 12.5, 0.3), (loaded.SeepSoilFB.afb, loaded.SeepSoilFB.jfb, loaded.SeepSWCCEstimationT.Tyler_AEV.Value, loaded.SeepSWCCEstimationT.Tyler_Max_Slope.Value))
+        ' The whole-row update (the cloud save) writes jfb from jfb as well.
+        soil.SeepSoilFB.jfb = 8.5
+        Assert.True(DBController.Instance.DBModify(SQLprovider.UpdateSWCC(soil, False)))
+        Assert.Equal(8.5, load().SeepSoilFB.jfb)
+    End Sub
+
+    <Fact>
+    Public Sub LoadedTriaxialAndAASHTOSectionsTakeTheSoilIDAndTheAASHTOTotal()
+        NewDatabase()
+        Dim soil As New OneSoil(Guid.NewGuid()) With {.SoilID = "T-1"}
+        ' A row of the soil query with the triaxial and grain-size sections: every column of their tables.
+        Dim row As New Dictionary(Of String, String) From {{"s.Saturated", "0"}}
+        For Each t In {("ts", "SV5_Shear_Triaxial"), ("g", "SV5_GrainsizeDistribution")}
+            For Each col As DataColumn In DBController.Instance.DBSelect("SELECT * FROM " & t.Item2 & " LIMIT 0").Columns
+                row(t.Item1 & "." & col.ColumnName) = Nothing
+            Next
+            row(t.Item1 & ".SoilGUID") = soil.SoilGUID.ToString()
+        Next
+        row("ts.Traixial_Dry_Density") = Nothing ' the loader's spelling of Triaxial_Dry_Density
+        For Each p In {("Clay", "0.1"), ("Silt", "0.3"), ("Sand", "0.4"), ("Coarse", "0.2")}
+            row("g.AASHTO_Percent_" & p.Item1) = p.Item2
+        Next
+        soil.LoadOneMaterialGeneralInfoFromCloud(row)
+        Assert.Equal("T-1", soil.aSlopeSoil.ShearTriaxial.Soil_ID)
+        Assert.Equal(1.0, soil.GrainsizeDistribution.AASHTOPercentTotal, 9)
+    End Sub
 End Class
