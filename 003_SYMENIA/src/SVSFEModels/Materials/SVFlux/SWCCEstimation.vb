@@ -1022,7 +1022,7 @@ Namespace SVSFEModels.Materials.SVFlux
                 hb = ((9.81 * hb)) / 100 * 20.885F
             End If
             ' ** from meters of water to centimeters of water								
-            Lambda = Math.Exp(-0.784 + (0.018 * pSand) - (1.062 * fPorosity) - (0.00005 * (pSand ^ 2.0)) - (0.003 * (pClay ^ 2.0)) + (1.111 * (fPorosity ^ 2.0)) - ((0.031 * pSand) * fPorosity) + ((0.003 * (pSand ^ 2.0)) * (fPorosity ^ 2.0)) - ((0.006 * (pClay ^ 2.0)) * (fPorosity ^ 2.0)) - ((0.000002 * (pSand ^ 2.0)) * pClay) + ((0.008 * (pClay ^ 2.0)) * fPorosity) - ((0.007 * (fPorosity ^ 2.0)) * pClay))
+            Lambda = Math.Exp(-0.784 + (0.018 * pSand) - (1.062 * fPorosity) - (0.00005 * (pSand ^ 2.0)) - (0.003 * (pClay ^ 2.0)) + (1.111 * (fPorosity ^ 2.0)) - ((0.031 * pSand) * fPorosity) + ((0.0003 * (pSand ^ 2.0)) * (fPorosity ^ 2.0)) - ((0.006 * (pClay ^ 2.0)) * (fPorosity ^ 2.0)) - ((0.000002 * (pSand ^ 2.0)) * pClay) + ((0.008 * (pClay ^ 2.0)) * fPorosity) - ((0.007 * (fPorosity ^ 2.0)) * pClay))
             ' ** Note: Rawls et al. (1978 , 1982) seem to have based this equation								
             'on soil water retention ** measurements made in suctions of about 								
             'hb: ** 60 - 70 mm of water (i.e residual suction heads). These authors								
@@ -1737,7 +1737,7 @@ Namespace SVSFEModels.Materials.SVFlux
                     Dim k_yolo As Double = 0.000000123 ' m / s
                     ' The ksat presets are given in m/s and converted to the model's unit type and
                     ' time unit, so ds must be set for YOLO, GUELPH and SUPERSITION.
-                    k_yolo = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, "HC", ds.GlobalModelSettings.UnitType, 1, "s", ds.GlobalModelSettings.UnitS.time, k_yolo, "", "")
+                    k_yolo = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, "HC", 1, ds.GlobalModelSettings.UnitType, "s", ds.GlobalModelSettings.UnitS.time, k_yolo, "", "")
                     asoil.SoilSettings_SVFlux.ksatUser = k_yolo
                     asoil.SeepSoilFX.swcc_fit = True
 
@@ -1748,7 +1748,7 @@ Namespace SVSFEModels.Materials.SVFlux
                     asoil.SeepSoilFX.hr = 300
                     asoil.SoilSettings_General.satVWC = 0.52
                     Dim k_guelph As Double = 0.000003917 ' m / s
-                    k_guelph = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, "HC", ds.GlobalModelSettings.UnitType, 1, "s", ds.GlobalModelSettings.UnitS.time, k_guelph, "", "")
+                    k_guelph = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, "HC", 1, ds.GlobalModelSettings.UnitType, "s", ds.GlobalModelSettings.UnitS.time, k_guelph, "", "")
                     asoil.SoilSettings_SVFlux.ksatUser = k_guelph
                     asoil.SeepSoilFX.swcc_fit = True
 
@@ -1766,7 +1766,7 @@ Namespace SVSFEModels.Materials.SVFlux
                     asoil.SeepSoilFX.mf = 0.45
                     asoil.SeepSoilFX.hr = 300
                     Dim k_superstition As Double = 0.0000183 ' m / s
-                    k_superstition = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, "HC", ds.GlobalModelSettings.UnitType, 1, "s", ds.GlobalModelSettings.UnitS.time, k_superstition, "", "")
+                    k_superstition = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, "HC", 1, ds.GlobalModelSettings.UnitType, "s", ds.GlobalModelSettings.UnitS.time, k_superstition, "", "")
                     asoil.SoilSettings_SVFlux.ksatUser = k_superstition
                     asoil.SeepSoilFX.swcc_fit = True
 
