@@ -262,7 +262,7 @@ Namespace SVSFEModels.Materials.SVAirFlow
             With svDataSource.GlobalModelSettings.AirFlowModelSettings
                 Dim viscosityProps As FluidViscosityProperties = .FluidMaterialProperties.ViscosityProperties
                 Dim g As Double = GeneralDEF.UNITS.GetDEFGravity(GeneralDEF.UNIT_TYPE.METRIC)
-                Dim airDensity As Double = .FluidMaterialProperties.CalcGasDensity(GeneralDEF.UNIT_TYPE.METRIC, temperature, poreAirPressure)
+                Dim airDensity As Double = .FluidMaterialProperties.CalcGasDensity(svDataSource.GlobalModelSettings.UnitType, temperature, poreAirPressure)
                 ' Viscosity comes back in the model's units and time unit, and is converted to
                 ' metric per-second so the SI formula stays consistent.
                 Dim airDynamicViscosity As Double = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW, "viscosity",
@@ -361,7 +361,7 @@ Namespace SVSFEModels.Materials.SVAirFlow
                 End If
 
                 'convert intrinsic permeability
-                If (IntrinsicPerm.HasValue) Then
+                If (IntrinsicPerm.HasValue AndAlso oldUnit <> newUnit) Then
                     ' Intrinsic permeability is an area with no time part, so it uses the area
                     ' conversion rather than cRef.
                     IntrinsicPerm = GeneralDEF.UNITS.ConvertUnits("area", isoldUnitImperial, IntrinsicPerm.Value)
@@ -540,8 +540,8 @@ Namespace SVSFEModels.Materials.SVAirFlow
 
             If (_paramN.HasValue) Then
                 Dim n As Double = _paramN.Value
-                ' Example with n = 4 and Se = 0.5: 0.707 * 0.646^2 = 0.296.
-                Return (1 - effectiveAirSat) ^ 0.5 * (1 - effectiveAirSat ^ ((2 + n) / n)) ^ 2
+                ' Example with n = 4 and Se = 0.5: 0.707 * 0.580^2 = 0.238.
+                Return (1 - effectiveAirSat) ^ 0.5 * (1 - effectiveAirSat ^ ((1 + n) / n)) ^ 2
             End If
             Return 0
         End Function

@@ -164,7 +164,7 @@ Public Class GasDiffusionProperties
                     Dim ratio As Double = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, "diffusion", oldUnit, newUnit, oldTimeUnit, newTimeUnit, 1, "", "")
                     ' Each conversion appends one more factor to the text, so repeated conversions
                     ' lengthen the expression.
-                    Me.DeExpr = Me.DeExpr & "* (" & CStr(ratio) & ")"
+                    Me.DeExpr = "(" & Me.DeExpr & ")*" & CStr(ratio)
                 End If
             End If
         End If
@@ -344,15 +344,15 @@ Public Class GasDiffusion_Aach04
             ' Constant.
             Return 1 / (n ^ 2) * (gasDeA * effectivePorosity ^ gasPa.Value + henryCoef * gasDeW * vwc ^ gasPw.Value)
         ElseIf TortusotyMethod = TORTUOSITY_METHOD.Data_Fitting Then
-            ' The A and B cubic terms combine to -0.314·x^3. With n - vwc = 0.3, pa ≈ -0.0085 +
-            ' 0.0888 + 3.119 ≈ 3.199. pw uses the same polynomial in vwc.
-            Dim pa As Double = GasDiffusion_Aach04.Aachib_A * effectivePorosity ^ 3 - GasDiffusion_Aach04.Aachib_B * effectivePorosity ^ 3 + GasDiffusion_Aach04.Aachib_C * effectivePorosity ^ 2 + GasDiffusion_Aach04.Aachib_D
-            Dim pw As Double = GasDiffusion_Aach04.Aachib_A * vwc ^ 3 - GasDiffusion_Aach04.Aachib_B * vwc ^ 3 + GasDiffusion_Aach04.Aachib_C * vwc ^ 2 + GasDiffusion_Aach04.Aachib_D
+            ' The cubic A·x^3 - B·x^2 + C·x + D. With n - vwc = 0.3, pa ≈ 0.0324 - 0.1364 +
+            ' 0.2961 + 3.119 ≈ 3.311. pw uses the same polynomial in vwc.
+            Dim pa As Double = GasDiffusion_Aach04.Aachib_A * effectivePorosity ^ 3 - GasDiffusion_Aach04.Aachib_B * effectivePorosity ^ 2 + GasDiffusion_Aach04.Aachib_C * effectivePorosity + GasDiffusion_Aach04.Aachib_D
+            Dim pw As Double = GasDiffusion_Aach04.Aachib_A * vwc ^ 3 - GasDiffusion_Aach04.Aachib_B * vwc ^ 2 + GasDiffusion_Aach04.Aachib_C * vwc + GasDiffusion_Aach04.Aachib_D
             Return 1 / (n ^ 2) * (gasDeA * effectivePorosity ^ pa + henryCoef * gasDeW * vwc ^ pw)
         ElseIf Me.TortusotyMethod = TORTUOSITY_METHOD.Expression Then
-            ' Both strings must pass ValidateNegativeNumber before CDbl converts them. Otherwise
+            ' Both strings must pass ValidateNonNegativeNumber before CDbl converts them. Otherwise
             ' Nothing is returned.
-            If SYMENIAUtilities.Validator.ValidateNegativeNumber(gasPaExpr) = True AndAlso SYMENIAUtilities.Validator.ValidateNegativeNumber(gasPwExpr) = True Then
+            If SYMENIAUtilities.Validator.ValidateNonNegativeNumber(gasPaExpr) = True AndAlso SYMENIAUtilities.Validator.ValidateNonNegativeNumber(gasPwExpr) = True Then
                 Return 1 / (n ^ 2) * (gasDeA * effectivePorosity ^ CDbl(gasPaExpr) + henryCoef * gasDeW * vwc ^ CDbl(gasPwExpr))
             End If
         Else
