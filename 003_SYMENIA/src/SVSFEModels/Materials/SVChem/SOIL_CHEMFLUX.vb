@@ -545,7 +545,7 @@ Public Class SOIL_CHEMFLUX
             ' S is the degree of saturation. A dblSatVWC of zero gives infinite S, because Double
             ' division does not throw.
             Dim S As Double = d / dblSatVWC
-            Dim dEffetive As Double? = GasDiffusionProp.CalcEffectiveDiffusionCoeff(svDataSource, S, d)
+            Dim dEffetive As Double? = GasDiffusionProp.CalcEffectiveDiffusionCoeff(svDataSource, dblSatVWC, d)
             ' Points where no coefficient can be computed are dropped, so the result may hold
             ' fewer than 300 points.
             If dEffetive.HasValue Then theTimeSerialData.Add(New SYMENIAUtilities.TimeSerialData(S * 100, dEffetive.Value))

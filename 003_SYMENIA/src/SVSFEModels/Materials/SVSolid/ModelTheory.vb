@@ -211,15 +211,14 @@ Public Class ModelTheory
 
     ''' <summary>
     ''' True for the types that GetModelName labels as function fits, consolidation or solver
-    ''' results and that need the seepage solver; the thaw strain and extended power fits return
-    ''' False.
+    ''' results and that need the seepage solver; the thaw strain fits return False.
     ''' </summary>
     Public Shared Function ModelTheoryRequiresSVFlux(intMTheory As MODEL_THEORY) As Boolean
         Select Case intMTheory
             Case MODEL_THEORY.NE_GITIRANA, MODEL_THEORY.NE_VU,
                  MODEL_THEORY.SIMPLECONSOLIDATION, MODEL_THEORY.SolverResults_VoidRatiovsStress,
                  MODEL_THEORY.POWER_FUNCTION, MODEL_THEORY.LOG_FUNCTION,
-                 MODEL_THEORY.WEIBULLFUNCTION
+                 MODEL_THEORY.WEIBULLFUNCTION, MODEL_THEORY.EXTENDEDPOWERFUNCTION
                 Return True
 
             Case Else

@@ -386,17 +386,17 @@ Namespace SVSFEModels.Materials.SVSolid
                     If theOldMaterialType = MODEL_THEORY.NON_LINEAR_ELASTIC Then Message.Add("Initial Void Ratio")
 
                 Case MODEL_THEORY.POWER_FUNCTION
-                    ' The EPF settings are created here when absent, because the LOG_FUNCTION and
-                    ' EXTENDEDPOWERFUNCTION branches below read Aepf and Lim_epf from them.
+                    ' The EPF settings are created here when absent, because the
+                    ' EXTENDEDPOWERFUNCTION branch below reads Aepf and Lim_epf from them.
                     If aMaterial.SoilSettings_SD_EPF Is Nothing Then aMaterial.SoilSettings_SD_EPF = New SOIL_SD_EPF()
                     If theOldMaterialType = MODEL_THEORY.NON_LINEAR_ELASTIC Then Message.Add("Initial Void Ratio")
 
                     ' From LOG_FUNCTION, A and the limit carry over but B does not, so B is listed
                     ' for entry.
                     If theOldMaterialType = MODEL_THEORY.LOG_FUNCTION Then 'from logarithmic values
-                        aMaterial.SoilSettings_SD_Power_Function.Ap = aMaterial.SoilSettings_SD_EPF.Aepf
+                        aMaterial.SoilSettings_SD_Power_Function.Ap = aMaterial.SoilSettings_SD_Logarithmic_Function.Alog
                         Message.Add("B")
-                        aMaterial.SoilSettings_SD_Power_Function.Lim_p = aMaterial.SoilSettings_SD_EPF.Lim_epf
+                        aMaterial.SoilSettings_SD_Power_Function.Lim_p = aMaterial.SoilSettings_SD_Logarithmic_Function.Lim_p
                     ElseIf theOldMaterialType = MODEL_THEORY.WEIBULLFUNCTION Then 'weibull function values
                         Message.Add("A")
                         Message.Add("B")
