@@ -111,7 +111,7 @@ Namespace SVSFEModels.Materials.SVHeat
             End If
 
             If (Me.IsEqualToUnforzenValue) Then
-                unfrozen_hc = frozen_hc
+                frozen_hc = unfrozen_hc
             End If
 
             'distance to transition width

@@ -169,7 +169,7 @@ Public Class ThermalConductivityProperties
             If cotekonradApproach IsNot Nothing Then
                 calResult = CoteKonradConductivity.CalculateThermalConductivity(svDataSource, currentMaterial, temperature, vwc, satVWC)
             End If
-        ElseIf conductMethod = COND_METHOD.ConstantExpression Then
+        ElseIf conductMethod = COND_METHOD.None Then
             If constantApproach IsNot Nothing Then
                 calResult = ConstantConduct.SimulatedSWAGEFunction(currentMaterial, temperature)
             End If
@@ -214,7 +214,7 @@ Public Class ThermalConductivityProperties
             johansenApproach.Validate(materialName)
         ElseIf conductMethod = COND_METHOD.LaboratoryData Then
             DataBasedConductivity.Validate(materialName)
-        ElseIf conductMethod = COND_METHOD.ConstantExpression Then
+        ElseIf conductMethod = COND_METHOD.None Then
             ConstantConduct.Validate(materialName)
         ElseIf CondMethod = COND_METHOD.Fehm_LinearTemperature Then
             FehmLinearTempConductivity.Validate(materialName)
