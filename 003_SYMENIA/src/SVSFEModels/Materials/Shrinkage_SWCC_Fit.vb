@@ -460,12 +460,12 @@ Public Class Shrinkage_SWCC_Fit
 
         HydrauConductivity.Clear()
         SoilSuctionHydrau.Clear()
-        ' Points at and below IntegPoint get a fixed value of 1.0, while later points are scaled
-        ' by Ksat.
+        ' Points at and below IntegPoint get Ksat itself, while later points are Ksat scaled by
+        ' the relative conductivity.
         SoilSuctionHydrau.Add(SoilSuction(0))
-        HydrauConductivity.Add(1.0)
+        HydrauConductivity.Add(Ksat)
         SoilSuctionHydrau.Add(IntegPoint)
-        HydrauConductivity.Add(1.0)
+        HydrauConductivity.Add(Ksat)
         For i = ii To nFitting - 2
             SumKrPoint = 0
             SumKr1 = Diff_1rd(SoilSuction(i), SoilSuction, DegreeOfSaturation, NumbDegreeOfSaturation1)

@@ -210,8 +210,8 @@ Public Class ThermalHelper
     End Function
 
     ''' <summary>
-    ''' The weighted sum of curve increments is added to the incoming fQuartzPercent, not assigned
-    ''' to it. Returns False, with fQuartzPercent unchanged, when there is no unimodal or bimodal
+    ''' The weighted sum of curve increments is returned in fQuartzPercent, starting from 0.
+    ''' Returns False, with fQuartzPercent unchanged, when there is no unimodal or bimodal
     ''' fit.
     ''' </summary>
     Public Shared Function Predict_Quartz(ByRef fQuartzPercent As Double, ByRef curSoil As OneSoil) As Boolean
@@ -319,6 +319,7 @@ Public Class ThermalHelper
 
 
         nPoints = 0
+        fQuartzPercent = 0
         ' -99 marks that there is no previous point yet, so the first pass only primes Fz_old and
         ' curVWC.
         Fz_old = -99

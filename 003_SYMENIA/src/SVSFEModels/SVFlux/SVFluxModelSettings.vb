@@ -14,7 +14,7 @@ Namespace SVSFEModels.SVFlux
         ''' </summary>
         Public Shared BIG_TUNNEL As Single = 10000
         Public Shared BIG_WELL As Single = 10000
-        Public Shared DEFAULT_THERMAL_EXPANSION As Single = 0.00207
+        Public Shared DEFAULT_THERMAL_EXPANSION As Single = 0.000207
         Public Shared DEFAULT_TEMPERATURE_AT_MAX_DENSITY As Single = 4
         Public TemporalCoeff As Single = 100 'TRANS(49)
         Public SpatialCoeff As Single = 0.06 'TRANS(50)

@@ -398,7 +398,7 @@ Namespace SVSFEModels.Materials.SVHeat
                                                                                               oldUnit, newUnit, oldTimeUnit, newTimeUnit, RefConductivity.Value)
 
                 If LinearCoef.HasValue Then
-                    temperatureFactor = UNITS.ConvertUnits("temperature", isOldUnitMetric, 1.0)
+                    temperatureFactor = If(oldUnit <> newUnit, UNITS.ConvertUnits("temperature", isOldUnitMetric, 1.0) - UNITS.ConvertUnits("temperature", isOldUnitMetric, 0.0), 1)
 
                     conductivityFactor = UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity",
                                                                     oldUnit, newUnit, oldTimeUnit, newTimeUnit, 1.0)

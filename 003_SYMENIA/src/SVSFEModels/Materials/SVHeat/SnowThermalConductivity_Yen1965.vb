@@ -31,9 +31,8 @@ Namespace SVSFEModels.Materials.SVHeat
             ' Nothing is converted unless the unit or the time unit changed.
             If oldUnit <> newUnit OrElse oldTimeUnit <> newTimeUnit Then
                 If ParamA.HasValue Then
-                    ' The target units come from svDataSource's settings, not from newUnit and
-                    ' newTimeUnit. The value passes through Single, so some precision is lost.
-                    ParamA = CDbl(GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity", 1, svDataSource.GlobalModelSettings.UnitType, oldTimeUnit, svDataSource.GlobalModelSettings.UnitS.time, CSng(ParamA.Value), "", ""))
+                    ' The value passes through Single, so some precision is lost.
+                    ParamA = CDbl(GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity", oldUnit, newUnit, oldTimeUnit, newTimeUnit, CSng(ParamA.Value), "", ""))
                 End If
             End If
         End Sub
