@@ -607,4 +607,182 @@ Public Class MaterialsTests
         Assert.InRange(x.Last(), 87.75 * 0.98, 87.75 * 1.02)
         Assert.Equal(0.0, y.Last(), 3)
     End Sub
+
+    <Fact>
+    Public Sub AirConductivityFromIntrinsicPermeabilityIsTheSameInEitherUnitSystem()
+        ' Ka = g·k·ρa/μa for air at 20 °C = 68 °F (ρa = 1000·0.02896·101.325/(8.3144·293.15) kg/m³, μa 1.81e-5 Pa·s), k 1e-12 m².
+        Dim ka As New List(Of Double)
+        For Each unit In {GeneralDEF.UNIT_TYPE.METRIC, GeneralDEF.UNIT_TYPE.IMPERIAL}
+            Dim src As SYMENIAFrontEndModelSource = ModelOf(unit).svFEModelDataSource
+            src.GlobalModelSettings.AirFlowModelSettings = New SVSFEModels.SVAirFlow.AirFlowModelSettings()
+            Dim fluid = src.GlobalModelSettings.AirFlowModelSettings.FluidMaterialProperties
+            fluid.AtmPressure = 101.325F : fluid.MolecularWeight = 0.02896F : fluid.ViscosityProperties.FluidViscosityConstant = 0.0000181F
+            fluid.ConvertUnit(GeneralDEF.UNIT_TYPE.METRIC, "s", unit, "s")
+            Dim air As New SVAirFlow.AirConductivityProperties With {.AirPermMethod = SVAirFlow.AIR_PERM_METHOD.Intrinsic, .IntrinsicPerm = 0.000000000001}
+            air.ConvertUnit(GeneralDEF.UNIT_TYPE.METRIC, "s", unit, "s")
+            ka.Add(air.CalcuMetricAirConductivityWithIntrinsicPerm(src, If(unit = GeneralDEF.UNIT_TYPE.METRIC, 20.0, 68.0), 0, "S"))
+        Next
+        Assert.Equal(6.52E-7, ka(0), 9)
+        Assert.Equal(1.0, ka(1) / ka(0), 2)
+        ' A change of time unit alone leaves the permeability, an area, as it is.
+        Dim perDay As New SVAirFlow.AirConductivityProperties With {.IntrinsicPerm = 0.000000000001}
+        perDay.ConvertUnit(GeneralDEF.UNIT_TYPE.METRIC, "s", GeneralDEF.UNIT_TYPE.METRIC, "day")
+        Assert.Equal(0.000000000001, perDay.IntrinsicPerm.Value)
+    End Sub
+
+    <Fact>
+    Public Sub BrooksCoreyMualemAirRelativePermeability()
+        ' Mualem on the Brooks-Corey curve: kra = (1 - Se)^0.5·(1 - Se^((1 + n)/n))², here n 4, Se 0.5.
+        Dim air As New SVAirFlow.AirConductivityProperties With {.AirRelativePermMethod = SVAirFlow.AIR_RELATIVE_PERM_METHOD.BrooksCorey_Mualem}
+        air.RelativePermBC.FittingParamN = 4
+        Assert.Equal(0.5 ^ 0.5 * (1 - 0.5 ^ 1.25) ^ 2, air.CalcuRelativePerm(0.5, 0), 12)
+        Assert.Equal(0.2375, air.CalcuRelativePerm(0.5, 0), 4)
+    End Sub
+
+    <Fact>
+    Public Sub GasEffectiveDiffusionByAachibWithItsTortuosityOptions()
+        Dim src As SYMENIAFrontEndModelSource = ModelOf().svFEModelDataSource
+        src.GlobalModelSettings.ChemModelSettings = New SVSFEModels.ChemFlux.ChemModelSettings()
+        Dim da As Double = 0.000018F, dw As Double = 0.0000000022F
+        src.GlobalModelSettings.ChemModelSettings.GasDiffusion.GasDeAir = CSng(da)
+        src.GlobalModelSettings.ChemModelSettings.GasDiffusion.GasDeWater = CSng(dw)
+        ' Aachib (2004): De = (Da·(n - θ)^pa + H·Dw·θ^pw)/n², p(x) = 1.201x³ - 1.515x² + 0.987x + 3.119; n 0.4, θ 0.1, H 0.03.
+        Dim p As Func(Of Double, Double) = Function(x) 1.201 * x ^ 3 - 1.515 * x ^ 2 + 0.987 * x + 3.119
+        Dim gas As New SVFluid.GasDiffusionProperties With {.GasDeMethod = SVFluid.GAS_DE_METHOD.MMQ_Aachib04}
+        Dim de As Double = gas.CalcEffectiveDiffusionCoeff(src, 0.4, 0.1).Value
+        Assert.Equal((da * 0.3 ^ p(0.3) + 0.03F * dw * 0.1 ^ p(0.1)) / 0.16 / da, de / da, 10)
+        Assert.Equal(0.11602, de / da, 5)
+        ' Exponents typed as plain numbers give the result of the same Constant exponents.
+        gas.GasDe_Aach04.TortusotyMethod = SVFluid.TORTUOSITY_METHOD.Expression
+        gas.GasDe_Aach04.gasPaExpr = "3.4" : gas.GasDe_Aach04.gasPwExpr = "3.4"
+        Dim byExpression As Double = gas.CalcEffectiveDiffusionCoeff(src, 0.4, 0.1).Value
+        gas.GasDe_Aach04.TortusotyMethod = SVFluid.TORTUOSITY_METHOD.Constant
+        Assert.Equal(gas.CalcEffectiveDiffusionCoeff(src, 0.4, 0.1).Value, byExpression)
+        Assert.Equal(1.877E-6, byExpression, 9)
+        ' A De expression converted from per second to per day is scaled as a whole.
+        gas.DeExpr = "1e-6+2e-6"
+        gas.ConvertUnit(GeneralDEF.UNIT_TYPE.METRIC, "s", GeneralDEF.UNIT_TYPE.METRIC, "day")
+        Assert.Equal(0.2592, CDbl(New DataTable().Compute(gas.DeExpr, "")), 10)
+    End Sub
+
+    <Fact>
+    Public Sub GasDiffusionPreviewTakesTheSaturatedWaterContentAsPorosity()
+        Dim src As SYMENIAFrontEndModelSource = ModelOf().svFEModelDataSource
+        src.GlobalModelSettings.ChemModelSettings = New SVSFEModels.ChemFlux.ChemModelSettings()
+        src.GlobalModelSettings.ChemModelSettings.GasDiffusion.GasDeAir = 1
+        Dim chem As New SVChem.SOIL_CHEMFLUX()
+        chem.GasDiffusionProp.GasDeMethod = SVFluid.GAS_DE_METHOD.MQ_Millington61
+        ' Millington-Quirk De = Da·(n - θ)^(10/3)/n², n 0.4, against saturation θ/n: it falls as the soil wets.
+        Dim points = chem.PreviewGasEffectiveDiffusionCoefficient(src, 0.4)
+        Assert.Equal(25.0, points(0).KeyValue, 9)
+        Assert.Equal(0.11297, points(0).VarValue, 5)
+        For Each pt In points
+            Assert.Equal((0.4 - pt.KeyValue / 250) ^ (10 / 3) / 0.16, pt.VarValue, 9)
+        Next
+        Assert.True(points.Last().VarValue < points(0).VarValue)
+    End Sub
+
+    <Fact>
+    Public Sub StressDeformationFunctionsKeepTheirOwnSettingsAndNeedSVFlux()
+        Dim soil As New OneSoil(Guid.NewGuid())
+        soil.SoilSettings_SD_Logarithmic_Function = New SVSolid.SOIL_SD_Logarithmic_Function With {.Alog = -0.1, .Lim_p = 5}
+        soil.SoilModelType = SVSolid.MODEL_THEORY.POWER_FUNCTION
+        ' From the log function A and the limit carry over; the message box asking for B is closed by the timer.
+        Using closer As New Windows.Forms.Timer With {.Interval = 200}
+            AddHandler closer.Tick, Sub() Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().ToList().ForEach(Sub(f) f.Close())
+            closer.Start()
+            SVSolid.SOIL_SVSOLID.ChangeDataType(SVSolid.MODEL_THEORY.LOG_FUNCTION, soil)
+        End Using
+        Assert.Equal(-0.1, soil.SoilSettings_SD_Power_Function.Ap)
+        Assert.Equal(5.0, soil.SoilSettings_SD_Power_Function.Lim_p)
+        ' The extended power function needs SVFlux as its power, log and Weibull siblings do.
+        For Each theory In {SVSolid.MODEL_THEORY.POWER_FUNCTION, SVSolid.MODEL_THEORY.LOG_FUNCTION, SVSolid.MODEL_THEORY.WEIBULLFUNCTION, SVSolid.MODEL_THEORY.EXTENDEDPOWERFUNCTION}
+            Assert.True(SVSolid.ModelTheory.ModelTheoryRequiresSVFlux(theory), theory.ToString())
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub TiedFrozenHeatCapacityAndConstantConductivityTakeTheUnfrozenValue()
+        Dim material As New SVHeat.SOIL_SVHEAT()
+        ' Tied, the frozen heat capacity is the unfrozen one, whether it is missing or stale; -5 ° is on the frozen side.
+        Dim hc As New SVHeat.ConstantHC With {.UnfrozenSoilVHC = 2000000.0, .IsEqualToUnforzenValue = True}
+        Assert.Equal(New Double?() {2000000.0, 2000000.0}, hc.SimulatedSWAGEFunction(material, -5))
+        hc.FrozenSoilVHC = 1500000.0
+        Assert.Equal(New Double?() {2000000.0, 2000000.0}, hc.SimulatedSWAGEFunction(material, -5))
+        ' The constant conductivity is the None method ("TR_Constant").
+        Dim tc As New SVHeat.ThermalConductivityProperties With {.CondMethod = SVHeat.COND_METHOD.None}
+        tc.ConstantConduct.UnfrozenLamba = 2 : tc.ConstantConduct.IsEqualUnfrozenAndFrozenLamba = True
+        Assert.Equal(New Double?() {2.0, 2.0}, tc.CalculateThermalConductivity(ModelOf().svFEModelDataSource, material, 20, 0.3, 0.4))
+    End Sub
+
+    <Fact>
+    Public Sub HeatParametersConvertBetweenUnitSystemsAndBack()
+        Dim metric As GeneralDEF.UNIT_TYPE = GeneralDEF.UNIT_TYPE.METRIC, imperial As GeneralDEF.UNIT_TYPE = GeneralDEF.UNIT_TYPE.IMPERIAL
+        ' A per-degree coefficient takes the interval ratio 1.8 °F/°C, and no temperature factor when only the time unit changes.
+        Dim lin As New SVHeat.LinearTempDependentConductivity With {.RefTemperature = 20, .RefConductivity = 2, .LinearCoef = 0.01}
+        lin.ConvertUnit(metric, "s", imperial, "s")
+        Assert.Equal(0.005 / 1.8, lin.LinearCoef.Value / lin.RefConductivity.Value, 8)
+        lin.ConvertUnit(imperial, "s", metric, "s")
+        Assert.Equal(0.01, lin.LinearCoef.Value, 6)
+        lin.ConvertUnit(metric, "s", metric, "day")
+        Assert.Equal(0.005, lin.LinearCoef.Value / lin.RefConductivity.Value, 8)
+        ' Snow (Yen 1965) A is converted from the old units to the new: 2.86 W/(m·K) is 0.000459 imperial.
+        Dim yen As New SVHeat.SnowThermalConductivity_Yen1965 With {.ParamA = 2.86}
+        Dim src As SYMENIAFrontEndModelSource = ModelOf().svFEModelDataSource
+        yen.ConvertUnit(src, metric, "s", imperial, "s")
+        Assert.Equal(0.000459, yen.ParamA.Value, 6)
+        yen.ConvertUnit(src, imperial, "s", metric, "s")
+        Assert.Equal(2.86, yen.ParamA.Value, 3)
+    End Sub
+
+    <Fact>
+    Public Sub ShrinkageFitPeltatraConductivityIsKsatUpToTheAirEntryValue()
+        Dim soil As OneSoil = SoilWithVolumeMass()
+        soil.Shrinkage = New Shrinkage(soil.SoilGUID, "S")
+        With soil.Shrinkage.Shrinkage_Hyperbolic_Fit
+            .Ash = 0.5 : .Bsh = 0.2 : .Csh = 3
+        End With
+        soil.SoilSettings_SVFlux.swccMethod = SWCC.SWCC_METHOD.PeltatraAndXing
+        soil.SoilData.VoledUserSuction = New List(Of Double) From {1, 3, 10, 30, 100, 300, 1000, 3000, 10000}
+        soil.SoilData.GravWater_Content = soil.SoilData.VoledUserSuction.ConvertAll(Function(p) 0.6 / 2.7 * FX(p))
+        soil.SoilData.VoledWater_Content = New List(Of Double)
+        Dim fit As New Shrinkage_SWCC_Fit() With {.Ksat = 0.0000005}
+        fit.SetSoil(soil, ModelOf())
+        Assert.True(fit.GetIsFitting())
+        ' The first two points, the first suction and the air-entry value, are Ksat; beyond, Ksat·kr.
+        Dim k As List(Of Double) = fit.GetHydrauConductivity()
+        Assert.Equal({0.0000005, 0.0000005}, {k(0), k(1)})
+        Assert.All(k, Sub(v) Assert.InRange(v, 0, 0.0000005))
+    End Sub
+
+    <Fact>
+    Public Sub JohansenGraphEstimatesTheQuartzContentAfreshEachTime()
+        Dim soil As OneSoil = SoilWithVolumeMass()
+        soil.Thermal = New Thermal(soil.SoilGUID, "S") With {.Quartz_Content = 0.5, .Soil_State = "Natural", .Soil_Gradation = "Fine", .Johansen_Fit_Type = SWCC.SWCC_METHOD.PeltatraAndXing}
+        With soil.GrainsizeDistribution
+            .Grainsize_Stats = "Unimodal" : .Unimodal_Fit = True : .agr = 0.4 : .ngr = 4 : .mgr = 2 : .hrgr = 0.001 : .Smallest_Particle_Size = 0.000001
+        End With
+        ' The estimate weights table fractions of at most 0.875 by the grain-size curve; a second graph gives the same.
+        Dim quartz As New List(Of Double)
+        For i As Integer = 1 To 2
+            Assert.True(ThermalHelper.Digi_Thermal_Total(soil, New SYMENIAGraphDataD(), New SYMENIA.View.SYMENIAGraphTemplate(), Nothing, ThermalHelper.THERMAL_GRAPH.JOHANSEN_PTF) > 10)
+            quartz.Add(soil.Thermal.Quartz_Content)
+        Next
+        Assert.InRange(quartz(0), 0.05, 0.875)
+        Assert.Equal(quartz(0), quartz(1))
+    End Sub
+
+    <Fact>
+    Public Sub ViscousFlowFactorTakesTheThermalExpansionOfWater()
+        Dim src As SYMENIAFrontEndModelSource = ModelOf().svFEModelDataSource
+        src.GlobalModelSettings.ModelSettings.PW = 1000
+        src.GlobalModelSettings.FluxModelSettings = New SVSFEModels.SVFlux.SVFluxModelSettings()
+        With src.GlobalModelSettings.FluxModelSettings
+            .ApplyViscousFlow = True
+            .FluidMaterialProperties.ViscosityProperties.WaterNormalViscosity = 0.001F
+            .FluidMaterialProperties.ViscosityProperties.FluidViscosityConstant = 0.001F
+        End With
+        ' Constant viscosity, so at 30 °C the factor is the density ratio 1 - 2.07e-4·(30 - 4).
+        Assert.Equal(0.99462, New SVFlux.SOIL_SVFLUX().GetKsatViscousRecuctionFactor(src, 30), 5)
+    End Sub
 End Class
