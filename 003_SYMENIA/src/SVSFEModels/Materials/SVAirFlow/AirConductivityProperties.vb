@@ -540,7 +540,7 @@ Namespace SVSFEModels.Materials.SVAirFlow
 
             If (_paramN.HasValue) Then
                 Dim n As Double = _paramN.Value
-                ' Example with n = 4 and Se = 0.5: 0.707 * 0.580^2 = 0.238.
+                ' Example with n = 4 and Se = 0.5: 0.707 * 0.580^2 = 0.2375.
                 Return (1 - effectiveAirSat) ^ 0.5 * (1 - effectiveAirSat ^ ((1 + n) / n)) ^ 2
             End If
             Return 0
