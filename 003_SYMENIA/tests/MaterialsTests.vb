@@ -638,8 +638,8 @@ Public Class MaterialsTests
         ' e = 2·σ^-0.01 stays above 0.2 from 0.001 to 10^7 kPa: 100 steps give 101 points.
         Dim soil As OneSoil = SoilWithPeltatraFit()
         soil.SoilSettings_SD_Power_Function = New SVSolid.SOIL_SD_Power_Equation With {.Ap = 2, .Bp = -0.01, .Lim_p = 0.001}
-        Dim x As New List(Of Double), y As New List(Of Double)
-        Assert.Equal(101, SYMENIAGraphRoutines.Digi_VoidRatio(GeneralDEF.UNIT_TYPE.METRIC, soil, SVSolid.MODEL_THEORY.POWER_FUNCTION, 100, x, y))
+        Dim x As New List(Of Double), y As New List(Of Double), legend As String = "", n1, n2, n3, n4 As Integer
+        Assert.Equal(101, SYMENIAGraphRoutines.Digi_VoidRatio_Total(soil, SVSolid.MODEL_THEORY.POWER_FUNCTION, x, y, legend, n1, n2, n3, n4, 100, False, ModelOf()))
         Assert.Equal((0.001, 10000000.0), (x.First(), x.Last()))
     End Sub
 
