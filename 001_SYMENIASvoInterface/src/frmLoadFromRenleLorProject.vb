@@ -53,6 +53,7 @@ Public Class frmLoadFromRenleLorProject
             UpdateUI()
 
         Catch ex As Exception
+            MessageBox.Show(Me, ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             _updating = False
         End Try
