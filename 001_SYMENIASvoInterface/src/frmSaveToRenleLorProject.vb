@@ -75,7 +75,7 @@ Public Class frmSaveToRenleLorProject
             cboProject.SelectedIndex = 0
             UpdateUI()
         Catch ex As Exception
-
+            MessageBox.Show(Me, ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
@@ -169,7 +169,7 @@ Public Class frmSaveToRenleLorProject
         With SaveRenleLorFileDialog
             .Filter = FILTER_LANROREN_MODEL
             If Not String.IsNullOrEmpty(_fileName) Then
-                .InitialDirectory = Path.GetFullPath(_fileName)
+                .InitialDirectory = Path.GetDirectoryName(Path.GetFullPath(_fileName))
                 .FileName = _fileName
             End If
             If .ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then
