@@ -114,17 +114,17 @@ Public Class BSPTriangle
         If dt0 < dt2 AndAlso dt1 < dt2 Then
             ' The first triangle holds the lone corner. The other two fill the quadrilateral on
             ' the other side.
-            frontTriangle1 = CloneWithNewData(_pnt1, cutPnt0, cutPnt1)
+            frontTriangle1 = CloneWithNewData(_pnt1, cutPnt1, cutPnt0)
             backTriangle = CloneWithNewData(_pnt0, cutPnt0, cutPnt1)
-            frontTriangle2 = CloneWithNewData(_pnt0, _pnt2, cutPnt1)
+            frontTriangle2 = CloneWithNewData(_pnt0, cutPnt1, _pnt2)
         ElseIf dt1 < dt0 AndAlso dt2 < dt0 Then
-            frontTriangle1 = CloneWithNewData(_pnt2, cutPnt1, cutPnt2)
+            frontTriangle1 = CloneWithNewData(_pnt2, cutPnt2, cutPnt1)
             backTriangle = CloneWithNewData(_pnt1, cutPnt1, cutPnt2)
-            frontTriangle2 = CloneWithNewData(_pnt1, _pnt0, cutPnt2)
+            frontTriangle2 = CloneWithNewData(_pnt1, cutPnt2, _pnt0)
         Else
-            frontTriangle1 = CloneWithNewData(_pnt0, cutPnt2, cutPnt0)
+            frontTriangle1 = CloneWithNewData(_pnt0, cutPnt0, cutPnt2)
             backTriangle = CloneWithNewData(_pnt2, cutPnt2, cutPnt0)
-            frontTriangle2 = CloneWithNewData(_pnt2, _pnt1, cutPnt0)
+            frontTriangle2 = CloneWithNewData(_pnt2, cutPnt0, _pnt1)
         End If
 
         ' A cut through a corner makes a cut point equal that corner. Such pieces are dropped, so
