@@ -319,7 +319,7 @@ Public Class Clipper2D
 
         'now recurse
         If polyUnion.Count <> 1 AndAlso Not polyUnion.Count = subjPolys.Count AndAlso recurseOnMultiples Then
-            Return MakePolygonUnion(polyUnion)
+            Return MakePolygonUnion(polyUnion, addMissingPoints, recurseOnMultiples)
         Else
             Return polyUnion
         End If
