@@ -283,6 +283,7 @@ Namespace CalroTec.Algorithms.Clipper
                   If found(0) >= subjIndexes(i) Then
                     ' This writes into the caller's Clips list.
                     _clips(ci)(ii).Z = _subjects(i)(found(0) - subjIndexes(i)).Z
+                    cl(ii) = New IntPoint(cl(ii).X, cl(ii).Y, subjs(i)(found(0) - subjIndexes(i)).Z)
                     Exit For
                   End If
                 Next
