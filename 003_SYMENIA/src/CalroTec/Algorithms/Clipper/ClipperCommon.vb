@@ -63,6 +63,7 @@ Namespace CalroTec.Algorithms.Clipper
             If clips.Count = 0 Then
                 Dim clipper As Clipper = New Clipper(Nothing)
                 AddSubjectHelper(clipper, solution, False)
+                clipper.ZFillFunction = AddressOf ZFill
                 clipper.Execute(ct, solution, subjPolyFillType, clipPolyFillType)
             Else
                 Dim clipIndex As Integer = 0
