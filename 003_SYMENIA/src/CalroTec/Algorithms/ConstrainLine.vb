@@ -28,6 +28,7 @@ Namespace CalroTec.Algorithms
         Public Shared Function ConstrainHorizontal(ByVal line As Polyline2, ByVal lineLeft As Polyline2, ByVal lineRight As Polyline2) As Polyline2
             ' The inputs are swapped X for Y in place so the vertical routine can work on
             ' horizontal lines; the second set of flips restores them.
+            Dim original = line
             FlipAxis(line)
             FlipAxis(lineLeft)
             FlipAxis(lineRight)
@@ -38,6 +39,7 @@ Namespace CalroTec.Algorithms
                 line = Constrain(line, lineRight, -1)
             End If
             FlipAxis(line)
+            If original IsNot line Then FlipAxis(original)
             FlipAxis(lineLeft)
             FlipAxis(lineRight)
             Return line
