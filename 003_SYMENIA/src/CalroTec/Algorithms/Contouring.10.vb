@@ -35,7 +35,7 @@ Namespace CalroTec.Algorithms
                 Dim bValidIsosurface As Boolean
 
                 'make sure infinity values won't return data
-                If (maxValue >= contourValue(0) AndAlso minValue <= contourValue(contourValue.Length - 1)) AndAlso maxValue < Double.MaxValue Then
+                If (maxValue >= contourValue(0) AndAlso minValue <= contourValue(contourValue.Length - 1)) AndAlso maxValue < Double.MaxValue AndAlso minValue > Double.MinValue Then
                     For values = 0 To contourValue.Length - 1
 
                         ' A level equal to the highest or lowest corner value still passes and is
@@ -419,10 +419,9 @@ Namespace CalroTec.Algorithms
                                     rgb = settings.GetColorMap().AverageColor(CSng(contourValue(values)))
                                     fill.Add(New ContourFillTriangled(regionNumber, rgb, isoLines(values, 0, 0), isoLines(values, 0, 1), isoLines(values, 0, 2), isoLines(values, 1, 0), isoLines(values, 1, 1), isoLines(values, 1, 2), isoLines(values, 2, 0), isoLines(values, 2, 1), isoLines(values, 2, 2)))
 
-                                    ' The second fan triangle 0-2-3 is added only when slot 3 lies
-                                    ' beyond the tolerance from the origin on some axis, so an
-                                    ' empty slot 3 adds nothing.
-                                    If Abs(isoLines(values, 3, 0)) > deltaX Or Abs(isoLines(values, 3, 1)) > deltaY Or Abs(isoLines(values, 3, 2)) > deltaZ Then
+                                    ' The second fan triangle 0-2-3 is added only when slot 3 is
+                                    ' not exactly 0,0,0, so an empty slot 3 adds nothing.
+                                    If Not (isoLines(values, 3, 0) = 0.0 AndAlso isoLines(values, 3, 1) = 0.0 AndAlso isoLines(values, 3, 2) = 0.0) Then
                                         fill.Add(New ContourFillTriangled(regionNumber, rgb, isoLines(values, 0, 0), isoLines(values, 0, 1), isoLines(values, 0, 2), isoLines(values, 2, 0), isoLines(values, 2, 1), isoLines(values, 2, 2), isoLines(values, 3, 0), isoLines(values, 3, 1), isoLines(values, 3, 2)))
                                     End If
 
