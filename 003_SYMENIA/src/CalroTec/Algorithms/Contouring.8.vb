@@ -116,9 +116,9 @@ Namespace CalroTec.Algorithms
                             ' As in the single-precision overload, each index plus its table
                             ' offset must stay below the array length on that axis, or the access
                             ' throws.
-                            trianglesXYZ(threeVertexesIter, 0) = CType(gridX(xIndex + ContouringTables.caseCubeTetrahedra(tetrahedronIter, vertexIter, threeVertexesIter, 0)), Single)
-                            trianglesXYZ(threeVertexesIter, 1) = CType(gridY(yIndex + ContouringTables.caseCubeTetrahedra(tetrahedronIter, vertexIter, threeVertexesIter, 1)), Single)
-                            trianglesXYZ(threeVertexesIter, 2) = CType(gridZ(zIndex + ContouringTables.caseCubeTetrahedra(tetrahedronIter, vertexIter, threeVertexesIter, 2)), Single)
+                            trianglesXYZ(threeVertexesIter, 0) = CType(gridX(xIndex + ContouringTables.caseCubeTetrahedra(tetrahedronIter, vertexIter, threeVertexesIter, 0)), Double)
+                            trianglesXYZ(threeVertexesIter, 1) = CType(gridY(yIndex + ContouringTables.caseCubeTetrahedra(tetrahedronIter, vertexIter, threeVertexesIter, 1)), Double)
+                            trianglesXYZ(threeVertexesIter, 2) = CType(gridZ(zIndex + ContouringTables.caseCubeTetrahedra(tetrahedronIter, vertexIter, threeVertexesIter, 2)), Double)
                             trianglesValues(threeVertexesIter) = value
                         Next
                         'Sorcery
