@@ -487,12 +487,12 @@ Partial Public Class Contouring
                                                            isoLines(i1, 2, 0), isoLines(i1, 2, 1), isoLines(i1, 2, 2)))
 
                                 'Handle quadrilaterals
-                                If Math.Abs(isoLines(i1, 3, 0)) > deltaX _
-               Or Math.Abs(isoLines(i1, 3, 1)) > deltaY _
-               Or Math.Abs(isoLines(i1, 3, 2)) > deltaZ Then
-                                    ' Slot 3 counts as present only when one of its coordinates
-                                    ' exceeds the matching delta in magnitude. A point within the
-                                    ' deltas of the origin is treated as absent. The quadrilateral
+                                If Math.Abs(isoLines(i1, 3, 0)) <> 0.0 _
+               Or Math.Abs(isoLines(i1, 3, 1)) <> 0.0 _
+               Or Math.Abs(isoLines(i1, 3, 2)) <> 0.0 Then
+                                    ' Slot 3 counts as present when any of its coordinates is
+                                    ' non-zero, as in the test above. Only a point exactly at the
+                                    ' origin is treated as absent. The quadrilateral
                                     ' is split along the 0-2 diagonal into (0,1,2) and (0,2,3).
                                     fill.Add(New ContourFillTriangled(regionNumber, contourColor,
                                                            isoLines(i1, 0, 0), isoLines(i1, 0, 1), isoLines(i1, 0, 2),
