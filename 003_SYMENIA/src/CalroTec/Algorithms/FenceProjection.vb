@@ -260,6 +260,7 @@ Namespace CalroTec.Algorithms
             mesh.Points.Transform(standardTrans)
             ' The tree bounds are grown by 1 on every side of the point box.
             bBox.ExpandBy(1, 1, 1)
+            rtc?.Dispose()
             rtc = New GeometryTree(bBox.MinX, bBox.MaxX, bBox.MinY, bBox.MaxY, bBox.MinZ, bBox.MaxZ)
             'raytracer is adding an infinitesimal bit of code so that I dont have to keep setting an epsilon
             For i As Integer = 0 To mesh.Inds.Count - 1 Step 3
