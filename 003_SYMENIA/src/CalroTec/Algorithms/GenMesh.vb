@@ -160,7 +160,7 @@ Public Class GenMesh
         ' existing point's height as it is.
         If replaceZ = ElevationOptions.Replace OrElse wasAdded Then
             _pointElevs(pointIndex) = p0.Z
-        ElseIf (replaceZ = ElevationOptions.InterpIfExists) AndAlso Not wasAdded AndAlso Not _pointElevs(pointIndex) = point.Z Then
+        ElseIf (replaceZ = ElevationOptions.InterpIfExists) AndAlso Not wasAdded AndAlso Not _pointElevs(pointIndex) = p0.Z Then
             _pointElevs(pointIndex) = Double.NaN
         End If
         Return pointIndex
