@@ -529,7 +529,7 @@ Namespace CalroTec.Algorithms
                 ' This runs after the row pass, so each left corner takes its interior neighbour's
                 ' value. zValues(0) takes zValues(1), which the row pass copied from zValues(23).
                 zValues(i * (numXColumns + 2)) = zValues(i * (numXColumns + 2) + 1)                    'duplicate the values of left
-                zValues(i * (numXColumns + 2) + numYColumns + 1) = zValues(i * (numXColumns + 2) + numXColumns)    'duplicate the value of the right
+                zValues(i * (numXColumns + 2) + numXColumns + 1) = zValues(i * (numXColumns + 2) + numXColumns)    'duplicate the value of the right
             Next
 
             'perform intersection with pit surface
@@ -639,12 +639,12 @@ Namespace CalroTec.Algorithms
             'get bounding box
             Dim boundingBox As BoundingBox2d =
                 _boundary.BoundingBox.ToBoundingBox2d()
-            ' The counts come from _lowerSurfaceElevations, not from the fields, so
+            ' The counts come from the fields, so _lowerSurfaceElevations,
             ' _upperSurfaceElevations and _boundaryCache must be at least as large. With DeltaX
             ' and DeltaY of 100 and 20 columns, each cell is 25 square units, and a column 2 high
             ' adds 50.
-            Dim numXColumns As Integer = _lowerSurfaceElevations.GetLength(0)
-            Dim numYColumns As Integer = _lowerSurfaceElevations.GetLength(1)
+            Dim numXColumns As Integer = _numXColumns
+            Dim numYColumns As Integer = _numYColumns
             Dim deltaX As Double = boundingBox.DeltaX / numXColumns
             Dim deltaY As Double = boundingBox.DeltaY / numYColumns
 
@@ -1966,7 +1966,7 @@ Namespace CalroTec.Algorithms
                     _upperSurfaceElevations = BuildSurfaceMeshFromElevation_TestAlgorithm(currentElevation, Nothing, depositionPoints, True)
                 End If
 
-                Dim currentVolume As Double = FindVolumeFromCache(0.0)
+                Dim currentVolume As Double = FindVolumeFromCache(If(_depositionPoints.Count > 0, 0.0, currentElevation))
                 ' Convergence needs both the absolute and the relative test. With totalVolume
                 ' 10000 and relative error 0.001, the difference must be under 10. A totalVolume
                 ' of zero makes the ratio NaN or infinite, which fails the test, so a zero target
@@ -1989,7 +1989,7 @@ Namespace CalroTec.Algorithms
                         Exit For
                     Else
                         'use the finite difference Newton's method to refine the search
-                        Dim volumeHigh As Double = FindVolumeFromCache(currentElevation + _dh)
+                        Dim volumeHigh As Double = FindVolumeFromCache(If(_depositionPoints.Count > 0, 0.0, currentElevation) + _dh)
 
                         ' The step is deltaVolume times _dh divided by (volumeHigh -
                         ' currentVolume). Equal volumes make the divisor zero, and the elevation
