@@ -509,10 +509,18 @@ Public Class LevelCalculations
         Dim validInputCount = 0
         Dim minValue = Double.NaN
         If Not String.IsNullOrEmpty(txtMinValue.Text) AndAlso
-            Double.TryParse(txtMinValue.Text, minValue) Then validInputCount += 1
+            Double.TryParse(txtMinValue.Text, minValue) Then
+            validInputCount += 1
+        Else
+            minValue = Double.NaN
+        End If
         Dim maxValue = Double.NaN
         If Not String.IsNullOrEmpty(txtMaxValue.Text) AndAlso
-            Double.TryParse(txtMaxValue.Text, maxValue) Then validInputCount += 1
+            Double.TryParse(txtMaxValue.Text, maxValue) Then
+            validInputCount += 1
+        Else
+            maxValue = Double.NaN
+        End If
         ' This check runs before anything else, so a reversed range is reported against the edited
         ' box. A minimum edit blames the minimum; any other edit blames the maximum.
         If validInputCount >= 2 AndAlso minValue >= maxValue Then
@@ -570,6 +578,8 @@ Public Class LevelCalculations
                 txtDelta.Text = deltaValue.ToString()
             End If
             validInputCount += 1
+        Else
+            deltaValue = Double.NaN
         End If
 
 
@@ -741,16 +751,17 @@ Public Class LevelCalculations
                     Return INPUT_STATUS.OK_VALID
                 End If
 
-                ' The typed step is kept here as well. If it does not divide the range, the
-                ' maximum moves to min + (n - 1) * delta before the size test, so in this branch
-                ' the maximum can change.
+                ' The limits are kept here. If the typed step does not divide the range, it is
+                ' snapped to one that does before the size test, so in this branch the maximum
+                ' stays as typed.
                 If ruleSet = RULESET.CONTOURING_AVOID_CHANGING_MIN_MAX OrElse
                     ruleSet = RULESET.GRIDS_AVOID_CHANGING_MIN_MAX Then
                     Dim stepDelta = 0.0
                     CalculateNewIntervalsFromDelta(ruleSet, minValue, maxValue,
                                                    deltaValue, intervals, stepDelta)
                     If stepDelta <> deltaValue Then
-                        CalculateNewMaxValue(intervals, minValue, deltaValue, maxValue)
+                        deltaValue = stepDelta
+                        txtDelta.Text = deltaValue.ToString()
                     End If
                     If TestDeltaSize(minValue, maxValue, deltaValue) Then
                         Return INPUT_STATUS.ERR_DELTA_TOO_SMALL
@@ -810,7 +821,7 @@ Public Class LevelCalculations
                     Return INPUT_STATUS.OK_VALID
                 End If
 
-                If Double.IsNaN(intervals) Then
+                If intervals <= 0 Then
                     'user didn't finish entering data
                     Return INPUT_STATUS.ERR_NOT_ENOUGH_DATA
                 End If
