@@ -50,6 +50,7 @@ Namespace CalroTec.Algorithms
         Public Sub Reset() Implements IEnumerator.Reset
             _visitList.Clear()
             _visitList.Push(_rootNode)
+            _currentNode = Nothing
             _currentIndex = -1
         End Sub
 
