@@ -28,7 +28,7 @@ Public Class MeshSpatialQuery
     ''' Highest Z among triangles containing (x, y) in plan view. Falls back to edges and vertices
     ''' within tolerance, and returns NaN if neither matches.
     ''' </summary>
-    Public Function TopElevation(ByVal x As Double, ByVal y As Double, Optional ByVal tolerance As Double = 0.001, Optional ByVal triId As Integer = -1) As Double
+    Public Function TopElevation(ByVal x As Double, ByVal y As Double, Optional ByVal tolerance As Double = 0.001, Optional ByRef triId As Integer = -1) As Double
         Dim top = Double.NaN
         If rt Is Nothing Then Return top
         ' The box spans the whole mesh Z range, so every triangle above or below the XY square is
