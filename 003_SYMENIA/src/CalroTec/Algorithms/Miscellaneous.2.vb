@@ -359,6 +359,7 @@ Partial Public Class Miscellaneous
                 ' (A,B),(B,C),(C,A) give [A,B,C,A]: (C,A) is appended at the tail because A
                 ' differs from the second-to-last index B.
                 For i As Integer = 0 To lineSegmentsCopy.Count - 1 Step 2
+                    If i + 1 >= lineSegmentsCopy.Count Then Continue For
                     If lineSegmentsCopy(i) = result(result.Count - 1)(0) Then
                         If lineSegmentsCopy(i + 1) = result(result.Count - 1)(1) Then
                             lineSegmentsCopy.RemoveAt(i)
