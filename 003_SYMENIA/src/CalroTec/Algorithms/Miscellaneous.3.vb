@@ -265,7 +265,7 @@ Namespace CalroTec.Algorithms
                         Dim v0 As Vector3d
                         Dim v1 As Vector3d
                         Dim v2 As Vector3d
-                        If indexes Is Nothing Then
+                        If indexes Is Nothing OrElse indexes.Count = 0 Then
                             v0 = nodes(vertexIndex * 3)
                             v1 = nodes(vertexIndex * 3 + 1)
                             v2 = nodes(vertexIndex * 3 + 2)
@@ -299,7 +299,7 @@ Namespace CalroTec.Algorithms
                         Dim v0 As Vector3d
                         Dim v1 As Vector3d
                         Dim v2 As Vector3d
-                        If indexes Is Nothing Then
+                        If indexes Is Nothing OrElse indexes.Count = 0 Then
                             v0 = nodes(vertexIndex * 3)
                             v1 = nodes(vertexIndex * 3 + 1)
                             v2 = nodes(vertexIndex * 3 + 2)
@@ -325,7 +325,7 @@ Namespace CalroTec.Algorithms
                         Dim v0 As Vector3d
                         Dim v1 As Vector3d
                         Dim v2 As Vector3d
-                        If indexes Is Nothing Then
+                        If indexes Is Nothing OrElse indexes.Count = 0 Then
                             v0 = nodes(vertexIndex * 3)
                             v1 = nodes(vertexIndex * 3 + 1)
                             v2 = nodes(vertexIndex * 3 + 2)
@@ -351,7 +351,7 @@ Namespace CalroTec.Algorithms
                         Dim v0 As Vector3d
                         Dim v1 As Vector3d
                         Dim v2 As Vector3d
-                        If indexes Is Nothing Then
+                        If indexes Is Nothing OrElse indexes.Count = 0 Then
                             v0 = nodes(vertexIndex * 3)
                             v1 = nodes(vertexIndex * 3 + 1)
                             v2 = nodes(vertexIndex * 3 + 2)
@@ -450,30 +450,30 @@ Namespace CalroTec.Algorithms
                 triangleFromYmax.AddRange(_ymaxes(_ymaxList(i)))
             Next
 
-            ' The four candidate lists are merged without repeats, in the order of the MinX list
-            ' first. Each entry is a triangle number times three, as in GetTheTriangle.
+            ' Only triangles found in all four candidate lists are kept, without repeats, in the
+            ' order of the MinX list. Each entry is a triangle number times three, as in GetTheTriangle.
             Dim triangles As New List(Of Integer)
 
             For Each triangleIndex As Integer In triangleFromXmin
-                If Not triangles.Contains(triangleIndex * 3) Then
+                If Not triangles.Contains(triangleIndex * 3) AndAlso triangleFromXmin.Contains(triangleIndex) AndAlso triangleFromXmax.Contains(triangleIndex) AndAlso triangleFromYmin.Contains(triangleIndex) AndAlso triangleFromYmax.Contains(triangleIndex) Then
                     triangles.Add(triangleIndex * 3)
                 End If
             Next
 
             For Each triangleIndex As Integer In triangleFromXmax
-                If Not triangles.Contains(triangleIndex * 3) Then
+                If Not triangles.Contains(triangleIndex * 3) AndAlso triangleFromXmin.Contains(triangleIndex) AndAlso triangleFromXmax.Contains(triangleIndex) AndAlso triangleFromYmin.Contains(triangleIndex) AndAlso triangleFromYmax.Contains(triangleIndex) Then
                     triangles.Add(triangleIndex * 3)
                 End If
             Next
 
             For Each triangleIndex As Integer In triangleFromYmin
-                If Not triangles.Contains(triangleIndex * 3) Then
+                If Not triangles.Contains(triangleIndex * 3) AndAlso triangleFromXmin.Contains(triangleIndex) AndAlso triangleFromXmax.Contains(triangleIndex) AndAlso triangleFromYmin.Contains(triangleIndex) AndAlso triangleFromYmax.Contains(triangleIndex) Then
                     triangles.Add(triangleIndex * 3)
                 End If
             Next
 
             For Each triangleIndex As Integer In triangleFromYmax
-                If Not triangles.Contains(triangleIndex * 3) Then
+                If Not triangles.Contains(triangleIndex * 3) AndAlso triangleFromXmin.Contains(triangleIndex) AndAlso triangleFromXmax.Contains(triangleIndex) AndAlso triangleFromYmin.Contains(triangleIndex) AndAlso triangleFromYmax.Contains(triangleIndex) Then
                     triangles.Add(triangleIndex * 3)
                 End If
             Next
