@@ -25,15 +25,15 @@ Partial Public Class Miscellaneous
             For j = 0 To objRegion.LayerStageSettings(0).Count - 1
                 Dim oneREGION_STAGE_SETTINGS = objRegion.LayerStageSettings(0)(j)
                 ' Only the first layer's stage settings are read. Any excavated stage in any
-                ' region, or a region constructed in two stages, ends the routine before the model
-                ' is changed.
+                ' region, a region constructed in two stages, or two regions constructed in one
+                ' stage, ends the routine before the model is changed.
                 If oneREGION_STAGE_SETTINGS.blnConstructed Then
-                    'one region can't be constructed twice
-                    If dictExcavationFollowedByConstruction.ContainsValue(objRegion.RegionID) Then
+                    'one region can't be constructed twice, and one stage can't construct two regions
+                    If dictExcavationFollowedByConstruction.ContainsValue(objRegion.RegionID) OrElse dictExcavationFollowedByConstruction.ContainsKey(j) Then
                         Exit Sub
                     Else
                         ' Keyed by stage index, so each stage may hold only one constructed
-                        ' region. A second region constructed in the same stage makes Add throw.
+                        ' region.
                         dictExcavationFollowedByConstruction.Add(j, objRegion.RegionID)
                         listStageIDs.Add(j)
                         listConstructionRegions.Add(objRegion.RegionID)
@@ -190,8 +190,8 @@ Partial Public Class Miscellaneous
         Dim iNumPoints As Integer = 50
         Dim sngPrevLimP As Single = CSng(aNewSoil.SoilSettings_SD_Power_Function.Lim_p)
         Dim dblMerge As Double = 500 '[psf] or 24 [kPa]
-        If objSYMENIAFrontEndModelSource.GlobalModelSettings.UnitType = GeneralDEF.UNIT_TYPE.IMPERIAL Then
-            dblMerge = dblMerge * 20.885 'convert from psf to kPa
+        If objSYMENIAFrontEndModelSource.GlobalModelSettings.UnitType <> GeneralDEF.UNIT_TYPE.IMPERIAL Then
+            dblMerge = dblMerge / 20.885 'convert from psf to kPa
         End If
         ' Geometric step chosen so that Lim_p * step ^ 50 reaches dblMerge. With Lim_p = 10 and
         ' dblMerge = 500 the step is 50 ^ (1/50), about 1.081. Lim_p must be above zero.
@@ -265,8 +265,8 @@ Partial Public Class Miscellaneous
         Dim iNumPoints As Integer = 10
         Dim sngPrevLimWb As Single = CSng(aNewSoil.SoilSettings_SD_WB.Lim_wb)
         Dim dblMerge As Double = 500 '[psf] or 24 [kPa]
-        If objSYMENIAFrontEndModelSource.GlobalModelSettings.UnitType = GeneralDEF.UNIT_TYPE.IMPERIAL Then
-            dblMerge = dblMerge * 20.885 'convert from psf to kPa
+        If objSYMENIAFrontEndModelSource.GlobalModelSettings.UnitType <> GeneralDEF.UNIT_TYPE.IMPERIAL Then
+            dblMerge = dblMerge / 20.885 'convert from psf to kPa
         End If
         Dim incrementStep As Double = (dblMerge / sngPrevLimWb) ^ (1 / iNumPoints)
         Dim listNewStress As New List(Of Double)
