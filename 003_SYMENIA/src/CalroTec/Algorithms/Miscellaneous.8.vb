@@ -34,9 +34,9 @@ Namespace CalroTec.Algorithms
                     ' use is to choose which corner indices updateColumnYCoordinates treats as the
                     ' left and right sides.
                     If defShape.pVertex(0).X = defShape.pVertex(1).X Then
-                        pVertexOrder = 0
-                    ElseIf defShape.pVertex(0).Y = defShape.pVertex(1).Y Then
                         pVertexOrder = 1
+                    ElseIf defShape.pVertex(0).Y = defShape.pVertex(1).Y Then
+                        pVertexOrder = 0
                     End If
                     'get the element shift amount if shifting
                     updateColumnYCoordinates(pVertexOrder, defShape, regionMinY, regionMaxY, shiftValues, shiftLength, lengthFactor)
@@ -429,6 +429,9 @@ Namespace CalroTec.Algorithms
                             Next
                         ElseIf aIc.ICVariable = SYMENIAInitialConditions.IC_VARIABLE.EFFECTIVESTRESS Then
                             For j As Integer = 0 To dewateredSoils.Count - 1
+                                If dewateredSoils(j) Is Nothing Then
+                                    Continue For
+                                End If
                                 aSoil = dewateredSoils(j)
                                 If aRegion.RegionSoilIndex = aSoil.SoilIndex Then
                                     'updated void ratio
@@ -474,6 +477,9 @@ Namespace CalroTec.Algorithms
                     ' enabled, the flag stays False and nothing changes.
                     For i As Integer = 0 To dewateredSoils.Count - 1
                         aSoil1 = dewateredSoils(i)
+                        If aSoil1 Is Nothing Then
+                            Continue For
+                        End If
                         If aSoil1.SoilModelType = Materials.SVSolid.MODEL_THEORY.WEIBULLFUNCTION Then
                             If aSoil1.SoilSettings_SD_WB.blnIncludeInitialDewatering Then
                                 blnInitialDewaterIncluded = True
