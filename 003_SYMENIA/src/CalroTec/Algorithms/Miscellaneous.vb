@@ -712,8 +712,8 @@ Partial Public Class Miscellaneous
             Dim index = meshindex
             tasks.Add(System.Threading.Tasks.Task.Factory.StartNew(
                 Sub()
-                    ' One pass per three points, so each mesh's index list gets one entry per
-                    ' triangle. Each task writes only allMesns(index).Mesh.
+                    ' One pass per three points, so each mesh's index list gets three vertex
+                    ' indices per triangle. Each task writes only allMesns(index).Mesh.
                     For pointIndex As Integer = 0 To lstMeshes(index).Points.P.Count() - 1 Step 3
 
                         Dim ptCurr1 As SYMENIA.CalroTec.Geometry.Vec3 = lstMeshes(index).Points(pointIndex)
@@ -721,7 +721,9 @@ Partial Public Class Miscellaneous
                         Dim ptCurr3 As SYMENIA.CalroTec.Geometry.Vec3 = lstMeshes(index).Points(pointIndex + 2)
                         Dim worldPt As New Vector3d(ptCurr1.X, ptCurr1.Y, ptCurr1.Z)
 
-                        allMesns(index).Mesh.Add(pointIndexer2.LookupKey(index))
+                        allMesns(index).Mesh.Add(pointIndex)
+                        allMesns(index).Mesh.Add(pointIndex + 1)
+                        allMesns(index).Mesh.Add(pointIndex + 2)
                     Next
 
                 End Sub))
