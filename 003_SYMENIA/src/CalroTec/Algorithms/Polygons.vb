@@ -193,7 +193,7 @@ Namespace CalroTec.Algorithms
                     ' ratios are 1.0, and ties go to backup2.
                     Dim val1 As Double = Math.Round(Math.Max(area1, area2) / Math.Min(area1, area2), 3)
                     Dim val2 As Double = Math.Round(Math.Max(area3, area4) / Math.Min(area3, area4), 3)
-                    If val1 > val2 Then
+                    If val1 < val2 Then
                         indices = backup
                         Return
                     Else
@@ -449,7 +449,7 @@ Namespace CalroTec.Algorithms
 
                     Dim val1 As Double = Math.Round(Math.Max(area1, area2) / Math.Min(area1, area2), 3)
                     Dim val2 As Double = Math.Round(Math.Max(area3, area4) / Math.Min(area3, area4), 3)
-                    If val1 > val2 Then
+                    If val1 < val2 Then
                         indices = backup
                         Return
                     Else
