@@ -80,7 +80,10 @@ Public Class VolumeMeshSlicer
     Private Sub Calc2dSegments()
         ' The 0.001 tolerances apply in plane-local units.
         Dim fixer As SegmentFixer = New SegmentFixer(0.001, 0.001, True)
-        If mvm.Points.Count < 3 OrElse mvm.Inds.Count < 3 Then Exit Sub
+        If mvm.Points.Count < 3 OrElse mvm.Inds.Count < 3 Then
+            Segments = New List(Of LineSegment2)()
+            Exit Sub
+        End If
 
         ' Inds holds triangles as triples. InputTransform is applied before intersecting, and
         ' transform then maps to plane-local coordinates, where z is dropped.
