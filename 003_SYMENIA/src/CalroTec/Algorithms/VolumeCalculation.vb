@@ -1008,11 +1008,11 @@ Public Class VolumeCalculation
             ' Only layers above the first reuse the block below, and only when neither this layer
             ' nor the one below is limited. A missing flag counts as not limited.
             If surfInd > 0 AndAlso (limitedLayersPresent.Count <= surfInd OrElse (Not limitedLayersPresent(surfInd) AndAlso Not limitedLayersPresent(surfInd - 1))) Then
-                ' The block below is found by stepping back this layer's region count. That lands
-                ' on the same region only when the layer below has the same number of clipped
-                ' regions in the same order.
-                Dim mergedBlockInd = blockInd - clippedRegions(surfInd).Count
-                If mergedBlockInd >= 0 AndAlso mergedBlockInd < imBls.Count Then
+                ' The block below is found by stepping back the lower layer's region count, and
+                ' only when both layers have the same number of clipped regions. That lands on the
+                ' same region when the regions are in the same order.
+                Dim mergedBlockInd = blockInd - clippedRegions(surfInd - 1).Count
+                If clippedRegions(surfInd - 1).Count = clippedRegions(surfInd).Count AndAlso mergedBlockInd >= 0 AndAlso mergedBlockInd < imBls.Count Then
                     Return imBls(mergedBlockInd)
                 Else
                     Return Nothing
@@ -1089,8 +1089,9 @@ Public Class VolumeCalculation
                         ' measured from zero, so their difference is the layer volume, and that
                         ' block's top mesh becomes this bottom.
                         imageBlock.Volume = imageBlock.TopVolume - existingData.TopVolume
-                        imageBlock.BottomFillPoints = existingData.TopFillPoints
-                        imageBlock.BottomFillIndices = existingData.TopFillIndices
+                        imageBlock.BottomFillPoints = New Polygon3d(existingData.TopFillPoints.Count)
+                        imageBlock.BottomFillPoints.AddRange(existingData.TopFillPoints)
+                        imageBlock.BottomFillIndices = New List(Of Integer)(existingData.TopFillIndices)
                     Else
                         imageBlock.Volume = imageBlock.TopVolume - imageBlock.BotVolume
                     End If
