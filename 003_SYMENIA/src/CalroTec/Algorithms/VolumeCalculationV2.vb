@@ -82,6 +82,7 @@ Public Class VolumeCalculationV2
             With bb
                 internallyCreatedBoundary = True
                 _boundary = New Polygon2d(New Double(,) {{.MinX, .MinX, .MaxX, .MaxX}, {.MinY, .MaxY, .MaxY, .MinY}})
+                _boundaryBB = New BoundingBox2d(_boundary)
                 Call PopulateBoundaryCache()
             End With
         End If
@@ -421,11 +422,12 @@ Public Class VolumeCalculationV2
             ' the segment is dropped. partiallyInBoundary stays True only when every cell is 1
             ' (inside), and the segment is kept without further tests. For mixed cells, the
             ' segment is dropped if it crosses the boundary or its midpoint is outside the
-            ' boundary polygon.
+            ' boundary polygon or inside a hole; a midpoint on an edge counts as outside.
             If completelyInBoundary OrElse
                (Not partiallyInBoundary AndAlso
                 (Miscellaneous.SegmentIntersectBoundary(_boundaryQT, v0x, v0y, v1x, v1y) OrElse
-                 Not _boundary.PointInsidePolygon((v0x + v1x) / 2.0, (v0y + v1y) / 2.0))) Then Exit Sub
+                 Not _boundary.PointInsidePolygon((v0x + v1x) / 2.0, (v0y + v1y) / 2.0) OrElse
+                 _holes.Any(Function(hole) hole.PointInsidePolygonIncludeBoundary((v0x + v1x) / 2.0, (v0y + v1y) / 2.0)))) Then Exit Sub
         End If
 
         Dim newSegment As Segment = Nothing
