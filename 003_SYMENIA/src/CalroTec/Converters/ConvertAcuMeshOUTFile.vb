@@ -172,9 +172,9 @@ Namespace CalroTec.Converters
 
         Private _DeformedStaticHPMap As Dictionary(Of Double, OneFeature) = Nothing
         ''' <summary>
-        ''' Starting at -1 makes the first node row load the feature for its time.
+        ''' Starting below any time index makes the first node row load the feature for its time.
         ''' </summary>
-        Private _currentTimeIndexForDeformedStaticHPMap As Integer = -1
+        Private _currentTimeIndexForDeformedStaticHPMap As Integer = Integer.MinValue
         Private _currentFeatureForDeformedStaticHPMap As OneFeature = Nothing
 
         ''' <summary>
@@ -581,7 +581,7 @@ Namespace CalroTec.Converters
 
         Public Sub CreateTimeStepsCache(ByVal filename As String)
             Dim currentCulture As CultureInfo = Nothing
-            Dim filenameTimeStamps = filename.Replace(".dat", "TimeStamps.dat")
+            Dim filenameTimeStamps = IO.Path.ChangeExtension(filename, Nothing) & "TimeStamps" & IO.Path.GetExtension(filename)
             Dim sw As StreamWriter = Nothing
             Try
 
@@ -645,17 +645,27 @@ Namespace CalroTec.Converters
         Public Sub ReadAndWrite(ByVal inputFilename As String, ByVal outputFilename As String)
             _title = Path.GetFileNameWithoutExtension(inputFilename)
             Try
-                ReadAndWrite(New StreamReader(inputFilename), New StreamWriter(outputFilename + "c"))
+                Dim sr As New StreamReader(inputFilename)
+                Dim sw As StreamWriter
+                Try
+                    sw = New StreamWriter(outputFilename + "c")
+                Catch
+                    sr.Close()
+                    Throw
+                End Try
+                ReadAndWrite(sr, sw)
 
                 'This line of code is a binary copy...the file is to important to discard
 
-                If File.Exists(outputFilename) = True Then
-                    File.Delete(outputFilename)
-                End If
+                If Abort = False Then
+                    If File.Exists(outputFilename) = True Then
+                        File.Delete(outputFilename)
+                    End If
 
-                File.Copy(outputFilename + "c", outputFilename)
-                SYMENIA.SYMENIAUtilities.Miscelllaneous.WaitForFile(outputFilename + "c")
-                File.Delete(outputFilename + "c")
+                    File.Copy(outputFilename + "c", outputFilename)
+                    SYMENIA.SYMENIAUtilities.Miscelllaneous.WaitForFile(outputFilename + "c")
+                    File.Delete(outputFilename + "c")
+                End If
             Finally
 
                 If File.Exists(outputFilename + "c") Then
@@ -678,12 +688,6 @@ Namespace CalroTec.Converters
                 Abort = False
                 RaiseEvent ConvertProgress(0)
 
-                _HPMapNodeByCoords = New IntegerKDTree3D
-                ' The tree must exist before this call, because BuildHPMapNodeByCoordLookup does
-                ' nothing when it is Nothing. This runs before the number format is replaced, so
-                ' CDbl there uses the thread's original culture.
-                BuildHPMapNodeByCoordLookup()
-
                 Dim fileSize As Long = sr.BaseStream.Length
 
 
@@ -692,6 +696,12 @@ Namespace CalroTec.Converters
                 Dim noLocaleCulture As CultureInfo = DirectCast(Thread.CurrentThread.CurrentCulture.Clone, CultureInfo)
                 noLocaleCulture.NumberFormat = New NumberFormatInfo
                 Thread.CurrentThread.CurrentCulture = noLocaleCulture
+
+                _HPMapNodeByCoords = New IntegerKDTree3D
+                ' The tree must exist before this call, because BuildHPMapNodeByCoordLookup does
+                ' nothing when it is Nothing. This runs after the number format is replaced, so
+                ' CDbl there parses like the node rows.
+                BuildHPMapNodeByCoordLookup()
 
 
                 ConvertBegin()
@@ -968,6 +978,7 @@ Namespace CalroTec.Converters
 
             End If
             Dim indexOfLengthUnit As Integer = strNEWOneLine.IndexOf(" lengthunit:")
+            Dim indexOfTail As Integer = If(indexOfLengthUnit > 0, indexOfLengthUnit, strNEWOneLine.Length - 1)
             ' Offsets are written only when both configured offsets are above zero. Zero or
             ' negative offsets leave the line's own offset tokens as they are.
             If _offsetX > 0.0 AndAlso _offsetY > 0.0 Then
@@ -975,18 +986,18 @@ Namespace CalroTec.Converters
                 If indexOfOffestX > 0 Then
 
 
-                    ' This branch keeps the text from " lengthunit:" onward, so that token must
-                    ' follow the offsets. Both offsets are rewritten with three decimals, so 12.5
-                    ' becomes "12.500".
+                    ' This branch keeps the text from " lengthunit:" onward, or only the closing
+                    ' quote when that token is absent. Both offsets are rewritten with three
+                    ' decimals, so 12.5 becomes "12.500".
                     strNEWOneLine = strNEWOneLine.Substring(0, indexOfOffestX + 1 + OFFSET_X.Length) + _offsetX.ToString("F3") +
-                                   " offsety:" + _offsetY.ToString("F3") + strNEWOneLine.Substring(indexOfLengthUnit)
+                                   " offsety:" + _offsetY.ToString("F3") + strNEWOneLine.Substring(indexOfTail)
 
 
                 ElseIf indexOfOffestX <= 0 AndAlso indexOfOffestY > 0 Then
 
                     strNEWOneLine = strNEWOneLine.Substring(0, indexOfOffestY) +
                                    " offsetx:" + _offsetX.ToString("F3") +
-                                   " offsety:" + _offsetY.ToString("F3") + strNEWOneLine.Substring(indexOfLengthUnit)
+                                   " offsety:" + _offsetY.ToString("F3") + strNEWOneLine.Substring(indexOfTail)
 
 
                 ElseIf indexOfLengthUnit > 0 Then
@@ -1013,12 +1024,14 @@ Namespace CalroTec.Converters
             If indexOfTimeUnit > 0 Then
                 indexBeforeTimeUnit = strNEWOneLine.IndexOf(" ", indexOfTimeUnit + 1)
             End If
+            If indexBeforeTimeUnit < 0 Then indexBeforeTimeUnit = strNEWOneLine.Length - 1
             If String.IsNullOrEmpty(_lengthUnit) = False AndAlso String.IsNullOrEmpty(_timeUnit) = False Then
 
                 If indexOfLengthUnit > 0 Then
 
                     ' The values of existing lengthunit and timeunit tokens are replaced. The text
-                    ' is kept from the first space after the timeunit token.
+                    ' is kept from the first space after the timeunit token, or from the closing
+                    ' quote when there is none.
                     strNEWOneLine = strNEWOneLine.Substring(0, indexOfLengthUnit + 1 + LENGTH_UNIT.Length) +
                                     _lengthUnit + " timeunit:" + _timeUnit + strNEWOneLine.Substring(indexBeforeTimeUnit)
 
