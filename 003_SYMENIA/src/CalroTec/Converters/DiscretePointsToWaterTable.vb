@@ -77,7 +77,9 @@ Namespace CalroTec.Converters
             Dim planeN As Vector2d = plane.Normal.ToVector2d()
             Dim planeXYZ As Polygon2d = bb.IntersectWithLine(plane.A, plane.B, plane.D)
             If planeXYZ IsNot Nothing AndAlso planeXYZ.Count = 2 Then
-                Dim df = planeXYZ.OrderBy(Function(p) (p - planeP).Dot(planeN))
+                ' Ordered along (N.Y, -N.X), the local x axis of GetTransformToLocalCoords, so the
+                ' samples run in increasing local x.
+                Dim df = planeXYZ.OrderBy(Function(p) (p - planeP).Dot(New Vector2d(planeN.Y, -planeN.X)))
                 Const nSamples As Integer = 1024
                 Dim spacing As Vector2d = (df(1) - df(0)) / nSamples
                 Dim result As New List(Of Vector2d)
