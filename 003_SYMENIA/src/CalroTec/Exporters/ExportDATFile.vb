@@ -159,6 +159,7 @@ Namespace CalroTec.Exporters
                 WriteZones(sw)
 
             Catch ex As Exception
+                Abort = True
                 MessageBox.Show(ex.ToString, GlobalSettings.Language.Translate("TR_ExportToDXF"),
                                  MessageBoxButtons.OK, MessageBoxIcon.Error)
             Finally
@@ -184,9 +185,11 @@ Namespace CalroTec.Exporters
 
             sw.Write("VARIABLES=")
 
+            Dim wroteName As Boolean = False
             For v As Integer = 0 To _zones(0).Variables.Count - 1
                 If _stripBlankVarData = True AndAlso _zones(0).Variables(v) = "" Then Continue For
-                If v <> 0 Then sw.Write(",")
+                If wroteName Then sw.Write(",")
+                wroteName = True
                 sw.Write(Chr(34) & _zones(0).Variables(v) & Chr(34))
             Next
 
