@@ -323,6 +323,7 @@ Public Class ExportDXFFile
             ' Exceptions, including the mesh size limit from WriteMesh, are shown here and not
             ' rethrown, so Write returns normally to its caller.
             MessageBox.Show(ex.ToString(), GlobalSettings.Language.Translate("TR_ExportToDXF"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Me.Abort = True
         Finally
             If (sw IsNot Nothing) Then
                 sw.Close()
@@ -858,7 +859,7 @@ Public Class ExportDXFFile
 
             'Report progress when the percentage changes, otherwise on a time basis
             Dim currentPercent As Integer = CInt(100 * layerCount / _layers.Count)
-            If (oldPercent <> currentPercent) OrElse (Date.Now.Subtract(oldTime).Milliseconds > 500) Then
+            If (oldPercent <> currentPercent) OrElse (Date.Now.Subtract(oldTime).TotalMilliseconds > 500) Then
                 oldTime = Date.Now
                 oldPercent = currentPercent
                 RaiseEvent ExportProgress(oldPercent)
@@ -1081,8 +1082,8 @@ Public Class ExportDXFFile
 
                 polygon.Clear()
                 v = New Vector3d
-                v.X = center.X
-                v.Y = center.Y + 0.5 * rad
+                v.X = center.X + 0.375 * rad
+                v.Y = center.Y
                 polygon.Add(v)
                 v = New Vector3d
                 v.X = center.X - 0.375 * rad
@@ -1218,7 +1219,7 @@ Public Class ExportDXFFile
                     polygon.Clear()
                     v = New Vector3d
                     v.X = center.X + 0.5 * rad
-                    v.Y = center.Y - 0.5 * rad
+                    v.Y = center.Y + 0.5 * rad
                     polygon.Add(v)
                     v = New Vector3d
                     v.X = center.X - 0.5 * rad
