@@ -121,6 +121,7 @@ Namespace CalroTec.Exporters
 
         Private Sub Write(sw As StreamWriter)
             Dim c As CultureInfo = Nothing
+            Dim completed As Boolean = False
 
             Try
                 ' Abort is reset here, so setting it before calling Write has no effect; cancel
@@ -140,7 +141,7 @@ Namespace CalroTec.Exporters
                 sw.WriteLine("#OBJ file created by " & GlobalSettings.GetBrandedSoftwareName(GlobalSettings.SYMENIA_SOFTWARE.LANROREN) & If(_includeWatermark, " - NOT FOR COMMERCIAL USE", ""))
 
                 Dim lastTime As DateTime = DateTime.Now, lastPercent As Integer = 0
-                Dim node As Integer = 0, index As Integer = 0
+                Dim node As Integer = 0, index As Integer = 0, uv As Integer = 0
                 For Each layer In _layers
                     ' Exit Sub still runs Finally: the writer is closed, the culture restored and
                     ' ExportComplete(False) raised.
@@ -185,9 +186,9 @@ Namespace CalroTec.Exporters
                             For k = 0 To layer.Stride - 1
                                 Dim nodeNum As Integer = layer.Nodes(i + k) + 1 + node
                                 If useUVMap Then
-                                    ' The same number is written as vertex and texture-coordinate
-                                    ' index.
-                                    sw.Write(String.Format(" {0}/{0}", nodeNum))
+                                    ' The texture-coordinate index is shifted by the number of
+                                    ' texture coordinates written for earlier layers.
+                                    sw.Write(String.Format(" {0}/{1}", nodeNum, layer.Nodes(i + k) + 1 + uv))
                                 Else
                                     sw.Write(String.Format(" {0}", nodeNum))
                                 End If
@@ -202,13 +203,16 @@ Namespace CalroTec.Exporters
                         node += layer.Vertices.Count
                     End If
 
+                    If useUVMap Then uv += layer.TextureCoords.Count
+
                     index += 1
                 Next
+                completed = True
 
             Finally
                 If sw IsNot Nothing Then sw.Close()
                 If c IsNot Nothing Then Thread.CurrentThread.CurrentCulture = c
-                RaiseEvent ExportComplete(Not Abort)
+                RaiseEvent ExportComplete(completed AndAlso Not Abort)
             End Try
         End Sub
 
