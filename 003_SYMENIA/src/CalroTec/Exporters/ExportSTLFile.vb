@@ -132,7 +132,12 @@ Namespace CalroTec.Exporters
 
         Public Sub Write(ByVal filename As String)
             Dim path As New BinaryWriter(New FileStream(filename, FileMode.Create, FileAccess.Write))
-            Write(path)
+            Try
+                Write(path)
+            Catch
+                If File.Exists(filename) Then File.Delete(filename)
+                Throw
+            End Try
 
             If Abort = True Then
                 If File.Exists(filename) Then File.Delete(filename)
@@ -141,6 +146,7 @@ Namespace CalroTec.Exporters
 
         Private Sub Write(ByVal bw As BinaryWriter)
             Dim curCulture As CultureInfo = Nothing
+            Dim completed As Boolean = False
             Try
                 Abort = False
 
@@ -153,8 +159,8 @@ Namespace CalroTec.Exporters
 
                 Validate()
 
-                ' The header is padded with spaces or cut to 80 characters. BinaryWriter encodes
-                ' chars as UTF-8 by default, so only ASCII text keeps it at exactly 80 bytes.
+                ' The header is padded with spaces or cut to 80 characters. The chars are written
+                ' as ASCII bytes, so the header is always exactly 80 bytes.
                 Dim Buf(79) As Char
                 Dim i As Integer
                 For i = 0 To 79
@@ -170,7 +176,7 @@ Namespace CalroTec.Exporters
                     Array.Copy(watermark.ToCharArray, 0, Buf, 80 - watermark.Length, watermark.Length)
                 End If
 
-                bw.Write(Buf)
+                bw.Write(System.Text.Encoding.ASCII.GetBytes(Buf))
 
                 ' Vertices are taken three per triangle and any remainder is dropped: 10 vertices
                 ' give 3 triangles.
@@ -190,7 +196,7 @@ Namespace CalroTec.Exporters
                     ' For example, i = 50 of 200 gives 25. The loop never reports 100.
                     Dim curPercent As Integer = CInt(100 * CDbl(i) / CDbl(triCount))
 
-                    If progressCurrentValue <> curPercent OrElse Date.Now.Subtract(progressCurrentTime).Milliseconds > 500 Then
+                    If progressCurrentValue <> curPercent OrElse Date.Now.Subtract(progressCurrentTime).TotalMilliseconds > 500 Then
 
                         progressCurrentTime = Date.Now
                         progressCurrentValue = curPercent
@@ -217,6 +223,8 @@ Namespace CalroTec.Exporters
 
                 Next
 
+                completed = True
+
             Finally
                 If bw IsNot Nothing Then
                     bw.Close()
@@ -224,7 +232,7 @@ Namespace CalroTec.Exporters
 
                 ' restore the original CultureInfo
                 If curCulture IsNot Nothing Then Threading.Thread.CurrentThread.CurrentCulture = curCulture
-                RaiseEvent ExportComplete(Not Abort)
+                RaiseEvent ExportComplete(completed AndAlso Not Abort)
             End Try
 
         End Sub 'Write
