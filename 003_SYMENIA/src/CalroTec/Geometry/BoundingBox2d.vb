@@ -848,6 +848,11 @@ Namespace CalroTec.Geometry
 
         End Function
 
+        Private Shared Function IsNearPoint(p As Vector2d, q As Vector2d, epsilon As Double) As Boolean
+            Return Not (q Is Nothing) AndAlso Math.Abs(p.X - q.X) <= epsilon AndAlso
+                Math.Abs(p.Y - q.Y) <= epsilon
+        End Function
+
         ''' <summary>
         ''' Cross the bounding box with a line of the form
         ''' a*x + b*y + c = 0
@@ -881,13 +886,15 @@ Namespace CalroTec.Geometry
 
             If Not (pc Is Nothing) AndAlso
                     Me.MinX <= pc.X + epsilon AndAlso pc.X - epsilon <= Me.MaxX AndAlso
-                    poly.Count < 2 Then
+                    poly.Count < 2 AndAlso
+                    Not IsNearPoint(pc, pa, epsilon) AndAlso Not IsNearPoint(pc, pb, epsilon) Then
                 poly.Add(pc)
             End If
 
             If Not (pd Is Nothing) AndAlso
                     Me.MinX <= pd.X + epsilon AndAlso pd.X - epsilon <= Me.MaxX AndAlso
-                    poly.Count < 2 Then
+                    poly.Count < 2 AndAlso
+                    Not IsNearPoint(pd, pa, epsilon) AndAlso Not IsNearPoint(pd, pb, epsilon) Then
                 poly.Add(pd)
             End If
 
