@@ -522,12 +522,15 @@ Namespace CalroTec.Geometry
             Dim v3 As Vector2f = SliceYLineIntersection(a, b, c, MinY)
             Dim v4 As Vector2f = SliceYLineIntersection(a, b, c, MaxY)
             Dim pg As New Polygon2f
-            If v1 IsNot Nothing AndAlso (MinY <= v1.Y AndAlso v1.Y <= MaxY) Then pg.Add(v1)
-            If v2 IsNot Nothing AndAlso (MinY <= v2.Y AndAlso v2.Y <= MaxY) Then pg.Add(v2)
+            Dim hitMinX As Boolean = v1 IsNot Nothing AndAlso (MinY <= v1.Y AndAlso v1.Y <= MaxY)
+            Dim hitMaxX As Boolean = v2 IsNot Nothing AndAlso (MinY <= v2.Y AndAlso v2.Y <= MaxY)
+            If hitMinX Then pg.Add(v1)
+            If hitMaxX Then pg.Add(v2)
             ' Hits on the bottom and top edges only fill the slots that the left and right edges
-            ' left free, so at most two points are kept.
-            If v3 IsNot Nothing AndAlso (MinX <= v3.X AndAlso v3.X <= MaxX) AndAlso pg.Count < 2 Then pg.Add(v3)
-            If v4 IsNot Nothing AndAlso (MinX <= v4.X AndAlso v4.X <= MaxX) AndAlso pg.Count < 2 Then pg.Add(v4)
+            ' left free, so at most two points are kept. A corner already taken from a side edge
+            ' is not added again.
+            If v3 IsNot Nothing AndAlso (MinX <= v3.X AndAlso v3.X <= MaxX) AndAlso pg.Count < 2 AndAlso Not ((hitMinX AndAlso v3.X = MinX) OrElse (hitMaxX AndAlso v3.X = MaxX)) Then pg.Add(v3)
+            If v4 IsNot Nothing AndAlso (MinX <= v4.X AndAlso v4.X <= MaxX) AndAlso pg.Count < 2 AndAlso Not ((hitMinX AndAlso v4.X = MinX) OrElse (hitMaxX AndAlso v4.X = MaxX)) Then pg.Add(v4)
             If pg.Count <> 2 Then
                 IntersectWithLine = Nothing
             Else : IntersectWithLine = pg
