@@ -302,7 +302,7 @@ Namespace CalroTec.Geometry
             End If
 
             'assume that the item just added hasn't been saved
-            _notSaved = False
+            _notSaved = True
         End Sub
 
         ''' <summary>
@@ -339,7 +339,7 @@ Namespace CalroTec.Geometry
                 MyBase.Item(index) = value
 
                 'assume that the item just added hasn't been saved
-                _notSaved = False
+                _notSaved = True
             End Set
         End Property
 
@@ -470,7 +470,7 @@ Namespace CalroTec.Geometry
                 _explosionDistance = New List(Of Double)(s._explosionDistance)
             End If
 
-            Me.Clear()
+            MyBase.Clear()
             For Each t As ContourFillTriangled In s
                 ' Each triangle is deep-copied, so later edits to the source fill do not affect
                 ' this one.
