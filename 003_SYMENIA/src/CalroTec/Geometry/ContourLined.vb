@@ -58,7 +58,7 @@ Namespace CalroTec.Geometry
             For i As Integer = 0 To Count - 1
                 If i > 0 Then
                     If MyBase.Item(i - 1).XE <> MyBase.Item(i).XS OrElse MyBase.Item(i - 1).YE <> MyBase.Item(i).YS Then
-                        polygon.Add(New Vector2f(CSng(MyBase.Item(i).XE), CSng(MyBase.Item(i).YE)))
+                        polygon.Add(New Vector2f(CSng(MyBase.Item(i - 1).XE), CSng(MyBase.Item(i - 1).YE)))
                         polygons.Add(polygon)
                         polygon = New Polygon2f()
                     End If
@@ -81,7 +81,7 @@ Namespace CalroTec.Geometry
             For i As Integer = 0 To Count - 1
                 If i > 0 Then
                     If MyBase.Item(i - 1).XE <> MyBase.Item(i).XS OrElse MyBase.Item(i - 1).YE <> MyBase.Item(i).YS OrElse MyBase.Item(i - 1).ZE <> MyBase.Item(i).ZS Then
-                        polygon.Add(New Vector3f(CSng(MyBase.Item(i).XE), CSng(MyBase.Item(i).YE), CSng(MyBase.Item(i).ZE)))
+                        polygon.Add(New Vector3f(CSng(MyBase.Item(i - 1).XE), CSng(MyBase.Item(i - 1).YE), CSng(MyBase.Item(i - 1).ZE)))
                         polygons.Add(polygon)
                         polygon = New Polygon3f()
                     End If
@@ -176,21 +176,21 @@ Namespace CalroTec.Geometry
         ''' <param name="item">item to add</param>
         Public Overloads Sub Add(ByVal item As ContourLineSegmentd)
             MyBase.Add(item)
-            _notSaved = False
+            _notSaved = True
         End Sub
 
         Public Overloads Sub Insert(ByVal index As Integer, ByVal item As ContourLineSegmentd)
             MyBase.Insert(index, item)
-            _notSaved = False
+            _notSaved = True
         End Sub
 
         Public Overloads Function Remove(ByVal item As ContourLineSegmentd) As Boolean
-            _notSaved = False
+            _notSaved = True
             Return MyBase.Remove(item)
         End Function
 
         Public Overloads Sub RemoveAt(ByVal index As Integer)
-            _notSaved = False
+            _notSaved = True
             MyBase.RemoveAt(index)
         End Sub
 
@@ -204,7 +204,7 @@ Namespace CalroTec.Geometry
             End Get
             Set(ByVal value As ContourLineSegmentd)
                 MyBase.Item(index) = value
-                _notSaved = False
+                _notSaved = True
             End Set
         End Property
 
