@@ -239,7 +239,7 @@ Namespace CalroTec.Geometry
         ''' <param name="item">item to add</param>
         Public Overloads Sub Add(ByVal item As ContourLined)
             MyBase.Add(item)
-            _notSaved = False
+            _notSaved = True
         End Sub
 
         ''' <summary>
@@ -252,7 +252,7 @@ Namespace CalroTec.Geometry
             End Get
             Set(ByVal value As ContourLined)
                 MyBase.Item(index) = value
-                _notSaved = False
+                _notSaved = True
             End Set
         End Property
 
