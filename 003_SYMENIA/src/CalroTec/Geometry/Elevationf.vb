@@ -138,12 +138,14 @@ Namespace CalroTec.Geometry
         Public Overloads Function ToString(ByVal format As String) As String
             Dim temp As String = ""
             Dim re As Single
-            For Each re In Me._e
-                If Not String.IsNullOrEmpty(temp) Then
-                    temp &= ", "
-                End If
-                temp &= re.ToString(format)
-            Next re
+            If Me._e IsNot Nothing Then
+                For Each re In Me._e
+                    If Not String.IsNullOrEmpty(temp) Then
+                        temp &= ", "
+                    End If
+                    temp &= re.ToString(format)
+                Next re
+            End If
 
 
             ' The region suffix appears only for region points, e.g. "1.000, 2.000 {RID: 7}".
