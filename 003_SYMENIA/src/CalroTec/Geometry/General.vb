@@ -106,6 +106,9 @@ Namespace CalroTec.Geometry
             ' Meshes under 1000 points are cached synchronously on the calling thread.
             If mesh.Points.Count < 1000 Then
                 ' Directly cache the puppy if sufficiently small
+                If textureTransform IsNot Nothing Then
+                    mic.SetTextureTransform(textureTransform)
+                End If
                 mic.Cache()
             Else
                 ' 'Create' in a new thread. NOTE: we still want to lock the mesh while it's being formed
