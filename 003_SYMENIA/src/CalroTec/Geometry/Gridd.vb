@@ -288,7 +288,7 @@ Namespace CalroTec.Geometry
                 End If
                 ReAllocateArrays()
                 Dim i As Integer
-                For i = 0 To value.Length - 1 Step 1
+                For i = 0 To Me._nX - 1 Step 1
                     Me._valueX(i) = value(i)
                 Next i
                 Me._notSaved = True
@@ -349,7 +349,7 @@ Namespace CalroTec.Geometry
                 End If
                 ReAllocateArrays()
                 Dim i As Integer
-                For i = 0 To value.Length - 1 Step 1
+                For i = 0 To Me._nY - 1 Step 1
                     Me._valueY(i) = value(i)
                 Next i
                 Me._notSaved = True
@@ -441,7 +441,7 @@ Namespace CalroTec.Geometry
                 End If
 
                 Dim i As Integer
-                For i = 0 To value.Length - 1 Step 1
+                For i = 0 To Me._nX * Me._nY - 1 Step 1
                     Me._valueZ(i) = value(i)
                 Next i
                 Me._notSaved = True
