@@ -43,21 +43,21 @@ Implements ICloneable
 
 	Public Overloads Sub Add(item As Gridd)
 		MyBase.Add(item)
-		_notSaved = False
+		_notSaved = True
 	End Sub
 
 	Public Overloads Sub Insert(index As Integer, item As Gridd)
 		MyBase.Insert(index, item)
-		_notSaved = False
+		_notSaved = True
 	End Sub
 
 	Public Overloads Function Remove(item As Gridd) As Boolean
-		_notSaved = False
+		_notSaved = True
 		Return MyBase.Remove(item)
 	End Function
 
 	Public Overloads Sub RemoveAt(index As Integer)
-		_notSaved = False
+		_notSaved = True
 		MyBase.RemoveAt(index)
 	End Sub
 
@@ -67,7 +67,7 @@ Implements ICloneable
 		End Get
 		Set(value As Gridd)
 			MyBase.Item(index) = value
-			_notSaved = False
+			_notSaved = True
 		End Set
 	End Property
 
