@@ -524,7 +524,7 @@ Namespace CalroTec.Geometry
                 ReAllocateArrays()
                 ' Copies into the array ReAllocateArrays sized, so the caller's array is not kept,
                 ' unlike Grid_Xs.
-                For i As Integer = 0 To value.Length - 1
+                For i As Integer = 0 To _nX - 1
                     _valueX(i) = value(i)
                 Next i
                 _notSaved = True
@@ -596,7 +596,7 @@ Namespace CalroTec.Geometry
                     _nY = value.Length
                 End If
                 ReAllocateArrays()
-                For i As Integer = 0 To value.Length - 1
+                For i As Integer = 0 To _nY - 1
                     _valueY(i) = value(i)
                 Next i
                 _notSaved = True
@@ -713,7 +713,7 @@ Namespace CalroTec.Geometry
                 ElseIf _nX * _nY <> value.Length Then
                     Throw New System.IndexOutOfRangeException("Z data does not match X / Y array!")
                 End If
-                For i As Integer = 0 To value.Length - 1
+                For i As Integer = 0 To _nX * _nY - 1
                     _valueZ(i) = value(i)
                 Next i
                 _notSaved = True
@@ -1770,12 +1770,12 @@ Namespace CalroTec.Geometry
                 ' counts. The upper grid's OffsetZ is part of the comparison, so separate the
                 ' highest pair first and work downward.
                 For i As Integer = 0 To _polyData(j).Triangles.Count - 1
+                    _polyData(j).OffsetZ(i) = 0
                     For jj As Integer = 0 To upperGrid._polyData.Count - 1
                         For ii As Integer = 0 To upperGrid._polyData(jj).Triangles.Count - 1
                             If _polyData(j).Triangles(i).X = upperGrid._polyData(jj).Triangles(ii).X _
                                 AndAlso _polyData(j).Triangles(i).Y = upperGrid._polyData(jj).Triangles(ii).Y Then
-                                _polyData(j).OffsetZ(i) = 0
-                                If _polyData(j).Triangles(i).Z > upperGrid._polyData(jj).Triangles(ii).Z + upperGrid._polyData(jj).OffsetZ(ii) - minimumSeparation Then
+                                If _polyData(j).Triangles(i).Z + _polyData(j).OffsetZ(i) > upperGrid._polyData(jj).Triangles(ii).Z + upperGrid._polyData(jj).OffsetZ(ii) - minimumSeparation Then
                                     ' Offsets only ever lower this grid. Example: Z = 5 against an
                                     ' upper Z of 5.02 with offset 0 and minimumSeparation 0.1
                                     ' gives -0.08, so the vertex is drawn at 4.92.
@@ -2036,7 +2036,7 @@ Namespace CalroTec.Geometry
                         v3.ScaleBy(scaleX, scaleY, scaleZ, scaleOrigin)
                         Dim vy As Vector3f = v2 - v3
                         i1 = (v0 - v3).Cross(vy)
-                        _faceNormal(2 * (_nX * iy + ix) + 1) = i1.Normalize()
+                        _faceNormal(2 * (_nX * (iy - 1) + ix - 1) + 1) = i1.Normalize()
                         CalculateOrientationHelper(i1, 1, ix, iy, searchPoints, searchPointNormals, searchPointGridIX, searchPointGridIY,
                                                    searchPointPolyDataIndex, searchPointTriangleIndex)
                     ElseIf (iy > 0 AndAlso iy < _nY - 1 AndAlso ix = _nX - 1) Then
@@ -2329,6 +2329,7 @@ Namespace CalroTec.Geometry
             _key = source._key
 
             _surfaceOption = source._surfaceOption
+            _surfaceType = source._surfaceType
             _surfaceConstant = source._surfaceConstant
             _modifierSurfaceRelative = source._modifierSurfaceRelative
             _relativeSurfaceID = source._relativeSurfaceID
