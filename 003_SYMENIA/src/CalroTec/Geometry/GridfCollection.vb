@@ -54,21 +54,21 @@ Namespace CalroTec.Geometry
 
         Public Overloads Sub Add(item As Gridf)
             MyBase.Add(item)
-            _notSaved = False
+            _notSaved = True
         End Sub
 
         Public Overloads Sub Insert(index As Integer, item As Gridf)
             MyBase.Insert(index, item)
-            _notSaved = False
+            _notSaved = True
         End Sub
 
         Public Overloads Function Remove(item As Gridf) As Boolean
-            _notSaved = False
+            _notSaved = True
             Return MyBase.Remove(item)
         End Function
 
         Public Overloads Sub RemoveAt(index As Integer)
-            _notSaved = False
+            _notSaved = True
             MyBase.RemoveAt(index)
         End Sub
 
@@ -78,7 +78,7 @@ Namespace CalroTec.Geometry
             End Get
             Set(value As Gridf)
                 MyBase.Item(index) = value
-                _notSaved = False
+                _notSaved = True
             End Set
         End Property
 
