@@ -566,10 +566,10 @@ Namespace CalroTec.Geometry
             For ii As Integer = 0 To 15
                 data(ii) = _data(ii)
             Next
+            Dim notSaved As Boolean = _notSaved
 
             ' The adjugate is written through the property setters into this matrix before the
-            ' determinant is known. A False return therefore leaves the matrix holding the
-            ' unscaled adjugate, not its original values.
+            ' determinant is known. A False return restores the original values and flag.
             XX = data(5)*data(10)*data(15) - data(5)*data(11)*data(14) - data(9)*data(6)*data(15) + _
                 data(9)*data(7)*data(14) + data(13)*data(6)*data(11) - data(13)*data(7)*data(10)
             YX = -data(4)*data(10)*data(15) + data(4)*data(11)*data(14) + data(8)*data(6)*data(15) - _
@@ -612,7 +612,11 @@ Namespace CalroTec.Geometry
             Dim det As Double = data(0)*XX + data(1)*YX + data(2)*ZX + data(3)*TX
             ' Only an exact zero fails. A nearly singular matrix is still divided through and can
             ' yield very large entries.
-            If det = 0 Then Return False
+            If det = 0 Then
+                data.CopyTo(_data, 0)
+                _notSaved = notSaved
+                Return False
+            End If
 
             ' This divides _data directly, so the unsaved flag reflects only what the setters
             ' above changed.
@@ -877,6 +881,7 @@ Namespace CalroTec.Geometry
             For ii As Integer = 0 To 15
                 temp(ii) = _data(ii)
             Next
+            If data Is _data Then data = temp
 
             ' Computes this × data with this matrix on the left. Entry (r, c) is the dot product
             ' of old row r with column c of data.
