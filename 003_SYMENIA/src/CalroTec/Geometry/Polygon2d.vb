@@ -826,6 +826,9 @@ Namespace CalroTec.Geometry
             Else
                 Dim bb = New BoundingBox2d(Me)
                 Dim deltaY = bb.DeltaY
+                ' With every vertex on one horizontal line the scanline could never leave it, so
+                ' the midpoint of the first two vertices is used, as for two vertices.
+                If deltaY = 0 Then Return New Vector2d((Me(0).X + Me(1).X) / 2, Me(0).Y)
                 y = bb.MinY + deltaY * 0.2
                 ' The scanline moves in steps of 1% of DeltaY until no vertex lies exactly on it.
                 ' Every crossing edge then has one end strictly above the line and one strictly
