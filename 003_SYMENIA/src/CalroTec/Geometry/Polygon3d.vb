@@ -1391,6 +1391,7 @@ Namespace CalroTec.Geometry
                 first = 0
                 last = nodeList.Count - 1
                 templist = New List(Of Int32)
+                Dim closed As Boolean = False
                 For i As Int32 = first To (first + 1) - 1
                     For j As Int32 = i + 1 To last
                         If (nodeList(i) = nodeList(j)) Then
@@ -1398,6 +1399,7 @@ Namespace CalroTec.Geometry
                             i += 1
                             last = (j - 1)
                             j = i
+                            closed = True
                         End If
                     Next
                 Next
@@ -1416,6 +1418,8 @@ Namespace CalroTec.Geometry
                         nodeList.RemoveAt(first)
                     Next
                 End If
+                ' The repeat that closed the run has shifted to first; it is not part of the next run.
+                If closed Then nodeList.RemoveAt(first)
 
             End While
 
