@@ -499,7 +499,7 @@ Namespace CalroTec.Geometry
                 Next
             End If
 
-            _notSaved = True
+            If k = 0 Then _notSaved = True
 
         End Sub
 
