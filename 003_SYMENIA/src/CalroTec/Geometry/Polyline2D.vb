@@ -422,7 +422,11 @@ Namespace CalroTec.Geometry
         Dim l2 As Double = a.DistanceTo(b)
         If l2 < 0.000001 Then
           val = p.DistanceTo(b)
-          If val < lowValue Then lowValue2Point = New Vector2d(b)
+          If val < lowValue Then
+            ip = New Vector2d(b)
+            lowValue = val
+          End If
+          Continue For
         End If
 
         '// Consider the line extending the segment, parameterized as v + t (w - v).
