@@ -1110,7 +1110,7 @@ Namespace CalroTec.Geometry
                 ip = p1
                 Return DistanceXYTo(p1)
             Else
-                Dim u As Double = (Me - p0).Dot(p1 - p0)
+                Dim u As Double = (_x - p0._x) * (p1._x - p0._x) + (_y - p0._y) * (p1._y - p0._y)
                 u /= l145 * l145
                 ip = p0 + u * (p1 - p0)
                 Return DistanceXYTo(ip)
