@@ -736,7 +736,7 @@ Namespace CalroTec.Geometry
             ip = p1
             Return DistanceXYTo(p1)
         End If
-        Dim u As Single = CType(Me - p0, Vector3f).Dot(p1 - p0)
+        Dim u As Single = (_x - p0._x) * (p1._x - p0._x) + (_y - p0._y) * (p1._y - p0._y)
         u /= (d * d)
 
         If u < 0 Then
