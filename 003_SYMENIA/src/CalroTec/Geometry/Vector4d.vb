@@ -454,6 +454,8 @@ Namespace CalroTec.Geometry
         cosOmega = -cosOmega
         q = -q
       End If
+      ' Equal rotations give no arc to follow, so the two are blended linearly.
+      If cosOmega >= 1.0 Then Return Me * (1.0 - t) + q * t
       Dim omega As Double = Math.Acos(cosOmega)
       ' The result keeps Me's key, because the key follows the left operand through * , + and /.
       Dim vec1 As Vector4d = Me * Math.Sin((1.0 - t) * omega)
@@ -470,9 +472,17 @@ Namespace CalroTec.Geometry
       Dim v2_normal As Vector3d = v2.Normalize
       Dim dotProduct As Double = v1_normal.Dot(v2_normal)
       ' For nearly opposite vectors the cross product is too short to give an axis, so a half turn
-      ' about Z, (0,0,1,0), is returned.
+      ' about an axis perpendicular to v1 is returned.
       If dotProduct < -0.999999 Then
-        Return New Vector4d(0.0, 0.0, 1.0, 0.0)
+        Dim axis As Vector3d
+        If Math.Abs(v1_normal.X) <= Math.Abs(v1_normal.Y) AndAlso Math.Abs(v1_normal.X) <= Math.Abs(v1_normal.Z) Then
+          axis = v1_normal.Cross(New Vector3d(1.0, 0.0, 0.0))
+        ElseIf Math.Abs(v1_normal.Y) <= Math.Abs(v1_normal.Z) Then
+          axis = v1_normal.Cross(New Vector3d(0.0, 1.0, 0.0))
+        Else
+          axis = v1_normal.Cross(New Vector3d(0.0, 0.0, 1.0))
+        End If
+        Return New Vector4d(axis, Math.PI)
       ElseIf dotProduct > 0.999999 Then
         ' Nearly equal vectors give the identity rotation.
         Return New Vector4d(0.0, 0.0, 0.0, 1.0)
