@@ -735,11 +735,11 @@ Namespace CalroTec.Geometry
             Dim v = DirectCast(obj, VerticalStripf)
 
             Me.Clear()
+            _nE = v._nE
             For Each e In v
                 Me.Add(New Elevationf(e))
             Next
 
-            _nE = v._nE
             _pointNormals = Nothing
             ' Normals are copied element by element, and empty entries stay Nothing.
             If v._pointNormals IsNot Nothing Then
