@@ -422,9 +422,9 @@ Namespace CalroTec.Geometry
             ' Values are node-major: each node holds one row of Variables.Count doubles. With 4
             ' variables, node 2 variable 1 sits at 2 * 4 + 1 = 9.
             Dim varloc As Integer = nodeID * _variables.Count + variableID
-            ' Only a negative combined offset yields NaN; node 0 with a variable index of -1 is
-            ' one such case.
-            If varloc < 0 Then Return Double.NaN
+            ' A negative variable index, such as -1 for a column the zone lacks, or a negative
+            ' combined offset yields NaN.
+            If variableID < 0 OrElse varloc < 0 Then Return Double.NaN
             Return _variableData(varloc)
         End Get
         Set(ByVal value As Double)
@@ -1398,6 +1398,8 @@ Namespace CalroTec.Geometry
                     CalculateVertexDataTetrahedron()
                 Case ELEMENT_TYPE.TRIANGLE
                     CalculateVertexDataTriangle()
+                Case ELEMENT_TYPE.QUADRILATERAL
+                    CalculateVertexDataQuadrilateral()
                 Case ELEMENT_TYPE.BRICK, ELEMENT_TYPE.HEXAHEDRON
                     CalculateVertexDataBrick()
                 Case Else
