@@ -690,7 +690,7 @@ Namespace CalroTec.Importers
                                      regionLayers As List(Of String),
                                      ByRef isTransisent As Boolean)
             Dim previousCulture As CultureInfo = Nothing
-            Dim timestampfile As String = filename.Replace(".dat", "TimeStamps.dat")
+            Dim timestampfile As String = IO.Path.ChangeExtension(filename, Nothing) & "TimeStamps" & IO.Path.GetExtension(filename)
             Dim frstamp As IO.StreamReader = Nothing
             Dim fwstamp As IO.StreamWriter = Nothing
 
@@ -731,7 +731,7 @@ Namespace CalroTec.Importers
                     Dim filePosition As Integer = CInt(100 * frstamp.BaseStream.Position / FILE_SIZE)
                     ' Progress is raised only when the whole percent changes or the time test
                     ' passes, so handlers are not called for every line.
-                    If lastFilePosition <> filePosition OrElse Date.Now.Subtract(dtNow).Milliseconds > 500 Then
+                    If lastFilePosition <> filePosition OrElse Date.Now.Subtract(dtNow).TotalMilliseconds > 500 Then
                         dtNow = Date.Now
                         lastFilePosition = filePosition
                         RaiseEvent ImportProgress(lastFilePosition)
@@ -744,7 +744,7 @@ Namespace CalroTec.Importers
                         ImportOneLineTitleBlock(sOneLine)
                     ElseIf IsZoneLine(sOneLine) Then
                         tlist.Add(sOneLine)
-                        ImportOneLineZoneBlock(sOneLine)
+                        ImportOneLineZoneBlock(Trim(sOneLine.Substring(GetRecordKeyword(RecordKeywords.ZONE).Length)))
                         If Me._zone.HasTimeIndex Then
                             isTransisent = True
                         Else
@@ -885,7 +885,7 @@ Namespace CalroTec.Importers
 
                 Do While Not Abort AndAlso Not sr.EndOfStream
                     Dim filePosition As Integer = CInt(100 * sr.BaseStream.Position / FILE_SIZE)
-                    If lastFilePosition <> filePosition OrElse Date.Now.Subtract(dtNow).Milliseconds > 500 Then
+                    If lastFilePosition <> filePosition OrElse Date.Now.Subtract(dtNow).TotalMilliseconds > 500 Then
                         dtNow = Date.Now
                         lastFilePosition = filePosition
                         RaiseEvent ImportProgress(lastFilePosition)
@@ -996,9 +996,9 @@ Namespace CalroTec.Importers
             _zones.Clear()
             _elementCount = 0
             _varShareList.Clear()
-            ' -1 means no sharing. These values are reset only here, not for each zone, so a
-            ' VARSHARELIST or CONNECTIVITYSHAREZONE stays in effect for later zones until another
-            ' zone line sets it again.
+            ' -1 means no sharing. CONNECTIVITYSHAREZONE is also reset for each zone line. The
+            ' VARSHARELIST zone is reset only here, so it stays in effect for later zones until
+            ' another zone line sets it again.
             _varShareListZone = -1
             _connectivityShareZone = -1
             _nodeEntry = 0
@@ -1021,6 +1021,7 @@ Namespace CalroTec.Importers
                         _zone = New Zoned
                         _nodeCount = 0
                         _elementCount = 0
+                        _connectivityShareZone = -1
                         _zone.Variables.Clear()
                         _zone.VariableMinimums.Clear()
                         _zone.VariableMaximums.Clear()
@@ -1041,7 +1042,7 @@ Namespace CalroTec.Importers
                         ProcessNewZone()
                     End If
                 Case Else
-                    If strOneLine(0) = "S"c AndAlso strOneLine.StartsWith("SOLUTIONTIME") Then
+                    If strOneLine.Length > 0 AndAlso strOneLine(0) = "S"c AndAlso strOneLine.StartsWith("SOLUTIONTIME") Then
                         'Solution time lines carry no node or element data
                     ElseIf strOneLine.Length = 0 OrElse
                     (Not Char.IsDigit(strOneLine(0)) AndAlso strOneLine(0) <> "-"c) Then
@@ -1122,6 +1123,7 @@ Namespace CalroTec.Importers
                 _availableDescriptions.Add(_zone.FriendlyDescription)
                 _availableStages.Add(_zone.StageNumber)
             End If
+            Dim timeAndStageIndex As Integer = _currentTimeAndStages.IndexOf(_currentRegionLayersTimeAndStages(_zone.RegionLayerName))
 
             ' Only zones with a time index are checked. A zone with the same full title and time
             ' as one already loaded is not loaded again.
@@ -1135,7 +1137,7 @@ Namespace CalroTec.Importers
                 Next
             End If
 
-            If (_selectedTimeAndStageIndexes Is Nothing) OrElse (_selectedTimeAndStageIndexes.Count = 0) OrElse _selectedTimeAndStageIndexes.Contains(_currentTimeAndStages.Count - 1) Then
+            If (_selectedTimeAndStageIndexes Is Nothing) OrElse (_selectedTimeAndStageIndexes.Count = 0) OrElse _selectedTimeAndStageIndexes.Contains(timeAndStageIndex) Then
                 If Not zoneIsDuplicate Then
                     If (_selectedRegionLayers Is Nothing) OrElse _selectedRegionLayers.Count = 0 OrElse _selectedRegionLayers.Contains(_zone.RegionLayerName) OrElse _selectedRegionLayers.Contains(_zone.FullTitle) Then
                         _fileState = FileState.DATA
@@ -1155,11 +1157,11 @@ Namespace CalroTec.Importers
                                 _loadedRegionLayers.Add(_zone.RegionLayerName)
                             End If
                         End If
-                        If Not _loadedTimeAndStageIndexes.Contains(_currentTimeAndStages.Count - 1) Then
-                            _loadedTimeAndStageIndexes.Add(_currentTimeAndStages.Count - 1)
+                        If Not _loadedTimeAndStageIndexes.Contains(timeAndStageIndex) Then
+                            _loadedTimeAndStageIndexes.Add(timeAndStageIndex)
                             _loadedDescriptions.Add(_zone.FriendlyDescription)
                         End If
-                        _zone.TimeAndStageIndex = _availableTimeAndStageIndexes.Count - 1
+                        _zone.TimeAndStageIndex = timeAndStageIndex
 
                         _zones.Add(_zone)
                         ' The zone now belongs to _zones. The counters restart so the following
