@@ -158,6 +158,7 @@ Namespace CalroTec.Importers
         Public Sub Read(ByVal filename As String)
             'this procedure reads a file from a CSV file
             'and imports the values of the header files
+            Dim completed As Boolean = False
             Try
                 'set flags...
                 Abort = False
@@ -188,13 +189,15 @@ Namespace CalroTec.Importers
                 ' Headers list sees the new collars.
                 _headers.Clear()
                 _headers.AddRange(x.Data)
+                _notSaved = True
 
                 If Abort Then
                 End If
 
                 Validate()
+                completed = True
             Finally
-                RaiseEvent ImportComplete(Not Abort)
+                RaiseEvent ImportComplete(completed AndAlso Not Abort)
             End Try
         End Sub
     End Class
