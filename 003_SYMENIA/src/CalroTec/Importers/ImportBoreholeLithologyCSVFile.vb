@@ -107,6 +107,7 @@ Namespace CalroTec.Importers
             ' rows.
             _lithologies.Clear()
             _lithologies.AddRange(csv.Data)
+            _notSaved = True
 
             If Abort Then
             End If
