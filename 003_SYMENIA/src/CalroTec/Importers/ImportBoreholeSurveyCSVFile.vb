@@ -104,6 +104,7 @@ Namespace CalroTec.Importers
             ' current.
             _surveys.Clear()
             _surveys.AddRange(csv.Data)
+            _notSaved = True
 
             If Abort Then
             End If
