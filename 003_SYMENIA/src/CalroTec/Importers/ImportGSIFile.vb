@@ -266,8 +266,9 @@ Namespace CalroTec.Importers
                 Directory.Delete(Path.GetTempPath + "Temp_Unzipped_GSI", True)
             End If
 
-            Dim zip As ZipFile = New ZipFile(filename)
-            ExtractEntriesWithinFolder(zip, Path.GetTempPath + "Temp_Unzipped_GSI")
+            Using zip As ZipFile = New ZipFile(filename)
+                ExtractEntriesWithinFolder(zip, Path.GetTempPath + "Temp_Unzipped_GSI")
+            End Using
             Dim xmlpath As String = ""
             ' Only the top level of the folder is searched and the extension test ignores case.
             ' When several XML files are present, the last one listed wins.
@@ -305,8 +306,9 @@ Namespace CalroTec.Importers
                 Directory.Delete(Path.GetTempPath + "Temp_Unzipped_GSI", True)
             End If
 
-            Dim zip As ZipFile = New ZipFile(filename)
-            ExtractEntriesWithinFolder(zip, Path.GetTempPath + "Temp_Unzipped_GSI")
+            Using zip As ZipFile = New ZipFile(filename)
+                ExtractEntriesWithinFolder(zip, Path.GetTempPath + "Temp_Unzipped_GSI")
+            End Using
             Dim xmlpath As String = ""
             For Each x As String In Directory.GetFiles(Path.GetTempPath + "Temp_Unzipped_GSI")
                 If Path.GetExtension(x).ToUpper = ".XML" Then
@@ -447,19 +449,13 @@ Namespace CalroTec.Importers
             Dim words() As Char = ", ".ToCharArray()
             Dim fileVersion As Integer = 0
             Dim root As XmlElement = xDoc.DocumentElement
-            Try
-            Finally
-                ' ImportComplete is raised from this Finally and from each later one, so a
-                ' subscriber receives it several times during one read.
-                RaiseEvent ImportComplete(Not Abort)
-            End Try
 
             ' ReportProgress gets the step number, 1 to 10, not a percentage. The worker must have
             ' WorkerReportsProgress set or BackgroundWorker throws InvalidOperationException.
             ' Without a worker, reporting is skipped.
             If Not _bgw Is Nothing Then _bgw.ReportProgress(1)
-            ' This block has no Catch, so an exception leaves Read right after the Finally raises
-            ' ImportComplete, and the later steps do not run.
+            ' An exception in this block raises ImportComplete with False and leaves Read, so the
+            ' later steps do not run.
             Try
                 ''''''''''''''''''''''''''''''''''''''''''''''''''''
                 'Step 0: Read the Model Run Settings
@@ -604,8 +600,9 @@ Namespace CalroTec.Importers
                 Next
 
                 status.Add("Model Settings...done")
-            Finally
-                RaiseEvent ImportComplete(Not Abort)
+            Catch
+                RaiseEvent ImportComplete(False)
+                Throw
             End Try
 
             If Not _bgw Is Nothing Then _bgw.ReportProgress(2)
@@ -626,14 +623,14 @@ Namespace CalroTec.Importers
                 Dim gsiPointDictionary As New Dictionary(Of Integer, CalroTec.Geometry.Vector2d)
 
                 ' Points without an X attribute are skipped, and a repeated point ID throws
-                ' ArgumentException. Coordinates are parsed with the current culture.
+                ' ArgumentException. Coordinates are parsed with the invariant culture.
                 For i As Integer = 0 To xAllPoints.Count - 1
                     Dim xPoint As XmlNode = xAllPoints.Item(i)
                     Dim xCoordinate As XmlAttribute = xPoint.Attributes("X")
                     Dim index As Integer = Integer.Parse(xPoint.Attributes("ID").Value)
                     If Not xCoordinate Is Nothing Then
-                        Dim x As Double = Double.Parse(xPoint.Attributes("X").Value)
-                        Dim y As Double = Double.Parse(xPoint.Attributes("Y").Value)
+                        Dim x As Double = Double.Parse(xPoint.Attributes("X").Value, CultureInfo.InvariantCulture)
+                        Dim y As Double = Double.Parse(xPoint.Attributes("Y").Value, CultureInfo.InvariantCulture)
                         gsiPointDictionary.Add(index, New CalroTec.Geometry.Vector2d(x, y))
                     End If
                 Next
@@ -672,8 +669,9 @@ Namespace CalroTec.Importers
                     End If
                 Next
                 status.Add("Geometry...done")
-            Finally
-                RaiseEvent ImportComplete(Not Abort)
+            Catch
+                RaiseEvent ImportComplete(False)
+                Throw
             End Try
 
             If Not _bgw Is Nothing Then _bgw.ReportProgress(3)
@@ -706,6 +704,7 @@ Namespace CalroTec.Importers
                     If Directory.Exists(String.Concat(Path.GetTempPath, "\Temp_Unzipped_GSI")) Then
                         Directory.Delete(String.Concat(Path.GetTempPath, "\Temp_Unzipped_GSI"), True)
                     End If
+                    RaiseEvent ImportComplete(False)
                     Return
                 End If
 
@@ -851,13 +850,13 @@ Namespace CalroTec.Importers
                     For Each xplCoordList As XmlElement In xStabilityItem("Entry")("PiezometricLines")
                         piezoLineCount += 1
                     Next
-                    Dim pLineType As Integer = GeneralDEF.PIEZOLINE_TYPE.WATER_TABLE
+                    Dim pLineType As Integer = GeneralDEF.PIEZOLINE_TYPE.PIEZO_LINE
                     ' One line is stored as the water table and reported as converted; a
                     ' PiezometricLines element with no children also counts as fewer than two. Two
                     ' or more lines go to the piezometric line list, and the user is warned to
                     ' convert any daylighting line by hand.
                     If piezoLineCount < 2 Then
-                        pLineType = GeneralDEF.PIEZOLINE_TYPE.PIEZO_LINE
+                        pLineType = GeneralDEF.PIEZOLINE_TYPE.WATER_TABLE
                         Warnings.Add("Piezometric line detected. It has been converted into a water table.")
                     Else
                         Warnings.Add("Multiple piezometric lines detected. User must convert any daylighting piezometric line into a water table within Slope Stability.")
@@ -958,8 +957,9 @@ Namespace CalroTec.Importers
                 Next
 
                 status.Add("Pore water settings...done")
-            Finally
-                RaiseEvent ImportComplete(Not Abort)
+            Catch
+                RaiseEvent ImportComplete(False)
+                Throw
             End Try
 
             If Not _bgw Is Nothing Then _bgw.ReportProgress(5)
@@ -970,6 +970,12 @@ Namespace CalroTec.Importers
 
             Dim xSlopeItems As XmlNodeList = If(fileVersion >= 9, root.SelectNodes("/GSIData/StabilityItems/StabilityItem"), root.SelectNodes("/GSIData/SlopeItems/SlopeItem"))
             Dim xAnalysis2 As XmlNode = root.SelectSingleNode("/GSIData/Analyses/Analysis")
+            For Each xa As XmlNode In root.SelectNodes("/GSIData/Analyses/Analysis")
+                If If(xa("ID") IsNot Nothing, Integer.Parse(xa("ID").InnerText), 1) = analysisID Then
+                    xAnalysis2 = xa
+                    Exit For
+                End If
+            Next
 
             ' These counters live outside the loop, so a value read for one grid is reused by any
             ' later grid or stability item that lacks the attribute. For example, a LeftGrid with
@@ -1176,39 +1182,43 @@ Namespace CalroTec.Importers
 
 
                             Dim xLimit As XmlElement = If(fileVersion >= 9, xSlopeItem("Entry")("SlipSurface")("Limit"), xSlopeItem("Entry")("SlipSurfaceLimit"))
-                            If rGrid.Attributes("XLeft") IsNot Nothing Then
-                                p1 = Integer.Parse(rGrid.Attributes("XLeft").Value)
+                            If xLimit IsNot Nothing AndAlso xLimit.Attributes("XLeft") IsNot Nothing Then
+                                p1 = Integer.Parse(xLimit.Attributes("XLeft").Value)
                             End If
-                            If rGrid.Attributes("YLeft") IsNot Nothing Then
-                                p1 = Integer.Parse(rGrid.Attributes("YLeft").Value)
+                            If xLimit IsNot Nothing AndAlso xLimit.Attributes("YLeft") IsNot Nothing Then
+                                p2 = Integer.Parse(xLimit.Attributes("YLeft").Value)
                             End If
-                            If rGrid.Attributes("XRight") IsNot Nothing Then
-                                p1 = Integer.Parse(rGrid.Attributes("XRight").Value)
+                            If xLimit IsNot Nothing AndAlso xLimit.Attributes("XRight") IsNot Nothing Then
+                                p3 = Integer.Parse(xLimit.Attributes("XRight").Value)
                             End If
-                            If rGrid.Attributes("YRight") IsNot Nothing Then
-                                p1 = Integer.Parse(rGrid.Attributes("YRight").Value)
+                            If xLimit IsNot Nothing AndAlso xLimit.Attributes("YRight") IsNot Nothing Then
+                                p4 = Integer.Parse(xLimit.Attributes("YRight").Value)
                             End If
 
 
                             If dataPointDictionary.ContainsKey(p1) Then
                                 Dim firstPtL As Vector2d = dataPointDictionary.Item(p1)
+                                _dataSrc.slpSlope2D.SlopeLimit.firstPtL.X = firstPtL.X
+                                _dataSrc.slpSlope2D.SlopeLimit.firstPtL.Y = firstPtL.Y
                             End If
-                            _dataSrc.slpSlope2D.SlopeLimit.firstPtL.X = p1
 
                             If dataPointDictionary.ContainsKey(p2) Then
                                 Dim firstPtR As Vector2d = dataPointDictionary.Item(p2)
+                                _dataSrc.slpSlope2D.SlopeLimit.firstPtR.X = firstPtR.X
+                                _dataSrc.slpSlope2D.SlopeLimit.firstPtR.Y = firstPtR.Y
                             End If
-                            _dataSrc.slpSlope2D.SlopeLimit.firstPtR.X = p2
 
                             If dataPointDictionary.ContainsKey(p3) Then
                                 Dim secondPtL As Vector2d = dataPointDictionary.Item(p3)
+                                _dataSrc.slpSlope2D.SlopeLimit.SecondPtL.X = secondPtL.X
+                                _dataSrc.slpSlope2D.SlopeLimit.SecondPtL.Y = secondPtL.Y
                             End If
-                            _dataSrc.slpSlope2D.SlopeLimit.SecondPtL.X = p3
 
                             If dataPointDictionary.ContainsKey(p4) Then
                                 Dim secondPtR As Vector2d = dataPointDictionary.Item(p4)
+                                _dataSrc.slpSlope2D.SlopeLimit.SecondPtR.X = secondPtR.X
+                                _dataSrc.slpSlope2D.SlopeLimit.SecondPtR.Y = secondPtR.Y
                             End If
-                            _dataSrc.slpSlope2D.SlopeLimit.SecondPtR.X = p4
                         Case "Block"
 
                             'SEARCH_METHOD_BLOCK
@@ -1286,8 +1296,8 @@ Namespace CalroTec.Importers
                                 newGrid.nIncrement_Y = nBlockIncrement_Y
 
                                 If bGrid.Name = "LeftGrid" Then
-                                    _dataSrc.slpSlope2D.BlockSearch.AngleLeftStart = Double.Parse(bGrid.Attributes("Angle1").Value)
-                                    _dataSrc.slpSlope2D.BlockSearch.AngleLeftEnd = Double.Parse(bGrid.Attributes("Angle2").Value)
+                                    _dataSrc.slpSlope2D.BlockSearch.AngleLeftStart = Double.Parse(bGrid.Attributes("Angle1").Value, CultureInfo.InvariantCulture)
+                                    _dataSrc.slpSlope2D.BlockSearch.AngleLeftEnd = Double.Parse(bGrid.Attributes("Angle2").Value, CultureInfo.InvariantCulture)
                                     If Not (bGrid.Attributes("NumAngleDiv") Is Nothing) Then
                                         _dataSrc.slpSlope2D.BlockSearch.AngleNum_Left = Integer.Parse(bGrid.Attributes("NumAngleDiv").Value)
                                     End If
@@ -1301,8 +1311,8 @@ Namespace CalroTec.Importers
                                     newGrid.ValidateBlock(_dataSrc, False)
                                     _dataSrc.slpSlope2D.BlockSearch.blockList.Add(newGrid)
                                 ElseIf bGrid.Name = "RightGrid" Then
-                                    _dataSrc.slpSlope2D.BlockSearch.AngleRightStart = Double.Parse(bGrid.Attributes("Angle1").Value)
-                                    _dataSrc.slpSlope2D.BlockSearch.AngleRightEnd = Double.Parse(bGrid.Attributes("Angle2").Value)
+                                    _dataSrc.slpSlope2D.BlockSearch.AngleRightStart = Double.Parse(bGrid.Attributes("Angle1").Value, CultureInfo.InvariantCulture)
+                                    _dataSrc.slpSlope2D.BlockSearch.AngleRightEnd = Double.Parse(bGrid.Attributes("Angle2").Value, CultureInfo.InvariantCulture)
                                     If Not (bGrid.Attributes("NumAngleDiv") Is Nothing) Then
                                         _dataSrc.slpSlope2D.BlockSearch.AngleNum_Right = Integer.Parse(bGrid.Attributes("NumAngleDiv").Value)
                                     End If
@@ -1384,15 +1394,15 @@ Namespace CalroTec.Importers
                         If Not (leftEntryExit1 Is Nothing) Then
                             Dim x1 As String = leftEntryExit1.Attributes("X").Value
                             Dim y1 As String = leftEntryExit1.Attributes("Y").Value
-                            ptL1.leftPoint.X = CDbl(x1)
-                            ptL1.leftPoint.Y = CDbl(y1)
+                            ptL1.leftPoint.X = Double.Parse(x1, CultureInfo.InvariantCulture)
+                            ptL1.leftPoint.Y = Double.Parse(y1, CultureInfo.InvariantCulture)
                         End If
 
                         If Not (leftEntryExit2 Is Nothing) Then
                             Dim x2 As String = leftEntryExit2.Attributes("X").Value
                             Dim y2 As String = leftEntryExit2.Attributes("Y").Value
-                            ptL1.rightPoint.X = CDbl(x2)
-                            ptL1.rightPoint.Y = CDbl(y2)
+                            ptL1.rightPoint.X = Double.Parse(x2, CultureInfo.InvariantCulture)
+                            ptL1.rightPoint.Y = Double.Parse(y2, CultureInfo.InvariantCulture)
                         End If
 
                         'IF LEFT SIDE ONLY DEFINES ONE POINT
@@ -1417,15 +1427,15 @@ Namespace CalroTec.Importers
                         If Not (rightEntryExit1 Is Nothing) Then
                             Dim x4 As String = rightEntryExit1.Attributes("X").Value
                             Dim y4 As String = rightEntryExit1.Attributes("Y").Value
-                            ptR1.leftPoint.X = CDbl(x4)
-                            ptR1.leftPoint.Y = CDbl(y4)
+                            ptR1.leftPoint.X = Double.Parse(x4, CultureInfo.InvariantCulture)
+                            ptR1.leftPoint.Y = Double.Parse(y4, CultureInfo.InvariantCulture)
                         End If
 
                         If Not (rightEntryExit2 Is Nothing) Then
                             Dim x5 As String = rightEntryExit2.Attributes("X").Value
                             Dim y5 As String = rightEntryExit2.Attributes("Y").Value
-                            ptR1.rightPoint.X = CDbl(x5)
-                            ptR1.rightPoint.Y = CDbl(y5)
+                            ptR1.rightPoint.X = Double.Parse(x5, CultureInfo.InvariantCulture)
+                            ptR1.rightPoint.Y = Double.Parse(y5, CultureInfo.InvariantCulture)
                         End If
 
                         'IF RIGHT SIDE ONLY DEFINES ONE POINT
@@ -1602,6 +1612,7 @@ Namespace CalroTec.Importers
             'Step 9: Conclude
             ''''''''''''''''''''''''''''''''''''''''''''''''''''
             Warnings.Add("Conversion complete")
+            RaiseEvent ImportComplete(Not Abort)
         End Sub
 
         ''' <summary>
@@ -1618,8 +1629,8 @@ Namespace CalroTec.Importers
             Dim lastSavedNumber As Integer = -1
             For Each dataPoints As XmlElement In array
                 Dim number As Integer = Integer.Parse(dataPoints.Attributes("Number").Value)
-                Dim xValue As Double = Double.Parse(dataPoints.Attributes("X").Value)
-                Dim yValue As Double = Double.Parse(dataPoints.Attributes("Y").Value)
+                Dim xValue As Double = Double.Parse(dataPoints.Attributes("X").Value, CultureInfo.InvariantCulture)
+                Dim yValue As Double = Double.Parse(dataPoints.Attributes("Y").Value, CultureInfo.InvariantCulture)
                 If dataPointDictionary.ContainsKey(number) Then
                     lastSavedNumber = number
                 Else
