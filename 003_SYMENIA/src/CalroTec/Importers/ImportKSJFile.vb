@@ -204,6 +204,9 @@ Namespace CalroTec.Importers
                 ' Runs even when nothing was loaded, so BoundingBox and DefaultScaleZ always
                 ' reflect the current vertices.
                 Validate()
+            Catch
+                Abort = True
+                Throw
             Finally
                 ' Raised from Finally, so it also fires when an exception escapes.
                 RaiseEvent ImportComplete(Not Abort)
@@ -360,7 +363,7 @@ Namespace CalroTec.Importers
             ' Vertex offsets assume each mesh block holds exactly 100 vertices, stored in file
             ' order, so block k starts at vertex k*100. iBlockIY here is the two-digit mesh code,
             ' not the block's order in the file.
-            For iBlockIY As Integer = 0 To _vertices.Count \ 100 - 1
+            For iBlockIY As Integer = 0 To 99
                 If iBlockIX(iBlockIY) <> -1 Then
                     'need to be sure that we examine again the next block's first x range, and first y range
                     For pIX As Integer = GridIXStart To GridIXEnd
@@ -368,7 +371,7 @@ Namespace CalroTec.Importers
                             ' The corner cell of a mesh is only triangulated when the diagonal
                             ' neighbour (code + 11) was loaded, because its p3 comes from that
                             ' block.
-                            If pIX <> GridIXEnd OrElse pIY <> GridIYEnd OrElse (iBlockIY <> 99 AndAlso iBlockIX(iBlockIY + 11) <> -1) Then
+                            If pIX <> GridIXEnd OrElse pIY <> GridIYEnd OrElse (iBlockIY Mod 10 <> 9 AndAlso iBlockIY \ 10 <> 9 AndAlso iBlockIX(iBlockIY + 11) <> -1) Then
                                 ' The last column stitches to the mesh one code to the east (code
                                 ' + 1). A code ending in 9 has no east neighbour in this
                                 ' numbering.
