@@ -181,6 +181,7 @@ Namespace CalroTec.Importers
         End Sub
 
         Private Sub Read(xpd As XPathDocument, readDate As Date)
+            Dim completed As Boolean = False
             Try
                 Abort = False
                 RaiseEvent ImportProgress(0)
@@ -251,7 +252,6 @@ Namespace CalroTec.Importers
                                         ' Vertices, because faces refer to file ids, not list
                                         ' positions. A repeated id makes Dictionary.Add throw, and
                                         ' a missing or non-numeric id makes Integer.Parse throw.
-                                        ptDict.Add(id, curLayer.Vertices.Count)
                                         Dim valsText = curPnt.Value.Trim().Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
                                         Dim pt As New Vector3d()
                                         ' LandXML gives each point as three space-separated
@@ -260,6 +260,7 @@ Namespace CalroTec.Importers
                                         ' fewer than three numbers, or one that fails to parse, is
                                         ' not added.
                                         If valsText.Length > 2 AndAlso Double.TryParse(valsText(0), pt.Y) AndAlso Double.TryParse(valsText(1), pt.X) AndAlso Double.TryParse(valsText(2), pt.Z) Then
+                                            ptDict.Add(id, curLayer.Vertices.Count)
                                             curLayer.Vertices.Add(pt)
                                         End If
                                     Next
@@ -304,8 +305,9 @@ Namespace CalroTec.Importers
                 If Abort Then Layers.Clear()
 
                 Validate()
+                completed = True
             Finally
-                RaiseEvent ImportComplete(Not Abort)
+                RaiseEvent ImportComplete(completed AndAlso Not Abort)
             End Try
         End Sub
 
