@@ -128,6 +128,7 @@ Namespace CalroTec.Importers
       ' won't work correctly.
       '
       Dim saveCultureInfo As Globalization.CultureInfo = Nothing
+      Dim completed As Boolean = False
       Try
         Abort = False
         RaiseEvent ImportProgress(0)
@@ -153,7 +154,7 @@ Namespace CalroTec.Importers
           If lastPercent = percent Then
             Dim nowTime As Date = Date.Now
             Dim duration As TimeSpan = nowTime.Subtract(lastReport)
-            If duration.Milliseconds <= 500 Then
+            If duration.TotalMilliseconds <= 500 Then
               reportNow = False
             End If
           End If
@@ -172,6 +173,7 @@ Namespace CalroTec.Importers
           ImportBegin() ' Clear out partially imported data
         End If
         Validate()
+        completed = True
 
       Finally
         If sr IsNot Nothing Then
@@ -183,9 +185,9 @@ Namespace CalroTec.Importers
           Thread.CurrentThread.CurrentCulture = saveCultureInfo
         End If
 
-        ' Raised from Finally, so it also fires when an exception propagates. success reflects
-        ' only Abort.
-        RaiseEvent ImportComplete(Not Abort)
+        ' Raised from Finally, so it also fires when an exception propagates. success is False
+        ' when the import was aborted or threw.
+        RaiseEvent ImportComplete(completed AndAlso Not Abort)
       End Try
     End Sub
 
