@@ -268,6 +268,7 @@ Namespace CalroTec.Importers
 
         Private Overloads Sub Read(sr As StreamReader, fileDate As Date)
             Dim previousCulture As Globalization.CultureInfo = Nothing
+            Dim success As Boolean = False
             Try
                 _abort = False
                 RaiseEvent ImportProgress(0)
@@ -305,15 +306,17 @@ Namespace CalroTec.Importers
                 ' After an abort, the partial zones and node tables are cleared again.
                 If _abort Then
                     ImportBegin()
+                    ImportEnd()
                 End If
 
                 Validate()
+                success = True
 
             Finally
                 If sr IsNot Nothing Then sr.Close()
                 If previousCulture IsNot Nothing Then Threading.Thread.CurrentThread.CurrentCulture = previousCulture
                 ' This is raised from Finally, so listeners receive it even when parsing throws.
-                RaiseEvent ImportComplete(Not _abort)
+                RaiseEvent ImportComplete(success AndAlso Not _abort)
             End Try
         End Sub
 
