@@ -138,13 +138,18 @@ Namespace CalroTec.Importers
         Try
             Dim b As Byte() = br.ReadBytes(6)
             ' The file is text only if the first five bytes match a fixed signature and the sixth
-            ' is whitespace. Files shorter than six bytes are read as binary.
+            ' is whitespace, unless its size matches the binary layout for the triangle count in
+            ' bytes 80 to 83. Files shorter than six bytes are read as binary.
             If b.Length = 6 AndAlso b(0) = 115 AndAlso
                 b(1) = 111 AndAlso
                 b(2) = 108 AndAlso
                 b(3) = 105 AndAlso
                 b(4) = 100 AndAlso
                 Char.IsWhiteSpace(Chr(b(5))) Then
+                If br.BaseStream.Length >= 84 Then
+                    br.ReadBytes(74)
+                    Return 84L + 50L * br.ReadInt32() <> br.BaseStream.Length
+                End If
                 Return True
             End If
         Finally
@@ -156,6 +161,7 @@ Namespace CalroTec.Importers
     End Function
     Private Sub Read(sr As StreamReader, dateOfFile As Date)
         Dim ci As Globalization.CultureInfo = Nothing
+        Dim success = False
         Try
             Abort = False
             FileDate = dateOfFile
@@ -186,7 +192,7 @@ Namespace CalroTec.Importers
                 ' limits event traffic.
                 If percent = percentNew Then
                     Dim dateNew = Date.Now
-                    If dateNew.Subtract(progressDate).Milliseconds <= 500 Then
+                    If dateNew.Subtract(progressDate).TotalMilliseconds <= 500 Then
                         skipProgress = True
                     End If
                 End If
@@ -203,6 +209,7 @@ Namespace CalroTec.Importers
                 Vertices.Clear()
             End If
             Validate()
+            success = Not Abort
         Finally
             If sr IsNot Nothing Then
                 sr.Close()
@@ -210,7 +217,7 @@ Namespace CalroTec.Importers
             If ci IsNot Nothing Then
                 Threading.Thread.CurrentThread.CurrentCulture = ci
             End If
-            RaiseEvent ImportComplete(Not Abort)
+            RaiseEvent ImportComplete(success)
         End Try
     End Sub
     Private Sub ImportBegin()
@@ -274,6 +281,7 @@ Namespace CalroTec.Importers
         End If
     End Sub
     Private Sub Read(br As BinaryReader, dateOfFile As Date)
+        Dim success = False
         Try
             Abort = False
             RaiseEvent ImportProgress(0)
@@ -286,10 +294,10 @@ Namespace CalroTec.Importers
             Dim progressDate = Date.Now
             Dim percent As Integer = 0
 
-            ' The layout read is an 80-character header, an Int32 triangle count, then per
+            ' The layout read is an 80-byte header, an Int32 triangle count, then per
             ' triangle three normal floats, nine corner floats and a UInt16 attribute. A zero or
             ' negative count reads no triangles, and a short file throws from the reader.
-            Header = New String(br.ReadChars(80))
+            Header = System.Text.Encoding.UTF8.GetString(br.ReadBytes(80))
             Dim count = br.ReadInt32
             Do While Not Abort AndAlso count > 0
                 count -= 1
@@ -297,7 +305,7 @@ Namespace CalroTec.Importers
                 Dim skipProgress = False
                 If percent = percentNew Then
                     Dim dateNew = Date.Now
-                    If dateNew.Subtract(progressDate).Milliseconds <= 500 Then
+                    If dateNew.Subtract(progressDate).TotalMilliseconds <= 500 Then
                         skipProgress = True
                     End If
                 End If
@@ -330,11 +338,12 @@ Namespace CalroTec.Importers
                 Vertices.Clear()
             End If
             Validate()
+            success = Not Abort
         Finally
             If br IsNot Nothing Then
                 br.Close()
             End If
-            RaiseEvent ImportComplete(Not Abort)
+            RaiseEvent ImportComplete(success)
         End Try
     End Sub
 
