@@ -799,12 +799,11 @@ Namespace CalroTec.Importers
 						recString = recString & record(i)
 					Next
 
-					' IndexOf <= 0 rejects a tag at index 0 as well as a missing one. The root
-					' element must therefore be preceded by at least one character, such as an XML
-					' declaration, and must start within the first 1000 characters. The tag text
+					' IndexOf < 0 rejects a missing tag. The root element may start at index 0
+					' or after an XML declaration, and must start within the first 1000 characters. The tag text
 					' includes " xmlns", so a root element without a namespace attribute right
 					' after its name is also INVALID.
-					If recString.IndexOf(FORMAT_XMLTAG) <= 0 Then
+					If recString.IndexOf(FORMAT_XMLTAG) < 0 Then
 						' this is an old SVO file
 						Return FILE_FORMAT.INVALID
 					End If
