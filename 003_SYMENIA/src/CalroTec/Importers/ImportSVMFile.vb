@@ -844,9 +844,8 @@ Namespace CalroTec.Importers
             aLine &= buffer(i)
           Next
 
-          ' The check is <= 0, so the root tag must be preceded by at least one character. A file
-          ' that starts directly with the tag is INVALID too.
-          If aLine.IndexOf(ImportSVMFile.FORMAT_XMLTAG) <= 0 Then
+          ' The root tag may appear anywhere in the examined text, including at its very start.
+          If aLine.IndexOf(ImportSVMFile.FORMAT_XMLTAG) < 0 Then
             IsSupportedFormat = FILE_FORMAT.INVALID
             Exit Function
           End If
@@ -1008,6 +1007,7 @@ Namespace CalroTec.Importers
 
     Public Sub Read(filename As String)
       Dim model As LanroRenModel = Nothing
+      Dim succeeded As Boolean = False
       Try
         ' Resetting here stops an abort from a previous import from cancelling this one.
         Abort = False
@@ -1026,10 +1026,11 @@ Namespace CalroTec.Importers
           Me.Clear()
         End If
         Validate()
+        succeeded = True
       Finally
-        ' This is raised on every exit, including exceptions. The flag reflects only Abort, so an
-        ' exception without an abort still reports True.
-        RaiseEvent ImportComplete(Not Abort)
+        ' This is raised on every exit, including exceptions. The flag is False when an exception
+        ' occurred or an abort was requested.
+        RaiseEvent ImportComplete(succeeded AndAlso Not Abort)
       End Try
     End Sub
 
