@@ -126,8 +126,8 @@ Namespace CalroTec.Importers
                     strHeader &= c(i)
                 Next
 
-                ' Rejected unless the root tag is found after the first character of the header.
-                If strHeader.IndexOf(FORMAT_XMLTAG) <= 0 Then Return FILE_FORMAT.INVALID
+                ' Rejected unless the root tag is found somewhere in the header.
+                If strHeader.IndexOf(FORMAT_XMLTAG) < 0 Then Return FILE_FORMAT.INVALID
 
                 Dim lanroRenVersionStartLoc As Integer = strHeader.IndexOf(FORMAT_START_LANRORENVERSION)
                 Dim lanroRenVersionEndLoc As Integer = strHeader.IndexOf(FORMAT_END_LANRORENVERSION)
@@ -212,6 +212,7 @@ Namespace CalroTec.Importers
     Public Overridable Sub Read(ByVal filename As String)
 
         Dim prjSVP As Model.LanroRenProject = Nothing
+        Dim succeeded As Boolean = False
 
         Try
 
@@ -228,12 +229,13 @@ Namespace CalroTec.Importers
 
             If Abort Then Clear()
             Validate()
+            succeeded = True
 
         Finally
 
-            ' Raised from Finally, so it fires even when reading throws; its flag only reflects
-            ' Abort.
-            RaiseEvent ImportComplete(Abort = False)
+            ' Raised from Finally, so it fires even when reading throws; its flag is False then
+            ' or when aborted.
+            RaiseEvent ImportComplete(succeeded AndAlso Abort = False)
 
         End Try
 
