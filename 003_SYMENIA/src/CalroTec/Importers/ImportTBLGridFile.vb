@@ -318,6 +318,7 @@ Namespace CalroTec.Importers
 
     Private Sub Read(ByVal sr As IO.StreamReader)
 
+        Dim success As Boolean = False
         Try
 
             Abort = False
@@ -338,7 +339,7 @@ Namespace CalroTec.Importers
                 Dim percent As Integer = CInt(100L * sr.BaseStream.Position / ilength)
                 ' Events are raised when the whole percentage changes, limiting their number on
                 ' large files; the time test can also raise one.
-                If (lastPercent <> percent) OrElse (DateTime.Now.Subtract(lastTime).Milliseconds > 500) Then
+                If (lastPercent <> percent) OrElse (DateTime.Now.Subtract(lastTime).TotalMilliseconds > 500) Then
 
                     lastTime = DateTime.Now
                     lastPercent = percent
@@ -351,15 +352,18 @@ Namespace CalroTec.Importers
             End While
 
             ImportEnd()
-            If Abort Then Clear()
-
-            Validate()
+            If Abort Then
+                Clear()
+            Else
+                Validate()
+                success = True
+            End If
 
         Finally
 
             ' Runs on every exit, including when a line throws InvalidDataException.
             If sr IsNot Nothing Then sr.Close()
-            RaiseEvent ImportComplete(Abort = False)
+            RaiseEvent ImportComplete(success)
 
         End Try
 
