@@ -196,6 +196,7 @@ Namespace CalroTec.Importers
         Public Sub Read(ByVal filename As String)
             Dim originalCulture As Globalization.CultureInfo = Nothing
             Dim newCulture As Globalization.CultureInfo
+            Dim success As Boolean = False
 
             Try
                 Abort = False
@@ -218,7 +219,8 @@ Namespace CalroTec.Importers
                     ReadNodeFile(New StreamReader(filename), System.IO.File.GetLastWriteTime(filename), 0, 49)
                     ' The column count from the node header picks the second file: 3 columns reads
                     ' faces, and any other count reads elements.
-                    If _is3D Then
+                    If Abort Then
+                    ElseIf _is3D Then
                         ReadFaceFile(New StreamReader(filename.Substring(0, filename.Length - 4) & "face"), 50, 99)
                     Else
                         ReadElementFile(New StreamReader(filename.Substring(0, filename.Length - 4) & "ele"), 50, 99)
@@ -231,6 +233,7 @@ Namespace CalroTec.Importers
                 If Abort Then Clear()
 
                 Validate()
+                success = Not Abort
             Finally
                 ' Restored only when it was captured, so an exception before capture leaves the
                 ' thread culture as it was.
@@ -238,8 +241,8 @@ Namespace CalroTec.Importers
                     Thread.CurrentThread.CurrentCulture = originalCulture
                 End If
                 ' Raised from Finally so listeners hear of every exit, including a thrown parse
-                ' error. The flag depends only on Abort.
-                RaiseEvent ImportComplete(Not Abort)
+                ' error. The flag is True only when the read ended without an exception or abort.
+                RaiseEvent ImportComplete(success)
             End Try
         End Sub
 
@@ -268,7 +271,7 @@ Namespace CalroTec.Importers
                     Dim curPercent As Integer = (progEnd - progStart) * sr.BaseStream.Position / length
                     ' The empty Then branch means progress is raised only in Else, so an unchanged
                     ' percentage is not re-sent on every line.
-                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).Milliseconds <= 500 Then
+                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).TotalMilliseconds <= 500 Then
                     Else
                         lastSignal = DateTime.Now
                         lastPercent = curPercent
@@ -309,7 +312,7 @@ Namespace CalroTec.Importers
                 ' rows than declared ends early without an error.
                 While Not Abort AndAlso Not sr.EndOfStream AndAlso numRead < numNodes
                     Dim curPercent As Integer = (progEnd - progStart) * sr.BaseStream.Position / length
-                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).Milliseconds <= 500 Then
+                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).TotalMilliseconds <= 500 Then
                     Else
                         lastSignal = DateTime.Now
                         lastPercent = curPercent
@@ -364,7 +367,7 @@ Namespace CalroTec.Importers
                 Dim nodesPerElement As Integer = 0
                 If Not Abort AndAlso Not sr.EndOfStream Then
                     Dim curPercent As Integer = (progEnd - progStart) * sr.BaseStream.Position / length
-                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).Milliseconds <= 500 Then
+                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).TotalMilliseconds <= 500 Then
                     Else
                         lastSignal = DateTime.Now
                         lastPercent = curPercent
@@ -399,7 +402,7 @@ Namespace CalroTec.Importers
                 Dim numRead As Integer = 0
                 While Not Abort AndAlso Not sr.EndOfStream AndAlso numRead < numElems
                     Dim curPercent As Integer = (progEnd - progStart) * sr.BaseStream.Position / length
-                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).Milliseconds <= 500 Then
+                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).TotalMilliseconds <= 500 Then
                     Else
                         lastSignal = DateTime.Now
                         lastPercent = curPercent
@@ -463,7 +466,7 @@ Namespace CalroTec.Importers
                 Dim numFaces As Integer = 0
                 If Not Abort AndAlso Not sr.EndOfStream Then
                     Dim curPercent As Integer = (progEnd - progStart) * sr.BaseStream.Position / length
-                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).Milliseconds <= 500 Then
+                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).TotalMilliseconds <= 500 Then
                     Else
                         lastSignal = DateTime.Now
                         lastPercent = curPercent
@@ -488,7 +491,7 @@ Namespace CalroTec.Importers
                 Dim numRead As Integer = 0
                 While Not Abort AndAlso Not sr.EndOfStream AndAlso numRead < numFaces
                     Dim curPercent As Integer = (progEnd - progStart) * sr.BaseStream.Position / length
-                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).Milliseconds <= 500 Then
+                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).TotalMilliseconds <= 500 Then
                     Else
                         lastSignal = DateTime.Now
                         lastPercent = curPercent
@@ -564,7 +567,7 @@ Namespace CalroTec.Importers
                 If Not Abort AndAlso Not sr.EndOfStream Then
 
                     Dim curPercent As Integer = (progEnd - progStart) * sr.BaseStream.Position / length
-                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).Milliseconds <= 500 Then
+                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).TotalMilliseconds <= 500 Then
                     Else
                         lastSignal = DateTime.Now
                         lastPercent = curPercent
@@ -593,7 +596,7 @@ Namespace CalroTec.Importers
                 numRead = 0
                 While Not Abort AndAlso Not sr.EndOfStream AndAlso numRead < numNodes
                     Dim curPercent As Integer = (progEnd - progStart) * sr.BaseStream.Position / length
-                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).Milliseconds <= 500 Then
+                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).TotalMilliseconds <= 500 Then
                     Else
                         lastSignal = DateTime.Now
                         lastPercent = curPercent
@@ -627,7 +630,7 @@ Namespace CalroTec.Importers
                 If Not Abort AndAlso Not sr.EndOfStream Then
                     'read the number of faces
                     Dim curPercent As Integer = (progEnd - progStart) * sr.BaseStream.Position / length
-                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).Milliseconds <= 500 Then
+                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).TotalMilliseconds <= 500 Then
                     Else
                         lastSignal = DateTime.Now
                         lastPercent = curPercent
@@ -652,7 +655,7 @@ Namespace CalroTec.Importers
                 numRead = 0
                 While Not Abort AndAlso Not sr.EndOfStream AndAlso numRead < numFaces
                     Dim curPercent As Integer = (progEnd - progStart) * sr.BaseStream.Position / length
-                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).Milliseconds <= 500 Then
+                    If lastPercent = curPercent AndAlso DateTime.Now.Subtract(lastSignal).TotalMilliseconds <= 500 Then
                     Else
                         lastSignal = DateTime.Now
                         lastPercent = curPercent
@@ -674,11 +677,11 @@ Namespace CalroTec.Importers
                     End If
 
                     If Not strs(0).StartsWith("#") Then
-                        ' The first token is the facet's vertex count. When it exceeds the tokens
-                        ' on this line, the tokens of the next non-comment line are appended, so a
+                        ' The first token is the facet's vertex count. When this line holds fewer
+                        ' indices than that, the tokens of the next non-comment line are appended, so a
                         ' facet may continue onto one more line. The layer name is then taken from
                         ' the last token of the joined list.
-                        If CInt(strs(0)) > strs.Length AndAlso Not sr.EndOfStream Then
+                        If CInt(strs(0)) >= strs.Length AndAlso Not sr.EndOfStream Then
                             Dim count As Integer = strs.Length
                             Dim temp2 As String = Trim(sr.ReadLine)
                             While temp2.StartsWith("#") AndAlso Not sr.EndOfStream
