@@ -183,6 +183,7 @@ Namespace CalroTec.Importers
 
         Public Sub Read(filename As String)
             Dim defaultCulture As CultureInfo = Nothing
+            Dim succeeded As Boolean = False
 
             Try
                 Abort = False
@@ -209,11 +210,12 @@ Namespace CalroTec.Importers
                 End If
                 'make certain the ImportTriangleFile.ImportTriangleFile object is valid
                 Validate()
+                succeeded = True
             Finally
                 If defaultCulture IsNot Nothing Then Threading.Thread.CurrentThread.CurrentCulture = defaultCulture
                 ' This is raised on every exit, even when an exception propagates. The flag
-                ' reflects only Abort.
-                RaiseEvent ImportComplete(Not Abort)
+                ' is false when the import failed or was aborted.
+                RaiseEvent ImportComplete(succeeded AndAlso Not Abort)
             End Try
         End Sub
 
@@ -234,7 +236,7 @@ Namespace CalroTec.Importers
                     ' Read the vertex information
 
                     Dim newpercent As Integer = CInt((progEnd - progStart) * sr.BaseStream.Position / file_size)
-                    If percent_done <> newpercent OrElse DateTime.Now.Subtract(last_update).Milliseconds > 500 Then
+                    If percent_done <> newpercent OrElse DateTime.Now.Subtract(last_update).TotalMilliseconds > 500 Then
                         last_update = DateTime.Now
                         percent_done = newpercent
                         RaiseEvent ImportProgress(percent_done + progStart)
@@ -268,7 +270,7 @@ Namespace CalroTec.Importers
                 ' without an error.
                 While Not Abort AndAlso Not sr.EndOfStream AndAlso vertex_index < verticies_count
                     Dim newpercent As Integer = CInt((progEnd - progStart) * sr.BaseStream.Position / file_size)
-                    If percent_done <> newpercent OrElse DateTime.Now.Subtract(last_update).Milliseconds > 500 Then
+                    If percent_done <> newpercent OrElse DateTime.Now.Subtract(last_update).TotalMilliseconds > 500 Then
                         last_update = DateTime.Now
                         percent_done = newpercent
                         RaiseEvent ImportProgress(percent_done + progStart)
@@ -306,7 +308,7 @@ Namespace CalroTec.Importers
                     ' Read the segment information
 
                     Dim newpercent As Integer = CInt((progEnd - progStart) * sr.BaseStream.Position / file_size)
-                    If percent_done <> newpercent OrElse DateTime.Now.Subtract(last_update).Milliseconds > 500 Then
+                    If percent_done <> newpercent OrElse DateTime.Now.Subtract(last_update).TotalMilliseconds > 500 Then
                         last_update = DateTime.Now
                         percent_done = newpercent
                         RaiseEvent ImportProgress(percent_done + progStart)
@@ -320,9 +322,9 @@ Namespace CalroTec.Importers
                     End While
 
                     Dim words = line.Split(tokens, StringSplitOptions.RemoveEmptyEntries)
-                    ' A missing or zero segment count throws. All segments go into one layer named
+                    ' A missing or negative segment count throws. All segments go into one layer named
                     ' "Layer" that holds every vertex.
-                    If words.Length > 0 AndAlso Integer.TryParse(Trim(words(0)), layers_count) AndAlso layers_count > 0 Then
+                    If words.Length > 0 AndAlso Integer.TryParse(Trim(words(0)), layers_count) AndAlso layers_count >= 0 Then
                         _layers.Add(New Layer)
                         With _layers(_layers.Count - 1)
                             .Name = "Layer"
@@ -337,7 +339,7 @@ Namespace CalroTec.Importers
                 Dim segment_index As Integer = 0
                 While Not Abort AndAlso Not sr.EndOfStream AndAlso segment_index < layers_count
                     Dim newpercent As Integer = CInt((progEnd - progStart) * sr.BaseStream.Position / file_size)
-                    If percent_done <> newpercent OrElse DateTime.Now.Subtract(last_update).Milliseconds > 500 Then
+                    If percent_done <> newpercent OrElse DateTime.Now.Subtract(last_update).TotalMilliseconds > 500 Then
                         last_update = DateTime.Now
                         percent_done = newpercent
                         RaiseEvent ImportProgress(percent_done + progStart)
