@@ -35,6 +35,7 @@ Namespace EvneRa.BackEnd
         Private _contourDigits As Integer(,)
         Private _methodIndex As Integer
         Private _initialColorScheme As SYMENIA.SVSFEModels.GeneralDEF.COLOR_SCHEME
+        Private _isBlastDisturbanceUsed As Boolean = True
 
         ''' <summary>
         ''' Not written to XML, but MemberCopy copies it.
@@ -81,6 +82,7 @@ Namespace EvneRa.BackEnd
                 totalMethods = temp.totalMethods
                 totalVariables = temp.totalVariables
                 _initialColorScheme = temp._initialColorScheme
+                _isBlastDisturbanceUsed = temp._isBlastDisturbanceUsed
 
                 ' Cleared first, so a source with no array leaves this object with none rather
                 ' than with an old one.
@@ -198,7 +200,7 @@ Namespace EvneRa.BackEnd
         End Sub
         ''' <summary>
         ''' Maps VariableIndex by fixed index rather than through GetVariableList. Indices outside 0
-        ''' to 16 give a single space, not an empty string.
+        ''' to 17 give a single space, not an empty string.
         ''' </summary>
         Public Function GetVariableName(ds As SYMENIA.SVSFEModels.SYMENIAFrontEndModelSource) As String
             Dim vName As String
@@ -233,10 +235,10 @@ Namespace EvneRa.BackEnd
                     vName = "Angle of Anisotropy"
                 Case 14
                     vName = "Triggering FOS"
-                ' Index 15 reads ALM Color for any 3D model with an anisotropic soil, whatever the
-                ' blast disturbance setting.
+                ' Index 15 reads ALM Color for any 3D model with an anisotropic soil when blast
+                ' disturbance is off.
                 Case 15
-                    If ds.SystemType = SYMENIA.SVSFEModels.GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                    If ds.SystemType = SYMENIA.SVSFEModels.GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION AndAlso Not ds.GlobalModelSettings.SlopeAnalysisSettings.IsBlastDisturbanceUsed Then
                         Dim anyAnisotropic As Boolean = False
                         If Not ds.SoilInfoList Is Nothing Then
                             For Each osoil As SVSFEModels.Materials.OneSoil In ds.SoilInfoList
@@ -256,6 +258,8 @@ Namespace EvneRa.BackEnd
                     End If
                 Case 16
                     vName = "Distance to Ground"
+                Case 17
+                    vName = "ALM Color"
                 Case Else
                     vName = " "
             End Select
@@ -299,6 +303,7 @@ Namespace EvneRa.BackEnd
                 If criticalMass3DList.Count > 0 Then
 
                     totalMethods = criticalMass3DList.Count
+                    _isBlastDisturbanceUsed = ds.GlobalModelSettings.SlopeAnalysisSettings.IsBlastDisturbanceUsed
                     ' ReDim takes upper bounds, so each dimension gets one extra entry. For 3
                     ' methods and totalVariables 17, the range arrays are 4 by 18 by 2, and the
                     ' last method row is never filled here.
@@ -318,7 +323,7 @@ Namespace EvneRa.BackEnd
                             ' Single limits rather than Double limits keep these sentinels finite
                             ' when stored with CSng below. When no column contributes, the stored
                             ' maximum stays below the minimum. This happens for Material, for
-                            ' index 17, for an empty column list, and for index 14 when no column
+                            ' an empty column list, and for index 14 when no column
                             ' has liquefaction data.
                             minV = Single.MaxValue
                             maxV = -Single.MaxValue
@@ -329,7 +334,12 @@ Namespace EvneRa.BackEnd
                                         Case 0  'Material
                                             'nothing to do here
                                         Case 17
-                                            'nothing to do here
+                                            If (columnSoil.ALM_Zone > maxV) Then
+                                                maxV = columnSoil.ALM_Zone
+                                            End If
+                                            If (columnSoil.ALM_Zone < minV) Then
+                                                minV = columnSoil.ALM_Zone
+                                            End If
                                         Case 1 'C
                                             If (columnSoil.ShearStength.c > maxV) Then
                                                 maxV = columnSoil.ShearStength.c
@@ -535,7 +545,7 @@ Namespace EvneRa.BackEnd
                 Case 14
                     ccValue = If(aColumn.LiquefactionInfo Is Nothing, Double.NaN, aColumn.LiquefactionInfo.FOS_Triggering)
                 Case 15
-                    ccValue = aColumn.DisturbanceFactor      'Disturbance
+                    ccValue = If(_isBlastDisturbanceUsed, aColumn.DisturbanceFactor, aColumn.ALM_Zone)      'Disturbance
                 Case 16
                     ccValue = aColumn.DistanceToGround      'DistanceToGround
                 Case 17
@@ -709,14 +719,14 @@ Namespace EvneRa.BackEnd
         ''' <summary>
         ''' Builds evenly spaced levels from minimum to maximum inclusive. For example, minimum 0,
         ''' maximum 10 and 5 levels give 0, 2.5, 5, 7.5 and 10. A count of 0 gives no levels, and a
-        ''' count of 1 divides 0 by 0 and yields a single NaN level.
+        ''' count of 1 gives a single level at the minimum.
         ''' </summary>
         Private Sub TemporarySetColorMapContourLevelsHelper(ByVal methodIndex As Integer, ByVal variableIndex As Integer)
             Dim newLevels As Double() = New Double(Me._contourNumLevels(methodIndex, variableIndex) - 1) {}
             For i As Integer = 0 To newLevels.Length - 1
                 newLevels(i) = _contourMaxMin(methodIndex, variableIndex, 1) + ( _
                     i * (_contourMaxMin(methodIndex, variableIndex, 0) - _contourMaxMin(methodIndex, _
-                    variableIndex, 1))) / (newLevels.Length - 1)
+                    variableIndex, 1))) / Math.Max(newLevels.Length - 1, 1)
             Next
             Me.SetColorMapContourLevels(newLevels)
         End Sub
