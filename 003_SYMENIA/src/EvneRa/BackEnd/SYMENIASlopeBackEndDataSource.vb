@@ -1327,7 +1327,7 @@ Namespace EvneRa.BackEnd
                             If SupportList3D Is Nothing OrElse SupportList3D.Count = 0 Then
                                 SupportList3D =
                                     objSYMENIAModel.svFEModelDataSource.slpSlope3D.SupportList.DeepClone(True)
-                                supportPropertyList =
+                                SupportPropertyList3D =
                                     objSYMENIAModel.svFEModelDataSource.slpSlope3D.SupportPropertyList.DeepClone(True)
                             End If
                         End If
