@@ -123,10 +123,12 @@ Namespace EvneRa.BackEnd
             slips3dToShow = Nothing
             FiltersFromExcel = source.FiltersFromExcel
             SolrotorFilterMode = source.SolrotorFilterMode
+            SolrotorFilterSelectedPlanesOnly = source.SolrotorFilterSelectedPlanesOnly
 
             CustomColor = source.CustomColor
             LineStroke = New CADDEF.LINE_STROKE(source.LineStroke)
             ShowFOSBands = source.ShowFOSBands
+            NumberFOSBands = source.NumberFOSBands
             ' The band lists are shared with the source rather than copied, so editing a band in
             ' one copy changes it in the other too.
             FOSBandColours = source.FOSBandColours
@@ -413,8 +415,8 @@ Namespace EvneRa.BackEnd
                     ' plus 1 gives 5.
                     Dim contValue As Integer = CInt((1 - Me._levelValues(0)) / interval) + 1
                     If contValue >= 0 AndAlso Me._levelValues(0) + contValue * interval <= Me._levelValues(Me._levelValues.Length - 1) Then
-                        Me.OverrideContourLineColor = False
-                        Me.OverrideContourNumber = 0
+                        Me.OverrideContourLineColor = True
+                        Me.OverrideContourNumber = contValue
                     Else
                         Me.OverrideContourLineColor = False
                         Me.OverrideContourNumber = 0
