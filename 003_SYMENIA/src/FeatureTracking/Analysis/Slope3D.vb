@@ -203,8 +203,8 @@ Namespace FeatureTracking.Analysis
             If Not slp.PointLoadList.IsNullOrEmpty Then
                 Start(VendorCode.BENTLEY_FEATURE.F1756)
             End If
-            ' This block runs only when a seismic load exists and advanced seismic is enabled.
-            If sas.SeismicLoad IsNot Nothing AndAlso sas.EnableAdvancedSeismic Then
+            ' This block runs only when a seismic load exists.
+            If sas.SeismicLoad IsNot Nothing Then
                 If Not sas.EnableAdvancedSeismic OrElse sas.advancedSeismicAnalysisSettings Is Nothing OrElse Not sas.advancedSeismicAnalysisSettings.EnableDisplacementCalculation Then
                     If Not sas.EnableAdvancedSeismic OrElse sas.advancedSeismicAnalysisSettings Is Nothing OrElse Not sas.advancedSeismicAnalysisSettings.EnableKyCalculation Then
                         ' The horizontal feature is recorded only when neither displacement nor Ky
