@@ -626,7 +626,7 @@ Public Class GlobalSettings
     ''' </summary>
     Public Shared ReadOnly Property DBConnectionString(dbPathAndNameInfo As String) As String
         Get
-            Return "$Provider='Microsoft.ACE.OLEDB.12.0';Data Source=" + dbPathAndNameInfo + ";" + "Jet OLEDB:System Database=" + allDBGroupFilePathAndName + ";User Id=" + theUseID + ";Password=" + thePassword + ""
+            Return "Provider='Microsoft.ACE.OLEDB.12.0';Data Source=" + dbPathAndNameInfo + ";" + "Jet OLEDB:System Database=" + allDBGroupFilePathAndName + ";User Id=" + theUseID + ";Password=" + thePassword + ""
         End Get
     End Property
 
@@ -921,17 +921,18 @@ Public Class GlobalSettings
 
             ' Start the FlexPDE solver as a hidden process
             If File.Exists(SYMENIA_Config.FlexPDE_Solver_Path) AndAlso File.Exists(sHiddenTempFile) Then
-                Dim aFlexPDEProc As New Process()
-                aFlexPDEProc.StartInfo.WorkingDirectory = Path.GetDirectoryName(sHiddenTempFile)
-                aFlexPDEProc.StartInfo.FileName = SYMENIA_Config.FlexPDE_Solver_Path
-                ' The path is quoted so that a temp folder with spaces reaches the solver as one
-                ' argument.
-                aFlexPDEProc.StartInfo.Arguments = " /S """ & sHiddenTempFile & """"
+                Using aFlexPDEProc As New Process()
+                    aFlexPDEProc.StartInfo.WorkingDirectory = Path.GetDirectoryName(sHiddenTempFile)
+                    aFlexPDEProc.StartInfo.FileName = SYMENIA_Config.FlexPDE_Solver_Path
+                    ' The path is quoted so that a temp folder with spaces reaches the solver as one
+                    ' argument.
+                    aFlexPDEProc.StartInfo.Arguments = " /S """ & sHiddenTempFile & """"
 
-                aFlexPDEProc.Start()
-                ' Waits at most 10000 ms. The process is not stopped after that, so the cleanup
-                ' below can run while the solver is still going.
-                aFlexPDEProc.WaitForExit(10000)
+                    aFlexPDEProc.Start()
+                    ' Waits at most 10000 ms. The process is not stopped after that, so the cleanup
+                    ' below can run while the solver is still going.
+                    aFlexPDEProc.WaitForExit(10000)
+                End Using
             End If
 
         Finally
