@@ -442,9 +442,9 @@ Namespace Model.BlockModel
                                                                                                                       End If
                                                                                                                       If b.HasTop Then
                                                                                                                           addTri(New Vec3(xMin, yMin, zMax),
-                                                                                                                                 New Vec3(xMax, yMin, zMax),
+                                                                                                                                 New Vec3(xMin, yMax, zMax),
                                                                                                                                  New Vec3(xMax, yMax, zMax),
-                                                                                                                                 New Vec3(xMin, yMax, zMax))
+                                                                                                                                 New Vec3(xMax, yMin, zMax))
                                                                                                                       End If
                                                                                                                       If b.HasLeft Then
                                                                                                                           addTri(New Vec3(xMin, yMin, zMin),
