@@ -49,9 +49,13 @@ Public Class CachedLoader
             Dim csvLoader As New CsvLoader(ent)
             Dim newBm = csvLoader.Load(enableQueries)
             logger.Debug($"Building cache for block model {fileName}")
-            ' Writing the cache is outside any Try, so an IO error here reaches the caller even
-            ' though the CSV loaded.
-            MakeCache(newBm)
+            ' An IO error while writing the cache is logged and the model loaded from the CSV is
+            ' still returned.
+            Try
+                MakeCache(newBm)
+            Catch ex As Exception
+                logger.Warn(ex, "Error while writing block model cache")
+            End Try
             Return newBm
         End If
     End Function
