@@ -352,15 +352,18 @@ Public Class PolyhedralModel(Of T)
     Class ConvexPolyhedronElement
         Public Data As T
         Private ReadOnly facePlanes As Plane()
+        Private vertices As Vec3()
         Public Shared Function MakeHexahedron(p000 As Vec3, p100 As Vec3, p110 As Vec3, p010 As Vec3, p001 As Vec3, p101 As Vec3, p111 As Vec3, p011 As Vec3) As ConvexPolyhedronElement
             ' Each face's corner order sets its normal; IsPointInside needs all six faces to agree
             ' on which side is the inside.
-            Return New ConvexPolyhedronElement({New Plane(p000, p100, p110),
+            Dim elem = New ConvexPolyhedronElement({New Plane(p000, p100, p110),
                                             New Plane(p001, p111, p101),
                                             New Plane(p000, p010, p011),
                                             New Plane(p110, p100, p101),
                                             New Plane(p100, p000, p001),
                                             New Plane(p010, p110, p111)})
+            elem.vertices = {p000, p100, p110, p010, p001, p101, p111, p011}
+            Return elem
         End Function
         Public Sub New(planes As Plane())
             facePlanes = planes
@@ -387,10 +390,15 @@ Public Class PolyhedralModel(Of T)
         Public Function GetBoundingBox() As BoundingBox3d
             Dim bb As New BoundingBox3d
             For Each plane In facePlanes
-                ' The box spans only each plane's stored point. The tree and the model bounds use
-                ' this box, so a point outside it is never tested against the element.
+                ' The box spans each plane's stored point and any stored corners. The tree and the
+                ' model bounds use this box, so a point outside it is never tested against the element.
                 bb.Combine(plane.point)
             Next
+            If vertices IsNot Nothing Then
+                For Each v In vertices
+                    bb.Combine(v)
+                Next
+            End If
             Return bb
         End Function
     End Class
