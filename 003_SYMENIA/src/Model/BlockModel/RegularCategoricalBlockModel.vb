@@ -21,7 +21,8 @@ Namespace Model.BlockModel
         Private grid()() As Byte ' [ny][nx*nz] storage for block values, nx*nz is 1 Z-column
         ''' <summary>
         ''' values(0) is never assigned, so an empty cell reads as the default of T. Codes run from
-        ''' 1 to nextVal - 1, so one byte leaves room for at most 255 distinct values.
+        ''' 1 to nextVal - 1, and nextVal itself must fit in a byte, so there is room for at most
+        ''' 254 distinct values.
         ''' </summary>
         Private values(255) As T ' value held by the indexed block, blocks have bytes
         Private valueMap As New Dictionary(Of T, Byte) ' lookup table from values to block byte codes
@@ -64,10 +65,11 @@ Namespace Model.BlockModel
         Public Sub AddBlock(center As Vec3, data As T)
             Dim v As Byte = Me.nextVal
             If Not (valueMap.TryGetValue(data, v)) Then
+                Dim nv As Byte = CByte(Me.nextVal + 1)
                 valueMap(data) = Me.nextVal
                 v = Me.nextVal
                 values(v) = data
-                Me.nextVal = CByte(Me.nextVal + 1)
+                Me.nextVal = nv
             End If
             Dim tup = GridInd(center.X, center.Y, center.Z)
             grid(tup.Item1)(tup.Item2) = v
@@ -91,11 +93,11 @@ Namespace Model.BlockModel
                 Return BlockValueAt(x, y, z)
             Else ' find the nearest cell
                 Dim tup = GridInd(x, y, z)
-                ' Clamps the row index and the flat column offset separately, so the lookup stays
-                ' inside the arrays.
-                Dim ix As Integer = Math.Max(Math.Min(tup.Item1, Me.ny - 1), 0)
-                Dim iz As Integer = Math.Max(Math.Min(tup.Item2, Me.nx * Me.nz - 1), 0)
-                Dim v As Byte = grid(ix)(iz)
+                ' Clamps the Y, X and Z indices separately, so the lookup stays inside the arrays.
+                Dim iy As Integer = Math.Max(Math.Min(tup.Item1, Me.ny - 1), 0)
+                Dim ix As Integer = Math.Max(Math.Min(CType(Math.Round(((x - origin.X) / blockSize.X) - 0.5), Integer), Me.nx - 1), 0)
+                Dim iz As Integer = Math.Max(Math.Min(CType(Math.Round(((z - origin.Z) / blockSize.Z) - 0.5), Integer), Me.nz - 1), 0)
+                Dim v As Byte = grid(iy)(ix * Me.nz + iz)
                 Return values(v)
             End If
         End Function
@@ -271,11 +273,15 @@ Namespace Model.BlockModel
             Dim dy As Double = y - origin.Y
             Dim dz As Double = z - origin.Z
             ' Subtracting 0.5 and rounding maps a coordinate to its cell. Math.Round sends ties to
-            ' the even number, so a point on a face goes to the even index. Example with blockSize
+            ' the even number, so a point on an inner face goes to the even index, and a point on
+            ' the upper face of the box goes to the last cell. Example with blockSize
             ' 2: dx 3 gives 1, dx 4 gives 2, dx 2 gives 0.
             Dim iy As Integer = CType(Math.Round((dy / blockSize.Y) - 0.5), Integer)
             Dim ix As Integer = CType(Math.Round((dx / blockSize.X) - 0.5), Integer)
             Dim iz As Integer = CType(Math.Round((dz / blockSize.Z) - 0.5), Integer)
+            If iy = ny AndAlso dy / blockSize.Y <= ny Then iy = ny - 1
+            If ix = nx AndAlso dx / blockSize.X <= nx Then ix = nx - 1
+            If iz = nz AndAlso dz / blockSize.Z <= nz Then iz = nz - 1
             ' Returns the row and the flat column offset; neither is range checked.
             Return (iy, ix * Me.nz + iz)
         End Function
