@@ -139,25 +139,25 @@ Public Class GeometricStructure
                             Dim isrc As SYMENIA.SVSFEModels.OneRegion = _model.svFEModelDataSource.RegionInfoList(i)
 
                             If isrc.PolygonList.Count > 0 OrElse isrc.CircleList.Count > 0 Then
-                                Dim exclude As Geometry.Polygon2d = Nothing
+                                Dim excludes As New List(Of Geometry.Polygon2d)
 
                                 ' Extract clipping polygon for exclude region
                                 If isrc.PolygonList.Count > 0 Then
                                     Dim sourceRegionPolygon As SVSFEModels.OneRegionPolygon = isrc.PolygonList(0)
                                     If sourceRegionPolygon.nVertex > 0 Then
-                                        exclude = GetPolygon(sourceRegionPolygon)
+                                        excludes.Add(GetPolygon(sourceRegionPolygon))
                                     End If
                                 End If
 
-                                ' When a region has both a polygon and a circle, the circle
-                                ' replaces the polygon as the exclusion shape.
+                                ' When a region has both a polygon and a circle, both are
+                                ' used as exclusion shapes.
                                 If isrc.CircleList.Count > 0 Then
                                     Dim sourceRegionCircle As SVSFEModels.OneRegionCircle = isrc.CircleList(0)
-                                    exclude = GetPolygon(sourceRegionCircle)
+                                    excludes.Add(GetPolygon(sourceRegionCircle))
                                 End If
 
 
-                                If exclude IsNot Nothing Then
+                                For Each exclude As Geometry.Polygon2d In excludes
                                     ' A difference can split a piece into several pieces or remove
                                     ' it entirely, so Polygons may grow or become empty. An empty
                                     ' region gets volume 0.
@@ -173,7 +173,7 @@ Public Class GeometricStructure
 
                                     ' Save min poly into result poly
                                     rData.Polygons = resultPolygon
-                                End If
+                                Next
                             End If
                         Next
                     End If
@@ -560,7 +560,7 @@ Public Class GeometricStructure
             z1 = _regionData(regionIndex).Elevations(i + 1)(bottomIndex)
             z2 = _regionData(regionIndex).Elevations(i + 2)(bottomIndex)
 
-            If z0 <> Double.NaN AndAlso z1 <> Double.NaN AndAlso z2 <> Double.NaN Then
+            If Not Double.IsNaN(z0) AndAlso Not Double.IsNaN(z1) AndAlso Not Double.IsNaN(z2) Then
 
                 ' Wedge above the plane through the lowest vertex: (1/3) * (u * w / 2) * (d1 +
                 ' d2), i.e. area times the mean height. Example: u = 4, w = 3, d1 = 1, d2 = 2
@@ -587,7 +587,7 @@ Public Class GeometricStructure
             z1 = _regionData(regionIndex).Elevations(i + 1)(surfaceIndex)
             z2 = _regionData(regionIndex).Elevations(i + 2)(surfaceIndex)
 
-            If z0 <> Double.NaN AndAlso z1 <> Double.NaN AndAlso z2 <> Double.NaN Then
+            If Not Double.IsNaN(z0) AndAlso Not Double.IsNaN(z1) AndAlso Not Double.IsNaN(z2) Then
 
                 ' Mirror of the bottom wedge, measured down from the highest vertex. When the fast
                 ' term counted the triangle, the sum is area * (mean bottom - mean top).
@@ -606,9 +606,9 @@ Public Class GeometricStructure
                     w = p2.DistanceToLine(p0, p1)
                 End If
                 oneVolume += t3 * v * w
-                i += 2
 
             End If
+            i += 2
 
         Next
 
@@ -649,7 +649,6 @@ Public Class GeometricStructure
 
             fast_calculated = New List(Of Boolean)
             For k As Integer = 0 To nSurfaces - 2
-                volume.Add(0)
                 fast_calculated.Add(False)
             Next
             ACCURATE_VOLUME_CALCULATED.Add(fast_calculated)
