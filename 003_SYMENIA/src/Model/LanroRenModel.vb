@@ -14,6 +14,7 @@ Imports System.Xml.XPath
 Imports System.Xml.Xsl
 Imports System.IO
 Imports System.Text
+Imports System.Text.RegularExpressions
 
 Namespace Model
 <Serializable()> <XmlRoot("SVSXMLModel")> Public Class LanroRenModel : Inherits XMLFile
@@ -431,7 +432,7 @@ Namespace Model
                 foldername = foldername.Substring(0, foldername.LastIndexOf("\"))
                 Dim newGuid As Guid = Guid.NewGuid()
                 Dim shortGuid As String = newGuid.ToString("n").Substring(0, 8)
-                Dim transformedFileName As String = String.Format("{0}\{1} {2}\Transformed_{3}_{4}.{5}", foldername, "PRINOTEC LE",
+                Dim transformedFileName As String = String.Format("{0}\{1} {2}\Transformed_{3}_{4}{5}", foldername, "PRINOTEC LE",
                     "CONNECT Edition", Path.GetFileNameWithoutExtension(fileName), shortGuid, Path.GetExtension(fileName))
                 If Directory.Exists(Path.GetDirectoryName(transformedFileName)) Then
                     Dim msreader As New StreamReader(ms)
@@ -1022,7 +1023,7 @@ Namespace Model
 
             If Path.GetExtension(fileName).ToLower().StartsWith("." + GlobalSettings.FILEEXT_SVA) Then
                 If _acuMeshDataSource.svBEMeshDataSource IsNot Nothing Then
-                    SetZoneSerializationState(False)
+                    If _modelDataSource IsNot Nothing Then SetZoneSerializationState(False)
                     _acuMeshDataSource.svBEMeshDataSource.UserEntities = Nothing
                 End If
                 If _acuMeshDataSource.svBESlopeDataSource IsNot Nothing Then
@@ -1161,9 +1162,9 @@ Namespace Model
 
     Public Overloads Sub ReadWithTemplate(ByVal modelFileName As String)
         Read(modelFileName)
-        Dim modelTemplateName As String = modelFileName.Replace("." + GlobalSettings.FILEEXT_SVM, "." + GlobalSettings.FILEEXT_SVT)
+        Dim modelTemplateName As String = Regex.Replace(modelFileName, Regex.Escape("." + GlobalSettings.FILEEXT_SVM), "." + GlobalSettings.FILEEXT_SVT, RegexOptions.IgnoreCase)
         If System.IO.File.Exists(modelTemplateName) Then
-            Read(modelFileName.Replace("." + GlobalSettings.FILEEXT_SVM, "." + GlobalSettings.FILEEXT_SVT))
+            Read(modelTemplateName)
         End If
     End Sub
 
