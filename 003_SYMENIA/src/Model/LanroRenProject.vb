@@ -496,20 +496,24 @@ Namespace Model
                 Return True
             End If
 
-            Me._projectDataSource.RWLock.EnterReadLock()
-            Try
-                If (Not Me._projectDataSource Is Nothing AndAlso Me._projectDataSource.NeedsSaving()) Then
-                    Return True
-                End If
-            Finally
-                Me._projectDataSource.RWLock.ExitReadLock()
-            End Try
+            If Not Me._projectDataSource Is Nothing Then
+                Me._projectDataSource.RWLock.EnterReadLock()
+                Try
+                    If (Not Me._projectDataSource Is Nothing AndAlso Me._projectDataSource.NeedsSaving()) Then
+                        Return True
+                    End If
+                Finally
+                    Me._projectDataSource.RWLock.ExitReadLock()
+                End Try
+            End If
 
-            SyncLock Me._viewTemplate
-                If (Not Me._viewTemplate Is Nothing AndAlso Me._viewTemplate.NeedsSaving()) Then
-                    Return True
-                End If
-            End SyncLock
+            If Not Me._viewTemplate Is Nothing Then
+                SyncLock Me._viewTemplate
+                    If (Not Me._viewTemplate Is Nothing AndAlso Me._viewTemplate.NeedsSaving()) Then
+                        Return True
+                    End If
+                End SyncLock
+            End If
 
             Return (Me._notSaved)
         End Function
@@ -535,7 +539,7 @@ Namespace Model
             MyBase.MemberCopy(obj)
             Dim project As LanroRenProject = DirectCast(obj, LanroRenProject)
 
-            If project._projectDataSource Is Nothing AndAlso Not Me._viewTemplate Is Nothing Then
+            If project._projectDataSource Is Nothing AndAlso Not project._viewTemplate Is Nothing Then
                 Me._viewTemplate = New LanroRenTemplate(project._viewTemplate)
             ElseIf Not project._projectDataSource Is Nothing Then
                 Me._onlineModelID = project._onlineModelID
@@ -563,7 +567,7 @@ Namespace Model
 
             If Not Me._viewTemplate Is Nothing Then
                 Me._viewTemplate.Validate()
-                Me._projectDataSource.SYMENIAValidate(Me._viewTemplate, GlobalSettings.GetSoftwareVersionCode(SourceVersion))
+                If Not Me._projectDataSource Is Nothing Then Me._projectDataSource.SYMENIAValidate(Me._viewTemplate, GlobalSettings.GetSoftwareVersionCode(SourceVersion))
             End If
         End Sub
 
