@@ -489,7 +489,7 @@ Namespace Model
             If Not ReferenceEquals(Me, obj) Then
                 MyBase.MemberCopy(obj)
                 Dim m As TailingsPlannerProject = CType(obj, TailingsPlannerProject)
-                If m._projectDataSource Is Nothing AndAlso Not _viewTemplate Is Nothing Then
+                If m._projectDataSource Is Nothing AndAlso Not m._viewTemplate Is Nothing Then
                     _viewTemplate = New LanroRenTemplate(m._viewTemplate)
                 Else
                     If Not m._projectDataSource Is Nothing Then
@@ -524,7 +524,7 @@ Namespace Model
             If Not _projectDataSource Is Nothing Then _projectDataSource.Validate()
             If Not _viewTemplate Is Nothing Then
                 _viewTemplate.Validate()
-                _projectDataSource.SYMENIAValidate_TemplateIndexIDs(_viewTemplate)
+                If Not _projectDataSource Is Nothing Then _projectDataSource.SYMENIAValidate_TemplateIndexIDs(_viewTemplate)
             End If
 
             'this is to fix the transformation on the Group Item linekey
