@@ -500,7 +500,7 @@ Namespace Model
             If Not (_viewTemplate Is Nothing) Then
                 _viewTemplate.Validate()
                 ' This needs to be done after the viewTemplate Is validated
-                _pileDataSource.SYMENIAValidate(_viewTemplate, GlobalSettings.GetSoftwareVersionCode(Me.SourceVersion))
+                If Not (_pileDataSource Is Nothing) Then _pileDataSource.SYMENIAValidate(_viewTemplate, GlobalSettings.GetSoftwareVersionCode(Me.SourceVersion))
             End If
         End Sub
 
