@@ -157,7 +157,7 @@ Namespace My.Resources
 
         Friend Shared ReadOnly Property TR_JameNewman() As String
             Get
-                Return ResourceManager.GetString("TR_AlexSample", resourceCulture)
+                Return ResourceManager.GetString("TR_JameNewman", resourceCulture)
             End Get
         End Property
 
