@@ -1,6 +1,7 @@
 Imports SYMENIA.SVSFEModels
 Imports SYMENIA.SYMENIAEntities
 Imports System.Xml.Serialization
+Imports System.Linq
 Imports SYMENIA.CalroTec
 Imports SYMENIA.CalroTec.Geometry
 
@@ -259,13 +260,12 @@ Namespace ObsaLor
         End Function
 
         Public Function Clone() As MESH_SETTINGS
-            ' SidewallLayerMeshSpacing is assigned by reference, so the clone and this object
-            ' share one dictionary. BoundaryObjectMeshSpacingDict keeps the clone's own new empty
-            ' dictionary.
+            ' SidewallLayerMeshSpacing and BoundaryObjectMeshSpacingDict are copied, so the clone
+            ' and this object each hold their own dictionaries and lists.
             Dim cloned As New MESH_SETTINGS With {.Angle_Constraint = Angle_Constraint, .Area_Constraint = Area_Constraint,
                .Mesh_Spacing = Mesh_Spacing, .Max_Nodes = Max_Nodes, .MergeDistance = MergeDistance,
                .Volume_Constraint = Volume_Constraint, .Tolerance_Coplanar = Tolerance_Coplanar, .CIRCLE_NODES = CIRCLE_NODES,
-               .SidewallLayerMeshSpacing = SidewallLayerMeshSpacing,
+               .SidewallLayerMeshSpacing = CopySpacingDict(SidewallLayerMeshSpacing), .BoundaryObjectMeshSpacingDict = CopySpacingDict(BoundaryObjectMeshSpacingDict),
                .ShowMesh = ShowMesh, .ShowInteriorMesh = ShowInteriorMesh, .ShowOnlyPoorShapeQualityElements = ShowOnlyPoorShapeQualityElements, .ShowNode_All = ShowNode_All, .ShowNode_Boundary = ShowNode_Boundary, .ShowElement = ShowElement,
                .SelectedNodeID1 = SelectedNodeID1, .SelectedNodeID2 = SelectedNodeID2, .SelectedNodeID3 = SelectedNodeID3,
                     .totalNodesToShow = totalNodesToShow, .coordTorelance = coordTorelance, .areaTorelance = areaTorelance, .volumeTorelance = volumeTorelance}
@@ -286,6 +286,8 @@ Namespace ObsaLor
             cloned.apply_Snapping_Between_Surfaces_And_Regions = apply_Snapping_Between_Surfaces_And_Regions
             cloned.isImproveElementQuality = isImproveElementQuality
             cloned.isElementQualityWarningOn = isElementQualityWarningOn
+            cloned.elementPoorShapeQualityLimit = elementPoorShapeQualityLimit
+            cloned.isSurfaceMeshOnly = isSurfaceMeshOnly
 
             Return cloned
         End Function
@@ -293,7 +295,7 @@ Namespace ObsaLor
         Public Function SettingsChanged(objCloned As MESH_SETTINGS) As Boolean
             ' Returns at the first difference found, using exact float comparison. ShowMesh,
             ' ShowNode_All, ShowNode_Boundary, ShowElement, the selected node IDs,
-            ' totalNodesToShow, meshRefineArea and both spacing dictionaries are never compared.
+            ' totalNodesToShow and meshRefineArea are never compared.
             ' objCloned must not be Nothing.
             If Angle_Constraint <> objCloned.Angle_Constraint Then
                 Return True
@@ -339,9 +341,43 @@ Namespace ObsaLor
                 Return True
             ElseIf isElementQualityWarningOn <> objCloned.isElementQualityWarningOn Then
                 Return True
+            ElseIf elementPoorShapeQualityLimit <> objCloned.elementPoorShapeQualityLimit Then
+                Return True
+            ElseIf isSurfaceMeshOnly <> objCloned.isSurfaceMeshOnly Then
+                Return True
+            ElseIf SpacingDictsDiffer(BoundaryObjectMeshSpacingDict, objCloned.BoundaryObjectMeshSpacingDict) Then
+                Return True
+            ElseIf SpacingDictsDiffer(SidewallLayerMeshSpacing, objCloned.SidewallLayerMeshSpacing) Then
+                Return True
             Else
                 Return False
             End If
+        End Function
+
+        Private Shared Function CopySpacingDict(src As Dictionary(Of Integer, List(Of Double))) As Dictionary(Of Integer, List(Of Double))
+            If src Is Nothing Then Return Nothing
+            Dim copy As New Dictionary(Of Integer, List(Of Double))
+            For Each kvp In src
+                copy.Add(kvp.Key, If(kvp.Value Is Nothing, Nothing, New List(Of Double)(kvp.Value)))
+            Next
+            Return copy
+        End Function
+
+        Private Shared Function SpacingDictsDiffer(a As Dictionary(Of Integer, List(Of Double)), b As Dictionary(Of Integer, List(Of Double))) As Boolean
+            Dim countA As Integer = If(a Is Nothing, 0, a.Count)
+            Dim countB As Integer = If(b Is Nothing, 0, b.Count)
+            If countA <> countB Then Return True
+            If countA = 0 Then Return False
+            For Each kvp In a
+                Dim other As List(Of Double) = Nothing
+                If Not b.TryGetValue(kvp.Key, other) Then Return True
+                If kvp.Value Is Nothing OrElse other Is Nothing Then
+                    If kvp.Value IsNot other Then Return True
+                ElseIf Not kvp.Value.SequenceEqual(other) Then
+                    Return True
+                End If
+            Next
+            Return False
         End Function
 
         <XmlElement("SidewallLayerMeshSpacingDictProxy")>
