@@ -267,13 +267,13 @@ Namespace ObsaLor
 
 
         ''' <summary>
-        ''' Node IDs in faceEdgeList are 1-based, hence the -1 on each lookup. nodes(3) declares
-        ''' four slots. Only three are filled, and the fourth keeps a default NODE_INFO.
+        ''' Node IDs in faceEdgeList are 1-based, hence the -1 on each lookup. nodes(2) declares
+        ''' three slots, one for each of ID1 to ID3.
         ''' </summary>
         Public Function GetFaceNodesList() As IList(Of MeshDEF.NODE_INFO())
             Dim nodesArraysList As New List(Of MeshDEF.NODE_INFO())
             For Each anEdge As ObsaLor.MeshDEF.EDGE In Me.faceEdgeList
-                Dim nodes(3) As ObsaLor.MeshDEF.NODE_INFO
+                Dim nodes(2) As ObsaLor.MeshDEF.NODE_INFO
                 nodes(0) = Me.nodesList(anEdge.ID1 - 1)
                 nodes(1) = Me.nodesList(anEdge.ID2 - 1)
                 nodes(2) = Me.nodesList(anEdge.ID3 - 1)
