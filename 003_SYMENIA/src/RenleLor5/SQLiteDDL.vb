@@ -37,7 +37,7 @@ Public Class SQLiteDDL
                     ' DB_LastModified takes the file's last write time as the file stood before
                     ' this insert, not the current time. REPLACE overwrites any row that already
                     ' has version '5.0.0'.
-                    strSql = "REPLACE INTO [SV5_Config] ([DB_Version],[DB_LastModified]) VALUES ('5.0.0', '" & IO.File.GetLastWriteTime(DBFilePath).ToString("yyyy-MM-dd  hh:mm:ss") & "');"
+                    strSql = "REPLACE INTO [SV5_Config] ([DB_Version],[DB_LastModified]) VALUES ('5.0.0', '" & IO.File.GetLastWriteTime(DBFilePath).ToString("yyyy-MM-dd  HH:mm:ss") & "');"
                     ' A failed insert leaves an empty config table. This block runs only when the
                     ' table is missing, so later runs do not retry the insert.
                     If SQLite.DBModify(strSql, True) = False Then ErrorMsg.Add("Error:  Data Insert SV5_Config")
@@ -80,7 +80,7 @@ Public Class SQLiteDDL
                 & "  [Station_GUID] GUID," & vbCrLf _
                 & "  [SoilID] CHAR(50) NOT NULL, " & vbCrLf _
                 & "  [SoilName] CHAR(100) NOT NULL, " & vbCrLf _
-                & "  [SampleDate] DATETIME NOT NULL DEFAULT (1900-01-01), " & vbCrLf _
+                & "  [SampleDate] DATETIME NOT NULL DEFAULT ('1900-01-01'), " & vbCrLf _
                 & "  [DepthSampled_m] CHAR(50), " & vbCrLf _
                 & "  [Saturated] INTEGER NOT NULL DEFAULT 0, " & vbCrLf _
                 & "  [Compacted] CHAR(20), " & vbCrLf _
