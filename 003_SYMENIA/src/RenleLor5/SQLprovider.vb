@@ -198,8 +198,9 @@ Namespace RenleLor5
                 & " (select de.SoilGUID as 'SoilGUID', count(de.SoilGUID) as 'Diffusion_Count' from SV5_Diffusion_Experimental de group by de.SoilGUID) l ON ss.Soil_GUID = l.soilguid " & vbCrLf _
                 & ") data " & vbCrLf _
                 & "on s.Soil_GUID = data.Soil_GUID_1 " & vbCrLf
+            sqlStr = sqlStr + " WHERE s.Soil_Status = 'ENABLE' "
             If condition <> "" Then
-                sqlStr = sqlStr + " WHERE s.Soil_Status = 'ENABLE' AND " + condition
+                sqlStr = sqlStr + " AND " + condition
             End If
             sqlStr = sqlStr + " ORDER BY pro.Project_ID ,s.Soilname ; "
             Return sqlStr
@@ -298,8 +299,9 @@ Namespace RenleLor5
                 & ") data " & vbCrLf _
                 & "on s.Soil_GUID = data.Soil_GUID_1 JOIN SV5_Projects pro ON s.Project_GUID = pro.project_GUID" & vbCrLf
 
+            sqltemp = sqltemp + " WHERE s.Soil_Status = 'ENABLE' "
             If condition <> "" Then
-                sqltemp = sqltemp + " WHERE s.Soil_Status = 'ENABLE' AND " + condition
+                sqltemp = sqltemp + " AND " + condition
             End If
             sqlStr = sqltemp + " ORDER BY pro.Project_ID ,s.Soilname ; "
             Return sqlStr
