@@ -84,6 +84,7 @@ Public Class SV5OneSoil
         Me.TextureStandard = ss.TextureStandard
         Me.USDA = ss.USDA
         Me.USCS = ss.USCS
+        Me.AASHTO = ss.AASHTO
         Me.GrainsizePoints = ss.GrainsizePoints
         Me.SWCCPoints = ss.SWCCPoints
         Me.ksat = ss.ksat
@@ -96,6 +97,7 @@ Public Class SV5OneSoil
         Me.SoilUnit = ss.SoilUnit
         Me.SoilLocation = ss.SoilLocation
         Me.Enable = ss.Enable
+        Me.Distribution = ss.Distribution
         Me.UnfrozenPoints = ss.UnfrozenPoints
         Me.ThermalPoints = ss.ThermalPoints
         Me.DirectSPoints = ss.DirectSPoints
