@@ -70,6 +70,15 @@ Public Class SV5SearchOptions
         GIS = aSearch.GIS
         GIS_Coords = aSearch.GIS_Coords
         Area = aSearch.Area
+        hasUnfrozen = aSearch.hasUnfrozen
+        hasThermal = aSearch.hasThermal
+        hasDirectShear = aSearch.hasDirectShear
+        hasTriaxial = aSearch.hasTriaxial
+        hasDiffusion = aSearch.hasDiffusion
+        Clay = CType(aSearch.Clay.Clone(), Single())
+        Silt = CType(aSearch.Silt.Clone(), Single())
+        Sand = CType(aSearch.Sand.Clone(), Single())
+        Coarse = CType(aSearch.Coarse.Clone(), Single())
         IsSeached = aSearch.IsSeached
     End Sub
 
