@@ -106,9 +106,9 @@ Namespace SOLROTOR
       Dim leftPlanes = FromPolyline(contourLeft, intervalDistance, maxLength)
       ' Flipping normals and order makes the left planes run in the contour's own direction.
       planes.AddRange(leftPlanes.Select(Function(p) New Plane3d(p.Point, -p.Normal)).Reverse)
-      ' Skip(1) drops the right half's first plane, since the left half already starts at the
-      ' shared vertex.
-      planes.AddRange(FromPolyline(contourRight, intervalDistance, maxLength).Skip(1))
+      ' When the left half has segments, Skip(1) drops the right half's first plane, since the
+      ' left half already starts at the shared vertex.
+      planes.AddRange(FromPolyline(contourRight, intervalDistance, maxLength).Skip(If(closestIndex > 0, 1, 0)))
 
       Return GetPlanesInRegions(planes).ToList
     End Function
