@@ -263,7 +263,9 @@ Namespace SOLROTOR
 
 				If BEDataSource.ProbabilityResultsFoS IsNot Nothing Then
 					entity.FailureProbability(i) = BEDataSource.ProbabilityResultsFoS.PF(i)
-					result.MinP = CSng(BEDataSource.ProbabilityResultsFoS.PF(i))
+					If result.MinP.IsNaN() OrElse BEDataSource.ProbabilityResultsFoS.PF(i) < result.MinP Then
+						result.MinP = CSng(BEDataSource.ProbabilityResultsFoS.PF(i))
+					End If
 				End If
 			Next
 
@@ -323,9 +325,9 @@ Namespace SOLROTOR
 
 			For i As Integer = 0 To parentModel.svFEModelDataSource.GlobalModelSettings.SlopeAnalysisSettings.TotalSelectedMethods() - 1
 				Dim methodIndex As Constant.METHOD_INDEX = parentModel.svFEModelDataSource.GlobalModelSettings.SlopeAnalysisSettings.validMethodIndex(i)
-				' For each method, the entity with the lowest FoS supplies element 0 of that
-				' method's result.
-				Dim resultEntity = resultEnts.OrderBy(Function(e) e.MFFoS(i).Get_FoS(methodIndex)).FirstOrDefault()
+				' For each method, the entity with the lowest valid positive FoS supplies element 0
+				' of that method's result.
+				Dim resultEntity = resultEnts.Where(Function(e) e.MFFoS(i).ValidFoS AndAlso e.MFFoS(i).Get_FoS(methodIndex) > 0).OrderBy(Function(e) e.MFFoS(i).Get_FoS(methodIndex)).FirstOrDefault()
 				If resultEntity IsNot Nothing Then
 					BEDataSource.FOSAnalysisMethod(methodIndex)(0) = resultEntity.MFFoS(i)
 				End If
