@@ -396,13 +396,16 @@ Public Class AcuMeshPlotManager
     End Function
     Public Sub SaveDataSummary(ByVal fileName As String)
         Dim fSum As IO.FileInfo = New IO.FileInfo(fileName)
-        Dim fsSumWriter As IO.StreamWriter
+        Dim fsSumWriter As IO.StreamWriter = Nothing
         Try
             fsSumWriter = fSum.CreateText()
 
             fsSumWriter.WriteLine(ReportDataSummary.FormatHeader(Me.ModelTimeUnit, Me.ModelVolumeUnit, Me._cumulativeSummaryHeader, Me._selDatePeriod))
         Catch ex As Exception
             MessageBox.Show(GlobalSettings.Language.Translate("FailToOpenFile{param1}DueTo{param2}", fileName, ex.ToString, Nothing, Nothing, Nothing))
+            If Not fsSumWriter Is Nothing Then
+                fsSumWriter.Close()
+            End If
             Exit Sub
         End Try
 
@@ -952,7 +955,7 @@ Public Class AcuMeshPlotManager
                     Dim endIndex As Integer = headerString.IndexOf(">")
                     If startIndex <> -1 AndAlso endIndex <> -1 Then
                         'get header name
-                        headerName = headerString.Substring(startIndex + 1, endIndex - 1)
+                        headerName = headerString.Substring(startIndex + 1, endIndex - startIndex - 1)
                         'validate
                         If (headerName.IndexOf("TPRF") <> -1 OrElse headerName.IndexOf("PRF") <> -1) AndAlso Not Me._cumulativeSummaryHeader.ContainsKey("Precipitation (PR)") Then
                             Me._cumulativeSummaryHeader.Add("Precipitation (PR)", i)
@@ -1309,7 +1312,7 @@ Public Class AcuMeshPlotManager
         ' One slot per mapped key other than Inflow, Outflow and Balance. Time is never put in the
         ' map. Example: columns Time, Inflow, Outflow, Balance, B1, B2 give 5 keys, so ReDim(1)
         ' gives the two slots B1 and B2.
-        ReDim cumulative.Boundary(_balancecumulativeSummaryHeader.Count - 4)
+        ReDim cumulative.Boundary(_balancecumulativeSummaryHeader.Count - 1 - If(HasBalanceSummaryHeader("Inflow"), 1, 0) - If(HasBalanceSummaryHeader("Outflow"), 1, 0) - If(HasBalanceSummaryHeader("Balance"), 1, 0))
 
         For Each dictitem As KeyValuePair(Of String, Integer) In _balancecumulativeSummaryHeader
             ' Slots are filled in the order the dictionary enumerates its keys. The count here has
@@ -1398,7 +1401,7 @@ Public Class AcuMeshPlotManager
                     Dim endIndex As Integer = headerString.IndexOf(">")
                     If startIndex <> -1 AndAlso endIndex <> -1 Then
                         'get header name
-                        headerName = headerString.Substring(startIndex + 1, endIndex - 1)
+                        headerName = headerString.Substring(startIndex + 1, endIndex - startIndex - 1)
                         'validate
                         If headerName.IndexOf("Inflow") <> -1 AndAlso Not Me._balancecumulativeSummaryHeader.ContainsKey("Inflow") Then
                             Me._balancecumulativeSummaryHeader.Add("Inflow", i)
