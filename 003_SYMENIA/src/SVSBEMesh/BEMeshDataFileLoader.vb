@@ -200,9 +200,9 @@ Namespace SVSBEMesh
                     End If
 
                     If blnJustLoadData Then
-                        ' Existing states can be reused only if there is one per stage. A 3D model
-                        ' also needs its iso-surfaces, which the full load clears.
-                        If svDataSource.FEAStates.Count <> _importer.AvailableDistinctStages.Count OrElse (svDataSource.SystemType = SYSTEM_TYPE.THREE_DIMMENSION AndAlso svDataSource.ContourIsoSurfaces.Count = 0) Then
+                        ' Existing states can be reused only if there is one per loaded stage. A 3D
+                        ' model also needs its iso-surfaces, which the full load clears.
+                        If svDataSource.FEAStates.Count <> _importer.LoadedDistinctStages.Count OrElse (svDataSource.SystemType = SYSTEM_TYPE.THREE_DIMMENSION AndAlso svDataSource.ContourIsoSurfaces.Count = 0) Then
                             Return False
                         End If
                         For stateNumber As Integer = 0 To _importer.LoadedDistinctStages.Count - 1
