@@ -229,21 +229,21 @@ Namespace SVSBEMesh
                     ' becomes 0.5.
                     distance = distance * sngPercent / 100
                     ' Each axis gets the full scaled distance, signed only by the direction of the
-                    ' offset. A zero offset counts as negative, so (3, 4, 0) gives (0.5, 0.5,
-                    ' -0.5).
+                    ' offset. A zero offset leaves that axis unmoved, so (3, 4, 0) gives (0.5, 0.5,
+                    ' 0).
                     If regionBoxCenters(iState, iLayer, 0) - modelCenter(0) > 0 Then
                         explosionDis(iState, iLayer, 0) = CSng(distance)
-                    Else
+                    ElseIf regionBoxCenters(iState, iLayer, 0) - modelCenter(0) < 0 Then
                         explosionDis(iState, iLayer, 0) = -CSng(distance)
                     End If
                     If regionBoxCenters(iState, iLayer, 1) - modelCenter(1) > 0 Then
                         explosionDis(iState, iLayer, 1) = CSng(distance)
-                    Else
+                    ElseIf regionBoxCenters(iState, iLayer, 1) - modelCenter(1) < 0 Then
                         explosionDis(iState, iLayer, 1) = -CSng(distance)
                     End If
                     If regionBoxCenters(iState, iLayer, 2) - modelCenter(2) > 0 Then
                         explosionDis(iState, iLayer, 2) = CSng(distance)
-                    Else
+                    ElseIf regionBoxCenters(iState, iLayer, 2) - modelCenter(2) < 0 Then
                         explosionDis(iState, iLayer, 2) = -CSng(distance)
                     End If
                 Next
