@@ -250,52 +250,6 @@ Namespace SVSBEMesh
                         Dim width1 As Integer = _labelImage(il).ImageWidth
                         Dim height1 As Integer = _labelImage(il).ImageHeight
 
-                        ' Label il is kept, and other labels it covers are hidden, including ones
-                        ' at lower indexes. A label out of view is hidden here even if it lies
-                        ' past the cap.
-                        For il2 = 0 To _labelOriginX.Count - 1
-                            If (il <> il2) AndAlso Not _labelOverlapped(il2) Then
-                                Dim ScreenPosition2 As Int32() =
-                                    SYMENIAUtilities.Geometry.GetMouseScreenCoord(_labelOriginX(il2),
-                                                                              _labelOriginY(il2),
-                                                                              ViewRight,
-                                                                              ViewLeft,
-                                                                              ViewTop,
-                                                                              ViewBottom,
-                                                                              HorizontalScale,
-                                                                              VerticalScale,
-                                                                              Width,
-                                                                              Height)
-                                ' OK, first we see if this label origin is in the view
-                                If ScreenPosition2(0) < 0 OrElse ScreenPosition2(0) > Width OrElse ScreenPosition2(1) < 0 OrElse ScreenPosition2(1) > Height Then
-                                    ' not in view
-                                    _labelOverlapped(il2) = True
-                                Else
-                                    ' In the view.  First compare each label with the others           
-                                    ' Check all the other parameters
-                                    Dim width2 As Integer = _labelImage(il2).ImageWidth
-                                    ' A label box runs from its screen position to that position
-                                    ' plus image width and height. Overlap means one of il's four
-                                    ' corners lies inside or on the edge of il2's box. For il at
-                                    ' (100, 50) sized 40 by 12, the corners tested are (100, 50),
-                                    ' (140, 50), (100, 62) and (140, 62).
-                                    Dim height2 As Integer = _labelImage(il2).ImageHeight
-
-                                    ' Check to see if left top corner of il is in il2
-                                    If (ScreenPosition2(0) <= ScreenPosition(0) And ScreenPosition2(0) + width2 >= ScreenPosition(0)) AndAlso
-                                        (ScreenPosition2(1) + height2 >= ScreenPosition(1) And ScreenPosition2(1) <= ScreenPosition(1)) Then _labelOverlapped(il2) = True
-                                    ' Check to see if right top corner of il is in il2
-                                    If (ScreenPosition2(0) <= ScreenPosition(0) + width1 And ScreenPosition2(0) + width2 >= ScreenPosition(0) + width1) AndAlso
-                                        (ScreenPosition2(1) + height2 >= ScreenPosition(1) And ScreenPosition2(1) <= ScreenPosition(1)) Then _labelOverlapped(il2) = True
-                                    ' Check to see if left bottom corner of il is in il2
-                                    If (ScreenPosition2(0) <= ScreenPosition(0) And ScreenPosition2(0) + width2 >= ScreenPosition(0)) AndAlso
-                                        (ScreenPosition2(1) + height2 >= ScreenPosition(1) + height1 And ScreenPosition2(1) <= ScreenPosition(1) + height1) Then _labelOverlapped(il2) = True
-                                    ' Check to see if right bottom corner of il is in il2
-                                    If (ScreenPosition2(0) <= ScreenPosition(0) + width1 And ScreenPosition2(0) + width2 >= ScreenPosition(0) + width1) AndAlso
-                                        (ScreenPosition2(1) + height2 >= ScreenPosition(1) + height1 And ScreenPosition2(1) <= ScreenPosition(1) + height1) Then _labelOverlapped(il2) = True
-                                End If
-                            End If
-                        Next
                         ' Now compare each label with the highlight labels, if any
                         ' In this case, we see all highlight labels, so we dont need to check _labelOverlaps
                         For il2 = 0 To _highlightLabelOriginX.Count - 1
@@ -331,6 +285,52 @@ Namespace SVSBEMesh
                                 (ScreenPosition2(1) + height2 >= ScreenPosition(1) + height1 And ScreenPosition2(1) <= ScreenPosition(1) + height1) Then _labelOverlapped(il) = True
                         Next
 
+                        ' Unless a highlight label has hidden it, label il is kept, and other labels
+                        ' it covers are hidden, including ones at lower indexes. A label out of view
+                        ' is hidden here even if it lies past the cap.
+                        For il2 = 0 To _labelOriginX.Count - 1
+                            If (il <> il2) AndAlso Not _labelOverlapped(il2) Then
+                                Dim ScreenPosition2 As Int32() =
+                                    SYMENIAUtilities.Geometry.GetMouseScreenCoord(_labelOriginX(il2),
+                                                                              _labelOriginY(il2),
+                                                                              ViewRight,
+                                                                              ViewLeft,
+                                                                              ViewTop,
+                                                                              ViewBottom,
+                                                                              HorizontalScale,
+                                                                              VerticalScale,
+                                                                              Width,
+                                                                              Height)
+                                ' OK, first we see if this label origin is in the view
+                                If ScreenPosition2(0) < 0 OrElse ScreenPosition2(0) > Width OrElse ScreenPosition2(1) < 0 OrElse ScreenPosition2(1) > Height Then
+                                    ' not in view
+                                    _labelOverlapped(il2) = True
+                                ElseIf Not _labelOverlapped(il) Then
+                                    ' In the view.  First compare each label with the others           
+                                    ' Check all the other parameters
+                                    Dim width2 As Integer = _labelImage(il2).ImageWidth
+                                    ' A label box runs from its screen position to that position
+                                    ' plus image width and height. Overlap means one of il's four
+                                    ' corners lies inside or on the edge of il2's box. For il at
+                                    ' (100, 50) sized 40 by 12, the corners tested are (100, 50),
+                                    ' (140, 50), (100, 62) and (140, 62).
+                                    Dim height2 As Integer = _labelImage(il2).ImageHeight
+
+                                    ' Check to see if left top corner of il is in il2
+                                    If (ScreenPosition2(0) <= ScreenPosition(0) And ScreenPosition2(0) + width2 >= ScreenPosition(0)) AndAlso
+                                        (ScreenPosition2(1) + height2 >= ScreenPosition(1) And ScreenPosition2(1) <= ScreenPosition(1)) Then _labelOverlapped(il2) = True
+                                    ' Check to see if right top corner of il is in il2
+                                    If (ScreenPosition2(0) <= ScreenPosition(0) + width1 And ScreenPosition2(0) + width2 >= ScreenPosition(0) + width1) AndAlso
+                                        (ScreenPosition2(1) + height2 >= ScreenPosition(1) And ScreenPosition2(1) <= ScreenPosition(1)) Then _labelOverlapped(il2) = True
+                                    ' Check to see if left bottom corner of il is in il2
+                                    If (ScreenPosition2(0) <= ScreenPosition(0) And ScreenPosition2(0) + width2 >= ScreenPosition(0)) AndAlso
+                                        (ScreenPosition2(1) + height2 >= ScreenPosition(1) + height1 And ScreenPosition2(1) <= ScreenPosition(1) + height1) Then _labelOverlapped(il2) = True
+                                    ' Check to see if right bottom corner of il is in il2
+                                    If (ScreenPosition2(0) <= ScreenPosition(0) + width1 And ScreenPosition2(0) + width2 >= ScreenPosition(0) + width1) AndAlso
+                                        (ScreenPosition2(1) + height2 >= ScreenPosition(1) + height1 And ScreenPosition2(1) <= ScreenPosition(1) + height1) Then _labelOverlapped(il2) = True
+                                End If
+                            End If
+                        Next
                         ' This counts il even when a highlight label has just hidden it.
                         labelCount += 1
 
