@@ -148,6 +148,7 @@ Namespace SVSBEMesh
 
             Dim source As ValueBlanking = CType(obj, ValueBlanking)
 
+            blnShowValueBlanking = source.blnShowValueBlanking
             intBlankMethod = source.intBlankMethod
             intMatchAllConstraints = source.intMatchAllConstraints
 
