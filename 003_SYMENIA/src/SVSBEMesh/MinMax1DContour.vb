@@ -284,7 +284,7 @@ Namespace SVSBEMesh
 
         Public Function GetGlobalMinMaxVarValue() As Double()
             ' When the selected variable has no recorded range, both slots are Double.MinValue.
-            If Me.globalMinMaxVarValue.ContainsKey(Me.SelectedVarName) Then
+            If Me.SelectedVarName IsNot Nothing AndAlso Me.globalMinMaxVarValue.ContainsKey(Me.SelectedVarName) Then
                 Return Me.globalMinMaxVarValue(Me.SelectedVarName)
             Else
                 Return New Double() {Double.MinValue, Double.MinValue}
@@ -313,7 +313,7 @@ Namespace SVSBEMesh
 
         Public Function GetModelVarUnit() As String
             ' Returns "" for a variable without a recorded unit.
-            If Me.varUnit.ContainsKey(Me.selVarName) Then
+            If Me.selVarName IsNot Nothing AndAlso Me.varUnit.ContainsKey(Me.selVarName) Then
                 Return Me.varUnit(Me.selVarName)
             Else
                 Return ""
