@@ -102,6 +102,9 @@ Namespace SVSBEMesh
                 ' The flag is cleared only after all zones of the first state have been processed.
                 firstFE = False
             Next
+            If Not varNodeInfoMap.ContainsKey(Me.SelectedVarName) Then
+                varNodeInfoMap.Add(Me.SelectedVarName, New List(Of MinMaxNodeInfo))
+            End If
             Me.CalculateStatistics()
         End Sub
 
@@ -295,9 +298,7 @@ Namespace SVSBEMesh
         Private Sub CalculateStatistics()
             If globalMinMaxVarValue.ContainsKey(Me.SelectedVarName) Then Return
 
-            ' Replacing the dictionary keeps only the selected variable's range, and the Y bounds
-            ' are recomputed for it.
-            globalMinMaxVarValue = New Dictionary(Of String, Double())
+            ' Ranges of variables loaded before are kept, and the Y bounds are recomputed.
             globalMinMaxY(0) = Single.PositiveInfinity
             globalMinMaxY(1) = Single.NegativeInfinity
 
