@@ -67,7 +67,7 @@ Namespace SVSBEMesh
         End Function
 
         Public Function GetFrameNodeInfo(frameStartTime As Double) As MinMaxNodeInfo
-            Return GetFrameNodeInfo(frameStartTime, nodeValues.Count - 1)
+            Return GetFrameNodeInfo(frameStartTime, Double.MaxValue)
         End Function
 
         Public Function GetFrameNodeInfo(frameStartTime As Double, frameEndTime As Double) As MinMaxNodeInfo
