@@ -121,7 +121,7 @@ Namespace SVSBEMesh
     Public Const Percent_Vwdiff_Header As String = "Percent Vwdiff"
     Public Const Percent_WBNF_Header As String = "Percent WBNF"
     Public Const Percent_WBS_Header As String = "Percent WBS"
-    Public Const Percent_MS_Header As String = "Percent WBS"
+    Public Const Percent_MS_Header As String = "Percent MS"
 
     ''' <summary>
     '''   Initializes a new ReportDataSummary instance.
