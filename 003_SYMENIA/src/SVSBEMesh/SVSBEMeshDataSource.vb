@@ -600,8 +600,8 @@ Namespace SVSBEMesh
 
         ''' <summary>
         ''' Sets the contour variable and colour map of a ZoneNode or an Isosurfaces and records the
-        ''' scheme for that variable name. Either type returns True even when the name is not found,
-        ''' in which case the index is -1. Only other entity types return False.
+        ''' scheme for that variable name. Either type returns True only when the name is found;
+        ''' otherwise the index is set to -1 and it returns False. Other entity types return False.
         ''' </summary>
         Public Function TrySetVariableAndColorScheme(entity As EntityBase,
                                                      theVariableName As String,
@@ -628,7 +628,7 @@ Namespace SVSBEMesh
                 UpdateVariableSchemeAndReversed(theVariableName, colorScheme, reverseColorMap, _colorMapVariables, _colorMapVariableSchemes, _colorMapVariableReversed)
 
                 TrySetVariableAndColorScheme = True
-                Return True
+                Return curVarIdx >= 0
             ElseIf TypeOf entity Is Isosurfaces Then
                 Dim bIsosurfaces As Isosurfaces = DirectCast(entity, Isosurfaces)
 
@@ -649,7 +649,7 @@ Namespace SVSBEMesh
                 UpdateVariableSchemeAndReversed(theVariableName, colorScheme, reverseColorMap, _colorMapVariablesIso, _colorMapVariableSchemesIso, _colorMapVariableReversedIso)
 
                 TrySetVariableAndColorScheme = True
-                Return True
+                Return curVarIdx >= 0
             End If
 
             Return False
@@ -2010,7 +2010,7 @@ Namespace SVSBEMesh
             ' Only FilledEntity objects directly in _userEntities are disposed, each under its own
             ' write lock.
             If Not disposedValue Then
-                If disposing Then
+                If disposing AndAlso _userEntities IsNot Nothing Then
                     For Each entityObj As FilledEntity In _userEntities.OfType(Of FilledEntity)()
                         Using New EntityWriteLockBase(entityObj)
                             If entityObj IsNot Nothing Then
