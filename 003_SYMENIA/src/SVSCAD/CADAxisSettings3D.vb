@@ -729,6 +729,7 @@ Namespace SVSCAD
                     ReturnVal = Me.dblTitleX0
                 ElseIf (Me.axisType = CADDEF.SYMENIA_AXIS_TYPE.SYMENIA_AXIS_Z) Then
                     Me.dblTitleX0 = Me.X0
+                    ReturnVal = Me.dblTitleX0
                 End If
                 Return ReturnVal
             End Get
@@ -760,6 +761,7 @@ Namespace SVSCAD
                     Else
                         If (Me.axisType = CADDEF.SYMENIA_AXIS_TYPE.SYMENIA_AXIS_Z) Then
                             Me.dblTitleY0 = Me.Y0
+                            retVar = Me.dblTitleY0
                         End If
                     End If
                 End If
@@ -971,7 +973,7 @@ Namespace SVSCAD
 
         Public Property MajorTickLen() As Integer
             Get
-                Return 6
+                Return intMajorTickLen
             End Get
             Set(ByVal Value As Integer)
                 intMajorTickLen = Value
@@ -1027,7 +1029,7 @@ Namespace SVSCAD
 
         Public Property MinorTickLen() As Integer
             Get
-                Return 4
+                Return intMinorTickLen
             End Get
             Set(ByVal Value As Integer)
                 intMinorTickLen = Value
