@@ -1134,15 +1134,15 @@ Namespace CalroTec.Geometry
             For i As Integer = 0 To Me._polyData.Count - 1 Step 1
                 lowerPolyData = Me._polyData(i)
                 For j As Integer = 0 To lowerPolyData.Triangles.Count - 1 Step 1
+                    lowerPolyData.OffsetZ(j) = 0.0R
                     For k As Integer = 0 To upperGrid._polyData.Count - 1 Step 1
                         upperPolyData = upperGrid._polyData(k)
                         For m As Integer = 0 To upperPolyData.Triangles.Count - 1 Step 1
-                            ' Vertices pair up only on exact X and Y equality. Each match resets
-                            ' the offset first, so the result comes from the last matching upper
-                            ' vertex examined.
+                            ' Vertices pair up only on exact X and Y equality. The offset is reset
+                            ' once per vertex and only ever lowered, so the lowest matching upper
+                            ' vertex decides it.
                             If (lowerPolyData.Triangles(j).X = upperPolyData.Triangles(m).X) AndAlso (lowerPolyData.Triangles(j).Y = upperPolyData.Triangles(m).Y) Then
-                                lowerPolyData.OffsetZ(j) = 0.0R
-                                If (lowerPolyData.Triangles(j).Z > upperPolyData.Triangles(m).Z + upperPolyData.OffsetZ(m) - minimumSeparation) Then
+                                If (lowerPolyData.Triangles(j).Z + lowerPolyData.OffsetZ(j) > upperPolyData.Triangles(m).Z + upperPolyData.OffsetZ(m) - minimumSeparation) Then
                                     lowerPolyData.OffsetZ(j) = upperPolyData.Triangles(m).Z + upperPolyData.OffsetZ(m) - minimumSeparation - lowerPolyData.Triangles(j).Z
                                     Exit For
                                 End If
