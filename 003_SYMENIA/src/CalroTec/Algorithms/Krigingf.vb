@@ -447,7 +447,7 @@ Namespace CalroTec.Algorithms
                     Me._nX = value.Length
                 End If
                 ReAllocateArrays()
-                For i As Integer = 0 To value.Length - 1
+                For i As Integer = 0 To Me._nX - 1
                     Me._valueX(i) = value(i)
                 Next
                 Me._notSaved = True
@@ -504,7 +504,7 @@ Namespace CalroTec.Algorithms
                     Me._nY = value.Length
                 End If
                 ReAllocateArrays()
-                For i As Integer = 0 To value.Length - 1
+                For i As Integer = 0 To Me._nY - 1
                     Me._valueY(i) = value(i)
                 Next
                 Me._notSaved = True
