@@ -232,7 +232,7 @@ Namespace CalroTec.Importers
                     Dim percent As Integer = CInt(100 * br.BaseStream.Position / count)
                     ' Raised when the whole percent changes; the elapsed-time test can also raise
                     ' it.
-                    If lastpercent <> percent OrElse Date.Now.Subtract(lastupdate).Milliseconds > 500 Then
+                    If lastpercent <> percent OrElse Date.Now.Subtract(lastupdate).TotalMilliseconds > 500 Then
                         lastupdate = Date.Now
                         lastpercent = percent
                         RaiseEvent ImportProgress(lastpercent)
