@@ -102,7 +102,7 @@ Public Class ImportGeoTIFF
                 If Not tif.ReadScanline(buf, j) Then Throw New System.Exception("Error reading GeoTIFF file")
 
                 Dim nowProgress = DateTime.Now
-                If (nowProgress.Subtract(lastProgress).Milliseconds > 500) Then
+                If (nowProgress.Subtract(lastProgress).TotalMilliseconds > 500) Then
                     lastProgress = DateTime.Now
                     RaiseEvent ImportProgress(100 * j \ (Height - 1))
                 End If
