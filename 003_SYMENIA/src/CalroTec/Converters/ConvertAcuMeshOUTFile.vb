@@ -714,7 +714,7 @@ Namespace CalroTec.Converters
                     ' buffering, so it can run ahead of the line being converted. For example, 25
                     ' MB read of a 50 MB file reports 49.
                     Dim percent As Integer = CInt(99 * sr.BaseStream.Position / fileSize)
-                    If prevPercent <> percent OrElse Date.Now.Subtract(time).Milliseconds > 500 Then
+                    If prevPercent <> percent OrElse Date.Now.Subtract(time).TotalMilliseconds > 500 Then
                         time = Date.Now
                         prevPercent = percent
                         RaiseEvent ConvertProgress(prevPercent)
