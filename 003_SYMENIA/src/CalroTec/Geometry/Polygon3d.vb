@@ -558,8 +558,7 @@ Namespace CalroTec.Geometry
                 Next
             End If
 
-            ' Set even for k > 0, where this polygon's order is unchanged.
-            _notSaved = True
+            If k = 0 Then _notSaved = True
 
         End Sub
 
