@@ -413,7 +413,7 @@ Public Class Polygon3f
                 selection(selection.Count - 1).ID = id ' Was changed by explicit Vector3f and add operator of polygon3f
             Next
         End If
-        _notSaved = True
+        If k = 0 Then _notSaved = True
     End Sub
 
     Public Sub SortByX()
