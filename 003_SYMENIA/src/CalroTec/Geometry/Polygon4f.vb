@@ -429,9 +429,7 @@ Public Class Polygon4f
                 selection(selection.Count - 1).ID = i
             Next kvp
         End If
-        ' The flag is set even when only selection was filled and this polygon's order did not
-        ' change.
-        _notSaved = True
+        If k = 0 Then _notSaved = True
     End Sub
     Public Sub SortByX()
         Sort(New Vector4fByXComparer)
