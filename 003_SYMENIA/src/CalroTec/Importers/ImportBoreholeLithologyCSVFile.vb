@@ -84,6 +84,7 @@ Namespace CalroTec.Importers
     Public Event ImportProgress(percent As Integer)
     Public Event ImportComplete(success As Boolean)
     Public Sub Read(filename As String)
+        Dim completed As Boolean = False
         Try
             ' Any abort requested before this call is discarded.
             Abort = False
@@ -112,9 +113,10 @@ Namespace CalroTec.Importers
             If Abort Then
             End If
             Validate()
+            completed = True
         Finally
-            ' This is raised even when reading throws; the flag reflects only Abort.
-            RaiseEvent ImportComplete(Not Abort)
+            ' This is raised even when reading throws, then with False.
+            RaiseEvent ImportComplete(completed AndAlso Not Abort)
         End Try
     End Sub
 
