@@ -81,6 +81,7 @@ Namespace CalroTec.Importers
     Public Event ImportProgress(percent As Integer)
     Public Event ImportComplete(success As Boolean)
     Public Sub Read(filename As String)
+        Dim completed As Boolean = False
         Try
             ' An abort set before Read starts is discarded.
             Abort = False
@@ -109,9 +110,10 @@ Namespace CalroTec.Importers
             If Abort Then
             End If
             Validate()
+            completed = True
         Finally
-            ' This is raised even when reading throws; success reflects only Abort.
-            RaiseEvent ImportComplete(Not Abort)
+            ' This is raised even when reading throws, then with False.
+            RaiseEvent ImportComplete(completed AndAlso Not Abort)
         End Try
     End Sub
 
