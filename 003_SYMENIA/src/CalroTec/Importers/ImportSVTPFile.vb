@@ -27,8 +27,8 @@ Namespace CalroTec.Importers
 
         ''' <summary>
         ''' Reads up to FORMAT_LENGTH characters into a 1001-character buffer, so that constant must
-        ''' not exceed 1001. The root tag must occur after the first character; a match at index 0
-        ''' counts as not found. An empty file reads 0 characters and gives INVALID.
+        ''' not exceed 1001. The root tag may occur anywhere in that text, including at index 0. An
+        ''' empty file reads 0 characters and gives INVALID.
         ''' </summary>
         Public Shared Function IsSupportedFormat(ByVal filename As String, ByVal desiredAppID As GlobalSettings.SYMENIA_SOFTWARE, ByRef version As String, ByRef appID As GlobalSettings.SYMENIA_SOFTWARE, ByRef appVersion As String) As FILE_FORMAT
             Dim buffer(1000) As Char
@@ -51,7 +51,7 @@ Namespace CalroTec.Importers
                     Next
 
                     'parse
-                    If seq.IndexOf(ImportSVTPFile.FORMAT_XMLTAG_SVTP) > 0 Then
+                    If seq.IndexOf(ImportSVTPFile.FORMAT_XMLTAG_SVTP) >= 0 Then
                         'Success this is an SYMENIA tailings plan project file
 
                         'look for format tags
@@ -130,6 +130,7 @@ Namespace CalroTec.Importers
             'and imports its entities into *this* data structure
 
             Dim p As SYMENIA.Model.TailingsPlannerProject = Nothing
+            Dim succeeded As Boolean = False
 
             Try
                 'set flags...
@@ -154,9 +155,10 @@ Namespace CalroTec.Importers
                     Clear()
                 End If
                 Validate()
+                succeeded = True
 
             Finally
-                ReportComplete(Not Abort)
+                ReportComplete(succeeded AndAlso Not Abort)
             End Try
         End Sub
 
