@@ -949,6 +949,7 @@ Namespace CalroTec.Importers
 
 		Public Sub Read(ByVal filename As String)
 			Dim officeModel As SYMENIA.Model.LanroRenModel = Nothing
+			Dim succeeded As Boolean = False
 			Try
 				' Reset first so an abort left over from an earlier import does not cancel this
 				' one.
@@ -972,11 +973,11 @@ Namespace CalroTec.Importers
 				End If
 				' Runs even after an abort, on the now-empty lists.
 				Validate()
+				succeeded = True
 			Finally
-				' Raised from Finally, so listeners are told even when reading throws. success
-				' reflects only the abort flag, so an exception without an abort still reports
-				' True before it propagates.
-				RaiseEvent ImportComplete(Not Abort)
+				' Raised from Finally, so listeners are told even when reading throws. success is
+				' False when an exception occurred or an abort was requested.
+				RaiseEvent ImportComplete(succeeded AndAlso Not Abort)
 			End Try
 		End Sub
 
