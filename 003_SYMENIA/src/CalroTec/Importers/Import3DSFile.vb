@@ -208,6 +208,7 @@ Namespace CalroTec.Importers
             Dim newlength As UInt32
             Dim message As String
             Dim ch As Byte
+            Dim succeeded As Boolean = False
 
             Try
                 'set flags...
@@ -307,13 +308,14 @@ Namespace CalroTec.Importers
                 End If
 
                 Validate()
+                succeeded = True
             Finally
                 ' Closing the reader also closes the underlying file or memory stream.
                 If br IsNot Nothing Then
                     br.Close()
                 End If
                 ' Raised after the stream is closed, so handlers may reopen the file.
-                RaiseEvent ImportComplete(Not Abort)
+                RaiseEvent ImportComplete(succeeded AndAlso Not Abort)
             End Try
 
         End Sub
