@@ -347,6 +347,7 @@ Namespace CalroTec.Importers
         End Function
 
         Public Sub Read(filename As String)
+            Dim succeeded As Boolean = False
             Try
                 Abort = False
                 ' With no columns configured, the default layout is X, Y, Z, Value, Group with one
@@ -372,9 +373,10 @@ Namespace CalroTec.Importers
                 _data.AddRange(importer.Data)
 
                 Validate()
+                succeeded = True
             Finally
-                ' This is raised even when reading throws. Its flag reflects only Abort.
-                RaiseEvent ImportComplete(Not Abort)
+                ' This is raised even when reading throws. Its flag is False then, or after an abort.
+                RaiseEvent ImportComplete(succeeded AndAlso Not Abort)
             End Try
         End Sub
     End Class
