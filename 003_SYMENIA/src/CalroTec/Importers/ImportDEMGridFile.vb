@@ -322,6 +322,7 @@ Namespace CalroTec.Importers
 
     Public Overloads Sub Read(filename As String)
       Dim fs As FileStream = Nothing
+      Dim succeeded As Boolean = False
       Try
         Abort = False
         RaiseEvent ImportProgress(0)
@@ -637,13 +638,14 @@ Namespace CalroTec.Importers
         End If
 
         Validate()
+        succeeded = True
       Finally
         If fs IsNot Nothing Then
           fs.Close()
         End If
-        ' This is raised on every exit, including when an exception propagates. The flag reflects
-        ' only Abort.
-        RaiseEvent ImportComplete(Not Abort)
+        ' This is raised on every exit, including when an exception propagates. The flag is False
+        ' then, or after an abort.
+        RaiseEvent ImportComplete(succeeded AndAlso Not Abort)
       End Try
 
     End Sub
