@@ -306,6 +306,7 @@ Namespace CalroTec.Importers
         ''' bounds are taken last so they match the kept vertices.
         ''' </summary>
         Private Sub ReadDTM(ByVal sr As StreamReader)
+            Dim succeeded As Boolean = False
             Try
                 Abort = False
                 RaiseEvent ImportProgress(0)
@@ -323,7 +324,7 @@ Namespace CalroTec.Importers
                     If (oldSeconds = progress) Then
                         Dim currentTime As DateTime = DateTime.Now
                         Dim deltaTime = currentTime.Subtract(oldTime)
-                        If (deltaTime.Milliseconds > 500) Then
+                        If (deltaTime.TotalMilliseconds > 500) Then
                             oldTime = DateTime.Now
                             oldSeconds = progress
                             RaiseEvent ImportProgress(oldSeconds)
@@ -338,16 +339,17 @@ Namespace CalroTec.Importers
                 End While
 
                 'STR File
-                ReadSTR(New StreamReader(_stringFileName))
+                If Not Abort Then ReadSTR(New StreamReader(_stringFileName))
 
                 'Remove any vertices without triangles attached
                 RemoveInvalidPoints_NotReferenced()
 
                 If (Abort) Then Clear()
                 Validate()
+                succeeded = True
             Finally
                 sr?.Close()
-                RaiseEvent ImportComplete(Not Abort)
+                RaiseEvent ImportComplete(succeeded AndAlso Not Abort)
             End Try
         End Sub
         Private Sub ImportBeginDTM()
@@ -410,6 +412,7 @@ Namespace CalroTec.Importers
         End Sub
 
         Private Sub ReadSTR(ByVal sr As StreamReader)
+            Dim succeeded As Boolean = False
             Try
                 Abort = False
                 RaiseEvent ImportProgress(0)
@@ -422,7 +425,7 @@ Namespace CalroTec.Importers
                     If (oldSeconds = progress) Then
                         Dim currentTime As DateTime = DateTime.Now
                         Dim deltaTime = currentTime.Subtract(oldTime)
-                        If (deltaTime.Milliseconds > 500) Then
+                        If (deltaTime.TotalMilliseconds > 500) Then
                             oldTime = DateTime.Now
                             oldSeconds = progress
                             RaiseEvent ImportProgress(oldSeconds)
@@ -437,9 +440,10 @@ Namespace CalroTec.Importers
                 End While
                 If (Abort) Then Clear()
                 Validate()
+                succeeded = True
             Finally
                 sr?.Close()
-                RaiseEvent ImportComplete(Not Abort)
+                RaiseEvent ImportComplete(succeeded AndAlso Not Abort)
             End Try
         End Sub
         ''' <summary>
