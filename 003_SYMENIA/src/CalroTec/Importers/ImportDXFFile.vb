@@ -1059,7 +1059,7 @@ Namespace CalroTec.Importers
                     If Not isDue Then
                         Dim newTime As DateTime = DateTime.Now
                         Dim span As TimeSpan = newTime.Subtract(initialTime)
-                        isDue = span.Milliseconds > 500
+                        isDue = span.TotalMilliseconds > 500
                     End If
                     If isDue Then
                         initialTime = DateTime.Now
