@@ -429,6 +429,7 @@ Namespace CalroTec.Importers
         ''' </summary>
         ''' <param name="sr">Streamreader to read data from.</param>
         Private Sub Read(sr As StreamReader)
+            Dim succeeded As Boolean = False
             Try
                 ' Abort is reset at the start of each import so an earlier cancel does not stop
                 ' this one.
@@ -452,7 +453,7 @@ Namespace CalroTec.Importers
                     Dim percent As Integer = CInt(100 * sr.BaseStream.Position / fileSize)
                     Dim nowTime As DateTime = DateTime.Now
                     Dim diffTime As TimeSpan = nowTime.Subtract(startTime)
-                    If lastUpdate <> percent OrElse diffTime.Milliseconds > 500 Then
+                    If lastUpdate <> percent OrElse diffTime.TotalMilliseconds > 500 Then
                         startTime = DateTime.Now
                         lastUpdate = percent
                         RaiseEvent ImportProgress(lastUpdate)
@@ -467,13 +468,14 @@ Namespace CalroTec.Importers
                     Clear()
                 End If
                 Validate()
+                succeeded = True
             Finally
                 If sr IsNot Nothing Then
                     sr.Close()
                 End If
                 ' This is raised from Finally so listeners hear of completion on every exit path.
-                ' The argument reflects only the Abort flag.
-                RaiseEvent ImportComplete(Not Abort)
+                ' The argument is False when an exception propagates or after an abort.
+                RaiseEvent ImportComplete(succeeded AndAlso Not Abort)
             End Try
         End Sub
         ''' <summary>
@@ -743,6 +745,7 @@ Namespace CalroTec.Importers
         ''' Surfer binary 6 format 
         ''' </summary>
         Private Sub ReadVersion6(br As BinaryReader)
+            Dim succeeded As Boolean = False
             Try
                 Abort = False
                 RaiseEvent ImportProgress(0)
@@ -818,7 +821,7 @@ Namespace CalroTec.Importers
                         Dim percent As Integer = CInt(100 * br.BaseStream.Position / fileSize)
                         Dim nowTime As DateTime = DateTime.Now
                         Dim diffTime As TimeSpan = nowTime.Subtract(startTime)
-                        If lastUpdate <> percent OrElse diffTime.Milliseconds > 500 Then
+                        If lastUpdate <> percent OrElse diffTime.TotalMilliseconds > 500 Then
                             startTime = DateTime.Now
                             lastUpdate = percent
                             RaiseEvent ImportProgress(lastUpdate)
@@ -845,18 +848,20 @@ Namespace CalroTec.Importers
                     Clear()
                 End If
                 Validate()
+                succeeded = True
 
             Finally
                 If br IsNot Nothing Then
                     br.Close()
                 End If
-                RaiseEvent ImportComplete(Not Abort)
+                RaiseEvent ImportComplete(succeeded AndAlso Not Abort)
             End Try
         End Sub
         ''' <summary>
         ''' Surfer binary 7 format
         ''' </summary>
         Private Sub ReadVersion7(br As BinaryReader)
+            Dim succeeded As Boolean = False
             Try
                 Abort = False
                 RaiseEvent ImportProgress(0)
@@ -898,7 +903,7 @@ Namespace CalroTec.Importers
                     Dim percent As Integer = CInt(100 * br.BaseStream.Position / fileSize)
                     Dim nowTime As DateTime = DateTime.Now
                     Dim diffTime As TimeSpan = nowTime.Subtract(startTime)
-                    If lastUpdate <> percent OrElse diffTime.Milliseconds > 500 Then
+                    If lastUpdate <> percent OrElse diffTime.TotalMilliseconds > 500 Then
                         startTime = DateTime.Now
                         lastUpdate = percent
                         RaiseEvent ImportProgress(lastUpdate)
@@ -931,12 +936,13 @@ Namespace CalroTec.Importers
                     Clear()
                 End If
                 Validate()
+                succeeded = True
 
             Finally
                 If br IsNot Nothing Then
                     br.Close()
                 End If
-                RaiseEvent ImportComplete(Not Abort)
+                RaiseEvent ImportComplete(succeeded AndAlso Not Abort)
             End Try
         End Sub
         Private Sub ReadVersion7Grid(ByVal b As Byte())
