@@ -260,6 +260,7 @@ Namespace CalroTec.Importers
 
     Private Sub Read(ByVal sr As StreamReader, ByVal fileDate As Date)
       Dim c As Globalization.CultureInfo = Nothing
+      Dim succeeded As Boolean = False
       Try
         Abort = False
         ' Report progress
@@ -299,13 +300,14 @@ Namespace CalroTec.Importers
 
         ' Perform postprocessing to reduces the data to its essential components and verifies data
         Validate()
+        succeeded = True
 
       Finally
         If sr IsNot Nothing Then sr.Close()
         If c IsNot Nothing Then Threading.Thread.CurrentThread.CurrentCulture = c
-        ' Raised from Finally, so it also fires when an exception escapes. Its argument only
-        ' reflects Abort.
-        RaiseEvent ImportComplete(Not Abort)
+        ' Raised from Finally, so it also fires when an exception escapes. Its argument is then
+        ' False, as after an abort.
+        RaiseEvent ImportComplete(succeeded AndAlso Not Abort)
       End Try
     End Sub
 
