@@ -274,9 +274,11 @@ Namespace CalroTec.Importers
 
         ''' <summary>
         ''' Replaces the previous layers and metadata names. ImportComplete is raised from Finally,
-        ''' so it fires even when an exception propagates, and its argument reflects only Abort.
+        ''' so it fires even when an exception propagates, and its argument is then False, as after
+        ''' an abort.
         ''' </summary>
         Public Sub Read(ByVal filename As String)
+            Dim succeeded As Boolean = False
             Try
                 Abort = False
                 RaiseEvent ImportProgress(0)
@@ -516,8 +518,9 @@ Namespace CalroTec.Importers
                 ' Rebuilds the name lookup; until this runs it still holds the previous file's
                 ' names.
                 Validate()
+                succeeded = True
             Finally
-                RaiseEvent ImportComplete(Not Abort)
+                RaiseEvent ImportComplete(succeeded AndAlso Not Abort)
             End Try
         End Sub
 
