@@ -466,8 +466,9 @@ Namespace CalroTec.Importers
                 ImportEnd()
                 If Abort Then
                     Clear()
+                Else
+                    Validate()
                 End If
-                Validate()
                 succeeded = True
             Finally
                 If sr IsNot Nothing Then
@@ -846,8 +847,9 @@ Namespace CalroTec.Importers
 
                 If Abort Then
                     Clear()
+                Else
+                    Validate()
                 End If
-                Validate()
                 succeeded = True
 
             Finally
@@ -934,8 +936,9 @@ Namespace CalroTec.Importers
                 End While
                 If Abort Then
                     Clear()
+                Else
+                    Validate()
                 End If
-                Validate()
                 succeeded = True
 
             Finally
