@@ -12,6 +12,7 @@ Imports System.Xml.Xsl
 Imports System.Windows.Forms
 Imports System.IO
 Imports System.Threading
+Imports System.Text.RegularExpressions
 
 Imports SYMENIA.CalroTec.Utilities
 Imports SYMENIA.GlobalSettings
@@ -466,7 +467,7 @@ Namespace Model
             If Not ReferenceEquals(Me, obj) Then
                 MyBase.MemberCopy(obj)
                 Dim f As TalteTroProject = DirectCast(obj, TalteTroProject)
-                If f._pileDataSource Is Nothing AndAlso Not _viewTemplate Is Nothing Then
+                If f._pileDataSource Is Nothing AndAlso Not f._viewTemplate Is Nothing Then
                     ' User wants the default full template
                     _viewTemplate = New SYMENIA.View.LanroRenTemplate(f._viewTemplate)
                 Else
@@ -522,8 +523,9 @@ Namespace Model
         End Sub
         Public Overloads Sub ReadWithTemplate(ByVal modelFileName As String)
             Me.Read(modelFileName)
-            If File.Exists(modelFileName.Replace("." & GlobalSettings.FILEEXT_SVPL, "." & GlobalSettings.FILEEXT_SVT)) Then
-                Me.Read(modelFileName.Replace("." & GlobalSettings.FILEEXT_SVPL, "." & GlobalSettings.FILEEXT_SVT))
+            Dim modelTemplateName As String = Regex.Replace(modelFileName, Regex.Escape("." & GlobalSettings.FILEEXT_SVPL), "." & GlobalSettings.FILEEXT_SVT, RegexOptions.IgnoreCase)
+            If File.Exists(modelTemplateName) Then
+                Me.Read(modelTemplateName)
             End If
         End Sub
         ' Use this when writing out a Model File
