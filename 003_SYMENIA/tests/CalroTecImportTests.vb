@@ -554,4 +554,33 @@ Public Class CalroTecImportTests
 
         Assert.Equal(3, tds.Layers.Single().Vertices.Count)
     End Sub
+
+    <Fact>
+    Public Sub LandXml_FaceOnAPointWithoutItsThreeNumbersIsSkipped()
+        Dim file As String = TempFile("gaps.xml",
+            "<?xml version=""1.0""?><LandXML xmlns=""http://www.landxml.org/schema/LandXML-1.2""><Surfaces>" &
+            "<Surface name=""Ground""><Definition surfType=""TIN""><Pnts><P id=""1"">0 0 1</P><P id=""2"">0 10</P><P id=""3"">5 10 3</P><P id=""4"">5 0 4</P></Pnts>" &
+            "<Faces><F>1 2 3</F><F>1 3 4</F></Faces></Definition></Surface></Surfaces></LandXML>")
+
+        Dim xml As New ImportLandXMLFile()
+        xml.Read(file)
+
+        ' Point 2 has no elevation and is left out, so only the face 1 3 4 remains.
+        Dim ground = xml.Layers.Single()
+        Assert.Equal(3, ground.Vertices.Count)
+        Assert.Equal({0, 1, 2}, ground.TriangleNodes.ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub Triangle_PolyFileWithoutSegmentsKeepsItsVertices()
+        Dim poly As String = TempFile("points.poly", "3 2 0 0|1 0 0|2 4 0|3 4 3|0 0|")
+
+        Dim tri As New ImportTriangleFile()
+        tri.Read(poly)
+
+        Dim layer = tri.Layers.Single()
+        Assert.Equal(3, layer.Vertices.Count)
+        Assert.True(layer.Vertices(1).EquivalentTo(4, 0, 0, 9))
+        Assert.Empty(layer.SegmentNodes)
+    End Sub
 End Class

@@ -386,4 +386,48 @@ Public Class EntitiesTests
         Assert.False(box.PointInside(0.3, 0.4, 1))
         Assert.False(box.PointInside(0.3, 0.4, 6))
     End Sub
+
+    <Fact>
+    Public Sub ModelVolume_LayersSplitIntoPiecesHoldTheVolumeBetweenTheirSurfacesAndEachPieceOnce()
+        ' Flat surfaces z = 0, 10, 20, 30 over region 2..6 x 1..9; the lowest layer is one piece,
+        ' the two above are split at x = 4. Every layer holds 32 * 10 = 320.
+        Dim surfaces As New List(Of GeometryNodeKeyData)
+        For Each z In {0.0, 10.0, 20.0, 30.0}
+            Dim n As New GeometryNode(CInt(z) + 1, "z" & z, GeometryNode.GEOMETRY_DATA_TYPE.MESH, New Polygon3d From {
+                New Vector3d(0, 0, z), New Vector3d(10, 0, z), New Vector3d(10, 10, z), New Vector3d(0, 0, z), New Vector3d(10, 10, z), New Vector3d(0, 10, z)})
+            n.RebuildGeometryCache()
+            surfaces.Add(New GeometryNodeKeyData(n.Key) With {.GeometryNode = n})
+        Next
+        Dim piece As Func(Of Double, Double, ModelVolumeClippedRegion) =
+            Function(x0, x1) New ModelVolumeClippedRegion With {.VolumeRegionIndex = 0,
+                .Data = New Polygon2d From {New Vector2d(x0, 1), New Vector2d(x1, 1), New Vector2d(x1, 9), New Vector2d(x0, 9)}}
+        Dim clipped As New List(Of List(Of ModelVolumeClippedRegion)) From {
+            New List(Of ModelVolumeClippedRegion) From {piece(2, 6)},
+            New List(Of ModelVolumeClippedRegion) From {piece(2, 4), piece(4, 6)},
+            New List(Of ModelVolumeClippedRegion) From {piece(2, 4), piece(4, 6)}}
+        Dim progress As New List(Of Integer)
+
+        Dim data = CalroTec.Algorithms.VolumeCalculation.CalculateVolumeData(surfaces, clipped, New List(Of GeometryNodeKeyData) From {New GeometryNodeKeyData(100)},
+                                                                            New List(Of Boolean), New SYMENIAUtilities.Miscelllaneous.CalculationProgressCallback(AddressOf progress.Add))
+
+        Assert.Equal({320.0, 320.0, 320.0}, data.Select(Function(b) Math.Round(b.Volume, 3)))
+        ' The top layer's bottom is the middle layer's top, 32 in plan.
+        Dim bottom As ModelVolumeDataBlock = data(2)
+        Dim area As Double = 0
+        For i = 0 To bottom.BottomFillIndices.Count - 3 Step 3
+            Dim a As Vector3d = bottom.BottomFillPoints(bottom.BottomFillIndices(i))
+            area += Math.Abs((bottom.BottomFillPoints(bottom.BottomFillIndices(i + 1)) - a).Cross(bottom.BottomFillPoints(bottom.BottomFillIndices(i + 2)) - a).Z) / 2
+        Next
+        Assert.Equal(32.0, area, 6)
+    End Sub
+
+    <Fact>
+    Public Sub BalanceSummary_WithoutABalanceColumnLoadsItsBoundaryFlows()
+        ' Cumulative inflow and outflow (days) and one user boundary, Well; the file has no Balance column.
+        Dim csv As String = TempFile("balance_summary.csv", "<Time>,<Inflow>,<Outflow>,<Well>", "(day),(m^3),(m^3),(m^3)", "10,5,2,1", "20,9,4,3")
+        Dim plots As New SVSBEMesh.AcuMeshPlotManager("day", "m^3", "m^3/day", csv, Nothing, New SVSFEModels.GeneralDEF.PLOT_SETTINGS)
+        Assert.True(plots.HasValidBalanceSummaryData())
+        Dim last = plots.GetTimeSerialBalanceSummary(Nothing, False).Last().Value
+        Assert.Equal({9.0, 4.0, 3.0}, {last.Inflow, last.Outflow, last.Boundary(0)})
+    End Sub
 End Class

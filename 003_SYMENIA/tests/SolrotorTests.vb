@@ -239,4 +239,37 @@ Public Class SolrotorTests
         Assert.Equal(1.65, New EntryExit().EffectiveGap(ent, False), 6)
     End Sub
 
+    <Fact>
+    Public Sub CollectResults_AChildWithoutAValidSlipLeavesTheLowestValidFactorOfSafety()
+        ' two children: the first solved with 1.7, the second found no valid slip and its back end keeps the default entry
+        Dim dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "solrotor-" & Guid.NewGuid().ToString("N"))).FullName
+        Dim parentSvm As String = Path.Combine(dir, "hill.svm")
+        Dim model = NewHillModel()
+        NewSlipPlane(model.svFEModelDataSource, New Plane3d(New Vector3d(20, 7, 15), New Vector3d(0, 1, 0)))
+        NewSlipPlane(model.svFEModelDataSource, New Plane3d(New Vector3d(20, 12, 15), New Vector3d(0, 1, 0)))
+        model.Write(parentSvm)
+        Dim children = SliceExporter.ExportChildren(parentSvm)
+        Dim proc As New Processor(Processor.GetSvaPathForModel(parentSvm), model, True)
+        For Each childSvm In children
+            Dim child As New LanroRenModel()
+            child.Read(childSvm)
+            Dim sva As String = Path.ChangeExtension(childSvm, ".sva")
+            If childSvm = children(0) Then
+                WriteSolution(child, sva, 1.7F)
+            Else
+                Dim be As New SYMENIA.EvneRa.BackEnd.SYMENIASlopeBackEndDataSource(Constant.TotalMethodNumber, GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION)
+                SYMENIA.EvneRa.BackEnd.GeneralCode.CopyFEDataIntoBE(child.svFEModelDataSource, be)
+                be.SolrotorChildInfo = child.svFEModelDataSource.SolrotorChildInfo
+                child.svBEModelDataSource = New SYMENIA.SVSBEMesh.SYMENIAAcuMeshDataSource With {.svBESlopeDataSource = be}
+                child.Write(sva)
+                Dim writer As New TrialSlipWriter(sva)
+                writer.Add(1, New List(Of Slope_DEF.OneSlipSurface_3D) From {New Slope_DEF.OneSlipSurface_3D With {
+                    .FactorOfSafety = -1.0F, .ValidFOS = False, .MethodIndex = Constant.METHOD_INDEX.Spencer}})
+                writer.Write()
+            End If
+            proc.AfterOne(sva)
+        Next
+        Dim result = proc.CollectResults().svBEModelDataSource.svBESlopeDataSource.FOSAnalysisMethod(Constant.METHOD_INDEX.Spencer)(0)
+        Assert.Equal(1.7, result.mfos, 5)
+    End Sub
 End Class

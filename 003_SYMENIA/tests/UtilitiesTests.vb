@@ -305,4 +305,25 @@ Public Class UtilitiesTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub MinMaxProfile_AVariableSelectedAgainKeepsItsRange()
+        Dim dat As String = TempPath("profile.dat")
+        File.WriteAllLines(dat, {"TITLE = ""h""", "VARIABLES = ""x"" ""y"" ""h""", "ZONE T=""Region 1"", N=3, E=1, ZONETYPE=FETRIANGLE, DATAPACKING=POINT",
+                                 "0 0 1", "1 0 5", "0 1 10", "1 2 3"})
+        Dim model As New Model.LanroRenModel
+        model.svFEModelDataSource = New SVSFEModels.SYMENIAFrontEndModelSource With {.SystemType = SVSFEModels.GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION}
+        model.svFEModelDataSource.ExternalUserEntities1 = New SYMENIAEntities.EntityCollection
+        Assert.True(New SVSBEMesh.BEMeshDataFileLoader(model).ReadDataFile(model.svFEModelDataSource, dat, New List(Of String), False))
+        model.svBEModelDataSource.svBEMeshDataSource.FileFullName = dat
+        model.svFEModelDataSource.OutputSettings = New SVSFEModels.SYMENIAOutputSettings With {.PlotSettingList = New ArrayList}
+        Dim profile As New SVSBEMesh.MinMax1DMcuMeshConcour(model)
+
+        ' h is read, then x is shown again.
+        For Each name As String In {"h", "x"}
+            profile.SelectedVarName = name
+            profile.CalculateProfiles(New List(Of Double), New List(Of Double))
+        Next
+        Assert.Equal({0.0, 1.0}, profile.GetGlobalMinMaxVarValue())
+    End Sub
+
 End Class
