@@ -452,6 +452,8 @@ Namespace SVSCAD
                 Return "Vertical Hatching"
             Case TEXTURE.WATER
                 Return "Water"
+            Case TEXTURE.WATER_DISTORTED
+                Return "Water, Distorted"
             Case TEXTURE.WAVYDOT
                 Return "Wavy Dots"
             Case TEXTURE.WAVY_MEZZO
