@@ -69,7 +69,7 @@ Namespace SVSFEModels.Boundary
             If bcData._userBCType <> _userBCType Then Return False
 
             'constant 
-            If bcData._constant <> _constant Then Return False
+            If Not Nullable.Equals(bcData._constant, _constant) Then Return False
 
             'expression
             If bcData._expression <> _expression Then Return False
@@ -357,7 +357,7 @@ Namespace SVSFEModels.Boundary
         ''' <returns>true if read succeeded</returns>
         Public Function ReadData(fullFilename As String, isAppended As Boolean) As Boolean
             ' Always returns True, so a failed read is not reported through the result.
-            TimeSerialDataUtils.ReadData(fullFilename, Data, False)
+            TimeSerialDataUtils.ReadData(fullFilename, Data, isAppended)
             Return True
         End Function
 
@@ -710,9 +710,9 @@ Namespace SVSFEModels.Boundary
         ''' added.
         ''' </summary>
         Public Function HasSameSettingsAs(bc As ThermalInsulationBC) As Boolean
-            If bc._thickness <> _thickness Then Return False
+            If Not Nullable.Equals(bc._thickness, _thickness) Then Return False
 
-            If bc._thermalConductivity <> _thermalConductivity Then Return False
+            If Not Nullable.Equals(bc._thermalConductivity, _thermalConductivity) Then Return False
 
             If bc._surfaceTemperatureExpr <> _surfaceTemperatureExpr Then Return False
 
