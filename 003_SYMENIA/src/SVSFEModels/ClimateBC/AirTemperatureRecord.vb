@@ -106,14 +106,13 @@ Public Class AirTemperatureRecord
         If (other Is Nothing) Then
             Return 1
         Else
-            ' Records compare equal only when this record has a time and it matches the other's
-            ' time.
-            If (Me.Time.HasValue AndAlso Me.Time.Equals(other.Time)) Then
+            ' Records compare equal when their times match or both have no time.
+            If (Me.Time.Equals(other.Time)) Then
                 Return 0
             Else
-                ' When this record has a time, the other record must have one too, since its Value
-                ' is read directly. A record without a time sorts before any non-null record.
-                If (Me.Time.HasValue AndAlso Me.Time.Value > other.Time.Value) Then
+                ' A record with a time sorts after another record that has no time. A record without
+                ' a time sorts before any non-null record.
+                If (Me.Time.HasValue AndAlso (Not other.Time.HasValue OrElse Me.Time.Value > other.Time.Value)) Then
                     Return 1
                 Else
                     Return -1
@@ -191,14 +190,14 @@ Public Class AirTemperatureRecord
                 Me.Time = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, "time",
                                                      oldUnit, newUnit, oldTimeUnit, newTimeUnit, Me.Time.Value, "", "")
             End If
-            If Me.Temperature.HasValue Then
+            If oldUnit <> newUnit AndAlso Me.Temperature.HasValue Then
                 Me.Temperature = GeneralDEF.UNITS.ConvertUnits("temperature", oldUnitBool, Me.Temperature.Value)
             End If
             ' do max and min temp
-            If Me.MinTemperature.HasValue Then
+            If oldUnit <> newUnit AndAlso Me.MinTemperature.HasValue Then
                 Me.MinTemperature = GeneralDEF.UNITS.ConvertUnits("temperature", oldUnitBool, Me.MinTemperature.Value)
             End If
-            If Me.MaxTemperature.HasValue Then
+            If oldUnit <> newUnit AndAlso Me.MaxTemperature.HasValue Then
                 Me.MaxTemperature = GeneralDEF.UNITS.ConvertUnits("temperature", oldUnitBool, Me.MaxTemperature.Value)
             End If
         End If
