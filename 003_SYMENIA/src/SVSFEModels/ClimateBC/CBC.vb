@@ -88,8 +88,9 @@ Namespace SVSFEModels.ClimateBC
                     preTime = FBCdailydata.time
                 End If
 
-                ' One row gives one constant point and skips the per-option handling.
-                If (FBCDataList Is Nothing) Or (FBCDataList.Count = 1) Then
+                ' Outside the daily option, one row gives one constant point and skips the
+                ' per-option handling.
+                If (CorrectionOption <> FBC_CORRECTION_OPTIONS.DAILY_SPECIFICATION) AndAlso (FBCDataList IsNot Nothing) AndAlso (FBCDataList.Count = 1) Then
                     FBCd = ReadVirtualFBCTableRecord(i, False)
                     x_values.Add(FBCd.time)
                     y_values.Add(FBCd.flux)
@@ -97,7 +98,7 @@ Namespace SVSFEModels.ClimateBC
                 End If
 
                 If CorrectionOption = FBC_CORRECTION_OPTIONS.NONE Then
-                    If (FBCDataList Is Nothing) Or (FBCDataList.Count < 2) Then Return False
+                    If (FBCDataList Is Nothing) OrElse (FBCDataList.Count < 2) Then Return False
 
                     Dim lngMAXFBCIndex As Int32 = GetMaxVirtualFBCIndex(True)
 
@@ -153,7 +154,7 @@ Namespace SVSFEModels.ClimateBC
                         Return False
                     End If
                 ElseIf CorrectionOption = FBC_CORRECTION_OPTIONS.GLOBAL_SPECIFICATION Then
-                    If (FBCDataList Is Nothing) Or (FBCDataList.Count < 2) Then Return False
+                    If (FBCDataList Is Nothing) OrElse (FBCDataList.Count < 2) Then Return False
 
                     Dim lngMAXFBCIndex As Int32 = GetMaxVirtualFBCIndex(True)
 
@@ -302,8 +303,10 @@ Namespace SVSFEModels.ClimateBC
                                         End If
                                     Else
 
-                                        x_values.Add(dblStartTime)
-                                        y_values.Add(0.0#)
+                                        If dblTT > 0 Then
+                                            x_values.Add(dblStartTime)
+                                            y_values.Add(0.0#)
+                                        End If
 
                                         x_values.Add(CDbl(dblStartTime + dblTT))
                                         y_values.Add(0.0#)
@@ -327,11 +330,17 @@ Namespace SVSFEModels.ClimateBC
                                         ' last sample at the same spacing for TDiscretization
                                         ' beyond it. The first of them falls at
                                         ' dblStartTime+dblT2. Points are added only while before
-                                        ' record i+2, and only if that record is dry too. Example:
-                                        ' a storm of 0.5 gives a spacing of 0.01, so a
+                                        ' record i+2, and only if that record is dry too; if it
+                                        ' is wet, only the zero at dblStartTime+dblT2 is added.
+                                        ' Example: a storm of 0.5 gives a spacing of 0.01, so a
                                         ' TDiscretization of 0.1 adds about 10 zeros.
                                         If FBCd1.ElementValue = 0.0# Then
                                             dblTDtime = dblPEt
+
+                                            If FBCd2.ElementValue <> 0.0# Then
+                                                x_values.Add(CDbl(dblStartTime + dblT2))
+                                                y_values.Add(0.0#)
+                                            End If
 
                                             Do While dblTDtime < dblPEt + TDiscretization
 
@@ -359,7 +368,7 @@ Namespace SVSFEModels.ClimateBC
                         Return False
                     End If
                 ElseIf CorrectionOption = FBC_CORRECTION_OPTIONS.DAILY_SPECIFICATION Then
-                    If (FBCDailyDataList Is Nothing) Or (FBCDailyDataList.Count < 2) Then Return False
+                    If (FBCDailyDataList Is Nothing) OrElse (FBCDailyDataList.Count < 2) Then Return False
 
                     Dim lngMAXFBCIndex As Int32 = GetMaxVirtualFBCDailyIndex(True)
 
