@@ -180,6 +180,7 @@ Namespace SVSFEModels.ClimateBC
                 Else
                     For idata = 0 To svDataSource.GlobalModelSettings.CBCList.Count - 1
                         theCBC = svDataSource.GlobalModelSettings.CBCList(idata)
+                        theSmallIncrementTimeUnit = False
                         ' CTType is checked for every dataset type. RHAType, WindType and QNType
                         ' are checked only for the dataset types named on the lines below.
                         If Check_SmallTimeIncrementRecommendedforInterpolationMethod(theCBC.CTType) Then
@@ -397,9 +398,19 @@ Namespace SVSFEModels.ClimateBC
             'Check for certain boundaries
             Dim theGlobalCBCIndex As Integer = -1
             ' theGlobalCBCIndex starts at -1 so that GetOneGlobalCBC actually searches. An index
-            ' of 0 selects the first dataset in use on SVFlux rather than a dataset numbered 0.
+            ' of 0 selects the first dataset in use (on SVHeat when checking SVHeat, otherwise on
+            ' SVFlux) rather than a dataset numbered 0.
             If intCBCIndex = 0 Then
-                GetOneGlobalCBC(svDataSource, svDataSource.GlobalModelSettings.CBCList, theGlobalCBCIndex, theCBC)
+                If (softwareID = GlobalSettings.SYMENIA_SOFTWARE.SVHEAT) Then
+                    For Each aCBC As CBC In svDataSource.GlobalModelSettings.CBCList
+                        If Get_SingleAppliedCBCcount(softwareID, svDataSource, aCBC.CBCIndex, False) > 0 Then
+                            theCBC = aCBC
+                            Exit For
+                        End If
+                    Next
+                Else
+                    GetOneGlobalCBC(svDataSource, svDataSource.GlobalModelSettings.CBCList, theGlobalCBCIndex, theCBC)
+                End If
             Else
                 GetOneCBC(svDataSource.GlobalModelSettings.CBCList, intCBCIndex, theGlobalCBCIndex, theCBC)
             End If
