@@ -485,8 +485,8 @@ Partial Public Class Climate
         varRecord.FBC = False
         varRecord.Rate = False
         varRecord.SnowCoverIncluded = True
-        varRecord.AreaIntegral = True
-        varRecord.TimeIntegral = False
+        varRecord.AreaIntegral = False
+        varRecord.TimeIntegral = True
         varRecord.Evapotranspiration = False
         varRecord.PlotNegative = False
         varRecord.ForSVFlux = True
@@ -1123,7 +1123,7 @@ Partial Public Class Climate
 
             factor.description = "Concrete pavement"
             factor.freezing = "0.25 - 0.95"
-            factor.thawing = vbTab & "1.3 - 2.1"
+            factor.thawing = "1.3 - 2.1"
             .Add(factor)
 
             ' Qualifies the concrete row just above.
