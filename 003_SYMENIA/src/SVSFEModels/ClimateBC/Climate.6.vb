@@ -90,7 +90,8 @@ Namespace SVSFEModels.ClimateBC
             ' with ties going to the even number. Example: nPts 100 with 5 inputs gives 25 per
             ' interval, and nPts 10 with 5 inputs gives CInt(2.5) = 2. nPts is ByVal, so the
             ' caller's value is not changed.
-            nPts = CInt(nPts / (x_input.Count - 1))
+            If x_input.Count >= 2 Then nPts = CInt(nPts / (x_input.Count - 1))
+            If nPts = 0 Then nPts = 1
             If x_input.Count = y_input.Count AndAlso x_input.Count >= 2 Then
                 ' The first input point is copied as it is. The curve then continues from the
                 ' midpoint of the first interval, with no points in between; y stays at y_input(0)
