@@ -507,6 +507,7 @@ Partial Public Class Climate
         If svDataSource.HasSVFlux OrElse svDataSource.HasSVHeat Then
             For iCBC As Int32 = 0 To svDataSource.GlobalModelSettings.CBCList.Count - 1
                 Dim aCBC As CBC = svDataSource.GlobalModelSettings.CBCList.Item(iCBC)
+                countSVFluxEvap = 0
                 If svDataSource.HasSVFlux AndAlso aCBC.IncludeEvap Then
                     countSVFluxEvap = Get_SingleAppliedCBCcount(SYMENIA_SOFTWARE.SVFLUX, svDataSource, aCBC.CBCIndex, False, Nothing)
                 End If
@@ -529,6 +530,7 @@ Partial Public Class Climate
         If svDataSource.HasSVFlux OrElse svDataSource.HasSVHeat Then
             For iCBC As Int32 = 0 To svDataSource.GlobalModelSettings.CBCList.Count - 1
                 Dim aCBC As CBC = svDataSource.GlobalModelSettings.CBCList.Item(iCBC)
+                countSVFlux = 0
                 If svDataSource.HasSVFlux Then
                     If aCBC.IncludeEvap OrElse aCBC.IncludePrec Then
                         countSVFlux = Get_SingleAppliedCBCcount(SYMENIA_SOFTWARE.SVFLUX, svDataSource, aCBC.CBCIndex, False, Nothing)
@@ -552,6 +554,7 @@ Partial Public Class Climate
         If svDataSource.HasSVFlux OrElse svDataSource.HasSVHeat Then
             For iCBC As Int32 = 0 To svDataSource.GlobalModelSettings.CBCList.Count - 1
                 Dim aCBC As CBC = svDataSource.GlobalModelSettings.CBCList.Item(iCBC)
+                countSVFluxEvap = 0
                 If svDataSource.HasSVFlux AndAlso aCBC.IncludeEvap Then
                     countSVFluxEvap = Get_SingleAppliedCBCcount(SYMENIA_SOFTWARE.SVFLUX, svDataSource, aCBC.CBCIndex, False, Nothing)
                 End If
@@ -575,6 +578,7 @@ Partial Public Class Climate
             Return result
         ElseIf svDataSource.HasSVFlux OrElse svDataSource.HasSVHeat Then
             For Each aCBC As CBC In svDataSource.GlobalModelSettings.CBCList
+                countSVFluxPrec = 0
                 If svDataSource.HasSVFlux AndAlso aCBC.IncludePrec Then
                     countSVFluxPrec = Get_SingleAppliedCBCcount(SYMENIA_SOFTWARE.SVFLUX, svDataSource, aCBC.CBCIndex, False, Nothing)
                 End If
