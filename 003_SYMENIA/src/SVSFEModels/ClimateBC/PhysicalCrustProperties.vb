@@ -221,6 +221,7 @@ Namespace SVSFEModels.ClimateBC
 					sr.Close()
 				End If
 			End Try
+			Return True
 		End Function
 
 		''' <summary>
@@ -234,14 +235,14 @@ Namespace SVSFEModels.ClimateBC
 			Dim timeDataText As String
 
 			unitLength = GeneralDEF.UNITS.GetUnits(GlobalSettings.SoftwareID, svDataSource.GlobalModelSettings.UnitType, svDataSource.GlobalModelSettings.UnitS.time, _
-																						"length", "")
+																						"pressure", "")
 
 			Try
 				' Append is False, so an existing file is overwritten. For methods other than
 				' Linear_Time_Data the file is left empty.
 				sw = New StreamWriter(fileFullName, False)
 				If Me.CurrentMethod = OSMOTIC_METHOD.Linear_Time_Data Then
-					timeDataText = "time(" & svDataSource.GlobalModelSettings.UnitS.time & "( osmotic(" & unitLength & ")"
+					timeDataText = "time(" & svDataSource.GlobalModelSettings.UnitS.time & ") osmotic(" & unitLength & ")"
 					sw.WriteLine(timeDataText)
 					For Each snowData As SYMENIAUtilities.TimeSerialData In Me.OsmoticData
 						timeDataText = snowData.KeyValue & ", " & snowData.VarValue
@@ -273,13 +274,13 @@ Namespace SVSFEModels.ClimateBC
 			Dim toImperial As Boolean = (oldUnit = GeneralDEF.UNIT_TYPE.IMPERIAL)
 			' only Pressure
 			If oldUnit <> newUnit OrElse oldTimeUnit <> newTimeUnit Then
-				If Me.OsmoticConstant.HasValue Then
+				If oldUnit <> newUnit AndAlso Me.OsmoticConstant.HasValue Then
 					Me.OsmoticConstant = CDbl(GeneralDEF.UNITS.ConvertUnits("pressure", toImperial, CSng(Me.OsmoticConstant.Value)))
 				End If
 
 				' The expression is wrapped, not rewritten: "2*t" becomes "(2*t)*k", with k the
 				' pressure factor. Each call adds another layer.
-				If Not Me.OsmoticExpression Is Nothing AndAlso Me.OsmoticExpression.Trim.Length > 0 Then
+				If oldUnit <> newUnit AndAlso Not Me.OsmoticExpression Is Nothing AndAlso Me.OsmoticExpression.Trim.Length > 0 Then
 					' multiplied by the unit
 					Me.OsmoticExpression = "(" & Me.OsmoticExpression & ")" & "*" & CStr(GeneralDEF.UNITS.ConvertUnits("pressure", toImperial, 1.0F))
 				End If
@@ -313,7 +314,7 @@ Namespace SVSFEModels.ClimateBC
 				If Me.OsmoticExpression Is Nothing Then
 					Throw New ClimateException(GlobalSettings.Language.Translate("MissingExpressionForOsmotic", Nothing, Nothing, Nothing, Nothing, Nothing))
 				Else
-					If SYMENIAUtilities.Validator.ValidateNonNegativeNumber(Me.OsmoticExpression) AndAlso CSng(Me.OsmoticExpression) < 0 Then
+					If SYMENIAUtilities.Validator.ValidateNumber(Me.OsmoticExpression) AndAlso CSng(Me.OsmoticExpression) < 0 Then
 						Throw New ClimateException(GlobalSettings.Language.Translate("TR_Error{param1}ValueMustBeNonNegative", "Osmotic Suction", Nothing, Nothing, Nothing, Nothing))
 					End If
 				End If
