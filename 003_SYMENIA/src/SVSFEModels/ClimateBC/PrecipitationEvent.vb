@@ -143,12 +143,11 @@ Namespace SVSFEModels.ClimateBC
 				Return 1
 			End If
 
-			' An event without a time compares as less than any other, even another without a
-			' time. When this event has a time and the other does not, reading other.Time.Value
-			' throws InvalidOperationException.
-			If Me.Time.HasValue AndAlso Me.Time.Equals(other.Time) Then
+			' An event without a time compares as less than any event with a time, and equal to
+			' another event without a time.
+			If Me.Time.Equals(other.Time) Then
 				Return 0
-			ElseIf Me.Time.HasValue AndAlso (Me.Time.Value > other.Time.Value) Then
+			ElseIf Me.Time.HasValue AndAlso (Not other.Time.HasValue OrElse Me.Time.Value > other.Time.Value) Then
 				Return 1
 			Else
 				Return -1
@@ -194,10 +193,7 @@ Namespace SVSFEModels.ClimateBC
 
 		Public Overrides Function GetHashCode() As Integer
 			Return GetType(PrecipitationEvent).GetHashCode() Xor
-						Me.Time.GetHashCode() Xor
-						Me.Flux.GetHashCode() Xor
-						Me.Start.GetHashCode() Xor
-						Me.Duration.GetHashCode()
+						Me.Time.GetHashCode()
 		End Function
 
 #End Region
