@@ -208,10 +208,11 @@ Public Class DegreeDaySnowMelting
 
     Public Function ClearMeltFactorData() As Boolean
         MeltingFactorData.Clear()
+        Return True
     End Function
 
     Public Function ReadData(ByVal fullFilename As String, ByVal isAppended As Boolean) As Boolean
-        TimeSerialDataUtils.ReadData(fullFilename, MeltingFactorData, False)
+        TimeSerialDataUtils.ReadData(fullFilename, MeltingFactorData, isAppended)
         Return True
     End Function
 
