@@ -360,6 +360,7 @@ Namespace SVSFEModels.ClimateBC.Snow
                 If Not isAppended Then ClearSnowDepthData()
                 While Not stmReader.EndOfStream
                     Dim line As String = stmReader.ReadLine.Trim
+                    If line.Length = 0 Then Continue While
                     recCount += 1
                     ' The first record may hold non-numeric tokens and is then treated as a
                     ' header. From the second record on, any non-numeric token aborts the read.
@@ -374,7 +375,7 @@ Namespace SVSFEModels.ClimateBC.Snow
                         Else
                             ' The flag is overwritten for every token, so after the loop it
                             ' reflects only the last token of the line. It is also not reset
-                            ' between lines, so a blank line keeps the previous line's value.
+                            ' between lines.
                             hasNonNumberCols = False
                         End If
                     Next
@@ -395,6 +396,7 @@ Namespace SVSFEModels.ClimateBC.Snow
                         End If
                     End If
                 End While
+                Return True
             Catch ex As Exception
                 ' Every failure, including invalid data and duplicates, surfaces as this one
                 ' message naming the file, with the original exception not attached.
@@ -409,6 +411,8 @@ Namespace SVSFEModels.ClimateBC.Snow
             Dim timeUnit As String = svDataSource.GlobalModelSettings.UnitS.time
             Dim lengthUnit As String = GeneralDEF.UNITS.GetUnits(GlobalSettings.SoftwareID, svDataSource.GlobalModelSettings.UnitType,
                                                                  svDataSource.GlobalModelSettings.UnitS.time, "length", "")
+            ' With a comma decimal separator the columns are split by tabs, so ReadData can read the file back.
+            Dim sep As String = If(System.Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator = ",", vbTab, ", ")
             Try
                 ' False overwrites any existing file.
                 stmWriter = New IO.StreamWriter(fileFullName, False)
@@ -417,27 +421,27 @@ Namespace SVSFEModels.ClimateBC.Snow
                     ' when the file is read back.
                     stmWriter.WriteLine("time(" & timeUnit & ") snow_depth(" & lengthUnit & ")")
                     For Each item As SnowDepthDistribution In SnowDepthData()
-                        stmWriter.WriteLine(item.Time & ", " & item.Depth)
+                        stmWriter.WriteLine(item.Time & sep & item.Depth)
                     Next
                 ElseIf CurrentMethod = HWANG_SNOW_COVER_METHOD.Linear_Time_LocationXY_Data Then
                     stmWriter.WriteLine("time(" & timeUnit & ") X(" & lengthUnit & ") Y(" & lengthUnit & ") snow_depth(" & lengthUnit & ")")
                     For Each item As SnowDepthDistribution In SnowDepthData()
-                        stmWriter.WriteLine(item.Time & ", " & item.CoordX & ", " & item.CoordY & ", " & item.Depth)
+                        stmWriter.WriteLine(item.Time & sep & item.CoordX & sep & item.CoordY & sep & item.Depth)
                     Next
                 ElseIf CurrentMethod = HWANG_SNOW_COVER_METHOD.Linear_Time_LocationXYZ_Data Then
                     stmWriter.WriteLine("time(" & timeUnit & ") X(" & lengthUnit & ") Y(" & lengthUnit & ") Z(" & lengthUnit & ") snow_depth(" & lengthUnit & ")")
                     For Each item As SnowDepthDistribution In SnowDepthData()
-                        stmWriter.WriteLine(item.Time & ", " & item.CoordX & ", " & item.CoordY & ", " & item.CoordZ & ", " & item.Depth)
+                        stmWriter.WriteLine(item.Time & sep & item.CoordX & sep & item.CoordY & sep & item.CoordZ & sep & item.Depth)
                     Next
                 ElseIf CurrentMethod = HWANG_SNOW_COVER_METHOD.Linear_LocationXY_Data Then
                     stmWriter.WriteLine("X(" & lengthUnit & ") Y(" & lengthUnit & ") snow_depth(" & lengthUnit & ")")
                     For Each item As SnowDepthDistribution In SnowDepthData()
-                        stmWriter.WriteLine(item.CoordX & ", " & item.CoordY & ", " & item.Depth)
+                        stmWriter.WriteLine(item.CoordX & sep & item.CoordY & sep & item.Depth)
                     Next
                 ElseIf CurrentMethod = HWANG_SNOW_COVER_METHOD.Linear_LocationXYZ_Data Then
                     stmWriter.WriteLine("X(" & lengthUnit & ") Y(" & lengthUnit & ") Z(" & lengthUnit & ") snow_depth(" & lengthUnit & ")")
                     For Each item As SnowDepthDistribution In SnowDepthData()
-                        stmWriter.WriteLine(item.CoordX & ", " & item.CoordY & ", " & item.CoordZ & ", " & item.Depth)
+                        stmWriter.WriteLine(item.CoordX & sep & item.CoordY & sep & item.CoordZ & sep & item.Depth)
                     Next
                 End If
             Catch ex As Exception
@@ -462,10 +466,10 @@ Namespace SVSFEModels.ClimateBC.Snow
             ' The flag passed to ConvertUnits is True when the old system is imperial.
             Dim toImperial As Boolean = oldUnit = GeneralDEF.UNIT_TYPE.IMPERIAL
             If oldUnit <> newUnit OrElse oldTimeUnit <> newTimeUnit Then
-                If SnowDepthConstant.HasValue Then
+                If oldUnit <> newUnit AndAlso SnowDepthConstant.HasValue Then
                     SnowDepthConstant = GeneralDEF.UNITS.ConvertUnits("length", toImperial, CSng(SnowDepthConstant.Value))
                 End If
-                If SnowDepthExpression IsNot Nothing AndAlso SnowDepthExpression.Trim.Length > 0 Then
+                If oldUnit <> newUnit AndAlso SnowDepthExpression IsNot Nothing AndAlso SnowDepthExpression.Trim.Length > 0 Then
                     ' The parentheses make the factor scale the whole expression, e.g. a+b becomes
                     ' (a+b)*factor. Each conversion adds another wrapper.
                     SnowDepthExpression = "(" & SnowDepthExpression & ")*" & GeneralDEF.UNITS.ConvertUnits("length", toImperial, 1.0F)
