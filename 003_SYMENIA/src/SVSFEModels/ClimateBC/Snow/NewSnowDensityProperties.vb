@@ -49,7 +49,7 @@ Namespace SVSFEModels.ClimateBC.Snow
                 xList.Add(airTemperature)
                 yList.Add(Preview(airTemperature, MinRainTemperature, MaxSnowTemperature, UnitType))
             Next
-
+            Return True
         End Function
         ''' <summary>
         ''' MinNewSnowDensity must be set, because calling Value on an empty Nullable throws
@@ -131,7 +131,7 @@ Namespace SVSFEModels.ClimateBC.Snow
         ''' </summary>
         Public Sub ConvertUnit(ByVal oldUnit As GeneralDEF.UNIT_TYPE, ByVal oldTimeUnit As String, ByVal newUnit As GeneralDEF.UNIT_TYPE, ByVal newTimeUnit As String)
             Dim isImperial As Boolean = (oldUnit = GeneralDEF.UNIT_TYPE.IMPERIAL)
-            If oldUnit <> newUnit OrElse oldTimeUnit <> newTimeUnit Then
+            If oldUnit <> newUnit Then
                 If MinNewSnowDensity.HasValue Then MinNewSnowDensity = GeneralDEF.UNITS.ConvertUnits("density", isImperial, MinNewSnowDensity.Value)
             End If
         End Sub
