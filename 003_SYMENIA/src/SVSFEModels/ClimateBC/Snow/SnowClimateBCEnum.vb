@@ -42,7 +42,7 @@ End Enum
     <Description("Density (Expression)")> Density_Expression
     <Description("Density (User Input Data)")> Linear_Time_Density
     <Description("Density (New Snow Density Calculated)")> New_Snow_Density
-    <Description("Equation (Jordan 1991)")> Linear_Model_Jansson_1998
+    <Description("Equation (Linear Model: Jansson 1998)")> Linear_Model_Jansson_1998
     <Description("Equation (Jordan 1991)")> Jordan_Anderson_Densification_1991 'a. Jordan 1991
 End Enum
 #End Region
