@@ -143,7 +143,7 @@ Namespace SVSFEModels.ClimateBC.Snow
             SnowDensityData.Clear()
         End Function
         Public Function ReadData(ByVal fullFilename As String, ByVal isAppended As Boolean) As Boolean
-            TimeSerialDataUtils.ReadData(fullFilename, SnowDensityData, False)
+            TimeSerialDataUtils.ReadData(fullFilename, SnowDensityData, isAppended)
             Return True
         End Function
         ''' <summary>
