@@ -261,7 +261,7 @@ Namespace SVSFEModels.ClimateBC.Snow
                 End If
                 Return data
             ElseIf snowDepthMethod = HWANG_SNOW_COVER_METHOD.Linear_LocationXY_Data Then
-                Dim data As String() = {"", "", "", "", ""}
+                Dim data As String() = {"", "", ""}
                 If Me.Depth.HasValue AndAlso Me.CoordX.HasValue AndAlso Me.CoordY.HasValue Then
                     data(0) = CStr(Me.CoordX.Value)
                     data(1) = CStr(Me._coordY.Value)
@@ -269,7 +269,7 @@ Namespace SVSFEModels.ClimateBC.Snow
                 End If
                 Return data
             ElseIf snowDepthMethod = HWANG_SNOW_COVER_METHOD.Linear_LocationXYZ_Data Then
-                Dim data As String() = {"", "", "", "", ""}
+                Dim data As String() = {"", "", "", ""}
                 If Me.Depth.HasValue AndAlso Me.CoordX.HasValue AndAlso Me.CoordY.HasValue AndAlso Me._coordZ.HasValue Then
                     data(0) = CStr(Me.CoordX.Value)
                     data(1) = CStr(Me._coordY.Value)
@@ -299,9 +299,7 @@ Namespace SVSFEModels.ClimateBC.Snow
         End Function
 
         Public Overrides Function GetHashCode() As Integer
-            Return GetType(SnowDepthDistribution).GetHashCode() Xor Me.Time.GetHashCode() _
-                Xor Me.Depth.GetHashCode() Xor Me.CoordX.GetHashCode() Xor Me.CoordY.GetHashCode() _
-                Xor Me.CoordZ.GetHashCode()
+            Return GetType(SnowDepthDistribution).GetHashCode() Xor Me.Time.GetHashCode()
 
         End Function
 
@@ -314,7 +312,7 @@ Namespace SVSFEModels.ClimateBC.Snow
 
             ' Nullable Equals is true only when both times hold the same value.
             If Me.Time.HasValue AndAlso Me.Time.Equals(other.Time) Then Return 0
-            If Me.Time.HasValue AndAlso Me.Time.Value > other.Time.Value Then Return 1
+            If Me.Time.HasValue AndAlso (Not other.Time.HasValue OrElse Me.Time.Value > other.Time.Value) Then Return 1
 
             Return -1
         End Function
@@ -441,12 +439,12 @@ Namespace SVSFEModels.ClimateBC.Snow
             ' run before the new settings are applied.
             Dim isImperial As Boolean = oldUnit = GeneralDEF.UNIT_TYPE.IMPERIAL
             If oldUnit <> newUnit OrElse oldTimeUnit <> newTimeUnit Then
-                If Me.MeltRateConstant.HasValue Then
+                If oldUnit <> newUnit AndAlso Me.MeltRateConstant.HasValue Then
                     Me.MeltRateConstant = GeneralDEF.UNITS.ConvertUnits("hc", isImperial, Me.MeltRateConstant.Value)
                 End If
                 ' The expression is kept as text and scaled by wrapping it. If the factor for 1
                 ' were f, "a+b" would become "(a+b)*f". Each later conversion wraps it again.
-                If Me.MeltRateExpression IsNot Nothing AndAlso Me.MeltRateExpression.Trim.Length > 0 Then
+                If oldUnit <> newUnit AndAlso Me.MeltRateExpression IsNot Nothing AndAlso Me.MeltRateExpression.Trim.Length > 0 Then
                     Me.MeltRateExpression = "(" & Me.MeltRateExpression & ")*" & CStr(GeneralDEF.UNITS.ConvertUnits("hc", isImperial, 1.0F))
                 End If
                 ' The degree-day settings are converted even when a different method is current,
