@@ -391,7 +391,7 @@ Namespace SVSFEModels.ClimateBC.Snow
                     End If
                 Next
 
-                If Not Invalid Then
+                If Not Invalid AndAlso tData.Length > 0 Then
                     If CurrentMethod = SNOW_PRECIPITATION_METHOD.Linear_Time_Data OrElse CurrentMethod = SNOW_PRECIPITATION_METHOD.Step_Time_Data Then
                         AddSnowEvent(CDbl(tData(0)), CDbl(tData(1)))
                     End If
@@ -421,7 +421,7 @@ Namespace SVSFEModels.ClimateBC.Snow
             End If
             For Each snowData As PrecipitationEvent In SnowEventData
                 If CurrentMethod = SNOW_PRECIPITATION_METHOD.Linear_Time_Data OrElse CurrentMethod = SNOW_PRECIPITATION_METHOD.Step_Time_Data Then
-                    dataStreamWriter.WriteLine(snowData.Time.Value & ", " & snowData.Flux.Value)
+                    dataStreamWriter.WriteLine(snowData.Time.Value & If(System.Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator = ",", vbTab, ", ") & snowData.Flux.Value)
                 End If
             Next
         Catch ex As Exception
@@ -555,7 +555,7 @@ Namespace SVSFEModels.ClimateBC.Snow
             Dim prevRecord As AirTemperatureRecord = airTemperatureData.Item(prevIndex)
             Return preciseRecord.Temperature.Value + (preciseRecord.Temperature.Value - prevRecord.Temperature.Value) / (preciseRecord.Time.Value - prevRecord.Time.Value) * (timeOfPrecipitation - preciseRecord.Time.Value)
         ElseIf preciseIndex <> -1 AndAlso prevIndex = -1 AndAlso nextIndex = -1 Then
-            Throw New InvalidExpressionException("Air temperature is not available for precipitation time: " & timeOfPrecipitation)
+            Return Nothing
         ElseIf airTemperatureData.Count >= 2 Then
             Dim firstRecord As AirTemperatureRecord = airTemperatureData.Item(0)
             Dim secondRecord As AirTemperatureRecord = airTemperatureData.Item(1)
