@@ -64,7 +64,7 @@ Public Class SoilTexture
                "Well-graded sand with silt", "Well-graded sand with silt and gravel", "Well-graded sand with clay", "Well-graded sand with clay and gravel",
                "Poorly graded sand with silt", "Poorly graded sand with silt and gravel", "Poorly graded sand with clay",
                "Poorly graded sand with clay and gravel", "Silty sand", "Silty sand with gravel", "Clayey sand", "Clayey sand with gravel",
-               "Silty, clayey sand", "Silty, clayey sand", "Organic clay", "Organic clay with sand", "Organic clay with gravel", "Sandy organic clay",
+               "Silty, clayey sand", "Silty, clayey sand with gravel", "Organic clay", "Organic clay with sand", "Organic clay with gravel", "Sandy organic clay",
                "Sandy organic clay with gravel", "Gravelly organic clay", "Gravelly organic clay with sand", "Organic silt", "Organic silt with sand",
                "Organic silt with gravel", "Sandy organic silt", "Sandy organic silt with gravel", "Gravelly organic silt", "Gravelly organic silt with sand",
                "Organic clay", "Organic clay with sand", "Organic clay with gravel", "Sandy organic clay", "Sandy organic clay with gravel",
@@ -73,7 +73,7 @@ Public Class SoilTexture
                "Loam clay", "Loam clay with sand", "Loam clay with gravel", "Sandy loam clay", "Sandy loam clay with gravel", "Gravelly loam clay", "Gravelly loam clay with sand", "Silty clay", "Silty clay with sand", "Silty clay with gravel", "Sandy silty clay", "Sandy silty clay with gravel",
                "Gravelly silty clay", "Gravelly silty clay with sand", "Silt", "Silt with sand", "Silt with gravel", "Sandy silt", "Sandy silt with gravel", "Gravelly silt", "Gravelly silt with sand",
                "Fat clay", "Fat clay with sand", "Fat clay with gravel", "Sandy fat clay", "Sandy fat clay with gravel", "Gravelly fat clay", "Gravelly fat clay with sand",
-               "Elastic silt", "Elastic silt with sand", "Elastic silt with gravel", "Sandy elastic silt", "Sandy elastic silt with gravel", "Gravelly elastic silt", "Gravelly elastic silt"}
+               "Elastic silt", "Elastic silt with sand", "Elastic silt with gravel", "Sandy elastic silt", "Sandy elastic silt with gravel", "Gravelly elastic silt", "Gravelly elastic silt with sand"}
 
     End Function
 
