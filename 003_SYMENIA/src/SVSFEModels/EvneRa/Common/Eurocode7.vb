@@ -28,28 +28,27 @@ Namespace SVSFEModels.EvneRa.Common
 
 
         Public Function Clone() As Eurocode7
-            ' Each value is read through its getter. For any standard other than USER, the copy's
-            ' backing fields receive that standard's preset numbers, not this instance's stored
-            ' user values. A copy of an APP1_C1 instance later switched to USER reads 1.35 for
-            ' F_Permanent_U, whatever the source had stored.
+            ' Each value is read from its backing field, so the copy keeps this instance's stored
+            ' user values whatever standard is active. A copy of an APP1_C1 instance later
+            ' switched to USER reads the F_Permanent_U value the source had stored.
             Dim bf As New Eurocode7() With {.DesignStardard = Me.DesignStardard,
-                .F_Anchorage_Bond_Strength = Me.F_Anchorage_Bond_Strength,
-                        .F_Anchorage_Compressive_Strength = Me.F_Anchorage_Compressive_Strength,
-                        .F_Anchorage_Shear_Strength = Me.F_Anchorage_Shear_Strength,
-                        .F_Anchorage_Tensile_Strength = Me.F_Anchorage_Tensile_Strength,
-                        .F_Earth_Resistance = Me.F_Earth_Resistance,
-                        .F_Material_C = Me.F_Material_C,
-                        .F_Material_Cu = Me.F_Material_Cu,
-                        .F_Material_Other_ShearStrength = Me.F_Material_Other_ShearStrength,
-                        .F_Material_Phi = Me.F_Material_Phi,
-                        .F_Material_Weight_Density = Me.F_Material_Weight_Density,
-                        .F_Permanent_F = Me.F_Permanent_F,
-                        .F_Permanent_U = Me.F_Permanent_U,
-                        .F_Seismic = Me.F_Seismic,
-                        .F_Soil_Unit_Mass_F = Me.F_Soil_Unit_Mass_F,
-                        .F_Soil_Unit_Mass_U = Me.F_Soil_Unit_Mass_U,
-                        .F_Variable_F = Me.F_Variable_F,
-                        .F_Variable_U = Me.F_Variable_U}
+                .F_Anchorage_Bond_Strength = Me._F_Anchorage_Bond_Strength,
+                        .F_Anchorage_Compressive_Strength = Me._F_Anchorage_Compressive_Strength,
+                        .F_Anchorage_Shear_Strength = Me._F_Anchorage_Shear_Strength,
+                        .F_Anchorage_Tensile_Strength = Me._F_Anchorage_Tensile_Strength,
+                        .F_Earth_Resistance = Me._F_Eartch_Resistence,
+                        .F_Material_C = Me._F_Material_c,
+                        .F_Material_Cu = Me._F_Material_Cu,
+                        .F_Material_Other_ShearStrength = Me._F_Material_S,
+                        .F_Material_Phi = Me._F_Material_Phi,
+                        .F_Material_Weight_Density = Me._F_Material_Density,
+                        .F_Permanent_F = Me._F_Permanent_F,
+                        .F_Permanent_U = Me._F_Permanent_U,
+                        .F_Seismic = Me._F_Seismic,
+                        .F_Soil_Unit_Mass_F = Me._F_Soil_Mass_F,
+                        .F_Soil_Unit_Mass_U = Me._F_Soil_Mass_U,
+                        .F_Variable_F = Me._F_Variable_F,
+                        .F_Variable_U = Me._F_Variable_U}
 
             Return bf
         End Function
