@@ -55,11 +55,16 @@ Public Class External_Load
     ''' <returns>Line segment and distance points</returns>
     Public Shared Function RegionSegmentNearestPoint(ByVal regions As ArrayList, ByVal point As Vector2d) As Tuple(Of LineSegmentd, Double)
         Dim lineSegment As New LineSegmentd With {.StartPoint = New Vector3d, .EndPoint = New Vector3d}
-        Dim closestDist As Single = Single.MaxValue
+        Dim closestDist As Double = Double.MaxValue
+        Dim nearX As Double = Double.NaN
+        Dim nearY As Double = Double.NaN
         ' Scales of 1.0 make the scaled angle equal the plain angle. The region index found is
         ' kept in the shared _regionIndex, which RegionIndex exposes to later callers.
-        GetSlopeLineLoadIntersectedPoint(regions, 1.0, 1.0, point.X, point.Y, 0.0, 0.0, lineSegment.StartPoint.X,
+        GetSlopeLineLoadIntersectedPoint(regions, 1.0, 1.0, point.X, point.Y, nearX, nearY, lineSegment.StartPoint.X,
                                          lineSegment.StartPoint.Y, lineSegment.EndPoint.X, lineSegment.EndPoint.Y, 0, _regionIndex)
+        If Not Double.IsNaN(nearX) Then
+            closestDist = Math.Sqrt((point.X - nearX) ^ 2 + (point.Y - nearY) ^ 2)
+        End If
         Return New Tuple(Of LineSegmentd, Double)(lineSegment, closestDist)
     End Function
 
@@ -293,12 +298,12 @@ Public Class External_Load
         End If
 
         If distLoads IsNot Nothing Then
-            ' mfDist lives outside the loop, so a staged load's factor starts from the value left
-            ' by the load before it.
+            ' mfDist lives outside the loop and is reset for each load.
             Dim mfDist As Double = 0.0
             Dim mfActual As Double = 1.0
 
             For i As Integer = 0 To distLoads.Count - 1
+                mfDist = 0.0
                 If (distLoads(i).StageFactors IsNot Nothing AndAlso distLoads(i).StageFactors.Count > currentStageIndex) AndAlso distLoads(i).blnStageIt Then
                     For j = 0 To numStages - 1
                         mfDist = Math.Max(mfDist, distLoads(i).StageFactors(j))
@@ -317,6 +322,7 @@ Public Class External_Load
             Dim mfActual As Double = 1.0
 
             For i As Integer = 0 To lineLoads.Count - 1
+                mfLine = 0.0
                 If (lineLoads(i).StageFactors IsNot Nothing AndAlso lineLoads(i).StageFactors.Count > currentStageIndex) AndAlso lineLoads(i).blnStageIt Then
                     For j = 0 To numStages - 1
                         If (lineLoads(i).StageFactors IsNot Nothing) Then
