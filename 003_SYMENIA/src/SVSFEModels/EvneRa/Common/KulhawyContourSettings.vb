@@ -466,9 +466,9 @@ Namespace SVSFEModels.EvneRa.Common
         <System.Xml.Serialization.XmlArray("Default_MaxMin_List"), System.Xml.Serialization.XmlArrayItem("D")> _
         Public Property XMLDefaultMaxMin() As Double()
             Get
-                ' With one state and one variable, XMLm and XMLn are both 0, so the getter returns
-                ' Nothing and no defaults are saved.
-                If XMLm > 0 Or XMLn > 0 Then
+                ' Until the default ranges have been built, the getter returns Nothing and no
+                ' defaults are saved.
+                If _defaultMaxMin IsNot Nothing Then
                     Dim xml((XMLm + 1) * (XMLn + 1) * 2) As Double
                     Dim s, v, loc As Integer
                     For s = 0 To XMLm
