@@ -139,30 +139,29 @@ Namespace SVSFEModels.EvneRa.Common
                         aMaterial.aSlopeSoil.MaterialStrength.Anisotropic.cv =
                             aMaterial.aSlopeSoil.MaterialStrength.UnsaturatedNonLinear.c
                         ' For the unsaturated non-linear family (NonLinear, Vanapalli, Vilar,
-                        ' Khalili, Bao) the friction angle is written to Phih. All other sources
-                        ' in this case write Phiv, so which anisotropic angle gets filled depends
-                        ' on the old model.
-                        aMaterial.aSlopeSoil.MaterialStrength.Anisotropic.Phih =
+                        ' Khalili, Bao) the friction angle is written to Phiv, as for all other
+                        ' sources in this case.
+                        aMaterial.aSlopeSoil.MaterialStrength.Anisotropic.Phiv =
                             aMaterial.aSlopeSoil.MaterialStrength.UnsaturatedNonLinear.Phi
                     ElseIf theOldMaterialType = MATERIAL_STRENGTH_INDEX.Unsaturated_Soil_Vanapalli Then
                         aMaterial.aSlopeSoil.MaterialStrength.Anisotropic.cv =
                             aMaterial.aSlopeSoil.MaterialStrength.UnsaturatedNonLinear_Vanapalli.c
-                        aMaterial.aSlopeSoil.MaterialStrength.Anisotropic.Phih =
+                        aMaterial.aSlopeSoil.MaterialStrength.Anisotropic.Phiv =
                             aMaterial.aSlopeSoil.MaterialStrength.UnsaturatedNonLinear_Vanapalli.Phi
                     ElseIf theOldMaterialType = MATERIAL_STRENGTH_INDEX.Unsaturated_Soil_Vilar Then
                         aMaterial.aSlopeSoil.MaterialStrength.Anisotropic.cv =
                             aMaterial.aSlopeSoil.MaterialStrength.UnsaturatedNonLinear_Vilar.c
-                        aMaterial.aSlopeSoil.MaterialStrength.Anisotropic.Phih =
+                        aMaterial.aSlopeSoil.MaterialStrength.Anisotropic.Phiv =
                             aMaterial.aSlopeSoil.MaterialStrength.UnsaturatedNonLinear_Vilar.Phi
                     ElseIf theOldMaterialType = MATERIAL_STRENGTH_INDEX.Unsaturated_Soil_Khalili Then
                         aMaterial.aSlopeSoil.MaterialStrength.Anisotropic.cv =
                             aMaterial.aSlopeSoil.MaterialStrength.UnsaturatedNonLinear_Khalili.c
-                        aMaterial.aSlopeSoil.MaterialStrength.Anisotropic.Phih =
+                        aMaterial.aSlopeSoil.MaterialStrength.Anisotropic.Phiv =
                             aMaterial.aSlopeSoil.MaterialStrength.UnsaturatedNonLinear_Khalili.Phi
                     ElseIf theOldMaterialType = MATERIAL_STRENGTH_INDEX.Unsaturated_Soil_Bao Then
                         aMaterial.aSlopeSoil.MaterialStrength.Anisotropic.cv =
                             aMaterial.aSlopeSoil.MaterialStrength.UnsaturatedNonLinear_Bao.c
-                        aMaterial.aSlopeSoil.MaterialStrength.Anisotropic.Phih =
+                        aMaterial.aSlopeSoil.MaterialStrength.Anisotropic.Phiv =
                             aMaterial.aSlopeSoil.MaterialStrength.UnsaturatedNonLinear_Bao.Phi
                     ElseIf theOldMaterialType = MATERIAL_STRENGTH_INDEX.Unsaturated_Soil_Phib Then
                         aMaterial.aSlopeSoil.MaterialStrength.Anisotropic.cv = aMaterial.aSlopeSoil.MaterialStrength.UnsaturatedPhib.c
@@ -785,7 +784,7 @@ Namespace SVSFEModels.EvneRa.Common
                     End If
 
                 ' Same pattern as the non-linear case. The cohesion cap comes from NonLinear and
-                ' Vanapalli only, and an old Phib material gives only Phi.
+                ' Vanapalli only.
                 Case Is = MATERIAL_STRENGTH_INDEX.Unsaturated_Soil_Vilar
                     If theOldMaterialType = MATERIAL_STRENGTH_INDEX.Anisotropic_Strength Then
                         aMaterial.aSlopeSoil.MaterialStrength.UnsaturatedNonLinear_Vilar.Phi =
@@ -809,8 +808,9 @@ Namespace SVSFEModels.EvneRa.Common
                             aMaterial.aSlopeSoil.MaterialStrength.MorhCoulomb.Phai
                     ElseIf theOldMaterialType = MATERIAL_STRENGTH_INDEX.Anisotropic_Function Then
                     ElseIf theOldMaterialType = MATERIAL_STRENGTH_INDEX.Unsaturated_Soil_Phib Then
-                        ' Only the friction angle is taken from Phib here; cohesion keeps its
-                        ' earlier Vilar value.
+                        ' Cohesion and friction angle are both taken from Phib here.
+                        aMaterial.aSlopeSoil.MaterialStrength.UnsaturatedNonLinear_Vilar.c =
+                            aMaterial.aSlopeSoil.MaterialStrength.UnsaturatedPhib.c
                         aMaterial.aSlopeSoil.MaterialStrength.UnsaturatedNonLinear_Vilar.Phi =
                             aMaterial.aSlopeSoil.MaterialStrength.UnsaturatedPhib.Phi
                     ElseIf theOldMaterialType = MATERIAL_STRENGTH_INDEX.Unsaturated_Soil_NonLinear Then
