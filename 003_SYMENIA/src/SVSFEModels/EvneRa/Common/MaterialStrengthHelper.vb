@@ -30,7 +30,7 @@ Namespace SVSFEModels.EvneRa.Common
         ''' <summary>
         ''' Normal-stress range sampled by the Mohr-Coulomb and power-curve routines. These fields
         ''' are shared and writable, so every caller sees the values set by
-        ''' ConverShearStrengthFromOtherSoil.
+        ''' ConverShearStrengthFromOtherSoil while that sub runs.
         ''' </summary>
         Public Shared MIN_NS As Double = 0.00001
         Public Shared MAX_NS As Double = 10000
@@ -293,7 +293,7 @@ Namespace SVSFEModels.EvneRa.Common
 
             ' MC, PC1 and PC2 sample MIN_NS to MAX_NS linearly and ignore LogNormalStress. With
             ' the defaults the step is about 33.33 and Y runs from 0.00001 to about 9966.7. After
-            ' ConverShearStrengthFromOtherSoil the step is 1666.67 and Y runs from 0 to 498333.3.
+            ' ConverShearStrengthFromOtherSoil (while it runs) the step is 1666.67 and Y runs from 0 to 498333.3.
             Dim step_v As Double = (MAX_NS - MIN_NS) / N
             Try
                 For i = 0 To N - 1
@@ -518,6 +518,7 @@ Namespace SVSFEModels.EvneRa.Common
                     aSoil.aSlopeSoil.MaterialStrength.PowerCurve_2.a = RenleLor5.DBController.convertDBDouble(strengthTable.Rows(0)("PC2_a"))
                     aSoil.aSlopeSoil.MaterialStrength.PowerCurve_2.b = RenleLor5.DBController.convertDBDouble(strengthTable.Rows(0)("PC2_b"))
                     aSoil.aSlopeSoil.MaterialStrength.PowerCurve_2.d = RenleLor5.DBController.convertDBDouble(strengthTable.Rows(0)("PC2_d"))
+                    LoadOneShearStrengthFromDB = True
                 End If
             Catch ex As Exception
             End Try
@@ -528,6 +529,11 @@ Namespace SVSFEModels.EvneRa.Common
         ''' the result on CurrentSoil as the vertex array selected by myCase.
         ''' </summary>
         Public Shared Sub ConverShearStrengthFromOtherSoil(ByVal CurrentSoil As OneSoil, ByVal importedSoil As OneSoil, ByVal myCase As ALM_TYPE)
+            Dim savedMaxNS As Double = MAX_NS
+            Dim savedMinNS As Double = MIN_NS
+            Dim savedMaxMP As Double = MAX_MP
+            Dim savedMinMP As Double = MIN_MP
+            Dim savedLogNormalStress As Boolean = LogNormalStress
             Try
 
 
@@ -546,10 +552,9 @@ Namespace SVSFEModels.EvneRa.Common
                 Dim Shear_S As List(Of Double) = New List(Of Double)
                 Dim Normal_S As List(Of Double) = New List(Of Double)
 
-                ' These five shared settings stay in force after this sub returns. Every later
-                ' Digi_* call in the process then samples normal stress from 0 to 500000, starts
-                ' minor principal stress at -50 and uses growing steps, unless a caller resets
-                ' them.
+                ' These five shared settings are in force while this sub runs. Digi_* calls then
+                ' sample normal stress from 0 to 500000, start minor principal stress at -50 and
+                ' use growing steps. The previous values are put back when this sub returns.
                 MAX_NS = 500000
                 MIN_NS = 0
                 MAX_MP = 500000
@@ -653,6 +658,12 @@ Namespace SVSFEModels.EvneRa.Common
                 End If
             Catch ex As Exception
 
+            Finally
+                MAX_NS = savedMaxNS
+                MIN_NS = savedMinNS
+                MAX_MP = savedMaxMP
+                MIN_MP = savedMinMP
+                LogNormalStress = savedLogNormalStress
             End Try
 
         End Sub
