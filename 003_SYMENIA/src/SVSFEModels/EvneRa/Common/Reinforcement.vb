@@ -329,7 +329,7 @@ Public Class Reinforcement
                             ' example 300 gives 390, stored as 30.
                             Dim bAngleTemp As Double = S2D.Geometry.LineSegment_Angle(pIntersection.X, pIntersection.Y, pCircle.point0.X, pCircle.point0.Y)
                             bAngle = bAngleTemp + 90
-                            If bAngle > 360 Then bAngle = bAngle - 360
+                            If bAngle >= 360 Then bAngle = bAngle - 360
                             If bAngle < 0 Then bAngle = bAngle + 360
                         End If
                     Else 'outside
