@@ -277,9 +277,9 @@ Namespace SVSFEModels.EvneRa.Common
                 End If
                 If (Xmin = c AndAlso Xmin = Xmax) Then
                     If x = Xmin Then
-                        Density_Triangular = 0
-                    Else
                         Density_Triangular = 1
+                    Else
+                        Density_Triangular = 0
                     End If
                     Exit Function
                 End If
@@ -288,7 +288,11 @@ Namespace SVSFEModels.EvneRa.Common
                     If x > Math.Max(Xmin, Xmax) AndAlso x < Math.Min(Xmin, Xmax) Then
                         Density_Triangular = 0
                     Else
-                        Density_Triangular = (x - Xmin) / (Xmax - Xmin)
+                        If Xmin = c Then
+                            Density_Triangular = 2 * (Xmax - x) / (Xmax - Xmin) / (Xmax - Xmin)
+                        Else
+                            Density_Triangular = 2 * (x - Xmin) / (Xmax - Xmin) / (Xmax - Xmin)
+                        End If
                     End If
                     Exit Function
                 End If
@@ -358,7 +362,7 @@ Namespace SVSFEModels.EvneRa.Common
                 s = s / (sngMax - sngMin)
                 Dim ad As Double = (m * m * (1 - m) - m * s * s) / (s * s)
                 Dim bd As Double = (ad - m * ad) / m
-                Density_Beta = Math.Pow(x, ad - 1) * Math.Pow(1 - x, bd - 1) / beta(ad, bd)
+                Density_Beta = Math.Pow(x, ad - 1) * Math.Pow(1 - x, bd - 1) / beta(ad, bd) / (sngMax - sngMin)
             Catch ex As Exception
                 System.Windows.Forms.MessageBox.Show(ex.ToString, "Density_Beta", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
