@@ -42,7 +42,9 @@ Namespace SVSFEModels.EvneRa.Common
         End Sub
 
         Public Sub New(ByVal s As DirectShear)
-            MemberCopy(s)
+            _SoilGUID = s.SoilGUID
+            _SoilID = s.Soil_ID
+            _Shear_Parameter = s.Shear_Parameter
         End Sub
         Public Sub MemberCopy(ByVal obj As Object)
             Dim soil = CType(obj, ShearTriaxial)
@@ -344,11 +346,11 @@ Namespace SVSFEModels.EvneRa.Common
                     aSoil.aSlopeSoil.ShearBox.Shear_Dry_Density = RenleLor5.DBController.convertDBDouble(dt.Rows(0).Item("Shear_Dry_Density"))
                     aSoil.aSlopeSoil.ShearBox.Ultimate_Shear = RenleLor5.DBController.convertDBDouble(dt.Rows(0).Item("Ultimate_Shear"))
                     aSoil.aSlopeSoil.ShearBox.Residual_Shear = RenleLor5.DBController.convertDBDouble(dt.Rows(0).Item("Residual_Shear"))
-
+                    Return True
                 End If
 
             Catch ex As Exception
-
+                Return False
             End Try
         End Function
 
