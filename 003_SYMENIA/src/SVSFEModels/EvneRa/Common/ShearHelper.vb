@@ -654,7 +654,7 @@ Namespace SVSFEModels.EvneRa.Common
                 If fX = fEnd Then
                     fY = 0
                 Else
-                    fY = Math.Sqrt(fRadius ^ 2 - (fX - fCenter) ^ 2)
+                    fY = Math.Sqrt(Math.Max(0.0, fRadius ^ 2 - (fX - fCenter) ^ 2))
                 End If
                 'error catch in case effective stress is too small
                 If fY < 0 Then fY = 0
