@@ -93,7 +93,7 @@ Public Class ShearTriaxialHelper
             Return True
 
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         End Try
         Return False
 
@@ -131,7 +131,7 @@ Public Class ShearTriaxialHelper
                     sqlDict.Add(aProp.Name, Miscelllaneous.ConvertGUIDToSql(aProp.GetValue(aSoil.aSlopeSoil.ShearTriaxial, Nothing), isSVCloud))
                 End If
                 If aProp.PropertyType.Equals(GetType(Double)) Then
-                    sqlDict.Add(aProp.Name, Miscelllaneous.ConvertDoubleToString(aProp.GetValue(aSoil.aSlopeSoil.ShearTriaxial, Nothing)))
+                    sqlDict.Add(aProp.Name, Miscelllaneous.ConvertDoubleToString(aProp.GetValue(aSoil.aSlopeSoil.ShearTriaxial, Nothing)).Replace("NaN", "Null"))
                 ElseIf aProp.PropertyType.Equals(GetType(DateTime)) Then
                     Dim currentDate As DateTime = aProp.GetValue(aSoil.aSlopeSoil.ShearTriaxial, Nothing)
                     strFromDB = currentDate.ToString("yyyy-MM-dd")
@@ -150,7 +150,6 @@ Public Class ShearTriaxialHelper
             Next
 
             sqlQueryString = sqlQueryString & colString.Substring(0, colString.Length - 1) & ")" & " VALUES (" & valuesString.Substring(0, valuesString.Length - 1) & ");"
-            sqlQueryString = sqlQueryString.Replace("NaN", "Null")
 
             If sqlQueryString <> "" Then
                 If isSVCloud Then
