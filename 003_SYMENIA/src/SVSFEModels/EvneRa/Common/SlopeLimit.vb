@@ -31,8 +31,7 @@ Public Class SlopeLimit
         isVertical = False
         For i = 0 To GroundSurfaceEdgeList.Count - 1
             ' GroundSurfaceEdgeList holds 1-based edge numbers, while EdgeList is 0-based.
-            edgeIndex = GroundSurfaceEdgeList(i) - 1
-            mEdge = EdgeList(edgeIndex)
+            mEdge = EdgeList(GroundSurfaceEdgeList(i) - 1)
             If mEdge.Position = GeneralDEF.EDGE_POSITION.Upper Then
                 p1 = mEdge.Point1
                 p2 = mEdge.Point2
@@ -57,7 +56,7 @@ Public Class SlopeLimit
                         If isVertical AndAlso yVertical <> y1 Then
                             isVertical = False
                         End If
-                        edgeIndex = i        'get the last one
+                        edgeIndex = GroundSurfaceEdgeList(i) - 1        'get the last one
                     End If
                     blnDONE = True
                 End If
