@@ -337,6 +337,7 @@ Namespace SVSFEModels.EvneRa.Common
                     Dim thePoint = New BlockSearch_Point
                     thePoint.p1 = New SIMPLE_2D_POINT_D(BlockSearchGrid.RightGrid.TopLeft.X, BlockSearchGrid.RightGrid.TopLeft.Y)
                     thePoint.ValidatePoint(svDataSource, False)
+                    thePoint.commonSettings.LineStroke = BlockSearchGrid.RightGrid.LineStroke
                     thePoint.commonSettings.showRightAngle = True
                     Me.pointList.Add(thePoint)
 
@@ -348,6 +349,7 @@ Namespace SVSFEModels.EvneRa.Common
                     theLine.p2 = New SIMPLE_2D_POINT_D(BlockSearchGrid.RightGrid.TopRight.X, BlockSearchGrid.RightGrid.TopRight.Y)
                     theLine.nIncrement = BlockSearchGrid.RightGrid.XIncreasement
                     theLine.ValidateLine(svDataSource, False)
+                    theLine.commonSettings.LineStroke = BlockSearchGrid.RightGrid.LineStroke
                     theLine.commonSettings.showRightAngle = True
                     Me.lineList.Add(theLine)
                 Else
