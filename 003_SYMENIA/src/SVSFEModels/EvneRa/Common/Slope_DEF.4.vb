@@ -95,13 +95,13 @@ skipTest:
                 Dim xVal As Double = pVertex(i).X
                 Dim j As Integer
                 For j = 0 To i - 1
-                    If pVertex(j).X > xVal Then
+                    If pVertex(j).X >= xVal Then
                         commonSettings.blnValid = False
                         Exit For
                     End If
                 Next j
                 For j = i + 1 To nVertex - 1
-                    If pVertex(j).X < xVal Then
+                    If pVertex(j).X <= xVal Then
                         commonSettings.blnValid = False
                         Exit For
                     End If
@@ -545,6 +545,7 @@ skipTest:
 
                 ' Same flat layout and the same reliance on the current grid sizes as the newer
                 ' GridPointVals3D element.
+                ReDim Me.gridPointValues_3D(Me.gridX - 1, Me.gridY - 1, Me.gridZ - 1)
                 For x As Integer = 0 To Me.gridX - 1
                     For y As Integer = 0 To Me.gridY - 1
                         For z As Integer = 0 To Me.gridZ - 1
@@ -574,10 +575,11 @@ skipTest:
                 Return v
             End Get
             Set(value As Points1)
-                ' Writes into the existing array without resizing it, so gridX, gridY and gridZ
-                ' must already hold the saved sizes and the array must be at least that large. The
+                ' Resizes the array to the current grid sizes, so gridX, gridY and gridZ
+                ' must already hold the saved sizes. The
                 ' flat index is x*gridY*gridZ + y*gridZ + z; with 30 per axis, cell (1, 2, 3) is
                 ' 1*900 + 2*30 + 3 = 963.
+                ReDim Me.gridPointValues_3D(Me.gridX - 1, Me.gridY - 1, Me.gridZ - 1)
                 For x As Integer = 0 To Me.gridX - 1
                     For y As Integer = 0 To Me.gridY - 1
                         For z As Integer = 0 To Me.gridZ - 1
@@ -593,7 +595,7 @@ skipTest:
             For i = 0 To levs.Length - 1
                 ' Evenly spaced levels from _minValue to _maxValue inclusive; with min 0, max 10
                 ' and 5 levels they are 0, 2.5, 5, 7.5 and 10.
-                levs(i) = Me._minValue + (i * (Me._maxValue - Me._minValue) / (levs.Length - 1))
+                levs(i) = Me._minValue + (i * (Me._maxValue - Me._minValue) / Math.Max(levs.Length - 1, 1))
             Next
             Me.SetColorMapContourLevels(levs)
         End Sub
