@@ -23,9 +23,9 @@ Namespace SVSFEModels.EvneRa.Common
                 End Get
                 Set(value As String)
                     Me.WireFrameColor = SYMENIAUtilities.SVSXMLHelper.DeserializeColor(value)
-                    'Ensure this is visible in case deserialization happens in an order such that Slope2D_ANA.Sliding_Mass_Explosion.XmlWallFrameColor occurs before the mass 
+                    ' A stored colour with zero alpha is made fully opaque with the same RGB, as for the other colours.
                     If Me.WireFrameColor.A = 0 Then
-                        Me.MassColor = Color.FromArgb(255, MassColor.R, MassColor.G, MassColor.B)
+                        Me.WireFrameColor = Color.FromArgb(255, WireFrameColor.R, WireFrameColor.G, WireFrameColor.B)
                     End If
                 End Set
             End Property
