@@ -483,7 +483,7 @@ Namespace SVSFEModels.EvneRa.Common
                 ' Factors of safety are written as absolute values, while indices and geometry are
                 ' deltas from the previous slip.
                 WriteFloat(slip.FactorOfSafety)
-                WriteFloat(slip.FOS_Lowest)
+                WriteFloat(Math.Min(slip.FOS_Lowest, 10000000.0))
                 WriteInt(slip.IterationIndex - oldSlip.IterationIndex)
                 WriteInt(slip.SubIndex - oldSlip.SubIndex)
                 ' The raw flags are written only when not everything is enabled. Otherwise bit 5
