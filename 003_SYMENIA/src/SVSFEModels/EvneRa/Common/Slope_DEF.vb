@@ -81,7 +81,7 @@ Namespace SVSFEModels.EvneRa.Common
                 Case PROBABILITY_INDEX_SUPPORT.Tensile_Strength : Return "Tensile Strength"
                 Case PROBABILITY_INDEX_SUPPORT.Bond_Strength : Return "Bond Strength"
                 Case PROBABILITY_INDEX_SUPPORT.Bonded_Length : Return "Bonded Length"
-                Case PROBABILITY_INDEX_SUPPORT.Plate_Capacity : Return "Place Capacity"
+                Case PROBABILITY_INDEX_SUPPORT.Plate_Capacity : Return "Plate Capacity"
                 Case PROBABILITY_INDEX_SUPPORT.Tensile_Capacity : Return "Tensile Capacity"
                 Case PROBABILITY_INDEX_SUPPORT.Grout_Diameter : Return "Grout Diameter"
                 Case PROBABILITY_INDEX_SUPPORT.Pile_Shear_Strength : Return "Pile Shear Strength"
