@@ -42,7 +42,7 @@ Public Class TrialSlipReader
         ' is closed once Read returns. The LZ4 layer is flagged not to close fs itself, and the
         ' BinaryReader leaves the LZ4 stream open, so each stream is disposed exactly once, in
         ' reverse order.
-        Using fs As Stream = If(stream Is Nothing, New IO.FileStream(fpath, FileMode.Open), stream), ms As New LZ4.LZ4Stream(fs, LZ4.LZ4StreamMode.Decompress, LZ4.LZ4StreamFlags.IsolateInnerStream, 10 * 1024 * 1024), reader As New BinaryReader(ms, System.Text.Encoding.UTF8, True)
+        Using fs As Stream = If(stream Is Nothing, New IO.FileStream(fpath, FileMode.Open, FileAccess.Read), stream), ms As New LZ4.LZ4Stream(fs, LZ4.LZ4StreamMode.Decompress, LZ4.LZ4StreamFlags.IsolateInnerStream, 10 * 1024 * 1024), reader As New BinaryReader(ms, System.Text.Encoding.UTF8, True)
 
             Me.reader = reader
             Try
