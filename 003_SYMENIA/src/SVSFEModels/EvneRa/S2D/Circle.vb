@@ -130,9 +130,10 @@ Public Class Circle
         Else
             Dim k1 As Double = dy1 / dx1
             Dim k2 As Double = dy2 / dx2
-            ' Equal slopes mean the points are collinear. -1 is returned, and m_Center and
-            ' m_dRadius are left as they were.
+            ' Equal slopes mean the points are collinear. m_dRadius is set to -1 and returned,
+            ' and m_Center is left as it was.
             If Math.Abs(k1 - k2) <= Constant.EqualLimit Then
+                m_dRadius = -1
                 Return -1
             Else
                 ' The center point of the circle 
@@ -173,7 +174,7 @@ Public Class Circle
         ElseIf DY > 0 Then
             AngleLeft = 1.57
         ElseIf DY < 0 Then
-            AngleLeft = 4.71
+            AngleLeft = 1.57
         End If
 
         If DY >= 0 And DX >= 0 Then
@@ -193,7 +194,7 @@ Public Class Circle
         ElseIf DY > 0 Then
             AngleRight = 1.57
         ElseIf DY < 0 Then
-            AngleRight = 4.71
+            AngleRight = 1.57
         End If
 
         If DY >= 0 And DX >= 0 Then
