@@ -1144,7 +1144,7 @@ Public Class Geometry
     Public Shared Sub Slice_BottomeLeft_Y_Circle(ByVal sli As Slice2D, ByVal mas As SlidingMass2D, ByVal svFEDataSource As SYMENIAFrontEndModelSource)
         Dim dst As Double
         dst = sli.leftX - mas.RotationCenter.X
-        If dst < mas.SlipRadius Then
+        If Math.Abs(dst) < mas.SlipRadius Then
             sli.bottomLeftY = mas.RotationCenter.Y - Math.Sqrt(mas.SlipRadius * mas.SlipRadius - dst * dst)
         Else
             sli.bottomLeftY = mas.RotationCenter.Y
@@ -1370,9 +1370,9 @@ Public Class Geometry
             aRegion = svFEDataSource.RegionInfoList(svFEDataSource.slpSlope2D.FluidLayerRegionIndexes(i))
             For j = 0 To aRegion.PolygonList.Count - 1
                 aPolygon = aRegion.PolygonList(j)
-                For k = 0 To aPolygon.nVertex - 2
+                For k = 0 To aPolygon.nVertex - 1
                     aRap = aPolygon.pVertex(k)
-                    aRap1 = aPolygon.pVertex(k + 1)
+                    aRap1 = aPolygon.pVertex((k + 1) Mod aPolygon.nVertex)
                     If x > Math.Min(aRap.X, aRap1.X) AndAlso x <= Math.Max(aRap.X, aRap1.X) Then
                         If Math.Abs(aRap.X - aRap1.X) > calculate_error Then
                             tempy = (x - aRap.X) * (aRap1.Y - aRap.Y) / (aRap1.X - aRap.X) + aRap.Y
