@@ -414,9 +414,10 @@ Namespace SVSFEModels.EvneRa.S3D
             ' thus, it has to have a value
 
             If aColumn.BaseBeddingIndex >= 0 Then
-                ' This samples in unrotated plan coordinates (p). Only the ellipsoid and the
-                ' optimized base use pRotated.
-                If GetPointZ_From_Bedding(p.X, p.Y, dataSrc.slpSlope3D.Beddings(aColumn.BaseBeddingIndex), z) Then
+                ' Bedding grids are sampled in the rotated frame when the model is rotated, as in
+                ' the slip-surface search.
+                Dim p2d As Vector2d = If(dataSrc.ModelCurrentlyRotated, pRotated, p)
+                If GetPointZ_From_Bedding(p2d.X, p2d.Y, dataSrc.slpSlope3D.Beddings(aColumn.BaseBeddingIndex), z) Then
                     bln_Pointe_Inside_The_Mass = True
                     highestZ = z
                 End If
