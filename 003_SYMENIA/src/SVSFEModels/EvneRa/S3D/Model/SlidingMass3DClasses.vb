@@ -173,8 +173,8 @@ Namespace SVSFEModels.EvneRa.S3D.Model
 			Zs = Nothing
 			baseZ = 0
 
-			_alfaX = 0.0
-			_alfaY = 0.0
+			AlfaX = 0.0
+			AlfaY = 0.0
 			COS_GamaZ = 0.0
 			Alpha_i = 0.0
 			malfa = 0.0
@@ -299,9 +299,9 @@ Namespace SVSFEModels.EvneRa.S3D.Model
 			If alpha_prime = 0 Then
 				Me.Alpha_i = 0.0
 			ElseIf alpha_prime = 90 Then
-				MessageBox.Show("alpha_prime = 90")
+				Me.Alpha_i = Math.Atan(sinC / (Math.Cos(c) + Cos_AlfaY / (tan_alpha_prime * Cos_AlfaX)))
 			ElseIf alpha_prime = 180 Then
-				MessageBox.Show("alpha_prime = 180")
+				Me.Alpha_i = Math.Atan(sinC / (Math.Cos(c) + Cos_AlfaY / (tan_alpha_prime * Cos_AlfaX)))
 			Else
 				Me.Alpha_i = Math.Atan(sinC / (Math.Cos(c) + Cos_AlfaY / (tan_alpha_prime * Cos_AlfaX)))
 			End If
@@ -395,7 +395,7 @@ Namespace SVSFEModels.EvneRa.S3D.Model
 					End If
 				End If
 			End If
-			Me.baseSoilIndex = Me.baseSoil.SoilIndex
+			If Me.baseSoil IsNot Nothing Then Me.baseSoilIndex = Me.baseSoil.SoilIndex
 			Return Me.baseSoil
 		End Function
 	End Class
