@@ -182,7 +182,7 @@ Namespace SVSFEModels.EvneRa.S3D.Model
         Dim nfi As System.Globalization.NumberFormatInfo = curr_culture.NumberFormat
         ' The CSV field separator comes from the current culture, and AppendFormat also writes the
         ' numbers in that culture.
-        Dim sep As String = nfi.CurrencyGroupSeparator
+        Dim sep As String = curr_culture.TextInfo.ListSeparator
 
         Dim sbTab As StringBuilder = New StringBuilder()
         Dim sbComma As StringBuilder = New StringBuilder()
@@ -222,7 +222,7 @@ Namespace SVSFEModels.EvneRa.S3D.Model
 
         Dim curr_culture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         Dim nfi As System.Globalization.NumberFormatInfo = curr_culture.NumberFormat
-        Dim sep As String = nfi.CurrencyGroupSeparator
+        Dim sep As String = curr_culture.TextInfo.ListSeparator
 
         Dim sbTab As StringBuilder = New StringBuilder()
         Dim sbComma As StringBuilder = New StringBuilder()
