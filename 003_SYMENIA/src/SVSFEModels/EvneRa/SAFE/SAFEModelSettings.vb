@@ -126,6 +126,7 @@ Namespace SVSFEModels.EvneRa.SAFE
 
             result.blnInludeTension = blnInludeTension
             result.blnUseCompositeSlipSurfaces = blnUseCompositeSlipSurfaces
+            result.blnEarthPressure = blnEarthPressure
 
             result.ConvergenceFactorIndex = ConvergenceFactorIndex
             result.ConvergentTolerance = ConvergentTolerance
