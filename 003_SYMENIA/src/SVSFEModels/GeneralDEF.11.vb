@@ -34,7 +34,7 @@ Partial Public Class GeneralDEF
                     Return CByte(SVSBCSettings.SVSolidBCFromUserBC(SVSBCSettings.UserBCFromSVSolidBC(CType(Me.BCType(isSegment, 1, isLine), SVSBCSettings.BC_TYPE_SVSolid)), isSegment, 0, isLine))
                 End If
 
-            ElseIf Me.IsDefault(theSystemType, isSegment, 1) AndAlso Me.IsDefault(theSystemType, isSegment, 2) Then
+            ElseIf Me.IsDefault(theSystemType, isSegment, 1, isLine) AndAlso Me.IsDefault(theSystemType, isSegment, 2, isLine) Then
                 ' Only axis 0 can carry a non-default setting in this branch.
                 If Me.IsAxisValid(theSystemType, isSegment, 0, False) Then
                     Return Me.BCType(isSegment, 0, isLine)
@@ -42,7 +42,7 @@ Partial Public Class GeneralDEF
                     Return CByte(SVSBCSettings.SVSolidBCFromUserBC(SVSBCSettings.UserBCFromSVSolidBC(CType(Me.BCType(isSegment, 1, isLine), SVSBCSettings.BC_TYPE_SVSolid)), isSegment, 0, isLine))
                 End If
 
-            ElseIf Me.IsDefault(theSystemType, isSegment, 0) AndAlso Me.IsDefault(theSystemType, isSegment, 2) Then
+            ElseIf Me.IsDefault(theSystemType, isSegment, 0, isLine) AndAlso Me.IsDefault(theSystemType, isSegment, 2, isLine) Then
                 ' Only axis 1 can carry a non-default setting here. It is converted to its axis-0
                 ' code, and if axis 1 does not apply to this system type, the axis-0 code is used
                 ' as is.
@@ -52,7 +52,7 @@ Partial Public Class GeneralDEF
                     Return Me.BCType(isSegment, 0, isLine)
                 End If
 
-            ElseIf Me.IsDefault(theSystemType, isSegment, 0) AndAlso Me.IsDefault(theSystemType, isSegment, 1) AndAlso Not Me.IsDefault(theSystemType, isSegment, 2) Then
+            ElseIf Me.IsDefault(theSystemType, isSegment, 0, isLine) AndAlso Me.IsDefault(theSystemType, isSegment, 1, isLine) AndAlso Not Me.IsDefault(theSystemType, isSegment, 2, isLine) Then
                 ' Only axis 2 is set, so its code is converted to the axis-0 form.
                 Return CByte(SVSBCSettings.SVSolidBCFromUserBC(SVSBCSettings.UserBCFromSVSolidBC(CType(Me.BCType(isSegment, 2, isLine), SVSBCSettings.BC_TYPE_SVSolid)), isSegment, 0, isLine))
 
