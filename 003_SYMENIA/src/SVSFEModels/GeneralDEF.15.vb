@@ -87,12 +87,11 @@ Partial Public Class GeneralDEF
     <Serializable()>
     Public Class PROB_STAT_DATA
         ''' <summary>
-        ''' Field initializers run in declaration order, before the arrays below are sized. The call
-        ''' resolves NULL to GlobalSettings.SoftwareID, so the value stored here is the count for
-        ''' whichever software is active at construction.
+        ''' Field initializers run in declaration order, before the arrays below are sized. Each
+        ''' cache is filled with the count for its own software.
         ''' </summary>
-        Private _totalNumberProbabilitySlope As Integer = TotalNumberProbability(GlobalSettings.SYMENIA_SOFTWARE.NULL)
-        Private _totalNumberProbabilityFlux As Integer = TotalNumberProbability(GlobalSettings.SYMENIA_SOFTWARE.NULL)
+        Private _totalNumberProbabilitySlope As Integer = TotalNumberProbability(GlobalSettings.SYMENIA_SOFTWARE.EVNERA)
+        Private _totalNumberProbabilityFlux As Integer = TotalNumberProbability(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX)
 
         ''' <summary>
         ''' Every array in this class is sized once, at construction, from the active software's
