@@ -390,7 +390,7 @@ Partial Public Class GeneralDEF
                 If theUnitType = UNIT_TYPE.METRIC Then
                     LabelUnit = "kg/" & UnitLength & "-" & theTimeUnit
                 Else
-                    LabelUnit = "lbf/" & UnitLength & "-" & theTimeUnit
+                    LabelUnit = "lbm/" & UnitLength & "-" & theTimeUnit
                 End If
             ElseIf strParameter.ToLower = "deg" Then
                 LabelUnit = "deg"
