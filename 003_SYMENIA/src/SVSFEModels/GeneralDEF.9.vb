@@ -220,7 +220,7 @@ Namespace SVSFEModels
                     ' acceptable for them.
                     Case SVSBCSettings.USER_BC_TYPE.Displacement, SVSBCSettings.USER_BC_TYPE.Normal_Flux_Constant, SVSBCSettings.USER_BC_TYPE.X_Flux_Constant, SVSBCSettings.USER_BC_TYPE.Y_Flux_Constant, SVSBCSettings.USER_BC_TYPE.Z_Flux_Constant, SVSBCSettings.USER_BC_TYPE.R_Flux_Constant,
                          SVSBCSettings.USER_BC_TYPE.Head_Constant, SVSBCSettings.USER_BC_TYPE.Pressure_Head_Constant, SVSBCSettings.USER_BC_TYPE.Flux_Constant, SVSBCSettings.USER_BC_TYPE.Concentration_Constant, SVSBCSettings.USER_BC_TYPE.Temperature_Constant, SVSBCSettings.USER_BC_TYPE.Pressure_Constant,
-                         SVSBCSettings.USER_BC_TYPE.GroundSurfacePond_Constant, SVSBCSettings.USER_BC_TYPE.Excess_Pore_Pressure_Constant, SVSBCSettings.USER_BC_TYPE.Normal_Flux_Constant_Review, SVSBCSettings.USER_BC_TYPE.X_Flux_Constant_Review, SVSBCSettings.USER_BC_TYPE.Y_Flux_Constant_Review, SVSBCSettings.USER_BC_TYPE.Z_Flux_Constant_Review
+                         SVSBCSettings.USER_BC_TYPE.GroundSurfacePond_Constant, SVSBCSettings.USER_BC_TYPE.Excess_Pore_Pressure_Constant, SVSBCSettings.USER_BC_TYPE.Saturation_Constant, SVSBCSettings.USER_BC_TYPE.Normal_Flux_Constant_Review, SVSBCSettings.USER_BC_TYPE.X_Flux_Constant_Review, SVSBCSettings.USER_BC_TYPE.Y_Flux_Constant_Review, SVSBCSettings.USER_BC_TYPE.Z_Flux_Constant_Review
                         Return False
                     ' Any user type not listed above, including every *_Data type and any type
                     ' added later, counts as needing an expression or data. For *_Data types, a
