@@ -567,7 +567,7 @@ Partial Public Class GeneralDEF
     End Function
 
     Private _criticalTimeSet As List(Of Double)
-    <XmlArray("CriticalTimeSet")> <XmlArrayItem("CriticTime", GetType(Single))> Public Property CriticalTimeSet As List(Of Double)
+    <XmlArray("CriticalTimeSet")> <XmlArrayItem("CriticTime", GetType(Double))> Public Property CriticalTimeSet As List(Of Double)
       Get
         ' The list is created on first read, so the getter never returns Nothing even after the
         ' setter assigns Nothing.
@@ -991,7 +991,7 @@ Partial Public Class GeneralDEF
 		End Sub
 
 		Public Sub CopyCriticalTimeSet(dataList As List(Of Double))
-			For Each dataItem As Single In Me.CriticalTimeSet
+			For Each dataItem As Double In Me.CriticalTimeSet
 				dataList.Add(dataItem)
 			Next
 		End Sub
