@@ -382,7 +382,7 @@ Namespace SVSFEModels
 
         Public Shared Function GetVarUnit(ByVal svDataSource As SYMENIAFrontEndModelSource, ByVal varName As String) As String
             Dim wellVar As WELL_VARIABLES = GetWellVariable(varName)
-            If IsNothing(wellVar) Then
+            If wellVar.Variable Is Nothing Then
                 Return ""
             Else
                 ' The software ID comes from GlobalSettings rather than from the variable's own
