@@ -764,22 +764,49 @@ Namespace SVSFEModels
 
         Public Sub New(ByVal s As OneScatterData)
 
-            MemberCopy(s)
+            CopyFromDouble(s)
 
         End Sub
 
         Public Sub New(ByVal scatterKey As Integer, ByVal s As OneScatterData)
 
-            MemberCopy(s)
+            CopyFromDouble(s)
             _key = scatterKey
 
         End Sub
 
         Public Sub New(ByVal scatterKey As Integer, ByVal title As String, ByVal s As OneScatterData)
 
-            MemberCopy(s)
+            CopyFromDouble(s)
             _key = scatterKey
             _title = title
+
+        End Sub
+
+        ''' <summary>
+        ''' Copies a double-precision object by converting each polygon to single precision.
+        ''' </summary>
+        Private Sub CopyFromDouble(ByVal s As OneScatterData)
+
+            _key = s.Key
+            _title = s.Title
+
+            _scatter2 = Nothing
+            If s.Scatter2 IsNot Nothing Then
+                _scatter2 = s.Scatter2.ToPolygon2f()
+            End If
+
+            _scatter3 = Nothing
+            If s.Scatter3 IsNot Nothing Then
+                _scatter3 = s.Scatter3.ToPolygon3f()
+            End If
+
+            _scatter4 = Nothing
+            If s.Scatter4 IsNot Nothing Then
+                _scatter4 = s.Scatter4.ToPolygon4f()
+            End If
+
+            _scatterType = CType(CInt(s.ScatterType), SCATTER_DATA_TYPE)
 
         End Sub
 
