@@ -339,14 +339,15 @@ Public Class Classification
     ''' <remarks></remarks>
     Public Function getTextureList() As Boolean
         Try
-            ' Rows are appended to _textureList without clearing it, so each call adds the full
-            ' table again.
+            ' When the table has rows, _textureList is replaced by a new list holding those rows,
+            ' so each call leaves one entry per row.
             Dim textures As DataTable = Instance.GetTexture
 
             If textures Is Nothing Then
                 Return False
             Else
                 If textures.Rows.Count > 0 Then
+                    _textureList = New List(Of Texture)
 
                     For x As Integer = 0 To textures.Rows.Count - 1
                         Dim NewTexture As Texture = New Texture()
