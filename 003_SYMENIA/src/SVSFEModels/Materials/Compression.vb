@@ -373,7 +373,8 @@ Namespace SVSFEModels.Materials
                     If PropInfo.PropertyType.Equals(GetType(System.Guid)) Then
                         componentList.Add(PropInfo.Name, Miscelllaneous.ConvertGUIDToSql(CType(PropInfo.GetValue(Me, Nothing), System.Guid), isSVCloud))
                     ElseIf PropInfo.PropertyType.Equals(GetType(System.Double)) Then
-                        componentList.Add(PropInfo.Name, Miscelllaneous.ConvertDoubleToString(CDbl(PropInfo.GetValue(Me, Nothing))))
+                        ' Doubles still at NaN go to the database as SQL NULL.
+                        componentList.Add(PropInfo.Name, Miscelllaneous.ConvertDoubleToString(CDbl(PropInfo.GetValue(Me, Nothing))).Replace("NaN", "Null"))
                     ElseIf PropInfo.PropertyType.Equals(GetType(System.DateTime)) Then
                         Dim dt As Date = CDate(PropInfo.GetValue(Me, Nothing))
                         ' Only the date part is written, so the time of day is lost when the
@@ -404,9 +405,6 @@ Namespace SVSFEModels.Materials
                 ' that is removed here.
                 sql = sql & SqlFieldsString.Substring(0, SqlFieldsString.Length - 1) & ") VALUES (" & SqlValuesString.Substring(0, SqlValuesString.Length - 1) & ");"
 
-                ' Doubles still at NaN go to the database as SQL NULL.
-                sql = sql.Replace("NaN", "Null")
-
                 If sql <> "" Then
                     ' In cloud mode the statement is only handed back to the caller. Nothing is
                     ' executed, and the two estimation records are not saved.
@@ -415,11 +413,11 @@ Namespace SVSFEModels.Materials
                         Return True
                     Else
                         If SYMENIA.RenleLor5.DBController.Instance.DBModify(sql) = True Then
-                            ' The estimation saves run only after the main row succeeds. Their
-                            ' results do not change the return value.
-                            Me.Compression_Classic_Estimation.SaveInDB(Me.SoilGUID)
-                            Me.Compression_Verysoft_Estimation.SaveInDB(Me.SoilGUID)
-                            Return True
+                            ' The estimation saves run only after the main row succeeds. Both
+                            ' must succeed for the return value to be True.
+                            Dim classicSaved As Boolean = Me.Compression_Classic_Estimation.SaveInDB(Me.SoilGUID)
+                            Dim verysoftSaved As Boolean = Me.Compression_Verysoft_Estimation.SaveInDB(Me.SoilGUID)
+                            Return classicSaved AndAlso verysoftSaved
                         End If
                     End If
                 Else
