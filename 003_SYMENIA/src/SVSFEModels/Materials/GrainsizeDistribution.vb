@@ -1112,7 +1112,7 @@ Namespace SVSFEModels.Materials
 
                 Dim temp As DataTable = DBController.Instance.GetGSdistribution(Me.SoilGUID)
 
-                If temp IsNot Nothing And temp.Rows.Count > 0 Then
+                If temp IsNot Nothing AndAlso temp.Rows.Count > 0 Then
 
                     Me.Soil_Id = DBController.convertDBString(temp.Rows(0).Item("Soil_Id"))
                     Me.Test_Date = DBController.convertDBDate(temp.Rows(0).Item("Test_Date"))
@@ -1301,6 +1301,9 @@ Namespace SVSFEModels.Materials
             Me.Graphic_Standard_Deviation = 0
             Me.Inclusive_Graphic_Standard_Deviation = 0
             Me.Cc = 0
+            Me.Cu = 0
+            Me.Effective_Grain_Diameter = 0
+            Me.Sorting_Index = 0
         End Sub
 
         ''' <summary>
@@ -2057,12 +2060,14 @@ Namespace SVSFEModels.Materials
 
             SV5_Graph_Properties.Get_GraphMinMax(dmin, dmax, linInterval, nint)
 
+            Dim dminPlot As Double = MINPLOTSIZE ' Smallest diameter plotted
+
             If unitType = GeneralDEF.UNIT_TYPE.IMPERIAL Then
                 ' 0.03937 inch per millimetre, matching the 1/25.4 note; for example, 100 mm
                 ' becomes 3.937 inch.
                 dmin = dmin * 0.03937 '1/25.4
                 dmax = dmax * 0.03937
-                MINPLOTSIZE = MINPLOTSIZE * 0.03937
+                dminPlot = MINPLOTSIZE * 0.03937
             End If
 
             ' Calculate upper and lower bounds for digitizing the parent curve of rel.cum.wt.retained
@@ -2085,8 +2090,8 @@ Namespace SVSFEModels.Materials
             temp = dmin
 
             'Updated to use minimum plot size.
-            If temp < MINPLOTSIZE Then
-                temp = MINPLOTSIZE
+            If temp < dminPlot Then
+                temp = dminPlot
             End If
 
             While temp <= dmax
@@ -2140,10 +2145,12 @@ Namespace SVSFEModels.Materials
 
             SV5_Graph_Properties.Get_GraphMinMax(dmin, dmax, linInterval, nint)
 
+            Dim dminPlot As Double = MINPLOTSIZE ' Smallest diameter plotted
+
             If unitType = GeneralDEF.UNIT_TYPE.IMPERIAL Then
                 dmin = dmin * 0.03937
                 dmax = dmax * 0.03937
-                MINPLOTSIZE = MINPLOTSIZE * 0.03937
+                dminPlot = MINPLOTSIZE * 0.03937
             End If
 
 
@@ -2154,8 +2161,8 @@ Namespace SVSFEModels.Materials
             End If
 
             aY = dmin
-            If aY < MINPLOTSIZE Then
-                aY = MINPLOTSIZE
+            If aY < dminPlot Then
+                aY = dminPlot
             End If
 
             Dim jj As Integer = 0
