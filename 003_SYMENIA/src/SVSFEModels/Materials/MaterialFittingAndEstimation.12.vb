@@ -45,7 +45,7 @@ Namespace SVSFEModels.Materials
                     ErrorMsg.Add("Porosity must be present")
                     GoTo ExitProperly
                 End If
-                If Not (Silt > 0.0R AndAlso Clay > 0.0R) Then
+                If Not (Silt > 0.0R OrElse Clay > 0.0R) Then
                     ErrorMsg.Add("Either USDA % clay or USDA % silt must be present to estimate Rawls 1993 ksat")
                     GoTo ExitProperly
                 End If
