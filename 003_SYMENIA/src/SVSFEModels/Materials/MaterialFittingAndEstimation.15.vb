@@ -19,7 +19,7 @@ Partial Public Class MaterialFittingAndEstimation
         ''' <summary>
         ''' Fits the two-slope compression model to the soil's experimental data and writes Cc, Cs,
         ''' preconsolidation pressure, swelling pressure and maximum stress onto SoilSettings_SD_NE.
-        ''' Any exception is reported only as False.
+        ''' Any exception is recorded in ErrorMsg and reported as False.
         ''' </summary>
         Public Shared Function Control_TwoSlope(oneSoil As OneSoil) As Boolean
             Dim Cc As Double
@@ -77,6 +77,7 @@ Partial Public Class MaterialFittingAndEstimation
                     Return False
                 End If
             Catch ex As Exception
+                ErrorMsg.Add(ex.ToString)
                 Return False
             End Try
 
@@ -389,7 +390,7 @@ Partial Public Class MaterialFittingAndEstimation
                         If E_NewtonMax <= 0 Then Exit For
                         'We Are Stuck In a Non-Zero Minimum
                         'So Jiggle The Solution And Try Again
-                        Dim rand As New Random 'we dont have good seeding.
+                        Static rand As New Random 'we dont have good seeding.
                         ' Only p_testa and p_testb are restarted, to [0, 100) and (-100, 0].
                         ' p_testc and p_testd carry on from where they were.
                         p_testa = rand.NextDouble * 100 ' 3D Space Guess Forward Step
@@ -580,22 +581,22 @@ Partial Public Class MaterialFittingAndEstimation
                         'Determine Total Sum Of Squares (TSS)
                         'Compute Variance Of Each Point Against The Experimental Data
                         For i As Integer = 0 To NumCoord - 1
-                            ' YM is converted to log10 only after the residual sum has been taken
-                            ' from the raw values, so the total sum of squares below is in log10
-                            ' space.
+                            ' With HistorySlope 1 the residual sum above compares log10 values, so
+                            ' YM is converted to log10 before the total sum of squares below, and
+                            ' both sums are in log10 space.
                             YM(i) = Math.Log10(YM(i)) 'Manipulates YM So It Is Consistant With X Space
                         Next
                         'Now Calculate Total Variance Of The Points
                         'This Function Calculates Total Variance (Tss)
                         total_variance_tss = GeneralCode.CalcSStot(YM, -1)
-                        If residual_rss > 0 And total_variance_tss > 0 Then
+                        If residual_rss >= 0 And total_variance_tss > 0 Then
                             'Now Copy Everything Out
                             Dim rSquared As Double = 1 - (residual_rss / total_variance_tss)
                             err = rSquared
                         Else
-                            ' Any non-positive residual or total sum lands here, including an
-                            ' exact fit. err then holds Double.MinValue, the most negative Double,
-                            ' rather than an R-squared.
+                            ' A negative residual or a non-positive total sum lands here. err
+                            ' then holds Double.MinValue, the most negative Double, rather than
+                            ' an R-squared.
                             err = Double.MinValue
                         End If
                     End If
@@ -674,7 +675,7 @@ Partial Public Class MaterialFittingAndEstimation
                         'Determine Total Sum Of Squares (TSS)
                         'This Function Calculates Total Variance (Tss)
                         total_variance_tss = GeneralCode.CalcSStot(YM, -1)
-                        If residual_rss > 0 And total_variance_tss > 0 Then
+                        If residual_rss >= 0 And total_variance_tss > 0 Then
                             'Now Copy Everything Out
                             Dim rSquared As Double = 1 - (residual_rss / total_variance_tss)
                             err = rSquared
@@ -760,7 +761,7 @@ Partial Public Class MaterialFittingAndEstimation
                         'Determine Total Sum Of Squares (TSS)
                         'This Function Calculates Total Variance (Tss)
                         Dim total_variance_tss As Double = GeneralCode.CalcSStot(YM, -1)
-                        If residual_rss > 0 And total_variance_tss > 0 Then
+                        If residual_rss >= 0 And total_variance_tss > 0 Then
                             'Now Copy Everything Out
                             Dim rSquared As Double = 1 - (residual_rss / total_variance_tss)
                             err = rSquared
