@@ -89,7 +89,7 @@ Partial Public Class MaterialFittingAndEstimation
                 Dim hr As Double
                 hr = curSoil.UnfrozenWaterContent.Unfrozen_Parameter
                 If (curSoil.UnfrozenWaterContent.Unfrozen_Fit_Method = SVHeat.SFCC_METHOD.COOLING_FIT) Then
-                    If (curSoil.UnfrozenWaterContent.Unfrozen_Cooling_Fit.Cooling_Data_Source <> UnfrozenWaterContent.UNFROZEN_SOURCE.USER_INPUT) Then
+                    If (curSoil.UnfrozenWaterContent.Unfrozen_Cooling_Fit IsNot Nothing) Then
                         If (Not (Curve_Fit_Froz(100, UnfrozenTotal, Dtemp_unfrozen, Dtemp_unfrozen_VWC, ThetaS, hr, afc, nfc, mfc, afw, error_frozen, FitIterations, curSoil.SoilUnit))) Then
                             GoTo ExitWithoutEstimation
                         Else
@@ -102,7 +102,7 @@ Partial Public Class MaterialFittingAndEstimation
                         End If
                     End If
                 ElseIf curSoil.UnfrozenWaterContent.Unfrozen_Fit_Method = SVHeat.SFCC_METHOD.WARMING_FIT Then
-                    If (curSoil.UnfrozenWaterContent.Unfrozen_Warming_Fit.Warming_Data_Source <> UnfrozenWaterContent.UNFROZEN_SOURCE.USER_INPUT) Then
+                    If (curSoil.UnfrozenWaterContent.Unfrozen_Warming_Fit IsNot Nothing) Then
                         If (Not (Curve_Fit_Froz(100, UnfrozenTotal, Dtemp_unfrozen, Dtemp_unfrozen_VWC, ThetaS, hr, afc, nfc, mfc, afw, error_frozen, FitIterations, curSoil.SoilUnit))) Then
                             GoTo ExitWithoutEstimation
                         Else
@@ -601,6 +601,7 @@ CheckConvergence:
                                             TempShearError = TempShearError + (res - TT(i)) ^ 2
                                         Next
                                         aSoil.aSlopeSoil.ShearTriaxial.Triaxial_Error = TempShearError
+                                        Return True
                                     End If
                                 End If
                             End If
