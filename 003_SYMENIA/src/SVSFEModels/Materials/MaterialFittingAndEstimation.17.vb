@@ -131,6 +131,7 @@ Namespace SVSFEModels.Materials
                         ' For example, the points (100, 70) and (200, 128) give m = 0.58 and b =
                         ' 12, so Phai is about 30.1 degrees and C is 12. A single point, or normal
                         ' stresses that are all equal, make the denominator zero.
+                        If (Normal_Stresses.Count * sumX2 - SumX ^ 2) = 0 Then Return False
                         b = (SumY * sumX2 - SumX * sumXY) / (Normal_Stresses.Count * sumX2 - SumX ^ 2)
                         m = (Normal_Stresses.Count * sumXY - SumX * SumY) / (Normal_Stresses.Count * sumX2 - SumX ^ 2)
                         aSoil.aSlopeSoil.MaterialStrength.MorhCoulomb.Phai = Math.Atan(m) * (180 / Math.PI)
@@ -171,6 +172,7 @@ Namespace SVSFEModels.Materials
                                 sumX2 = sumX2 + (Sigma_3L(j) ^ 2)
                                 sumXY = sumXY + (Sigma_3L(j) * Sigma_1L(j))
                             Next
+                            If (Sigma_3L.Count * sumX2 - sumX ^ 2) = 0 Then Return False
                             b = (sumY * sumX2 - sumX * sumXY) / (Sigma_1L.Count * sumX2 - sumX ^ 2)
                             m = (Sigma_3L.Count * sumXY - sumX * sumY) / (Sigma_3L.Count * sumX2 - sumX ^ 2)
                             Dim SinPhai As Double
