@@ -27,7 +27,7 @@ Partial Public Class MaterialFittingAndEstimation
             ' Returns -1 for missing data, fewer than 3 points, or a failed parameter lookup, and
             ' 0 otherwise. A 0 does not prove that a fit ran.
             Dim Err As Integer
-            If curSoil Is Nothing OrElse curSoil.Thermal Is Nothing OrElse curSoil.SoilSettings_General Is Nothing Then
+            If curSoil Is Nothing OrElse curSoil.Thermal Is Nothing OrElse curSoil.SoilSettings_General Is Nothing OrElse curSoil.SoilData Is Nothing Then
                 Return -1
             End If
             If curSoil.SoilData.theeSuction Is Nothing OrElse curSoil.SoilData.theeSuction.Count = 0 Then
@@ -100,7 +100,7 @@ Partial Public Class MaterialFittingAndEstimation
                     ' fixed p4 value also changes with the unit system, so hr_fit must match the
                     ' units that genu_1 receives.
                     epsilon = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.RENLELOR, "conductivity", 1, 2, "s", "s", epsilon, "", "")
-                    lambda_Ref = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.RENLELOR, "conductivity", 1, 2, "s", "s", lambda_Ref, "", "")
+                    If Validator.IsValidDouble(curSoil.Thermal.Quartz_Content) Then lambda_Ref = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.RENLELOR, "conductivity", 1, 2, "s", "s", lambda_Ref, "", "")
                     hr_fit = 62655
 
 
