@@ -139,6 +139,7 @@ Namespace SVSFEModels.Materials
                                 ErrorMsg.Add("Must have a valid Coefficient of Curvature, Cc, to properly classify soil by USCS method")
                                 Classify_USCS_ASTM = ""
                             End If
+                            If fD60_10 <= 0 Or Cc <= 0 Then Exit Function
 
                             ' no method; See ASTM D2487-17, p. 3, Para. 6.2.3, Note 1
                             ' returns Group Symbol from ASTM D2487-17, p. 7, Table 1 row 3 for clay and Group Symbol from ASTM D2487-17, p. 7, Table 1 row 4 for silt or organic fines
@@ -221,6 +222,7 @@ Namespace SVSFEModels.Materials
                                 ErrorMsg.Add("Must have a valid Coefficient of Curvature, Cc, to properly classify soil by USCS method")
                                 Classify_USCS_ASTM = ""
                             End If
+                            If fD60_10 <= 0 Or Cc <= 0 Then Exit Function
 
                             ' Fines under 0.05 skip the plasticity call, so the symbol depends on
                             ' gradation alone.
@@ -312,6 +314,7 @@ Namespace SVSFEModels.Materials
                                 ErrorMsg.Add("Must have a valid Coefficient of Curvature, Cc, to properly classify soil by USCS method")
                                 Classify_USCS_ASTM = ""
                             End If
+                            If fD60_10 <= 0 Or Cc <= 0 Then Exit Function
                             ' This nested call runs after Cu and Cc are computed. In these 5-12%
                             ' branches CL-ML takes the clay symbol (SW-SC or SP-SC), not a silty
                             ' one.
@@ -392,6 +395,7 @@ Namespace SVSFEModels.Materials
                                 ErrorMsg.Add("Must have a valid Coefficient of Curvature, Cc, to properly classify soil by USCS method")
                                 Classify_USCS_ASTM = ""
                             End If
+                            If fD60_10 <= 0 Or Cc <= 0 Then Exit Function
 
                             If (fD60_10 >= 6 And (Cc >= 1 And Cc <= 3)) Then
                                 ' sand, well-graded; Group Symbol from ASTM D2487-17, p. 7, Table 1 row 11
@@ -457,12 +461,12 @@ Namespace SVSFEModels.Materials
                         If fPlasticityIndex > 0.07F And fPlasticityIndex >= fLimitOfLean Then
                             strAbb = "CL"
                             ' 1 - fPass200 is the coarse fraction. Under 0.15 gives the plain
-                            ' name, 0.15 to 0.29 adds "with sand" or "with gravel", and 0.3 and up
+                            ' name, 0.15 to under 0.3 adds "with sand" or "with gravel", and 0.3 and up
                             ' makes the name "sandy" or "gravelly".
                             If 1 - fPass200 < 0.3 Then
                                 If 1 - fPass200 < 0.15 Then
                                     Classify_USCS_ASTM = "Lean clay"
-                                ElseIf 1 - fPass200 >= 0.15 And 1 - fPass200 <= 0.29 Then
+                                ElseIf 1 - fPass200 >= 0.15 And 1 - fPass200 < 0.3 Then
                                     ' Equal sand and gravel fractions name the soil "with sand".
                                     If fP4_Sand >= fP4_Gravel Then
                                         Classify_USCS_ASTM = "Lean clay with sand"
@@ -493,7 +497,7 @@ Namespace SVSFEModels.Materials
                             If 1 - fPass200 < 0.3 Then
                                 If 1 - fPass200 < 0.15 Then
                                     Classify_USCS_ASTM = "Silty clay"
-                                ElseIf 1 - fPass200 >= 0.15 And 1 - fPass200 <= 0.29 Then
+                                ElseIf 1 - fPass200 >= 0.15 And 1 - fPass200 < 0.3 Then
                                     If fP4_Sand >= fP4_Gravel Then
                                         Classify_USCS_ASTM = "Silty clay with sand"
                                     Else
@@ -521,7 +525,7 @@ Namespace SVSFEModels.Materials
                             If 1 - fPass200 < 0.3 Then
                                 If 1 - fPass200 < 0.15 Then
                                     Classify_USCS_ASTM = "Silt"
-                                ElseIf 1 - fPass200 >= 0.15 And 1 - fPass200 <= 0.29 Then
+                                ElseIf 1 - fPass200 >= 0.15 And 1 - fPass200 < 0.3 Then
                                     If fP4_Sand >= fP4_Gravel Then
                                         Classify_USCS_ASTM = "Silt with sand"
                                     Else
@@ -554,7 +558,7 @@ Namespace SVSFEModels.Materials
                             If 1 - fPass200 < 0.3 Then
                                 If 1 - fPass200 < 0.15 Then
                                     Classify_USCS_ASTM = "Fat clay"
-                                ElseIf 1 - fPass200 >= 0.15 And 1 - fPass200 <= 0.29 Then
+                                ElseIf 1 - fPass200 >= 0.15 And 1 - fPass200 < 0.3 Then
                                     If fP4_Sand >= fP4_Gravel Then
                                         Classify_USCS_ASTM = "Fat clay with sand"
                                     Else
@@ -579,7 +583,7 @@ Namespace SVSFEModels.Materials
                             If 1 - fPass200 < 0.3 Then
                                 If 1 - fPass200 < 0.15 Then
                                     Classify_USCS_ASTM = "Elastic silt"
-                                ElseIf 1 - fPass200 >= 0.15 And 1 - fPass200 <= 0.29 Then
+                                ElseIf 1 - fPass200 >= 0.15 And 1 - fPass200 < 0.3 Then
                                     If fP4_Sand >= fP4_Gravel Then
                                         Classify_USCS_ASTM = "Elastic silt with sand"
                                     Else
