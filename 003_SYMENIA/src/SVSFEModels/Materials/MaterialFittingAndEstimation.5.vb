@@ -245,7 +245,7 @@ Namespace SVSFEModels.Materials
 
                     'Warn when the first SWCC data point differs too much from the entered saturated VWC,
                     'since a poor fit may occur
-                    If aSoil.SeepSoilFX.Source = SWCCEstimation.SWCC_ESTIMATION.EXPERIMENTAL Then
+                    If aSoil.SeepSoilBC.Source = SWCCEstimation.SWCC_ESTIMATION.EXPERIMENTAL Then
                         sat_Highest_Wr = SYMENIA.SYMENIAUtilities.Miscelllaneous.GetMaxValueFromListD(aSoil.SoilData.VoledWater_Content)
                         If List_Y IsNot Nothing Then
                             ' The warning does not stop the fit. For example, satVWC 0.40 against
@@ -505,7 +505,7 @@ Namespace SVSFEModels.Materials
                     ' are their lengths. The ratio is therefore the cosine between the two
                     ' vectors.
                     If (trip = 0 Or db(0) = 0) Then
-                        dblAbsoluteError = dscld / ErrorMax
+                        dblAbsoluteError = 0
                     Else
                         dblAbsoluteError = dscld / (trip * db(0))
                     End If
@@ -640,7 +640,7 @@ Namespace SVSFEModels.Materials
                 Put_Burdine(False, 0, 0, 0, 0, False, 0, 0, 0, aSoil)
                 Dim List_X As New List(Of Double)
                 Dim List_Y As New List(Of Double)
-                nPointsRet = SWCCEstimation.Digi_SWCC_ESTIMATION(aSoil, aSoil.SeepSoilGF.Source, List_X, List_Y, "SATURATION")
+                nPointsRet = SWCCEstimation.Digi_SWCC_ESTIMATION(aSoil, aSoil.SeepSoilB.Source, List_X, List_Y, "SATURATION")
                 ' With fewer than 3 points, the cleared results are left in place and False is
                 ' returned.
                 If nPointsRet >= 3 Then
