@@ -306,7 +306,7 @@ Namespace SVSFEModels.Materials
                 End If
                 Bubble_Sort_Descending_ForDoubleList(sPtTmp.Count, sPtTmp, wc)
 
-                If aSoil.SeepSoilFX.Source = SWCCEstimation.SWCC_ESTIMATION.EXPERIMENTAL Then
+                If aSoil.SeepSoilGF.Source = SWCCEstimation.SWCC_ESTIMATION.EXPERIMENTAL Then
                     Dim max_water_content_data As Double = GetMaxValueFromListD(aSoil.SoilData.VoledWater_Content)
                     If wc IsNot Nothing AndAlso wc.Count > 0 AndAlso Math.Abs(aSoil.SoilSettings_General.satVWC - max_water_content_data) / max_water_content_data > minErrorPercent Then
                         ErrorMsg.Add(GlobalSettings.Language.Translate("TR_PoorFitOfSWCCDataMayOccurBecauseTheDifferenceBetweenThefirstSWCCDataPointAndTheEnteredSaturatedVWCValueIsgreaterThan{param1}Percent", (minErrorPercent * 100.0).ToString, Nothing, Nothing, Nothing, Nothing))
@@ -457,9 +457,9 @@ Namespace SVSFEModels.Materials
                     A(3, 1) = 0
                     A(3, 2) = 0
                     If res4 <> 0 Then
-                        A(3, 3) = Math.Abs(p3 / (2 * res4))
+                        A(3, 3) = Math.Abs(p4 / (2 * res4))
                     Else
-                        A(3, 3) = Math.Abs(p3 / 0.00000000000000000002)
+                        A(3, 3) = Math.Abs(p4 / 0.00000000000000000002)
                     End If
 
                     ' Stops when the summed absolute gradient drops to f, when the squared error
@@ -641,9 +641,9 @@ Namespace SVSFEModels.Materials
                             A(3, 1) = 0
                             A(3, 2) = 0
                             If res4 <> 0 Then
-                                A(3, 3) = Math.Abs(p3 / (2 * res4))
+                                A(3, 3) = Math.Abs(p4 / (2 * res4))
                             Else
-                                A(3, 3) = Math.Abs(p3 / 0.00000000000000000002)
+                                A(3, 3) = Math.Abs(p4 / 0.00000000000000000002)
                             End If
                         Else
                             A(0, 0) = A(0, 0) + (b(0) * b(0) / tmpc)
