@@ -358,6 +358,7 @@ Namespace SVSFEModels.Materials
                     nf = aSoil.SeepSoilFX.nf
                     mf = aSoil.SeepSoilFX.mf
                     aDefault_HP = aSoil.SeepSoilFX.hr
+                    nDataPoints = 0
 
                     'find the fitting parameters
                     nFitPoints = SYMENIAGraphRoutines.GRAPH_PROPERTIES.CurveFit_Points
@@ -506,6 +507,7 @@ Namespace SVSFEModels.Materials
                     nf = aSoil.SeepSoilFX.nf
                     mf = aSoil.SeepSoilFX.mf
                     Dim aDefault_HP As Double = aSoil.SeepSoilFX.hr
+                    nDataPoints = 0
 
                     'find the fitting parameters
                     nFitPoints = SYMENIAGraphRoutines.GRAPH_PROPERTIES.CurveFit_Points
@@ -725,11 +727,11 @@ Namespace SVSFEModels.Materials
                 Else
 
                     ' In this branch, the residual stored afterwards is aInitial_Residual_VWC as
-                    ' read at entry, not am.
+                    ' read at entry, or the 0.01 starting value when none was stored.
                     Curve_Fit(unitType, aSoil, nCurveType, nSWCCDataPoints, aSWCCDataPoints, aGWCDataPoints, satGWC, amaxv, nmax, Sigma, am, 0, SVFlux.SWCC.SWCC_METHOD.vanGenuchten, ad, 150, mref, sngError, mseopt, Yhatmean, nFitPoints, False, Nothing, Nothing)
 
                     'put all values into the data structure
-                    Put_vanGenuchten(True, amaxv, nmax, Sigma, aInitial_Residual_VWC, Yhatmean, True, mref, sngError, mseopt, aSoil)
+                    Put_vanGenuchten(True, amaxv, nmax, Sigma, If(aInitial_Residual_VWC = Double.MinValue, 0.01, aInitial_Residual_VWC), Yhatmean, True, mref, sngError, mseopt, aSoil)
                 End If
                 'update R^2 values
                 UpdateRSquaredSWCCVG(aSoil)
