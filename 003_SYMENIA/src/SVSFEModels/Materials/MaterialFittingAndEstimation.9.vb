@@ -682,8 +682,12 @@ Partial Public Class MaterialFittingAndEstimation
                 Return False
             End If
 
-            soil_data_suction.AddRange(oneSoil.SoilData.VoledUserSuction)
-            soil_data_water_content.AddRange(oneSoil.SoilData.VoledWater_Content)
+            If oneSoil.SoilData.VoledUserSuction IsNot Nothing Then
+                soil_data_suction.AddRange(oneSoil.SoilData.VoledUserSuction)
+            End If
+            If oneSoil.SoilData.VoledWater_Content IsNot Nothing Then
+                soil_data_water_content.AddRange(oneSoil.SoilData.VoledWater_Content)
+            End If
             ' When there are no laboratory points, a message is added to the shared error list and
             ' the method returns False.
             If soil_data_suction.Count = 0 Then
@@ -742,16 +746,16 @@ Partial Public Class MaterialFittingAndEstimation
                 Por = Por + Por_Step
 
                 Por_Step = Por_Step_Old
-                If Por > Por_A And Por_good = True Then
+                If Por > Por_H And Por_good = True Then
                     Por = Por_Old
                     Exit Do
                 End If
                 ' Leaving the interval clamps the porosity to the bound and sets Por_good, which
                 ' forces the step below to reverse and halve. This keeps every trial within the
                 ' interval and makes the loop finish.
-                If Por > Por_A Then
+                If Por > Por_H Then
                     Por_good = True
-                    Por = Por_A
+                    Por = Por_H
                 ElseIf Por < Por_L And Por_good = True Then
                     Por = Por_Old
                     Exit Do
@@ -767,7 +771,7 @@ Partial Public Class MaterialFittingAndEstimation
                     Exit Do
                 End If
                 'if the error gets worse, change direction
-                If (Error_Squared_minimum >= Error_Squared) Or Por_good = True Then
+                If (Error_Squared_minimum < Error_Squared) Or Por_good = True Then
                     'change the signs in deltaP & deltaP0
                     Por_Step_Old = -Por_Step * 0.5
                     Por_Step = -Por_Step * 0.5
