@@ -399,11 +399,11 @@ Partial Public Class MaterialFittingAndEstimation
 
 
                 '4.6   Calculate curvature coefficients
-                If ((s6 > 0) AndAlso (s7 > 0) AndAlso (s8 > 0)) Then
+                If ((s2 > 0) AndAlso (s6 > 0) AndAlso (s8 > 0)) Then
                     s28 = GrainsizeDistribution.Coef_Curvature(s2, s6, s8)
                     s29 = GrainsizeDistribution.Coef_Uniform(s2, s8)
                     ' The sorting index is sqrt(D75/D25). For example, 0.9 and 0.1 give 3.
-                    s30 = Math.Sqrt(s9 / s5)
+                    If (s5 > 0) Then s30 = Math.Sqrt(s9 / s5)
                 End If
 
                 aGrainsize.Modes = s20
