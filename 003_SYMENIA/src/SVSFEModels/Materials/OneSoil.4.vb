@@ -217,7 +217,7 @@ Partial Public Class OneSoil
             ' The order of these checks matters. The boundary-condition form must be tested before
             ' the plain single-stage 3D form, which would also match.
             If totalGPstages = 1 AndAlso svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION AndAlso bcCount > 0 Then
-                Return CStr(RegList.Count) & " Regions, " & CStr(LayerList.Count) & " Layers, " & theDiscontinuity & CStr(bcCount) & " Boundary Conditions" & theDiscontinuity
+                Return CStr(RegList.Count) & " Regions, " & CStr(LayerList.Count) & " Layers, " & CStr(bcCount) & " Boundary Conditions" & theDiscontinuity
             End If
 
             If totalGPstages = 1 AndAlso svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
@@ -236,7 +236,7 @@ Partial Public Class OneSoil
 
             ' The remaining checks cover 2D models.
             If totalGPstages = 1 AndAlso bcCount > 0 Then
-                Return CStr(RegList.Count) & " Regions,  " & theDiscontinuity & CStr(bcCount) & " Boundary Conditions" & theDiscontinuity
+                Return CStr(RegList.Count) & " Regions, " & CStr(bcCount) & " Boundary Conditions" & theDiscontinuity
             End If
 
             If totalGPstages = 1 Then
