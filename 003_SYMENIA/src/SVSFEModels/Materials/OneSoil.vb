@@ -445,6 +445,8 @@ Namespace SVSFEModels.Materials
             Me._soilSettings_SD_NEG = Nothing
             Me._soilSettings_SD_NEV = Nothing
             Me._soilSettings_SD_SC = Nothing
+            Me._soilSettings_SD_CAM = Nothing
+            Me._soilSettings_SD_HB = Nothing
             Me._soilSettings_SD_FD = Nothing
 
             Validate_soilSettings_SD()
