@@ -52,7 +52,7 @@ Namespace SVSFEModels.Materials
             Get
                 ' Written back as text, so files saved now keep the same element shape that older
                 ' files used.
-                Return _VoidRatio.ToString()
+                Return _VoidRatio.ToString(Globalization.CultureInfo.InvariantCulture)
             End Get
             Set(value As String)
                 ' In VB a Nothing string compares equal to "", so both empty and null text give
@@ -60,9 +60,11 @@ Namespace SVSFEModels.Materials
                 If value = "" Then
                     _VoidRatio = DefaultVoidRatio
                 Else
-                    ' CDbl throws InvalidCastException on text that is not a number, so such an
-                    ' element stops deserialization instead of falling back to the default.
-                    _VoidRatio = CDbl(value)
+                    ' Invariant text is read as such. Other text goes to CDbl, which reads files
+                    ' written with a comma decimal separator and throws InvalidCastException on
+                    ' text that is not a number, so such an element stops deserialization instead
+                    ' of falling back to the default.
+                    If Not Double.TryParse(value, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, _VoidRatio) Then _VoidRatio = CDbl(value)
                 End If
                 ' Parsed text still goes through the range check, so "-3" ends up as 1.0.
                 If Me.IsVoidRatioValid() = False Then
@@ -93,13 +95,13 @@ Namespace SVSFEModels.Materials
         <XmlElement("SpecificGravity")>
         Public Property SpecificGravityFromSVM As String
             Get
-                Return _SpecificGravity.ToString()
+                Return _SpecificGravity.ToString(Globalization.CultureInfo.InvariantCulture)
             End Get
             Set(value As String)
                 If value = "" Then
                     _SpecificGravity = DefaultSpecificGravity
                 Else
-                    _SpecificGravity = CDbl(value)
+                    If Not Double.TryParse(value, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, _SpecificGravity) Then _SpecificGravity = CDbl(value)
                 End If
                 If Me.IsSpecificGravityValid() = False Then
                     _SpecificGravity = DefaultSpecificGravity
@@ -130,13 +132,13 @@ Namespace SVSFEModels.Materials
         <XmlElement("satVWC")>
         Public Property satVWCFromSVM As String
             Get
-                Return _satVWC.ToString()
+                Return _satVWC.ToString(Globalization.CultureInfo.InvariantCulture)
             End Get
             Set(value As String)
                 If value = "" Then
                     _satVWC = DefaultsatVWC
                 Else
-                    _satVWC = CDbl(value)
+                    If Not Double.TryParse(value, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, _satVWC) Then _satVWC = CDbl(value)
                 End If
                 If Me.IssatVWCValid() = False Then
                     _satVWC = DefaultsatVWC
