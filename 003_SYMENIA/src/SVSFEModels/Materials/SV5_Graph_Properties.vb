@@ -81,6 +81,7 @@ Public Class SV5_Graph_Properties
         fMax = Concentration_Max
         nLog = Concentration_Log
         nPts = Digitized_Points
+        Return True
     End Function
 
     Shared Function Get_NormalMinMax(ByVal unitType As GeneralDEF.UNIT_TYPE, ByRef fMin As Double,
