@@ -512,11 +512,11 @@ Public Class SOIL_AIRFLOW
     End Sub
 
     ''' <summary>
-    ''' The conductivity properties are visited before this object, through the backing field rather
-    ''' than the AirPermProperties getter.
+    ''' The conductivity properties are visited before this object, through the AirPermProperties
+    ''' getter, which recreates them when missing.
     ''' </summary>
     Public Sub Accept(visitor As Visitor) Implements AcceptsVisitors.Accept
-        _airConductivityProperties.Accept(visitor)
+        AirPermProperties.Accept(visitor)
         visitor.Visit(Me)
     End Sub
 #End Region
