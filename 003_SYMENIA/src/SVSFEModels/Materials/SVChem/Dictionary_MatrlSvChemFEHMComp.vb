@@ -26,14 +26,14 @@ Namespace SVSFEModels.Materials.SVChem
             End Function
 
             ''' <summary>
-            ''' A null component hashes to 0. Otherwise the hash comes only from CompName.
+            ''' A null component hashes to 0. Otherwise the hash comes only from CompID.
             ''' </summary>
             Public Overloads Function GetHashCode(ByVal product As SOIL_SVCHEM_FEHMCOMP) As Integer Implements IEqualityComparer(Of SOIL_SVCHEM_FEHMCOMP).GetHashCode
                 'Check whether the object is null
                 If product Is Nothing Then Return 0
 
-                'Get hash code for the other field if it is not null.
-                Dim hashCode As Integer = If(product.CompName Is Nothing, 0, product.CompName.GetHashCode())
+                'Get hash code for the ID field used by Equals.
+                Dim hashCode As Integer = product.CompID.GetHashCode()
 
                 'Calculate the hash code for the product
                 Return hashCode
@@ -133,7 +133,7 @@ Namespace SVSFEModels.Materials.SVChem
             End Set
         End Property
         Public Function IsSorpA1lValid() As Boolean
-            If _SorpA1l = Double.NaN Then Return False
+            If Double.IsNaN(_SorpA1l) Then Return False
             Return True
         End Function
 
@@ -152,7 +152,7 @@ Namespace SVSFEModels.Materials.SVChem
             End Set
         End Property
         Public Function IsSorpA2lValid() As Boolean
-            If _SorpA2l = Double.NaN Then Return False
+            If Double.IsNaN(_SorpA2l) Then Return False
             Return True
         End Function
 
@@ -171,7 +171,7 @@ Namespace SVSFEModels.Materials.SVChem
             End Set
         End Property
         Public Function IsSorpBlValid() As Boolean
-            If _SorpBl = Double.NaN Then Return False
+            If Double.IsNaN(_SorpBl) Then Return False
             Return True
         End Function
 
@@ -207,7 +207,7 @@ Namespace SVSFEModels.Materials.SVChem
             End Set
         End Property
         Public Function IsMSInitialConcentrationValid() As Boolean
-            If _MSInitialConcentration = Double.NaN Then Return False
+            If Double.IsNaN(_MSInitialConcentration) Then Return False
             ' This check, unlike the sorption and Henry checks, treats the -1 left by a negative
             ' setter call as invalid.
             If _MSInitialConcentration < 0 Then Return False
@@ -232,7 +232,7 @@ Namespace SVSFEModels.Materials.SVChem
             End Set
         End Property
         Public Function IsCdenMolecularWeightValid() As Boolean
-            If _CdenMolecularWeight = Double.NaN Then Return False
+            If Double.IsNaN(_CdenMolecularWeight) Then Return False
             ' A negative input stored as -1 is reported as invalid here.
             If _CdenMolecularWeight < 0 Then Return False
             Return True
@@ -282,7 +282,7 @@ Namespace SVSFEModels.Materials.SVChem
             End Set
         End Property
         Public Function IsHenryHoffAhValid() As Boolean
-            If _HenryHoffAh = Double.NaN Then Return False
+            If Double.IsNaN(_HenryHoffAh) Then Return False
             Return True
         End Function
 
@@ -301,7 +301,7 @@ Namespace SVSFEModels.Materials.SVChem
             End Set
         End Property
         Public Function IsHenryHoffDhhValid() As Boolean
-            If _HenryHoffDhh = Double.NaN Then Return False
+            If Double.IsNaN(_HenryHoffDhh) Then Return False
             Return True
         End Function
 
@@ -320,7 +320,7 @@ Namespace SVSFEModels.Materials.SVChem
             End Set
         End Property
         Public Function IsHenryMultiAh1Valid() As Boolean
-            If _HenryMultiAh1 = Double.NaN Then Return False
+            If Double.IsNaN(_HenryMultiAh1) Then Return False
             Return True
         End Function
 
@@ -339,7 +339,7 @@ Namespace SVSFEModels.Materials.SVChem
             End Set
         End Property
         Public Function IsHenryMultiAh2Valid() As Boolean
-            If _HenryMultiAh2 = Double.NaN Then Return False
+            If Double.IsNaN(_HenryMultiAh2) Then Return False
             Return True
         End Function
 
@@ -358,7 +358,7 @@ Namespace SVSFEModels.Materials.SVChem
             End Set
         End Property
         Public Function IsHenryMultiAh3Valid() As Boolean
-            If _HenryMultiAh3 = Double.NaN Then Return False
+            If Double.IsNaN(_HenryMultiAh3) Then Return False
             Return True
         End Function
 
@@ -377,7 +377,7 @@ Namespace SVSFEModels.Materials.SVChem
             End Set
         End Property
         Public Function IsHenryMultiAh4Valid() As Boolean
-            If _HenryMultiAh4 = Double.NaN Then Return False
+            If Double.IsNaN(_HenryMultiAh4) Then Return False
             Return True
         End Function
 
@@ -396,7 +396,7 @@ Namespace SVSFEModels.Materials.SVChem
             End Set
         End Property
         Public Function IsHenryMultiAh5Valid() As Boolean
-            If _HenryMultiAh5 = Double.NaN Then Return False
+            If Double.IsNaN(_HenryMultiAh5) Then Return False
             Return True
         End Function
 
@@ -415,7 +415,7 @@ Namespace SVSFEModels.Materials.SVChem
             End Set
         End Property
         Public Function IsHenryWvpHhValid() As Boolean
-            If _HenryWvpHh = Double.NaN Then Return False
+            If Double.IsNaN(_HenryWvpHh) Then Return False
             Return True
         End Function
 
@@ -434,7 +434,7 @@ Namespace SVSFEModels.Materials.SVChem
             End Set
         End Property
         Public Function IsHenryWvpAhValid() As Boolean
-            If _HenryWvpAh = Double.NaN Then Return False
+            If Double.IsNaN(_HenryWvpAh) Then Return False
             Return True
         End Function
 
@@ -531,7 +531,7 @@ Namespace SVSFEModels.Materials.SVChem
             End Set
         End Property
         Public Function IsCplxHeqValid() As Boolean
-            If _CplxHeq = Double.NaN Then Return False
+            If Double.IsNaN(_CplxHeq) Then Return False
             If _CplxHeq < 0 Then Return False
             Return True
         End Function
