@@ -448,7 +448,7 @@ Namespace SVSFEModels.Materials.SVChem
                     If product Is Nothing Then
                         Return 0
                     Else
-                        Return If(product.CompName Is Nothing, 0, product.CompName.GetHashCode())
+                        Return product.CompID.GetHashCode()
                     End If
                 End Function
             End Class
@@ -471,7 +471,7 @@ Namespace SVSFEModels.Materials.SVChem
                     If product Is Nothing Then
                         Return 0
                     Else
-                        Return If(product.CompName Is Nothing, 0, product.CompName.GetHashCode())
+                        Return product.CompID.GetHashCode()
                     End If
                 End Function
             End Class
