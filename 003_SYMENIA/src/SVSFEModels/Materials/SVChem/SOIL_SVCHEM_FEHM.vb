@@ -10,9 +10,8 @@ Public Class SOIL_SVCHEM_FEHM
     Implements AcceptsVisitors
 
     ''' <summary>
-    ''' Key comparer for FehmTrxnComp_Dict. Equals compares CompID only, but GetHashCode hashes
-    ''' CompName, so a key is found only when CompID matches and CompName hashes alike. Don't change
-    ''' CompName while a component is a key.
+    ''' Key comparer for FehmTrxnComp_Dict. Equals and GetHashCode both use CompID only, so a key
+    ''' is found whenever CompID matches. Don't change CompID while a component is a key.
     ''' </summary>
     <Serializable>
     Public Class ComponentComponentComparer
@@ -40,14 +39,14 @@ Public Class SOIL_SVCHEM_FEHM
         End Function
 
         ''' <summary>
-        ''' A null component and a component with a null CompName both hash to 0.
+        ''' A null component hashes to 0.
         ''' </summary>
         Public Overloads Function GetHashCode(product As SOIL_SVCHEM_FEHMCOMP) As Integer Implements IEqualityComparer(Of SOIL_SVCHEM_FEHMCOMP).GetHashCode
             'Check whether the object is null 
             If product Is Nothing Then Return 0
 
-            'Get hash code for the product name field if it is not null. 
-            Dim hashProductName As Integer = If(product.CompName Is Nothing, 0, product.CompName.GetHashCode())
+            'Get hash code for the ID field, the same field that Equals compares. 
+            Dim hashProductName As Integer = product.CompID.GetHashCode()
 
             Return hashProductName
 
