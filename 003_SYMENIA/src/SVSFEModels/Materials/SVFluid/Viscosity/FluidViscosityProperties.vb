@@ -186,13 +186,14 @@ Namespace SVSFEModels.Materials.SVFluid.Viscosity
             End If
 
             Dim spliter() As String = delimitedList.ToArray
+            Dim backupData As New List(Of TimeSerialData)(FluidViscosityData)
 
             Try
                 reader = New StreamReader(fileFullName)
                 Dim i As Integer = 0
                 Dim addData As Boolean = False
-                ' The clear happens before any line is parsed. A file that fails partway leaves
-                ' only the rows read before the failure.
+                ' The clear happens before any line is parsed. A file that fails partway restores
+                ' the rows held before the read.
                 If Not isAppended Then
                     Call ClearFulidViscosityData()
                 End If
@@ -202,6 +203,7 @@ Namespace SVSFEModels.Materials.SVFluid.Viscosity
 
                     ' RemoveEmptyEntries lets several delimiters in a row act as one.
                     lineArray = line.Split(spliter, StringSplitOptions.RemoveEmptyEntries)
+                    If lineArray.Length = 0 Then Continue Do
                     ' On the first line, a non-numeric last token marks the line as a header to
                     ' skip. On any later line, a non-numeric token throws.
                     For j = 0 To lineArray.Length - 1
@@ -226,13 +228,15 @@ Namespace SVSFEModels.Materials.SVFluid.Viscosity
             Catch ex As Exception
                 ' Every failure, including a duplicate temperature, is reported with this one
                 ' message and the file name. The original exception is not kept.
+                FluidViscosityData.Clear()
+                FluidViscosityData.AddRange(backupData)
                 Throw New Exception(GlobalSettings.Language.Translate("FailedToReadDataFromFile") & ": " & fileFullName)
             Finally
                 If Not reader Is Nothing Then
                     reader.Close()
                 End If
             End Try
-
+            Return True
         End Function
 
 
@@ -247,7 +251,7 @@ Namespace SVSFEModels.Materials.SVFluid.Viscosity
                 ' line.
                 writer.WriteLine("temperature(" & tUnits & ") viscosity(" & vUnits & ")")
                 For Each tsDataItem As TimeSerialData In FluidViscosityData
-                    writer.WriteLine(tsDataItem.KeyValue & ", " & tsDataItem.VarValue)
+                    writer.WriteLine(tsDataItem.KeyValue & If(Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator = ",", vbTab, ", ") & tsDataItem.VarValue)
                 Next
 
             Catch ex As Exception
