@@ -61,6 +61,7 @@ Namespace SVSFEModels.Materials.SVFluid.Viscosity
                 Dim viscosity As Single = CalcViscosityWithTemperature(svDataSource, temperature)
                 yList.Add(viscosity)
             Next
+            Return True
         End Function
 
         Public Function CalcViscosityWithTemperature(svDataSource As SYMENIAFrontEndModelSource, temperature As Single) As Single
