@@ -113,6 +113,7 @@ Namespace SVSFEModels.Materials.SVFluid.Viscosity
                 Dim viscosity As Single = CalcViscosityWithTempeature(svDataSource, temperature)
                 yList.Add(viscosity)
             Next
+            Return True
         End Function
 
         ''' <summary>
