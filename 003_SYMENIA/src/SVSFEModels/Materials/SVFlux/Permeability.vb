@@ -1443,10 +1443,10 @@ Namespace SVSFEModels.Materials.SVFlux
             Public aga As Double = Double.MinValue
             Public nga As Double = Double.MinValue
             Public Function IsagaValid() As Boolean
-                Return Not Double.IsNaN(aga) AndAlso aga >= Double.MinValue
+                Return Not Double.IsNaN(aga) AndAlso aga > Double.MinValue
             End Function
             Public Function IsngaValid() As Boolean
-                Return Not Double.IsNaN(nga) AndAlso nga >= Double.MinValue
+                Return Not Double.IsNaN(nga) AndAlso nga > Double.MinValue
             End Function
 
             Public Write_Option As WRITEOPTION = WRITEOPTION.DATA
@@ -1591,7 +1591,7 @@ Namespace SVSFEModels.Materials.SVFlux
 
 
             Public Function IsSlopeValid() As Boolean
-                Return Not Double.IsNaN(slope) AndAlso slope >= Double.MinValue
+                Return Not Double.IsNaN(slope) AndAlso slope > Double.MinValue
             End Function
 
             Public Write_Option As WRITEOPTION = WRITEOPTION.DATA
