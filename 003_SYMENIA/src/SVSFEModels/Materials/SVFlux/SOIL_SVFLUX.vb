@@ -262,8 +262,8 @@ Namespace SVSFEModels.Materials.SVFlux
             End Get
             Set(ByVal Value As String)
                 If Value <> "" Then
-                    If CDbl(Value) > 0.0 Then
-                        _saturated_VWC = CDbl(Value)
+                    If ParseStoredDouble(Value) > 0.0 Then
+                        _saturated_VWC = ParseStoredDouble(Value)
                         _SVMContainssaturated_VWC = True
                     End If
 
@@ -286,6 +286,13 @@ Namespace SVSFEModels.Materials.SVFlux
         Public Sub New()
 
         End Sub
+        Friend Shared Function ParseStoredDouble(text As String) As Double
+            Dim result As Double
+            If Double.TryParse(text, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, result) Then
+                Return result
+            End If
+            Return CDbl(text)
+        End Function
         Public Property IntrinsicPerm As Double?
             Get
                 Return _intrinsicPerm
@@ -504,17 +511,17 @@ Namespace SVSFEModels.Materials.SVFlux
         Public Property ksatUserFromSVM() As String
             Get
                 If _ksatUser <= 0.0 Then
-                    Return INVALID_KEY.ToString
+                    Return INVALID_KEY.ToString(Globalization.CultureInfo.InvariantCulture)
                 End If
-                Return _ksatUser.ToString
+                Return _ksatUser.ToString(Globalization.CultureInfo.InvariantCulture)
             End Get
             Set(ByVal Value As String)
-                ' OrElse keeps the empty string away from CDbl. Zero, negatives and empty text all
+                ' OrElse keeps the empty string away from the parse. Zero, negatives and empty text all
                 ' store -1. For example, "0" stores -1 and "2.5E-5" stores 2.5E-5.
-                If Value = "" OrElse CDbl(Value) <= 0.0 Then
+                If Value = "" OrElse ParseStoredDouble(Value) <= 0.0 Then
                     _ksatUser = INVALID_KEY
                 Else
-                    _ksatUser = CDbl(Value)
+                    _ksatUser = ParseStoredDouble(Value)
                 End If
 
             End Set
