@@ -1263,8 +1263,8 @@ Namespace SVSFEModels.Materials.SVFlux
                     wx(j) = x2
                     wz(j) = z1 / cc
                     j = j + 1
-                    w2 = x_values(i)
-                    w3 = y_values(i)
+                    w2 = x_values(i + 1)
+                    w3 = y_values(i + 1)
                 End If
             Next i
 
@@ -1482,7 +1482,7 @@ Namespace SVSFEModels.Materials.SVFlux
                     pd = volumeMassProps.Item("drydensity")
                     Gs = volumeMassProps.Item("specificgravity")
 
-                    If oneSoil.SeepSWCCEstimationAP IsNot Nothing Then
+                    If oneSoil.SeepSWCCEstimationAP IsNot Nothing AndAlso oneSoil.SeepSWCCEstimationAP.Arya_Alpha.HasValue Then
                         nPoints = Digi_SWCCAryaGS(oneSoil, oneSoil.SeepSWCCEstimationAP.Arya_Alpha.Value, voidratio_in, pd, Gs, Dsaturation, x_values, y_values)
                     End If
 
@@ -1623,6 +1623,7 @@ Namespace SVSFEModels.Materials.SVFlux
                     ' GravWater_Content is rebuilt from y when the data are VWC, and
                     ' VoledUserSaturation is rebuilt from GravWater_Content.
                     nPoints = Get_SWCC_Experimental(oneSoil, x_values, y_values)
+                    If oneSoil.SoilData Is Nothing Then Exit Function
                     'determine the oneSoil.SoilData.GWC
                     If oneSoil.SeepSWCCEstimationGeneral.WaterContent_Type = WATER_CONTENT_TYPE.VWC Then
                         oneSoil.SoilData.GravWater_Content.Clear()
