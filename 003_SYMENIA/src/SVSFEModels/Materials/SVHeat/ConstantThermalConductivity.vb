@@ -188,7 +188,7 @@ Namespace SVSFEModels.Materials.SVHeat
         End Function
 
         Public Function Validate(ByVal materialName As String) As Boolean
-            Dim valid As Boolean = False
+            Dim valid As Boolean = True
             'At least unfrozen thermal conductivity must be defined
             If (Not Me.UnfrozenLamba.HasValue OrElse Me.UnfrozenLamba < 0) Then
                 ' Each failure is logged to the error report first and then thrown, so callers get
