@@ -109,11 +109,12 @@ Namespace SVSFEModels.Materials.SVHeat
         Public Function ClearConductivityData() As Boolean
             ' Only the active series is cleared.
             ConductivityData.Clear()
+            Return True
         End Function
 
         Public Function ReadData(ByVal fullFilename As String, ByVal isAppended As Boolean) As Boolean
             ' Rows are read into whichever series is active.
-            SYMENIAUtilities.TimeSerialDataUtils.ReadData(fullFilename, Me.ConductivityData, False)
+            SYMENIAUtilities.TimeSerialDataUtils.ReadData(fullFilename, Me.ConductivityData, isAppended)
             Return True
         End Function
 
@@ -147,15 +148,14 @@ Namespace SVSFEModels.Materials.SVHeat
 
         Public Sub ConvertUnit(ByVal oldUnit As GeneralDEF.UNIT_TYPE, ByVal oldTimeUnit As String, ByVal newUnit As GeneralDEF.UNIT_TYPE, ByVal newTimeUnit As String)
             If (oldUnit <> newUnit OrElse oldTimeUnit <> newTimeUnit) Then
-                ' Only the active series is converted, so the inactive series keeps the old units.
+                ' Both series are converted, so the inactive series also holds the new units.
                 ' The x column is converted only when it holds temperatures, because VWC has no
                 ' unit.
-                For Each item As SYMENIAUtilities.TimeSerialData In Me.ConductivityData
-                    If (Me.IsChangedWithTemperature) Then
-                        item.ConvertUnit(oldUnit, oldTimeUnit, newUnit, newTimeUnit, False, "temperature", True, "conductivity")
-                    Else
-                        item.ConvertUnit(oldUnit, oldTimeUnit, newUnit, newTimeUnit, False, Nothing, True, "conductivity")
-                    End If
+                For Each item As SYMENIAUtilities.TimeSerialData In Me.ConductivityDataWithTemperature
+                    item.ConvertUnit(oldUnit, oldTimeUnit, newUnit, newTimeUnit, False, "temperature", True, "conductivity")
+                Next
+                For Each item As SYMENIAUtilities.TimeSerialData In Me.ConductivityDataWithVWC
+                    item.ConvertUnit(oldUnit, oldTimeUnit, newUnit, newTimeUnit, False, Nothing, True, "conductivity")
                 Next
             End If
         End Sub
