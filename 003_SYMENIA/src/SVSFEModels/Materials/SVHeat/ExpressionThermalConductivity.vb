@@ -48,7 +48,7 @@ Namespace SVSFEModels.Materials.SVHeat
                     expr = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity", oldUnit, newUnit, oldTimeUnit, newTimeUnit, CType(expr, Single), "", "")
 
                 Else
-                    expr = "(" & expr & ")" & GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity", oldUnit, newUnit, oldTimeUnit, newTimeUnit, 1.0, "", "")
+                    expr = "(" & expr & ")*" & GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity", oldUnit, newUnit, oldTimeUnit, newTimeUnit, 1.0, "", "")
                 End If
             End If
         End Sub
