@@ -469,7 +469,7 @@ Namespace SVSFEModels.Materials.SVHeat
             uSat = PreviewUSat(thermalMaterial, temperature, satVWC)
 
             ' For T below 0 this value is positive.
-            mi = -2 * ParamA.Value ^ 2 * temperature / uSat ^ 2
+            mi = -2 * ParamA.Value ^ 2 * temperature * uSat ^ 2
 
             ' When the curve exceeds vwc, the capped content stays flat at vwc, so the slope is 0.
             If uSat <= vwc Then
@@ -489,7 +489,7 @@ Namespace SVSFEModels.Materials.SVHeat
             ' The conversion direction is chosen from the old unit type alone.
             Dim isImp As Boolean = oldUnit = GeneralDEF.UNIT_TYPE.IMPERIAL
 
-            If (oldUnit <> newUnit) OrElse (oldTimeUnit <> newTimeUnit) Then
+            If isImp <> (newUnit = GeneralDEF.UNIT_TYPE.IMPERIAL) Then
                 If ParamA.HasValue Then
                     ParamA = UNITS.ConvertUnits("m2i", isImp,
                                             CSng(ParamA.Value))
