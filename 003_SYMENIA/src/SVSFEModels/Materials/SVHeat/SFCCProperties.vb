@@ -132,11 +132,11 @@ Namespace SVSFEModels.Materials.SVHeat
             ElseIf curSFCCMethod = SFCC_METHOD.None Then
                 result = ConstantSFCC.Validate(materialName)
             ElseIf curSFCCMethod = SFCC_METHOD.TiceAndsonFit Then
-                result = ticeFitting.Validate(materialName)
+                result = TiceFittingSFCC.Validate(materialName)
             ElseIf curSFCCMethod = SFCC_METHOD.MultiLinearEstimation Then
                 result = MultiLineEstimatedSFCC.Validate(materialName)
             ElseIf SFCCMethod = SFCC_METHOD.ExponentialFunc Then
-                result = exponentialFunc.Validate(materialName)
+                result = ExponentialFuncSFCC.Validate(materialName)
             Else
                 result = True
             End If
@@ -152,11 +152,11 @@ Namespace SVSFEModels.Materials.SVHeat
             If curSFCCMethod = SFCC_METHOD.None Then
                 result = ConstantSFCC.CalculateUVWC()
             ElseIf curSFCCMethod = SFCC_METHOD.TiceAndsonFit Then
-                result = ticeFitting.CalculateUVWC(svDataSource, curMaterial, temperature, vwc, satVWC)
+                result = TiceFittingSFCC.CalculateUVWC(svDataSource, curMaterial, temperature, vwc, satVWC)
             ElseIf curSFCCMethod = SFCC_METHOD.MultiLinearEstimation Then
                 result = MultiLineEstimatedSFCC.CalculateUVWC(curMaterial, temperature, vwc, satVWC)
             ElseIf SFCCMethod = SFCC_METHOD.ExponentialFunc Then
-                result = exponentialFunc.CalculateUVWC(curMaterial, temperature, vwc, satVWC)
+                result = ExponentialFuncSFCC.CalculateUVWC(curMaterial, temperature, vwc, satVWC)
             ElseIf SFCCMethod = SFCC_METHOD.EstimatedBySWCC Then
                 ' Without a soil the SWCC curve cannot be evaluated, so the result is 0 instead of
                 ' an exception.
@@ -165,7 +165,7 @@ Namespace SVSFEModels.Materials.SVHeat
                 Else
                     ' The freezing depression from the Clapeyron equation is passed as m2f, which
                     ' turns temperature into suction.
-                    result = swccBasedSFCCAproach.CalculateUVWC(oneSoil, oneSoil.SoilSettings_SVFlux.swccMethod, temperature, Global.SYMENIA.SVSFEModels.SVHeat.theory.ClapeyronEquation.GetFreezingDepression(svDataSource))
+                    result = SWCCEestimatedSFCC.CalculateUVWC(oneSoil, oneSoil.SoilSettings_SVFlux.swccMethod, temperature, Global.SYMENIA.SVSFEModels.SVHeat.theory.ClapeyronEquation.GetFreezingDepression(svDataSource))
                 End If
             Else
                 result = 0
@@ -183,11 +183,11 @@ Namespace SVSFEModels.Materials.SVHeat
             If curSFCCMethod = SFCC_METHOD.None Then
                 result = ConstantSFCC.CalculateM2I()
             ElseIf curSFCCMethod = SFCC_METHOD.TiceAndsonFit Then
-                result = ticeFitting.CalculateM2I(svDataSource, curMaterial, temperature, vwc, satVWC)
+                result = TiceFittingSFCC.CalculateM2I(svDataSource, curMaterial, temperature, vwc, satVWC)
             ElseIf curSFCCMethod = SFCC_METHOD.MultiLinearEstimation Then
                 result = MultiLineEstimatedSFCC.PreviewM2I(curMaterial, temperature, vwc, satVWC)
             ElseIf SFCCMethod = SFCC_METHOD.ExponentialFunc Then
-                result = exponentialFunc.CalculateM2I(curMaterial, temperature, vwc, satVWC)
+                result = ExponentialFuncSFCC.CalculateM2I(curMaterial, temperature, vwc, satVWC)
             Else
                 result = SWCCEestimatedSFCC.CalculateM2I(curSoil, temperature, Global.SYMENIA.SVSFEModels.SVHeat.theory.ClapeyronEquation.GetFreezingDepression(svDataSource))
             End If
