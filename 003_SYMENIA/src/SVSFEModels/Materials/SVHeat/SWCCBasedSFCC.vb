@@ -56,9 +56,9 @@ Namespace SVSFEModels.Materials.SVHeat
             If temperature = 0 Then
                 temperature = 0.0000000001
             End If
-            ' The step carries the temperature's sign. For example, at -2 the step is -0.002 and
-            ' the samples are -2, -2.002, -2.004 and -2.006, moving further from zero.
-            Dim stepSize As Double = temperature / 1000
+            ' The step is always negative, so the samples move down, away from the freezing point.
+            ' For example, at -2 the step is -0.002 and the samples are -2, -2.002, -2.004 and -2.006.
+            Dim stepSize As Double = -Math.Abs(temperature) / 1000
             Dim method As SVFlux.SWCC.SWCC_METHOD = currentSoil.SoilSettings_SVFlux.swccMethod
             Dim uvwc0 As Double = CalculateUVWC(currentSoil, method, temperature, m2f)
             Dim uvwc1 As Double = CalculateUVWC(currentSoil, method, temperature + stepSize, m2f)
