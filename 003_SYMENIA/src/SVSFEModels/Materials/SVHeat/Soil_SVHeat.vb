@@ -569,6 +569,11 @@ Namespace SVSFEModels.Materials.SVHeat
                         _waterFlux(i) = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "velocity", oldUnit, newUnit, oldTimeUnit, newTimeUnit, WaterFlux(i).Value, "", "")
                     End If
                 Next
+                For i As Integer = 0 To GasFlux.Length - 1
+                    If GasFlux(i) IsNot Nothing Then
+                        _gasFlux(i) = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "velocity", oldUnit, newUnit, oldTimeUnit, newTimeUnit, GasFlux(i).Value, "", "")
+                    End If
+                Next
             End If
 
             ' The nested property sets are converted on every call that gets past the early
@@ -661,7 +666,7 @@ Namespace SVSFEModels.Materials.SVHeat
 
                 ' The roles swap here: each series is one temperature, and the x values, collected
                 ' in vTemps, are water contents from vwcFrom to vwcTo in graphNum steps.
-                Dim delta As Double = (vwcTo - vwcFrom) / (graphNum - 1)
+                Dim delta As Double = If(graphNum > 1, (vwcTo - vwcFrom) / (graphNum - 1), 0.0)
                 Dim dVWCValue As Double
                 Dim dVWCPer As Double = 0
 
@@ -753,7 +758,7 @@ Namespace SVSFEModels.Materials.SVHeat
                         ' serves both as the top of the x range and as the saturated VWC passed to
                         ' the calculation.
                         Dim newMaxVWC As Double = Math.Max(0.1, 1 - dCurrentDensity / blkDensityUsed / specificGravityUsed)
-                        Dim deltaVWC = (newMaxVWC - vwcFrom) / (graphNum - 1)
+                        Dim deltaVWC = If(graphNum > 1, (newMaxVWC - vwcFrom) / (graphNum - 1), 0.0)
                         Dim dVWCValue = vwcFrom + i * deltaVWC
                         vTemps.Add(dVWCValue)
 
