@@ -72,9 +72,9 @@ Public Class TiceAnderSonFitSFCC
 
         If ParamB Is Nothing Then
             ErrorReportFactory.addError(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "missing_Tice_Fitting_ParamB", "SVHEAT material",
-                                                GlobalSettings.Language.Translate("MissingTiceFittingParamAForMaterial{param1}", materialName, Nothing, Nothing, Nothing, Nothing),
+                                                GlobalSettings.Language.Translate("MissingTiceFittingParamBForMaterial{param1}", materialName, Nothing, Nothing, Nothing, Nothing),
                                                 GlobalSettings.Language.Translate("EditSFCCInSVHeatMaterialProperties", Nothing, Nothing, Nothing, Nothing, Nothing))
-            Throw New Exception(GlobalSettings.Language.Translate("MissingTiceFittingParamAForMaterial{param1}", materialName, Nothing, Nothing, Nothing, Nothing))
+            Throw New Exception(GlobalSettings.Language.Translate("MissingTiceFittingParamBForMaterial{param1}", materialName, Nothing, Nothing, Nothing, Nothing))
         End If
 
         Return True
