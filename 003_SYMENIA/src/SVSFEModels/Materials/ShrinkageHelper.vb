@@ -98,6 +98,7 @@ Public Class ShrinkageHelper
                     aSoil.Shrinkage.Shrinkage_Hyperbolic_Fit = New Shrinkage_Fit_Hyperbolic()
                 End If
                 aSoil.Shrinkage.Shrinkage_Hyperbolic_Fit.LoadFromDB(data1.Rows(0))
+                Return True
             End If
         Catch ex As Exception
         End Try
@@ -121,7 +122,7 @@ Public Class ShrinkageHelper
                 If propInfo.PropertyType.Equals(GetType(Guid)) Then
                     NameValuePairs.Add(propInfo.Name, Miscelllaneous.ConvertGUIDToSql(CType(propInfo.GetValue(aSoil.Shrinkage, Nothing), Guid), isSVCloud))
                 ElseIf propInfo.PropertyType.Equals(GetType(Double)) Then
-                    NameValuePairs.Add(propInfo.Name, Miscelllaneous.ConvertDoubleToString(CType(propInfo.GetValue(aSoil.Shrinkage, Nothing), Double)))
+                    NameValuePairs.Add(propInfo.Name, Miscelllaneous.ConvertDoubleToString(CType(propInfo.GetValue(aSoil.Shrinkage, Nothing), Double)).Replace("NaN", "Null"))
                 ElseIf propInfo.PropertyType.Equals(GetType(DateTime)) Then
                     Dim tst_dt As DateTime = CDate(propInfo.GetValue(aSoil.Shrinkage, Nothing))
                     formatedDateTime = tst_dt.ToString("yyyy-MM-dd")
@@ -145,7 +146,6 @@ Public Class ShrinkageHelper
             Next
             sSQLStatement = sSQLStatement & sFieldNamesList.Substring(0, sFieldNamesList.Length - 1) & ") " & "VALUES (" & sFieldValuesList.Substring(0, sFieldValuesList.Length - 1) & ");"
 
-            sSQLStatement = sSQLStatement.Replace("NaN", "Null")
 
             If sSQLStatement <> "" Then
                 If isSVCloud Then
