@@ -69,6 +69,7 @@ Namespace SVSFEModels.Materials
             _Unfrozen_Technician = src._Unfrozen_Technician
             _Unfrozen_Test_Date = src._Unfrozen_Test_Date
             _Unfrozen_Fit_Method = src._Unfrozen_Fit_Method
+            _Unfrozen_Parameter = src._Unfrozen_Parameter
             ' The three sub-objects are copied through their copy constructors, so the copy and
             ' the source never share them and later edits to one do not reach the other.
             _Unfrozen_Black_PTF = New UnfrozenWaterBlack(src._Unfrozen_Black_PTF)
