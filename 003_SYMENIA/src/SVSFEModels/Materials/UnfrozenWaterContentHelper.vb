@@ -13,7 +13,7 @@ Namespace SVSFEModels.Materials
 
         Public Shared Function GetUnfrozenMethodTitle(ByVal UnfrozenMethod As SFCC_METHOD) As String
 
-            ' Only LaboratoryData is passed through the translator. Any other value not listed
+            ' Only the laboratory data methods are passed through the translator. Any other value not listed
             ' returns an empty string.
             Select Case UnfrozenMethod
                 Case SFCC_METHOD.None
@@ -25,7 +25,7 @@ Namespace SVSFEModels.Materials
                 Case SFCC_METHOD.WARMING_FIT
                     Return "Warming Fit"
                 Case SFCC_METHOD.LaboratoryDataWarming
-                    Return "TR_LaboratoryDataWarming"
+                    Return GlobalSettings.Language.Translate("TR_LaboratoryDataWarming")
                 Case Else
                     Return ""
             End Select
@@ -215,7 +215,8 @@ Namespace SVSFEModels.Materials
                     If pi.PropertyType.Equals(GetType(System.Guid)) Then
                         PropertyList.Add(pi.Name, SYMENIA.SYMENIAUtilities.Miscelllaneous.ConvertGUIDToSql(CType(pi.GetValue(aSoil.UnfrozenWaterContent), System.Guid), isSVCloud))
                     ElseIf pi.PropertyType.Equals(GetType(Double)) Then
-                        PropertyList.Add(pi.Name, SYMENIA.SYMENIAUtilities.Miscelllaneous.ConvertDoubleToString(CType(pi.GetValue(aSoil.UnfrozenWaterContent), Double)))
+                        ' NaN is not a valid SQL literal, so a NaN value is written as Null.
+                        PropertyList.Add(pi.Name, SYMENIA.SYMENIAUtilities.Miscelllaneous.ConvertDoubleToString(CType(pi.GetValue(aSoil.UnfrozenWaterContent), Double)).Replace("NaN", "Null"))
                     ElseIf pi.PropertyType.Equals(GetType(Date)) Then
                         Dim theDate As Date = CType(pi.GetValue(aSoil.UnfrozenWaterContent), Date)
                         ' Only the calendar date is stored, so the time of day is dropped. For
@@ -245,9 +246,6 @@ Namespace SVSFEModels.Materials
                 Next
 
                 SqliteStatement = SqliteStatement + FieldSegment.Substring(0, FieldSegment.Length - 1) + ") VALUES (" + ValueSegment.Substring(0, ValueSegment.Length - 1) + ");"
-                ' NaN is not a valid SQL literal, so every NaN in the finished text is written as
-                ' Null.
-                SqliteStatement = SqliteStatement.Replace("NaN", "Null")
                 If SqliteStatement <> "" Then
                     ' For the cloud target, the statement is only handed back through SqlOutput.
                     ' Nothing is written, and the child fit and PTF objects are not saved.
