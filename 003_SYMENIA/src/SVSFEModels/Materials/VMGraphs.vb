@@ -2,6 +2,7 @@ Imports SYMENIA.View.SYMENIAGraphTemplate
 Namespace SVSFEModels.Materials
 Public Class VMGraphs
     Public Shared Density_of_water As Single = 1000
+    Private InstanceDensityOfWater As Single = 1000
 
     Public Saturation As Single
     Public VWC As Single
@@ -61,9 +62,10 @@ Public Class VMGraphs
     ''' built.
     ''' </summary>
     Sub New(aSoil As OneSoil)
-        ' Set before Initialize, which scales the dry-density axis by it. Because the field is
-        ' Shared, each new instance replaces it for all instances.
-        Density_of_water = GeneralDEF.UNITS.GetDEFWaterDensity(aSoil.SoilUnit)
+        ' Set before Initialize, which scales the dry-density axis by it. The Shared field is
+        ' still updated, but this instance's curves use their own copy.
+        InstanceDensityOfWater = GeneralDEF.UNITS.GetDEFWaterDensity(aSoil.SoilUnit)
+        Density_of_water = InstanceDensityOfWater
         CurrentSoil = aSoil
 
         Saturation = aSoil.SoilSettings_General.Saturation
@@ -163,7 +165,7 @@ Public Class VMGraphs
                     w = w1 / 100
                     ' ρd = Gs·S·ρw / (S + Gs·w). Example: Gs 2.7, S 1, w 0.2 → 2700 / 1.54 = 1753
                     ' kg/m³.
-                    rhod1 = SpecificGravity * slope * Density_of_water / (slope + SpecificGravity * w)
+                    rhod1 = SpecificGravity * slope * InstanceDensityOfWater / (slope + SpecificGravity * w)
                     yVals.Add(rhod1)
                 Next w1
 
@@ -529,10 +531,10 @@ Public Class VMGraphs
         Dim retValue As Single = 0
         Try
             ' Saturated total density solved for water content: ρsat = ρw(Gs + Gs·w)/(1 + Gs·w).
-            ' At thePt = Density_of_water the Single division yields infinity or NaN instead of
+            ' At thePt = InstanceDensityOfWater the Single division yields infinity or NaN instead of
             ' throwing. The Catch then does not fire, and the caller's range test sends the curve
             ' to the full-range branch.
-            retValue = (SpecificGravity * Density_of_water - thePt) / (SpecificGravity * (thePt - Density_of_water))
+            retValue = (SpecificGravity * InstanceDensityOfWater - thePt) / (SpecificGravity * (thePt - InstanceDensityOfWater))
         Catch ex As Exception
             MessageBox.Show(ex.ToString, GlobalSettings.Language.Translate("TR_Help", Nothing, Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
@@ -560,7 +562,7 @@ Public Class VMGraphs
         tempValue = Math.Ceiling(tempValue)
         ' Gs is rounded up to one decimal and multiplied by water density: Gs 2.65 → 2.7 × 1000 =
         ' 2700 kg/m³.
-        MaxDryDensity = tempValue * Density_of_water / 10
+        MaxDryDensity = tempValue * InstanceDensityOfWater / 10
         Dim delta_rhod As Single
         Dim delta_rhod_max, delta_rhod_min As Single
         delta_rhod_max = 1800 'kg
