@@ -58,7 +58,9 @@ Public Class VolumeMassCalculator
     Public Shared Function isCombinationOK(ByVal oneSoil As OneSoil) As Boolean
 
 
+        Dim savedTotalDensity As Nullable(Of Double) = oneSoil.SoilSettings_General.TotalDensity
         getCombination(oneSoil)
+        oneSoil.SoilSettings_General.TotalDensity = savedTotalDensity
 
         Select Case theCombination
             Case "123"
@@ -162,6 +164,7 @@ Public Class VolumeMassCalculator
         ' reach SoilSettings_General. When validation fails, the unknowns have already been set to
         ' NaN and are written back before this exits.
         If Calc_VolumeMass(theCombination, oneSoil.SoilSettings_General.Saturation, oneSoil.SoilSettings_General.VolumetricWaterContent, oneSoil.SoilSettings_General.satVWC, oneSoil.SoilSettings_General.VoidRatio, oneSoil.SoilSettings_General.WaterContent, oneSoil.SoilSettings_General.DryDensity, oneSoil.SoilSettings_General.TotalDensity, oneSoil.SoilSettings_General.UnitWeight, oneSoil.SoilSettings_General.SpecificGravity, oneSoil.SoilSettings_General.SolidContent) = False Then
+            inputsToImperial(oneSoil)
             Exit Sub
         End If
 
@@ -205,7 +208,7 @@ Public Class VolumeMassCalculator
             End If
 
             If oneSoil.SoilSettings_General.SelectedUnitWeight = True Then     ' Unit Weight
-                oneSoil.SoilSettings_General.UnitWeight = oneSoil.SoilSettings_General.UnitWeight * 0.15719999372959137
+                oneSoil.SoilSettings_General.UnitWeight = oneSoil.SoilSettings_General.UnitWeight / 6.365880489349365
             End If
 
         End If
@@ -222,11 +225,29 @@ Public Class VolumeMassCalculator
 
 
         If oneSoil.SoilUnit = GeneralDEF.UNIT_TYPE.IMPERIAL Then
-            oneSoil.SoilSettings_General.DryDensity = oneSoil.SoilSettings_General.DryDensity * 0.06247299909591675  '    Dry Density
-            oneSoil.SoilSettings_General.TotalDensity = oneSoil.SoilSettings_General.TotalDensity * 0.06247299909591675    '   Total Density
+            oneSoil.SoilSettings_General.DryDensity = oneSoil.SoilSettings_General.DryDensity / 16.01849937438965  '    Dry Density
+            oneSoil.SoilSettings_General.TotalDensity = oneSoil.SoilSettings_General.TotalDensity / 16.01849937438965    '   Total Density
             oneSoil.SoilSettings_General.UnitWeight = oneSoil.SoilSettings_General.UnitWeight * 6.365880489349365     ' Unit Weight
         End If
 
+    End Sub
+
+    ''' <summary>
+    ''' Returns the values that toMetric and getCombination put in metric to the soil's imperial
+    ''' units, for a run that ends without a solve.
+    ''' </summary>
+    Private Shared Sub inputsToImperial(ByVal oneSoil As OneSoil)
+        If oneSoil.SoilUnit = GeneralDEF.UNIT_TYPE.IMPERIAL Then
+            If oneSoil.SoilSettings_General.SelectedDryDensity = True Then
+                oneSoil.SoilSettings_General.DryDensity = oneSoil.SoilSettings_General.DryDensity / 16.01849937438965
+            End If
+            If oneSoil.SoilSettings_General.SelectedTotalDensity = True OrElse oneSoil.SoilSettings_General.SelectedUnitWeight = True Then
+                oneSoil.SoilSettings_General.TotalDensity = oneSoil.SoilSettings_General.TotalDensity / 16.01849937438965
+            End If
+            If oneSoil.SoilSettings_General.SelectedUnitWeight = True Then
+                oneSoil.SoilSettings_General.UnitWeight = oneSoil.SoilSettings_General.UnitWeight * 6.365880489349365
+            End If
+        End If
     End Sub
 
     ''' <summary>
@@ -935,7 +956,7 @@ Public Class VolumeMassCalculator
         Try
             Dim dataTable As DataTable = DBController.Instance.GetVolumeMess(oneSoil.SoilGUID)
 
-            If dataTable IsNot Nothing And dataTable.Rows.Count > 0 Then
+            If dataTable IsNot Nothing AndAlso dataTable.Rows.Count > 0 Then
 
                 oneSoil.SoilSettings_General.SpecificGravity = DBController.convertDBDouble(dataTable.Rows(0)("SpecificGravity"))
                 oneSoil.SoilSettings_General.WaterContent = DBController.convertDBDouble(dataTable.Rows(0)("WaterContent"))
@@ -1052,7 +1073,7 @@ Public Class VolumeMassCalculator
                         ListWC.AddRange(aSoil.SoilData.shreGWC)
                         ListVR.AddRange(aSoil.SoilData.shreVoid_Ratio)
                         Algorithms.Bubble_Sort_Descending_ForDoubleList(ListWC.Count, ListWC, ListVR)
-                        aWC = aSoil.SoilData.shreGWC(0)
+                        aWC = ListWC(0)
                         If aWC > aSoil.SoilSettings_General.WaterContent Then
                             WC = aWC
                             doShrink = True
@@ -1060,7 +1081,7 @@ Public Class VolumeMassCalculator
                             WC = aSoil.SoilSettings_General.WaterContent
                         End If
 
-                        aVR = aSoil.SoilData.shreVoid_Ratio(0)
+                        aVR = ListVR(0)
                         If aVR > aSoil.SoilSettings_General.VoidRatio Then
                             VR = aVR
                             doShrink = True
@@ -1132,7 +1153,7 @@ Public Class VolumeMassCalculator
                 vbCrLf & "Total Density = " & String.Format("{0:F1}", oneSoil.SoilSettings_General.TotalDensity) & " kg/m³" & _
                 vbCrLf & "Total Unit Weight = " & String.Format("{0:F1}", oneSoil.SoilSettings_General.UnitWeight) & " kN/m³" & _
                 vbCrLf & "Specific Gravity = " & String.Format("{0:F2}", oneSoil.SoilSettings_General.SpecificGravity) & _
-                vbCrLf & "Solids Content = " & String.Format("{0:F2}", oneSoil.SoilSettings_General.SolidContent) & " %"
+                vbCrLf & "Solids Content = " & String.Format("{0:F2}", oneSoil.SoilSettings_General.SolidContent * 100) & " %"
 
         Else
             ' The imperial labels use lb/ft³ for unit weight as well, the unit toImperial gives
@@ -1146,7 +1167,7 @@ Public Class VolumeMassCalculator
                 vbCrLf & "Total Density = " & String.Format("{0:F1}", oneSoil.SoilSettings_General.TotalDensity) & " lb/ft³" & _
                 vbCrLf & "Total Unit Weight = " & String.Format("{0:F1}", oneSoil.SoilSettings_General.UnitWeight) & " lb/ft³" & _
                 vbCrLf & "Specific Gravity = " & String.Format("{0:F2}", oneSoil.SoilSettings_General.SpecificGravity) & _
-                vbCrLf & "Solids Content = " & String.Format("{0:F2}", oneSoil.SoilSettings_General.SolidContent) & " %"
+                vbCrLf & "Solids Content = " & String.Format("{0:F2}", oneSoil.SoilSettings_General.SolidContent * 100) & " %"
 
         End If
 
