@@ -300,7 +300,7 @@ Public Class OneFeature : Implements ICloneable
             If Me._polyline.pVertex(Me._polyline.nVertex - 1).X > bb.MinX Then
                 Dim p As OneRegionPoint = CType(Me._polyline.pVertex(Me._polyline.nVertex - 1).Clone(), OneRegionPoint)
                 p.X = bb.MinX
-                Me._polyline.InsertPoint(svDataSource, Me._polyline.nVertex - 1, p)
+                Me._polyline.AppendPoint(svDataSource, p)
             Else
                 Me._polyline.pVertex(Me._polyline.nVertex - 1).X = bb.MinX
             End If
@@ -319,7 +319,7 @@ Public Class OneFeature : Implements ICloneable
             If Me._polyline.pVertex(0).X < bb.MaxX Then
                 Dim p As OneRegionPoint = CType(Me._polyline.pVertex(0).Clone(), OneRegionPoint)
                 p.X = bb.MaxX
-                Me._polyline.AppendPoint(svDataSource, p)
+                Me._polyline.InsertPoint(svDataSource, 0, p)
             Else
                 Me._polyline.pVertex(0).X = bb.MaxX
             End If
@@ -434,6 +434,8 @@ Public Class OneFeature : Implements ICloneable
                 p0.Y = newy
                 p1.X += (Me._polyline.pVertex(i + 2).X - p1.X) / 2
                 p1.Y = newy
+                ' Each call moves p0 or p1 onto the crossing it returns, so the second call,
+                ' made with the same points, finds the other crossing.
                 Dim intersection1 As OneRegionPoint = CType(SYMENIAUtilities.Geometry.LineWithRegionGeometryIntersection(svDataSource, p0, p1, True, True, True).Clone, OneRegionPoint)
                 Dim intersection2 As OneRegionPoint = CType(SYMENIAUtilities.Geometry.LineWithRegionGeometryIntersection(svDataSource, p0, p1, True, True, True).Clone, OneRegionPoint)
                 ' The two results are stored left to right so the vertices stay in increasing X
@@ -634,7 +636,7 @@ Public Class OneFeature : Implements ICloneable
         prevlY = Me._polyline.pVertex(0).Y
 
         'for each x points in "xExtPoints" find the waternet y points
-        For Each xPoint As Single In xExtPoints
+        For Each xPoint As Double In xExtPoints
 
             'reset X and Y values
             Dim found As Boolean = False
