@@ -471,7 +471,7 @@ Namespace SVSFEModels
                     ' Wrap-around check between the last and the first vertex. The containment
                     ' test here uses the coordinates of vertex 0.
                     If j = nVertex - 1 AndAlso firstBC_Internal <> thisBC_Internal Then
-                        If firstBC_Internal <> bcself.IsInternal(softwareID) Then
+                        If firstBC_Internal <> thisBC_Internal Then
                             'Something's wrong here! We may have 2 internal boundaries in the same section.
                             For k = 0 To svDataSource.RegionInfoList.Count - 1
                                 region = CType(svDataSource.RegionInfoList(k), OneRegion)
