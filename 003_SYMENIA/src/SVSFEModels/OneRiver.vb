@@ -178,7 +178,7 @@ Public Class OneRiver
 
       ' Dividing by the XY length makes each step cover the spacing in plan view, whatever the Z
       ' change.
-      vDelta /= vDelta.LengthXY()
+      If vDelta.LengthXY() > 0 Then vDelta /= vDelta.LengthXY()
 
       'add all ready-to mesh points to the final output if we're on a plane
       For ip = 0 To nPointsForThisSegment
@@ -216,10 +216,11 @@ Public Class OneRiver
   'It is called by Extend_EndPoint() to test if a projected line on a point cross the line segment
   Private Function Same_Side(ByVal p1() As Double, ByVal p2() As Double, ByVal p3() As Double) As Boolean
     ' Only x is compared. The result is True when p1 to p2 and p2 to p3 move the same way in x,
-    ' e.g. x = 0, 2, 5 gives +1 and +1. When p1 and p2 share an x, only a p3 with that same x
-    ' passes, whatever its y.
+    ' e.g. x = 0, 2, 5 gives +1 and +1. When p1 and p2 share an x, y is compared the same way
+    ' instead.
     Dim sign12, sign23 As Integer
 
+    If p2(0) = p1(0) Then Return Math.Sign(p2(1) - p1(1)) = Math.Sign(p3(1) - p2(1))
     If p2(0) > p1(0) Then
       sign12 = 1
     ElseIf p2(0) < p1(0) Then
