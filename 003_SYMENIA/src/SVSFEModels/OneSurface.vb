@@ -543,7 +543,7 @@ Namespace SVSFEModels
         ''' and an empty array never overwrites loaded values.
         ''' </summary>
         <XmlArray("GridYs")>
-        <XmlArrayItem("Y", GetType(Single))>
+        <XmlArrayItem("Y")>
         Public Property GridY() As List(Of Double)
             Get
                 If String.IsNullOrEmpty(XMLGridYs) Then
