@@ -659,13 +659,13 @@ Namespace SVSFEModels.Pseudo3D
             If _groundSurfaceKey = -1 Then Return -1
             ' The stored ground key is a surface info key, which is mapped here to the matching
             ' surface entity key. SurfaceInfoList and SurfaceEntities must be index aligned. When
-            ' nothing matches, the function ends without a Return and yields the Integer default
-            ' 0.
+            ' nothing matches, the function returns -1.
             For i As Integer = 0 To datasource.SurfaceInfoList.Count - 1
                 If datasource.SurfaceInfoList(i).Key = _groundSurfaceKey Then
                     Return datasource.SurfaceEntities(i).Key
                 End If
             Next
+            Return -1
         End Function
 
         ''' <summary>
