@@ -169,9 +169,9 @@ ByRef cal_values_alt As ArrayList, ByRef cal_times_alt As ArrayList, ByRef cal_e
                 Dim strPageFieldName As String
                 'aplot.plotgroup will be non-null and empty("") only for report type since group defined through Find option
                 If Not IsNothing(aPlot.PlotGroup) AndAlso Not aPlot.PlotGroup = "" Then
-                    strPageFieldName = aPlot.PlotGroup
+                    strPageFieldName = GeneralCode.FileNameChrReplace(aPlot.PlotGroup)
                 Else
-                    strPageFieldName = aPlot.Title
+                    strPageFieldName = GeneralCode.FileNameChrReplace(aPlot.Title)
                 End If
 
                 ' Stripping the plot name leaves the step suffix, e.g. "Flux_3.txt" with name
@@ -291,6 +291,7 @@ ByRef cal_values_alt As ArrayList, ByRef cal_times_alt As ArrayList, ByRef cal_e
                 ' The result is the last entry of cal_values_alt, which holds rows from every file
                 ' read into the same list, not just this one.
                 If srSourceFile.EndOfStream Then
+                    If cal_values_alt.Count = 0 Then Return Double.MinValue
                     Return CDbl(cal_values_alt(cal_values_alt.Count - 1))
                 End If
 
@@ -407,13 +408,13 @@ Label:          Dim aList As New ArrayList(aLine.Split("="c))
             If Not blnTransient Then
                 ' Steady state keeps only the first and last rows. Removing backward from Count -
                 ' 2 down to 1 leaves index 0 and the last index in place, e.g. 5 rows lose indexes
-                ' 3, 2 and 1. Times are then forced to 0 and 1, so at least two rows are required.
+                ' 3, 2 and 1. Times are then forced to 0 and 1; a single row keeps only time 0.
                 For idx As Integer = cal_values_alt.Count - 2 To 1 Step -1
                     cal_values_alt.RemoveAt(idx)
                     cal_times_alt.RemoveAt(idx)
                 Next
                 cal_times_alt(0) = 0
-                cal_times_alt(1) = 1
+                If cal_times_alt.Count > 1 Then cal_times_alt(1) = 1
             End If
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show(ex.ToString, GlobalSettings.Language.Translate("LoadingDataFile"), MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -453,6 +454,7 @@ Label:          Dim aList As New ArrayList(aLine.Split("="c))
             Else
                 gammaWater = CSng(ds.GlobalModelSettings.ModelSettings.PW)
             End If
+            _blnTimeStep = False
             While sr.Peek() > -1
                 aLine = Trim(sr.ReadLine)
                 If aLine.StartsWith("VARIABLES") Then
