@@ -1213,7 +1213,7 @@ Public Class AirFlowVariables
         ' pair fluxar,fluxaz.
         OneAirFlowVar.Variable_Index = 24
         OneAirFlowVar.Description = GlobalSettings.Language.Translate("XZAirFlux")
-        OneAirFlowVar.Category = "Air Flux"
+        OneAirFlowVar.Category = "Air Flow"
         OneAirFlowVar.Variable_Viewed = "fluxax,fluxaz"
         OneAirFlowVar.Three_D = True
         OneAirFlowVar.SteadyState = True
@@ -1390,7 +1390,7 @@ Public Class AirFlowVariables
         OneAirFlowVar.CreateAs2DFromAxi = True
         OneAirFlowVar.CreateAs2DFromAxiVar = "vay"
         OneAirFlowVar.CreateAsAxisymmetric = True
-        OneAirFlowVar.CreateAsAxiVar = "var,vat"
+        OneAirFlowVar.CreateAsAxiVar = "var,vaz"
         OneAirFlowVar.UnitType = "velocity"
 
         _AirFlowVariableList.Add(OneAirFlowVar)
@@ -1407,7 +1407,7 @@ Public Class AirFlowVariables
         OneAirFlowVar.Vector = True
         OneAirFlowVar.Need_CT = True
         OneAirFlowVar.CreateAs2DFromAxi = True
-        OneAirFlowVar.CreateAs2DFromAxiVar = "vax"
+        OneAirFlowVar.CreateAs2DFromAxiVar = "vax,vay"
         OneAirFlowVar.UnitType = "velocity"
 
         _AirFlowVariableList.Add(OneAirFlowVar)
@@ -1598,7 +1598,7 @@ Public Class AirFlowVariables
         OneAirFlowVar.Vector = True
         OneAirFlowVar.Need_CT = True
         OneAirFlowVar.CreateAsAxisymmetric = True
-        OneAirFlowVar.CreateAsAxiVar = "qr,qt"
+        OneAirFlowVar.CreateAsAxiVar = "qr,qz"
         OneAirFlowVar.UnitType = "massflux"
 
         _AirFlowVariableList.Add(OneAirFlowVar)
