@@ -1980,7 +1980,7 @@ Namespace SVSFEModels.SVFlux
             aSVFluxVariable.Vector = True
             aSVFluxVariable.Evaporation = True
             aSVFluxVariable.CreateAsAxisymmetric = True
-            aSVFluxVariable.CreateAsAxiVar = "fluxvr,fluxvr"
+            aSVFluxVariable.CreateAsAxiVar = "fluxvr,fluxvz"
             aSVFluxVariable.UnitType = "velocity"
             _SeepVariableList.Add(aSVFluxVariable)
             _SeepVarDictionary.Add(aSVFluxVariable.Variable_Viewed.ToLower, aSVFluxVariable)
@@ -1994,7 +1994,7 @@ Namespace SVSFEModels.SVFlux
             aSVFluxVariable.Vector = True
             aSVFluxVariable.Evaporation = True
             aSVFluxVariable.CreateAs2DFromAxi = True
-            aSVFluxVariable.CreateAs2DFromAxiVar = "fluxvx+fluxvy"
+            aSVFluxVariable.CreateAs2DFromAxiVar = "fluxvx,fluxvy"
             aSVFluxVariable.UnitType = "velocity"
             _SeepVariableList.Add(aSVFluxVariable)
             _SeepVarDictionary.Add(aSVFluxVariable.Variable_Viewed.ToLower, aSVFluxVariable)
@@ -2039,7 +2039,7 @@ Namespace SVSFEModels.SVFlux
             aSVFluxVariable.Vector = True
             aSVFluxVariable.Evaporation = True
             aSVFluxVariable.CreateAsAxisymmetric = True
-            aSVFluxVariable.CreateAsAxiVar = "fluxr+fluxvr,fluxt+fluxvr"
+            aSVFluxVariable.CreateAsAxiVar = "fluxr+fluxvr,fluxz+fluxvz"
             aSVFluxVariable.UnitType = "velocity"
             _SeepVariableList.Add(aSVFluxVariable)
             _SeepVarDictionary.Add(aSVFluxVariable.Variable_Viewed.ToLower, aSVFluxVariable)
@@ -2371,7 +2371,7 @@ Namespace SVSFEModels.SVFlux
             aSVFluxVariable.Report = True
             aSVFluxVariable.History = True
             aSVFluxVariable.CreateAsAxisymmetric = True
-            aSVFluxVariable.CreateAsAxiVar = "vr"
+            aSVFluxVariable.CreateAsAxiVar = "vrad"
             aSVFluxVariable.UnitType = "velocity"
             _SeepVariableList.Add(aSVFluxVariable)
             _SeepVarDictionary.Add(aSVFluxVariable.Variable_Viewed.ToLower, aSVFluxVariable)
@@ -2668,7 +2668,7 @@ Namespace SVSFEModels.SVFlux
             aSVFluxVariable.Need_Gs = True
             aSVFluxVariable.Need_SatVWC = True
             aSVFluxVariable.AreaVolume = True
-            aSVFluxVariable.UnitType = "none"
+            aSVFluxVariable.UnitType = "Density"
             aSVFluxVariable.IsInitial = True
             _SeepVariableList.Add(aSVFluxVariable)
             _SeepVarDictionary.Add(aSVFluxVariable.Variable_Viewed.ToLower, aSVFluxVariable)
@@ -2695,7 +2695,7 @@ Namespace SVSFEModels.SVFlux
             aSVFluxVariable.Need_Gs = True
             aSVFluxVariable.Need_SatVWC = True
             aSVFluxVariable.AreaVolume = True
-            aSVFluxVariable.UnitType = "none"
+            aSVFluxVariable.UnitType = "UnitWeight"
             aSVFluxVariable.IsInitial = True
             _SeepVariableList.Add(aSVFluxVariable)
             _SeepVarDictionary.Add(aSVFluxVariable.Variable_Viewed.ToLower, aSVFluxVariable)
@@ -2953,7 +2953,7 @@ Namespace SVSFEModels.SVFlux
             aSVFluxVariable.History = True
             aSVFluxVariable.Evaporation = True
             aSVFluxVariable.CreateAsAxisymmetric = True
-            aSVFluxVariable.CreateAsAxiVar = "kVTx"
+            aSVFluxVariable.CreateAsAxiVar = "kVTr"
             aSVFluxVariable.UnitType = "kVT"
             ' RequiredHeat is returned by GetVariableNeedsHeatCoupling; the plot filters do not
             ' consult it.
@@ -3148,7 +3148,7 @@ Namespace SVSFEModels.SVFlux
             aSVFluxVariable.History = True
             aSVFluxVariable.Evaporation = True
             aSVFluxVariable.CreateAsAxisymmetric = True
-            aSVFluxVariable.CreateAsAxiVar = "fluxvr"
+            aSVFluxVariable.CreateAsAxiVar = "fluxdmr"
             aSVFluxVariable.UnitType = "velocity"
             _SeepVariableList.Add(aSVFluxVariable)
             _SeepVarDictionary.Add(aSVFluxVariable.Variable_Viewed.ToLower, aSVFluxVariable)
@@ -3169,7 +3169,7 @@ Namespace SVSFEModels.SVFlux
             aSVFluxVariable.History = True
             aSVFluxVariable.Evaporation = True
             aSVFluxVariable.CreateAs2DFromAxi = True
-            aSVFluxVariable.CreateAs2DFromAxiVar = "fluxvx"
+            aSVFluxVariable.CreateAs2DFromAxiVar = "fluxdmx"
             aSVFluxVariable.UnitType = "velocity"
             _SeepVariableList.Add(aSVFluxVariable)
             _SeepVarDictionary.Add(aSVFluxVariable.Variable_Viewed.ToLower, aSVFluxVariable)
@@ -3234,7 +3234,7 @@ Namespace SVSFEModels.SVFlux
             aSVFluxVariable.Vector = True
             aSVFluxVariable.Evaporation = True
             aSVFluxVariable.CreateAsAxisymmetric = True
-            aSVFluxVariable.CreateAsAxiVar = "fluxvr,fluxvr"
+            aSVFluxVariable.CreateAsAxiVar = "fluxdmr,fluxdmz"
             aSVFluxVariable.UnitType = "velocity"
             _SeepVariableList.Add(aSVFluxVariable)
             _SeepVarDictionary.Add(aSVFluxVariable.Variable_Viewed.ToLower, aSVFluxVariable)
@@ -3249,7 +3249,7 @@ Namespace SVSFEModels.SVFlux
             aSVFluxVariable.Vector = True
             aSVFluxVariable.Evaporation = True
             aSVFluxVariable.CreateAs2DFromAxi = True
-            aSVFluxVariable.CreateAs2DFromAxiVar = "fluxvx+fluxvy"
+            aSVFluxVariable.CreateAs2DFromAxiVar = "fluxdmx,fluxdmy"
             aSVFluxVariable.UnitType = "velocity"
             _SeepVariableList.Add(aSVFluxVariable)
             _SeepVarDictionary.Add(aSVFluxVariable.Variable_Viewed.ToLower, aSVFluxVariable)
@@ -3322,7 +3322,7 @@ Namespace SVSFEModels.SVFlux
             aSVFluxVariable.History = True
             aSVFluxVariable.Evaporation = True
             aSVFluxVariable.CreateAs2DFromAxi = True
-            aSVFluxVariable.CreateAs2DFromAxiVar = "fluxVTr+fluxVTz"
+            aSVFluxVariable.CreateAs2DFromAxiVar = "fluxVTx"
             aSVFluxVariable.UnitType = "velocity"
             aSVFluxVariable.RequiredHeat = True
             _SeepVariableList.Add(aSVFluxVariable)
