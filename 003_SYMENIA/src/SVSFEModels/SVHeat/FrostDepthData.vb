@@ -70,13 +70,11 @@ Namespace SVSFEModels.SVHeat
         ''' caller.
         ''' </summary>
         Public Function ToDataList(ByVal timeList As List(Of Double), ByVal dataList As List(Of Double)) As Boolean
-            If clb.Count > 1 OrElse ThawDepthData.Count > 1 Then
-                If timeList Is Nothing Then
-                    timeList = New List(Of Double)
-                End If
-                If dataList Is Nothing Then
-                    dataList = New List(Of Double)
-                End If
+            If timeList Is Nothing Then
+                timeList = New List(Of Double)
+            End If
+            If dataList Is Nothing Then
+                dataList = New List(Of Double)
             End If
             clb.TosDataAsList(timeList, dataList)
             Dim thawTimeList As New System.Collections.Generic.List(Of Double), thawDataList As New System.Collections.Generic.List(Of Double)
