@@ -286,6 +286,8 @@ Namespace SVSFEModels.SVHeat
                 If _iceLamda.HasValue Then _iceLamda = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity", oldUnit, newUnit, oldTimeUnit, newTimeUnit, _iceLamda.Value, "", "")
                 If _airLamda.HasValue Then _airLamda = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity", oldUnit, newUnit, oldTimeUnit, newTimeUnit, _airLamda.Value, "", "")
                 If _vaporLamda.HasValue Then _vaporLamda = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "conductivity", oldUnit, newUnit, oldTimeUnit, newTimeUnit, _vaporLamda.Value, "", "")
+                If _wellHeatPerformance.HasValue Then _wellHeatPerformance = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "performance", oldUnit, newUnit, oldTimeUnit, newTimeUnit, _wellHeatPerformance.Value, "", "")
+                If _tunnelHeatPerformance.HasValue Then _tunnelHeatPerformance = GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "performance", oldUnit, newUnit, oldTimeUnit, newTimeUnit, _tunnelHeatPerformance.Value, "", "")
 
                 ' Heat capacities and density have no time component, so they change only with the
                 ' unit system.
