@@ -2101,7 +2101,7 @@ Public Class SVSBCSettings
                 ElseIf theUserBCType = USER_BC_TYPE.Y_Flux_Data Then
                     Return USER_BC_TYPE.Z_Flux_Data
                 ElseIf theUserBCType = USER_BC_TYPE.Y_Flux_Expression Then
-                    Return USER_BC_TYPE.Z_Flux_Data
+                    Return USER_BC_TYPE.Z_Flux_Expression
                 End If
             Case GeneralDEF.CREATEAS.AXISYMMETRIC_TO_3D,
                  GeneralDEF.CREATEAS.AXISYMMETRIC_TO_1DHORIZONTAL,
@@ -2112,7 +2112,7 @@ Public Class SVSBCSettings
                 ElseIf theUserBCType = USER_BC_TYPE.R_Flux_Data Then
                     Return USER_BC_TYPE.X_Flux_Data
                 ElseIf theUserBCType = USER_BC_TYPE.R_Flux_Expression Then
-                    Return USER_BC_TYPE.X_Flux_Data
+                    Return USER_BC_TYPE.X_Flux_Expression
                 End If
             Case GeneralDEF.CREATEAS.ONEDHORIZONTAL_TO_AXISYMMETRIC
                 ' Going from 1D horizontal to axisymmetric turns the X flux into an R flux.
@@ -2121,7 +2121,7 @@ Public Class SVSBCSettings
                 ElseIf theUserBCType = USER_BC_TYPE.X_Flux_Data Then
                     Return USER_BC_TYPE.R_Flux_Data
                 ElseIf theUserBCType = USER_BC_TYPE.X_Flux_Expression Then
-                    Return USER_BC_TYPE.R_Flux_Data
+                    Return USER_BC_TYPE.R_Flux_Expression
                 End If
             Case GeneralDEF.CREATEAS.THREED_VERTICALSLICE_TO_2D,
                  GeneralDEF.CREATEAS.THREED_TO_1DVERTICAL,
@@ -2132,7 +2132,7 @@ Public Class SVSBCSettings
                 ElseIf theUserBCType = USER_BC_TYPE.Z_Flux_Data Then
                     Return USER_BC_TYPE.Y_Flux_Data
                 ElseIf theUserBCType = USER_BC_TYPE.Z_Flux_Expression Then
-                    Return USER_BC_TYPE.Y_Flux_Data
+                    Return USER_BC_TYPE.Y_Flux_Expression
                 End If
         End Select
         Return theUserBCType
