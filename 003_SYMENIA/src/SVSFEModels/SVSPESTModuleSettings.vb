@@ -211,6 +211,7 @@ Namespace SVSFEModels
 
                 ' Without an existing control file, everything comes from setDefaultValue.
                 If File.Exists(strControlFile) Then
+                    txtBuffer.Clear()
                     Using sw As StreamReader = File.OpenText(strControlFile)
                         Dim s As String = sw.ReadLine()
                         While Not s Is Nothing
@@ -223,6 +224,7 @@ Namespace SVSFEModels
                     ' names come from it line by line. Otherwise defaults are built and the loaded
                     ' .pst lines go unused.
                     If File.Exists(strControlFile + ".spl") Then
+                        txtBufferSpl.Clear()
                         Using sw As StreamReader = File.OpenText(strControlFile + ".spl")
                             Dim s As String = sw.ReadLine()
                             While Not s Is Nothing
@@ -394,12 +396,12 @@ Namespace SVSFEModels
                     parameterDataItem.itmPARNME = strArr(0)
                     parameterDataItem.itmPARTRANS = strArr(1)
                     parameterDataItem.itmPARCHGLIM = strArr(2)
-                    parameterDataItem.itmPARVAL1 = Single.Parse(strArr(3))
-                    parameterDataItem.itmPARLBND = Single.Parse(strArr(4))
-                    parameterDataItem.itmPARUBND = Single.Parse(strArr(5))
+                    parameterDataItem.itmPARVAL1 = Single.Parse(strArr(3), Globalization.CultureInfo.InvariantCulture)
+                    parameterDataItem.itmPARLBND = Single.Parse(strArr(4), Globalization.CultureInfo.InvariantCulture)
+                    parameterDataItem.itmPARUBND = Single.Parse(strArr(5), Globalization.CultureInfo.InvariantCulture)
                     parameterDataItem.itmPARGP = strArr(6)
-                    parameterDataItem.itmSCALE = Single.Parse(strArr(7))
-                    parameterDataItem.itmOFFSET = Single.Parse(strArr(8))
+                    parameterDataItem.itmSCALE = Single.Parse(strArr(7), Globalization.CultureInfo.InvariantCulture)
+                    parameterDataItem.itmOFFSET = Single.Parse(strArr(8), Globalization.CultureInfo.InvariantCulture)
 
                     ' The nth parameter line gets the nth .spl line as its material name.
                     parameterDataItem.materialName = txtBufferSpl.Item(cnt).ToString
@@ -429,8 +431,8 @@ Namespace SVSFEModels
                     strArr = arrayLengthFix(itmSTR.Split(" "), 7)
                     parameterGroupItem.itmPARGPNME = strArr(0)
                     parameterGroupItem.itmINCTYP = strArr(1)
-                    parameterGroupItem.itmDERINC = Single.Parse(strArr(2))
-                    parameterGroupItem.itmDERINCLB = Single.Parse(strArr(3))
+                    parameterGroupItem.itmDERINC = Single.Parse(strArr(2), Globalization.CultureInfo.InvariantCulture)
+                    parameterGroupItem.itmDERINCLB = Single.Parse(strArr(3), Globalization.CultureInfo.InvariantCulture)
                     parameterGroupItem.itmFORCEN = strArr(4)
                     parameterGroupItem.itmDERINCMUL = Integer.Parse(strArr(5))
                     parameterGroupItem.itmDERMTHD = strArr(6)
@@ -458,7 +460,7 @@ Namespace SVSFEModels
                 itmSTR = regexRemoveSpace(txtBuffer.Item(index + 2).ToString.Trim)
                 strArr = arrayLengthFix(itmSTR.Split(" "), 2)
                 singularValueDecomposition.paraMAXSING = Integer.Parse(strArr(0))
-                singularValueDecomposition.paraEIGTHRESH = Single.Parse(strArr(1))
+                singularValueDecomposition.paraEIGTHRESH = Single.Parse(strArr(1), Globalization.CultureInfo.InvariantCulture)
 
                 itmSTR = txtBuffer.Item(index + 3).ToString.Trim
                 singularValueDecomposition.paraEIGWRITE = Integer.Parse(itmSTR)
@@ -512,13 +514,13 @@ Namespace SVSFEModels
                 'assume there are 5 params
                 strArr = arrayLengthFix(itmSTR.Split(" "), 5)
                 'rlambda1
-                controlData.paraRLAMBDA1 = Single.Parse(strArr(0))
+                controlData.paraRLAMBDA1 = Single.Parse(strArr(0), Globalization.CultureInfo.InvariantCulture)
                 'rlamfac
-                controlData.paraRLAMFAC = Single.Parse(strArr(1))
+                controlData.paraRLAMFAC = Single.Parse(strArr(1), Globalization.CultureInfo.InvariantCulture)
                 'phiratsuf
-                controlData.paraPHIRATSUF = Single.Parse(strArr(2))
+                controlData.paraPHIRATSUF = Single.Parse(strArr(2), Globalization.CultureInfo.InvariantCulture)
                 'phiredlam
-                controlData.paraPHIREDLAM = Single.Parse(strArr(3))
+                controlData.paraPHIREDLAM = Single.Parse(strArr(3), Globalization.CultureInfo.InvariantCulture)
                 'numlam
                 controlData.paraNUMLAM = Integer.Parse(strArr(4))
 
@@ -527,26 +529,26 @@ Namespace SVSFEModels
                 'assume there are three params
                 strArr = arrayLengthFix(itmSTR.Split(" "), 3)
                 'relparmax
-                controlData.paraRELPARMAX = Single.Parse(strArr(0))
+                controlData.paraRELPARMAX = Single.Parse(strArr(0), Globalization.CultureInfo.InvariantCulture)
                 'facparmax
-                controlData.paraFACPARMAX = Single.Parse(strArr(1))
+                controlData.paraFACPARMAX = Single.Parse(strArr(1), Globalization.CultureInfo.InvariantCulture)
                 'facorig
-                controlData.paraFACORIG = Single.Parse(strArr(2))
+                controlData.paraFACORIG = Single.Parse(strArr(2), Globalization.CultureInfo.InvariantCulture)
 
                 'sixth line
                 itmSTR = txtBuffer.Item(index + 6).ToString.Trim
                 ' This line holds one value, so it is parsed without splitting.
-                controlData.paraPHIREDSWH = Single.Parse(itmSTR)
+                controlData.paraPHIREDSWH = Single.Parse(itmSTR, Globalization.CultureInfo.InvariantCulture)
 
                 'seventh line
                 itmSTR = regexRemoveSpace(txtBuffer.Item(index + 7).ToString.Trim)
                 ' Six values: NOPTMAX PHIREDSTP NPHISTP NPHINORED RELPARSTP NRELPAR.
                 strArr = arrayLengthFix(itmSTR.Split(" "), 6)
                 controlData.paraNOPTMAX = Integer.Parse(strArr(0))
-                controlData.paraPHIREDSTP = Single.Parse(strArr(1))
+                controlData.paraPHIREDSTP = Single.Parse(strArr(1), Globalization.CultureInfo.InvariantCulture)
                 controlData.paraNPHISTP = Integer.Parse(strArr(2))
                 controlData.paraNPHINORED = Integer.Parse(strArr(3))
-                controlData.paraRELPARSTP = Single.Parse(strArr(4))
+                controlData.paraRELPARSTP = Single.Parse(strArr(4), Globalization.CultureInfo.InvariantCulture)
                 controlData.paraNRELPAR = Integer.Parse(strArr(5))
 
                 'last line
@@ -654,27 +656,27 @@ Namespace SVSFEModels
                     " " + controlData.generalDPOINT.ToString.PadLeft(5) + vbNewLine
 
                 'Fifth line 'control and parameter data
-                txtStr = txtStr + " " + controlData.paraRLAMBDA1.ToString.PadLeft(5) + _
-                    " " + controlData.paraRLAMFAC.ToString.PadLeft(5) + _
-                    " " + controlData.paraPHIRATSUF.ToString.PadLeft(5) + _
-                    " " + controlData.paraPHIREDLAM.ToString.PadLeft(5) + _
+                txtStr = txtStr + " " + controlData.paraRLAMBDA1.ToString(Globalization.CultureInfo.InvariantCulture).PadLeft(5) + _
+                    " " + controlData.paraRLAMFAC.ToString(Globalization.CultureInfo.InvariantCulture).PadLeft(5) + _
+                    " " + controlData.paraPHIRATSUF.ToString(Globalization.CultureInfo.InvariantCulture).PadLeft(5) + _
+                    " " + controlData.paraPHIREDLAM.ToString(Globalization.CultureInfo.InvariantCulture).PadLeft(5) + _
                     " " + controlData.paraNUMLAM.ToString.PadLeft(5) + vbNewLine
 
                 'sixth line
-                txtStr = txtStr + " " + controlData.paraRELPARMAX.ToString.PadLeft(5) + _
-                    " " + controlData.paraFACPARMAX.ToString.PadLeft(5) + _
-                    " " + controlData.paraFACORIG.ToString.PadLeft(5) + vbNewLine
+                txtStr = txtStr + " " + controlData.paraRELPARMAX.ToString(Globalization.CultureInfo.InvariantCulture).PadLeft(5) + _
+                    " " + controlData.paraFACPARMAX.ToString(Globalization.CultureInfo.InvariantCulture).PadLeft(5) + _
+                    " " + controlData.paraFACORIG.ToString(Globalization.CultureInfo.InvariantCulture).PadLeft(5) + vbNewLine
 
 
                 'seventh line
-                txtStr = txtStr + " " + controlData.paraPHIREDSWH.ToString.PadLeft(5) + vbNewLine
+                txtStr = txtStr + " " + controlData.paraPHIREDSWH.ToString(Globalization.CultureInfo.InvariantCulture).PadLeft(5) + vbNewLine
 
                 'eighth
                 txtStr = txtStr + " " + controlData.paraNOPTMAX.ToString.PadLeft(3) + _
-                    " " + controlData.paraPHIREDSTP.ToString.PadLeft(3) + _
+                    " " + controlData.paraPHIREDSTP.ToString(Globalization.CultureInfo.InvariantCulture).PadLeft(3) + _
                     " " + controlData.paraNPHISTP.ToString.PadLeft(3) + _
                     " " + controlData.paraNPHINORED.ToString.PadLeft(3) + _
-                    " " + controlData.paraRELPARSTP.ToString.PadLeft(3) + _
+                    " " + controlData.paraRELPARSTP.ToString(Globalization.CultureInfo.InvariantCulture).PadLeft(3) + _
                     " " + controlData.paraNRELPAR.ToString.PadLeft(3) + vbNewLine
 
 
@@ -689,7 +691,7 @@ Namespace SVSFEModels
                 'first line
 
                 txtStr = txtStr + singularValueDecomposition.paraSVDMODE.ToString + vbNewLine
-                txtStr = txtStr + singularValueDecomposition.paraMAXSING.ToString + "  " + singularValueDecomposition.paraEIGTHRESH.ToString + vbNewLine
+                txtStr = txtStr + singularValueDecomposition.paraMAXSING.ToString + "  " + singularValueDecomposition.paraEIGTHRESH.ToString(Globalization.CultureInfo.InvariantCulture) + vbNewLine
                 txtStr = txtStr + singularValueDecomposition.paraEIGWRITE.ToString + vbNewLine
 
 
@@ -697,14 +699,14 @@ Namespace SVSFEModels
                 txtStr = txtStr + "* parameter groups" + vbNewLine
                 For i = 0 To PARAMETER_GROUP.Count - 1
                     Me.parameterGroupItem = PARAMETER_GROUP(i)
-                    txtStr = txtStr + parameterGroupItem.itmPARGPNME.ToString.PadRight(4) + " " + parameterGroupItem.itmINCTYP.ToString + " " + parameterGroupItem.itmDERINC.ToString + " " + parameterGroupItem.itmDERINCLB.ToString + " " + parameterGroupItem.itmFORCEN.ToString + " " + parameterGroupItem.itmDERINCMUL.ToString + " " + parameterGroupItem.itmDERMTHD.ToString + vbNewLine
+                    txtStr = txtStr + parameterGroupItem.itmPARGPNME.ToString.PadRight(4) + " " + parameterGroupItem.itmINCTYP.ToString + " " + parameterGroupItem.itmDERINC.ToString(Globalization.CultureInfo.InvariantCulture) + " " + parameterGroupItem.itmDERINCLB.ToString(Globalization.CultureInfo.InvariantCulture) + " " + parameterGroupItem.itmFORCEN.ToString + " " + parameterGroupItem.itmDERINCMUL.ToString + " " + parameterGroupItem.itmDERMTHD.ToString + vbNewLine
                 Next
 
                 'Parameter data
                 txtStr = txtStr + "* parameter data" + vbNewLine
                 For i = 0 To PARAMETER_DATA.Count - 1
                     Me.parameterDataItem = PARAMETER_DATA(i)
-                    txtStr = txtStr + parameterDataItem.itmPARNME.ToString.PadRight(13) + " " + parameterDataItem.itmPARTRANS + " " + parameterDataItem.itmPARCHGLIM + " " + parameterDataItem.itmPARVAL1.ToString.PadRight(8) + " " + parameterDataItem.itmPARLBND.ToString.PadRight(6) + " " + parameterDataItem.itmPARUBND.ToString.PadRight(6) + " " + parameterDataItem.itmPARGP.ToString.PadRight(5) + " " & parameterDataItem.itmSCALE & "  " & parameterDataItem.itmOFFSET & vbNewLine
+                    txtStr = txtStr + parameterDataItem.itmPARNME.ToString.PadRight(13) + " " + parameterDataItem.itmPARTRANS + " " + parameterDataItem.itmPARCHGLIM + " " + parameterDataItem.itmPARVAL1.ToString(Globalization.CultureInfo.InvariantCulture).PadRight(8) + " " + parameterDataItem.itmPARLBND.ToString(Globalization.CultureInfo.InvariantCulture).PadRight(6) + " " + parameterDataItem.itmPARUBND.ToString(Globalization.CultureInfo.InvariantCulture).PadRight(6) + " " + parameterDataItem.itmPARGP.ToString.PadRight(5) + " " & parameterDataItem.itmSCALE.ToString(Globalization.CultureInfo.InvariantCulture) & "  " & parameterDataItem.itmOFFSET.ToString(Globalization.CultureInfo.InvariantCulture) & vbNewLine
                     ' One .spl line per parameter line, in the same order, so setParameterData can
                     ' pair them again on the next load.
                     txtStrSpl = txtStrSpl + parameterDataItem.materialName + vbNewLine
@@ -721,7 +723,7 @@ Namespace SVSFEModels
                 txtStr = txtStr + "* observation data" + vbNewLine
                 For i = 0 To OBSERVATION_DATA.Count - 1
                     Me.observationDataItem = OBSERVATION_DATA(i)
-                    txtStr = txtStr + observationDataItem.itmOBSNME.ToString.PadRight(9) + " " + observationDataItem.itmOBSVAL.ToString.PadRight(21) + " " + observationDataItem.itmWEIGHT.ToString.PadRight(17) + " " + observationDataItem.itmOBGNME + vbNewLine
+                    txtStr = txtStr + observationDataItem.itmOBSNME.ToString.PadRight(9) + " " + observationDataItem.itmOBSVAL.ToString(Globalization.CultureInfo.InvariantCulture).PadRight(21) + " " + observationDataItem.itmWEIGHT.ToString(Globalization.CultureInfo.InvariantCulture).PadRight(17) + " " + observationDataItem.itmOBGNME + vbNewLine
                 Next
 
                 'Model command file
@@ -740,6 +742,7 @@ Namespace SVSFEModels
 
             Catch ex As Exception
                 MessageBox.Show(ex.ToString, "GenerateNewPestControlFile", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Throw
             End Try
 
         End Sub
