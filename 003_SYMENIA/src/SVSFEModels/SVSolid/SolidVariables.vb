@@ -2252,6 +2252,7 @@ Public Class SolidVariables
         tmpVar.Transfer = True
         tmpVar.Report = True
         tmpVar.History = True
+        tmpVar.UnitType = "stress"
 
         SolidVariables.VariableList.Add(tmpVar)
         SolidVariables._SolidVarDictionary.Add(tmpVar.Variable_Viewed.ToLower(), tmpVar)
@@ -3602,6 +3603,7 @@ Public Class SolidVariables
         tmpVar.Transfer = True
         tmpVar.Report = True
         tmpVar.History = True
+        tmpVar.InitialVar = True
         tmpVar.UnitType = "stress"
 
         SolidVariables.VariableList.Add(tmpVar)
