@@ -133,8 +133,8 @@ Public Class SVTextureReference
             .TextureName = "Well-graded gravel"
             .Abbreviation = "GW"
             ' Abbreviation is not unique within USCS: 61 and 62 both use GW, and the whole run
-            ' from 97 to 110 uses OL. TextureName repeats too, for example 95 and 96, and 158 and
-            ' 159. Only TextureID can serve as a lookup key or a selection list value.
+            ' from 97 to 110 uses OL. TextureName repeats too, for example 97 and 111.
+            ' Only TextureID can serve as a lookup key or a selection list value.
             _USCSTextures.Add(newTexture)
             .TextureID = 62
             .System = "USCS"
@@ -308,7 +308,7 @@ Public Class SVTextureReference
             _USCSTextures.Add(newTexture)
             .TextureID = 96
             .System = "USCS"
-            .TextureName = "Silty, clayey sand"
+            .TextureName = "Silty, clayey sand with gravel"
             .Abbreviation = "SC-SM"
             _USCSTextures.Add(newTexture)
             ' IDs 97 to 110 and 111 to 124 carry the same names in the same order, 14 apart; for
@@ -628,7 +628,7 @@ Public Class SVTextureReference
             _USCSTextures.Add(newTexture)
             .TextureID = 159
             .System = "USCS"
-            .TextureName = "Gravelly elastic silt"
+            .TextureName = "Gravelly elastic silt with sand"
             .Abbreviation = "MH"
             _USCSTextures.Add(newTexture)
 
