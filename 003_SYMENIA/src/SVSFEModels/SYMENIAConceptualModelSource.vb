@@ -219,11 +219,15 @@ Namespace SVSFEModels
                     If bb.MinZ > gnkd.Constant Then bb.MinZ = gnkd.Constant
                     If bb.MaxZ < gnkd.Constant Then bb.MaxZ = gnkd.Constant
                 ElseIf gnkd.GeometryNode.DataType = GeometryNode.GEOMETRY_DATA_TYPE.GRID AndAlso gnkd.GeometryNode.GridXCurrent IsNot Nothing AndAlso gnkd.GeometryNode.GridYCurrent IsNot Nothing AndAlso gnkd.GeometryNode.GridZCurrent IsNot Nothing Then
-                    ' Only the first and last entry of each grid axis are combined, so the extent
-                    ' relies on these being the grid's end values.
+                    ' Only the first and last entry of the X and Y axes are combined, so their extent
+                    ' relies on these being the grid's end values; every Z value is checked.
                     If gnkd.GeometryNode.GridXCurrent.Count > 0 AndAlso gnkd.GeometryNode.GridYCurrent.Count > 0 AndAlso gnkd.GeometryNode.GridZCurrent.Count > 0 Then
                         bb.Combine(New Vector3d(gnkd.GeometryNode.GridXCurrent.Item(0), gnkd.GeometryNode.GridYCurrent.Item(0), gnkd.GeometryNode.GridZCurrent.Item(0)))
                         bb.Combine(New Vector3d(gnkd.GeometryNode.GridXCurrent.Item(gnkd.GeometryNode.GridXCurrent.Count - 1), gnkd.GeometryNode.GridYCurrent.Item(gnkd.GeometryNode.GridYCurrent.Count - 1), gnkd.GeometryNode.GridZCurrent.Item(gnkd.GeometryNode.GridZCurrent.Count - 1)))
+                        For Each z As Double In gnkd.GeometryNode.GridZCurrent
+                            If bb.MinZ > z Then bb.MinZ = z
+                            If bb.MaxZ < z Then bb.MaxZ = z
+                        Next
                     End If
                 ElseIf gnkd.GeometryNode.DataType = GeometryNode.GEOMETRY_DATA_TYPE.MESH AndAlso gnkd.GeometryNode.PointsCurrent IsNot Nothing Then
                     bb.Combine(gnkd.GeometryNode.PointsCurrent)
@@ -295,7 +299,11 @@ Namespace SVSFEModels
                 Dim conceptModel As SYMENIAConceptualModelSource = CType(obj, SYMENIAConceptualModelSource)
 
                 Me._unitType = conceptModel._unitType
-                Me._meshSettings = conceptModel._meshSettings.Clone
+                If conceptModel._meshSettings IsNot Nothing Then
+                    Me._meshSettings = conceptModel._meshSettings.Clone
+                Else
+                    Me._meshSettings = Nothing
+                End If
 
                 ' Cleared first so that a source without kriging options leaves this copy with
                 ' none, rather than keeping its previous ones.
@@ -320,6 +328,14 @@ Namespace SVSFEModels
 
                 Me.RestoreCoplanarTris = conceptModel.RestoreCoplanarTris
                 Me.IntersectorTolerance = conceptModel.IntersectorTolerance
+                Me.UseTriangleConstraints = conceptModel.UseTriangleConstraints
+                Me.MesherSettings = conceptModel.MesherSettings
+                Me.BoreMeshSettings = conceptModel.BoreMeshSettings
+                Me.BoreTopoKey = conceptModel.BoreTopoKey
+                Me.BoreGenerateVolume = conceptModel.BoreGenerateVolume
+                Me.SensorDataVisSettings = conceptModel.SensorDataVisSettings
+                Me.OpenGroundCurrentSettings = conceptModel.OpenGroundCurrentSettings
+                Me._ProjectID = conceptModel._ProjectID
             End If
         End Sub
 #End Region
