@@ -1516,22 +1516,38 @@ Namespace SVSFEModels
             _externalUserEntities1.RecalculateBoundingBox()
             If _boundingBoxIncludeInvisible Then
                 If _externalUserEntities1.GeometricBoundingBox IsNot Nothing Then
-                    _boundingBox = New BoundingBox3d(_externalUserEntities1.GeometricBoundingBox)
+                    If _boundingBox Is Nothing Then
+                        _boundingBox = New BoundingBox3d(_externalUserEntities1.GeometricBoundingBox)
+                    Else
+                        _boundingBox.Combine(_externalUserEntities1.GeometricBoundingBox)
+                    End If
                 End If
             Else
                 If _externalUserEntities1.VisibilityBoundingBox IsNot Nothing Then
-                    _boundingBox = New BoundingBox3d(_externalUserEntities1.VisibilityBoundingBox)
+                    If _boundingBox Is Nothing Then
+                        _boundingBox = New BoundingBox3d(_externalUserEntities1.VisibilityBoundingBox)
+                    Else
+                        _boundingBox.Combine(_externalUserEntities1.VisibilityBoundingBox)
+                    End If
                 End If
             End If
 
             _externalUserEntities2.RecalculateBoundingBox()
             If _boundingBoxIncludeInvisible Then
                 If _externalUserEntities2.GeometricBoundingBox IsNot Nothing Then
-                    _boundingBox = New BoundingBox3d(_externalUserEntities2.GeometricBoundingBox)
+                    If _boundingBox Is Nothing Then
+                        _boundingBox = New BoundingBox3d(_externalUserEntities2.GeometricBoundingBox)
+                    Else
+                        _boundingBox.Combine(_externalUserEntities2.GeometricBoundingBox)
+                    End If
                 End If
             Else
                 If _externalUserEntities2.VisibilityBoundingBox IsNot Nothing Then
-                    _boundingBox = New BoundingBox3d(_externalUserEntities2.VisibilityBoundingBox)
+                    If _boundingBox Is Nothing Then
+                        _boundingBox = New BoundingBox3d(_externalUserEntities2.VisibilityBoundingBox)
+                    Else
+                        _boundingBox.Combine(_externalUserEntities2.VisibilityBoundingBox)
+                    End If
                 End If
             End If
 
