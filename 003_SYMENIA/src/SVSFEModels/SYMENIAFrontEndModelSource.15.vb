@@ -254,11 +254,11 @@ Namespace SVSFEModels
                     If .Polyline.shapeIndex = 0 Then
                         .Polyline.shapeIndex = GetUniqueIndexID()
                     End If
-                End If
-                ' If InsertIndexID rejects the index, the feature gets a new unique ID, so every
-                ' polyline ends with an index that InsertIndexID accepted.
-                If Not InsertIndexID(.Polyline.shapeIndex) Then
-                    .Polyline.shapeIndex = GetUniqueIndexID()
+                    ' If InsertIndexID rejects the index, the feature gets a new unique ID, so every
+                    ' polyline ends with an index that InsertIndexID accepted.
+                    If Not InsertIndexID(.Polyline.shapeIndex) Then
+                        .Polyline.shapeIndex = GetUniqueIndexID()
+                    End If
                 End If
             End With
         End Sub
