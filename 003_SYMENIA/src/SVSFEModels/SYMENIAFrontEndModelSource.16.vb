@@ -54,8 +54,8 @@ Partial Public Class SYMENIAFrontEndModelSource
             fluxBC = Legacy_NewDefaultBC_Flux(index)
             Dim fluxCount As Integer = Legacy_GetPointBCCount(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, aPoint.Key)
             ' With surfaceIndex = -1 this only fires when the point has no BCs for this process,
-            ' since no count is below -1.
-            If fluxCount = 0 OrElse fluxCount < surfaceIndex Then
+            ' since no count is at or below -1.
+            If fluxCount = 0 OrElse fluxCount <= surfaceIndex Then
                 Legacy_ResetBCsHelper(aPoint, GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, fluxBC, surfaceIndex)
                 resetCount = resetCount + 1
             End If
@@ -64,7 +64,7 @@ Partial Public Class SYMENIAFrontEndModelSource
         If HasChemFlux() Then
             fluxBC = Legacy_NewDefaultBC_Flux(index)
             Dim chemCount As Integer = Legacy_GetPointBCCount(GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, aPoint.Key)
-            If chemCount = 0 OrElse chemCount < surfaceIndex Then
+            If chemCount = 0 OrElse chemCount <= surfaceIndex Then
                 Legacy_ResetBCsHelper(aPoint, GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, fluxBC, surfaceIndex)
                 resetCount = resetCount + 1
             End If
@@ -73,7 +73,7 @@ Partial Public Class SYMENIAFrontEndModelSource
         If ModelProcessDetailsList.Contains(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT) Then
             fluxBC = Legacy_NewDefaultBC_Flux(index)
             Dim heatCount As Integer = Legacy_GetPointBCCount(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, aPoint.Key)
-            If heatCount = 0 OrElse heatCount < surfaceIndex Then
+            If heatCount = 0 OrElse heatCount <= surfaceIndex Then
                 Legacy_ResetBCsHelper(aPoint, GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, fluxBC, surfaceIndex)
                 resetCount = resetCount + 1
             End If
@@ -82,7 +82,7 @@ Partial Public Class SYMENIAFrontEndModelSource
         If ModelProcessDetailsList.Contains(GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW) Then
             fluxBC = Legacy_NewDefaultBC_Flux(index)
             Dim airCount As Integer = Legacy_GetPointBCCount(GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW, aPoint.Key)
-            If airCount = 0 OrElse airCount < surfaceIndex Then
+            If airCount = 0 OrElse airCount <= surfaceIndex Then
                 Legacy_ResetBCsHelper(aPoint, GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW, fluxBC, surfaceIndex)
                 resetCount = resetCount + 1
             End If
@@ -91,7 +91,7 @@ Partial Public Class SYMENIAFrontEndModelSource
         If ModelProcessDetailsList.Contains(GlobalSettings.SYMENIA_SOFTWARE.SVSOLID) Then
             solidBC = Legacy_NewDefaultBC_Solid(index, False)
             Dim solidCount As Integer = Legacy_GetSolidPointBCCount(aPoint.Key)
-            If solidCount = 0 OrElse solidCount < surfaceIndex Then
+            If solidCount = 0 OrElse solidCount <= surfaceIndex Then
                 Legacy_ResetBCsHelper(aPoint, solidBC, surfaceIndex)
                 resetCount = resetCount + 1
             End If
@@ -100,7 +100,7 @@ Partial Public Class SYMENIAFrontEndModelSource
         If ModelProcessDetailsList.Contains(GlobalSettings.SYMENIA_SOFTWARE.SVSEISMIC) Then
             seismicBC = Legacy_NewDefaultBC_Seimic(index, False)
             Dim seismicCount As Integer = Legacy_GetSeismicPointBCCount(aPoint.Key)
-            If seismicCount = 0 OrElse seismicCount < surfaceIndex Then
+            If seismicCount = 0 OrElse seismicCount <= surfaceIndex Then
                 Legacy_ResetBCsHelper(aPoint, seismicBC, surfaceIndex)
                 resetCount = resetCount + 1
             End If
