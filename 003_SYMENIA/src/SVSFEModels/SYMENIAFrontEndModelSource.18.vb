@@ -73,6 +73,10 @@ Namespace SVSFEModels
         ''' </remarks>
         Private Sub ReserveBoundaryName(ByVal aPoint As OneRegionPoint)
 
+            If GlobalModelSettings Is Nothing OrElse GlobalModelSettings.FlexPDEMeshSettings Is Nothing Then
+                Exit Sub
+            End If
+
             If aPoint.IsBoundaryNameRequired(Me) Then
 
                 Dim bname As String = GlobalModelSettings.FlexPDEMeshSettings.AllPointSettings.ItemByKey(aPoint.Key).BoundaryName
