@@ -80,9 +80,9 @@ Namespace SVSFEModels
 				Return TopSurfaceDisplayMode
 			End Get
 			Set(ByVal value As TopSurfaceDisplayModes)
-				' In back-end mode with a BEDataSource the value is written to the back end,
-				' whatever kind of back end it is.
-				If GlobalSettings.IsBackEnd AndAlso BEDataSource IsNot Nothing Then
+				' In back-end mode with a slope BEDataSource the value is written to the back end,
+				' matching the getter.
+				If GlobalSettings.IsBackEnd AndAlso BEDataSource IsNot Nothing AndAlso BEDataSource.SlopeBackEnd Then
 					BEDataSource.TopSurfaceDisplayMode = value
 				Else
 					TopSurfaceDisplayMode = value
@@ -506,7 +506,7 @@ Namespace SVSFEModels
 
 		Public ReadOnly Property AcuMeshSelectedCellIndex(ByVal currentStateIndex As Integer) As Integer
 			Get
-				If currentStateIndex >= 0 AndAlso currentStateIndex < FEAStates.Count Then
+				If FEAStates IsNot Nothing AndAlso currentStateIndex >= 0 AndAlso currentStateIndex < FEAStates.Count Then
 					Dim feaState As AcuMeshFEAState = DirectCast(FEAStates(currentStateIndex), AcuMeshFEAState)
 					Dim zn As ZoneNode
 					For regionIndex As Integer = 0 To feaState.Collection.Count - 1
