@@ -316,8 +316,8 @@ Namespace SVSFEModels
                         pItem.Variable = "totalenergy"
                     End If
 
-                    If pItem.OutputVarListSVHeat.ToLower.Contains("stored energy") Then pItem.OutputVarListSVHeat = pItem.OutputVarListSVHeat.Replace("stored energy", "storedenergy")
-                    If pItem.OutputVarListSVHeat.ToLower.Contains("total energy") Then pItem.OutputVarListSVHeat = pItem.OutputVarListSVHeat.Replace("total energy", "totalenergy")
+                    If pItem.OutputVarListSVHeat.ToLower.Contains("stored energy") Then pItem.OutputVarListSVHeat = Microsoft.VisualBasic.Strings.Replace(pItem.OutputVarListSVHeat, "stored energy", "storedenergy", 1, -1, Microsoft.VisualBasic.CompareMethod.Text)
+                    If pItem.OutputVarListSVHeat.ToLower.Contains("total energy") Then pItem.OutputVarListSVHeat = Microsoft.VisualBasic.Strings.Replace(pItem.OutputVarListSVHeat, "total energy", "totalenergy", 1, -1, Microsoft.VisualBasic.CompareMethod.Text)
 
                 End If
 
