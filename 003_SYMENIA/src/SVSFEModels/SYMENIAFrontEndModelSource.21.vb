@@ -394,9 +394,11 @@ Namespace SVSFEModels
 
             'Convection constant
             If Not IsNothing(aCBC.ConvectionBC) Then
-                ' Always reset to the default, which is converted from a per-second value. Any
-                ' stored coefficient is replaced.
-                aCBC.ConvectionBC.ConvectionCoefficientConst = UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "convection", 1, GlobalModelSettings.UnitType, "s", GlobalModelSettings.UnitS.time, ConvectionBoundary.DEFAULTCONVECTIONCOEFFICIENT, "", "")
+                ' A coefficient never set (zero), or one equal to the raw per-second default in a
+                ' model not using seconds, is set to the default converted from a per-second value.
+                If aCBC.ConvectionBC.ConvectionCoefficientConst = 0 OrElse ("s" <> GlobalModelSettings.UnitS.time AndAlso aCBC.ConvectionBC.ConvectionCoefficientConst = ConvectionBoundary.DEFAULTCONVECTIONCOEFFICIENT) Then
+                    aCBC.ConvectionBC.ConvectionCoefficientConst = UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "convection", 1, GlobalModelSettings.UnitType, "s", GlobalModelSettings.UnitS.time, ConvectionBoundary.DEFAULTCONVECTIONCOEFFICIENT, "", "")
+                End If
             End If
 
             'Default RadiatorSize and Air Temp
