@@ -77,7 +77,7 @@ Partial Public Class SYMENIAFrontEndModelSource
                         .CustomMinBoundingColor = False
                         .CustomMaxBoundingColor = False
                         If .nVertex > 0 Then
-                            If .pUw.Length < .nVertex Then
+                            If .pUw Is Nothing OrElse .pUw.Length < .nVertex Then
                                 ' VB ReDim takes an upper bound, so nVertex = 50 gives indices
                                 ' 0..50, which is 51 slots. Existing vertex values are kept.
                                 ReDim Preserve .pUw(.nVertex)
