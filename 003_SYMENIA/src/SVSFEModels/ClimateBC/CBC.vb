@@ -118,7 +118,7 @@ Namespace SVSFEModels.ClimateBC
                                 x_values.Add(FBCd.time)
                                 y_values.Add(FBCd.flux)
                             ElseIf i = lngMAXFBCIndex Then
-                                Dim FBCd0 = ReadVirtualFBCTableRecord(i - 1, True, flagRepeat)
+                                Dim FBCd0 = ReadPreviousDistinctRecord(Of FBC_DATA)(i, FBCDataList, flagRepeat)
                                 ' The last record has no following gap, so the ramp uses only the
                                 ' preceding gap and ends at the midpoint flux.
                                 dblTT = (FBCd.time - FBCd0.time) * dblIStep / 2
@@ -127,7 +127,7 @@ Namespace SVSFEModels.ClimateBC
                                 y_values.Add(FBCd0.flux)
                                 y_values.Add(CDbl(FBCd0.flux + ((FBCd.flux - FBCd0.flux) / 2)))
                             Else
-                                Dim FBCd0 = ReadVirtualFBCTableRecord(i - 1, True, flagRepeat)
+                                Dim FBCd0 = ReadPreviousDistinctRecord(Of FBC_DATA)(i, FBCDataList, flagRepeat)
 
                                 FBCd1 = ReadVirtualFBCTableRecord(i + 1, True, flagRepeat)
                                 FBCd2 = ReadVirtualFBCTableRecord(i + 2, True, flagRepeat)
@@ -588,6 +588,21 @@ Namespace SVSFEModels.ClimateBC
                 Return blnReturnValue
             End Function
 
+            ''' <summary>
+            ''' Returns the nearest record before virtual record i whose time differs from that of
+            ''' record i, so a skipped duplicate of record i is never taken as its previous record.
+            ''' </summary>
+            Private Function ReadPreviousDistinctRecord(Of DATA_T As {ClimateTimeSeriesElement, New})(i As Integer, actualData As ArrayList, flagRepeat As Boolean) As DATA_T
+                Dim time As Double = ReadVirtualTableRecord(Of DATA_T)(i, actualData, True, flagRepeat).ElementTime
+                Dim j As Integer = i - 1
+                Dim rec As DATA_T = ReadVirtualTableRecord(Of DATA_T)(j, actualData, True, flagRepeat)
+                While j > 0 AndAlso rec.ElementTime = time
+                    j -= 1
+                    rec = ReadVirtualTableRecord(Of DATA_T)(j, actualData, True, flagRepeat)
+                End While
+                Return rec
+            End Function
+
             Public Function ReadVirtualFBCTableRecord(i As Integer, Optional flagNewMethod As Boolean = False, Optional flagRepeat As Boolean = False) As FBC_DATA
                 Return ReadVirtualTableRecord(Of FBC_DATA)(i, FBCDataList, flagNewMethod, flagRepeat)
             End Function
@@ -781,7 +796,7 @@ Namespace SVSFEModels.ClimateBC
                             x_values.Add(rdataA.Time)
                             y_values.Add(rdataA.PE)
                         ElseIf i = lngMaxPotentialIndex Then
-                            Dim rdataPre As EBC_Potential_DATA = ReadVirtualEBCPotentialTableRecord(i - 1, True, flagRepeat)
+                            Dim rdataPre As EBC_Potential_DATA = ReadPreviousDistinctRecord(Of EBC_Potential_DATA)(i, EBCPotentialDataList, flagRepeat)
 
                             ' Ramp half-width is a tenth of the smaller neighbouring gap, halved.
                             ' Example: times 0, 10, 14 give 4/10/2 = 0.2, so points fall at 9.8
@@ -792,7 +807,7 @@ Namespace SVSFEModels.ClimateBC
                             y_values.Add(rdataPre.PE)
                             y_values.Add(rdataPre.PE + ((rdataA.PE - rdataPre.PE) / 2.0F))
                         Else
-                            Dim rdataB0 As EBC_Potential_DATA = ReadVirtualEBCPotentialTableRecord(i - 1, True, flagRepeat)
+                            Dim rdataB0 As EBC_Potential_DATA = ReadPreviousDistinctRecord(Of EBC_Potential_DATA)(i, EBCPotentialDataList, flagRepeat)
                             Dim rdataB1 As EBC_Potential_DATA = ReadVirtualEBCPotentialTableRecord(i + 1, True, flagRepeat)
 
                             If (rdataA.Time - rdataB0.Time < rdataB1.Time - rdataA.Time) Then
