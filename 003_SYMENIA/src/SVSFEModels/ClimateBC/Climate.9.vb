@@ -208,7 +208,7 @@ Namespace SVSFEModels.ClimateBC
                         y_values.Add(temperatureOffset)
 
                     ElseIf i = virtualCTMaxIndex Then
-                        previousCT = Me.ReadVirtualCTTableRecord(i - 1, True, flagRepeat)
+                        previousCT = ReadPreviousDistinctRecord(Of CT_DATA)(i, CTDataList, flagRepeat)
                         ' The last record has no following gap, so only the preceding gap sets the
                         ' ramp, and the series ends at the record's own time, halfway between the
                         ' two temperatures. With the previous record at time 10 and 20 degrees and
@@ -230,7 +230,7 @@ Namespace SVSFEModels.ClimateBC
                         ' Each interior record becomes a short ramp: the previous temperature just
                         ' before its time and its own temperature just after. The series therefore
                         ' holds each value flat until shortly before the next record.
-                        previousCT = Me.ReadVirtualCTTableRecord(i - 1, True, flagRepeat)
+                        previousCT = ReadPreviousDistinctRecord(Of CT_DATA)(i, CTDataList, flagRepeat)
                         nextCT = Me.ReadVirtualCTTableRecord(i + 1, True, flagRepeat)
                         Dim time1 As Double = thiscurrentCT.Time - previousCT.Time
                         Dim time2 As Double = nextCT.Time - thiscurrentCT.Time
@@ -428,7 +428,7 @@ Namespace SVSFEModels.ClimateBC
                         y_values.Add(avgTemperature)
 
                     ElseIf i = virtualMaxDetailedCTIndex Then
-                        previousCT = Me.ReadVirtualCTDetailedTableRecord(i - 1, True, flagRepeat)
+                        previousCT = ReadPreviousDistinctRecord(Of CT_MINMAX_DATA)(i, CTMinMaxDataList, flagRepeat)
                         s = (thiscurrentCT.Time - previousCT.Time) / 10.0F / 2.0F
                         x_values.Add(thiscurrentCT.Time - s)
                         x_values.Add(thiscurrentCT.Time)
@@ -448,7 +448,7 @@ Namespace SVSFEModels.ClimateBC
                         ' and a current one of 25, the points carry 15 and then 20.
                         y_values.Add(avgTemperature1 + (avgTemperature - avgTemperature1) / 2.0F)
                     Else
-                        previousCT = Me.ReadVirtualCTDetailedTableRecord(i - 1, True, flagRepeat)
+                        previousCT = ReadPreviousDistinctRecord(Of CT_MINMAX_DATA)(i, CTMinMaxDataList, flagRepeat)
                         nextCT = Me.ReadVirtualCTDetailedTableRecord(i + 1, True, flagRepeat)
                         Dim time1 As Double = thiscurrentCT.Time - previousCT.Time
                         Dim time2 As Double = nextCT.Time - thiscurrentCT.Time
