@@ -405,7 +405,7 @@ Namespace SVSFEModels.ClimateBC
                         x_values.Add(rh_ad_pre.Time)
                         y_values.Add(currentValue)
                     ElseIf i = maxIndex Then
-                        Dim rh_ad_pre_pre As RHA_DATA = ReadVirtualRHATableRecord(i - 1, True, flagRepeat)
+                        Dim rh_ad_pre_pre As RHA_DATA = ReadPreviousDistinctRecord(Of RHA_DATA)(i, RHADataList, flagRepeat)
                         ' On the last record the ramp starts a twentieth of the previous gap
                         ' before it. For example, records at 0 and 86400 give c = 4320, with
                         ' points at 82080 and 86400. The final value is halfway between the two
@@ -421,7 +421,7 @@ Namespace SVSFEModels.ClimateBC
                             y_values.Add(rh_ad_pre_pre.RHA + (rh_ad_pre.RHA - rh_ad_pre_pre.RHA) / 2)
                         End If
                     Else
-                        Dim rh_ad_pre_pre As RHA_DATA = ReadVirtualRHATableRecord(i - 1, True, flagRepeat)
+                        Dim rh_ad_pre_pre As RHA_DATA = ReadPreviousDistinctRecord(Of RHA_DATA)(i, RHADataList, flagRepeat)
                         Dim rh_ad_nxt_nxt As RHA_DATA = ReadVirtualRHATableRecord(i + 1, True, flagRepeat)
                         ' An interior step is centred on the record time and spans a tenth of the
                         ' smaller neighbouring gap. For example, gaps of 3600 and 7200 give c =
@@ -530,7 +530,7 @@ Namespace SVSFEModels.ClimateBC
                 ' AEloc_pre is left unset for i = 0 and is only read in branches where i > 0.
                 AEloc_pre = Nothing
                 If i > 0 Then
-                    AEloc_pre = ReadVirtualRHAMinMaxTableRecord(i - 1, True, flagRepeat)
+                    AEloc_pre = ReadPreviousDistinctRecord(Of RHA_MINMAX_DATA)(i, RHAMinMaxDataList, flagRepeat)
                 End If
                 If i < maxIndex Then
                     AEloc_nxt = ReadVirtualRHAMinMaxTableRecord(i + 1, True, flagRepeat)
