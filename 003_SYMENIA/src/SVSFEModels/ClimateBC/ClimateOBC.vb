@@ -385,7 +385,7 @@ Namespace SVSFEModels.ClimateBC
                         x_values.Add(windData.Time)
                         y_values.Add(w)
                     ElseIf (i = maxVirtualIndex) Then
-                        windData_prev = ReadVirtualWindTableRecord(i - 1, flagNewMethod:=True, flagRepeat:=flagRepeat)
+                        windData_prev = ReadPreviousDistinctRecord(Of Wind_DATA)(i, WindDataList, flagRepeat)
                         ' The last record gets only the left half of a ramp, 5% of the gap back
                         ' from its Time. With times 10 and 20, deltat is 0.5, so the points are
                         ' 19.5 and 20.
@@ -405,7 +405,7 @@ Namespace SVSFEModels.ClimateBC
 
 
                     Else
-                        windData_prev = ReadVirtualWindTableRecord(i - 1, flagNewMethod:=True, flagRepeat:=flagRepeat)
+                        windData_prev = ReadPreviousDistinctRecord(Of Wind_DATA)(i, WindDataList, flagRepeat)
                         windData_next = ReadVirtualWindTableRecord(i + 1, flagNewMethod:=True, flagRepeat:=flagRepeat)
                         If (windData.Time - windData_prev.Time) < (windData_next.Time - windData.Time) Then
                             ' The ramp's half-width is 5% of the shorter neighbouring gap, which
@@ -599,7 +599,7 @@ Namespace SVSFEModels.ClimateBC
 
                     ElseIf (i = maxVirtualIndex) Then
 
-                        windData_prev = ReadVirtualWindMinMaxTableRecord(i - 1, flagNewMethod:=True, flagRepeat:=flagRepeat)
+                        windData_prev = ReadPreviousDistinctRecord(Of Wind_MINMAX_DATA)(i, WindMinMaxDataList, flagRepeat)
                         deltat = (windData_min.Time - windData_prev.Time) / 10 / 2
                         x_values.Add(windData_min.Time - deltat)
                         x_values.Add(windData_min.Time)
@@ -621,7 +621,7 @@ Namespace SVSFEModels.ClimateBC
                         y_values.Add(w1_average + (w_average - w1_average) / 2)
 
                     Else
-                        windData_prev = ReadVirtualWindMinMaxTableRecord(i - 1, flagNewMethod:=True, flagRepeat:=flagRepeat)
+                        windData_prev = ReadPreviousDistinctRecord(Of Wind_MINMAX_DATA)(i, WindMinMaxDataList, flagRepeat)
                         windData_next = ReadVirtualWindMinMaxTableRecord(i + 1, flagNewMethod:=True, flagRepeat:=flagRepeat)
                         If (windData_min.Time - windData_prev.Time) < (windData_next.Time - windData_min.Time) Then
                             deltat = (windData_min.Time - windData_prev.Time) / 10 / 2
@@ -807,7 +807,7 @@ Namespace SVSFEModels.ClimateBC
                         x_values.Add(qnData.Time)
                         y_values.Add(qn)
                     ElseIf (i = maxVirtualIndex) Then
-                        qnData_prev = ReadVirtualQNTableRecord(i - 1, flagNewMethod:=True, flagRepeat:=flagRepeat)
+                        qnData_prev = ReadPreviousDistinctRecord(Of QN_DATA)(i, QNDataList, flagRepeat)
                         deltat = (qnData.Time - qnData_prev.Time) / 10 / 2
                         x_values.Add(qnData.Time - deltat)
                         x_values.Add(qnData.Time)
@@ -821,7 +821,7 @@ Namespace SVSFEModels.ClimateBC
                         End If
 
                     Else
-                        qnData_prev = ReadVirtualQNTableRecord(i - 1, flagNewMethod:=True, flagRepeat:=flagRepeat)
+                        qnData_prev = ReadPreviousDistinctRecord(Of QN_DATA)(i, QNDataList, flagRepeat)
                         qnData_next = ReadVirtualQNTableRecord(i + 1, flagNewMethod:=True, flagRepeat:=flagRepeat)
                         If (qnData.Time - qnData_prev.Time) < (qnData_next.Time - qnData.Time) Then
                             deltat = (qnData.Time - qnData_prev.Time) / 10 / 2
@@ -1018,7 +1018,7 @@ Namespace SVSFEModels.ClimateBC
 
                     ElseIf (i = maxVirtualIndex) Then
 
-                        qnData_prev = ReadVirtualQNDetailedTableRecord(i - 1, flagNewMethod:=True, flagRepeat:=flagRepeat)
+                        qnData_prev = ReadPreviousDistinctRecord(Of QN_MINMAX_DATA)(i, QNDetailedDataList, flagRepeat)
                         deltat = (qnData_min.Time - qnData_prev.Time) / 10 / 2
                         x_values.Add(qnData_min.Time - deltat)
                         x_values.Add(qnData_min.Time)
@@ -1036,7 +1036,7 @@ Namespace SVSFEModels.ClimateBC
                         y_values.Add(qn1_average + (qn_average - qn1_average) / 2)
 
                     Else
-                        qnData_prev = ReadVirtualQNDetailedTableRecord(i - 1, flagNewMethod:=True, flagRepeat:=flagRepeat)
+                        qnData_prev = ReadPreviousDistinctRecord(Of QN_MINMAX_DATA)(i, QNDetailedDataList, flagRepeat)
                         qnData_next = ReadVirtualQNDetailedTableRecord(i + 1, flagNewMethod:=True, flagRepeat:=flagRepeat)
                         If (qnData_min.Time - qnData_prev.Time) < (qnData_next.Time - qnData_min.Time) Then
                             deltat = (qnData_min.Time - qnData_prev.Time) / 10 / 2
