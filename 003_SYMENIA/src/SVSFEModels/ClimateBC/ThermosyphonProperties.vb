@@ -186,7 +186,7 @@ Namespace SVSFEModels.ClimateBC
             ' and length use the untimed conversion. Performance values also depend on the time
             ' unit.
             If (oldUnit <> newUnit OrElse oldTimeUnit <> newTimeUnit) Then
-                If MaxAirTemperature IsNot Nothing Then
+                If oldUnit <> newUnit AndAlso MaxAirTemperature IsNot Nothing Then
                     MaxAirTemperature = GeneralDEF.UNITS.ConvertUnits("temperature", isImperial, MaxAirTemperature.Value)
                 End If
 
@@ -212,14 +212,14 @@ Namespace SVSFEModels.ClimateBC
                     End If
                 End If
 
-                If RadiatorSize IsNot Nothing Then
+                If oldUnit <> newUnit AndAlso RadiatorSize IsNot Nothing Then
                     RadiatorSize = GeneralDEF.UNITS.ConvertUnits("area", isImperial, RadiatorSize.Value)
                 End If
 
-                If EvaporatorDiameter IsNot Nothing Then
+                If oldUnit <> newUnit AndAlso EvaporatorDiameter IsNot Nothing Then
                     EvaporatorDiameter = GeneralDEF.UNITS.ConvertUnits("length", isImperial, EvaporatorDiameter.Value)
                 End If
-                If EvaporatorLength IsNot Nothing Then
+                If oldUnit <> newUnit AndAlso EvaporatorLength IsNot Nothing Then
                     EvaporatorLength = GeneralDEF.UNITS.ConvertUnits("length", isImperial, EvaporatorLength.Value)
                 End If
 
