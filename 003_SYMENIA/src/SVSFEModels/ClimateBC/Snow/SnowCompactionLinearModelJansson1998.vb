@@ -67,7 +67,7 @@ Namespace SVSFEModels.ClimateBC.Snow
         ''' </summary>
         Public Sub ConvertUnit(ByVal oldUnit As GeneralDEF.UNIT_TYPE, ByVal oldTimeUnit As String, ByVal newUnit As GeneralDEF.UNIT_TYPE, ByVal newTimeUnit As String)
             Dim ImperialUnit As Boolean = (oldUnit = GeneralDEF.UNIT_TYPE.IMPERIAL)
-            If oldUnit <> newUnit OrElse oldTimeUnit <> newTimeUnit Then
+            If oldUnit <> newUnit Then
                 If MinSnowDensity.HasValue Then _minSnowDensity = GeneralDEF.UNITS.ConvertUnits("density", ImperialUnit, MinSnowDensity.Value)
                 If ParamA.HasValue Then _paramA = GeneralDEF.UNITS.ConvertUnits("density", ImperialUnit, ParamA.Value)
                 If ParamB.HasValue Then _paramB = GeneralDEF.UNITS.ConvertUnits("density", ImperialUnit, ParamB.Value)
