@@ -103,13 +103,13 @@ Public Class TimeSerialData
         If oldUnit <> newUnit OrElse oldTimeUnit <> newTimeUnit Then
             If isKeyValueWithTime Then
                 KeyValue = SYMENIA.SVSFEModels.GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SoftwareID, keyValueUnit, oldUnit, newUnit, oldTimeUnit, newTimeUnit, KeyValue, "", "")
-            ElseIf keyValueUnit IsNot Nothing Then
+            ElseIf oldUnit <> newUnit AndAlso keyValueUnit IsNot Nothing Then
                 KeyValue = SYMENIA.SVSFEModels.GeneralDEF.UNITS.ConvertUnits(keyValueUnit, bIsMetric, KeyValue)
             End If
             If isVarValueWithTime Then
                 VarValue = SYMENIA.SVSFEModels.GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SoftwareID, valValueUnitName, oldUnit, newUnit, oldTimeUnit, newTimeUnit, VarValue, "", "")
             Else
-                If valValueUnitName IsNot Nothing Then
+                If oldUnit <> newUnit AndAlso valValueUnitName IsNot Nothing Then
                     VarValue = SYMENIA.SVSFEModels.GeneralDEF.UNITS.ConvertUnits(valValueUnitName, bIsMetric, VarValue)
                 End If
             End If
