@@ -43,7 +43,7 @@ Namespace SVSFEModels.Boundary
                 bc._transfCoeffType <> _transfCoeffType Then _
                 Return False
 
-            If bc._transfCoeffConstant <> _transfCoeffConstant Then Return False
+            If Not Nullable.Equals(bc._transfCoeffConstant, _transfCoeffConstant) Then Return False
 
 
             If bc._transfCoeffExpr <> _transfCoeffExpr Then Return False
@@ -52,7 +52,7 @@ Namespace SVSFEModels.Boundary
             If Not SameParts(bc._convectiveFlux, _convectiveFlux) Then Return False
 
 
-            If bc._climateBCIndex <> _climateBCIndex Then Return False
+            If Not Nullable.Equals(bc._climateBCIndex, _climateBCIndex) Then Return False
 
             If bc._minRate <> _minRate Then Return False
 
