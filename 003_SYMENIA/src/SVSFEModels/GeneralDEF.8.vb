@@ -423,14 +423,11 @@ Partial Public Class GeneralDEF
                     Return False
                 End If
 
-                ' With Single? operands, <> yields Nothing when either side is Nothing, and If
-                ' treats Nothing as False. So a missing value on one side does not return False
-                ' here; only two set values that differ do.
-                If (bc._GeomembraneThickness <> Me._GeomembraneThickness) Then
+                If Not Nullable.Equals(bc._GeomembraneThickness, Me._GeomembraneThickness) Then
                     Return False
-                ElseIf (bc._Geomembranek <> Me._Geomembranek) Then
+                ElseIf Not Nullable.Equals(bc._Geomembranek, Me._Geomembranek) Then
                     Return False
-                ElseIf (bc._geomembraneDispersion <> Me._geomembraneDispersion) Then
+                ElseIf Not Nullable.Equals(bc._geomembraneDispersion, Me._geomembraneDispersion) Then
                     Return False
                 End If
                 ' The backing fields are compared, not the lazy property. An object whose
