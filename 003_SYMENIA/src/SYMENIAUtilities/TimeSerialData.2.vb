@@ -170,6 +170,7 @@ Namespace SYMENIAUtilities
                     sr.Close()
                 End If
             End Try
+            Return True
         End Function
 
         Public Function WriteData(ByVal fileFullName As String, ByVal varKeyUnit As String, ByVal dataUnit As String) As Boolean
@@ -279,6 +280,7 @@ Namespace SYMENIAUtilities
                     sr.Close()
                 End If
             End Try
+            Return True
         End Function
 
         ''' <summary>
