@@ -141,6 +141,7 @@ Namespace SVSFEModels.ClimateBC.Snow
         End Sub
         Public Function ClearSnowDensityData() As Boolean
             SnowDensityData.Clear()
+            Return True
         End Function
         Public Function ReadData(ByVal fullFilename As String, ByVal isAppended As Boolean) As Boolean
             TimeSerialDataUtils.ReadData(fullFilename, SnowDensityData, isAppended)
