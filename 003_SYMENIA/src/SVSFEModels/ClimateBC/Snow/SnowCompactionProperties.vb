@@ -165,8 +165,8 @@ Namespace SVSFEModels.ClimateBC.Snow
         Public Sub ConvertUnit(ByVal oldUnit As GeneralDEF.UNIT_TYPE, ByVal oldTimeUnit As String, ByVal newUnit As GeneralDEF.UNIT_TYPE, ByVal newTimeUnit As String)
             Dim ImperialUnit As Boolean = (oldUnit = GeneralDEF.UNIT_TYPE.IMPERIAL)
             If oldUnit <> newUnit OrElse oldTimeUnit <> newTimeUnit Then
-                If SnowDensityConstant.HasValue Then SnowDensityConstant = GeneralDEF.UNITS.ConvertUnits("density", ImperialUnit, SnowDensityConstant.Value)
-                If SnowDensityExpression IsNot Nothing AndAlso SnowDensityExpression.Trim().Length > 0 Then
+                If oldUnit <> newUnit AndAlso SnowDensityConstant.HasValue Then SnowDensityConstant = GeneralDEF.UNITS.ConvertUnits("density", ImperialUnit, SnowDensityConstant.Value)
+                If oldUnit <> newUnit AndAlso SnowDensityExpression IsNot Nothing AndAlso SnowDensityExpression.Trim().Length > 0 Then
                     ' The expression is not evaluated here. It is wrapped in parentheses and
                     ' multiplied by the density factor, so "a+b" becomes "(a+b)*f" and keeps its
                     ' precedence. Each conversion wraps it once more.
@@ -174,7 +174,7 @@ Namespace SVSFEModels.ClimateBC.Snow
                 End If
                 For Each tempData As TimeSerialData In SnowDensityData
                     tempData.KeyValue = GeneralDEF.UNITS.ConvertTime(oldTimeUnit, newTimeUnit, tempData.KeyValue)
-                    tempData.VarValue = GeneralDEF.UNITS.ConvertUnits("density", ImperialUnit, tempData.VarValue)
+                    If oldUnit <> newUnit Then tempData.VarValue = GeneralDEF.UNITS.ConvertUnits("density", ImperialUnit, tempData.VarValue)
                 Next
                 'Convert units for included classes
                 NewSnowDensity.ConvertUnit(oldUnit, oldTimeUnit, newUnit, newTimeUnit)
