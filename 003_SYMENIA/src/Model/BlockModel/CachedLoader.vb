@@ -70,7 +70,7 @@ Public Class CachedLoader
         FindCsvChecksum() ' We will compare this checksum with the one in the file
 
         Try
-            Using cacheBlockModelFs As New FileStream(Me.cachePath, FileMode.Open)
+            Using cacheBlockModelFs As New FileStream(Me.cachePath, FileMode.Open, FileAccess.Read)
                 ' leaveOpen keeps the file stream open and positioned at the start of the body,
                 ' ready for the LZ4 stream.
                 Using cacheReader As New BinaryReader(cacheBlockModelFs, Encoding.UTF8, True)
