@@ -103,7 +103,7 @@ sw As New StreamWriter(entryStream)
             ' Each child directory needs a sibling zip with the same name. FileMode.Open throws if
             ' it is missing.
             For Each child In childrenDir.EnumerateDirectories()
-                Using solrotorParentStream As New FileStream($"{Path.Combine(childrenDir.FullName, child.Name)}.zip", FileMode.Open),
+                Using solrotorParentStream As New FileStream($"{Path.Combine(childrenDir.FullName, child.Name)}.zip", FileMode.Open, FileAccess.Read),
 zipArch = New ZipArchive(solrotorParentStream, ZipArchiveMode.Read, True)
                     Dim svaEntry As ZipArchiveEntry = zipArch.GetEntry($"{child.Name}.SVA")
                     ' Zip entry names are matched case-sensitively, so both extension spellings
@@ -175,7 +175,7 @@ sw As New StreamWriter(entryStream)
                 Throw New FileNotFoundException("SOLROTOR-children directory is missing. Results cannot be exported.")
             End If
             For Each child In childrenDir.EnumerateDirectories()
-                Using solrotorParentStream As New FileStream($"{Path.Combine(childrenDir.FullName, child.Name)}.zip", FileMode.Open),
+                Using solrotorParentStream As New FileStream($"{Path.Combine(childrenDir.FullName, child.Name)}.zip", FileMode.Open, FileAccess.Read),
                     zipArch As New ZipArchive(solrotorParentStream, ZipArchiveMode.Read, True)
                     Dim trialsStream = zipArch.GetEntry($"{child.Name}.svas").Open()
                     Dim trialSlipReader As New TrialSlipReader(trialsStream)
