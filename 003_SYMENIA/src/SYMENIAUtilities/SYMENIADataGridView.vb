@@ -499,11 +499,11 @@ Namespace SYMENIAUtilities
             ' Puts the string table on the clipboard twice: tab-separated as Unicode text, and
             ' joined by the CSV separator as a UTF-8 stream. Cells are written as given, with no
             ' quoting, so a cell holding a tab, a separator or a line break shifts the columns
-            ' when pasted. The CSV separator is the current culture's CurrencyGroupSeparator: ","
-            ' under en-US and "." under de-DE. An empty table leaves the text empty, and
+            ' when pasted. The CSV separator is the current culture's ListSeparator: ","
+            ' under en-US and ";" under de-DE. An empty table leaves the text empty, and
             ' DataObject.SetText throws for an empty string. Clipboard errors propagate to the
             ' caller.
-            Dim hasGroupSeparator As String = Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.CurrencyGroupSeparator
+            Dim hasGroupSeparator As String = Threading.Thread.CurrentThread.CurrentCulture.TextInfo.ListSeparator
 
             'Used for Speed
             _myTabText.Length = 0
@@ -561,7 +561,7 @@ Namespace SYMENIAUtilities
             ' goes through CType to Single, so it must be a number or a numeric string, otherwise
             ' InvalidCastException reaches the caller. Values are cut to Single precision, so
             ' 0.123456789 is written as 0.1234568. Decimal marks follow the current culture.
-            Dim hasGroupSeparator As String = Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.CurrencyGroupSeparator
+            Dim hasGroupSeparator As String = Threading.Thread.CurrentThread.CurrentCulture.TextInfo.ListSeparator
 
             Dim d1 As ArrayList
 
@@ -629,7 +629,7 @@ Namespace SYMENIAUtilities
             ' (para1 index, para2 index), so its first dimension must cover para1 and its second
             ' must cover para2. Example, with | standing for the separator: para1 {1, 2} and para2
             ' {10} give the lines FOS|P1, then P2|1|2, then 10|d(0,0)|d(1,0).
-            Dim hasGroupSeparator As String = Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.CurrencyGroupSeparator
+            Dim hasGroupSeparator As String = Threading.Thread.CurrentThread.CurrentCulture.TextInfo.ListSeparator
 
             'Used for Speed
             _myTabText.Length = 0
@@ -703,7 +703,7 @@ Namespace SYMENIAUtilities
             ' Single. Returns False when either argument is Nothing.
             If theChartData Is Nothing OrElse theChartTemplate Is Nothing Then Return False
 
-            Dim hasGroupSeparator As String = Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.CurrencyGroupSeparator
+            Dim hasGroupSeparator As String = Threading.Thread.CurrentThread.CurrentCulture.TextInfo.ListSeparator
 
             Dim I As Integer
             Dim J As Integer
@@ -820,7 +820,7 @@ Namespace SYMENIAUtilities
             ' to MaxPoints. The header has an empty cell and the legend for each series, so each
             ' legend sits above its series' Y column. Shorter series leave their cells empty.
             ' Values are cut to Single.
-            Dim hasGroupSeparator As String = Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.CurrencyGroupSeparator
+            Dim hasGroupSeparator As String = Threading.Thread.CurrentThread.CurrentCulture.TextInfo.ListSeparator
 
             'Used for Speed
             _myTabText.Length = 0
@@ -888,7 +888,7 @@ Namespace SYMENIAUtilities
             ' series follows with one line per point up to MaxPoints, each starting with an empty
             ' cell and then X and Y. Every other series needs at least one point and the last
             ' series at least MaxPoints points, or the ArrayList indexer throws.
-            Dim hasGroupSeparator As String = Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.CurrencyGroupSeparator
+            Dim hasGroupSeparator As String = Threading.Thread.CurrentThread.CurrentCulture.TextInfo.ListSeparator
 
             'Used for Speed
             _myTabText.Length = 0
@@ -961,7 +961,7 @@ Namespace SYMENIAUtilities
             ' x2, y2 for "Y". The comparison is case-sensitive. Any other CopyType leaves the text
             ' empty, and DataObject.SetText throws ArgumentNullException for an empty string.
             ' selectedSeries needs an entry for every series.
-            Dim hasGroupSeparator As String = Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.CurrencyGroupSeparator
+            Dim hasGroupSeparator As String = Threading.Thread.CurrentThread.CurrentCulture.TextInfo.ListSeparator
 
             Dim firstSelectedSeries As Integer = -1
             Dim lastSelectedSeries As Integer
@@ -1082,7 +1082,7 @@ Namespace SYMENIAUtilities
             ' Works like the overload without a selection, but copies only the series flagged in
             ' selectedSeries. seriesIndex counts the copied series so that separators fall only
             ' between them. selectedSeries needs an entry for every series.
-            Dim hasGroupSeparator As String = Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.CurrencyGroupSeparator
+            Dim hasGroupSeparator As String = Threading.Thread.CurrentThread.CurrentCulture.TextInfo.ListSeparator
             'Used for Speed
             _myTabText.Length = 0
             _myCSVText.Length = 0
@@ -1159,7 +1159,7 @@ Namespace SYMENIAUtilities
             ' lines, running to the larger of the two MaxPoints values. Each dataSource2 series
             ' starts with its own separator, which also divides the two blocks. If dataSource1 has
             ' no series, every line starts with a separator.
-            Dim hasGroupSeparator As String = Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.CurrencyGroupSeparator
+            Dim hasGroupSeparator As String = Threading.Thread.CurrentThread.CurrentCulture.TextInfo.ListSeparator
 
             'Used for Speed
             _myTabText.Length = 0
@@ -2297,9 +2297,8 @@ Namespace SYMENIAUtilities
         Private Shared Function HandlePaste_FromXls(ByVal DataGridView1 As DataGridView, ByVal objExcelData As IDataObject, ByVal blnApplyRounding As Boolean, ByVal nDigits As Integer, ByVal doNotRoundLastField As Boolean, ByVal OnlyNum As Boolean, ByRef pastedRows() As DataGridViewRow) As Boolean
             ' Reads the CSV clipboard entry as a stream. Cells are split at the current culture's
             ' TextInfo.ListSeparator, not at a fixed comma: "," under en-US and ";" under de-DE.
-            ' The copy methods in this class write CurrencyGroupSeparator between cells, so their
-            ' text splits back into the same cells only where the two separators are equal, as in
-            ' en-US. Up to eight pastable columns are handled. Returns True even when no row was
+            ' The copy methods in this class write the same separator between cells. Up to eight
+            ' pastable columns are handled. Returns True even when no row was
             ' produced, and returns False after showing an exception.
             Dim csvReader As New StreamReader(CType(objExcelData.GetData(DataFormats.CommaSeparatedValue), Stream))
             Try
