@@ -250,7 +250,7 @@ Namespace SYMENIAEntities
 
             'if we have just a geometry node, drop the nodes into the clipboard as well
             If entityCount = 1 AndAlso TypeOf Item(0) Is GeometryNode Then
-                Dim decimalSeparator As String = System.Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.CurrencyGroupSeparator
+                Dim decimalSeparator As String = System.Threading.Thread.CurrentThread.CurrentCulture.TextInfo.ListSeparator
                 Dim text As New System.Text.StringBuilder
                 Dim csv As New System.Text.StringBuilder
                 Dim gn As GeometryNode = CType(Item(0), GeometryNode)
