@@ -137,9 +137,9 @@ Namespace SYMENIAEntities
 			Clipboard.Clear()
 			objDat = New DataObject()
 
-			' The CSV copy separates coordinates with the culture's currency group separator (','
-			' in en-US), not the tab used for the text copy.
-			Dim sepCharTab As String = System.Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.CurrencyGroupSeparator
+			' The CSV copy separates coordinates with the culture's list separator (',' in en-US),
+			' not the tab used for the text copy.
+			Dim sepCharTab As String = System.Threading.Thread.CurrentThread.CurrentCulture.TextInfo.ListSeparator
 			Dim sbTabbedText As New System.Text.StringBuilder
 
 			Dim sbCSVText As New System.Text.StringBuilder
