@@ -1572,7 +1572,7 @@ Namespace SYMENIAEntities
 
             'the meshes we copy here now in this tab do not have to actually come from a triangular mesh. they just have to convert ok.
             Dim dataObj As New DataObject()
-            Dim listSeparator As String = Thread.CurrentThread.CurrentCulture.NumberFormat.CurrencyGroupSeparator   'should allow omission of listSeparator for new and odd cultures
+            Dim listSeparator As String = Thread.CurrentThread.CurrentCulture.TextInfo.ListSeparator   'should allow omission of listSeparator for new and odd cultures
             Dim stableFormat As New StringBuilder()           'tab-separated list, to be loaded back in
             Dim humanFormat As New StringBuilder()           'csv list, with human-readable separators of convenience
 
@@ -1603,7 +1603,7 @@ Namespace SYMENIAEntities
         Public Overrides Sub CopySelectedPointsToClipboard()
             Clipboard.Clear()
             Dim dataObj As New DataObject()
-            Dim listSeparator As String = Thread.CurrentThread.CurrentCulture.NumberFormat.CurrencyGroupSeparator   'should allow omission of listSeparator for new and odd cultures
+            Dim listSeparator As String = Thread.CurrentThread.CurrentCulture.TextInfo.ListSeparator   'should allow omission of listSeparator for new and odd cultures
             Dim stableFormat As New StringBuilder()           'tab-separated list, to be loaded back in
             Dim humanFormat As New StringBuilder()           'csv list, with human-readable separators of convenience
 
