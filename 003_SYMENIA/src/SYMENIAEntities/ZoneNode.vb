@@ -577,10 +577,10 @@ Namespace SYMENIAEntities
 
             Dim ci As System.Threading.Thread = Threading.Thread.CurrentThread
             Dim cultInfo As CultureInfo = ci.CurrentCulture
-            ' The CSV text uses the current culture's currency group separator between fields.
+            ' The CSV text uses the current culture's list separator between fields.
             ' Numbers are also formatted in the current culture, so a decimal comma or a grouping
             ' character can appear inside a value.
-            Dim separator As String = cultInfo.NumberFormat.CurrencyGroupSeparator
+            Dim separator As String = cultInfo.TextInfo.ListSeparator
 
             Dim stringDataTab As New StringBuilder 'Tab as separator
             Dim stringDataCSV As New StringBuilder 'CSV as separator
