@@ -376,7 +376,7 @@ Namespace SVSFEModels.EvneRa.Common
                     If fld.PropertyType.Equals(GetType(Guid)) Then
                         d2.Add(fld.Name, ConvertGUIDToSql(CType(fld.GetValue(aSoil.aSlopeSoil.ShearBox, Nothing), Guid), isSVCloud))
                     ElseIf fld.PropertyType.Equals(GetType(Double)) Then
-                        d2.Add(fld.Name, ConvertDoubleToString(CType(fld.GetValue(aSoil.aSlopeSoil.ShearBox, Nothing), Double)))
+                        d2.Add(fld.Name, ConvertDoubleToString(CType(fld.GetValue(aSoil.aSlopeSoil.ShearBox, Nothing), Double)).Replace("NaN", "Null"))
                     ElseIf fld.PropertyType.Equals(GetType(Date)) Then
                         Dim d3 As Date = CDate(fld.GetValue(aSoil.aSlopeSoil.ShearBox, Nothing))
                         sDate = d3.ToString("yyyy-MM-dd")
@@ -393,7 +393,6 @@ Namespace SVSFEModels.EvneRa.Common
                     Values &= kvp.Value & ","
                 Next
                 sql &= Fields.Substring(0, Fields.Length - 1) & ") VALUES (" & Values.Substring(0, Values.Length - 1) & ");"
-                sql = sql.Replace("NaN", "Null")
                 If sql <> "" Then
                     If isSVCloud Then
                         SqlOutput = sql
