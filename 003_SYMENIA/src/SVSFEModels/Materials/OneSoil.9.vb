@@ -487,11 +487,7 @@ Namespace SVSFEModels.Materials
                     If (Not .SoilData.directShearData Is Nothing) Then
                         result.Add(RenleLor5.SQLprovider.DeleteDirectShearLabDataSet(SoilGUID, True))
                         For index As Integer = 0 To .SoilData.directShearData.Count - 1
-                            ' A NaN double is formatted as the text NaN, which is not a SQL value,
-                            ' so replacing it stores NULL for unset readings. The replace covers
-                            ' the whole statement, so any text field containing NaN is changed as
-                            ' well.
-                            result.Add(RenleLor5.SQLprovider.InsertDirectShearLabData(.SoilData.directShearData.Item(index), SoilGUID, SoilID, True).Replace("NaN", "NULL"))
+                            result.Add(RenleLor5.SQLprovider.InsertDirectShearLabData(.SoilData.directShearData.Item(index), SoilGUID, SoilID, True))
                         Next
                     End If
 
@@ -499,9 +495,7 @@ Namespace SVSFEModels.Materials
                     If (Not .SoilData.shearTriaxialData Is Nothing) Then
                         result.Add(RenleLor5.SQLprovider.DeleteShearTriaxialLabDataSet(SoilGUID, True))
                         For index As Integer = 0 To .SoilData.shearTriaxialData.Count - 1
-                            ' Same NaN to NULL rule as the direct shear points, applied to the
-                            ' whole statement text.
-                            result.Add(RenleLor5.SQLprovider.InsertShearTriaxialLabData(.SoilData.shearTriaxialData.Item(index), SoilGUID, SoilID, True).Replace("NaN", "NULL"))
+                            result.Add(RenleLor5.SQLprovider.InsertShearTriaxialLabData(.SoilData.shearTriaxialData.Item(index), SoilGUID, SoilID, True))
                         Next
                     End If
 
