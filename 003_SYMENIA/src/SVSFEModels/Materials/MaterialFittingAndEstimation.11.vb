@@ -225,9 +225,8 @@ Namespace SVSFEModels.Materials
                     clayFrac = oneSoil.GrainsizeDistribution.USDA_Percent_Clay
 
                     If porosity > 0 Then
-                        ' Both the sand and the clay percentages must be above zero; a zero in
-                        ' either stops the estimate.
-                        If sandFrac > 0 AndAlso clayFrac > 0 Then
+                        ' Either the sand or the clay percentage must be above zero.
+                        If sandFrac > 0 OrElse clayFrac > 0 Then
                             ' vcFsilt takes the USDA clay percentage and vcForgm takes the
                             ' porosity in the regression below.
                             vcFsilt = IIf(clayFrac > 0, clayFrac, 0)
