@@ -690,7 +690,7 @@ Namespace SVSFEModels.Materials
 
                 ' This is a warning only. Example: satVWC 0.40 and maximum data 0.37 differ by
                 ' 8.1%, which is over 5%, so the message is added and fitting still runs.
-                If aSoil.SeepSoilFX.Source = SWCCEstimation.SWCC_ESTIMATION.EXPERIMENTAL Then
+                If aSoil.SeepSoilVG.Source = SWCCEstimation.SWCC_ESTIMATION.EXPERIMENTAL Then
                     Dim testmax As Double = Miscelllaneous.GetMaxValueFromListD(aSoil.SoilData.VoledWater_Content)
                     If (aGWCDataPoints IsNot Nothing AndAlso aGWCDataPoints.Count > 0 AndAlso (Math.Abs((aSoil.SoilSettings_General.satVWC - testmax)) / testmax > tolerance)) Then
                         ErrorMsg.Add(GlobalSettings.Language.Translate("TR_PoorFitOfSWCCDataMayOccurBecauseTheDifferenceBetweenThefirstSWCCDataPointAndTheEnteredSaturatedVWCValueIsgreaterThan{param1}Percent", (tolerance * 100).ToString, Nothing, Nothing, Nothing, Nothing))
