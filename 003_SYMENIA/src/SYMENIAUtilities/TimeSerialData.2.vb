@@ -139,6 +139,7 @@ Namespace SYMENIAUtilities
                     ' RemoveEmptyEntries merges runs of delimiters, so "1,  2" still gives two
                     ' tokens.
                     tokens = line.Split(delims, StringSplitOptions.RemoveEmptyEntries)
+                    If tokens.Length = 0 Then Continue Do
 
                     ' On the first line a non-numeric token marks the line as a header to skip,
                     ' and the last token decides. On any later line a non-numeric token aborts the
@@ -180,8 +181,9 @@ Namespace SYMENIAUtilities
                 outfile.WriteLine("varkey(" + varKeyUnit + ") data(" + dataUnit + ")")
                 For Each tsd As TimeSerialData In Me.DataList
                     ' The ", " separator gives "key," and "value". ReadData splits these on both
-                    ' the comma and the space, and drops the empty token.
-                    outfile.WriteLine(CStr(tsd.KeyValue) + ", " + CStr(tsd.VarValue))
+                    ' the comma and the space, and drops the empty token. Under a comma-decimal
+                    ' culture a tab is written instead, since the comma is not a delimiter there.
+                    outfile.WriteLine(CStr(tsd.KeyValue) + If(Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator = ",", vbTab, ", ") + CStr(tsd.VarValue))
                 Next
             End Using
             Return True
@@ -255,6 +257,7 @@ Namespace SYMENIAUtilities
                     line = line.Trim()
                     lineCount += 1
                     tokens = line.Split(delims, StringSplitOptions.RemoveEmptyEntries)
+                    If tokens.Length = 0 Then Continue Do
 
                     For i As Integer = 0 To tokens.Length - 1
                         If Not Validator.ValidateNumber(tokens(i)) Then
@@ -295,7 +298,7 @@ Namespace SYMENIAUtilities
                 sr.WriteLine(timeHeader + ", " + dataHeader)
 
                 For Each item As TimeSerialData In fromDataList
-                    sr.WriteLine(CStr(item.KeyValue) + ", " + CStr(item.VarValue))
+                    sr.WriteLine(CStr(item.KeyValue) + If(Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator = ",", vbTab, ", ") + CStr(item.VarValue))
                 Next
             Catch ex As Exception
                 Throw New System.Exception(GlobalSettings.Language.Translate("FailedToWriteDataToFile") + ": " + fileFullName)
@@ -319,7 +322,7 @@ Namespace SYMENIAUtilities
                 sr.WriteLine(timeHeader + ", " + dataHeader)
 
                 For i As Integer = 0 To xList.Count - 1
-                    sr.WriteLine(CStr(xList(i)) + ", " + CStr(yList(i)))
+                    sr.WriteLine(CStr(xList(i)) + If(Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator = ",", vbTab, ", ") + CStr(yList(i)))
                 Next
             Catch ex As Exception
                 Throw New System.Exception(GlobalSettings.Language.Translate("FailedToWriteDataToFile") + ": " + fileFullName)
