@@ -494,8 +494,8 @@ Public Class SOIL_AIRFLOW
         Set(value As String)
             ' Only positive values are kept. A non-empty string that is not numeric makes CDbl
             ' throw InvalidCastException.
-            If value <> "" AndAlso CDbl(value) > 0.0 Then
-                _satVWC = CDbl(value)
+            If value <> "" AndAlso SVFlux.SOIL_SVFLUX.ParseStoredDouble(value) > 0.0 Then
+                _satVWC = SVFlux.SOIL_SVFLUX.ParseStoredDouble(value)
                 _SVMContainssatVWC = True
             End If
         End Set
