@@ -1157,10 +1157,10 @@ Namespace SVSFEModels.Materials.SVHeat
                 'Fetching porosity from FE model properties is not allowed
             End Get
             Set(value As String)
-                If Validator.ValidateNonNegativeNumber(value) AndAlso CType(value, Double) > 0 Then
+                If Validator.ValidateNonNegativeNumber(value) AndAlso SVFlux.SOIL_SVFLUX.ParseStoredDouble(value) > 0 Then
                     ' Both this and the SatVWC element fill the same value, and whichever is read
                     ' last wins. The value is only held here until CopyOldsatVWC runs.
-                    _satVWC = CType(value, Double)
+                    _satVWC = SVFlux.SOIL_SVFLUX.ParseStoredDouble(value)
                     _SVMContainssatVWC = True
                 End If
             End Set
@@ -1227,9 +1227,9 @@ Namespace SVSFEModels.Materials.SVHeat
 
             End Get
             Set(value As String)
-                If value <> "" AndAlso CType(value, Double) > 0 Then
+                If value <> "" AndAlso SVFlux.SOIL_SVFLUX.ParseStoredDouble(value) > 0 Then
                     'If this is from SVM v207-300, this value is provided by SVM, remember, still do not use when operating on the Materials tab in SVHeat
-                    _satVWC = CType(value, Double)
+                    _satVWC = SVFlux.SOIL_SVFLUX.ParseStoredDouble(value)
                     _SVMContainssatVWC = True
                 End If
             End Set
