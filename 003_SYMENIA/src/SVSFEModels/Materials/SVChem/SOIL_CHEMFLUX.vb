@@ -610,7 +610,7 @@ Public Class SOIL_CHEMFLUX
         End Get
         Set(ByVal value As String)
             ' Empty or non-positive values are ignored, leaving the flag False.
-            If value <> "" AndAlso CDbl(value) > 0 Then _satVWC = CDbl(value) : _SVMContainssatVWC = True
+            If value <> "" AndAlso SVFlux.SOIL_SVFLUX.ParseStoredDouble(value) > 0 Then _satVWC = SVFlux.SOIL_SVFLUX.ParseStoredDouble(value) : _SVMContainssatVWC = True
         End Set
     End Property
     ''' <summary>
