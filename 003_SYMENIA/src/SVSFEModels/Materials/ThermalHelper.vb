@@ -114,9 +114,6 @@ Public Class ThermalHelper
             ' Substring drops the trailing comma. An empty dictionary gives a length of -1, which
             ' throws and so returns False.
             strSQL = strSQL & strFieldList.Substring(0, strFieldList.Length - 1) & ") " & "VALUES (" & strValueList.Substring(0, strValueList.Length - 1) & ");"
-            ' NaN doubles become SQL Null. The replacement runs over the whole statement text,
-            ' quoted strings included.
-            strSQL = strSQL.Replace("NaN", "Null")
 
             If strSQL <> "" Then
                 ' For the cloud target, the statement is passed back in SqlOutput and nothing is
