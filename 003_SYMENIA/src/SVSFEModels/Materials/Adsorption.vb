@@ -139,10 +139,6 @@ Namespace SVSFEModels.Materials
                 ' catch returns False.
                 insertStr &= columnStr.Substring(0, columnStr.Length - 1) & ") VALUES (" & valuesStr.Substring(0, valuesStr.Length - 1) & ");"
 
-                ' A Double that is NaN is written as the text NaN, and this turns it into SQL
-                ' Null.
-                insertStr = insertStr.Replace("NaN", "Null")
-
                 If Not insertStr = "" Then
                     ' For the cloud target the statement is only handed back to the caller.
                     ' Nothing is executed, and Taylor_Estimation is not saved on this path.
