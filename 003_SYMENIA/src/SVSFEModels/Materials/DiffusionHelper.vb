@@ -103,8 +103,9 @@ Namespace SVSFEModels.Materials
     ' Generate REPLACE sql command
     sqlComm = "REPLACE INTO " & sqlHead & " ("
     Dim v As KeyValuePair(Of String, String)
+    ' The column "add" is bracketed so it can be used as a column name.
     For Each v In values
-     sqlCols = sqlCols & v.Key & ","
+     sqlCols = sqlCols & If(v.Key = "add", "[add]", v.Key) & ","
      sqlVals = sqlVals & v.Value & ","
     Next
     ' Each column list ends with a comma, which the Substring removes. If there were no
@@ -112,11 +113,6 @@ Namespace SVSFEModels.Materials
     ' False.
     sqlComm = sqlComm & sqlCols.Substring(0, sqlCols.Length - 1) & ") VALUES (" & sqlVals.Substring(0, sqlVals.Length - 1) & ");"
 
-    ' Insert into SV5_Diffusion table
-    sqlComm = sqlComm.Replace("NaN", "Null").Replace("add", "[add]")
-
-    ' Before this point, any "NaN" text in the command is written as Null, and "add" is bracketed
-    ' so it can be used as a column name.
     If sqlComm <> "" Then
      ' For the cloud, the SQL is handed back through SqlOutput and nothing is run against the
      ' local database.
