@@ -2980,7 +2980,7 @@ Namespace SVSFEModels.SVFlux
             aSVFluxVariable.History = True
             aSVFluxVariable.Evaporation = True
             aSVFluxVariable.CreateAsAxisymmetric = True
-            aSVFluxVariable.CreateAsAxiVar = "log10(kVTx)"
+            aSVFluxVariable.CreateAsAxiVar = "log10(kVTr)"
             aSVFluxVariable.UnitType = "kVT"
             aSVFluxVariable.RequiredHeat = True
             _SeepVariableList.Add(aSVFluxVariable)
@@ -3025,7 +3025,7 @@ Namespace SVSFEModels.SVFlux
             aSVFluxVariable.History = True
             aSVFluxVariable.Evaporation = True
             aSVFluxVariable.CreateAs2DFromAxi = True
-            aSVFluxVariable.CreateAs2DFromAxiVar = "log10(kVTr)"
+            aSVFluxVariable.CreateAs2DFromAxiVar = "log10(kVTx)"
             aSVFluxVariable.UnitType = "kVT"
             aSVFluxVariable.RequiredHeat = True
             _SeepVariableList.Add(aSVFluxVariable)
@@ -3193,9 +3193,9 @@ Namespace SVSFEModels.SVFlux
             aSVFluxVariable.History = True
             aSVFluxVariable.Evaporation = True
             aSVFluxVariable.CreateAs3D = True
-            aSVFluxVariable.CreateAs3DVar = "fluxvz"
+            aSVFluxVariable.CreateAs3DVar = "fluxdmz"
             aSVFluxVariable.CreateAsAxisymmetric = True
-            aSVFluxVariable.CreateAsAxiVar = "fluxvz"
+            aSVFluxVariable.CreateAsAxiVar = "fluxdmz"
             aSVFluxVariable.UnitType = "velocity"
             _SeepVariableList.Add(aSVFluxVariable)
             _SeepVarDictionary.Add(aSVFluxVariable.Variable_Viewed.ToLower, aSVFluxVariable)
@@ -3217,7 +3217,7 @@ Namespace SVSFEModels.SVFlux
             aSVFluxVariable.History = True
             aSVFluxVariable.Evaporation = True
             aSVFluxVariable.CreateAs2DFromAxi = True
-            aSVFluxVariable.CreateAs2DFromAxiVar = "fluxvy"
+            aSVFluxVariable.CreateAs2DFromAxiVar = "fluxdmy"
             aSVFluxVariable.UnitType = "velocity"
             _SeepVariableList.Add(aSVFluxVariable)
             _SeepVarDictionary.Add(aSVFluxVariable.Variable_Viewed.ToLower, aSVFluxVariable)
@@ -3263,7 +3263,7 @@ Namespace SVSFEModels.SVFlux
             aSVFluxVariable.Vector = True
             aSVFluxVariable.Evaporation = True
             aSVFluxVariable.CreateAsAxisymmetric = True
-            aSVFluxVariable.CreateAsAxiVar = "fluxvr,fluxvz"
+            aSVFluxVariable.CreateAsAxiVar = "fluxdmr,fluxdmz"
             aSVFluxVariable.UnitType = "velocity"
             _SeepVariableList.Add(aSVFluxVariable)
             _SeepVarDictionary.Add(aSVFluxVariable.Variable_Viewed.ToLower, aSVFluxVariable)
@@ -3277,7 +3277,7 @@ Namespace SVSFEModels.SVFlux
             aSVFluxVariable.Vector = True
             aSVFluxVariable.Evaporation = True
             aSVFluxVariable.CreateAsAxisymmetric = True
-            aSVFluxVariable.CreateAsAxiVar = "fluxvr,fluxvz"
+            aSVFluxVariable.CreateAsAxiVar = "fluxdmr,fluxdmz"
             aSVFluxVariable.UnitType = "velocity"
             _SeepVariableList.Add(aSVFluxVariable)
             _SeepVarDictionary.Add(aSVFluxVariable.Variable_Viewed.ToLower, aSVFluxVariable)
@@ -3300,7 +3300,7 @@ Namespace SVSFEModels.SVFlux
             aSVFluxVariable.History = True
             aSVFluxVariable.Evaporation = True
             aSVFluxVariable.CreateAsAxisymmetric = True
-            aSVFluxVariable.CreateAsAxiVar = "fluxVTx"
+            aSVFluxVariable.CreateAsAxiVar = "fluxVTr"
             aSVFluxVariable.UnitType = "velocity"
             aSVFluxVariable.RequiredHeat = True
             _SeepVariableList.Add(aSVFluxVariable)
