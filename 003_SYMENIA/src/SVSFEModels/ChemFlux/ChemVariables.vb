@@ -904,7 +904,7 @@ Namespace SVSFEModels.ChemFlux
             oneDEF.Three_D = True
             oneDEF.Vector = True
             oneDEF.CreateAsAxisymmetric = True
-            oneDEF.CreateAsAxiVar = "DisprFlux,DisptFlux"
+            oneDEF.CreateAsAxiVar = "DisprFlux,DispzFlux"
             oneDEF.UnitType = "fluxperarea"
             _ChemVariableList.Add(oneDEF)
             _ChemVarDictionary.Add(oneDEF.Variable_Viewed.ToLower(), oneDEF)
@@ -1050,7 +1050,7 @@ Namespace SVSFEModels.ChemFlux
             oneDEF.Three_D = True
             oneDEF.Vector = True
             oneDEF.CreateAsAxisymmetric = True
-            oneDEF.CreateAsAxiVar = "AdvrFlux,AdvtFlux"
+            oneDEF.CreateAsAxiVar = "AdvrFlux,AdvzFlux"
             oneDEF.UnitType = "fluxperarea"
             _ChemVariableList.Add(oneDEF)
             _ChemVarDictionary.Add(oneDEF.Variable_Viewed.ToLower(), oneDEF)
@@ -1201,7 +1201,7 @@ Namespace SVSFEModels.ChemFlux
             oneDEF.Three_D = True
             oneDEF.Vector = True
             oneDEF.CreateAsAxisymmetric = True
-            oneDEF.CreateAsAxiVar = "CombrFlux,CombtFlux"
+            oneDEF.CreateAsAxiVar = "CombrFlux,CombzFlux"
             oneDEF.AdvectionRequired = True
             oneDEF.DispersionRequired = True
             oneDEF.UnitType = "fluxperarea"
