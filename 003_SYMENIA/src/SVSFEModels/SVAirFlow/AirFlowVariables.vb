@@ -1740,7 +1740,7 @@ Public Class AirFlowVariables
 
         OneAirFlowVar.Variable_Index = 30
         OneAirFlowVar.Description = GlobalSettings.Language.Translate("SpecificGravity")
-        OneAirFlowVar.Category = "Volume_mass"
+        OneAirFlowVar.Category = "Volume-Mass"
         OneAirFlowVar.Variable_Viewed = "Gs"
         OneAirFlowVar.One_DX = True
         OneAirFlowVar.One_DY = True
