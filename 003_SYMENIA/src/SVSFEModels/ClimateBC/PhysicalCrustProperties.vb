@@ -200,9 +200,9 @@ Namespace SVSFEModels.ClimateBC
 							skipData = False
 						End If
 					Next
-					' Only the first two values of a line are used. A line with fewer than two
-					' values, including an empty line after the first, makes the whole read fail.
-					If Not skipData Then
+					' Only the first two values of a line are used. An empty line is skipped; a line
+					' with one value makes the whole read fail.
+					If Not skipData AndAlso dataArray.Length > 0 Then
 						If Me.CurrentMethod = OSMOTIC_METHOD.Linear_Time_Data Then
 							' time ~ osmotic suction
 							AddOsmoticData(CSng(dataArray(0)), CSng(dataArray(1)))
