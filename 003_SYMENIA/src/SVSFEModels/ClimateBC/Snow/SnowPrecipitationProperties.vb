@@ -397,6 +397,7 @@ Namespace SVSFEModels.ClimateBC.Snow
                     End If
                 End If
             Loop
+            Return True
 
         Catch ex As Exception
             ' Every error surfaces as this one message with the file name, including a duplicate
