@@ -310,8 +310,8 @@ Namespace SVSFEModels.ClimateBC.Snow
         Public Function CompareTo(other As SnowDepthDistribution) As Integer Implements IComparable(Of SnowDepthDistribution).CompareTo
             If other Is Nothing Then Return 1
 
-            ' Nullable Equals is true only when both times hold the same value.
-            If Me.Time.HasValue AndAlso Me.Time.Equals(other.Time) Then Return 0
+            ' Records compare equal when their times match or both have no time.
+            If Me.Time.Equals(other.Time) Then Return 0
             If Me.Time.HasValue AndAlso (Not other.Time.HasValue OrElse Me.Time.Value > other.Time.Value) Then Return 1
 
             Return -1
