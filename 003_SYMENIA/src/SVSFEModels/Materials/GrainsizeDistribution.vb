@@ -1063,7 +1063,7 @@ Namespace SVSFEModels.Materials
 
                 Dim temp As DataTable = DBController.Instance.GetGSDataset(Me.SoilGUID)
 
-                If temp IsNot Nothing And temp.Rows.Count > 0 Then
+                If temp IsNot Nothing AndAlso temp.Rows.Count > 0 Then
 
                     ' Cleared only after rows are confirmed, so an empty result keeps the current
                     ' points.
