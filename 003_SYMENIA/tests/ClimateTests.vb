@@ -292,4 +292,111 @@ Public Class ClimateTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub StepNFactorSeriesWithARepeatedTimeStepsFromTheEarlierRecord()
+        Dim cbc As New Climate.CBC With {.NFactorType = Climate.INTERPOLATION_METHOD.STEP_FUNCTION}
+        cbc.NFACTORDataList = New ArrayList From {New Climate.NFACTOR_DATA With {.Time = 0, .nfactor = 0.5F}, New Climate.NFACTOR_DATA With {.Time = 10, .nfactor = 0.7F},
+                                                  New Climate.NFACTOR_DATA With {.Time = 10, .nfactor = 0.9F}, New Climate.NFACTOR_DATA With {.Time = 20, .nfactor = 1.0F}}
+        Dim t As New ArrayList, n As New ArrayList
+        Assert.True(cbc.ReadNFactorTableData(t, n))
+        ' of the two records at time 10 only the last is used; its step starts from the record at 0
+        Assert.Equal({0.0, 9.5, 10.5, 19.5, 20.0}, t.Cast(Of Double)())
+        Dim expected() As Single = {0.5F, 0.5F, 0.9F, 0.9F, 0.95F}
+        For k As Integer = 0 To expected.Length - 1
+            Assert.Equal(expected(k), CSng(n(k)), 5)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub PatchStormBeforeADryRecordEndsAtZeroAndKeepsItsVolume()
+        Dim cbc As New Climate.CBC With {.CorrectionOption = Climate.FBC_CORRECTION_OPTIONS.GLOBAL_SPECIFICATION, .IStart = 0.25F, .IEnd = 0.75F, .TDiscretization = 0.1F}
+        cbc.FBCDataList = New ArrayList From {New Climate.FBC_DATA With {.time = 0, .flux = 1}, New Climate.FBC_DATA With {.time = 1, .flux = 0},
+                                              New Climate.FBC_DATA With {.time = 2, .flux = 1}}
+        Dim t As New List(Of Double), p As New List(Of Double)
+        Assert.True(cbc.Read_PrecipitationTableData(False, t, p))
+        ' the storm of day 0 closes with a zero at its end, 0.75, before the dry record of day 1
+        Dim k As Integer = t.IndexOf(1.0)
+        Assert.Equal((0.75, 0.0), (t(k - 1), p(k - 1)))
+        Dim volume As Double = 0
+        For j As Integer = 1 To k
+            volume += (t(j) - t(j - 1)) * (p(j) + p(j - 1)) / 2
+        Next
+        Assert.Equal(1.0, volume, 2)
+    End Sub
+
+    <Fact>
+    Public Sub OsmoticSuctionKeepsItsValueWhenOnlyTheTimeUnitChanges()
+        Dim osmotic As New OsmoticProperties With {.OsmoticConstant = 100}
+        osmotic.ConvertUnit(GeneralDEF.UNIT_TYPE.METRIC, "day", GeneralDEF.UNIT_TYPE.METRIC, "hour")
+        Assert.Equal(100.0, osmotic.OsmoticConstant.Value)
+    End Sub
+
+    <Fact>
+    Public Sub SmoothedStepCurveWithFewerPointsThanIntervalsHasFiniteTimes()
+        Dim x As New ArrayList, y As New ArrayList
+        Assert.True(Climate.STEP_FUNCTION(New ArrayList From {0.0, 1.0, 2.0, 3.0}, New ArrayList From {1.0, 2.0, 3.0, 4.0}, x, y, 1))
+        Assert.Equal({0.0, 0.5, 1.5, 1.5, 2.5, 2.5, 3.0}, x.Cast(Of Double)())
+        Assert.True(y.Cast(Of Double)().All(Function(v) Not Double.IsNaN(v)))
+    End Sub
+
+    <Fact>
+    Public Sub AirTemperatureRecordsWithAndWithoutATimeSort()
+        ' 20 records with days 19 down to 1, where the records at positions 0 and 9 (day 11) have no day
+        Dim records As New List(Of AirTemperatureRecord)
+        For k As Integer = 0 To 19
+            records.Add(If(k = 0 OrElse k = 9, New AirTemperatureRecord(), New AirTemperatureRecord(20 - k, 5)))
+        Next
+        records.Sort()
+        Assert.False(records(0).Time.HasValue OrElse records(1).Time.HasValue)
+        Assert.Equal(Enumerable.Range(1, 19).Where(Function(d) d <> 11).Select(Function(d) CDbl(d)), records.Skip(2).Select(Function(r) r.Time.Value))
+    End Sub
+
+    <Fact>
+    Public Sub SnowDepthFileIsReadBackAfterItIsWritten()
+        Dim fe As New SYMENIAFrontEndModelSource()
+        Dim file As String = Path.Combine(Path.GetTempPath(), "snowdepth-" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim cover As New HWangSnowCover With {.CurrentMethod = HWANG_SNOW_COVER_METHOD.Linear_Time_Data}
+        cover.AddSnowDepthData(New SnowDepthDistribution With {.Time = 0, .Depth = 0.1F})
+        cover.AddSnowDepthData(New SnowDepthDistribution With {.Time = 5, .Depth = 0.3F})
+        cover.WriteData(fe, file)
+        ' an editor often leaves a blank line at the end
+        IO.File.AppendAllText(file, Environment.NewLine)
+        Dim back As New HWangSnowCover With {.CurrentMethod = HWANG_SNOW_COVER_METHOD.Linear_Time_Data}
+        Assert.True(back.ReadData(file, False))
+        Assert.Equal({5.0F, 0.3F}, {back.SnowDepthData(1).Time.Value, back.SnowDepthData(1).Depth.Value})
+        Assert.Equal(2, back.SnowDepthData.Count)
+    End Sub
+
+    <Fact>
+    Public Sub MeltFactorFileIsAddedToTheDataWhenAppending()
+        Dim file As String = Path.Combine(Path.GetTempPath(), "meltfactor-" & Guid.NewGuid().ToString("N") & ".txt")
+        IO.File.WriteAllLines(file, {"time(day) snow_melt_factor(m/day/C)", "10 0.002", "20 0.003"})
+        Dim melt As New DegreeDaySnowMelting()
+        melt.AddMeltFactorData(0, 0.001F)
+        Assert.True(melt.ReadData(file, True))
+        Assert.Equal({0.0F, 10, 20}, melt.MeltingFactorData.Select(Function(d) d.KeyValue))
+    End Sub
+
+    <Fact>
+    Public Sub ChangingOnlyTheTimeUnitLeavesSnowDensitiesAsTheyAre()
+        Dim compaction As New SnowCompactionProperties With {.SnowDensityConstant = 300}
+        compaction.NewSnowDensity.MinNewSnowDensity = 100
+        compaction.ConvertUnit(GeneralDEF.UNIT_TYPE.METRIC, "day", GeneralDEF.UNIT_TYPE.METRIC, "hour")
+        Assert.Equal(100.0, CDbl(compaction.NewSnowDensity.MinNewSnowDensity.Value), 6)
+        Assert.Equal(300.0, CDbl(compaction.SnowDensityConstant.Value), 6)
+    End Sub
+
+    <Fact>
+    Public Sub ConvectionCoefficientGetsItsDefaultOnceAndKeepsTheUserValue()
+        Dim fe As New SYMENIAFrontEndModelSource()
+        fe.GlobalModelSettings.UnitS.time = "day"
+        fe.GlobalModelSettings.CBCList = New ArrayList
+        Dim cbc As Climate.CBC = fe.CreateNewClimateBC("air")
+        ' The default of 50 per second is 4,320,000 per day.
+        Assert.Equal(4320000.0, cbc.ConvectionBC.ConvectionCoefficientConst, 0)
+        cbc.ConvectionBC.ConvectionCoefficientConst = 30.0F
+        fe.SYMENIAValidate_ClimateOptions_One(cbc)
+        Assert.Equal(30.0F, cbc.ConvectionBC.ConvectionCoefficientConst)
+    End Sub
+
 End Class

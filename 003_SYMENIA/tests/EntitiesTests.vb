@@ -430,4 +430,17 @@ Public Class EntitiesTests
         Dim last = plots.GetTimeSerialBalanceSummary(Nothing, False).Last().Value
         Assert.Equal({9.0, 4.0, 3.0}, {last.Inflow, last.Outflow, last.Boundary(0)})
     End Sub
+
+    <Fact>
+    Public Sub ProjectBoundingBox_SpansUserAndExternalEntities()
+        Dim project As New SVSFEModels.SYMENIAConceptualModelSource With {.BoundingBoxIncludeInvisible = True}
+        For Each e In {(project.UserEntities, 3, 0.0), (project.ExternalUserEntities1, 4, 100.0)}
+            Dim gn As New GeometryNode(e.Item2, "n", GeometryNode.GEOMETRY_DATA_TYPE.MESH,
+                                       New Polygon3d From {New Vector3d(e.Item3, 0, 0), New Vector3d(e.Item3 + 1, 0, 0), New Vector3d(e.Item3, 1, 0)})
+            gn.RebuildGeometryCache()
+            e.Item1.Add(gn)
+        Next
+        project.RecalculateBoundingBox()
+        Assert.True(project.BoundingBox.MinX <= 0.0 AndAlso project.BoundingBox.MaxX >= 101.0)
+    End Sub
 End Class

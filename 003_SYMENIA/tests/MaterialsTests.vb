@@ -941,4 +941,129 @@ Public Class MaterialsTests
         ' Constant viscosity, so at 30 °C the factor is the density ratio 1 - 2.07e-4·(30 - 4).
         Assert.Equal(0.99462, New SVFlux.SOIL_SVFLUX().GetKsatViscousRecuctionFactor(src, 30), 5)
     End Sub
+
+    <Fact>
+    Public Sub UnfrozenCoolingFitFitsTheLabPointsTheUserEntered()
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        soil.UnfrozenWaterContent = New UnfrozenWaterContent(soil.SoilGUID, "S") With {.Unfrozen_Parameter = 1110}
+        soil.UnfrozenWaterContent.Unfrozen_Fit_Method = SVHeat.SFCC_METHOD.COOLING_FIT
+        soil.UnfrozenWaterContent.Unfrozen_Cooling_Fit.Cooling_Data_Source = UnfrozenWaterContent.UNFROZEN_SOURCE.USER_INPUT
+        ' Cooling lab points on the curve a 20, n 1.5, m 1 (hr 180, the fit's own).
+        soil.SoilData.frocTemperature = New List(Of Double) From {-0.05, -0.1, -0.2, -0.5, -1, -2, -5, -10}
+        soil.SoilData.frocUnfrozen_VWC = soil.SoilData.frocTemperature.ConvertAll(Function(t) UnfrozenFit.genu_f(t, 1110, 0.4, 20, 1.5, 1, 180, GeneralDEF.UNIT_TYPE.METRIC))
+        Assert.True(MaterialFittingAndEstimation.Unfrozen.Control_Unfrozen_Fit(soil))
+        Assert.True(soil.UnfrozenWaterContent.Unfrozen_Cooling_Fit.Cooling_Fit)
+        Assert.InRange(soil.UnfrozenWaterContent.Unfrozen_Cooling_Fit.Cooling_Fit_Error, 0.99, 1.0)
+    End Sub
+
+    <Fact>
+    Public Sub MohrCoulombFitOfASingleShearBoxStoresNoAngle()
+        Dim soil As OneSoil = SoilWithPeltatraFit()
+        soil.aSlopeSoil = New SVSFEModels.EvneRa.Common.Slope_Soil()
+        soil.SoilData.directShearData = New List(Of SVSFEModels.EvneRa.Common.DirectShear_Experimental) From {
+            New SVSFEModels.EvneRa.Common.DirectShear_Experimental With {.Shear_Box_Specimen_ID = "B", .Normal_Stress = 100, .Shear_Stress = 70}}
+        ' One point gives no line, so no friction angle or cohesion is fitted.
+        Assert.False(MaterialFittingAndEstimation.ShearStrength.Control_MorhCoulomb(soil))
+        Assert.False(Double.IsNaN(soil.aSlopeSoil.MaterialStrength.MorhCoulomb.Phai))
+    End Sub
+
+    <Fact>
+    Public Sub UscsNamesAFineSoilWithJustUnder30PercentCoarse()
+        Dim soil As New OneSoil(Guid.NewGuid()) With {.Classification = New Classification() With {.Liquid_Limit = 0.3, .Plastic_Limit = 0.15}}
+        soil.GrainsizeDistribution = New GrainsizeDistribution() With {.USCS_Percent_Clay = 0.3, .USCS_Percent_Silt = 0.405, .USCS_Percent_Sand = 0.295,
+            .D10 = 0.001, .D30 = 0.005, .D60 = 0.05}
+        ' 29.5 % sand: under 30 %, so "with sand".
+        MaterialFittingAndEstimation.ClassificationMethods.USCS_Classify(soil)
+        Assert.Equal("Lean clay with sand", soil.Classification.USCS_Texture)
+    End Sub
+
+    <Fact>
+    Public Sub SoilValuesSavedWithADecimalPointReadTheSameUnderACommaCulture()
+        Dim saved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Dim general As New SOIL_GENERAL() With {.VoidRatioFromSVM = "0.65", .satVWCFromSVM = "0.45"}
+            Assert.Equal(0.65, general.VoidRatio, 10)
+            Assert.Equal(0.45, general.satVWC, 10)
+            Assert.Equal("0.65", general.VoidRatioFromSVM)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = saved
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub JordanSnowSFCCSlopeIsTheDerivativeOfItsCurve()
+        Dim material As New SVHeat.SOIL_SVHEAT() With {.SoilFreezingPoint = 0, .PhaseEndTemperature = -1}
+        Dim sfcc As New SVHeat.JordarnFitSnowSFCC With {.ParamA = 100}
+        ' At -0.01 ° the curve 1/(1 + (A·T)²) is 0.5, so its slope -2A²T/(1 + (A·T)²)² is 50.
+        Assert.Equal(0.5, sfcc.PreviewUVWC(material, -0.01, 0.6, 0.6), 10)
+        Assert.Equal(50.0, sfcc.PreviewM2I(material, -0.01, 0.6, 0.6), 6)
+    End Sub
+
+    <Fact>
+    Public Sub FractalTranslateTakesEachDropFromTheLastKeptPoint()
+        Dim d As New List(Of Double) From {1.0, 0.5, 0.25, 0.125}
+        Dim passing As New List(Of Double) From {100.0, 80.0, 50.0, 20.0}
+        Assert.Equal(3, SWCCEstimation.Fractal_Translate(4, d, passing))
+        ' The segments are 1-0.5, 0.5-0.25 and 0.25-0.125, with drops of 20, 30 and 30 percent.
+        Assert.Equal({0.75, 0.375, 0.1875}, d.GetRange(0, 3))
+        Dim weight As Func(Of Double, Double) = Function(x) 2.3561924999999997 * (x / 2.0) ^ 3.0 * 2.65E-06
+        Assert.Equal(20 / weight(0.75) + 30 / weight(0.375) + 30 / weight(0.1875), passing(2), 6)
+    End Sub
+
+    <Fact>
+    Public Sub ViscosityDataFileWithABlankLineIsReadWhole()
+        Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "visc_" & Guid.NewGuid().ToString("N") & ".txt")
+        IO.File.WriteAllLines(file, {"temperature(C) viscosity(Pa*s)", "0 0.0018", "", "20 0.001"})
+        Dim props As New SVFluid.Viscosity.FluidViscosityProperties()
+        Assert.True(props.ReadData(file, False))
+        Assert.Equal({0.0, 20.0}, props.FluidViscosityData.Select(Function(r) r.KeyValue))
+    End Sub
+
+    <Fact>
+    Public Sub ChemicalComponentsAreDictionaryKeysByIDWhateverTheirName()
+        Dim stored As New SVChem.SOIL_SVCHEM_FEHMCOMP With {.CompID = 3, .CompName = "Na"}
+        Dim renamed As New SVChem.SOIL_SVCHEM_FEHMCOMP With {.CompID = 3, .CompName = "Sodium"}
+        Dim material As New SVChem.SOIL_SVCHEM_FEHM()
+        material.FehmTrxnComp_Dict.Add(stored, 0.5)
+        Assert.Equal(0.5, material.FehmTrxnComp_Dict(renamed))
+        Dim complexes As New Dictionary(Of SVChem.SOIL_SVCHEM_FEHMCOMP, Integer)(New SVChem.SOIL_SVCHEM_FEHMCOMP.ComponentComponentComparer()) From {{stored, 1}}
+        Assert.True(complexes.ContainsKey(renamed))
+        Dim reaction As New SVChem.FehmReaction.SOIL_SVCHEM_FEHM_RXN3()
+        reaction.Reactant_Dict.Add(stored, 1)
+        reaction.Product_Dict.Add(stored, 2)
+        Assert.True(reaction.Reactant_Dict.ContainsKey(renamed) AndAlso reaction.Product_Dict.ContainsKey(renamed))
+    End Sub
+
+    <Fact>
+    Public Sub ImperialVolumeMassKeepsTheEnteredDryDensityAndShowsSolidsInPercent()
+        Dim soil As OneSoil = SoilWithVolumeMass()
+        soil.SoilUnit = GeneralDEF.UNIT_TYPE.IMPERIAL
+        Dim dryDensity As Double = 1500.0 / 16.01849937438965
+        soil.SoilSettings_General.DryDensity = dryDensity
+        soil.SoilSettings_General.SelectedSaturation = True : soil.SoilSettings_General.SelectedDryDensity = True : soil.SoilSettings_General.SelectedSpecificGravity = True
+        VolumeMassCalculator.CalculateVolumeMass(soil)
+        ' Case 157 converts the dry density to kg/m3 and back; e = 2.7·1000/1500 - 1 = 0.8, solids 2.7/(0.8 + 2.7).
+        Assert.Equal(dryDensity, soil.SoilSettings_General.DryDensity.Value, 9)
+        Dim summary As String = VolumeMassCalculator.VMCtoTXT(soil)
+        Assert.Contains("Dry Density = 93.6 lb/ft³", summary)
+        Assert.Contains("Solids Content = 77.14 %", summary)
+    End Sub
+
+    <Fact>
+    Public Sub HyperbolicShrinkageCurveRunsToTheLargestLabVoidRatio()
+        Dim soil As OneSoil = SoilWithVolumeMass()
+        soil.HasVolumeMass = True
+        soil.Shrinkage = New Shrinkage(soil.SoilGUID, "S")
+        With soil.Shrinkage.Shrinkage_Hyperbolic_Fit
+            .Ash = 0.5 : .Bsh = 0.2 : .Csh = 3
+        End With
+        ' Lab points out of order: the wettest point, w 0.6 and e 2.0, lies in the middle.
+        soil.SoilData.shreGWC = New List(Of Double) From {0.1, 0.6, 0.3}
+        soil.SoilData.shreVoid_Ratio = New List(Of Double) From {0.5, 2.0, 0.9}
+        Dim x As New List(Of Double), y As New List(Of Double)
+        Assert.True(ShrinkageHelper.Digi_Shrink_Total(soil, Shrinkage.SHRINKAGE_TYPE.HYPERBOLIC, x, y, "", "", ""))
+        ' The curve ends at the water content e/Gs = 2.0/2.7 of that point, in percent.
+        Assert.Equal(200.0 / 2.7, x.Last(), 9)
+    End Sub
 End Class

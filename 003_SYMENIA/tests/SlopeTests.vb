@@ -378,4 +378,99 @@ Public Class SlopeTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub CircleAngleOfAPointStraightBelowTheCentreIsThreeQuartersOfATurn()
+        Dim left, right As Double
+        Circle.CalculateCircleLineIntersectedAngles(0, 10, New SIMPLE_2D_POINT_D(0, 5), New SIMPLE_2D_POINT_D(5, 10), left, right)
+        Assert.Equal(4.71, left, 6)
+        Assert.Equal(6.28, right, 6)
+    End Sub
+
+    <Fact>
+    Public Sub DiscretePointGridLargerThanTheDefaultLoadsItsSavedValues()
+        Dim dp As New Slope_DEF.DiscretePoints With {.gridX = 40, .gridY = 2, .gridZ = 2}
+        Dim values(40 * 2 * 2 - 1) As Double
+        For i As Integer = 0 To values.Length - 1
+            values(i) = i
+        Next
+        dp.XMLGridPointValues3D = New Points1(values, True)
+        Assert.Equal(35 * 4 + 1 * 2 + 1, dp.gridPointValues_3D(35, 1, 1))
+        dp.XMLOldGridPointValues3D = values
+        Assert.Equal(39 * 4 + 3, dp.gridPointValues_3D(39, 1, 1))
+    End Sub
+
+    <Fact>
+    Public Sub MohrCircle_StartsOnTheAxisWithoutANaNPoint()
+        ' centre 0.8, radius 0.3: in doubles the first x, 0.5, lies a hair more than 0.3 from the centre
+        Dim xs As New List(Of Double), ys As New List(Of Double)
+        ShearHelper.Digi_Mohr(0.8, 0.3, 100, xs, ys)
+        Assert.Equal(0.0, ys(0), 6)
+        Assert.DoesNotContain(ys, Function(y) Double.IsNaN(y))
+    End Sub
+
+    <Fact>
+    Public Sub ShearStrengthTakenFromAnotherSoil_LeavesLaterCurvesOnTheDefaultStressRange()
+        Dim imported As New OneSoil(Guid.NewGuid()) With {.MaterialStrengthIndex = Constant.MATERIAL_STRENGTH_INDEX.Mohr_Coulomb, .aSlopeSoil = New Slope_Soil}
+        MaterialStrength.InitializeMaterial(imported, GeneralDEF.UNIT_TYPE.METRIC)
+        Dim current As New OneSoil(Guid.NewGuid()) With {.aSlopeSoil = New Slope_Soil}
+        MaterialStrengthHelper.ConverShearStrengthFromOtherSoil(current, imported, MaterialStrengthHelper.ALM_TYPE.BEDDING2)
+        ' 300 steps from 0.00001 to 10000 kPa: the last normal stress is about 9966.7
+        Dim shear As New List(Of Double), normal As New List(Of Double)
+        MaterialStrengthHelper.Digi_MC_Shear(imported.aSlopeSoil.MaterialStrength.MorhCoulomb, shear, normal)
+        Assert.Equal(9966.7, normal.Last(), 1)
+    End Sub
+
+    <Fact>
+    Public Sub KulhawyContours_OneStateAndOneVariable_KeepTheirDefaultRangeThroughSaveAndLoad()
+        Dim settings As New KulhawyContourSettings()
+        settings.Initialize(GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION, {"sy"}, New List(Of SYMENIA.SVSBEMesh.OneState) From {New SYMENIA.SVSBEMesh.OneState()}, DateTime.Now)
+        Dim serializer As New System.Xml.Serialization.XmlSerializer(GetType(KulhawyContourSettings))
+        Dim text As New StringWriter()
+        serializer.Serialize(text, settings)
+        Dim loaded = DirectCast(serializer.Deserialize(New StringReader(text.ToString())), KulhawyContourSettings)
+        loaded.VariableIndex = 0
+        ' an empty state gives the default range 1 to 0
+        Assert.Equal({1.0, 0.0}, loaded.GetDefaultMaxMin)
+    End Sub
+
+    <Fact>
+    Public Sub SupportNormalToTheTopOfACircularRegion_EndsStraightBelowItsStart()
+        ' a circle of radius 5 about (50,0): the support (50,3)-(50,8) leaves it at the top, where the boundary is level
+        Dim ds = NewSlopeModel().svFEModelDataSource
+        Dim lens As New OneRegion With {.RegionName = "Lens"}
+        lens.CircleList.Add(New OneRegionCircle With {.radius = 5, .point0 = New OneRegionPoint With {.X = 50, .Y = 0}})
+        ds.RegionInfoList.Add(lens)
+        Dim xs, ys, xe, ye, bAngle As Double
+        Dim regionIndex As Integer
+        Reinforcement.GetReinforcementSingleLineEndPoints(ds, True, Constant.LOAD_ORIENTATION.Normal_to_Boundary, 0,
+            New SIMPLE_2D_POINT_D(50, 3), New SIMPLE_2D_POINT_D(50, 8), xs, ys, xe, ye, bAngle, regionIndex)
+        ' the part inside is 2 long, so the end lies 2 below the start
+        Assert.Equal(50.0, xe, 6)
+        Assert.Equal(1.0, ye, 6)
+    End Sub
+
+    <Fact>
+    Public Sub ProbabilityCount_OfTheSlopeProgramIsItsOwnWhileAnotherProgramIsActive()
+        ' A Slide import sizes the soil's slope arrays by this count, whichever program is active.
+        Dim software = SYMENIA.GlobalSettings.SoftwareID
+        SYMENIA.GlobalSettings.SoftwareID = SYMENIA.GlobalSettings.SYMENIA_SOFTWARE.SVFLUX
+        Try
+            Dim data As New GeneralDEF.PROB_STAT_DATA
+            Assert.Equal([Enum].GetValues(GetType(Constant.PROBABILITY_INDEX)).Length, data.TotalNumberProbability(SYMENIA.GlobalSettings.SYMENIA_SOFTWARE.EVNERA))
+        Finally
+            SYMENIA.GlobalSettings.SoftwareID = software
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub WaterTableDrawnRightToLeftIsExtendedToBothSidesOfTheBank()
+        Dim model = NewSlopeModel()
+        Dim ds = model.svFEModelDataSource
+        Dim water As New OneFeature(ds, GeneralDEF.PIEZOLINE_TYPE.WATER_TABLE)
+        water.AddOnePolyline(model, 2, New Double(,) {{15.0, 5.0}, {4.0, 4.0}})
+        water.RebuildWaterTablePolyline(ds)
+        ' The bank runs from x 0 to 20; the line keeps its right-to-left order.
+        Assert.Equal({20.0, 15.0, 5.0, 0.0}, water.Polyline.pVertex.Take(water.Polyline.nVertex).Select(Function(p) p.X))
+    End Sub
+
 End Class

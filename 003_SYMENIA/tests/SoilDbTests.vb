@@ -126,4 +126,25 @@ Public Class SoilDbTests
         Assert.Equal("T-1", soil.aSlopeSoil.ShearTriaxial.Soil_ID)
         Assert.Equal(1.0, soil.GrainsizeDistribution.AASHTOPercentTotal, 9)
     End Sub
+
+    <Fact>
+    Public Sub SavedTriaxialNotesKeepTheTextNaN()
+        NewDatabase()
+        Dim soil As New OneSoil(Guid.NewGuid()) With {.SoilID = "Brine clay", .aSlopeSoil = New SVSFEModels.EvneRa.Common.Slope_Soil}
+        soil.aSlopeSoil.ShearTriaxial = New SVSFEModels.EvneRa.Common.ShearTriaxial(soil.SoilGUID, soil.SoilID) With {.Triaxial_Lab_Notes = "Saturated with NaNO3 solution"}
+        Assert.True(SVSFEModels.EvneRa.Common.ShearTriaxialHelper.SaveOneShearTriaxialInDB(soil, Nothing, False))
+        soil.aSlopeSoil.ShearTriaxial = Nothing
+        Assert.True(SVSFEModels.EvneRa.Common.ShearTriaxialHelper.LoadOneShearTriaxialFromDB(soil))
+        Assert.Equal("Saturated with NaNO3 solution", soil.aSlopeSoil.ShearTriaxial.Triaxial_Lab_Notes)
+    End Sub
+
+    <Fact>
+    Public Sub CompressionNotesThatMentionNaNAreStoredAsWritten()
+        NewDatabase()
+        Dim compression As New Compression(Guid.NewGuid(), "C-1") With {.Compression_Lab_Notes = "NaN readings removed"}
+        Assert.True(compression.SaveInDB("", False))
+        Dim readBack As New Compression(compression.SoilGUID, "C-1")
+        readBack.LoadFromDB()
+        Assert.Equal("NaN readings removed", readBack.Compression_Lab_Notes)
+    End Sub
 End Class
