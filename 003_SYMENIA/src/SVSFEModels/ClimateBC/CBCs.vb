@@ -90,14 +90,14 @@ Partial Public Class Climate
           y_values.Add(nfac_data.nfactor)
         ElseIf i = maxNFactorIndex Then
           ' Despite its name, nfac_dataNext holds the previous record from here on.
-          nfac_dataNext = ReadPreviousDistinctNFactorRecord(i, nfac_data.Time, flagRepeat)
+          nfac_dataNext = ReadPreviousDistinctRecord(Of NFACTOR_DATA)(i, Me.NFACTORDataList, flagRepeat)
           Deltatime = (nfac_data.Time - nfac_dataNext.Time) / 10 / 2  '/10 IS USED TO MOVE POINT 1 DECIMAL PLACE TO THE RIGHT AND /2 IS FOR THE MID INCREMENT OF VALUES
           x_values.Add(nfac_data.Time - Deltatime)
           x_values.Add(nfac_data.Time)
           y_values.Add(nfac_dataNext.nfactor)
           y_values.Add(nfac_dataNext.nfactor + (nfac_data.nfactor - nfac_dataNext.nfactor) / 2)
         Else
-          nfac_dataNext = ReadPreviousDistinctNFactorRecord(i, nfac_data.Time, flagRepeat)
+          nfac_dataNext = ReadPreviousDistinctRecord(Of NFACTOR_DATA)(i, Me.NFACTORDataList, flagRepeat)
 
           Dim nfac_dataAfter As NFACTOR_DATA = Me.ReadVirtualNFactorTableRecord(i + 1, True, flagRepeat)
 
@@ -120,19 +120,6 @@ Partial Public Class Climate
 
 
       Return True
-    End Function
-
-    ''' <summary>
-    ''' Returns the nearest record before virtual record i whose time differs from the given time.
-    ''' </summary>
-    Private Function ReadPreviousDistinctNFactorRecord(ByVal i As Integer, ByVal time As Double, ByVal flagRepeat As Boolean) As NFACTOR_DATA
-      Dim j As Integer = i - 1
-      Dim rec As NFACTOR_DATA = Me.ReadVirtualNFactorTableRecord(j, True, flagRepeat)
-      While j > 0 AndAlso rec.Time = time
-        j -= 1
-        rec = Me.ReadVirtualNFactorTableRecord(j, True, flagRepeat)
-      End While
-      Return rec
     End Function
     Public Function ReadVirtualNFactorTableRecord(ByVal i As Integer, Optional ByVal flagNewMethod As Boolean = False, Optional ByVal flagRepeat As Boolean = False) As NFACTOR_DATA
       Return ReadVirtualTableRecord(Of NFACTOR_DATA)(i, Me.NFACTORDataList, flagNewMethod, flagRepeat)
