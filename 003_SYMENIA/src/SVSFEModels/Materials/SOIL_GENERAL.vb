@@ -64,7 +64,7 @@ Namespace SVSFEModels.Materials
                     ' written with a comma decimal separator and throws InvalidCastException on
                     ' text that is not a number, so such an element stops deserialization instead
                     ' of falling back to the default.
-                    If Not Double.TryParse(value, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, _VoidRatio) Then _VoidRatio = CDbl(value)
+                    _VoidRatio = SVFlux.SOIL_SVFLUX.ParseStoredDouble(value)
                 End If
                 ' Parsed text still goes through the range check, so "-3" ends up as 1.0.
                 If Me.IsVoidRatioValid() = False Then
@@ -101,7 +101,7 @@ Namespace SVSFEModels.Materials
                 If value = "" Then
                     _SpecificGravity = DefaultSpecificGravity
                 Else
-                    If Not Double.TryParse(value, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, _SpecificGravity) Then _SpecificGravity = CDbl(value)
+                    _SpecificGravity = SVFlux.SOIL_SVFLUX.ParseStoredDouble(value)
                 End If
                 If Me.IsSpecificGravityValid() = False Then
                     _SpecificGravity = DefaultSpecificGravity
@@ -138,7 +138,7 @@ Namespace SVSFEModels.Materials
                 If value = "" Then
                     _satVWC = DefaultsatVWC
                 Else
-                    If Not Double.TryParse(value, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, _satVWC) Then _satVWC = CDbl(value)
+                    _satVWC = SVFlux.SOIL_SVFLUX.ParseStoredDouble(value)
                 End If
                 If Me.IssatVWCValid() = False Then
                     _satVWC = DefaultsatVWC
