@@ -563,16 +563,16 @@ Partial Public Class SYMENIAFrontEndModelSource
     End Function
 
     Public Function GetSoilForOneColumn(aColumn As EvneRa.S3D.Model.oneColumn) As OneSoil
-        ' A baseSoilIndex of -1 or more marks a user-specified base soil, so -1 itself counts as
-        ' specified. The soil is looked up once and cached on the column.
-        If aColumn.baseSoilIndex >= -1 Then
+        ' A baseSoilIndex of 0 or more marks a user-specified base soil; -1 means unset. The soil
+        ' is looked up once and cached on the column.
+        If aColumn.baseSoilIndex > -1 Then
             'column has user specified base soil - don't recompute it
             If aColumn.baseSoil Is Nothing Then aColumn.baseSoil = SoilByKey(aColumn.baseSoilIndex)
             Return aColumn.baseSoil
         Else
             'column base soil was not computed before or can change due to search rectangle movement
             With Me.slpSlope3D
-                ' Below -1, the soil is recomputed on every call at the column's grid point (pX
+                ' At -1 or below, the soil is recomputed on every call at the column's grid point (pX
                 ' over nX at ix, pY over nY at iy). Nothing is cached here, because the search
                 ' rectangle can move.
                 Return aColumn.FindAndSetBaseSoil(Me, .pX(GlobalModelSettings.SlopeAnalysisSettings.nX, aColumn.ix), .pY(GlobalModelSettings.SlopeAnalysisSettings.nY, aColumn.iy), True)
