@@ -1122,8 +1122,9 @@ Partial Public Class SYMENIAFrontEndModelSource
 
             ' The flux branch never assigns randomFieldParameter, so callers on this path always
             ' receive Nothing for it.
-            randomFieldSettings = GlobalModelSettings.FluxModelSettings.RandomFieldSettings
             currentSoil = Me.SoilByKey(GlobalModelSettings.FluxModelSettings.RandomFieldSettings.currentSoilIndex)
+            If currentSoil Is Nothing Then Return False
+            randomFieldSettings = GlobalModelSettings.FluxModelSettings.RandomFieldSettings
 
             ' ShowContour is written onto the settings handed back to the caller. When
             ' Check_OneSoilUsed reports False for this soil, the final check below turns the whole
@@ -1140,8 +1141,9 @@ Partial Public Class SYMENIAFrontEndModelSource
             blnCheckResult = blnCheckResult AndAlso GlobalModelSettings.SlopeAnalysisSettings.SpatialVariabilityType = SPATIAL_VARIABILITY_TYPE.Two_D
             If Not blnCheckResult Then Return False
 
-            randomFieldSettings = GlobalModelSettings.SlopeAnalysisSettings.RandomFieldSettings
             currentSoil = SoilByKey(GlobalModelSettings.SlopeAnalysisSettings.RandomFieldSettings.currentSoilIndex)
+            If currentSoil Is Nothing Then Return False
+            randomFieldSettings = GlobalModelSettings.SlopeAnalysisSettings.RandomFieldSettings
             randomFieldSettings.ShowContour = GeneralCode.Check_OneSoilUsed(currentSoil.SoilIndex, RegionInfoList, SurfaceInfoList, SystemType)
             ' The parameter is taken from the soil looked up by currentSoilIndex, not from the
             ' settings object itself.
