@@ -82,18 +82,21 @@ Namespace SVSFEModels
                         If bc.Free_Segment_X IsNot Nothing AndAlso compareStages(stageList, bc.Free_Segment_X, False) Then Return True
                         If bc.Free_Segment_Y IsNot Nothing AndAlso compareStages(stageList, bc.Free_Segment_Y, False) Then Return True
                         If bc.Free_Segment_Z IsNot Nothing AndAlso compareStages(stageList, bc.Free_Segment_Z, False) Then Return True
+                        Return False
                     End If
                 ElseIf isLine Then
                     If stageList IsNot Nothing AndAlso bc.blnStageLine Then
                         If bc.Free_Line_X IsNot Nothing AndAlso compareStages(stageList, bc.Free_Line_X, False) Then Return True
                         If bc.Free_Line_Y IsNot Nothing AndAlso compareStages(stageList, bc.Free_Line_Y, False) Then Return True
                         If bc.Free_Line_Z IsNot Nothing AndAlso compareStages(stageList, bc.Free_Line_Z, False) Then Return True
+                        Return False
                     End If
                 Else
                     If stageList IsNot Nothing AndAlso bc.blnStagePoint Then
                         If bc.Free_Point_X IsNot Nothing AndAlso compareStages(stageList, bc.Free_Point_X, False) Then Return True
                         If bc.Free_Point_Y IsNot Nothing AndAlso compareStages(stageList, bc.Free_Point_Y, False) Then Return True
                         If bc.Free_Point_Z IsNot Nothing AndAlso compareStages(stageList, bc.Free_Point_Z, False) Then Return True
+                        Return False
                     End If
                 End If
                 Return True
@@ -336,7 +339,7 @@ Namespace SVSFEModels
                             ' parentKey is set once the key is found, even when False is returned
                             ' below.
                             parentKey = pointBC.Key
-                            Dim foundBC = New GeneralDEF.BC_SOLID
+                            Dim foundBC = pointOneBC
                             Dim index = j
                             Dim bcTypeLoop = Sub(tracker As Integer) 'bc type loop
                                                  If Not foundBC.AreAllContinue(SystemType, isSegment, isLine) AndAlso Not foundBC.AreAllDefaults(SystemType, isSegment, isLine) Then
@@ -378,7 +381,7 @@ Namespace SVSFEModels
                                 pointOneBC = pointBC.SeismicBoundaryConditions(If(surfaceIndex = -1, 0, surfaceIndex))
                             End While
                             parentKey = pointBC.Key
-                            Dim foundBC = New GeneralDEF.BC_SEISMIC
+                            Dim foundBC = pointOneBC
                             Dim index = j
                             Dim bcTypeLoop = Sub(tracker As Integer)
                                                  If Not foundBC.AreAllContinue(SystemType, isSegment, isLine) AndAlso Not foundBC.AreAllDefaults(SystemType, isSegment) Then
