@@ -466,6 +466,7 @@ Partial Public Class SYMENIAFrontEndModelSource
                             ' the -1 is to compta the 1 based and 0 based between index vertex en  array 
 
                             .InsertPoint(Me, i + 1, o.X, o.Y)
+                            hasChanged = True
 
 
                         End If
