@@ -381,6 +381,9 @@ Namespace SVSFEModels
             For Each bc In SVCHEM_BCs
                 If bc.ContainsReferenceBoundary(surfaceID, boundaryID) Then Return True
             Next bc
+            For Each bc In SVGasDiffusion_BCs
+                If bc.ContainsReferenceBoundary(surfaceID, boundaryID) Then Return True
+            Next bc
             For Each bc In SVAIR_BCs
                 If bc.ContainsReferenceBoundary(surfaceID, boundaryID) Then Return True
             Next bc
