@@ -664,6 +664,7 @@ Namespace SVSFEModels
                         ' it will look for the GUID in the previous models, if found and the file name is different then it will 
                         ' recreate a new GUID and treat it as a new model.
 
+                        isUnique = True
                         If SVManagerDBFunctions.GetOneModelID(ModelGUID, modelPath, previousFilepath, previousGUID, SVManagerDBFunctions.SQLite) Then
                             ' Branch order matters. An exact path-and-GUID match comes first. The
                             ' second branch is therefore reached only when the GUID matches but
@@ -698,7 +699,6 @@ Namespace SVSFEModels
                                 End If
                             End If
                         End If
-                        isUnique = True
 
                     Catch ex As Exception
 
@@ -745,6 +745,7 @@ Namespace SVSFEModels
                 ' The result flag is ignored. If no path comes back, modelPath stays "", no folder
                 ' can match, and "" is returned.
                 SVManagerDBFunctions.GetOneModelID(Me.ModelGUID, "", modelPath, NULL_GUID, SVManagerDBFunctions.SQLite)
+                If String.IsNullOrEmpty(modelPath) Then Return ""
                 Dim root As String = Path.GetPathRoot(modelPath)
                 ' root.Count is the root's length, so the drive or share root is cut off before
                 ' splitting on either separator character.
