@@ -718,7 +718,7 @@ Partial Public Class SYMENIAFrontEndModelSource
     ''' <remarks>Search inside all BC collections</remarks>
     Public Sub ResetSurfaceBCs(surfaceID As Integer)
 
-        ' Only these four modules and the solid list are reset. Gas diffusion and seismic surface
+        ' Only these four modules and the solid and seismic lists are reset. Gas diffusion surface
         ' BCs are not touched by this method.
         Dim AllBCSoftwares = {GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW}
         For Each softwareID As GlobalSettings.SYMENIA_SOFTWARE In AllBCSoftwares
@@ -733,6 +733,10 @@ Partial Public Class SYMENIAFrontEndModelSource
         ' above.
         For regionIndex = 0 To RegionInfoList.Count - 1
             RemoveSolidSurfaceBC(surfaceID, regionIndex)
+        Next
+
+        For regionIndex = 0 To RegionInfoList.Count - 1
+            RemoveSeismicSurfaceBC(surfaceID, regionIndex)
         Next
 
     End Sub
