@@ -40,7 +40,7 @@ Partial Public Class SYMENIAGraphRoutines
             UseLogScale = True
             ' Both limits are converted before the increment is computed. This keeps the range,
             ' the step and the loop bound in the same units.
-            If (svDataSource.GlobalModelSettings.UnitType = GeneralDEF.UNIT_TYPE.IMPERIAL) Then
+            If (svDataSource IsNot Nothing AndAlso svDataSource.GlobalModelSettings.UnitType = GeneralDEF.UNIT_TYPE.IMPERIAL) Then
                 SoilProperty_Default_english_minimum = GeneralDEF.UNITS.ConvertUnits("stress", False, SoilProperty_Default_english_minimum)
                 SoilProperty_Default_english_maximum = GeneralDEF.UNITS.ConvertUnits("stress", False, SoilProperty_Default_english_maximum)
             End If
