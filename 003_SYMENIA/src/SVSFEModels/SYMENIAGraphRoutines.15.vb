@@ -208,12 +208,14 @@ Namespace SVSFEModels
             If Not (Variables.VarListToLower(svVarsinDAT).Contains(varName.ToLower)) Then
                 Dim arryVarValues As New List(Of Double)
                 ' Values are collected in the order of svPrimaryVarList, and names absent from the
-                ' results are passed over. The lookup table built from the same list gives each
-                ' name's position.
+                ' results take zero so positions still line up. The lookup table built from the
+                ' same list gives each name's position.
                 For Each varItem In svPrimaryVarList
                     intVariable = Variables.VarListToLower(svVarsinDAT).IndexOf(varItem.ToLower)
                     If intVariable >= 0 Then
                         arryVarValues.Add(zone.Datum(i, intVariable))
+                    Else
+                        arryVarValues.Add(0.0)
                     End If
                 Next
 
