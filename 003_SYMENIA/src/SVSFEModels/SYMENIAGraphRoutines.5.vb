@@ -43,7 +43,7 @@ Partial Public Class SYMENIAGraphRoutines
 
 
     'To digitize Sr=Ckai^3/(1+vr) VS Log Suction for the Taylor Geomechanics
-    Public Shared Function Digi_Taylor(ByVal C As Double, ByVal vr As Double, ByRef x_values As List(Of Double), ByVal y_values As List(Of Double), ByVal UnitType As GeneralDEF.UNIT_TYPE) As Integer
+    Public Shared Function Digi_Taylor(ByVal C As Double, ByVal vr As Double, ByRef x_values As List(Of Double), ByRef y_values As List(Of Double), ByVal UnitType As GeneralDEF.UNIT_TYPE) As Integer
 
         ' Digitizes C * suction^3 / (1 + vr) on linear steps and returns the number of points
         ' produced.
