@@ -124,10 +124,10 @@ Partial Public Class SYMENIAGraphRoutines
                 If nStorage = True Then
                     ' 1 changes changed water content to volumetric water storage
                     For i = 0 To nStorages - 1
-                        ' Each slope is multiplied by its own mean suction, which gives
-                        ' d(theta)/d(ln suction). Only the first nStorages points are scaled, and
+                        ' Each slope is multiplied by its own mean suction and ln 10, which gives
+                        ' d(theta)/d(log10 suction). Only the first nStorages points are scaled, and
                         ' with no data nothing changes.
-                        y_values(i) = y_values(i) * x_values(i)
+                        y_values(i) = y_values(i) * Math.Log(10) * x_values(i)
                     Next
                 End If
 
@@ -495,10 +495,10 @@ Partial Public Class SYMENIAGraphRoutines
             nPts = nPts - nNegpts
 
             If nLog = True Then
-                ' In log mode the step is (ln sMin + ln|sNegMin|) / (nNegpts - 1). With sNegMin
-                ' -100, sMin 0.1 and nNegpts 10, the step is ln(10) / 9 ≈ 0.256, so each magnitude
-                ' is about 0.774 of the last.
-                sbase = (Math.Log(sMin) + Math.Log(Math.Abs(sNegMin))) / (nNegpts - 1)
+                ' In log mode the step is (ln|sNegMin| - ln sMin) / (nNegpts - 1). With sNegMin
+                ' -100, sMin 0.1 and nNegpts 10, the step is ln(1000) / 9 ≈ 0.768, so each magnitude
+                ' is about 0.464 of the last.
+                sbase = (Math.Log(Math.Abs(sNegMin)) - Math.Log(sMin)) / (nNegpts - 1)
             Else
                 sbase = (sMin - sNegMin) / (nNegpts - 1)
             End If
