@@ -209,7 +209,9 @@ Namespace SVSFEModels
             Dim ksat As Double = currentSoil.SoilSettings_SVFlux.ksatUser
 
             'apply viscosity to ksat value (if apllicable)
-            ApplyViscosityToKsat(objSYMENIAModel.svFEModelDataSource, ksat)
+            If objSYMENIAModel IsNot Nothing AndAlso objSYMENIAModel.svFEModelDataSource IsNot Nothing Then
+                ApplyViscosityToKsat(objSYMENIAModel.svFEModelDataSource, ksat)
+            End If
 
             ' PermMethodList and SWCCMethodList are indexed together, so SWCCMethodList needs at
             ' least as many entries. An empty PermMethodList plots nothing and ends in the no-data
@@ -221,7 +223,7 @@ Namespace SVSFEModels
 
                 bln_Drained_1 = Seep_Digi_Perm_Total(softwareID, currentSoil, PermMethodList(i), SWCCMethodList(i), ksat, currentSoil.ApplykMin(), currentSoil.kMin(),
                                                      xArray, yArray, vPermList, vStrNameX_SWCC, vStrNameY_SWCC, vStrNameY2_SWCC, vPermNumPoints, NumPoints_,
-                                                     blnShowMsg, objSYMENIAModel.svFEModelDataSource, intStage, calledFromAcuMesh, varNames, meshFileName, kSquared,
+                                                     blnShowMsg, If(objSYMENIAModel IsNot Nothing, objSYMENIAModel.svFEModelDataSource, Nothing), intStage, calledFromAcuMesh, varNames, meshFileName, kSquared,
                                                      currentTimestep, currentStateNumber, currentRegionIndex, currentLayerName, SuctionList, KList, blnDataPointsInsteadEquationForMatVer)
                 ' A zero result means this method produced no curve. It is skipped without
                 ' touching the graph.
