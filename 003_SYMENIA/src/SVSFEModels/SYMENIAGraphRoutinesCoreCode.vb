@@ -155,7 +155,7 @@ Partial Public Class SYMENIAGraphRoutines
                     ' Sorting a copy leaves the caller's SuctionList order unchanged. After the
                     ' descending sort, element 0 is the largest measured suction, and the line
                     ' ends there.
-                    Dim SuctionListSorted As List(Of Double) = New List(Of Double)(SuctionList)
+                    Dim SuctionListSorted As List(Of Double) = If(SuctionList IsNot Nothing, New List(Of Double)(SuctionList), New List(Of Double)())
                     If SuctionListSorted.Count > 0 Then
                         SuctionListSorted.Sort()
                         SuctionListSorted.Reverse()
