@@ -102,7 +102,7 @@ Partial Public Class SYMENIAOutputSettings
                 aRegion = objSYMENIAModel.svFEModelDataSource.RegionInfoList(aPlot.RegionID - 1)
                 strLegend = strLegend & " for region " & objSYMENIAModel.svFEModelDataSource.GetRegionName(aPlot.RegionID)
             ElseIf aPlot.BoundaryID <> -1 Then
-                strVar = strVar & "_R_" & objSYMENIAModel.svFEModelDataSource.EntityFromKey(aPlot.BoundaryID).Name
+                strVar = strVar & "_R_" & NameNonLetterDigitReplace(objSYMENIAModel.svFEModelDataSource.EntityFromKey(aPlot.BoundaryID).Name)
                 strLegend = strLegend & " for region " & objSYMENIAModel.svFEModelDataSource.EntityFromKey(aPlot.BoundaryID).Name
             End If
             ' The surface layer is added to the variable only, as "_L_2" for layer 2, and never to
@@ -153,7 +153,7 @@ Partial Public Class SYMENIAOutputSettings
 
         '2009-04-21
         If aPlot.MultiplicationFactor <> 1.0 Then
-            strVar = "(" & aPlot.MultiplicationFactor.ToString & ")*(" & strVar & ")"
+            strVar = "(" & aPlot.MultiplicationFactor.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")*(" & strVar & ")"
         End If
 
         Return strVar
