@@ -133,9 +133,9 @@ Namespace SVSFEModels
                     ElseIf svDataSource.SystemType = 0 Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, svDataSource, "gasCombFluxy", aryVars)
                     ElseIf svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
-                        Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, svDataSource, "gasCombFluxx,CombFluxy,CombFluxz", aryVars)
+                        Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, svDataSource, "gasCombFluxx,gasCombFluxy,gasCombFluxz", aryVars)
                     Else
-                        Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, svDataSource, "gasCombFluxx,CombFluxy", aryVars)
+                        Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, svDataSource, "gasCombFluxx,gasCombFluxy", aryVars)
                     End If
 
                 End If
