@@ -276,6 +276,7 @@ Namespace SVSFEModels
                                 If modelName = tempName Then
                                     ''In this case, just show a warning meassage
                                     isUnique = False
+                                    Return
                                 Else
                                     ModelGUID = System.Guid.NewGuid()
                                     isGUIDChanged = True
