@@ -177,7 +177,7 @@ Partial Public Class SYMENIAProjectAndModel
                 om = DirectCast(ModelList(i), OneModel)
                 If om.ModelID = ModelID Then Return om
             Next
-            Return om
+            Return Nothing
         End Function
         Public Function GetOneModel(ModelGUID As Guid) As OneModel
             Dim om As OneModel = Nothing
@@ -185,7 +185,7 @@ Partial Public Class SYMENIAProjectAndModel
                 om = DirectCast(ModelList(i), OneModel)
                 If om.ModelGUID = ModelGUID Then Return om
             Next
-            Return om
+            Return Nothing
         End Function
         ''' <summary>
         ''' Returns False when ModelList is Nothing or no model has this GUID.
