@@ -251,7 +251,7 @@ Partial Public Class SYMENIAProjectAndModel
             Dim selectedSolver As GlobalSettings.SOLVER = GlobalSettings.SOLVER.NONE
             Dim modelType As GlobalSettings.SYMENIA_SOFTWARE = GlobalSettings.SYMENIA_SOFTWARE.NULL
             Dim modelProcessList As Generic.List(Of Integer) = New Generic.List(Of Integer)
-            If (ModelProcessDetailsList IsNot Nothing) Then
+            If (ModelProcessDetailsList IsNot Nothing AndAlso ModelProcessDetailsList.Count > 0) Then
                 ' ArrayList.Contains compares boxed values, and an enum box only equals a box of
                 ' the same enum type. Entries must therefore be SYMENIA_SOFTWARE values, not plain
                 ' integers, which is why MemberCopy casts each item.
@@ -267,7 +267,7 @@ Partial Public Class SYMENIAProjectAndModel
                 ' in.
                 modelProcessList.Sort()
             Else
-                ' A model with no process list is named after its ApplicationID alone.
+                ' A model with no or an empty process list is named after its ApplicationID alone.
                 modelProcessList.Add(ApplicationID)
             End If
 
