@@ -263,8 +263,8 @@ Partial Public Class SYMENIAWriteFiles
                     '6. save the m2w digitized points to a seperate table file
                     Call SYMENIAUtilities.Algorithms.Bubble_Sort_Descending_ForDoubleList(y_Digi.Count, y_Digi, x_Digi)
 
-                    ' The digitised lists are sorted by slope, largest first, with x moved
-                    ' alongside. The header count is the number of digitised points, not the
+                    ' The digitised lists are sorted by suction, largest first, with the slopes
+                    ' moved alongside. The header count is the number of digitised points, not the
                     ' number of input points.
                     If x_Digi.Count > 0 Then
                         swWrite = New IO.StreamWriter(Get_PDEInputFileWritePath(svDataSource, strFileName), False)
