@@ -715,20 +715,19 @@ Partial Public Class SYMENIAWriteFiles
                                 lngFldCntr = 0
                             End If
                         Else
-                            ' The message is shown for each cell that is not set, using strMsg to
-                            ' name the surface.
+                            ' The message is shown for the first cell that is not set, using strMsg
+                            ' to name the surface, and False is returned.
                             MessageBox.Show(GlobalSettings.Language.Translate("ErrorWritingFileFor{param1}", strMsg, Nothing, Nothing, Nothing, Nothing) + "!",
                                             defaultMsgTitle + " - " + currentSection + " - " + GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "Surface", Nothing, Nothing, Nothing, Nothing) _
                                             , MessageBoxButtons.OK, MessageBoxIcon.Error)
-
+                            Return False
                         End If
                     Next xCntr
                 Next yCntr
                 '  Print the remaining fields to the surface file
                 aStreamWriter.WriteLine(strZList)
                 strZList = ""
-                ' This is reached after every cell has been visited, whether or not each cell was
-                ' set.
+                ' This is reached only after every cell has been visited and found set.
                 Print_SurfaceFiles = True
             Else
                 '      Print a message that the grid x and y cannot be nothing
@@ -751,8 +750,8 @@ Partial Public Class SYMENIAWriteFiles
     ''' <summary>
     ''' Writes the Skempton A coefficient table for the function whose ID is given as text in
     ''' lngAFunctionID. The file has a "sdev n" header, a line of deviator stresses, a "Data"
-    ''' marker, and a line of matching A coefficients. At least two points must exist in the whole
-    ''' list before anything is written.
+    ''' marker, and a line of matching A coefficients. At least two points must exist for the
+    ''' requested function, or False is returned.
     ''' </summary>
     Public Shared Function Write_A_Table_File(ByVal svDataSource As SYMENIAFrontEndModelSource, ByVal strFileName As String, ByVal lngAFunctionID As String, _
                                                 ByVal defaultMsgTitle As String, ByVal currentSection As String) As Boolean
@@ -795,10 +794,17 @@ Partial Public Class SYMENIAWriteFiles
 
             ' numPoints now counts only the points that belong to the requested function ID.
             numPoints = devList.Count
+            If (numPoints < 2) Then
+                MessageBox.Show(GlobalSettings.Language.Translate("SkemptonFunctionDataMustHaveAtLeast2Points", Nothing, Nothing, Nothing, Nothing, Nothing) _
+                                , defaultMsgTitle + " - " + currentSection + " - " + GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "Skempton A", Nothing, Nothing, Nothing, Nothing) _
+                                , MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Write_A_Table_File = False
+                Exit Function
+            End If
             If (numPoints > 0) Then
-                ' The header shows the number of matched points, and is written only when at least
-                ' one point matched.
-                aStreamWriter.WriteLine("sdev " + CStr(numPoints))
+                ' The header shows the number of points written, the matched points up to ten,
+                ' as the B table does.
+                aStreamWriter.WriteLine("sdev " + CStr(IIf(numPoints >= 10, 10, numPoints)))
                 ' Deviator stresses and coefficients are sorted as a pair, so each coefficient
                 ' stays with its stress.
                 Call SYMENIAUtilities.Algorithms.QuickSortIncreasing_ForSingleArray(devList, coeffList, 0, devList.Count - 1)
