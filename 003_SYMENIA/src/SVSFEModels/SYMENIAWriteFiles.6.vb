@@ -46,11 +46,15 @@ Partial Public Class SYMENIAWriteFiles
 
 			Next
 			cntAllBVals = uwList.Count()
-			' With no matching points the header is skipped, but the value line and the Data
-			' section are still written and the function returns True.
+			If cntAllBVals < 2 Then
+				MessageBox.Show(GlobalSettings.Language.Translate("SkemptonFunctionDataMustHaveAtLeast2Points", Nothing, Nothing, Nothing, Nothing, Nothing), defaultMsgTitle + " - " + currentSection + " - " + GlobalSettings.Language.Translate("TR_Write{param1}TableFile", "Skempton B", Nothing, Nothing, Nothing, Nothing), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+				Return False
+			End If
+			' Fewer than two matching points were rejected above, so the header is always
+			' written here.
 			If cntAllBVals > 0 Then
 
-				fileStream.WriteLine("uw " + CStr(cntAllBVals))
+				fileStream.WriteLine("uw " + CStr(IIf(cntAllBVals >= 10, 10, cntAllBVals)))
 
 				' Pressures and coefficients are sorted as pairs, so each coefficient stays with
 				' its pressure.
