@@ -107,7 +107,7 @@ Partial Public Class SYMENIAWriteFiles
             ' that is a multiple of ten ends with an empty line.
             For iData = 0 To avgTitrxList.Count - 1
                 wrtLineCounter += 1
-                wLine &= avgTitrxList(iData) & " "
+                wLine &= avgTitrxList(iData).ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
                 If wrtLineCounter = 10 Then
                     newTableFile.WriteLine(wLine)
                     wLine = ""
@@ -127,7 +127,7 @@ Partial Public Class SYMENIAWriteFiles
             ' belongs to the same pair of points.
             For iData = 0 To avgdSitDTitrxList.Count - 1
                 wrtLineCounter += 1
-                wLine &= avgdSitDTitrxList(iData) & " "
+                wLine &= avgdSitDTitrxList(iData).ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
                 If wrtLineCounter = 10 Then
                     newTableFile.WriteLine(wLine)
                     wLine = ""
