@@ -699,6 +699,7 @@ Namespace SVSFEModels
                 Dim aLine As String = ""
 
                 'We need to sort the values
+                hydroConductivityDataList = New List(Of Double)(hydroConductivityDataList)
                 Algorithms.QuickSortIncreasing_ForDoubleList(freezingTempList, hydroConductivityDataList, 0, freezingTempList.Count - 1) 'Sort the data list in increasing data values in x direction
 
                 If Algorithms.DuplicatePresent(freezingTempList) = True Then
