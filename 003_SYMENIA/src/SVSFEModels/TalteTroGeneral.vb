@@ -61,17 +61,20 @@ Namespace SVSFEModels
         End Property
 
         ''' <summary>
-        ''' The getter ignores the stored _GWW. It recomputes the value from G0 and PW on every read
-        ''' and overwrites the field. A value set through the setter only lasts until the next read.
+        ''' While G0 and PW are both valid, the getter recomputes the value from them on every read
+        ''' and overwrites the field, so a value set through the setter only lasts until the next read.
+        ''' Otherwise the getter returns the stored _GWW.
         ''' </summary>
         Private _GWW As Single = Single.NaN
         ''' <summary>
         ''' This is the Default property, so general(unitType) reads it. Metric example: G0 9.81 and
-        ''' PW 1000 give 9.81 * 1000 / 1000 = 9.81. While G0 or PW is NaN, the result is NaN.
+        ''' PW 1000 give 9.81 * 1000 / 1000 = 9.81. While G0 or PW is unset, the stored value is returned.
         ''' </summary>
         Default Public Property GWW(unitType As GeneralDEF.UNIT_TYPE) As Single
             Get
-                If unitType = GeneralDEF.UNIT_TYPE.METRIC Then
+                If Not (IsG0Valid() AndAlso IsPWValid()) Then
+                    ' Keep the stored value.
+                ElseIf unitType = GeneralDEF.UNIT_TYPE.METRIC Then
                     _GWW = G0 * PW / 1000
                 ElseIf Math.Abs(G0 - 32.2) < 0.0001 Then
                     _GWW = PW
