@@ -365,7 +365,7 @@ Namespace SVSFEModels
 			ElseIf softwareID = GlobalSettings.SYMENIA_SOFTWARE.SVSOLID Then
 				Return SYMENIA.SVSFEModels.SVSolid.SolidVariables.GetVariableIsInitial(strVariable)
 			ElseIf softwareID = GlobalSettings.SYMENIA_SOFTWARE.SVSEISMIC Then
-				Return SYMENIA.SVSFEModels.SVSolid.SolidVariables.GetVariableIsInitial(strVariable)
+				Return SYMENIA.SVSFEModels.SVSeismic.SeismicVariables.GetVariableIsInitial(strVariable)
 			Else
 				Return False
 			End If
