@@ -391,10 +391,10 @@ Public Class GSISoilExtractor
         For I = 0 To inNodeSet.ChildNodes.Count - 1
             Select Case inNodeSet.ChildNodes.Item(I).Name
                 Case "ID"
-                    fnId = inNodeSet.ChildNodes.Item(0).InnerText
+                    fnId = inNodeSet.ChildNodes.Item(I).InnerText
                     targetSoilFn.ID = fnId
                 Case "Name"
-                    fnName = inNodeSet.ChildNodes.Item(1).InnerText
+                    fnName = inNodeSet.ChildNodes.Item(I).InnerText
                     targetSoilFn.Name = fnName
                 Case "Points"
                     For Each soilFnData As XmlNode In inNodeSet.ChildNodes.Item(I).ChildNodes
