@@ -298,7 +298,7 @@ Namespace SVSGSIModels.Materials
                 End If
             End If
             If curSVSoil.SoilModelType = SYMENIA.SVSFEModels.Materials.SVSolid.MODEL_THEORY.MOHR_COULOMB OrElse curSVSoil.SoilModelType = SYMENIA.SVSFEModels.Materials.SVSolid.MODEL_THEORY.HYPERBOLIC Then
-                curSVSoil.SoilSettings_General.FrictionAngle = 0
+                curSVSoil.SoilSettings_General.FrictionAngle = inGSISoil.phi.Value
             End If
             curSVSoil.SoilSettings_SVSolid.Ko = curSVSoil.SoilSettings_SVSolid.PoissonRatio / (1 - curSVSoil.SoilSettings_SVSolid.PoissonRatio)
         End Sub
