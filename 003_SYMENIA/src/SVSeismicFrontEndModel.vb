@@ -382,7 +382,7 @@ Public Class SVSeismicFrontEndModel
 							IO.File.Move(OutputFolder & TxtFileName, (OutputFolder & TxtFileName).Replace(".txt", ".org"))
 
 							'Force the Region.CultureInfo.Name to English-US 
-							cultureInfo_US = Globalization.CultureInfo.CurrentCulture
+							If IsNothing(cultureInfo_US) Then cultureInfo_US = Globalization.CultureInfo.CurrentCulture
 							' A fresh NumberFormatInfo uses culture-independent number
 							' formatting. This lets CDbl and the E3 format read and write '.'
 							' decimals whatever the user's region is. The Finally block
@@ -446,7 +446,7 @@ Public Class SVSeismicFrontEndModel
 											If DataLineEnd_org Then
 												' Only lines whose first field is numeric are
 												' converted. Any other line is copied as-is.
-												If line_org.Contains(",") AndAlso IsNumeric(line_org.Substring(0, line_org.IndexOf(",") - 1)) Then
+												If line_org.Contains(",") AndAlso IsNumeric(line_org.Substring(0, line_org.IndexOf(","))) Then
 													Dim colArr As String() = line_org.Split(",")
 													If plotSettings.Variable.ToUpper = "TOTD" Then
 														If timeIdx >= 0 AndAlso uxIdx >= 0 AndAlso uyIdx >= 0 AndAlso timeIdx < colArr.Length AndAlso uxIdx < colArr.Length AndAlso uyIdx < colArr.Length Then
@@ -478,6 +478,7 @@ Public Class SVSeismicFrontEndModel
 									End If
 								End If
 							End While
+							orgReader.Close()
 
 							'Make a new file
 							'Adding the time stpe values with node value
@@ -492,6 +493,7 @@ Public Class SVSeismicFrontEndModel
 					End If
 				End If
 			Next
+			Return True
 
 		Catch ex As Exception
 			' The first error stops the loop, so later plots are not rewritten.
