@@ -400,6 +400,7 @@ Public Class SVSeismicUtilities
         Dim pointIndex As Integer
 
         Dim seismicBC As GeneralDEF.BC_SEISMIC = Nothing
+        Dim pointSeismicBC As GeneralDEF.BC_SEISMIC = Nothing
         Dim blnOnSurface As Boolean
 
         Dim blnRegionPoint As Boolean
@@ -425,6 +426,7 @@ Public Class SVSeismicUtilities
             If SVDataSource.SystemType <> GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
                 If blnRegionPoint = True Then
                     seismicBC = GetSeismicNode_BC(SVDataSource, GlobalSettings.SYMENIA_SOFTWARE.SVSEISMIC, blnOnSurface, surfaceIndex, regionIndex, polygonIndex, circleIndex, internalbcIndex, pointIndex, blnRegionPoint, "x", "p", BC_ON_Xmin_P, BC_TYPE_SVSeismic.FIXED)
+                    pointSeismicBC = seismicBC
                 End If
 
                 If SVDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H Then
@@ -452,6 +454,7 @@ Public Class SVSeismicUtilities
         Else
             If blnRegionPoint = True Then
                 seismicBC = GetSeismicNode_BC(SVDataSource, GlobalSettings.SYMENIA_SOFTWARE.SVSEISMIC, blnOnSurface, surfaceIndex, regionIndex, polygonIndex, circleIndex, internalbcIndex, pointIndex, blnRegionPoint, "x", "p", BC_ON_Xmin_P, BC_TYPE_SVSeismic.FIXED)
+                pointSeismicBC = seismicBC
             End If
             ' In 3D, the line lookup runs only when the point lookup gave nothing (-1) or 81. The
             ' surface lookup then depends only on the line code. Because BC_On_Xmin_L stays -1
@@ -476,10 +479,10 @@ Public Class SVSeismicUtilities
             End If
             Ix = 0
         End If
-        ' seismicBC holds the record returned by the most recent lookup above. The force is read
-        ' from that record.
+        ' seismicBC holds the record returned by the most recent lookup above, and pointSeismicBC
+        ' the point record. The force is read from these records.
         If BC_ON_Xmin_P = 85 OrElse BC_ON_Xmin_P = 86 Then
-            Dx = seismicBC.BCForce_X_P
+            Dx = pointSeismicBC.BCForce_X_P
         End If
         If BC_On_Xmin_S = 85 OrElse BC_On_Xmin_S = 86 Then
             Dx = seismicBC.BCForce_X_S
@@ -502,6 +505,7 @@ Public Class SVSeismicUtilities
 
                 If blnRegionPoint = True Then
                     seismicBC = GetSeismicNode_BC(SVDataSource, GlobalSettings.SYMENIA_SOFTWARE.SVSEISMIC, blnOnSurface, surfaceIndex, regionIndex, polygonIndex, circleIndex, internalbcIndex, pointIndex, blnRegionPoint, "y", "p", BC_ON_Ymin_P, BC_TYPE_SVSeismic.FIXED)
+                    pointSeismicBC = seismicBC
                 End If
 
                 If SVDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
@@ -525,6 +529,7 @@ Public Class SVSeismicUtilities
         Else
             If blnRegionPoint = True Then
                 seismicBC = GetSeismicNode_BC(SVDataSource, GlobalSettings.SYMENIA_SOFTWARE.SVSEISMIC, blnOnSurface, surfaceIndex, regionIndex, polygonIndex, circleIndex, internalbcIndex, pointIndex, blnRegionPoint, "y", "p", BC_ON_Ymin_P, BC_TYPE_SVSeismic.FIXED)
+                pointSeismicBC = seismicBC
             End If
             If BC_ON_Ymin_P = -1 OrElse BC_ON_Ymin_P = 81 Then
                 seismicBC = GetSeismicNode_BC(SVDataSource, GlobalSettings.SYMENIA_SOFTWARE.SVSEISMIC, blnOnSurface, surfaceIndex, regionIndex, polygonIndex, circleIndex, internalbcIndex, pointIndex, blnRegionPoint, "y", "l", BC_On_Ymin_L, BC_TYPE_SVSeismic.FIXED)
@@ -545,7 +550,7 @@ Public Class SVSeismicUtilities
         End If
 
         If BC_ON_Ymin_P = 85 OrElse BC_ON_Ymin_P = 86 Then
-            Dy = seismicBC.BCForce_Y_P
+            Dy = pointSeismicBC.BCForce_Y_P
         End If
         If BC_On_Ymin_S = 85 OrElse BC_On_Ymin_S = 86 Then
             Dy = seismicBC.BCForce_Y_S
@@ -570,6 +575,7 @@ Public Class SVSeismicUtilities
         Else
             If blnRegionPoint Then
                 seismicBC = GetSeismicNode_BC(SVDataSource, GlobalSettings.SYMENIA_SOFTWARE.SVSEISMIC, blnOnSurface, surfaceIndex, regionIndex, polygonIndex, circleIndex, internalbcIndex, pointIndex, blnRegionPoint, "z", "p", BC_ON_Zmin_P, BC_TYPE_SVSeismic.FIXED)
+                pointSeismicBC = seismicBC
 
             End If
 
@@ -594,7 +600,7 @@ Public Class SVSeismicUtilities
 
         If SVDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
             If BC_ON_Zmin_P = 85 OrElse BC_ON_Zmin_P = 86 Then
-                Dz = seismicBC.BCForce_Z_P
+                Dz = pointSeismicBC.BCForce_Z_P
             End If
             If Bc_On_Zmin_S = 85 OrElse Bc_On_Zmin_S = 86 Then
                 Dz = seismicBC.BCForce_Z_S
@@ -956,16 +962,16 @@ Public Class SVSeismicUtilities
                             Exit For
                         Next
                         ' A node that sits exactly on a vertex takes no code from earlier
-                        ' vertices. It returns with resultBC 81.
+                        ' vertices. It goes to label 99 with resultBC 81.
                         If seismicBC Is Nothing Then
                             If blnRegionPoint Then
-                                Return seismicBC
+                                GoTo 99
                             End If
                         Else
                             ' On a surface below the top one, the record for the same point on the
                             ' layer above (surfaceIndex - 1) is also read.
                             If blnOnSurface AndAlso surfaceIndex >= 1 Then
-                                seismicBC = Nothing
+                                aboveLayerseismicBC = Nothing
                                 For Each aboveLayerseismicBC In SVDataSource.GetSeismicPointBC(aPoint.Key, Not strCase = "p", strCase = "l", surfaceIndex - 1)
                                     Exit For
                                 Next
@@ -1040,7 +1046,7 @@ Public Class SVSeismicUtilities
 
             If pointIndex <> -1 Then
                 For k = pointIndex To 0 Step -1
-                    aPoint = iFeat.Polyline.pVertex(pointIndex)
+                    aPoint = iFeat.Polyline.pVertex(k)
                     seismicBC = Nothing
                     For Each seismicBC In SVDataSource.GetSeismicPointBC(aPoint.Key, Not strCase = "p", strCase = "l", surfaceIndex)
                         Exit For
