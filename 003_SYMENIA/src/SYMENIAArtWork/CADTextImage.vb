@@ -43,10 +43,11 @@ Namespace SYMENIAArtWork
             Dim g As Graphics = Graphics.FromImage(bm)
             Dim pen As New Pen(fColor)
             Dim sf As New StringFormat
+            Dim brush As New SolidBrush(fColor)
             If theText IsNot Nothing Then
 
 
-                theText = theText.Replace("\t", "")
+                theText = theText.Replace(vbTab, "")
             End If
             ' A 1x1 bitmap is enough to get a Graphics for measuring. CInt rounds, and the +1 adds
             ' margin: a measured width of 37.6 gives 38 + 1 = 39.
@@ -62,7 +63,7 @@ Namespace SYMENIAArtWork
             End If
 
             ' The measuring bitmap is replaced by one of the final size before anything is drawn.
-            bm.Dispose() : bm = New Bitmap(iw, ih) : g = Graphics.FromImage(bm)
+            g.Dispose() : bm.Dispose() : bm = New Bitmap(iw, ih) : g = Graphics.FromImage(bm)
             g.Clear(bColor)
             If blnVertical Then
                 If blnShowBorder Then g.DrawRectangle(pen, 0, 0, iw - 1, ih - 2)
@@ -76,7 +77,7 @@ Namespace SYMENIAArtWork
             Dim i As Integer
             If blnVertical Then
                 sf.FormatFlags = StringFormatFlags.DirectionVertical
-                g.DrawString(theText, theFont, New SolidBrush(fColor), 0, 0, sf)
+                g.DrawString(theText, theFont, brush, 0, 0, sf)
                 g.Flush()
                 ' VB array bounds are inclusive, so this holds iw*ih*4 + 1 bytes. The loop fills
                 ' only the first iw*ih*4.
@@ -93,7 +94,7 @@ Namespace SYMENIAArtWork
                     Next x
                 Next y
             Else
-                g.DrawString(theText, theFont, New SolidBrush(fColor), 0, 1)
+                g.DrawString(theText, theFont, brush, 0, 1)
                 g.Flush()
                 ReDim pixels(iw * ih * 4)
                 i = 0
@@ -110,6 +111,7 @@ Namespace SYMENIAArtWork
             ' Only the pixel buffer outlives the bitmap. epsText keeps a reference to theFont, not
             ' a copy.
             bm.Dispose() : g.Dispose()
+            pen.Dispose() : sf.Dispose() : brush.Dispose()
             epsText.strText = theText
             epsText.width = ImageWidth
             epsText.height = ImageHeight
