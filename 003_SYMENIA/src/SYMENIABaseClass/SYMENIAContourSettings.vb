@@ -109,7 +109,7 @@ Namespace SYMENIABaseClass
       End Set
     End Property
     Public Sub ResetLabelVisibility()
-      For index As Integer = 0 To DefaultContours - 1
+      For index As Integer = 0 To _labelShow.GetLength(1) - 1
         LabelShow(index, 0) = False
         LabelShow(index, 1) = False
         LabelShow(index, 2) = False
@@ -265,11 +265,11 @@ Namespace SYMENIABaseClass
 
         Me._customColorPivot = Nothing
         If cs._customColorPivot IsNot Nothing Then
-          ' Copies a fixed 6 by 3 table, so the source pivot table must be at least that size.
-          Me._customColorPivot = New Byte(5, 2) {}
-          For i As Integer = 0 To 5
+          ' Copies the table at the source's size.
+          Me._customColorPivot = New Byte(cs._customColorPivot.GetLength(0) - 1, cs._customColorPivot.GetLength(1) - 1) {}
+          For i As Integer = 0 To cs._customColorPivot.GetLength(0) - 1
 
-            For j As Integer = 0 To 2
+            For j As Integer = 0 To cs._customColorPivot.GetLength(1) - 1
               Me._customColorPivot(i, j) = cs._customColorPivot(i, j)
             Next
           Next
