@@ -213,6 +213,10 @@ Namespace SYMENIABaseClass
                 IO.Directory.CreateDirectory(currentVersion)
             End If
 
+            SVManagerDBFunctions.SQLite.Close()
+            GC.Collect()
+            GC.WaitForPendingFinalizers()
+
             Try
 
                 'Move SV10 database from "RENLELOR 10" to "RENLELOR CONNECT Edition"
@@ -232,12 +236,9 @@ Namespace SYMENIABaseClass
 
                 Next
 
-                ' Repoint and reopen only after the copies. The GC calls let the old connection
-                ' release its file handle before a new one opens.
+                ' Repoint and reopen only after the copies. The old connection was closed before
+                ' them, so its file handle is released before a new one opens.
                 GlobalSettings.SYMENIA_Config.ProjectDatabaseName = currentVersion & "\" & DB_FILENAME
-                SVManagerDBFunctions.SQLite.Close()
-                GC.Collect()
-                GC.WaitForPendingFinalizers()
 
                 SVManagerDBFunctions.SQLite = New SQLiteDBFunctions(GlobalSettings.SYMENIA_Config.ProjectDatabaseName, GlobalSettings.SYMENIA_SOFTWARE.SVMANAGER)
 
@@ -259,8 +260,8 @@ Namespace SYMENIABaseClass
                 Return True
 
             Catch ex As Exception
-                ' If the loop throws, ProjectDatabaseName and the open connection are still the
-                ' old ones.
+                ' If the loop throws, ProjectDatabaseName is still the old one and the connection
+                ' has been closed.
                 Return False
             End Try
         End Function
@@ -345,8 +346,8 @@ Namespace SYMENIABaseClass
                     End If
 
                     'Copy the cache file
-                    If IO.File.Exists((NewSYMENIAProjectDataFolder & SVSOILS_DB_FILENAME_SV5).Replace(".db3", ".cache")) Then
-                        IO.File.Copy((NewSYMENIAProjectDataFolder & SVSOILS_DB_FILENAME_SV5).Replace(".db3", ".cache"), (NewSYMENIAProjectsBaseFolder & SVSOILS_DB_FILENAME).Replace(".db3", ".cache"), True)
+                    If IO.File.Exists((NewSYMENIAProjectDataFolder & SVSOILS_DB_FILENAME_SV10).Replace(".db3", ".cache")) Then
+                        IO.File.Copy((NewSYMENIAProjectDataFolder & SVSOILS_DB_FILENAME_SV10).Replace(".db3", ".cache"), (NewSYMENIAProjectsBaseFolder & SVSOILS_DB_FILENAME).Replace(".db3", ".cache"), True)
                     End If
 
                 End If
