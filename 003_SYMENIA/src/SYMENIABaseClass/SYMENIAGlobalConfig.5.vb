@@ -304,7 +304,7 @@ Partial Public Class SYMENIAGlobalConfig
                     If current <> -1 Then
                         Dim nextMark As Integer = values.IndexOf("""", current + 1)
                         If nextMark <> -1 Then result.Add(values.Substring(current + 1, nextMark - current - 1))
-                        current = nextMark + 1
+                        current = If(nextMark = -1, -1, nextMark + 1)
                     End If
                 End While
             End If
@@ -349,7 +349,7 @@ Partial Public Class SYMENIAGlobalConfig
                     If current <> -1 Then
                         Dim nextMark As Integer = values.IndexOf("""", current + 1)
                         If nextMark <> -1 Then result.Add(values.Substring(current + 1, nextMark - current - 1))
-                        current = nextMark + 1
+                        current = If(nextMark = -1, -1, nextMark + 1)
                     End If
                 End While
             End If
