@@ -183,8 +183,8 @@ Partial Public Class SYMENIAGlobalConfig
          Dim i As Integer
          For i = 0 To arrProcess.Length - 1
             If (arrProcess(i).MainWindowHandle <> Nothing) Then
-               If arrProcess(0).MainWindowTitle.Contains(commandLineArguments) AndAlso
-                   arrProcess(0).MainWindowTitle.Contains("CONNECT Edition") Then
+               If arrProcess(i).MainWindowTitle.Contains(commandLineArguments) AndAlso
+                   arrProcess(i).MainWindowTitle.Contains("CONNECT Edition") Then
                   Return True
                End If
             End If
@@ -219,7 +219,7 @@ Partial Public Class SYMENIAGlobalConfig
          arrProcess = Process.GetProcessesByName(strApplicationName)
          For Each mp As Process In arrProcess
             If mp.MainWindowTitle.Contains(commandLineArguments) AndAlso
-                  mp.MainWindowTitle.Contains("Slope stability Solver") Then
+                  mp.MainWindowTitle.ToLower().Contains("slope stability solver") Then
                Return True
             End If
          Next
@@ -254,7 +254,7 @@ Partial Public Class SYMENIAGlobalConfig
    End Function
 
    Public Function FindPESTWindow() As Boolean
-      Dim strApplicationName As String = "pest.exe"
+      Dim strApplicationName As String = "pest"
 
       Dim arrProcess() As Process = Process.GetProcessesByName(strApplicationName)
       If (arrProcess.Length > 0) Then
