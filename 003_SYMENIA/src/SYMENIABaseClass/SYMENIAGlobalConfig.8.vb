@@ -134,6 +134,7 @@ Partial Public Class SYMENIAGlobalConfig
                         Dim lvl3RegKey As RegistryKey = lvl2RegKey.OpenSubKey("5", True)
                         lvl2RegKey.Close()
                         If lvl3RegKey IsNot Nothing Then
+                            Using lvl3RegKey
                             For Each key As String In lvl3RegKey.GetValueNames()
                                 Dim value As Object = lvl3RegKey.GetValue(key)
                                 If value IsNot Nothing Then
@@ -166,7 +167,7 @@ Partial Public Class SYMENIAGlobalConfig
                                     End If
                                 End If
                             Next
-                            lvl3RegKey.Close()
+                            End Using
                         End If
                     End If
                 End If
@@ -190,6 +191,7 @@ Partial Public Class SYMENIAGlobalConfig
                         Dim lvl3RegKey As RegistryKey = lvl2RegKey.OpenSubKey("10", True)
                         lvl2RegKey.Close()
                         If lvl3RegKey IsNot Nothing Then
+                            lvl3RegKey.Close()
                             Return True
                         End If
                     End If
@@ -302,6 +304,7 @@ Partial Public Class SYMENIAGlobalConfig
                         If lvl3RegKey IsNot Nothing Then
                             ' RenleLor 10 is installed so there's no need to migrate RenleLor 6 keys
                             lvl3RegKey.Close()
+                            lvl2RegKey.Close()
                         Else
                             lvl3RegKey = lvl2RegKey.OpenSubKey("6", True)
                             If lvl3RegKey IsNot Nothing Then
@@ -417,6 +420,7 @@ Partial Public Class SYMENIAGlobalConfig
                         Dim lvl3RegKey As RegistryKey = lvl2RegKey.OpenSubKey(version, True)
                         lvl2RegKey.Close()
                         If lvl3RegKey IsNot Nothing Then
+                            lvl3RegKey.Close()
                             Return True
                         End If
                     End If
