@@ -371,7 +371,11 @@ Namespace SYMENIABaseClass
         Public Sub New()
             Try
 
-                SwitchV6ToV10()
+                Try
+                    SwitchV6ToV10()
+                Catch ex As Exception
+                    ''continue with the remaining setup
+                End Try
 
                 Dim NewHKCURegistry = NewHKCURegistryExists()
 
@@ -383,7 +387,11 @@ Namespace SYMENIABaseClass
                 EnsureBaseFoldersExist()
 
                 ''create default model folder , default project folder and My Project subfolder
-                CreateDefaultProjectFolders()
+                Try
+                    CreateDefaultProjectFolders()
+                Catch ex As Exception
+                    ''continue with the remaining setup
+                End Try
 
                 ''set flexPDE path
                 SetFlexPDEPath()
@@ -394,6 +402,7 @@ Namespace SYMENIABaseClass
 
                 'Run migration patch to move user data to new OS specific folder
                 'Migrate database to casing PRINOTEC LE 21
+                Try
                 If Not NewHKCURegistry Then
                     If PLAXISLECONNECTEditionV21Installed() AndAlso GlobalSettings.GetSoftwareVersionCode(GlobalSettings.SoftwareVersion) > 219999 Then ''PRINOTEC LE 21
                         MigratePLAXISLE21HKCURegistry()
@@ -410,6 +419,9 @@ Namespace SYMENIABaseClass
 
                     End If
                 End If
+                Catch ex As Exception
+                    ''continue with the remaining setup
+                End Try
 
                 ''clean up invalid registry entries from old versions
                 FixInvalidRegistryKeys()
@@ -471,8 +483,12 @@ Namespace SYMENIABaseClass
                     File.Copy(foundFile, destinationDir + "\" + SYMENIAGlobalConfig.DB_FILENAME)
 
                     'copy ini file of v6 to new db3 database filename (DB_FILENAME)
-                    File.Copy(foundFile.Replace("6.db3", "6.ini"), destinationDir + "\" + SYMENIAGlobalConfig.DB_FILENAME.Replace(".db3", ".ini"))
-                    File.Copy(foundFile.Replace("6.db3", "6Cloud.ini"), destinationDir + "\" + SYMENIAGlobalConfig.DB_FILENAME.Replace(".db3", "Cloud.ini"))
+                    If File.Exists(foundFile.Replace("6.db3", "6.ini")) Then
+                        File.Copy(foundFile.Replace("6.db3", "6.ini"), destinationDir + "\" + SYMENIAGlobalConfig.DB_FILENAME.Replace(".db3", ".ini"))
+                    End If
+                    If File.Exists(foundFile.Replace("6.db3", "6Cloud.ini")) Then
+                        File.Copy(foundFile.Replace("6.db3", "6Cloud.ini"), destinationDir + "\" + SYMENIAGlobalConfig.DB_FILENAME.Replace(".db3", "Cloud.ini"))
+                    End If
                 Next
             End If
 
@@ -493,6 +509,7 @@ Namespace SYMENIABaseClass
                             ''rename it.
                             File.Move(foundFile, soildb)
                             File.Move(foundFile.Replace(".db3", ".cache"), soildb.Replace(".db3", ".cache"))
+                            Exit For
 
                         Else
                             ''make it get used instead and rename the found file to the DB_FILENAME constant.
@@ -503,6 +520,7 @@ Namespace SYMENIABaseClass
                             File.Move(foundFile.Replace(".db3", ".cache"), destpath.Replace(".db3", ".cache"))
 
                             Me.SV5DatabaseFileName = destpath
+                            Exit For
                         End If
 
                     Next
