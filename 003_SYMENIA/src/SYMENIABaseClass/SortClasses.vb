@@ -53,19 +53,21 @@ Public Class ListViewItemSortNumberAscending
     Dim lvi2 As ListViewItem = DirectCast(y, ListViewItem)
     Try
 
-      ' Double.Parse uses the current culture, so a cell such as "1,5" reads differently by
+      ' Double.TryParse uses the current culture, so a cell such as "1,5" reads differently by
       ' locale.
-      If Double.Parse(lvi1.SubItems(_colNum).Text) < Double.Parse(lvi2.SubItems(_colNum).Text) Then
-        retVal = -1
-      ElseIf Double.Parse(lvi1.SubItems(_colNum).Text) > Double.Parse(lvi2.SubItems(_colNum).Text) Then
-        retVal = 1
-      Else
-        retVal = 0
-      End If
+      retVal = CellValue(lvi1).CompareTo(CellValue(lvi2))
     Catch ex As Exception
 
     End Try
     Return retVal
+  End Function
+
+  Private Function CellValue(lvi As ListViewItem) As Double
+    Dim d As Double
+    If _colNum < lvi.SubItems.Count AndAlso Double.TryParse(lvi.SubItems(_colNum).Text, d) Then
+      Return d
+    End If
+    Return Double.NegativeInfinity
   End Function
 
 End Class
