@@ -101,7 +101,7 @@ Namespace SYMENIAEntities
 
     Public Overloads Function Equals(other As ArtCanvasPlanView) As Boolean Implements IEquatable(Of ArtCanvasPlanView).Equals
       If other Is Nothing Then Return False
-      Return True 'What determines it is a different canvas?
+      Return Me.DrapeKey = other.DrapeKey 'The drape model determines the canvas
     End Function
 
     Public Overloads Overrides Function Equals(obj As Object) As Boolean
@@ -350,7 +350,7 @@ Namespace SYMENIAEntities
         Return Me._viewSpec
       End Get
       Set(value As ArtCanvasViewBase)
-        If (Me._viewSpec Is Nothing AndAlso value IsNot Nothing) OrElse Me._viewSpec.Equals(value) = False Then
+        If (Me._viewSpec Is Nothing AndAlso value IsNot Nothing) OrElse (Me._viewSpec IsNot Nothing AndAlso Me._viewSpec.Equals(value) = False) Then
           Me._viewSpec = value
           Me.MarkAsNeedingSaving()
         End If
