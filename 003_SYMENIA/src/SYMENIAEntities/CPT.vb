@@ -373,6 +373,7 @@ Namespace SYMENIAEntities
             Radius = aSource.Radius
             RadiusMult = aSource.RadiusMult
             LabelFontKey = aSource.LabelFontKey
+            ShowLabel = aSource.ShowLabel
             ValueUnit = aSource.ValueUnit
             ValueType = aSource.ValueType
             DataGraphicOrientationAngle = aSource.DataGraphicOrientationAngle
