@@ -595,12 +595,12 @@ Namespace SYMENIAEntities
         For i = 0 To SurfaceLine.Count - 1
             Dim polyline As Polygon2d = SurfaceLine(i)
             If polyline.Count < 2 Then
-                Return "Cross-section """ & Name & """: line " & i & " has not been defined yet"
+                Return "Cross-section """ & Name & """: line " & i + 1 & " has not been defined yet"
             End If
             For j = 0 To polyline.Count - 2
                 ' Equal X on consecutive vertices is rejected too.
                 If polyline(j).X >= polyline(j + 1).X Then
-                    Return "Cross-section """ & Name & """: line " & i & " coordinates must be in increasing order"
+                    Return "Cross-section """ & Name & """: line " & i + 1 & " coordinates must be in increasing order"
                 End If
             Next
 
