@@ -118,6 +118,11 @@ Namespace SYMENIAEntities
         ''' One flag per selection mode, in the same 0 to 3 order as _selectionValues.
         ''' </summary>
         Private _selectionEnabled() As Boolean = {True, True, True, True}  'Shows the selection type is enabled (can be selected in the GUI)
+        ''' <summary>
+        ''' Last list handed out by XMLSelectionEnabled. XmlSerializer adds loaded values to it.
+        ''' </summary>
+        <NonSerialized>
+        Private _loadedSelectionEnabled As List(Of Boolean) = Nothing
         Private _geometryTransform As Matrix4d = Nothing
 #End Region 'Properties Fields
 
@@ -355,10 +360,14 @@ Namespace SYMENIAEntities
         <Xml.Serialization.XmlElement("SectionEnabled")>
         Public Property XMLSelectionEnabled() As List(Of Boolean)
             Get
-                ' Returns a copy, so editing the returned list does not change the entity.
-                Return New List(Of Boolean)(_selectionEnabled)
+                ' Returns a copy. Values added after the first four, as XML loading does, are
+                ' taken back into the entity; other edits do not change it.
+                ApplyLoadedSelectionEnabled()
+                _loadedSelectionEnabled = New List(Of Boolean)(_selectionEnabled)
+                Return _loadedSelectionEnabled
             End Get
             Set(value As List(Of Boolean))
+                _loadedSelectionEnabled = Nothing
                 ' The incoming list needs at least four items or indexing throws. Items past the
                 ' fourth are ignored.
                 For selectionMode As Integer = 0 To 3
@@ -536,10 +545,12 @@ Namespace SYMENIAEntities
         Public Property SelectionModeEnabled(ByVal selectionMode As SVSFEModels.GeneralDEF.SelectionMode) As Boolean
             Get
                 ' The mode must be 0 to 3, or the array access throws.
+                ApplyLoadedSelectionEnabled()
                 Return _selectionEnabled(selectionMode)
             End Get
             Set(value As Boolean)
                 ' Only a real change marks the entity unsaved.
+                ApplyLoadedSelectionEnabled()
                 If _selectionEnabled(selectionMode) <> value Then
                     _selectionEnabled(selectionMode) = value
                     MarkAsNeedingSaving()
@@ -789,9 +800,20 @@ Namespace SYMENIAEntities
         Public Sub DisableAllSelection()
             ' Both disables each mode and clears its bits. Unlike SelectionModeEnabled, this does
             ' not mark the entity unsaved.
+            ApplyLoadedSelectionEnabled()
             For selectionMode As Integer = 0 To 3
                 _selectionEnabled(selectionMode) = False
                 If _selectionValues(selectionMode) IsNot Nothing Then _selectionValues(selectionMode).SetAll(False)
+            Next
+        End Sub
+
+        Private Sub ApplyLoadedSelectionEnabled()
+            If _loadedSelectionEnabled Is Nothing Then Return
+            Dim loaded As List(Of Boolean) = _loadedSelectionEnabled
+            _loadedSelectionEnabled = Nothing
+            If loaded.Count < 8 Then Return
+            For selectionMode As Integer = 0 To 3
+                _selectionEnabled(selectionMode) = loaded(4 + selectionMode)
             Next
         End Sub
 
@@ -824,6 +846,7 @@ Namespace SYMENIAEntities
 
             _visible = entity._visible
             'entity is only a clone and is not part of the Collection system hence the parent should not be cloned.
+            _perSceneVisibility = Nothing
             If entity._perSceneVisibility IsNot Nothing Then
                 ' Copied into a new dictionary, so scene visibility changes on the copy stay
                 ' separate.
