@@ -267,6 +267,9 @@ Namespace SYMENIAEntities
     Public Overrides Sub RebuildGeometryCache()
       MyBase.RebuildGeometryCache()
       Me.ResizeSelectionArrays(0, 0, 0)
+      Me.startPts.Clear()
+      Me.endPts.Clear()
+      Me.ip = 0
       ' RegionID -1 marks a point load. Any other value names a region for a distributed load.
       If Me.RegionID = -1 Then
         PointLoadPoints()
@@ -429,6 +432,9 @@ Namespace SYMENIAEntities
         Me.LengthFactor = f1.LengthFactor
         Me.ShowLabel = f1.ShowLabel
         Me.LabelFontKey = f1.LabelFontKey
+        Me.StageFactors = If(f1.StageFactors IsNot Nothing, New List(Of Double)(f1.StageFactors), Nothing)
+        Me.LabelSpacingInterval = f1.LabelSpacingInterval
+        Me.ds = f1.ds
       End If
     End Sub
 
