@@ -657,6 +657,7 @@ Namespace SYMENIAEntities
             _fillTexture = area._fillTexture
             _textureRotation = area._textureRotation
             _textureModulation = area._textureModulation
+            _textureStyle = area._textureStyle
             ' A new settings object is created so the two entities never share one instance. If
             ' the source has none, the current settings are kept.
             If area._contourSettings IsNot Nothing Then
