@@ -261,16 +261,16 @@ Namespace SYMENIAEntities
         ''' </summary>
         Public ReadOnly Property GetMaximum(ByVal range As LEVEL_RANGE) As Double
             Get
-                ' Scans from the last column down to column 2 and returns the first value that is
-                ' not NaN. If all of those are NaN, it returns column 1.
-                For i = _levelValues.GetLength(1) - 1 To 2 Step -1
+                ' Scans from the last column down to column 1 and returns the first value that is
+                ' not NaN. If all of those are NaN, it returns column 0.
+                For i = _levelValues.GetLength(1) - 1 To 1 Step -1
                     Dim temp As Double = _levelValues(range, i)
                     If Not Double.IsNaN(temp) Then
                         Return temp
                     End If
                 Next
                 'no levels defined so far, so just return lowest level
-                Return _levelValues(range, 1)
+                Return _levelValues(range, 0)
             End Get
         End Property
 
