@@ -269,6 +269,7 @@ Public Class InterpolationSkeleton
         Dim s As InterpolationSkeleton = entity
 
         EnableAutoMatchPoints = s.EnableAutoMatchPoints
+        LineSampleInterval = s.LineSampleInterval
         GapPenalty = s.GapPenalty
         LocalAngleDeltaThresh = s.LocalAngleDeltaThresh
         CumulativeAngleDeltaThresh = s.CumulativeAngleDeltaThresh
@@ -294,7 +295,7 @@ Public Class InterpolationSkeleton
                 .DisableAutoPoints = s.BySurface(i).DisableAutoPoints,
                 .VisibleLines = s.BySurface(i).VisibleLines,
                 .MatchPoints = s.BySurface(i).MatchPoints.DeepClone(False),
-                .SkeletonLines = s.BySurface(i).SkeletonLines}
+                .SkeletonLines = New List(Of Geometry.Polyline3)(s.BySurface(i).SkeletonLines)}
         Next
     End Sub
 
