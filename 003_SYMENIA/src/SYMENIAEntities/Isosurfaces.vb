@@ -251,7 +251,7 @@ Namespace SYMENIAEntities
                         xScaling = TargetFEAStateEntity.DeformationScalingX
                         yScaling = TargetFEAStateEntity.DeformationScalingY
                         zScaling = TargetFEAStateEntity.DeformationScalingZ
-                        xOrigin = TargetFEAStateEntity(TargetFEAStateEntity.Collection.IndexOf(Me._targetZoneEntity))
+                        xOrigin = TargetFEAStateEntity.CalculatedExplosionDistanceX(TargetFEAStateEntity.Collection.IndexOf(Me._targetZoneEntity))
                         yOrigin = TargetFEAStateEntity.CalculatedExplosionDistanceY(TargetFEAStateEntity.Collection.IndexOf(Me._targetZoneEntity))
                         zOrigin = TargetFEAStateEntity.CalculatedExplosionDistanceZ(TargetFEAStateEntity.Collection.IndexOf(Me._targetZoneEntity))
                     End If
@@ -373,6 +373,12 @@ Namespace SYMENIAEntities
                 _specificLevels = New List(Of Double)(targetEntity._specificLevels)
             End If
             _useLocalContourSettings = targetEntity._useLocalContourSettings
+            _targetFEAStateKey = targetEntity._targetFEAStateKey
+            _showVariableDescriptions = targetEntity._showVariableDescriptions
+            ' Deep copies: the items are refilled in place (Populate, MemberCopy), so sharing them
+            ' would let an edit of one entity's levels reach the other.
+            _perVariableLocalContourData = SYMENIA.CalroTec.Extensions.CloneExtensions.DeepClone(targetEntity._perVariableLocalContourData)
+            _perVariableGlobalContourData = SYMENIA.CalroTec.Extensions.CloneExtensions.DeepClone(targetEntity._perVariableGlobalContourData)
         End Sub
 
         Public Overrides Sub Validate()
