@@ -78,11 +78,13 @@ Namespace SYMENIAEntities
             MyBase.RebuildGeometryCache()
 
             If EnableDisplay Then
+                If GfxCache IsNot Nothing Then GfxCache.Dispose()
                 GfxCache = New MeshIntermediateCache(Mesh)
                 GfxCache.Cache()
             End If
 
             If EnableQuery Then
+                If _meshQuery IsNot Nothing Then _meshQuery.Dispose()
                 _meshQuery = New CytaDex.VolumeMeshQueryCache(Mesh)
             End If
 
@@ -218,10 +220,10 @@ Namespace SYMENIAEntities
             SoilKey = t.SoilKey
 
             Enabled = t.Enabled
-            Mesh = t.Mesh
-            ' The query cache is shared with the source, so the copy can answer vertical queries
-            ' without building its own cache.
-            _meshQuery = t._meshQuery
+            ' The query cache is not shared with the source; the copy builds its own on the first
+            ' vertical query.
+            If _meshQuery IsNot Nothing Then _meshQuery.Dispose()
+            _meshQuery = Nothing
         End Sub
 #End Region
 
