@@ -204,7 +204,11 @@ Namespace SYMENIAEntities
                 _pointSources = Nothing
                 If smol._pointSources IsNot Nothing Then _pointSources = New List(Of Integer)(smol._pointSources)
 
+                _contourValues = Nothing
+                If smol._contourValues IsNot Nothing Then _contourValues = New List(Of Double)(smol._contourValues)
+
                 _targetNodeIndex = smol._targetNodeIndex
+                _targetNodeSubIndex = smol._targetNodeSubIndex
                 _showContouring = smol._showContouring
             End If
         End Sub
