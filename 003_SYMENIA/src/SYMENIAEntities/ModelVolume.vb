@@ -271,7 +271,7 @@ Namespace SYMENIAEntities
             Get
                 ValidateRegionLayer(regionID, layerID)
                 Dim id As Integer = BlockIndex(regionID, layerID)
-                If _data Is Nothing OrElse id >= _visibility.Count Then
+                If _visibility Is Nothing OrElse id >= _visibility.Count Then
                     Throw New IO.InvalidDataException("Visibility not available")
                 Else
                     Return _visibility(id)
@@ -280,7 +280,7 @@ Namespace SYMENIAEntities
             Set(value As Boolean)
                 ValidateRegionLayer(regionID, layerID)
                 Dim id As Integer = BlockIndex(regionID, layerID)
-                If _data Is Nothing OrElse id >= _visibility.Count Then
+                If _visibility Is Nothing OrElse id >= _visibility.Count Then
                     Throw New IO.InvalidDataException("Visibility not available")
                 Else
                     If _visibility(id) <> value Then
@@ -539,9 +539,11 @@ Namespace SYMENIAEntities
             Dim tasks As New List(Of Task)
             For i As Integer = 0 To _surfaces.Count - 2
                 For j As Integer = 0 To m - 1
+                    Dim li As Integer = i
+                    Dim lj As Integer = j
                     tasks.Add(Task.Factory.StartNew(Sub()
-                                                        Dim vdb As ModelVolumeDataBlock = _data(m * i + j)
-                                                        FixBlockSidewalls(vdb, i, i + 1)
+                                                        Dim vdb As ModelVolumeDataBlock = _data(m * li + lj)
+                                                        FixBlockSidewalls(vdb, li, li + 1)
                                                     End Sub))
                 Next
             Next
@@ -569,7 +571,7 @@ Namespace SYMENIAEntities
                     _materials.Add(-1)
                 Next
             Else
-                _visibility = New List(Of Boolean)((_surfaces.Count - 1) * _regions.Count)
+                _visibility = New List(Of Boolean)(Math.Max(0, (_surfaces.Count - 1) * _regions.Count))
                 For i As Integer = 0 To (_surfaces.Count - 1) * _regions.Count - 1
                     _visibility.Add(True)
                 Next
