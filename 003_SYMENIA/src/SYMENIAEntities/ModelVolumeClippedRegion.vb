@@ -93,12 +93,26 @@ Namespace SYMENIAEntities
 
         Private _holes As List(Of Polygon2d)
 
+        ' String list handed to XMLHoles, read into _holes on the next Holes access.
+        Private _pendingXmlHoles As List(Of String)
+
+        Private Sub ApplyPendingXmlHoles()
+            If _pendingXmlHoles Is Nothing Then Return
+            _holes = New List(Of Polygon2d)(_pendingXmlHoles.Count)
+            For Each v As String In _pendingXmlHoles
+                _holes.Add(Conversion.StringToPolygon2D(v))
+            Next
+            _pendingXmlHoles = Nothing
+        End Sub
+
         <XmlIgnore>
         Public Property Holes() As List(Of Polygon2d)
             Get
+                ApplyPendingXmlHoles()
                 Return _holes
             End Get
             Set(value As List(Of Polygon2d))
+                _pendingXmlHoles = Nothing
                 _holes = value
             End Set
         End Property
@@ -109,6 +123,9 @@ Namespace SYMENIAEntities
         ''' </summary>
         <XmlElement("Holes")> Public Property XMLHoles As List(Of String)
             Get
+                If _pendingXmlHoles IsNot Nothing Then
+                    Return _pendingXmlHoles
+                End If
                 If _holes Is Nothing Then
                     Return Nothing
                 End If
@@ -128,6 +145,7 @@ Namespace SYMENIAEntities
                 Else
                     _holes = Nothing
                 End If
+                _pendingXmlHoles = value
             End Set
         End Property
 
