@@ -292,6 +292,7 @@ Public Class ModelVolumeDataBlock
             End If
             Dim temp As Int32 = -1
             Dim sidewallMesh As Mesh = General.MakeMesh(SidewallPoints, triangleInds, temp)
+            If _gfxCache IsNot Nothing Then _gfxCache.Dispose()
             _gfxCache = General.MakeMeshIntermediateCacheAsync(sidewallMesh, Nothing)
         End Sub
 
@@ -321,7 +322,7 @@ Public Class ModelVolumeDataBlock
             Dim sidewallLength As Double = cumLength.Last()
             ' CInt rounds to a whole number of repeats, so the tile length is stretched to fit the
             ' loop exactly. Example: length 10 and scaleFactor 3 give 3 repeats of length 3.333.
-            Dim numSquaresLong As Int32 = CInt(sidewallLength / scaleFactor)
+            Dim numSquaresLong As Int32 = Math.Max(1, CInt(sidewallLength / scaleFactor))
             Dim triangleLength As Double = sidewallLength / numSquaresLong
 
             Dim retVal As New List(Of Single)(3 * _sidewallPoints.Count)
@@ -806,7 +807,9 @@ Public Class ModelVolumeDataBlock
         temp = -1
         _bottomMesh = General.MakeMesh(_bottomFillPoints, _bottomFillIndices, temp)
         If Not DisableGfx Then
+            If _topMeshGfx IsNot Nothing Then _topMeshGfx.Dispose()
             _topMeshGfx = General.MakeMeshIntermediateCacheAsync(_topMesh, Nothing)
+            If _bottomMeshGfx IsNot Nothing Then _bottomMeshGfx.Dispose()
             _bottomMeshGfx = General.MakeMeshIntermediateCacheAsync(_bottomMesh, Nothing)
             If _sidewallSections IsNot Nothing Then
                 For Each sidewallSection In _sidewallSections
