@@ -230,7 +230,7 @@ Public Class Piezometer
                 Length *= distanceUnitPart
                 ' A tracked top elevation comes from the referenced entity, so it is left unscaled
                 ' here.
-                If Not TopElevationTracksReference Then TopElevation *= distanceUnitPart
+                If Not (TopElevationTracksReference AndAlso TopReferenceKey >= 0) Then TopElevation *= distanceUnitPart
 
                 ValueUnit = newUnits
             End If
@@ -361,6 +361,7 @@ Public Class Piezometer
         Me.Radius = A.Radius
         Me.DiskRadiusMult = A.DiskRadiusMult
         Me.LabelFontKey = A.LabelFontKey
+        Me.ShowLabel = A.ShowLabel
         Me.ValueUnit = A.ValueUnit
         Me.In2d = A.In2d
         Me.InSlice = A.InSlice
