@@ -134,6 +134,11 @@ Namespace SYMENIAEntities
         Public Overrides Sub MemberCopy(entity As EntityBase)
             MyBase.MemberCopy(entity)
             Dim ent As PositionSensor = entity
+            Me.Samples = If(ent.Samples Is Nothing, Nothing, New List(Of Sample)(ent.Samples))
+            Me.ShowHistoryLine = ent.ShowHistoryLine
+            Me.HistoryDisplayScale = ent.HistoryDisplayScale
+            Me.HistoryDisplayDays = ent.HistoryDisplayDays
+            Me.ArrowMinDaysDelta = ent.ArrowMinDaysDelta
         End Sub
 #End Region
 
