@@ -72,10 +72,10 @@ Public Class SearchWedge
             Return
         End If
         MyBase.MemberCopy(entity)
-        ' The source must be a SearchWedge, otherwise DirectCast throws. The constituent list is
-        ' new but shares its elements with the source.
+        ' The source must be a SearchWedge, otherwise DirectCast throws. A constituent list that is
+        ' set is new but shares its elements with the source; an unset one stays Nothing.
         Dim s = DirectCast(entity, SearchWedge)
-        _constituents = New List(Of ConstituentWedge)(s._constituents)
+        _constituents = If(s._constituents Is Nothing, Nothing, New List(Of ConstituentWedge)(s._constituents))
     End Sub
 
 
