@@ -31,7 +31,7 @@ Namespace SYMENIAEntities
                 Dim lat = coord(1)
                 ' Coordinates are longitude then latitude. With an EPSG code they are projected;
                 ' otherwise longitude becomes X and latitude Y.
-                Dim xy = If(epsgCode > 0, General.ProjectLatLong(lat, lon, epsgCode), New Vec2(lon * converter, lat * converter))
+                Dim xy = If(epsgCode > 0, General.ProjectLatLong(lat, lon, epsgCode), New Vec2(lon, lat))
                 ' Elevation is NaN when only two coordinates are given.
                 pos = New Vec3(xy.X, xy.Y, If(coord.Length >= 3, coord(2) * converter, Double.NaN))
             ElseIf sen.props.Location_XYZ IsNot Nothing Then
