@@ -128,6 +128,8 @@ Namespace SYMENIAEntities
 
                 Dim other As SlipSurface = CType(entity, SlipSurface)
 
+                _dims = other._dims
+                _outline = If(other._outline Is Nothing, Nothing, New List(Of SIMPLE_2D_POINT_F)(other._outline))
                 _center = other._center
                 _radius = other._radius
                 _fos = other._fos
@@ -293,7 +295,7 @@ Namespace SYMENIAEntities
                 Dim leng = Length()
 
                 ' Fraction of the grout
-                Dim groutFraction = (leng * (1 - _descriptor.getGroutFraction()))
+                Dim groutFraction = (leng * (1 - Math.Min(_descriptor.getGroutFraction(), 1)))
 
                 obj.Add(New LineSegment3() With {.StartPoint = New Vec3(-RebarRadius, 0, 0), .EndPoint = New Vec3(-RebarRadius, leng, 0)})
                 obj.Add(New LineSegment3() With {.StartPoint = New Vec3(-RebarRadius, 0, 0), .EndPoint = New Vec3(RebarRadius, 0, 0)})
@@ -401,6 +403,7 @@ Namespace SYMENIAEntities
                     Dim p As Vec3 = SphereMesh.Points(i)
                     SphereMesh.Points(i) = New Vec3(p.X, p.Y + embeddingPoints.Y, p.Z)
                 Next
+            Else : SphereMesh = Nothing
             End If
 
             ' Local box example: length 8, GroutRadius 0.3, end sphere only gives Y 0..8.3 and X/Z
