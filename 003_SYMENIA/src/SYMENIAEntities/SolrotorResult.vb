@@ -194,7 +194,11 @@ Public Class SolrotorResult
 
     Public Overrides Function Clone() As EntityBase
         Dim member As New SolrotorResult(Key, Plane.DeepClone(False), SliceFileName, UserPrefix, SlipSurfaces.DeepClone(False))
+        Dim clonedPlane = member.Plane
+        Dim clonedSlips = member.SlipSurfaces
         member.MemberCopy(Me)
+        member.Plane = clonedPlane
+        member.SlipSurfaces = clonedSlips
         Return member
     End Function
 
