@@ -195,6 +195,7 @@ Namespace SYMENIAEntities
                 ' Replaces any existing points with the single legacy point at z = 0.
                 LocalPoints = New SVCommon.Geometry.Polygon3d()
                 LocalPoints.Add(New Vector3d(_legacyPosition.X, _legacyPosition.Y, 0))
+                _legacyPosition = Nothing
             End If
 
             If (_fontTemplate = -1) Then
