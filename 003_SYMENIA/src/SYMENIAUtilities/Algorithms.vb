@@ -108,7 +108,7 @@ Public Class Algorithms
                 End If
             ElseIf theValue > DirectCast(aSortedArrayList(middleIndex), Single) Then
                 lowIndex = middleIndex + 1
-                If lowIndex = highIndex Then
+                If lowIndex >= highIndex Then
                     Exit While
                 End If
             End If
@@ -1325,7 +1325,7 @@ Public Class Algorithms
             ' INITIALIZE FLAG TO "SORTED"
             bin_sorted = 1
 
-            For J = I + 1 To Size - 1
+            For J = 1 To Size - 1 - I
                 ' CHECK ORDER OF ARRAY
                 If (vArray(J - 1) > vArray(J)) Then
                     'SWITCH LOCATIONS
@@ -1359,7 +1359,7 @@ Public Class Algorithms
             ' INITIALIZE FLAG TO "SORTED"
             bin_sorted = 1
 
-            For J = I + 1 To Size - 1
+            For J = 1 To Size - 1 - I
                 ' CHECK ORDER OF ARRAY
                 If (vArray2(J - 1) > vArray2(J)) Then
                     'SWITCH LOCATIONS
@@ -1821,7 +1821,7 @@ Public Class Algorithms
         End If
 
         Dim pts As List(Of SIMPLE_3D_POINT_D) = New List(Of SIMPLE_3D_POINT_D)(pVertex)
-        Geometry.Bubble_Sort_Points(pts, True, True, False)
+        Geometry.Bubble_Sort_Points(pts, blnAscending, blnX, Not blnX)
         ' pVertex is replaced by a new array, so other references to the old array keep the old
         ' order.
         pVertex = pts.ToArray()
@@ -1846,7 +1846,7 @@ Public Class Algorithms
         End If
 
         Dim pts As List(Of SIMPLE_3D_POINT_F) = New List(Of SIMPLE_3D_POINT_F)(pVertex)
-        Geometry.Bubble_Sort_Points(pts, True, True, False)
+        Geometry.Bubble_Sort_Points(pts, blnAscending, blnX, Not blnX)
         pVertex = pts.ToArray()
         BubbleSort = True
 
@@ -1871,7 +1871,7 @@ Public Class Algorithms
         End If
 
         pts = New List(Of SIMPLE_2D_POINT_F)(pVertex)
-        Geometry.Bubble_Sort_Points(pts, True, True, False)
+        Geometry.Bubble_Sort_Points(pts, blnAscending, blnX, Not blnX)
         pVertex = pts.ToArray()
         BubbleSort = True
     End Function
@@ -2569,7 +2569,7 @@ L1:
             b(i) = sum_Double
         Next i
 
-        For i = n - 1 To 0 Step -1
+        For i = n To 0 Step -1
             sum_Double = b(i)
             For j = i + 1 To n
                 sum_Double = sum_Double - a(i, j) * b(j)
@@ -2811,6 +2811,8 @@ L1:
             If indexLedt <> indexRight Then
                 Return False
             End If
+        Else
+            Return False
         End If
 
         ' VB: Translate some characters into a single space.
