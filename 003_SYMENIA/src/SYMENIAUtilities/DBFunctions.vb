@@ -154,13 +154,13 @@ Public Class DBFunctions
                 oleDBDAdapter.InsertCommand = cb.GetInsertCommand()
                 oleDBDAdapter.DeleteCommand = cb.GetDeleteCommand()
                 ' Only the added rows are sent. Rows that fail to insert are skipped with RowError
-                ' set, and the method still returns True.
+                ' set, and the method then returns False.
                 oleDBDAdapter.ContinueUpdateOnError = True
                 oleDBDAdapter.Update(oleDbdataSet, strTableName)
             End If
             oleDBDAdapter.Dispose()
 
-            ExecuteOneRowSaveAs = True
+            ExecuteOneRowSaveAs = Not oleDbdataSet.Tables(strTableName).HasErrors
         Catch ex As Exception
             MessageBox.Show(ex.ToString, GlobalSettings.Language.Translate("ErrorInUpdatingValuesInTable--") & strTableName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             ExecuteOneRowSaveAs = False
@@ -178,7 +178,9 @@ Public Class DBFunctions
             Dim oParams As Object() = Nothing
 
             'Define compact process
-            Dim strTmp As String = System.IO.Path.GetTempFileName & "FOO"
+            Dim strTmpBase As String = System.IO.Path.GetTempFileName
+            File.Delete(strTmpBase)
+            Dim strTmp As String = strTmpBase & "FOO"
             ' GetTempFileName creates an empty file, so the appended suffix gives a path that does
             ' not exist yet. CompactDatabase requires a destination that does not exist.
             oParams = New Object(1) {GlobalSettings.DBConnectionString(mdbPathAndNameToBeCompacted), GlobalSettings.DBConnectionString(strTmp)}
