@@ -28,7 +28,7 @@ Public Class DownloadEventArgs
     Public Sub New(totalFileSize As Long, currentFileSize As Long)
         _totalFileSize = totalFileSize
         _currentFileSize = currentFileSize
-        _percentDone = CInt(currentFileSize / totalFileSize * 100)
+        If totalFileSize <> 0 Then _percentDone = CInt(currentFileSize / totalFileSize * 100)
 
     End Sub
     Public Sub New(state As String)
