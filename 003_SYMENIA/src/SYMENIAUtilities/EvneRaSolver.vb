@@ -158,6 +158,7 @@ Public Class EvneRaSolver
     Public Shared Function ExecuteEvneRaSolver(inputFileName As String, outputFileName As String, options As ENTER_CODE, mre As AutoResetEvent, ByRef totalRunTime As Double) As EXIT_CODE
         Try
             ExecuteEvneRaSolver(Nothing, True, inputFileName, outputFileName, options, mre, False)
+            If String.IsNullOrEmpty(_process.StartInfo.FileName) Then Return EXIT_CODE.FAILURE
             _process.WaitForExit()
             Dim runtime As Integer = _process.ExitCode \ 10
             Dim [exit] As Integer = _process.ExitCode Mod 10
@@ -176,6 +177,7 @@ Public Class EvneRaSolver
     Public Shared Function ExecuteEvneRaSolver(inputFileName As String, outputFileName As String, options As ENTER_CODE, mre As AutoResetEvent, isSolrotor As Boolean, ByRef totalRunTime As Double, Optional ByVal blnShowSlopeSolverDialog As Boolean = True) As EXIT_CODE
         Try
             ExecuteEvneRaSolver(Nothing, True, inputFileName, outputFileName, options, mre, isSolrotor, blnShowSlopeSolverDialog)
+            If String.IsNullOrEmpty(_process.StartInfo.FileName) Then Return EXIT_CODE.FAILURE
             _process.WaitForExit()
             Dim runtime As Integer = _process.ExitCode \ 10
             Dim [exit] As Integer = _process.ExitCode Mod 10
@@ -245,7 +247,7 @@ Public Class EvneRaSolver
             Else
                 _process.StartInfo.Arguments = """" & _tempFileNameSVM & """ """ & outputFileName & """ " & CInt(options)
             End If
-            If objSYMENIAModel IsNot Nothing AndAlso objSYMENIAModel.svFEModelDataSource.GlobalModelSettings?.SolidModelSettings?.Pseudo3DAnalysis Then
+            If objSYMENIAModel IsNot Nothing AndAlso objSYMENIAModel.svFEModelDataSource?.GlobalModelSettings?.SolidModelSettings?.Pseudo3DAnalysis Then
                 _process.StartInfo.Arguments &= " -tmp"
             End If
             If Not blnShowSlopeSolver Then
@@ -266,10 +268,15 @@ Public Class EvneRaSolver
     End Sub
 
     ''' <summary>
-    ''' Resets only these fields; the process, the temp files, the output path and the start stamp
-    ''' stay as they are.
+    ''' Resets these fields and deletes the temp files where possible; the process, the output path
+    ''' and the start stamp stay as they are.
     ''' </summary>
     Private Shared Sub EvneRaSolverCleanup()
+        Try
+            If _tempFileName <> "" Then File.Delete(_tempFileName)
+            If _tempFileNameSVM <> "" Then File.Delete(_tempFileNameSVM)
+        Catch
+        End Try
         _process.StartInfo.FileName = ""
         _inputModelID = ""
         _tempFileName = ""
