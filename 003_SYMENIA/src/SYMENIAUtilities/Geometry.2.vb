@@ -265,13 +265,13 @@ Namespace SYMENIAUtilities
                         ElseIf Not blnIn0 AndAlso Not blnIn1 Then
                             thedistance0 = Math.Sqrt(((px - p00.X) * (px - p00.X)) + ((py - p00.Y) * (py - p00.Y)))
                             thedistance1 = Math.Sqrt(((px - p11.X) * (px - p11.X)) + ((py - p11.Y) * (py - p11.Y)))
-                            If (thedistance0 <= thedistance1) Then
+                            If (thedistance0 <= thedistance1 AndAlso thedistance0 < mindistance) Then
                                 mindistance = thedistance0
                                 p0x = px
                                 p0y = py
 
                                 aaIntersectP0 = True
-                            ElseIf (thedistance0 > thedistance1) Then
+                            ElseIf (thedistance0 > thedistance1 AndAlso thedistance1 < mindistance11) Then
                                 mindistance11 = thedistance1
                                 p1x = px
                                 p1y = py
@@ -279,13 +279,13 @@ Namespace SYMENIAUtilities
 
                             thedistance0 = Math.Sqrt(((pts - p00.X) * (pts - p00.X)) + ((ptr - p00.Y) * (ptr - p00.Y)))
                             thedistance1 = Math.Sqrt(((pts - p11.X) * (pts - p11.X)) + ((ptr - p11.Y) * (ptr - p11.Y)))
-                            If (thedistance0 <= thedistance1) Then
+                            If (thedistance0 <= thedistance1 AndAlso thedistance0 < mindistance) Then
                                 mindistance = thedistance0
                                 p0x = pts
                                 p0y = ptr
 
                                 aaIntersectP0 = True
-                            ElseIf (thedistance0 > thedistance1) Then
+                            ElseIf (thedistance0 > thedistance1 AndAlso thedistance1 < mindistance11) Then
                                 mindistance11 = thedistance1
                                 p1x = pts
                                 p1y = ptr
