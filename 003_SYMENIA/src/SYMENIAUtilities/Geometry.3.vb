@@ -558,7 +558,7 @@ lstrt:
             ' points tied on the extreme X. It then takes the lower Y for vp2 and the higher Y for
             ' vp1.
             If vp1.Y > vp2.Y Then
-                For i = 1 To linePoints.Count - 1
+                For i = 0 To linePoints.Count - 1
                     vpS = linePoints(i)
                     If vpS.X > dMax OrElse (vpS.X = dMax AndAlso vpS.Y < vp2.Y) Then
                         vp2 = vpS
