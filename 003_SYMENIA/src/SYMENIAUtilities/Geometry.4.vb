@@ -67,7 +67,7 @@ Namespace SYMENIAUtilities
             ' This pass therefore only re-decides ties on equal X, with the opposite preference:
             ' the lowest Y on the right edge and the highest Y on the left.
             If left_Point.Y > right_Point.Y Then
-                For pI = 1 To linePoints.Count - 1 Step 1
+                For pI = 0 To linePoints.Count - 1 Step 1
                     tempPoint = linePoints.Item(pI)
                     If tempPoint.X > rightClusterBound OrElse (tempPoint.X = rightClusterBound AndAlso tempPoint.Y < right_Point.Y) Then
                         right_Point = tempPoint
@@ -522,7 +522,7 @@ Namespace SYMENIAUtilities
             ' the list.
             For pI = 1 To linePoints.Count - 1 Step 1
                 tempPoint = linePoints.Item(pI)
-                If tempPoint.Y < startY OrElse (tempPoint.Y = startY AndAlso tempPoint.X < linePoints.Item(pI - 1).X) Then
+                If tempPoint.Y < startY OrElse (tempPoint.Y = startY AndAlso tempPoint.X < startPoint.X) Then
                     startPoint = tempPoint
                     startY = tempPoint.Y
                     start_Index = pI
@@ -614,7 +614,7 @@ Namespace SYMENIAUtilities
             startY = startPoint.Y
             For pI = 1 To linePoints.Count - 1 Step 1
                 tempPoint = linePoints.Item(pI)
-                If tempPoint.Y < startY OrElse (tempPoint.Y = startY AndAlso tempPoint.X < linePoints.Item(pI - 1).X) Then
+                If tempPoint.Y < startY OrElse (tempPoint.Y = startY AndAlso tempPoint.X < startPoint.X) Then
                     startPoint = tempPoint
                     startY = tempPoint.Y
                     start_Index = pI
