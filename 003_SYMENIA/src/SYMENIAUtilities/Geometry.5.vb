@@ -421,7 +421,7 @@ allOver:
                 Else
                     ' With no previous point, the point after the run decides instead. At or above
                     ' the midpoint it sorts ascending, so the run ends next to that point.
-                    If (linePoints.Item(sI + count + 1).Y >= (minYL + maxYL) / 2) Then
+                    If (linePoints.Item(sI + count).Y >= (minYL + maxYL) / 2) Then
                         positiveSlope = True
                     End If
 
@@ -474,7 +474,7 @@ allOver:
                     End If
 
                 Else
-                    If (linePoints.Item(sI + count + 1).X >= (minXL + maxXL) / 2.0!) Then
+                    If (linePoints.Item(sI + count).X >= (minXL + maxXL) / 2.0!) Then
                         positiveSlopeX = True
                     End If
 
@@ -656,7 +656,7 @@ allOver:
                     End If
 
                 Else
-                    If (linePoints.Item(sI + count + 1).Y >= (minYL + maxYL) / 2) Then
+                    If (linePoints.Item(sI + count).Y >= (minYL + maxYL) / 2) Then
                         positiveSlope = True
                     End If
 
@@ -704,7 +704,7 @@ allOver:
                     End If
 
                 Else
-                    If (linePoints.Item(sI + count + 1).X >= (minXL + maxXL) / 2.0!) Then
+                    If (linePoints.Item(sI + count).X >= (minXL + maxXL) / 2.0!) Then
                         positiveSlopeX = True
                     End If
 
