@@ -271,6 +271,7 @@ Namespace SYMENIAUtilities
                 If i <> syPrimary AndAlso i <> syJuvenile Then
                     brx = points(0, i)
                     bry = points(1, i)
+                    syRadius = i
                     Exit For
                 End If
             Next
