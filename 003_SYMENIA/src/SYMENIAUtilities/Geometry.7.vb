@@ -109,7 +109,7 @@ Partial Public Class Geometry
                         XTop.X = SlopeLimit.firstPtL.X
                     ElseIf (SlopeLimit.blnUseSecondLimit = False AndAlso SlopeLimit.firstPtR.X < XTop.X) OrElse
                                 (SlopeLimit.blnUseSecondLimit AndAlso SlopeLimit.SecondPtR.X < XTop.X) Then
-                        XTop.X = SlopeLimit.firstPtR.X
+                        XTop.X = If(SlopeLimit.blnUseSecondLimit, SlopeLimit.SecondPtR.X, SlopeLimit.firstPtR.X)
                     End If
                     For J = 0 To GroundSurfaceEdgeList.Count - 1
                         theGSEdge = EdgeList.Item(GroundSurfaceEdgeList(J) - 1)
@@ -260,7 +260,7 @@ Partial Public Class Geometry
                         XTop.X = SlopeLimit.firstPtL.X
                     ElseIf (SlopeLimit.blnUseSecondLimit = False AndAlso SlopeLimit.firstPtR.X < XTop.X) OrElse
                                 (SlopeLimit.blnUseSecondLimit AndAlso SlopeLimit.SecondPtR.X < XTop.X) Then
-                        XTop.X = SlopeLimit.firstPtR.X
+                        XTop.X = If(SlopeLimit.blnUseSecondLimit, SlopeLimit.SecondPtR.X, SlopeLimit.firstPtR.X)
                     End If
                     For J = 0 To GroundSurfaceEdgeList.Count - 1
                         theGSEdge = EdgeList.Item(GroundSurfaceEdgeList(J) - 1)
@@ -401,7 +401,7 @@ Partial Public Class Geometry
                         XIntersect.X = SlopeLimit.firstPtL.X
                     ElseIf (SlopeLimit.blnUseSecondLimit = False AndAlso SlopeLimit.firstPtR.X < XIntersect.X) OrElse
                             (SlopeLimit.blnUseSecondLimit AndAlso SlopeLimit.SecondPtR.X < XIntersect.X) Then
-                        XIntersect.X = SlopeLimit.firstPtR.X
+                        XIntersect.X = If(SlopeLimit.blnUseSecondLimit, SlopeLimit.SecondPtR.X, SlopeLimit.firstPtR.X)
                     End If
                     For J = 0 To GroundSurfaceEdgeList.Count - 1
                         theGSEdge = EdgeList.Item(GroundSurfaceEdgeList(J) - 1)
