@@ -398,7 +398,7 @@ Partial Public Class Geometry
                 For j = 1 To edgeCount - 1
                     If Not orderedList.Contains(groundSurfaceEdgeList(j)) Then
                         curEdge = edgeList(groundSurfaceEdgeList(j) - 1)
-                        If curEdge.PointsDirection = POINTS_DIRECTION.CW OrElse pEdge.PointsDirection = 0 Then
+                        If curEdge.PointsDirection = POINTS_DIRECTION.CW OrElse curEdge.PointsDirection = 0 Then
                             pnt = curEdge.Point1
                         Else
                             pnt = curEdge.Point2
@@ -408,7 +408,7 @@ Partial Public Class Geometry
                             System.Math.Abs(pnt.Y - lastPnt.Y) < SVSFEModels.EvneRa.Common.Constant.calculate_error Then
 
                             orderedList.Add(groundSurfaceEdgeList(j))
-                            If curEdge.PointsDirection = POINTS_DIRECTION.CW OrElse pEdge.PointsDirection = 0 Then
+                            If curEdge.PointsDirection = POINTS_DIRECTION.CW OrElse curEdge.PointsDirection = 0 Then
                                 lastPnt = curEdge.Point2
                             Else
                                 lastPnt = curEdge.Point1
@@ -434,7 +434,7 @@ Partial Public Class Geometry
                     For j = 1 To edgeCount - 1
                         If Not orderedList.Contains(groundSurfaceEdgeList(j)) Then
                             curEdge = edgeList(groundSurfaceEdgeList(j) - 1)
-                            If curEdge.PointsDirection = POINTS_DIRECTION.CW OrElse pEdge.PointsDirection = 0 Then
+                            If curEdge.PointsDirection = POINTS_DIRECTION.CW OrElse curEdge.PointsDirection = 0 Then
                                 pnt = curEdge.Point2
                             Else
                                 pnt = curEdge.Point1
@@ -444,7 +444,7 @@ Partial Public Class Geometry
                                 System.Math.Abs(pnt.Y - lastPnt.Y) < SVSFEModels.EvneRa.Common.Constant.calculate_error Then
 
                                 orderedList.Insert(0, groundSurfaceEdgeList(j))
-                                If curEdge.PointsDirection = POINTS_DIRECTION.CW OrElse pEdge.PointsDirection = 0 Then
+                                If curEdge.PointsDirection = POINTS_DIRECTION.CW OrElse curEdge.PointsDirection = 0 Then
                                     lastPnt = curEdge.Point1
                                 Else
                                     lastPnt = curEdge.Point2
@@ -465,7 +465,7 @@ Partial Public Class Geometry
             End If
 
             curEdge = edgeList(orderedList(orderedList.Count - 1) - 1)
-            If curEdge.PointsDirection = POINTS_DIRECTION.CW OrElse pEdge.PointsDirection = 0 Then
+            If curEdge.PointsDirection = POINTS_DIRECTION.CW OrElse curEdge.PointsDirection = 0 Then
                 pnt = curEdge.Point2
             Else
                 pnt = curEdge.Point1
@@ -598,11 +598,11 @@ Partial Public Class Geometry
                     y = Math.Max(pnt0.Y, pnt1.Y)   'Assuming near vertical edge on the ground surface, get the maximum Z
                 Else
                     y = pnt0.Y + (x - pnt0.X) * (pnt1.Y - pnt0.Y) / (pnt1.X - pnt0.X)
+                End If
 
-                    If y > maxY Then
-                        maxY = y
-                        haveOutput = True
-                    End If
+                If y > maxY Then
+                    maxY = y
+                    haveOutput = True
                 End If
 
             End If
