@@ -536,7 +536,7 @@ Partial Public Class Geometry
     ''' </summary>
     Public Shared Sub GenerateSurfaceLines_AddCutPerBC_FLUX_HEAT_CHEM(ByVal softwareID As GlobalSettings.SYMENIA_SOFTWARE, ByVal svDataSource As SYMENIAFrontEndModelSource, ByVal aPolygon As OneRegionPolygon, ByVal X As Double, ByVal v As Integer, ByRef blnBCFoundForAnyModule As Boolean, ByRef xCutValues As List(Of Double))
         If softwareID = GlobalSettings.SYMENIA_SOFTWARE.SVFLUX OrElse softwareID = GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX OrElse softwareID = GlobalSettings.SYMENIA_SOFTWARE.SVHEAT OrElse softwareID = GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW OrElse softwareID = GlobalSettings.SYMENIA_SOFTWARE.SVSOLID Then
-            For Each fluxBCObj In svDataSource.GetPointBC(softwareID, v, 0)
+            For Each fluxBCObj In svDataSource.GetPointBC(softwareID, aPolygon.pVertex(v).Key, 0)
                 If fluxBCObj.IsDefault(softwareID) = False Then
                     blnBCFoundForAnyModule = True
                     If Not xCutValues.Contains(X) Then xCutValues.Add(X)
