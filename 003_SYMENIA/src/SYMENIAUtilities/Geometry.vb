@@ -303,8 +303,8 @@ Partial Public Class Geometry
             ' Only roots with t in [0, 1] lie on the segment, and m counts them. A tangent line
             ' has disc = 0, so t0 = t1 and m becomes 2 for one point.
             If t0 >= 0 AndAlso t0 <= 1 Then
-                xi0 = CSng(x0 + t0 * (x1 - x0)) + xx
-                yi0 = CSng(y0 + t0 * (y1 - y0))
+                xi0 = x0 + t0 * (x1 - x0) + xx
+                yi0 = y0 + t0 * (y1 - y0)
                 m = m + 1
             End If
             If t1 >= 0 AndAlso t1 <= 1 Then
@@ -519,6 +519,7 @@ Partial Public Class Geometry
         Dim polyIndex As Integer
         Dim circleIndex As Integer
         Dim point1IndexOnPolygon As Integer
+        Dim nCircleHits As Integer
         Dim xi0, yi0, zi0, xi1, yi1, zi1 As Double
         Dim distanceToPoint0, distanceToPoint1 As Double
         Dim minDistanceToPoint0, minDistanceToPoint1 As Double
@@ -557,13 +558,13 @@ Partial Public Class Geometry
                             'For a vertical line the slope is infinit. It can not be extract a and b from "y = ax + b"
                             If aPoint0.X = x0 Then
                                 ' On a shared vertical line, a vertex counts as a hit only if its
-                                ' y differs from both segment ends, so the segment's own endpoints
-                                ' are not reported.
-                                If aPoint0.Y <> y0 AndAlso aPoint0.Y <> y1 Then
+                                ' y lies strictly between the segment ends, so the segment's own
+                                ' endpoints and vertices beyond them are not reported.
+                                If aPoint0.Y > Math.Min(y0, y1) AndAlso aPoint0.Y < Math.Max(y0, y1) Then
                                     xi0 = aPoint0.X
                                     yi0 = aPoint0.Y
                                     bIntersected = True
-                                ElseIf aPoint1.Y <> y0 AndAlso aPoint1.Y <> y1 Then
+                                ElseIf aPoint1.Y > Math.Min(y0, y1) AndAlso aPoint1.Y < Math.Max(y0, y1) Then
                                     xi0 = aPoint1.X
                                     yi0 = aPoint1.Y
                                     bIntersected = True
@@ -578,11 +579,11 @@ Partial Public Class Geometry
                             ' lines that differ only by rounding are treated as distinct.
                             If y0 - (alpha * x0) = aPoint0.Y - (alpha * aPoint0.X) Then
                                 'Same line
-                                If aPoint0.X <> x0 AndAlso aPoint0.X <> x1 Then
+                                If aPoint0.X <> x0 AndAlso aPoint0.X <> x1 AndAlso aPoint0.X > Math.Min(x0, x1) AndAlso aPoint0.X < Math.Max(x0, x1) Then
                                     xi0 = aPoint0.X
                                     yi0 = aPoint0.Y
                                     bIntersected = True
-                                ElseIf aPoint1.X <> x0 AndAlso aPoint1.X <> x1 Then
+                                ElseIf aPoint1.X <> x0 AndAlso aPoint1.X <> x1 AndAlso aPoint1.X > Math.Min(x0, x1) AndAlso aPoint1.X < Math.Max(x0, x1) Then
                                     xi0 = aPoint1.X
                                     yi0 = aPoint1.Y
                                     bIntersected = True
@@ -640,9 +641,9 @@ Partial Public Class Geometry
 
             For circleIndex = 0 To aRegion.CircleList.Count - 1
                 aRegionCircle = aRegion.CircleList(circleIndex)
-                If LineSphereIntersected(x0, y0, 0, x1, y1, 0,
-                                  aRegionCircle.point0.X, aRegionCircle.point0.Y, 0, aRegionCircle.radius,
-                                     xi0, yi0, zi0, xi1, yi1, zi1) = True Then
+                If LineSegmentCircleIntersected(x0, y0, x1, y1,
+                                  aRegionCircle.point0.X, aRegionCircle.point0.Y, aRegionCircle.radius,
+                                     xi0, yi0, xi1, yi1, nCircleHits) = True Then
                     If blnIn0 = True AndAlso blnIn1 = False Then
                         distanceToPoint1 = Math.Sqrt((xi0 - x1) * (xi0 - x1) + (yi0 - y1) * (yi0 - y1))
                         If distanceToPoint1 < minDistanceToPoint1 Then
@@ -678,12 +679,12 @@ Partial Public Class Geometry
                         distanceToPoint0 = Math.Sqrt((xi0 - x0) * (xi0 - x0) + (yi0 - y0) * (yi0 - y0))
                         distanceToPoint1 = Math.Sqrt((xi0 - x1) * (xi0 - x1) + (yi0 - y1) * (yi0 - y1))
 
-                        If distanceToPoint0 <= distanceToPoint1 Then
+                        If distanceToPoint0 <= distanceToPoint1 AndAlso distanceToPoint0 < minDistanceToPoint0 Then
                             minDistanceToPoint0 = distanceToPoint0
                             xNew0 = xi0
                             yNew0 = yi0
                             bIntersected0 = True
-                        ElseIf distanceToPoint0 > distanceToPoint1 Then
+                        ElseIf distanceToPoint0 > distanceToPoint1 AndAlso distanceToPoint1 < minDistanceToPoint1 Then
                             minDistanceToPoint1 = distanceToPoint1
                             xNew1 = xi0
                             yNew1 = yi0
@@ -693,12 +694,12 @@ Partial Public Class Geometry
                         distanceToPoint0 = Math.Sqrt((xi1 - x0) * (xi1 - x0) + (yi1 - y0) * (yi1 - y0))
                         distanceToPoint1 = Math.Sqrt((xi1 - x1) * (xi1 - x1) + (yi1 - y1) * (yi1 - y1))
 
-                        If distanceToPoint0 <= distanceToPoint1 Then
+                        If distanceToPoint0 <= distanceToPoint1 AndAlso distanceToPoint0 < minDistanceToPoint0 Then
                             minDistanceToPoint0 = distanceToPoint0
                             xNew0 = xi1
                             yNew0 = yi1
                             bIntersected0 = True
-                        ElseIf distanceToPoint0 > distanceToPoint1 Then
+                        ElseIf distanceToPoint0 > distanceToPoint1 AndAlso distanceToPoint1 < minDistanceToPoint1 Then
                             minDistanceToPoint1 = distanceToPoint1
                             xNew1 = xi1
                             yNew1 = yi1
