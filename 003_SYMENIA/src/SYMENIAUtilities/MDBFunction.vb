@@ -52,7 +52,7 @@ Public Class MDBFunction
 
             sqlComm = New OleDbCommand(sql, sqlConn)
 
-            Dim reader As OleDbDataReader = sqlComm.ExecuteReader()
+            Using reader As OleDbDataReader = sqlComm.ExecuteReader()
 
             Dim row As String()
             While reader.Read()
@@ -68,20 +68,21 @@ Public Class MDBFunction
                 results.Add(row)
             End While
             reader.Close()
+            End Using
 
             sqlComm.Dispose()
             Return results
         Catch ex As OleDbException
-            sqlComm.Dispose()
+            If (Not sqlComm Is Nothing) Then sqlComm.Dispose()
             Return Nothing
         Catch ex As Exception
-            sqlComm.Dispose()
+            If (Not sqlComm Is Nothing) Then sqlComm.Dispose()
             Return Nothing
         End Try
     End Function
 
     Sub Close()
-        sqlConn.Close()
+        If (Not sqlConn Is Nothing) Then sqlConn.Close()
     End Sub
 End Class
 
