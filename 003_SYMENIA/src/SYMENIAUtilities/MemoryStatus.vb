@@ -11,12 +11,12 @@ Public Class MemoryStatus
   Private Structure MEMORY_STATUS
     Dim dwLength As Integer
     Dim dwMemoryLoad As Integer
-    Dim dwTotalPhys As Integer
-    Dim dwAvailPhys As Integer
-    Dim dwTotalPageFile As Integer
-    Dim dwAvailPageFile As Integer
-    Dim dwTotalVirtual As Integer
-    Dim dwAvailVirtual As Integer
+    Dim dwTotalPhys As UIntPtr
+    Dim dwAvailPhys As UIntPtr
+    Dim dwTotalPageFile As UIntPtr
+    Dim dwAvailPageFile As UIntPtr
+    Dim dwTotalVirtual As UIntPtr
+    Dim dwAvailVirtual As UIntPtr
   End Structure
   ''' <summary>
   ''' This is filled once on first access and changes only on Refresh, so all properties show the
@@ -35,6 +35,10 @@ Public Class MemoryStatus
     GlobalMemoryStatus(m_ms)
   End Sub
 
+  Private Shared Function ToInt(ByVal v As UIntPtr) As Integer
+    Return CInt(Math.Min(v.ToUInt64(), CULng(Integer.MaxValue)))
+  End Function
+
   Public Shared ReadOnly Property MemoryLoad() As Integer
     Get
       Return m_ms.dwMemoryLoad
@@ -43,37 +47,37 @@ Public Class MemoryStatus
 
   Public Shared ReadOnly Property TotalPhysical() As Integer
     Get
-      Return m_ms.dwTotalPhys
+      Return ToInt(m_ms.dwTotalPhys)
     End Get
   End Property
 
   Public Shared ReadOnly Property AvaliablePhysical() As Integer
     Get
-      Return m_ms.dwAvailPhys
+      Return ToInt(m_ms.dwAvailPhys)
     End Get
   End Property
 
   Public Shared ReadOnly Property TotalPageFile() As Integer
     Get
-      Return m_ms.dwTotalPageFile
+      Return ToInt(m_ms.dwTotalPageFile)
     End Get
   End Property
 
   Public Shared ReadOnly Property AvailablePageFile() As Integer
     Get
-      Return m_ms.dwAvailPageFile
+      Return ToInt(m_ms.dwAvailPageFile)
     End Get
   End Property
 
   Public Shared ReadOnly Property TotalVirtual() As Integer
     Get
-      Return m_ms.dwTotalVirtual
+      Return ToInt(m_ms.dwTotalVirtual)
     End Get
   End Property
 
   Public Shared ReadOnly Property AvailableVirtual() As Integer
     Get
-      Return m_ms.dwAvailVirtual
+      Return ToInt(m_ms.dwAvailVirtual)
     End Get
   End Property
 End Class
