@@ -316,7 +316,9 @@ Namespace SYMENIAUtilities
                     Dim ftab6, ftab7 As Double
                     If uVariate > 0.0# Then
                         ftab6 = -ftab3 + ftab4
+                        ftab7 = -ftab3
                     Else
+                        ftab6 = -ftab3 + ftab4
                         ftab7 = -ftab3 + ftab4 - (ftab5 / (ftabvys + kErselaar + 1))
                     End If
 
@@ -365,8 +367,8 @@ Namespace SYMENIAUtilities
             End If
         End Function
         ''' <summary>
-        ''' Unlike GenPoisson, this sends every positive mean to the accept-reject routine, so that
-        ''' routine's m &gt;= 1 precondition applies. N2Current receives the last raw ran2 uniform,
+        ''' Unlike GenPoisson, this sends every mean of 1 or more to the accept-reject routine, whose
+        ''' precondition is m &gt;= 1; smaller positive means use the product method. N2Current receives the last raw ran2 uniform,
         ''' which a caller can pass back as N1Pre to chain correlated draws.
         ''' </summary>
         Public Shared Function RandomValue_Poisson(ByVal iSeed As Integer, ByVal m As Double, ByVal N1Pre As Double, ByRef N2Current As Double, ByVal blnCorrelation As Boolean, ByVal Correlation As Double) As Double
@@ -380,6 +382,8 @@ Namespace SYMENIAUtilities
                 randomnumber = -1.0#
             ElseIf m = 0.0# Then
                 randomnumber = 0.0#
+            ElseIf m < 1.0# Then
+                randomnumber = PoissonTest1_Correlation(iSeed, m, N1Pre, N2Current, blnCorrelation, Correlation)
             Else
                 randomnumber = PoissonTest2_Correlation(iSeed, m, N1Pre, N2Current, blnCorrelation, Correlation)
             End If
@@ -615,6 +619,8 @@ Namespace SYMENIAUtilities
                 randomnumber = -1.0#
             ElseIf m = 0.0# Then
                 randomnumber = 0.0#
+            ElseIf m < 1.0# Then
+                randomnumber = PoissonTest1_Latin(iSeed, m, SegmentMin, SegmentSize)
             Else
                 randomnumber = PoissonTest2_Latin(iSeed, m, SegmentMin, SegmentSize)
             End If
