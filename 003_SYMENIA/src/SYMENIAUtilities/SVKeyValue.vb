@@ -91,14 +91,14 @@ Public Class SVKeyValue
         If oldUnit <> newUnit OrElse oldTimeUnit <> newTimeUnit Then
             If isKeyValueWithTime Then
                 KeyValue = UNITS.ConvertUnitsWithTime(GlobalSettings.SoftwareID, keyValueUnit, oldUnit, newUnit, oldTimeUnit, newTimeUnit, KeyValue)
-            ElseIf keyValueUnit IsNot Nothing Then
+            ElseIf keyValueUnit IsNot Nothing AndAlso oldUnit <> newUnit Then
                 KeyValue = UNITS.ConvertUnits(keyValueUnit, isUSCByOldUnit, KeyValue)
             End If
 
             If isVarValueWithTime Then
                 VarValue = UNITS.ConvertUnitsWithTime(GlobalSettings.SoftwareID, valValueUnitName, oldUnit, newUnit, oldTimeUnit, newTimeUnit, VarValue)
             Else
-                If valValueUnitName IsNot Nothing Then
+                If valValueUnitName IsNot Nothing AndAlso oldUnit <> newUnit Then
                     VarValue = UNITS.ConvertUnits(valValueUnitName, isUSCByOldUnit, VarValue)
                 End If
             End If
@@ -120,7 +120,7 @@ Public Class SVKeyValue
     End Function
 
     Public Overrides Function GetHashCode() As Integer
-        Return GetType(SVKeyValue).GetHashCode() Xor KeyValue.GetHashCode() Xor VarValue.GetHashCode()
+        Return GetType(SVKeyValue).GetHashCode() Xor KeyValue.GetHashCode()
     End Function
 
     Public Function CompareTo(other As SVKeyValue) As Integer Implements IComparable(Of SVKeyValue).CompareTo
