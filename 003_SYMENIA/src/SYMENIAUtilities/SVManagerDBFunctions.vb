@@ -100,7 +100,7 @@ Public Class SVManagerDBFunctions
 
             '' To avoid insert error due to symbol "  
             If Not oneModel.Description Is Nothing Then
-                oneModel.Description = oneModel.Description.Replace("""", "").Replace("'", "''")
+                oneModel.Description = oneModel.Description.Replace("""", "")
             End If
 
             insertSql = "REPLACE INTO PM_Models (" +
@@ -151,7 +151,7 @@ Public Class SVManagerDBFunctions
                 CInt(oneModel.FEMVerificationReference) & ", " &
                 CInt(oneModel.NotValidFlexPDEStudent) & ", " &
                 CInt(oneModel.DistributionModel) & ", " &
-                "'" & oneModel.Description & "', " &
+                "'" & SqlText(oneModel.Description) & "', " &
                 "'" & SqlText(oneModel.Keywords) & "', " &
                 "'" & SqlText(oneModel.Features) & "', " &
                 CInt(oneModel.Solver) & ", " &
@@ -360,7 +360,8 @@ Public Class SVManagerDBFunctions
 
             Return SQLite.DBModify(sql, True)
         Catch ex As Exception
-
+            MessageBox.Show(ex.ToString, "ProjectManager Insert Watching Folders", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return False
         End Try
     End Function
 
@@ -377,7 +378,8 @@ Public Class SVManagerDBFunctions
 
             Return SQLite.DBModify(sql, True)
         Catch ex As Exception
-
+            MessageBox.Show(ex.ToString, "ProjectManager Insert Search Folders", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return False
         End Try
     End Function
 
@@ -390,7 +392,8 @@ Public Class SVManagerDBFunctions
 
             Return SQLite.DBModify(sql, True)
         Catch ex As Exception
-
+            MessageBox.Show(ex.ToString, "ProjectManager Insert Model Favorite", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return False
         End Try
     End Function
 
@@ -429,7 +432,7 @@ Public Class SVManagerDBFunctions
             If oneModel.ModelGUID = Nothing OrElse oneModel.ModelGUID = System.Guid.Empty Then Return False
 
             If Not oneModel.Description Is Nothing Then
-                oneModel.Description = oneModel.Description.Replace("""", "").Replace("'", "''")
+                oneModel.Description = oneModel.Description.Replace("""", "")
             End If
 
             Dim sql As String = "UPDATE PM_Models SET " & _
@@ -438,7 +441,7 @@ Public Class SVManagerDBFunctions
                 "[Model_SlopeMinFOS] = '" & oneModel.SlopeMinFOS & "' , " & _
                 "[Model_SlopeMinFOSType] = '" & oneModel.SlopeMinFOSType & "' , " & _
                 "[Model_DateExecuated] = '" & oneModel.DateExecuted.ToString("yyyy-MM-dd HH:mm:ss") & "' , " & _
-                "[Model_Description] = '" & oneModel.Description & "' " & _
+                "[Model_Description] = '" & SqlText(oneModel.Description) & "' " & _
                 " WHERE [Model_GUID] = " & Miscelllaneous.ConvertGUIDToSql(oneModel.ModelGUID, False) & " ;"
 
             Return SQLite.DBModify(sql, True)
@@ -944,8 +947,9 @@ Public Class SVManagerDBFunctions
                     '' Import Model Group information
                     For Each modelG As KeyValuePair(Of System.Guid, ModelGroupAndOrder) In modelGroupInfo
                         If modelG.Value.ModelGroupGUID = New Guid(group(3)) Then
-                            sql = "SELECT 1 FROM pm_View_ModelList m WHERE m.[Model_GUID] = " + Miscelllaneous.ConvertGUIDToSql(modelG.Key, False) + " m.[Project_Name] = '" & SqlText(group(2)) + "';"
-                            If newSQLite.DBSelect(sql) Is Nothing Then
+                            sql = "SELECT 1 FROM pm_View_ModelList m WHERE m.[Model_GUID] = " + Miscelllaneous.ConvertGUIDToSql(modelG.Key, False) + " AND m.[Project_Name] = '" & SqlText(group(2)) + "';"
+                            Dim existList As List(Of String()) = newSQLite.DBSelect(sql)
+                            If Not existList Is Nothing AndAlso existList.Count > 0 Then
                                 sql = "UPDATE PM_Models SET [Model_Group_GUID] = " + Miscelllaneous.ConvertGUIDToSql(modelG.Value.ModelGroupGUID, False) + ", [Model_Project_Sequence] = " + CStr(modelG.Value.ModelGroupOrder) + " WHERE [Model_GUID] = " + Miscelllaneous.ConvertGUIDToSql(modelG.Key, False) + ";"
                                 newSQLite.DBModify(sql, True)
                             End If
@@ -1097,11 +1101,11 @@ Public Class SVManagerDBFunctions
                     '' Convert Model grouping into models as one-to-many
                     Dim modelgroupOrder As Integer = 0
                     sql = "SELECT COUNT(*) FROM PM_ModelGroup;"
-                    dt = SQLite.DBSelectWithDataTable(sql)
+                    dt = targetDB.DBSelectWithDataTable(sql)
                     If Not dt Is Nothing Then
                         sql = "SELECT g.Group_Name, m.Model_ID, m.Model_Project_Sequence, g.Group_GUID ,m.Model_GUID FROM PM_Models m, PM_Groups g " +
                             "WHERE m.Model_Group_GUID = g.Group_GUID ORDER BY g.Group_Name, m.Model_Project_Sequence;"
-                        dt = SQLite.DBSelectWithDataTable(sql)
+                        dt = targetDB.DBSelectWithDataTable(sql)
                         If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
                             sql = ""
                             For Each row As DataRow In dt.Rows
@@ -1115,7 +1119,7 @@ Public Class SVManagerDBFunctions
                                 sql += InsertOneGroupModel(prevGroupGUID, modelGUID, modelgroupOrder)
                             Next
                         End If
-                        SQLite.DBModify(sql, True)
+                        targetDB.DBModify(sql, True)
                     End If
                 End If
             Next
@@ -1180,6 +1184,7 @@ Public Class SVManagerDBFunctions
             Return SQLite.DBModify(sql, True)
 
         Catch ex As Exception
+            MessageBox.Show(ex.ToString, "ProjectManager Update Model Group Sequence", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
 
         End Try
@@ -1226,7 +1231,7 @@ Public Class SVManagerDBFunctions
             Dim sql As String
             sql = "DELETE FROM PM_ModelProcess WHERE [Model_GUID] = X'" + BitConverter.ToString(modelGUID.ToByteArray).Replace("-", "") + "' ; "
             If SQLite.DBModify(sql, True) Then
-                sql = "DELETE FROM PM_Models WHERE [Model_GUID] = X'" + BitConverter.ToString(modelGUID.ToByteArray).Replace("-", "") + "' OR [Model_FilePathAndName] = '" + modelPath.Replace("'", "''") + "' ; "
+                sql = "DELETE FROM PM_Models WHERE [Model_GUID] = X'" + BitConverter.ToString(modelGUID.ToByteArray).Replace("-", "") + "'" + If(String.IsNullOrEmpty(modelPath), "", " OR [Model_FilePathAndName] = '" + modelPath.Replace("'", "''") + "'") + " ; "
                 If SQLite.DBModify(sql, True) Then
 
                     sql = "DELETE FROM PM_ModelGroup WHERE [Model_GUID] = " & Miscelllaneous.ConvertGUIDToSql(modelGUID, False) & ";"
@@ -1268,7 +1273,8 @@ Public Class SVManagerDBFunctions
 
             Return SQLite.DBModify(sql, True)
         Catch ex As Exception
-
+            MessageBox.Show(ex.ToString, "ProjectManager Delete Model Favorite", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return False
         End Try
     End Function
 
@@ -1630,9 +1636,12 @@ Public Class SVManagerDBFunctions
     Public Shared Function HttpGet(URI As String) As String
         Dim req As System.Net.WebRequest = System.Net.WebRequest.Create(URI)
         ' Get response  
-        Dim resp As System.Net.WebResponse = req.GetResponse()
-        ' Get the response stream and read the whole contents as a string  
-        Return New StreamReader(resp.GetResponseStream()).ReadToEnd().Trim()
+        Using resp As System.Net.WebResponse = req.GetResponse()
+            ' Get the response stream and read the whole contents as a string  
+            Using reader As New StreamReader(resp.GetResponseStream())
+                Return reader.ReadToEnd().Trim()
+            End Using
+        End Using
     End Function
 End Class
 End Namespace
