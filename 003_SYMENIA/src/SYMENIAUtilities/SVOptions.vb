@@ -66,7 +66,7 @@ Namespace SYMENIAUtilities
         End Property
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Me
+            Return New List(Of SVOptionItem(Of K))(_itemsList).GetEnumerator()
         End Function
 #End Region
 
