@@ -11,10 +11,10 @@ Public Class SYMENIAListViewHelper
             Dim firstColumn As Boolean = False
             For Each columnHeader As System.Windows.Forms.ColumnHeader In lv.Columns
                 If firstColumn Then
-                    delimitedValues.Append(", ")
+                    delimitedValues.Append(",")
                     csvFileData.Append(vbTab)
                 End If
-                delimitedValues.Append(columnHeader.Text)
+                delimitedValues.Append(QuoteCsvField(columnHeader.Text))
                 csvFileData.Append(columnHeader.Text)
                 firstColumn = True
             Next
@@ -25,10 +25,10 @@ Public Class SYMENIAListViewHelper
             Dim firstColumn As Boolean = False
             For Each subItem As System.Windows.Forms.ListViewItem.ListViewSubItem In item.SubItems
                 If firstColumn Then
-                    delimitedValues.Append(", ")
+                    delimitedValues.Append(",")
                     csvFileData.Append(vbTab)
                 End If
-                delimitedValues.Append(subItem.Text)
+                delimitedValues.Append(QuoteCsvField(subItem.Text))
                 csvFileData.Append(subItem.Text)
                 firstColumn = True
             Next
@@ -50,6 +50,11 @@ Public Class SYMENIAListViewHelper
         System.Windows.Forms.Clipboard.SetDataObject(data)
 
         Return True
+    End Function
+
+    Private Shared Function QuoteCsvField(value As String) As String
+        If value Is Nothing Then Return String.Empty
+        Return """" & value.Replace("""", """""") & """"
     End Function
 
 
