@@ -144,6 +144,8 @@ Public Class SYMENIAMaterialSolver
                 Next
             End If
             If errorMsg <> "" Then
+                If ErrMsg Is Nothing Then ErrMsg = New List(Of String)
+                ErrMsg.AddRange(errorMsg.Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries))
                 MessageBox.Show(errorMsg, "Material Batch Fit", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
 
