@@ -160,7 +160,7 @@ Public Class SYMENIAUndoRedo
                 objSYMENIAModel.svFEModelDataSource = objNewSYMENIAModel.svFEModelDataSource
                 objSYMENIAModel.svFEModelDataSource.GlobalModelSettings.Result_Files_Path = Result_Files_Path
 
-                Dim strActionName As String = CType(_ActionStack_FE.Item(_ActionStack_FE.Count), ACTION_RECORD).actionName
+                Dim strActionName As String = CType(_ActionStack_FE.Item(_CurrentSnapshot_FE + 1), ACTION_RECORD).actionName
                 If strActionName <> "Edit FEM Options" Then
                     objSYMENIAModel.svFEModelDataSource.obsaLorSource = objMeshSource
                 Else
