@@ -14,8 +14,10 @@ Namespace SYMENIAUtilities.algo
         ''' <param name="x_values"> Key values of the interpolated data.</param>
         ''' <param name="y_values"> Variable values of the interpolated data. </param>
         Public Shared Sub InterpolateDailyPatternTempOrHumidity(ByVal dataColleciton As IList(Of TimeSerialData), ByVal timeAtDailyMaxValue As Single, ByVal timeAtDailyMinValue As Single, ByVal x_values As ArrayList, ByVal y_values As ArrayList, Optional nPts As Integer = 0)
-            If dataColleciton Is Nothing OrElse dataColleciton.Count = 0 Then
-                Throw New ArgumentNullException("The dataColleciton cannot be Null or empty to interpolate daily changing pattern of relative humidity.")
+            If dataColleciton Is Nothing Then
+                Throw New ArgumentNullException("dataColleciton", "The dataColleciton cannot be Null or empty to interpolate daily changing pattern of relative humidity.")
+            ElseIf dataColleciton.Count = 0 Then
+                Throw New ArgumentException("The dataColleciton cannot be Null or empty to interpolate daily changing pattern of relative humidity.", "dataColleciton")
             End If
 
             If x_values Is Nothing Then x_values = New ArrayList
@@ -55,6 +57,7 @@ Namespace SYMENIAUtilities.algo
             Dim fAmp_avg As Single
             Dim fAmp_max As Single
             Dim nPoints As Integer = 24
+            Dim nOut As Integer = If(nPts > 0, nPts, nPoints)
 
             Dim mall As New List(Of TimeSerialData)
             Dim currentKey As Double = dataColleciton(0).KeyValue
@@ -62,7 +65,7 @@ Namespace SYMENIAUtilities.algo
             ' The first entry is kept as given. Later entries come from interpolation at each
             ' stepped key.
             mall.Add(dataColleciton(0))
-            ' Steps by 1 from the first key, and each step becomes one block of nPoints outputs.
+            ' Steps by 1 from the first key, and each step becomes one block of nOut outputs (24 by default).
             ' Keys 0 to 3 give 4 entries and 96 points.
             Do While currentKey < dataColleciton(dataColleciton.Count - 1).KeyValue
                 currentKey = currentKey + 1 ' 1-hour interval
@@ -109,14 +112,15 @@ Namespace SYMENIAUtilities.algo
                 End If
 
 
-                For i As Integer = 0 To nPoints - 1
+                For iPt As Integer = 0 To nOut - 1
+                    Dim i As Single = CSng(iPt * nPoints / nOut)
                     'calculation of interpolating data at each time interval
                     Dim newData As New TimeSerialData
                     lReturnList.Add(newData)
 
-                    ' Outputs are key + 0/24 through key + 23/24, and i is the hour compared
+                    ' Outputs are key + i/24 for evenly spaced hours i (0/24 through 23/24 by default), and i is the hour compared
                     ' against the max and min times.
-                    newData.KeyValue = currentData.KeyValue + i / nPoints
+                    newData.KeyValue = currentData.KeyValue + iPt / nOut
 
                     Dim fMean, fAmp, fContribution As Single
                     Dim phase_t0 As Single
