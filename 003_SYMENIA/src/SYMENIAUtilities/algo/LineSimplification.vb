@@ -20,11 +20,11 @@ Namespace SYMENIAUtilities.algo
 
         Private Shared Sub Initialize(ByVal svDataSource As SYMENIAFrontEndModelSource)
             _svDataSource = svDataSource
-            ' The coincidence tolerance scales with the larger coordinate bound, not the width,
+            ' The coincidence tolerance scales with the larger absolute coordinate bound, not the width,
             ' following the relative precision of Double. Example: MinX 0 and MaxX 2000 give 2000
             ' * 0.00000005 = 0.0001, so X values closer than 0.0001 count as equal in XAboutEqual.
-            _xTolerance = Math.Max(_svDataSource.BoundingBox.MaxX, _svDataSource.BoundingBox.MinX) * 0.00000005
-            _yTolerance = Math.Max(_svDataSource.BoundingBox.MaxY, _svDataSource.BoundingBox.MinY) * 0.00000005
+            _xTolerance = Math.Max(Math.Abs(_svDataSource.BoundingBox.MaxX), Math.Abs(_svDataSource.BoundingBox.MinX)) * 0.00000005
+            _yTolerance = Math.Max(Math.Abs(_svDataSource.BoundingBox.MaxY), Math.Abs(_svDataSource.BoundingBox.MinY)) * 0.00000005
             'Just using regular Double data would result in rounding error when attempting to sum or to divide
             'Using Decimal would result in huge performance penalty
         End Sub
