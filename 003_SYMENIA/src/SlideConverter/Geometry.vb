@@ -56,6 +56,7 @@ Friend Module Geometry
         al_1.Add("/SVSXMLModel/SYMENIA_Front_End_Model/AxisY3Dinfo/XMLOriginalX0")
         al_1.Add("/SVSXMLModel/SYMENIA_Front_End_Model/AxisY3Dinfo/XMLdblX0")
         al_1.Add("/SVSXMLModel/SYMENIA_Front_End_Model/AxisY3Dinfo/XMLnewX0")
+        al_1.Add("/SVSXMLModel/SYMENIA_Front_End_Model/AxisZ3Dinfo/X0")
         al_1.Add("/SVSXMLModel/SYMENIA_Front_End_Model/AxisZ3Dinfo/XMLOriginalX0")
         al_1.Add("/SVSXMLModel/SYMENIA_Front_End_Model/AxisZ3Dinfo/XMLdblX0")
         al_1.Add("/SVSXMLModel/SYMENIA_Front_End_Model/AxisZ3Dinfo/XMLnewX0")
@@ -221,7 +222,9 @@ Friend Module Geometry
             ' same order. A missing name gives index -1, which selects no soil node.
             Dim soilIndex As Integer = matInfos.SoilNames.IndexOf(OrderedPolygonMats(i))
 
-            xmlRegionList.Item(i).SelectSingleNode("SoilID_2D").InnerText = ImportSlideFile.MyXML.SelectNodes("/SVSXMLModel/SYMENIA_Front_End_Model/Soils/Soil").Item(soilIndex).Attributes(0).Value
+            If soilIndex >= 0 Then
+                xmlRegionList.Item(i).SelectSingleNode("SoilID_2D").InnerText = ImportSlideFile.MyXML.SelectNodes("/SVSXMLModel/SYMENIA_Front_End_Model/Soils/Soil").Item(soilIndex).Attributes(0).Value
+            End If
         Next
         ' create edges
         Dim EdgeCount As Integer = 0
