@@ -7,8 +7,8 @@ Namespace SlideConverter
 Partial Public Class ImportSlideFile
 
     ''' <summary>
-    ''' Each line must be "keyword: value". A line without a colon throws. Only the text between the
-    ''' first and second colon is kept, so a value that itself holds a colon is cut short.
+    ''' Each line must be "keyword: value". A line without a colon throws. All text after the
+    ''' first colon is kept, so a value may itself hold a colon.
     ''' </summary>
     Private Function ReadModelDescription(lines As List(Of String)) As ModelDescription
 
@@ -18,7 +18,7 @@ Partial Public Class ImportSlideFile
             ' The keyword is lowercased so matching ignores case. The value keeps its case and is
             ' stored as raw text.
             Dim keyword As String = lines(i).Split(":")(0).Trim.ToLower
-            Dim value As String = lines(i).Split(":")(1).Trim
+            Dim value As String = lines(i).Split(New Char() {":"c}, 2)(1).Trim
 
             ' reads values into block properties
             Select Case keyword
@@ -207,10 +207,10 @@ Partial Public Class ImportSlideFile
             Dim y As String = lines(i).Split(sepX, StringSplitOptions.None)(1).Split(sepY, StringSplitOptions.None)(1).Trim.TrimStart(":").ToLower
 
             NewBlock.Numbers.Add(number)
-            ' Double.Parse follows the current culture's decimal separator. Vertex coordinates are
+            ' Double.Parse uses the invariant culture, so the decimal separator is a point. Vertex coordinates are
             ' rounded with RoundToFullDec.
-            NewBlock.Xs.Add(Double.Parse(x).RoundToFullDec)
-            NewBlock.Ys.Add(Double.Parse(y).RoundToFullDec)
+            NewBlock.Xs.Add(Double.Parse(x, System.Globalization.CultureInfo.InvariantCulture).RoundToFullDec)
+            NewBlock.Ys.Add(Double.Parse(y, System.Globalization.CultureInfo.InvariantCulture).RoundToFullDec)
 
         Next i
 
