@@ -197,6 +197,8 @@ Partial Public Class ImportSlideFile
                     mt.aas.Add("")
                     mt.sigcs.Add("")
                     mt.cdatums.Add("")
+                    mt.vsr_tsratios.Add("")
+                    mt.vsr_tsmins.Add("")
 
                 Case "1"
                     '// ----------------------------
@@ -336,6 +338,8 @@ Partial Public Class ImportSlideFile
                     mt.rd_type.Add("")
                     mt.rd_cr.Add("")
                     mt.rd_phir.Add("")
+                    mt.vsr_tsratios.Add("")
+                    mt.vsr_tsmins.Add("")
 
                 Case "2"
                     '// ----------------------------
@@ -373,6 +377,8 @@ Partial Public Class ImportSlideFile
                     mt.rd_type.Add("")
                     mt.rd_cr.Add("")
                     mt.rd_phir.Add("")
+                    mt.vsr_tsratios.Add("")
+                    mt.vsr_tsmins.Add("")
 
                 Case "3"
                     '// ----------------------------
@@ -410,6 +416,8 @@ Partial Public Class ImportSlideFile
                     mt.rd_type.Add("")
                     mt.rd_cr.Add("")
                     mt.rd_phir.Add("")
+                    mt.vsr_tsratios.Add("")
+                    mt.vsr_tsmins.Add("")
 
                 Case "5"
                     '// ----------------------------
@@ -477,6 +485,8 @@ Partial Public Class ImportSlideFile
                     mt.rd_type.Add("")
                     mt.rd_cr.Add("")
                     mt.rd_phir.Add("")
+                    mt.vsr_tsratios.Add("")
+                    mt.vsr_tsmins.Add("")
 
                 Case "6"
                     '// ----------------------------
@@ -534,6 +544,8 @@ Partial Public Class ImportSlideFile
                     mt.rd_type.Add("")
                     mt.rd_cr.Add("")
                     mt.rd_phir.Add("")
+                    mt.vsr_tsratios.Add("")
+                    mt.vsr_tsmins.Add("")
 
                 Case "9"
                     '// ----------------------------
@@ -670,6 +682,8 @@ Partial Public Class ImportSlideFile
                     mt.rd_type.Add("")
                     mt.rd_cr.Add("")
                     mt.rd_phir.Add("")
+                    mt.vsr_tsratios.Add("")
+                    mt.vsr_tsmins.Add("")
 
                 Case "7"
                     '// ----------------------------
@@ -735,6 +749,8 @@ Partial Public Class ImportSlideFile
                     mt.rd_type.Add("")
                     mt.rd_cr.Add("")
                     mt.rd_phir.Add("")
+                    mt.vsr_tsratios.Add("")
+                    mt.vsr_tsmins.Add("")
 
                 Case Else
                     ' An unknown strength type stops the whole import. Soils converted before it
