@@ -96,15 +96,15 @@ Partial Public Class ImportSlideFile
             ' key and the next key. For "1: x1: 0 y1: 5 ..." the number is "1" once the trailing
             ' colon is trimmed.
             grids.Numbers.Add(lines(g).Split(X1Splitter, StringSplitOptions.None)(0).Trim.TrimEnd(":").ToLower)
-            grids.X1s.Add(Double.Parse(lines(g).Split(X1Splitter, StringSplitOptions.None)(1).Split(Y1Splitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower))
-            grids.Y1s.Add(Double.Parse(lines(g).Split(Y1Splitter, StringSplitOptions.None)(1).Split(X2Splitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower))
-            grids.X2s.Add(Double.Parse(lines(g).Split(X2Splitter, StringSplitOptions.None)(1).Split(Y2Splitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower))
-            grids.Y2s.Add(Double.Parse(lines(g).Split(Y2Splitter, StringSplitOptions.None)(1).Split(nxSplitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower))
+            grids.X1s.Add(Double.Parse(lines(g).Split(X1Splitter, StringSplitOptions.None)(1).Split(Y1Splitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower, System.Globalization.CultureInfo.InvariantCulture))
+            grids.Y1s.Add(Double.Parse(lines(g).Split(Y1Splitter, StringSplitOptions.None)(1).Split(X2Splitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower, System.Globalization.CultureInfo.InvariantCulture))
+            grids.X2s.Add(Double.Parse(lines(g).Split(X2Splitter, StringSplitOptions.None)(1).Split(Y2Splitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower, System.Globalization.CultureInfo.InvariantCulture))
+            grids.Y2s.Add(Double.Parse(lines(g).Split(Y2Splitter, StringSplitOptions.None)(1).Split(nxSplitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower, System.Globalization.CultureInfo.InvariantCulture))
             ' nx and ny are parsed as Double and stored in Integer lists, so a fractional count is
             ' rounded by the implicit conversion.
-            grids.nxs.Add(Double.Parse(lines(g).Split(nxSplitter, StringSplitOptions.None)(1).Split(nySplitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower))
+            grids.nxs.Add(Double.Parse(lines(g).Split(nxSplitter, StringSplitOptions.None)(1).Split(nySplitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower, System.Globalization.CultureInfo.InvariantCulture))
             ' Without "unique_id:", the rest of the line after "ny:" is taken as the value.
-            grids.nys.Add(Double.Parse(lines(g).Split(nySplitter, StringSplitOptions.None)(1).Split(unique_idSplitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower))
+            grids.nys.Add(Double.Parse(lines(g).Split(nySplitter, StringSplitOptions.None)(1).Split(unique_idSplitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower, System.Globalization.CultureInfo.InvariantCulture))
         Next
         Return grids
     End Function
