@@ -257,7 +257,11 @@ Namespace SlideConverter
                 out.Y1s.Add(readClause(lines(i), "y1"))
                 out.X2s.Add(readClause(lines(i), "x2"))
                 out.Y2s.Add(readClause(lines(i), "y2"))
-                out.materials.Add(readClause(lines(i), "material"))
+                Dim material As String = readClause(lines(i), "material")
+                If material.StartsWith("""") Then
+                    material = lines(i).Split({" material: """}, StringSplitOptions.None)(1).Split(""""c)(0)
+                End If
+                out.materials.Add(material)
                 out.group_ids.Add(readClause(lines(i), "group_id"))
                 out.index_in_groups.Add(readClause(lines(i), "index_in_group"))
             Next
