@@ -193,8 +193,8 @@ Module Md
     ''' <param name="unit"></param>
     Friend Sub ProcessUnit(ByVal unit As String)
         Dim xpathU As String = "/SVSXMLModel/SYMENIA_Front_End_Model/Model_Configurations/UnitType"
-        Dim xpathP1 As String = "/SVSXMLModel/SYMENIA_Front_End_Model/Output_Settings/Plot_Setting_List/Plot_Settings/PlotIndex"
-        Dim xpathP2 As String = "/SVSXMLModel/SYMENIA_Front_End_Model/Output_Settings/Plot_Setting_List/Plot_Settings/PlotIndex"
+        Dim xpathP1 As String = "/SVSXMLModel/SYMENIA_Front_End_Model/Output_Settings/Plot_Setting_List/Plot_Settings[1]/PlotIndex"
+        Dim xpathP2 As String = "/SVSXMLModel/SYMENIA_Front_End_Model/Output_Settings/Plot_Setting_List/Plot_Settings[2]/PlotIndex"
         ' Unit strings other than metric and imperial change nothing here.
         If unit = "metric" Then
             ChangeElementNode(xpathU, "METRIC", False)
