@@ -149,11 +149,12 @@ Public Module XMLHelper
     Private Sub ChangeElementNodeAttributes(ByRef root As XmlNode, ByVal keyVals As Dictionary(Of String, String))
         For k As Integer = 0 To keyVals.Count - 1
             'get the keyvalue pair to this number
+            Dim key As String = ""
             Dim val As String = ""
             Dim counter As Integer = -1
             For Each myKey As String In keyVals.Keys
                 counter += 1
-                If counter = k Then Exit For
+                If counter = k Then key = myKey : Exit For
             Next
             counter = -1
             For Each myVal As String In keyVals.Values
@@ -161,7 +162,7 @@ Public Module XMLHelper
                 If counter = k Then val = myVal : Exit For
             Next
             'change the Xml with keyvalue k
-            root.Attributes.Item(k).Value = val
+            root.Attributes.ItemOf(key).Value = val
         Next
     End Sub
     Public Sub CloneXmlChildNode(ByVal nodePath As String, ByVal n As Integer, ByVal childNameToColon As String, Optional ByVal keyVals As Dictionary(Of String, String) = Nothing)
