@@ -19,6 +19,7 @@ Public Class SoilInterested
     Private percent_Sand As Double = 0
     Private percent_Clay As Double = 0
     Private percent_Silt As Double = 0
+    Private Shared ReadOnly logger As Logger = LogManager.GetCurrentClassLogger()
 
     ''' <summary>
     ''' Sets only the identity. There is no database read, so texture, percentages, ksat and
@@ -85,7 +86,7 @@ Public Class SoilInterested
 
 
         Catch ex As Exception
-
+            logger.Error(ex, "Reading soil data failed for soil {0}", _SoilGUID)
         End Try
 
     End Sub
