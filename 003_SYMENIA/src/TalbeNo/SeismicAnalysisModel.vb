@@ -171,9 +171,11 @@ Namespace TalbeNo
             Dim pidModel As New Process
             pidModel.EnableRaisingEvents = True
             pidModel.StartInfo.FileName = DynamicProjectControls.SeismicExecutablePath & "\" & solverName
-            pidModel.StartInfo.Arguments = """" & projectPath & """" & " " & projectName & m_symeniaSeismicAnalysisControls
+            pidModel.StartInfo.Arguments = """" & projectPath & """" & " " & """" & projectName & """" & m_symeniaSeismicAnalysisControls
             pidModel.StartInfo.UseShellExecute = False
             pidModel.Start()
+            pidModel.Dispose()
+            bRtn = True
          Else
             MessageBox.Show(" Solver does not exist!")
             bRtn = False
@@ -194,6 +196,7 @@ Namespace TalbeNo
          m_symeniaSeismicAnalysisControls = DynamicProjectControls.SeismicAnalysisControl
          Dim strSolver As String = DynamicProjectControls.SeismicExecutablePath & "\" & solverName
          If System.IO.File.Exists(strSolver) Then
+            Call SVSeismicSolverCleanup()
             Me._process = New Process()
             Me._process.EnableRaisingEvents = True
             Me._process.StartInfo.WorkingDirectory = DynamicProjectControls.SeismicExecutablePath
@@ -224,6 +227,7 @@ Namespace TalbeNo
 
          Try
             If System.IO.File.Exists(DynamicProjectControls.SeismicExecutablePath & "\" & solverName) Then
+               Call SVSeismicSolverCleanup()
                Me._process = New Process()
                Me._process.EnableRaisingEvents = True
                ' The working directory is the solver's own folder, not the project folder.
@@ -231,15 +235,15 @@ Namespace TalbeNo
                Me._process.StartInfo.WorkingDirectory = DynamicProjectControls.SeismicExecutablePath
                Me._process.StartInfo.FileName = DynamicProjectControls.SeismicExecutablePath & "\" & solverName
 
-               ' Only the project path is quoted in this call.
-               Me._process.StartInfo.Arguments = """" & projectPath & """" & " " & projectName & m_symeniaSeismicAnalysisControls
+               ' The project path and the project name are quoted in this call.
+               Me._process.StartInfo.Arguments = """" & projectPath & """" & " " & """" & projectName & """" & m_symeniaSeismicAnalysisControls
                Me._process.StartInfo.UseShellExecute = False
 
                Me._process.Start()
 
             Else
                MessageBox.Show(" Solver does not exist!")
-
+               Return False
             End If
 
             Dim bFlag As Boolean = False
@@ -259,7 +263,7 @@ Namespace TalbeNo
 
                ' A run counts as done only when the process has exited and the result-file check
                ' also passes. If the process exits without a finished result it is treated as
-               ' canceled and no cleanup is called.
+               ' canceled, its handle is cleaned up, and the method returns False.
                If bSolverHasExited AndAlso bSolverIsFinished Then
                   'Solver Done
                   bFlag = True
@@ -267,6 +271,7 @@ Namespace TalbeNo
                ElseIf bSolverHasExited = True AndAlso bSolverIsFinished = False Then
                   'Solver canceled
                   bFlag = True
+                  Call SVSeismicSolverCleanup()
 
                ElseIf bSolverHasExited = False Then
                   'solver still running
@@ -275,7 +280,7 @@ Namespace TalbeNo
 
             End While
             Application.DoEvents()
-            bRtn = True
+            bRtn = bSolverIsFinished
          Catch ex As Exception
             ' Any exception during launch or polling, including reading HasExited, lands here and
             ' makes the method return False.
@@ -292,7 +297,7 @@ Namespace TalbeNo
       ''' </summary>
       Private Function IsModelProcessFinished() As Boolean
          Dim bSolverIsFinished As Boolean = True
-         bSolverIsFinished = SYMENIA.SYMENIAUtilities.Miscelllaneous.CheckModelResultFile(DynamicProjectControls.ProjectPath & "\" & DynamicProjectControls.ProjectName & ".svm", DynamicProjectControls.ProjectExecutePath, GlobalSettings.SoftwareID, GlobalSettings.SOLVER.SEISMIC)
+         bSolverIsFinished = SYMENIA.SYMENIAUtilities.Miscelllaneous.CheckModelResultFile(DynamicProjectControls.ProjectPath & "\" & DynamicProjectControls.ProjectName & ".svm", DynamicProjectControls.ProjectExecutePath, GlobalSettings.SYMENIA_SOFTWARE.SVSEISMIC, GlobalSettings.SOLVER.SEISMIC)
 
          Return bSolverIsFinished
       End Function
@@ -460,11 +465,12 @@ Namespace TalbeNo
             End If
             msg = "EndOfFile "
             writer.WriteLine(msg)
-            ' The writer is closed only on the success path, and any exception makes the method
+            ' The writer is closed on both paths, and any exception makes the method
             ' return False.
             writer.Close()
             bRtn = True
          Catch ex As Exception
+            writer.Close()
             bRtn = False
          End Try
          Return bRtn
@@ -508,7 +514,7 @@ Namespace TalbeNo
                ' Only "LE" models get a parameter row. The header line above lists the four LE
                ' parameters in the order they are written.
                If aSoil.ModelType = "LE" Then
-                  msg = msg & (aSoil.YoungsModulus) & ", " & aSoil.PoissonsRatio & ", " & aSoil.TotalUnitWeight & ", " & mass
+                  msg = msg & String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0}, {1}, {2}, {3}", aSoil.YoungsModulus, aSoil.PoissonsRatio, aSoil.TotalUnitWeight, mass)
                   writer.WriteLine(msg)
                End If
             Next
@@ -521,6 +527,7 @@ Namespace TalbeNo
             writer.Close()
             bRtn = True
          Catch ex As Exception
+            writer.Close()
             bRtn = False
          End Try
          Return bRtn
@@ -568,6 +575,7 @@ Namespace TalbeNo
                writer.Close()
                bRtn = True
             Catch ex As Exception
+               writer.Close()
                bRtn = False
             End Try
          End If
@@ -616,7 +624,7 @@ Namespace TalbeNo
                msg = ""
                objStreamWriter.WriteLine(msg)
             Catch ex As Exception
-
+               Throw
             End Try
          End If
       End Sub
@@ -654,7 +662,7 @@ Namespace TalbeNo
                msg = ""
                objStreamWriter.WriteLine(msg)
             Catch ex As Exception
-
+               Throw
             End Try
          End If
 
@@ -678,6 +686,7 @@ Namespace TalbeNo
             writer.Close()
             bRtn = True
          Catch ex As Exception
+            writer.Close()
             bRtn = False
          End Try
          Return bRtn
