@@ -65,14 +65,14 @@ Public Class ThawFronts
         With titleLine
             ' The checks run in this order and the first substring match wins. A title that
             ' matches none of them gives YEAR.
-            If (.Contains("s")) Then
-                curTimeUnitAcumesh = SYMENIAInitialConditions.TIME_UNIT_ACUMESH.SECOND
-            ElseIf (.Contains("min")) Then
+            If (.Contains("min")) Then
                 curTimeUnitAcumesh = SYMENIAInitialConditions.TIME_UNIT_ACUMESH.MINUTE
-            ElseIf (.Contains("hr")) Then
+            ElseIf (.Contains("hr") OrElse .Contains("hour")) Then
                 curTimeUnitAcumesh = SYMENIAInitialConditions.TIME_UNIT_ACUMESH.HOUR
             ElseIf (.Contains("day")) Then
                 curTimeUnitAcumesh = SYMENIAInitialConditions.TIME_UNIT_ACUMESH.DAY
+            ElseIf (.Contains("s")) Then
+                curTimeUnitAcumesh = SYMENIAInitialConditions.TIME_UNIT_ACUMESH.SECOND
             Else
                 curTimeUnitAcumesh = SYMENIAInitialConditions.TIME_UNIT_ACUMESH.YEAR
             End If
@@ -205,6 +205,7 @@ Public Class ThawFronts
                     Exit While
                 End If
             End While
+            objReader.Close()
             'Determine whether the start time is reached
             If (OneTxtTempData.TimeStamp >= _StartTime) Then
                 defaulttime = OneTxtTempData.TimeStamp
@@ -216,7 +217,7 @@ Public Class ThawFronts
         While defaulttime < _FinalTime
             filepath = _pathToDataFile & "_" & count.ToString & ".txt"
             Try
-                Dim objReader As New System.IO.StreamReader(filepath)
+                Using objReader As New System.IO.StreamReader(filepath)
                 While objReader.Peek() <> -1
                     Dim mystr As String = objReader.ReadLine()  'Operate the initial Line of Txt Data
                     mystr = System.Text.RegularExpressions.Regex.Replace(mystr, "\s{2,}", " ")  'Collapse repeated whitespace
@@ -248,15 +249,18 @@ Public Class ThawFronts
                 End While
                 count += 1
                 defaulttime = OneTxtTempData.TimeStamp
-                objReader.Close()
+                End Using
                 _TxtTempData.Add(OneTxtTempData)
                 ' Each step gets its own TxtTempData, so steps never share temperature or depth
                 ' lists.
                 OneTxtTempData = New TxtTempData
                 beginbook = False
-            Catch ex As Exception
+            Catch ex As System.IO.FileNotFoundException
                 MsgBox("Data File Does Not Exist")
                 Exit Sub
+            Catch ex As Exception
+                MsgBox("Data File Could Not Be Read: " & ex.Message)
+                Throw
             End Try
         End While
     End Sub
@@ -321,24 +325,27 @@ Public Class ThawFronts
             td.DepthData = _TxtTempData(i).DepthList    'Assign the depth and temp from txttempdata to tempdata
             td.cld = _TxtTempData(i).TempList
             td.ThawTemp = _ThawTemp     'Assign the thaw temp from property to tempdata
-            ' Reading ThawPointList here computes this step's crossings with the bounds passed to
-            ' the constructor above. The bound changes below only affect the steps after this one.
-            oneTempData.ThawPointList = td.ThawPointList    'Assign type List(of double) to tempdatalist
-            oneTempData.timeStamp = _TxtTempData(i).TimeStamp   ' Assign the time
-            Data.Add(oneTempData)   'Add to Data
             'Choose the way to set the upper and lowerbound
             If (UseTop AndAlso _ElevationOption = GeneralDEF.ELEVATIONPLOT_RANGE_OPTIONS.ENTIREMODEL) Then  'Default type is AUTOMATICALLY DETERMINED RANGE
                 _TopCoord = td.DepthData(td.DepthData.Count - 1)
                 _BottomCoord = td.DepthData(0)
+                td.TopCoord = _TopCoord
+                td.BottomCoord = _BottomCoord
                 UseTop = False
             End If
+            ' Reading ThawPointList here computes this step's crossings with the bounds set on td
+            ' above. The bottom change below only affects the steps after this one.
+            oneTempData.ThawPointList = td.ThawPointList    'Assign type List(of double) to tempdatalist
+            oneTempData.timeStamp = _TxtTempData(i).TimeStamp   ' Assign the time
+            Data.Add(oneTempData)   'Add to Data
             'If the selection choice is automatically determined, it willl set the depth by the values in the selected coords
             If UseBottom Then
-                ' This sorts the step's depth list in place. The bottom is raised to the lowest
+                ' This sorts a copy of the step's depth list. The bottom is raised to the lowest
                 ' depth at most once, and the check repeats each step until that happens.
-                td.DepthData.Sort()
-                If _BottomCoord < td.DepthData(0) Then
-                    _BottomCoord = td.DepthData(0)
+                Dim sortedDepth As New List(Of Double)(td.DepthData)
+                sortedDepth.Sort()
+                If _BottomCoord < sortedDepth(0) Then
+                    _BottomCoord = sortedDepth(0)
                     UseBottom = False
                 End If
             End If
@@ -863,9 +870,9 @@ Public Class TempData
     Private Function DetThawFront() As List(Of Double)
         Dim ThawDepths As List(Of Double) = New List(Of Double)
         ThawDepths.Clear()
-        ' Two or fewer values give no crossings. The last value is only ever used as the second of
+        ' Fewer than two values give no crossings. The last value is only ever used as the second of
         ' a pair.
-        If (_TempData.Count > 2) Then
+        If (_TempData.Count >= 2) Then
             For i = 0 To _TempData.Count - 2
                 ' Only the first depth of the pair is tested, and it must lie strictly inside the
                 ' bounds.
