@@ -217,7 +217,7 @@ Namespace View
                 Dim prefix As String = baseName & tag
                 If igt.Name = baseName Then
                     highestIndexSoFar = Math.Max(highestIndexSoFar, 0)
-                ElseIf igt.Name.StartsWith(prefix) AndAlso Integer.TryParse(igt.Name.Substring(prefix.Length), index) Then
+                ElseIf igt.Name IsNot Nothing AndAlso igt.Name.StartsWith(prefix) AndAlso Integer.TryParse(igt.Name.Substring(prefix.Length), index) Then
                     highestIndexSoFar = Math.Max(highestIndexSoFar, index)
                 End If
             Next
