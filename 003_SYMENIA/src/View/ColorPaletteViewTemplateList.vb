@@ -352,6 +352,7 @@ Public Class ColorPaletteViewTemplateList
             Dim copy As ColorPaletteViewTemplateList = CType(obj, ColorPaletteViewTemplateList)
 
             Me.Clear()
+            _notSaved = True
             For Each source In copy
                 ' Goes through Add, so the copy ends up in key order and a repeated key keeps only
                 ' the last entry.
