@@ -48,7 +48,8 @@ Public Class CustomView
 
         Dim Forward As Geometry.Vector3d = (pTo - pFrom).Normalize
         Dim Up As New Geometry.Vector3d(0.0, 0.0, 1.0)
-        Dim Right As Geometry.Vector3d = Forward.Cross(Up)
+        Dim Right As Geometry.Vector3d = Forward.Cross(Up).Normalize
+        Up = Right.Cross(Forward)
 
         'Matrix(Right.x,   Up.x,   Forward.x,   translation.x)
         '      (Right.y,   Up.y,   Forward.y,   translation.y)
