@@ -372,7 +372,7 @@ Namespace View
     Public Const CONTOUR_TEMPLATE_BACKEND_COLUMN_DEFAULT_KEY As Integer = 395
     Public Const CONTOUR_TEMPLATE_KULHAWY_DEFAULT As String = "KulhawyDefault"
     Public Const CONTOUR_TEMPLATE_KULHAWY_DEFAULT_KEY As Integer = 394
-    Public Const CONTOUR_TEMPLATE_SEISMIC_DEFAULT As String = "KulhawyDefault"
+    Public Const CONTOUR_TEMPLATE_SEISMIC_DEFAULT As String = "SeismicDefault"
     Public Const CONTOUR_TEMPLATE_SEISMIC_DEFAULT_KEY As Integer = 393
 
     '' anything under this is new font template.
