@@ -312,6 +312,7 @@ Namespace View
                 If values.Length > 1 Then
                     Integer.TryParse(values(1), _titleIndent)
                 End If
+                MarkAsNeedingSaving()
             End Set
         End Property
 
