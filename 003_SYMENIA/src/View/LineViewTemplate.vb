@@ -474,6 +474,7 @@ Public Class LineViewTemplate
         End Get
         Set(value As CADDEF.LINE_STROKE)
             _lineStroke = value
+            MarkAsNeedingSaving()
         End Set
     End Property
 
@@ -517,6 +518,7 @@ Public Class LineViewTemplate
         _lineStroke.LineColor = DEFAULT_COLOR
         _colorPalette = -1
         _colorFromInvertedBackground = DEFAULT_COLOR_FROM_INVERTED_BACKGROUND
+        MarkAsNeedingSaving()
     End Sub
 
     ''' <summary>
