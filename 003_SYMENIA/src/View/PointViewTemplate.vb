@@ -233,6 +233,7 @@ Public Class PointViewTemplate
         _size = val._size
         _weight = val._weight
         _color = val._color
+        _colorPalette = val._colorPalette
         _symbol = val._symbol
     End Sub
 
