@@ -274,9 +274,9 @@ Namespace View
 
         Public Sub HideDefaultTemplates()
             For Each dT As PointViewTemplate In _defaultTemplates
-                ' ExistsByKey is tested first because ItemByKey would insert the key if it were
-                ' missing.
-                If ExistsByKey(dT.Key) AndAlso ItemByKey(dT.Key) Is dT Then
+                ' The list holds only copies of the defaults, so an entry is compared by value; only
+                ' entries still equal to their default are removed, so edited ones stay.
+                If ExistsByKey(dT.Key) AndAlso ItemByKey(dT.Key) = dT Then
                     RemoveByKey(dT.Key)
                 End If
             Next
