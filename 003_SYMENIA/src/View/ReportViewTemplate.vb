@@ -492,7 +492,7 @@ Public Class ReportViewTemplate
                                        ByVal defaultTemplate As ReportViewTemplate)
         If Not allColorPaletteViewTemplates.ExistsByKey(_defaultColorTemplateKey) Then
             If defaultTemplate Is Nothing Then
-                _defaultColorTemplateKey = 402
+                _defaultColorTemplateKey = 413
             Else
                 _defaultColorTemplateKey = defaultTemplate.DefaultColorTemplateKey
             End If
