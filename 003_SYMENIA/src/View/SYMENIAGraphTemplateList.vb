@@ -464,10 +464,10 @@ Namespace View
                     End If
                 Else
                     'update the names of the default template (in case we change the spelling)
-                    If ItemByKey(t.Key).Name = "" Then
+                    If ItemByKey(t.Key).Name <> t.Name Then
                         ' ExistsByKey was true, so ItemByKey returns the existing entry here
-                        ' without inserting. Only an empty name is filled in; any other name is
-                        ' left as it is.
+                        ' without inserting. Any name that differs from the default's current
+                        ' name, including an empty one, is replaced.
                         ItemByKey(t.Key).Name = t.Name
                     End If
                 End If
