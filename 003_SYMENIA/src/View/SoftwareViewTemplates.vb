@@ -513,7 +513,7 @@ Namespace View
         End Sub
 
         Public Shared Operator =(ByVal l As LabelViewTemplate, ByVal r As LabelViewTemplate) As Boolean
-            If DirectCast(l, TemplateBase) IsNot DirectCast(r, TemplateBase) Then
+            If DirectCast(l, TemplateBase) <> DirectCast(r, TemplateBase) Then
                 Return False
             ElseIf l._show <> r._show Then
                 Return False
