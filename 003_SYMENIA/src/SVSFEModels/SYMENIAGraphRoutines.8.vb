@@ -165,7 +165,7 @@ Partial Public Class SYMENIAGraphRoutines
                     For i = 0 To nStorages - 1
                         ' The same scaling is applied after interpolation, so it uses the count
                         ' Seep_Linear returned rather than the count of measured pairs.
-                        y_values(i) = y_values(i) * x_values(i)
+                        y_values(i) = y_values(i) * Math.Log(10) * x_values(i)
                     Next
                 End If
 
@@ -549,7 +549,7 @@ Partial Public Class SYMENIAGraphRoutines
         nNegpts = nPts - CInt(nPts * 0.9)
         nPts = nPts - nNegpts
         If nLog = True Then
-            sbase = (Math.Log(sMin) + Math.Log(Math.Abs(sNegMin))) / (nNegpts - 1)
+            sbase = (Math.Log(Math.Abs(sNegMin)) - Math.Log(sMin)) / (nNegpts - 1)
         Else
             sbase = (sMin - sNegMin) / (nNegpts - 1)
         End If
