@@ -447,6 +447,7 @@ Namespace SVSFEModels
                         Dim foundModelName As String = ""
                         Dim foundModelID As Guid = Guid.Empty
                         Dim db As New SYMENIAUtilities.SQLiteDBFunctions(GlobalSettings.SYMENIA_Config.ProjectDatabaseName, GlobalSettings.SYMENIA_SOFTWARE.SVMANAGER)
+                        isUnique = True
                         ' All branches below need a database match; without one, the GUID is left
                         ' as it is.
                         If GetOneModelID(Me.ModelGUID, modelPath, foundModelPath, foundModelID, db) Then
@@ -493,7 +494,6 @@ Namespace SVSFEModels
                                 End If
                             End If
                         End If
-                        isUnique = True
                     Catch ex As Exception
                         ' Errors are shown to the user and not rethrown, so the GUID keeps
                         ' whatever value it had when the failure occurred.
