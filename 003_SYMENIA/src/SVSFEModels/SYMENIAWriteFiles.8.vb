@@ -203,7 +203,7 @@ Partial Public Class SYMENIAWriteFiles
                 ' then "Data", then the values in the same sorted order.
                 For iData = 0 To newTitrxList.Count - 1
                     wrtLineCounter += 1
-                    wLine &= newTitrxList(iData) & " "
+                    wLine &= newTitrxList(iData).ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
                     If wrtLineCounter = 10 Then
                         newTableFile.WriteLine(wLine)
                         wLine = ""
@@ -221,7 +221,7 @@ Partial Public Class SYMENIAWriteFiles
                 wrtLineCounter = 0
                 For iData = 0 To newTotWaterList.Count - 1
                     wrtLineCounter += 1
-                    wLine &= newTotWaterList(iData) & " "
+                    wLine &= newTotWaterList(iData).ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
                     If wrtLineCounter = 10 Then
                         newTableFile.WriteLine(wLine)
                         wLine = ""
@@ -294,7 +294,7 @@ Partial Public Class SYMENIAWriteFiles
                 wrtLineCounter = 0
                 For iData = 0 To newTeList.Count - 1
                     wrtLineCounter += 1
-                    wLine &= newTeList(iData) & " "
+                    wLine &= newTeList(iData).ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
                     If wrtLineCounter = 10 Then
                         newTableFile.WriteLine(wLine)
                         wLine = ""
@@ -312,7 +312,7 @@ Partial Public Class SYMENIAWriteFiles
                 wrtLineCounter = 0
                 For iData = 0 To newVHCList.Count - 1
                     wrtLineCounter += 1
-                    wLine &= newVHCList(iData) & " "
+                    wLine &= newVHCList(iData).ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
                     If wrtLineCounter = 10 Then
                         newTableFile.WriteLine(wLine)
                         wLine = ""
