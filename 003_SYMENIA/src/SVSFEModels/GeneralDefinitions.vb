@@ -815,16 +815,18 @@ Partial Public Class GeneralDEF
     End Function
 
     ''' <summary>
-    ''' The getter recomputes and overwrites _GWW from G0 and PW on every read, so a value set here
-    ''' or read from the GWW element lasts only until the next read. In metric units, G0 9.81 and PW
-    ''' 1000 give 9.81. If G0 or PW is NaN the result is NaN.
+    ''' While G0 and PW are both valid, the getter recomputes and overwrites _GWW from them on every
+    ''' read, so a value set here or read from the GWW element lasts only until the next read. In
+    ''' metric units, G0 9.81 and PW 1000 give 9.81. While G0 or PW is unset, the stored value is returned.
     ''' </summary>
     <XmlIgnore()> Default Public Property GWW(ByVal unitType As UNIT_TYPE) As Single
 
       Get
 
         'GWW Legacy Handling via replacement value "GWW"
-        If unitType = UNIT_TYPE.METRIC Then
+        If Not (IsG0Valid() AndAlso IsPWValid()) Then
+          ' Keep the stored value.
+        ElseIf unitType = UNIT_TYPE.METRIC Then
           'GWW (kN/m3) = [G0 (m/s2) * PW (kg/m3)]/1000
           _GWW = Me.G0 * Me.PW / 1000
         Else
