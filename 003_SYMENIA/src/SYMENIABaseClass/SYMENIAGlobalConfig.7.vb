@@ -209,8 +209,8 @@ Partial Public Class SYMENIAGlobalConfig
          Dim i As Integer
          For i = 0 To arrProcess.Length - 1
             If (arrProcess(i).MainWindowHandle <> Nothing) Then
-               If arrProcess(0).MainWindowTitle.Contains(commandLineArguments) AndAlso
-                   arrProcess(0).MainWindowTitle.Contains("Slope Stability Solver") Then
+               If arrProcess(i).MainWindowTitle.Contains(commandLineArguments) AndAlso
+                   arrProcess(i).MainWindowTitle.Contains("Slope Stability Solver") Then
                   Return True
                End If
             End If
@@ -235,8 +235,8 @@ Partial Public Class SYMENIAGlobalConfig
          Dim i As Integer
          For i = 0 To arrProcess.Length - 1
             If (arrProcess(i).MainWindowHandle <> Nothing) Then
-               If arrProcess(0).MainWindowTitle.Contains(commandLineArguments) AndAlso
-                   arrProcess(0).MainWindowTitle.Contains("SVCore") Then
+               If arrProcess(i).MainWindowTitle.Contains(commandLineArguments) AndAlso
+                   arrProcess(i).MainWindowTitle.Contains("SVCore") Then
                   Return True
                End If
             End If
@@ -261,7 +261,7 @@ Partial Public Class SYMENIAGlobalConfig
          Dim i As Integer
          For i = 0 To arrProcess.Length - 1
             If (arrProcess(i).MainWindowHandle <> Nothing) Then
-               If arrProcess(0).MainWindowTitle.Contains("pest") Then
+               If arrProcess(i).MainWindowTitle.Contains("pest") Then
                   Return True
                End If
             End If
