@@ -216,6 +216,7 @@ Partial Public Class SYMENIAGlobalConfig
                         Dim lvl3RegKey As RegistryKey = lvl2RegKey.OpenSubKey("10", True)
                         lvl2RegKey.Close()
                         If lvl3RegKey IsNot Nothing Then
+                            Using lvl3RegKey
                             For Each key As String In lvl3RegKey.GetValueNames()
                                 Dim value As Object = lvl3RegKey.GetValue(key)
                                 If value IsNot Nothing Then
@@ -234,7 +235,7 @@ Partial Public Class SYMENIAGlobalConfig
                                     End If
                                 End If
                             Next
-                            lvl3RegKey.Close()
+                            End Using
                         End If
                     End If
                 End If
@@ -260,6 +261,7 @@ Partial Public Class SYMENIAGlobalConfig
                             ' Source and destination are the same key here, so each value is
                             ' rewritten in place as a string, with only the seismic solver path
                             ' adjusted.
+                            Using lvl3RegKey
                             For Each key As String In lvl3RegKey.GetValueNames()
                                 Dim value As Object = lvl3RegKey.GetValue(key)
                                 If value IsNot Nothing Then
@@ -278,7 +280,7 @@ Partial Public Class SYMENIAGlobalConfig
                                     End If
                                 End If
                             Next
-                            lvl3RegKey.Close()
+                            End Using
                         End If
                     End If
                 End If
@@ -308,6 +310,7 @@ Partial Public Class SYMENIAGlobalConfig
                         Else
                             lvl3RegKey = lvl2RegKey.OpenSubKey("6", True)
                             If lvl3RegKey IsNot Nothing Then
+                                Using lvl3RegKey
                                 For Each key As String In lvl3RegKey.GetValueNames()
                                     Dim value As Object = lvl3RegKey.GetValue(key)
                                     ' Values go into the current user's COMPANY\PRODUCT\VERSION
@@ -334,7 +337,7 @@ Partial Public Class SYMENIAGlobalConfig
                                         End If
                                     End If
                                 Next
-                                lvl3RegKey.Close()
+                                End Using
                                 ' The old subtree is deleted only after every value has been
                                 ' copied, so the migration runs once. If a value throws during the
                                 ' copy, the Catch skips the delete and the next run repeats the
@@ -369,6 +372,7 @@ Partial Public Class SYMENIAGlobalConfig
                         Dim lvl3RegKey As RegistryKey = lvl2RegKey.OpenSubKey("5", True)
                         lvl2RegKey.Close()
                         If lvl3RegKey IsNot Nothing Then
+                            Using lvl3RegKey
                             For Each key As String In lvl3RegKey.GetValueNames()
                                 Dim value As Object = lvl3RegKey.GetValue(key)
                                 If value IsNot Nothing Then
@@ -378,7 +382,7 @@ Partial Public Class SYMENIAGlobalConfig
                                     WriteRegistryKey(key, CType(value, String))
                                 End If
                             Next
-                            lvl3RegKey.Close()
+                            End Using
                         End If
                     End If
                 End If
