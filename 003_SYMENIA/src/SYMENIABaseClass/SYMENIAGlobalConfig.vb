@@ -472,7 +472,7 @@ Namespace SYMENIABaseClass
             If Directory.Exists(strOldV6Folder) AndAlso Not Directory.Exists(strNewV10Folder) Then
                 Directory.Move(strOldV6Folder, strNewV10Folder)
                 File.Move(strNewV10Folder + "\SV6DB.db3", strNewV10Folder + "\" + SYMENIAGlobalConfig.SVSOILS_DB_FILENAME)
-                File.Move(strNewV10Folder + "\SV6DB.cache", strNewV10Folder + "\" + SYMENIAGlobalConfig.SVSOILS_DB_FILENAME.Replace("db3", "cache"))
+                If File.Exists(strNewV10Folder + "\SV6DB.cache") Then File.Move(strNewV10Folder + "\SV6DB.cache", strNewV10Folder + "\" + SYMENIAGlobalConfig.SVSOILS_DB_FILENAME.Replace("db3", "cache"))
 
                 ''get the last-used RenleLor 6 database directory, if any exists.
                 Dim destinationDir As String = Path.GetDirectoryName(ReadRegistryKeyProjectDatabaseName())
@@ -508,7 +508,7 @@ Namespace SYMENIABaseClass
                             ''1/2 we found the old legacy db3 file name but in a location where the new one (SVSOILS_DB_FILENAME) is expected
                             ''rename it.
                             File.Move(foundFile, soildb)
-                            File.Move(foundFile.Replace(".db3", ".cache"), soildb.Replace(".db3", ".cache"))
+                            If File.Exists(foundFile.Replace(".db3", ".cache")) Then File.Move(foundFile.Replace(".db3", ".cache"), soildb.Replace(".db3", ".cache"))
                             Exit For
 
                         Else
@@ -517,7 +517,7 @@ Namespace SYMENIABaseClass
                                                                   SVSOILS_DB_FILENAME)
                             File.Move(foundFile, destpath)
                             ''also move the cache and ini files with them
-                            File.Move(foundFile.Replace(".db3", ".cache"), destpath.Replace(".db3", ".cache"))
+                            If File.Exists(foundFile.Replace(".db3", ".cache")) Then File.Move(foundFile.Replace(".db3", ".cache"), destpath.Replace(".db3", ".cache"))
 
                             Me.SV5DatabaseFileName = destpath
                             Exit For
