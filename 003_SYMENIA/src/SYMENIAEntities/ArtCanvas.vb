@@ -545,7 +545,7 @@ Namespace SYMENIAEntities
       _softwareID = n._softwareID
       ' View spec and matrices are copied, so edits to the clone leave the source alone. The
       ' cached geometry node is not copied, so the clone uses base elevation until one is set.
-      _viewSpec = n._viewSpec.Clone
+      _viewSpec = If(n._viewSpec Is Nothing, Nothing, n._viewSpec.Clone)
       _transformToLocal = If(n._transformToLocal Is Nothing, Nothing, New Matrix4d(n._transformToLocal))
       _transformFromLocal = If(n._transformFromLocal Is Nothing, Nothing, New Matrix4d(n._transformFromLocal))
     End Sub
@@ -560,7 +560,7 @@ Namespace SYMENIAEntities
     Public Overloads Function Equals(other As ArtCanvas) As Boolean Implements System.IEquatable(Of ArtCanvas).Equals
       If other Is Nothing Then Return False
       'if not the same type of canvas entity, return false
-      If Me._softwareID <> other._softwareID OrElse Me._viewSpec.Equals(other._viewSpec) = False Then Return False
+      If Me._softwareID <> other._softwareID OrElse Not Object.Equals(Me._viewSpec, other._viewSpec) Then Return False
       'Adding another thing to check (triangulation), just add more ifs and returns false here
       Return True
     End Function
