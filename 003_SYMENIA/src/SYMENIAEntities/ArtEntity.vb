@@ -437,7 +437,7 @@ Namespace SYMENIAEntities
 			ReallocateGeometryTree(Me.objectTree, Me.internalBoundingBox)
 
 			' The mesh must exist before BuildMeshRtc adds it. It stays Nothing, or keeps its old
-			' value, when there is no canvas or no model points.
+			' value, when there are no model points.
 			Call Me.CacheMesh
 			Call Me.AddPointsToRTC(Me.ModelPointsCache)
 			Call Me.AddSegmentsToRTC(Me.ModelPointsCache, True, False, 1)
@@ -481,7 +481,7 @@ Namespace SYMENIAEntities
 		''' </summary>
 		''' <remarks></remarks>
 		Private Sub CacheMesh()
-			If Me.ModelPointsCache IsNot Nothing AndAlso Me.CanvasCache IsNot Nothing Then
+			If Me.ModelPointsCache IsNot Nothing Then
 				Dim transform As Mat4? = Nothing
 				If Me.CanvasCache?.TransformToLocal IsNot Nothing Then
 					transform = Me.CanvasCache.TransformToLocal.ToMat4()
