@@ -301,7 +301,7 @@ Namespace SYMENIAEntities
             Radius *= UnitFactor
 
             ' Finally if we keep reference we must convert as it is also absolute.
-            If Not Me.TopElevationTracksReference Then
+            If Not (Me.TopElevationTracksReference AndAlso Me.TopReferenceKey >= 0) Then
                 ' A top that tracks a reference is left unchanged here.
                 TopElevation *= UnitFactor
             End If
