@@ -211,9 +211,9 @@ Namespace SYMENIAUtilities
                     Next
                 Next
 
-                ' Circles are intersected as spheres lying in the z = 0 plane. The code reads two
-                ' candidate points, (px, py) and (pts, ptr), taking pts as X and ptr as Y, and
-                ' considers both.
+                ' Only circle crossings on the segment count; with a single crossing both candidate
+                ' points are that crossing. The code reads two candidate points, (px, py) and
+                ' (pts, ptr), taking pts as X and ptr as Y, and considers both.
                 For i = 0 To aRegion.CircleList.Count - 1
                     oneRegionCircle = aRegion.CircleList.Item(i)
                     Dim x02 = p00.X
@@ -230,9 +230,9 @@ Namespace SYMENIAUtilities
 
                     Dim radius2 = oneRegionCircle.radius
 
-                    Dim pointOutZ As Double
+                    Dim nCircleHits As Integer
 
-                    If LineSphereIntersected(x02, y02, z02, x12, y12, z12, pcx, pcy, pcz, radius2, px, py, pointOutZ, pts, ptr, pz) Then
+                    If LineSegmentCircleIntersected(x02, y02, x12, y12, pcx, pcy, radius2, px, py, pts, ptr, nCircleHits) Then
                         If blnIn0 AndAlso Not blnIn1 Then
                             ' Find the intersection closest to p11
                             thedistance = Math.Sqrt(((px - p11.X) * (px - p11.X)) + ((py - p11.Y) * (py - p11.Y)))
