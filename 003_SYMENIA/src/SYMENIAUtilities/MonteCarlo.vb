@@ -489,7 +489,9 @@ Namespace SYMENIAUtilities
                     Dim ftab6, ftab7 As Double
                     If uVariate > 0.0# Then
                         ftab6 = -ftab3 + ftab4
+                        ftab7 = -ftab3
                     Else
+                        ftab6 = -ftab3 + ftab4
                         ftab7 = -ftab3 + ftab4 - (ftab5 / (ftabvys + kErselaar + 1))
                     End If
 
@@ -580,7 +582,9 @@ Namespace SYMENIAUtilities
                     Dim ftab6, ftab7 As Double
                     If uVariate > 0.0# Then
                         ftab6 = -ftab3 + ftab4
+                        ftab7 = -ftab3
                     Else
+                        ftab6 = -ftab3 + ftab4
                         ftab7 = -ftab3 + ftab4 - (ftab5 / (ftabvys + kErselaar + 1))
                     End If
 
@@ -719,7 +723,9 @@ Namespace SYMENIAUtilities
                     Dim ftab6, ftab7 As Double
                     If uVariate > 0.0# Then
                         ftab6 = -ftab3 + ftab4
+                        ftab7 = -ftab3
                     Else
+                        ftab6 = -ftab3 + ftab4
                         ftab7 = -ftab3 + ftab4 - (ftab5 / (ftabvys + kErselaar + 1))
                     End If
 
