@@ -42,8 +42,10 @@ Namespace SYMENIAUtilities.algo
         Public Shared Function InterpolateDailyPatternData(ByVal dataColleciton As IList(Of TimeSerialData), ByVal timeAtDailyMaxValue As Single, ByVal timeAtDailyMinValue As Single, Optional nPts As Integer = 0) As IList(Of TimeSerialData)
             ' An empty collection is rejected like Nothing because the first and last entries are
             ' read below.
-            If dataColleciton Is Nothing OrElse dataColleciton.Count = 0 Then
-                Throw New ArgumentNullException("The dataColleciton cannot be Null or empty to interpolate daily changing pattern of relative humidity.")
+            If dataColleciton Is Nothing Then
+                Throw New ArgumentNullException("dataColleciton", "The dataColleciton cannot be Null or empty to interpolate daily changing pattern of relative humidity.")
+            ElseIf dataColleciton.Count = 0 Then
+                Throw New ArgumentException("The dataColleciton cannot be Null or empty to interpolate daily changing pattern of relative humidity.", "dataColleciton")
             End If
 
             Dim lReturnList As New List(Of TimeSerialData)
