@@ -133,7 +133,7 @@ Public Class TimeSerialData
 
     'GetHashCode method gets a hash value for an object
     Public Overrides Function GetHashCode() As Integer
-        Return GetType(TimeSerialData).GetHashCode() Xor Me.KeyValue.GetHashCode() Xor Me.VarValue.GetHashCode()
+        Return GetType(TimeSerialData).GetHashCode() Xor Me.KeyValue.GetHashCode()
     End Function
 
     Public Function [CompareTo](ByVal other As TimeSerialData) As Integer Implements System.IComparable(Of TimeSerialData).CompareTo
