@@ -7,8 +7,8 @@ Imports System.Threading
 Namespace SYMENIAUtilities
 
     ''' <summary>
-    ''' Keeps an ordered list of key/value pairs. It is its own enumerator, so all enumerations
-    ''' share one position.
+    ''' Keeps an ordered list of key/value pairs. For Each uses a separate enumerator over
+    ''' DataList, so enumerations do not share a position.
     ''' </summary>
     <Serializable()> _
     Public Class TimeSerialDataList
@@ -158,9 +158,8 @@ Namespace SYMENIAUtilities
 
                     If Not invalidLine Then
                         ' Each kept line needs at least two tokens. Only the first two are stored,
-                        ' narrowed to Single, so about 7 significant digits survive: 0.1234567891
-                        ' becomes about 0.1234568.
-                        Me.Add(CType(tokens(0), Single), CType(tokens(1), Single))
+                        ' as Double values.
+                        Me.Add(CType(tokens(0), Double), CType(tokens(1), Double))
                     End If
 
                 Loop
@@ -190,11 +189,10 @@ Namespace SYMENIAUtilities
         End Function
         
         ''' <summary>
-        ''' The same instance is returned each time and the position is not reset here. Call Reset
-        ''' before enumerating again.
+        ''' Each call returns a new enumerator over DataList, starting at the beginning.
         ''' </summary>
         Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Me
+            Return DataList.GetEnumerator()
         End Function
 
         Dim _index As Int32 = -1
@@ -272,7 +270,7 @@ Namespace SYMENIAUtilities
                     Next
 
                     If Not invalidLine Then
-                        toDataList.Add(New TimeSerialData(CType(tokens(0), Single), CType(tokens(1), Single)))
+                        toDataList.Add(New TimeSerialData(CType(tokens(0), Double), CType(tokens(1), Double)))
                     End If
 
                 Loop
