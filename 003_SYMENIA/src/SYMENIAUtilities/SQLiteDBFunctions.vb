@@ -192,7 +192,7 @@ Public Class SQLiteDBFunctions
             SQLcommand = SQLconnect.CreateCommand
 
             SQLcommand.CommandText = Query
-            Dim X As SQLiteDataReader = SQLcommand.ExecuteReader
+            Using X As SQLiteDataReader = SQLcommand.ExecuteReader
 
 
             While X.Read()
@@ -207,6 +207,7 @@ Public Class SQLiteDBFunctions
                 Next
                 ListData.Add(DataRecord)
             End While
+            End Using
             SQLcommand.Dispose()
             Return ListData
         Catch ex As System.Data.SQLite.SQLiteException
