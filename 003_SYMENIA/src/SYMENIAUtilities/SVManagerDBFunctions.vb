@@ -678,7 +678,7 @@ Public Class SVManagerDBFunctions
             If mGUID = Nothing OrElse mGUID = Guid.Empty Then Return False
 
             Dim sql As String = "SELECT m.[Model_FilePathAndName],m.[Model_GUID] FROM" +
-                                " PM_Models m WHERE m.[Model_FilePathAndName] = '" + SQLite.sqliteEscape(mPath) + "' OR " +
+                                " PM_Models m WHERE " + If(String.IsNullOrEmpty(mPath), "", "m.[Model_FilePathAndName] = '" + SQLite.sqliteEscape(mPath) + "' OR ") +
                                 "m.[Model_GUID] =  " + Miscelllaneous.ConvertGUIDToSql(mGUID, False) + ";"
 
             Dim resultList As List(Of String()) = SQLite.DBSelect(sql)
