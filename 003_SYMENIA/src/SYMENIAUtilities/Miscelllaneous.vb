@@ -3085,7 +3085,7 @@ Do_Return:
             Try
                 ' GetResponse throws for error status codes as well as network failures, so any of
                 ' them returns False.
-                request.GetResponse()
+                request.GetResponse().Close()
                 Return True
             Catch
                 Return False
