@@ -246,9 +246,9 @@ Partial Public Class ImportSlideFile
             Dim r As String = lines(i).Split(sepY, StringSplitOptions.None)(1).Split(sepR, StringSplitOptions.None)(1).Trim.TrimStart(":").ToLower
 
             NewBlock.Numbers.Add(number)
-            NewBlock.Xs.Add(Double.Parse(x))
-            NewBlock.Ys.Add(Double.Parse(y))
-            NewBlock.Rs.Add(Double.Parse(r))
+            NewBlock.Xs.Add(Double.Parse(x, System.Globalization.CultureInfo.InvariantCulture))
+            NewBlock.Ys.Add(Double.Parse(y, System.Globalization.CultureInfo.InvariantCulture))
+            NewBlock.Rs.Add(Double.Parse(r, System.Globalization.CultureInfo.InvariantCulture))
 
         Next i
 
@@ -314,13 +314,13 @@ Partial Public Class ImportSlideFile
 
             ' Keys must appear in the order x1 y1 x2 y2, optionally followed by x3 y3 x4 y4. Each
             ' value is read up to the next key.
-            Dim X1 As Double = Double.Parse(line.Split(x1Sep, StringSplitOptions.None)(1).Trim.ToLower.Split(y1Sep, StringSplitOptions.None)(0).Trim.ToLower)
-            Dim Y1 As Double = Double.Parse(line.Split(y1Sep, StringSplitOptions.None)(1).Trim.ToLower.Split(x2Sep, StringSplitOptions.None)(0).Trim.ToLower)
+            Dim X1 As Double = Double.Parse(line.Split(x1Sep, StringSplitOptions.None)(1).Trim.ToLower.Split(y1Sep, StringSplitOptions.None)(0).Trim.ToLower, System.Globalization.CultureInfo.InvariantCulture)
+            Dim Y1 As Double = Double.Parse(line.Split(y1Sep, StringSplitOptions.None)(1).Trim.ToLower.Split(x2Sep, StringSplitOptions.None)(0).Trim.ToLower, System.Globalization.CultureInfo.InvariantCulture)
 
-            Dim X2 As Double = Double.Parse(line.Split(x2Sep, StringSplitOptions.None)(1).Trim.ToLower.Split(y2Sep, StringSplitOptions.None)(0).Trim.ToLower)
+            Dim X2 As Double = Double.Parse(line.Split(x2Sep, StringSplitOptions.None)(1).Trim.ToLower.Split(y2Sep, StringSplitOptions.None)(0).Trim.ToLower, System.Globalization.CultureInfo.InvariantCulture)
             ' When "x3:" is absent the split returns the whole remainder, so Y2 runs to the end of
             ' the line.
-            Dim Y2 As Double = Double.Parse(line.Split(y2Sep, StringSplitOptions.None)(1).Trim.ToLower.Split(x3Sep, StringSplitOptions.None)(0).Trim.ToLower)
+            Dim Y2 As Double = Double.Parse(line.Split(y2Sep, StringSplitOptions.None)(1).Trim.ToLower.Split(x3Sep, StringSplitOptions.None)(0).Trim.ToLower, System.Globalization.CultureInfo.InvariantCulture)
 
             NewBlock.X1 = X1
             NewBlock.X2 = X2
@@ -334,12 +334,12 @@ Partial Public Class ImportSlideFile
             ' secondary limit.
             If line.Split(x3Sep, StringSplitOptions.None)(0) <> line Then
                 NewBlock.secondaryLimit = True
-                Dim X3 As Double = Double.Parse(line.Split(x3Sep, StringSplitOptions.None)(1).Trim.ToLower.Split(y3Sep, StringSplitOptions.None)(0).Trim.ToLower)
-                Dim Y3 As Double = Double.Parse(line.Split(y3Sep, StringSplitOptions.None)(1).Trim.ToLower.Split(x4Sep, StringSplitOptions.None)(0).Trim.ToLower)
+                Dim X3 As Double = Double.Parse(line.Split(x3Sep, StringSplitOptions.None)(1).Trim.ToLower.Split(y3Sep, StringSplitOptions.None)(0).Trim.ToLower, System.Globalization.CultureInfo.InvariantCulture)
+                Dim Y3 As Double = Double.Parse(line.Split(y3Sep, StringSplitOptions.None)(1).Trim.ToLower.Split(x4Sep, StringSplitOptions.None)(0).Trim.ToLower, System.Globalization.CultureInfo.InvariantCulture)
 
-                Dim X4 As Double = Double.Parse(line.Split(x4Sep, StringSplitOptions.None)(1).Trim.ToLower.Split(y4Sep, StringSplitOptions.None)(0).Trim.ToLower)
+                Dim X4 As Double = Double.Parse(line.Split(x4Sep, StringSplitOptions.None)(1).Trim.ToLower.Split(y4Sep, StringSplitOptions.None)(0).Trim.ToLower, System.Globalization.CultureInfo.InvariantCulture)
                 ' Y4 is the last key, so its value runs to the end of the line.
-                Dim Y4 As Double = Double.Parse(line.Split(y4Sep, StringSplitOptions.None)(1).Trim.ToLower)
+                Dim Y4 As Double = Double.Parse(line.Split(y4Sep, StringSplitOptions.None)(1).Trim.ToLower, System.Globalization.CultureInfo.InvariantCulture)
 
                 NewBlock.X3 = X3
                 NewBlock.X4 = X4
@@ -388,11 +388,11 @@ Partial Public Class ImportSlideFile
 
             ' The vertex field must be "x,y" with no spaces. For "12.5,3" that gives x 12.5 and y
             ' 3, both rounded with RoundToFullDec.
-            NewBlock.Vertex_X.Add(Double.Parse(lines(i).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)(2).Split(",")(0)).RoundToFullDec)
-            NewBlock.Vertex_Y.Add(Double.Parse(lines(i).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)(2).Split(",")(1)).RoundToFullDec)
+            NewBlock.Vertex_X.Add(Double.Parse(lines(i).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)(2).Split(",")(0), System.Globalization.CultureInfo.InvariantCulture).RoundToFullDec)
+            NewBlock.Vertex_Y.Add(Double.Parse(lines(i).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)(2).Split(",")(1), System.Globalization.CultureInfo.InvariantCulture).RoundToFullDec)
 
             ' The disc value is parsed but not rounded.
-            NewBlock.Disc_XY.Add(Double.Parse(lines(i).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)(3)))
+            NewBlock.Disc_XY.Add(Double.Parse(lines(i).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)(3), System.Globalization.CultureInfo.InvariantCulture))
             NewBlock.ABI.Add(lines(i).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)(4))
             NewBlock.Visible.Add(lines(i).Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)(5))
 
