@@ -128,7 +128,7 @@ Namespace SlideConverter
                 End If
                 out.Numbers.Add(Integer.Parse(number))
                 out.type.Add(Integer.Parse(type))
-                out.X1s.Add(Double.Parse(x1))
+                out.X1s.Add(Double.Parse(x1, System.Globalization.CultureInfo.InvariantCulture))
                 ' Only the last character of the type text is tested, so both "0" and "10" take
                 ' the two-point branch with x2, y2 and load2.
                 If type(type.Length - 1) = "0" Then
@@ -137,28 +137,28 @@ Namespace SlideConverter
                     y2 = lines(i).Split(y2Splitter, StringSplitOptions.None)(1).Split(angleSplitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
                     load = lines(i).Split(loadSplitter, StringSplitOptions.None)(1).Split(load2Splitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
                     load2 = lines(i).Split(load2Splitter, StringSplitOptions.None)(1).Split(stage2Splitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
-                    out.Y1s.Add(Double.Parse(y1))
-                    out.X2s.Add(Double.Parse(x2))
-                    out.Y2s.Add(Double.Parse(y2))
-                    out.load2.Add(Double.Parse(load2))
-                    out.load.Add(Double.Parse(load))
+                    out.Y1s.Add(Double.Parse(y1, System.Globalization.CultureInfo.InvariantCulture))
+                    out.X2s.Add(Double.Parse(x2, System.Globalization.CultureInfo.InvariantCulture))
+                    out.Y2s.Add(Double.Parse(y2, System.Globalization.CultureInfo.InvariantCulture))
+                    out.load2.Add(Double.Parse(load2, System.Globalization.CultureInfo.InvariantCulture))
+                    out.load.Add(Double.Parse(load, System.Globalization.CultureInfo.InvariantCulture))
                 Else
                     ' A line that is not a two-point load has no x2, y2 or load2. Here y1 ends at
                     ' "angle:" and load ends at "stage2:".
                     y1 = lines(i).Split(y1Splitter, StringSplitOptions.None)(1).Split(angleSplitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
                     load = lines(i).Split(loadSplitter, StringSplitOptions.None)(1).Split(stage2Splitter, StringSplitOptions.None)(0).Trim.TrimStart(":").ToLower
-                    out.Y1s.Add(Double.Parse(y1))
+                    out.Y1s.Add(Double.Parse(y1, System.Globalization.CultureInfo.InvariantCulture))
                     ' Zeros keep X2s, Y2s and load2 the same length as the other lists.
                     out.X2s.Add(0.0)
                     out.Y2s.Add(0.0)
                     out.load2.Add(0.0)
-                    out.load.Add(Double.Parse(load))
+                    out.load.Add(Double.Parse(load, System.Globalization.CultureInfo.InvariantCulture))
                 End If
-                out.angle.Add(Double.Parse(angle))
+                out.angle.Add(Double.Parse(angle, System.Globalization.CultureInfo.InvariantCulture))
                 ' Parsed as Double first so text like "2.0" is accepted. CInt then rounds to the
                 ' nearest integer, with halves going to the even value.
-                out.stage2.Add(CInt(Double.Parse(stage2)))
-                out.design_standard_option.Add(CInt(Double.Parse(design_standard_option)))
+                out.stage2.Add(CInt(Double.Parse(stage2, System.Globalization.CultureInfo.InvariantCulture)))
+                out.design_standard_option.Add(CInt(Double.Parse(design_standard_option, System.Globalization.CultureInfo.InvariantCulture)))
             Next
             Return out
         End Function
