@@ -439,9 +439,9 @@ Namespace TalbeNo
                   ' 3D models also write a Z coordinate, and the reader must expect the matching
                   ' field count for the system type.
                   If officeModel.svFEModelDataSource.SystemType = symenia.SVSFEModels.GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
-                     msg = "Nodal Index> " & (sNodalIndex) & ", X> " & sNodalX & ", Y>" & sNodalY & ", Z>" & sNodalZ & ", Path>" & nodalCentimation
+                     msg = String.Format(System.Globalization.CultureInfo.InvariantCulture, "Nodal Index> {0}, X> {1}, Y>{2}, Z>{3}, Path>{4}", sNodalIndex, sNodalX, sNodalY, sNodalZ, nodalCentimation)
                   Else
-                     msg = "Nodal Index> " & (sNodalIndex) & ", X> " & sNodalX & ", Y>" & sNodalY & ", Path>" & nodalCentimation
+                     msg = String.Format(System.Globalization.CultureInfo.InvariantCulture, "Nodal Index> {0}, X> {1}, Y>{2}, Path>{3}", sNodalIndex, sNodalX, sNodalY, nodalCentimation)
                   End If
 
                   writer.WriteLine(msg)
@@ -600,7 +600,7 @@ Namespace TalbeNo
                msg = "Duration,   Motion Units "
                objStreamWriter.WriteLine(msg)
                scale = aMotion.UnitCoefficient
-               msg = CStr(aMotion.Duration) & ",  " & CStr(scale)
+               msg = String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0},  {1}", aMotion.Duration, scale)
                objStreamWriter.WriteLine(msg)
 
                'Time Steps,   Dimensions,   Type
@@ -617,7 +617,7 @@ Namespace TalbeNo
                   ' Steps are written 1-based, and values are scaled by the unit coefficient. For
                   ' example, the first sample (0.0, 0.5) with coefficient 9.81 is written as "1,
                   ' 0, 4.905".
-                  msg = CStr(index) & ", " & aMotion.Times(n) & ", " & (aMotion.Values(n) * aMotion.UnitCoefficient)
+                  msg = String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0}, {1}, {2}", index, aMotion.Times(n), aMotion.Values(n) * aMotion.UnitCoefficient)
                   objStreamWriter.WriteLine(msg)
                Next
                ' A blank line closes each motion block.
@@ -643,7 +643,7 @@ Namespace TalbeNo
                msg = "Duration,   Motion Units "
                objStreamWriter.WriteLine(msg)
                ' The units field here is always the initial 0 for multipliers.
-               msg = CStr(aMultiplier.Time_Duration) & ",  " & CStr(scale)
+               msg = String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0},  {1}", aMultiplier.Time_Duration, scale)
                objStreamWriter.WriteLine(msg)
                'Time Steps,   Dimensions,   Type
                msg = "Time Steps,   Dimensions,   Type "
@@ -656,7 +656,7 @@ Namespace TalbeNo
                For n = 0 To aMultiplier.Times.Count - 1
                   index = n + 1
                   ' Multiplier values are written as stored, without any unit scaling.
-                  msg = CStr(index) & ", " & aMultiplier.Times(n) & ", " & (aMultiplier.Values(n))
+                  msg = String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0}, {1}, {2}", index, aMultiplier.Times(n), aMultiplier.Values(n))
                   objStreamWriter.WriteLine(msg)
                Next
                msg = ""
