@@ -47,7 +47,7 @@ Namespace View
             End Get
             Set(value As CADDEF.ARROWHEAD)
                 _arrowHead = value
-
+                MarkAsNeedingSaving()
             End Set
         End Property
 
@@ -71,6 +71,7 @@ Namespace View
             _arrowHead.HeadCenter = defaultArrowHead.HeadCenter
             _arrowHead.Head3D = defaultArrowHead.Head3D
             _arrowHead.HeadDoubleEnded = defaultArrowHead.HeadDoubleEnded
+            MarkAsNeedingSaving()
         End Sub
 
         Public Shared Operator =(l As ArrowHeadViewTemplate, r As ArrowHeadViewTemplate) As Boolean
@@ -341,7 +342,7 @@ Namespace View
                 Dim uniqueName As String = baseName & tag
                 If arrowheadview.Name = baseName Then
                     highestIndexSoFar = Math.Max(highestIndexSoFar, 0)
-                ElseIf arrowheadview.Name.StartsWith(uniqueName) AndAlso Integer.TryParse(arrowheadview.Name.Substring(uniqueName.Length), nameIndex) Then
+                ElseIf arrowheadview.Name IsNot Nothing AndAlso arrowheadview.Name.StartsWith(uniqueName) AndAlso Integer.TryParse(arrowheadview.Name.Substring(uniqueName.Length), nameIndex) Then
                     highestIndexSoFar = Math.Max(highestIndexSoFar, nameIndex)
                 End If
             Next
@@ -402,9 +403,9 @@ Namespace View
             If Not ReferenceEquals(Me, obj) Then
                 Dim source As ArrowHeadViewTemplateList = DirectCast(obj, ArrowHeadViewTemplateList)
                 ' Each copied template goes through Add, so the result is sorted by key and a
-                ' later duplicate key replaces an earlier one. An empty source leaves an empty
-                ' list whose saved flag is unchanged.
+                ' later duplicate key replaces an earlier one.
                 Clear()
+                _notSaved = True
                 For Each template In source
                     Add(New ArrowHeadViewTemplate(template))
                 Next
