@@ -925,7 +925,7 @@ Namespace View
 	End Function
 
 	''' <summary>
-	''' The fields are written directly, so the template is not marked as needing saving, and
+	''' The template is marked as needing saving, and
 	''' members of the base class are left as they are. The base date goes back to the date captured
 	''' when this instance was created.
 	''' </summary>
@@ -954,6 +954,7 @@ Namespace View
 		_showArrowHead = DEFAULT_SHOW_ARROWHEAD
 		_verticalTitle = DEFAULT_VERTICAL_TITLE
 		_verticalLabels = DEFAULT_VERTICAL_LABELS
+		MarkAsNeedingSaving()
 	End Sub
 
 	''' <summary>
