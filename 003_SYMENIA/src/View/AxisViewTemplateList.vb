@@ -286,7 +286,7 @@ Public Class AxisViewTemplateList
             Dim axisName As String = baseName & tag
             If (axisTemplate.Name = baseName) Then
                 highestIndexSoFar = Math.Max(highestIndexSoFar, 0)
-            ElseIf (axisTemplate.Name.StartsWith(axisName) AndAlso Int32.TryParse(axisTemplate.Name.Substring(axisName.Length), index)) Then
+            ElseIf (axisTemplate.Name IsNot Nothing AndAlso axisTemplate.Name.StartsWith(axisName) AndAlso Int32.TryParse(axisTemplate.Name.Substring(axisName.Length), index)) Then
                 highestIndexSoFar = Math.Max(highestIndexSoFar, index)
             End If
         Next
@@ -364,6 +364,7 @@ Public Class AxisViewTemplateList
 
         Dim p As AxisViewTemplateList = CType(obj, AxisViewTemplateList)
         Clear()
+        _notSaved = True
 
         For Each view As AxisViewTemplate In p
             Add(New AxisViewTemplate(view))
