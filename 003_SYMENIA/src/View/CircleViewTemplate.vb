@@ -137,13 +137,14 @@ Public Class CircleViewTemplate
     End Function
 
     ''' <summary>
-    ''' Does not call MarkAsNeedingSaving, so this reset is not tracked as an unsaved change.
+    ''' Marks the template as needing saving, so this reset is tracked as an unsaved change.
     ''' </summary>
     Public Sub ApplyDefaultSettings()
         _filled = True
         _fillColor = Color.Black
         _transparent = False
         _transparencyValue = 1
+        MarkAsNeedingSaving()
     End Sub
 
     ''' <summary>
