@@ -281,6 +281,7 @@ Namespace View
             If Me Is obj Then Exit Sub
             Dim t As CircleViewTemplateList = obj
             Clear()
+            _notSaved = True
             For Each v As CircleViewTemplate In t
                 Add(New CircleViewTemplate(v))
             Next
