@@ -281,7 +281,7 @@ Public Class ColorPaletteViewTemplateList
             Dim tagStep1 As String = baseName & tag
             If template.Name = baseName Then
                 highestIndexSoFar = Math.Max(highestIndexSoFar, 0)
-            ElseIf template.Name.StartsWith(tagStep1) AndAlso Integer.TryParse(template.Name.Substring(tagStep1.Length), index) Then
+            ElseIf template.Name IsNot Nothing AndAlso template.Name.StartsWith(tagStep1) AndAlso Integer.TryParse(template.Name.Substring(tagStep1.Length), index) Then
                 highestIndexSoFar = Math.Max(highestIndexSoFar, index)
             End If
         Next
@@ -292,8 +292,8 @@ Public Class ColorPaletteViewTemplateList
     Public Sub HideDefaultTemplates()
         For Each template As ColorPaletteViewTemplate In _defaultTemplates
             ' ExistsByKey runs first so that ItemByKey cannot insert a new entry. Only entries
-            ' that are the very default instances are removed. Entries built from defaults stay.
-            If ExistsByKey(template.Key) AndAlso ItemByKey(template.Key) Is template Then
+            ' still equal to their default are removed, so edited ones stay.
+            If ExistsByKey(template.Key) AndAlso ItemByKey(template.Key) = template Then
                 RemoveByKey(template.Key)
             End If
         Next
