@@ -233,6 +233,7 @@ Public Class ContourTemplate
         _lineStroke.LineWeight = DEFAULT_LINE_WEIGHT
         _lineStroke.LineStyle = DEFAULT_LINE_STYLE
         _lineStroke.LineColor = DEFAULT_LINE_COLOR
+        MarkAsNeedingSaving()
     End Sub
 
     Public Shared Operator =(ByVal l As ContourTemplate, ByVal r As ContourTemplate) As Boolean
@@ -364,7 +365,7 @@ End Class
     ''' Built-in templates are matched by key only, so each key must be unique. They are per list
     ''' instance and are never handed out directly: callers get copies.
     ''' </summary>
-    Private _defaultTemplates As ContourTemplate() = {New ContourTemplate(New GlobalSettings.SYMENIA_SOFTWARE() {}, 400, "Default"), New ContourTemplate(New GlobalSettings.SYMENIA_SOFTWARE() {GlobalSettings.SYMENIA_SOFTWARE.LANROREN}, 399, "FrontEndDefault"), New ContourTemplate(New GlobalSettings.SYMENIA_SOFTWARE() {GlobalSettings.SYMENIA_SOFTWARE.LANROREN}, 398, "BackEndDefault"), New ContourTemplate(New GlobalSettings.SYMENIA_SOFTWARE() {GlobalSettings.SYMENIA_SOFTWARE.LANROREN}, 397, "IsosurfaceDefault", ContourTemplate.ContourPlotType.Flood), GetDefaultFoSContourTemplate(New GlobalSettings.SYMENIA_SOFTWARE() {GlobalSettings.SYMENIA_SOFTWARE.LANROREN}, 396, "BackendFOSDefault"), New ContourTemplate(New GlobalSettings.SYMENIA_SOFTWARE() {GlobalSettings.SYMENIA_SOFTWARE.LANROREN}, 395, "BackendColumnDefault", ContourTemplate.ContourPlotType.AverageElement), New ContourTemplate(New GlobalSettings.SYMENIA_SOFTWARE() {GlobalSettings.SYMENIA_SOFTWARE.LANROREN}, 394, "KulhawyDefault"), New ContourTemplate(New GlobalSettings.SYMENIA_SOFTWARE() {GlobalSettings.SYMENIA_SOFTWARE.LANROREN}, 393, "KulhawyDefault", ContourTemplate.ContourPlotType.Flood)}
+    Private _defaultTemplates As ContourTemplate() = {New ContourTemplate(New GlobalSettings.SYMENIA_SOFTWARE() {}, 400, "Default"), New ContourTemplate(New GlobalSettings.SYMENIA_SOFTWARE() {GlobalSettings.SYMENIA_SOFTWARE.LANROREN}, 399, "FrontEndDefault"), New ContourTemplate(New GlobalSettings.SYMENIA_SOFTWARE() {GlobalSettings.SYMENIA_SOFTWARE.LANROREN}, 398, "BackEndDefault"), New ContourTemplate(New GlobalSettings.SYMENIA_SOFTWARE() {GlobalSettings.SYMENIA_SOFTWARE.LANROREN}, 397, "IsosurfaceDefault", ContourTemplate.ContourPlotType.Flood), GetDefaultFoSContourTemplate(New GlobalSettings.SYMENIA_SOFTWARE() {GlobalSettings.SYMENIA_SOFTWARE.LANROREN}, 396, "BackendFOSDefault"), New ContourTemplate(New GlobalSettings.SYMENIA_SOFTWARE() {GlobalSettings.SYMENIA_SOFTWARE.LANROREN}, 395, "BackendColumnDefault", ContourTemplate.ContourPlotType.AverageElement), New ContourTemplate(New GlobalSettings.SYMENIA_SOFTWARE() {GlobalSettings.SYMENIA_SOFTWARE.LANROREN}, 394, "KulhawyDefault"), New ContourTemplate(New GlobalSettings.SYMENIA_SOFTWARE() {GlobalSettings.SYMENIA_SOFTWARE.LANROREN}, 393, "SeismicDefault", ContourTemplate.ContourPlotType.Flood)}
 
     Private Shared Function GetDefaultFoSContourTemplate(ByVal product As GlobalSettings.SYMENIA_SOFTWARE(), ByVal legendKey As Integer, ByVal name As String) As ContourTemplate
         Dim t = New ContourTemplate(product, legendKey, name)
@@ -581,7 +582,7 @@ End Class
             Dim baseNameTag As String = baseName + tag
             If obj.Name = baseName Then
                 highestIndexSoFar = Math.Max(highestIndexSoFar, 0)
-            ElseIf obj.Name.StartsWith(baseNameTag) AndAlso Integer.TryParse(obj.Name.Substring(baseNameTag.Length), index) Then
+            ElseIf obj.Name IsNot Nothing AndAlso obj.Name.StartsWith(baseNameTag) AndAlso Integer.TryParse(obj.Name.Substring(baseNameTag.Length), index) Then
                 highestIndexSoFar = Math.Max(highestIndexSoFar, index)
             End If
         Next
@@ -656,6 +657,7 @@ End Class
         End If
         Dim p As ContourTemplateList = DirectCast(obj, ContourTemplateList)
         Me.Clear()
+        _notSaved = True
         For Each s In p
             Me.Add(New ContourTemplate(s))
         Next
