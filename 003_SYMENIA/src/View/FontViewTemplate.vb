@@ -194,13 +194,14 @@ Public Class FontViewTemplate
     End Function
 
     ''' <summary>
-    ''' Unlike the property setters, this does not call MarkAsNeedingSaving.
+    ''' Like the property setters, this calls MarkAsNeedingSaving.
     ''' </summary>
     Public Sub ApplyDefaultSettings()
         _font = New Drawing.Font(DEFAULT_FONT_NAME, DEFAULT_FONT_SIZE)
         _fontColor = DEFAULT_FONT_COLOR
         _backColor = DEFAULT_BACK_COLOR
         _border = DEFAULT_BORDER
+        MarkAsNeedingSaving()
     End Sub
 
     Public Shared Operator =(ByVal l As FontViewTemplate, ByVal r As FontViewTemplate) As Boolean
