@@ -206,7 +206,7 @@ Namespace View
 
             If item.Name = baseName Then
                 highestIndexSoFar = Math.Max(highestIndexSoFar, 0)
-            ElseIf item.Name.StartsWith(itemTag) AndAlso Integer.TryParse(item.Name.Substring(itemTag.Length), index) Then
+            ElseIf item.Name IsNot Nothing AndAlso item.Name.StartsWith(itemTag) AndAlso Integer.TryParse(item.Name.Substring(itemTag.Length), index) Then
                 highestIndexSoFar = Math.Max(highestIndexSoFar, index)
             End If
         Next
@@ -234,9 +234,8 @@ Namespace View
 
     Public Sub HideDefaultTemplates()
         For Each template As LabelViewTemplate In _defaultTemplates
-            ' An entry is removed only if it is the very default instance, not a copy of it with
-            ' the same key.
-            If Me.ExistsByKey(template.Key) AndAlso Me.ItemByKey(template.Key) Is template Then
+            ' An entry is removed only while it still equals its default, so edited ones stay.
+            If Me.ExistsByKey(template.Key) AndAlso Me.ItemByKey(template.Key) = template Then
                 Me.RemoveByKey(template.Key)
             End If
         Next
@@ -280,6 +279,7 @@ Namespace View
             ' Throws InvalidCastException if obj is not a LabelViewTemplateList.
             Dim item As LabelViewTemplateList = DirectCast(obj, LabelViewTemplateList)
             Me.Clear()
+            _notSaved = True
             For Each p As LabelViewTemplate In item
                 ' Copies go through Add, so the result is key-ordered and same-key entries
                 ' collapse to the last one.
