@@ -277,7 +277,7 @@ Public Class LegendViewTemplateList
 
             If layer.Name = baseName Then
                 highestIndexSoFar = Math.Max(highestIndexSoFar, 0)
-            ElseIf layer.Name.StartsWith(s1) AndAlso Integer.TryParse(layer.Name.Substring(s1.Length), strNum) Then
+            ElseIf layer.Name IsNot Nothing AndAlso layer.Name.StartsWith(s1) AndAlso Integer.TryParse(layer.Name.Substring(s1.Length), strNum) Then
                 highestIndexSoFar = Math.Max(highestIndexSoFar, strNum)
             End If
         Next
@@ -342,6 +342,7 @@ Public Class LegendViewTemplateList
         If Not Object.ReferenceEquals(Me, obj) Then
             Dim p As LegendViewTemplateList = DirectCast(obj, LegendViewTemplateList)
             Me.Clear()
+            _notSaved = True
             For Each legendViewTemplate As LegendViewTemplate In p
                 ' Goes through Add, so the copy is sorted by key and a later duplicate key
                 ' replaces an earlier one.
