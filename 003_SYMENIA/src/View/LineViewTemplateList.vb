@@ -401,7 +401,7 @@ Public Class LineViewTemplateList
       If LineViewTemplate.Name = baseName Then
         ' A bare base name counts as index 0, so the next name gets tag plus 1.
         highestIndexSoFar = Math.Max(highestIndexSoFar, 0)
-      ElseIf LineViewTemplate.Name.StartsWith(tempName) AndAlso
+      ElseIf LineViewTemplate.Name IsNot Nothing AndAlso LineViewTemplate.Name.StartsWith(tempName) AndAlso
              Integer.TryParse(LineViewTemplate.Name.Substring(tempName.Length), index) Then
         highestIndexSoFar = Math.Max(highestIndexSoFar, index)
       End If
@@ -486,6 +486,7 @@ Public Class LineViewTemplateList
       ' Any object that is not a LineViewTemplateList throws an InvalidCastException.
       Dim list = DirectCast(obj, LineViewTemplateList)
       Clear()
+      _notSaved = True
       For Each item As LineViewTemplate In list
         ' Each item is copied and goes through Add, so the result is in key order, and duplicate
         ' keys collapse to the last one.
