@@ -189,12 +189,13 @@ Public Class PointViewTemplate
     End Function
 
     ''' <summary>
-    ''' The fields are set directly, so no save flag is raised.
+    ''' The fields are set directly, then the template is marked as needing saving.
     ''' </summary>
     Public Sub ApplyDefaultSettings()
         _size = DEFAULT_SIZE
         _color = DEFAULT_COLOR
         _symbol = DEFAULT_SYMBOL
+        MarkAsNeedingSaving()
     End Sub
 
     ''' <summary>
