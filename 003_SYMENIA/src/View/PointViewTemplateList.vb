@@ -258,7 +258,7 @@ Namespace View
                 Dim patternPrev As String = baseName & tag
                 If item.Name = baseName Then
                     highestIndexSoFar = Math.Max(highestIndexSoFar, 0)
-                ElseIf item.Name.StartsWith(patternPrev) AndAlso Integer.TryParse(item.Name.Substring(patternPrev.Length), index) Then
+                ElseIf item.Name IsNot Nothing AndAlso item.Name.StartsWith(patternPrev) AndAlso Integer.TryParse(item.Name.Substring(patternPrev.Length), index) Then
                     highestIndexSoFar = Math.Max(highestIndexSoFar, index)
                 End If
             Next
@@ -335,6 +335,7 @@ Namespace View
             If (Not Object.ReferenceEquals(Me, obj)) Then
                 Dim other As PointViewTemplateList = obj
                 MyBase.Clear()
+                _notSaved = True
                 For Each item As PointViewTemplate In other
                     ' Each copy goes through Add, so the result is sorted by key, a duplicate key
                     ' keeps only its last item, and the list is marked unsaved.
