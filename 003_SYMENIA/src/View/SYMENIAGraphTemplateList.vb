@@ -335,7 +335,7 @@ Namespace View
                     'if we found a template with a name matching the baseName exactly
                     'then the highestNumberSoFar found should be at least zero
                     highestIndexSoFar = Math.Max(highestIndexSoFar, 0)
-                ElseIf t.Name.StartsWith(baseToMatch) AndAlso Integer.TryParse(t.Name.Substring(baseToMatch.Length), indexFound) Then
+                ElseIf t.Name IsNot Nothing AndAlso t.Name.StartsWith(baseToMatch) AndAlso Integer.TryParse(t.Name.Substring(baseToMatch.Length), indexFound) Then
                     'if we found a template with a name matching the baseName + tag + number
                     'then the highestNumberSoFar found should be at least that high
                     highestIndexSoFar = Math.Max(highestIndexSoFar, indexFound)
@@ -429,6 +429,7 @@ Namespace View
                 Dim l As SYMENIAGraphTemplateList = DirectCast(obj, SYMENIAGraphTemplateList)
 
                 Me.Clear()
+                _notSaved = True
                 For Each m In l
                     ' Each copy goes through Add, so the result is sorted by key with duplicate
                     ' keys collapsed to the last one, even if the source was unordered.
