@@ -288,7 +288,7 @@ Namespace View
           ' 1.
           highestIndexSoFar = Math.Max(highestIndexSoFar, 0)
 
-        ElseIf o.Name.StartsWith(baseNameAndTag) AndAlso
+        ElseIf o.Name IsNot Nothing AndAlso o.Name.StartsWith(baseNameAndTag) AndAlso
                Integer.TryParse(o.Name.Substring(baseNameAndTag.Length), val) Then
           highestIndexSoFar = Math.Max(highestIndexSoFar, val)
         End If
@@ -362,6 +362,7 @@ Namespace View
 
       l = CType(obj, ReportViewTemplateList)
       Me.Clear()
+      _notSaved = True
       For Each o In l
         ' Entries are copied through Add, so the result is sorted by key, a later duplicate key
         ' replaces an earlier one, and the list is marked unsaved.
