@@ -233,7 +233,7 @@ Namespace View
             If f.Name = baseName Then
                 highestIndexSoFar = Math.Max(highestIndexSoFar, 0)
 
-            ElseIf f.Name.StartsWith(digitPart) _
+            ElseIf f.Name IsNot Nothing AndAlso f.Name.StartsWith(digitPart) _
                  AndAlso Int32.TryParse(f.Name.Substring(digitPart.Length), n) Then
                 highestIndexSoFar = Math.Max(highestIndexSoFar, n)
 
@@ -255,9 +255,8 @@ Namespace View
     ''' </summary>
     Public Sub HideDefaultTemplates()
         For Each slopeTriangleViewTemplate As SlopeTriangleViewTemplate In _defaultTemplates
-            ' The item is removed only when the stored entry is the same instance as the one in
-            ' _defaultTemplates; an equal copy is kept.
-            If ExistsByKey(slopeTriangleViewTemplate.Key) AndAlso ItemByKey(slopeTriangleViewTemplate.Key) Is slopeTriangleViewTemplate Then
+            ' The item is removed only while it still equals its default, so edited ones stay.
+            If ExistsByKey(slopeTriangleViewTemplate.Key) AndAlso ItemByKey(slopeTriangleViewTemplate.Key) = slopeTriangleViewTemplate Then
                 RemoveByKey(slopeTriangleViewTemplate.Key)
             End If
         Next
@@ -319,6 +318,7 @@ Namespace View
         If (Not ReferenceEquals(Me, obj)) Then
             Dim src As SlopeTriangleViewTemplateList = DirectCast(obj, SlopeTriangleViewTemplateList)
             Clear()
+            _notSaved = True
             For Each f As SlopeTriangleViewTemplate In src
                 ' Each item is copied and added through Add, so the result is sorted by key and
                 ' later duplicates replace earlier ones.
