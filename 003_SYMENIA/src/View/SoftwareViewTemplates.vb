@@ -264,7 +264,7 @@ Namespace View
                 Dim prefix As String = baseName & tag
                 If sft.Name = baseName Then
                     highestIndexSoFar = Math.Max(highestIndexSoFar, 0)
-                ElseIf sft.Name.StartsWith(prefix) AndAlso Integer.TryParse(sft.Name.Substring(prefix.Length), index) Then
+                ElseIf sft.Name IsNot Nothing AndAlso sft.Name.StartsWith(prefix) AndAlso Integer.TryParse(sft.Name.Substring(prefix.Length), index) Then
                     highestIndexSoFar = Math.Max(highestIndexSoFar, index)
                 End If
             Next
@@ -336,6 +336,7 @@ Namespace View
             If Not ReferenceEquals(Me, obj) Then
                 Dim fvtl As FontViewTemplateList = DirectCast(obj, FontViewTemplateList)
                 Clear()
+                _notSaved = True
                 ' Going through Add re-sorts the copies by key, and a later entry with the same
                 ' key replaces an earlier one.
                 For Each fvwt As FontViewTemplate In fvtl
@@ -504,12 +505,13 @@ Namespace View
         End Function
 
         ''' <summary>
-        ''' Fields are written directly, so no change is recorded for saving.
+        ''' Fields are written directly, then the template is marked as needing saving.
         ''' </summary>
         Public Sub ApplyDefaultSettings()
             _show = True
             _selected = False
             _fontKey = &HB5
+            MarkAsNeedingSaving()
         End Sub
 
         Public Shared Operator =(ByVal l As LabelViewTemplate, ByVal r As LabelViewTemplate) As Boolean
