@@ -231,7 +231,7 @@ Namespace SVSFEModels
 
                 If ko.Name = baseName Then
                     highestIndexSoFar = Math.Max(highestIndexSoFar, 0)
-                ElseIf ko.Name.StartsWith(prefix) AndAlso Integer.TryParse(ko.Name.Substring(prefix.Length), indx) Then
+                ElseIf ko.Name IsNot Nothing AndAlso ko.Name.StartsWith(prefix) AndAlso Integer.TryParse(ko.Name.Substring(prefix.Length), indx) Then
                     highestIndexSoFar = Math.Max(highestIndexSoFar, indx)
                 End If
 
