@@ -443,4 +443,89 @@ Public Class EntitiesTests
         project.RecalculateBoundingBox()
         Assert.True(project.BoundingBox.MinX <= 0.0 AndAlso project.BoundingBox.MaxX >= 101.0)
     End Sub
+
+    <Fact>
+    Public Sub Entity_SelectionEnabledFlagsSurviveAnXmlRoundTrip()
+        Dim c As New EntityCollection
+        Dim cpt As New CPT(5)
+        cpt.SelectionModeEnabled(SVSFEModels.GeneralDEF.SelectionMode.EntireObject) = False
+        c.Add(cpt)
+        Dim w As New StringWriter
+        Dim xs As New Xml.Serialization.XmlSerializer(GetType(EntityCollection))
+        xs.Serialize(w, c)
+        Dim back = DirectCast(DirectCast(xs.Deserialize(New StringReader(w.ToString())), EntityCollection)(0), CPT)
+        Assert.False(back.SelectionModeEnabled(SVSFEModels.GeneralDEF.SelectionMode.EntireObject))
+        Assert.True(back.SelectionModeEnabled(SVSFEModels.GeneralDEF.SelectionMode.Points))
+    End Sub
+
+    <Fact>
+    Public Sub ExternalLoad3D_ClonedPointLoadRebuildsOneArrowWithTheSourcesStageFactors()
+        Dim ds As New SVSFEModels.SYMENIAFrontEndModelSource() With {.BoundingBox = New BoundingBox3d(0, 10, 0, 10, 0, 20)}
+        Dim load As New ExternalLoad3D(1, -1, New Vector3d(5, 5, 20), New Vector3d(0, 0, -100), New List(Of Double) From {1.0, 0.5}, Nothing, 0.25, ds, False, 0)
+        Dim copy = DirectCast(load.Clone(), ExternalLoad3D)
+        copy.RebuildGeometryCache()
+        copy.RebuildGeometryCache()
+        Assert.Equal(1, copy.startPts.Count)
+        Assert.Equal(0.5, copy.GetStageFactor(1))
+    End Sub
+
+    <Fact>
+    Public Sub GeometryNodeContourSettings_OneLevelIsAlsoTheMaximum()
+        Dim gncs As New GeometryNodeContourSettings()
+        gncs.SetRangeAndContourLevels(GeometryNodeContourSettings.LEVEL_RANGE.CUSTOM, New List(Of Double) From {7.0})
+        Assert.Equal(7.0, gncs.GetMaximum(GeometryNodeContourSettings.LEVEL_RANGE.CUSTOM))
+    End Sub
+
+    <Fact>
+    Public Sub ArtPolygon_AbsolutePolygonIsMeshed()
+        Dim poly As New ArtPolygon(1, "square", -1) With {
+            .LocalPoints = New Polygon3d From {New Vector3d(0, 0, 0), New Vector3d(4, 0, 0), New Vector3d(4, 4, 0), New Vector3d(0, 4, 0)}}
+        poly.RebuildGeometryCache()
+        Assert.NotNull(poly.CachedMesh)
+    End Sub
+
+    <Fact>
+    Public Sub MaterialMesh_CloneKeepsItsOwnMeshAndAnswersAfterTheSourceIsDisposed()
+        Dim pts As New Polygon3d
+        For Each z In {2.0, 5.0}
+            pts.AddRange({New Vector3d(0, 0, z), New Vector3d(1, 0, z), New Vector3d(1, 1, z), New Vector3d(0, 1, z)})
+        Next
+        Dim box As New MaterialMesh(5)
+        box.GetMeshFromGeometryNode(New GeometryNode(1, "box", pts, New List(Of Integer) From {
+            0, 2, 1, 0, 3, 2, 4, 5, 6, 4, 6, 7, 0, 1, 5, 0, 5, 4, 1, 2, 6, 1, 6, 5, 2, 3, 7, 2, 7, 6, 3, 0, 4, 3, 4, 7}))
+        Assert.True(box.PointInside(0.3, 0.4, 3))
+        Dim copy = DirectCast(box.Clone(), MaterialMesh)
+        Assert.NotSame(box.Mesh, copy.Mesh)
+        box.Dispose()
+        Assert.True(copy.PointInside(0.3, 0.4, 3))
+    End Sub
+
+    <Fact>
+    Public Sub Piezometer_ToImperialScalesAnUnreferencedTopElevation()
+        Dim pz As New Piezometer(1) With {.Position = New Vector2d(10, 20), .TopElevation = 100, .Length = 10}
+        pz.ConvertToUnits(SVSFEModels.GeneralDEF.UNIT_TYPE.IMPERIAL)
+        Assert.Equal(32.8084, pz.Length, 6)
+        Assert.Equal(328.084, pz.TopElevation, 6)
+    End Sub
+
+    <Fact>
+    Public Sub ModelVolume_RegionsWithoutSurfacesAllocateNoBlocks()
+        Dim vol As New ModelVolume(1, "v")
+        vol.Regions.Add(New GeometryNodeKeyData(2))
+        vol.AllocateVisibilbityData()
+        Assert.Empty(vol.Visibility)
+    End Sub
+
+    <Fact>
+    Public Sub ModelVolumeClippedRegion_HolesSurviveAnXmlRoundTrip()
+        Dim region As New ModelVolumeClippedRegion(0, 0, 0, New Polygon2d From {New Vector2d(0, 0), New Vector2d(10, 0), New Vector2d(10, 10), New Vector2d(0, 10)})
+        region.Holes = New List(Of Polygon2d) From {New Polygon2d From {New Vector2d(4, 4), New Vector2d(6, 4), New Vector2d(6, 6), New Vector2d(4, 6)}}
+        Dim ser As New Xml.Serialization.XmlSerializer(GetType(ModelVolumeClippedRegion))
+        Dim sw As New StringWriter()
+        ser.Serialize(sw, region)
+        Dim back = DirectCast(ser.Deserialize(New StringReader(sw.ToString())), ModelVolumeClippedRegion)
+        Assert.Single(back.Holes)
+        Assert.False(back.ContainsNotInHole(5, 5))
+        Assert.True(back.ContainsNotInHole(2, 2))
+    End Sub
 End Class

@@ -1066,4 +1066,29 @@ Public Class MaterialsTests
         ' The curve ends at the water content e/Gs = 2.0/2.7 of that point, in percent.
         Assert.Equal(200.0 / 2.7, x.Last(), 9)
     End Sub
+
+    <Fact>
+    Public Sub LaboratoryStorageData_IsScaledPerLog10CycleLikeTheFittedCurves()
+        Dim soil As New OneSoil(Guid.NewGuid())
+        soil.SoilData.VoledUserSuction = New List(Of Double) From {10.0, 100.0}
+        soil.SoilData.VoledWater_Content = New List(Of Double) From {0.4, 0.31}
+        Dim x As New List(Of Double), y As New List(Of Double)
+        SYMENIAGraphRoutines.Seep_Digi_Storage_Total(ModelOf().svFEModelDataSource, soil, SWCC.SWCC_METHOD.LaboratoryData, 0, x, y, "", 0, 0, 0, 0, True, 100, False)
+        ' Slope 0.001 per kPa at the mean suction of 55 kPa, per log10 cycle: 0.001 * 55 * ln 10.
+        Assert.Equal(0.001 * 55 * Math.Log(10), y(0), 6)
+    End Sub
+
+    <Fact>
+    Public Sub NegativeSuctionSectionInLogModeRunsUpToTheMinimumSuction()
+        Dim soil As New OneSoil(Guid.NewGuid())
+        Dim x As New List(Of Double), y As New List(Of Double)
+        Dim nNeg As Integer
+        ' From -100 toward -0.1 in 9 log steps, the last negative point is one step short of -0.1.
+        SYMENIAGraphRoutines.Digi_m2wNegSuction(SWCC.SWCC_METHOD.LaboratoryData, soil, -100, 0.1, True, True, 100, nNeg, x, y, False)
+        Assert.InRange(x(x.Count - 2), -1.0, -0.1)
+        x.Clear()
+        y.Clear()
+        SYMENIAGraphRoutines.Digi_vwcNegSuction(SWCC.SWCC_METHOD.None, soil, -100, 0.1, True, True, 100, nNeg, x, y, False)
+        Assert.InRange(x.Last(), -1.0, -0.1)
+    End Sub
 End Class

@@ -173,4 +173,17 @@ Public Class ProjectDatabaseTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub ModelDescriptionWithAnApostrophe_SavedTwice_ReadsBackAsGiven()
+        WithProjectDatabase(
+            Sub(file)
+                Dim model As New LanroRenModel
+                model.Read(file)
+                Dim oneModel As New SYMENIAProjectAndModel.OneModel(model, file) With {.Description = "Crest's seepage"}
+                Assert.True(SVManagerDBFunctions.InsertOneModel(oneModel))
+                Assert.True(SVManagerDBFunctions.InsertOneModel(oneModel))
+                Assert.Equal("Crest's seepage", SVManagerDBFunctions.GetOneModelInfo(oneModel.ModelGUID).Rows(0)("Model_Description"))
+            End Sub)
+    End Sub
+
 End Class

@@ -130,4 +130,36 @@ Public Class SeismicTests
         Assert.Equal("Quake lengthunit:m timeunit:" & model.svFEModelDataSource.GlobalModelSettings.UnitS.time, back.Title)
     End Sub
 
+    <Fact>
+    Public Sub WritesTheForceOfANonReflectingPointFromItsOwnRecord()
+        ' The corner keeps its point record while the segment lookups that follow a non-reflecting point find none.
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "SeismicTests_" & Guid.NewGuid().ToString("N"))
+        Dim model As Model.LanroRenModel = NewModel(dir)
+        model.svFEModelDataSource.SVSEISMIC_BCs(0).BC_X_P = SVSBCSettings.BC_TYPE_SVSeismic.NONREFLECTING
+        Dim mesh As List(Of String) = WriteMesh(model, dir)
+        Dim loads As Integer = mesh.IndexOf("#nLoad;" & vbTab & "Node," & vbTab & "Fx," & vbTab & "Fy," & vbTab & "Fz")
+        Assert.Equal({"1", "4" & vbTab & "7" & vbTab & "0" & vbTab & "0"}, mesh.Skip(loads + 1).Take(2))
+    End Sub
+
+    <Fact>
+    Public Sub SeismicDisplacementsAreInitialVariablesOfTheSeismicModule()
+        Assert.True(Variables.GetVariableIsInitial(GlobalSettings.SYMENIA_SOFTWARE.SVSEISMIC, "Ux"))
+    End Sub
+
+    <Fact>
+    Public Sub TraceRunOfASolverThatLeavesNoFinishedResultReturnsFalse()
+        ' No general controls are written, so the solver stand-in stops without a result.
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "SeismicTests_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Dim seismic As New TalbeNo.SeismicAnalysisModel
+        With seismic.DynamicProjectControls
+            .ProjectName = "quake" : .ProjectPath = dir : .ProjectExecutePath = dir
+            .SeismicExecutablePath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c) : .SeismicExecutableSolver = "SeismicAnalysisApp.exe"
+        End With
+        Dim run As Task(Of Boolean) = Task.Run(Function() seismic.RunSeismicAnalysisWithTrace())
+        Assert.True(run.Wait(60000))
+        Assert.False(run.Result)
+        Assert.Contains("Run failed.", File.ReadAllLines(Path.Combine(dir, "output", "quake.log")))
+    End Sub
+
 End Class

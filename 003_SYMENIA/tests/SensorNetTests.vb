@@ -63,4 +63,13 @@ Public Class SensorNetTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AnImperialPiezometerWithALongitudeLatitudeLocationKeepsItsDegrees()
+        Dim sen = JObject.Parse("{id:'S2',device:'D2',type:'VW_PIEZO',props:{Name:'PZ-2',Depth:10.0,Collar_Elevation:100.0,Location:{type:'Point',coordinates:[-120.5,49.25]}}}").ToObject(Of SenseMetrics.Sensor)()
+        Dim piezo = Assert.IsType(Of Piezometer)(SensemetricsToEntity.MakeFromSensorNet(sen, 2, 0, GeneralDEF.UNIT_TYPE.IMPERIAL, GeneralDEF.TimeUnits.Days))
+        Assert.Equal(-120.5, piezo.Position.X, 9)
+        Assert.Equal(49.25, piezo.Position.Y, 9)
+        Assert.Equal(32.8084, piezo.Length, 6)
+    End Sub
+
 End Class

@@ -58,4 +58,31 @@ Public Class ThawFrontTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub TwoValuesStraddlingTheThawTemperatureGiveOneCrossing()
+        Dim td As New TempData(10, 0) With {.DepthData = New List(Of Double) From {2, 4}, .cld = New List(Of Double) From {1, -1}, .ThawTemp = 0}
+        Assert.Equal({3.0}, td.ThawPointList)
+    End Sub
+
+    <Fact>
+    Public Sub EntireModelRangeKeepsTheCrossingOfTheFirstStep()
+        Dim basePath As String = Path.Combine(Path.GetTempPath(), "thaw-" & Guid.NewGuid().ToString("N"))
+        For n As Integer = 1 To 3
+            Dim lines As New List(Of String) From {"Time: " & n, "{", "}"}
+            For d As Integer = 0 To 10
+                lines.Add((d + 1) & " " & (d - 7.5 + 2 * (n - 1)).ToString(Globalization.CultureInfo.InvariantCulture) & " 0 " & d)
+            Next
+            File.WriteAllLines(basePath & "_" & n & ".txt", lines)
+        Next
+
+        ' no bounds given: the whole model's depth range (0 to 10) is taken from the first step
+        Dim tf As New ThawFronts() With {.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V, .StartTime = 1, .FinalTime = 3, .ThawTemp = 0.0,
+                                         .ElevationOption = GeneralDEF.ELEVATIONPLOT_RANGE_OPTIONS.ENTIREMODEL}
+        tf.PathToDataFile = basePath
+        tf.DetThawFront()
+
+        Dim curve = tf.ThawContour(0).xTime.Zip(tf.ThawContour(0).yThawDepth, Function(t, d) (t, Math.Round(d, 3))).Distinct().ToList()
+        Assert.Equal({(1.0, 7.5), (2.0, 5.5), (3.0, 3.5)}, curve)
+    End Sub
+
 End Class

@@ -326,4 +326,77 @@ Public Class UtilitiesTests
         Assert.Equal({0.0, 1.0}, profile.GetGlobalMinMaxVarValue())
     End Sub
 
+    <Fact>
+    Public Sub IntegerBubbleSort_OrdersKeysGivenInDescendingOrder()
+        Dim keys As Integer() = {3, 2, 1}
+        Algorithms.QuickSort(keys, keys.Length)
+        Assert.Equal(New Integer() {1, 2, 3}, keys)
+    End Sub
+
+    <Fact>
+    Public Sub RegionCut_ACircleBeyondTheOutsideEndOfTheSegmentIsNoHit()
+        Dim fe As New SVSFEModels.SYMENIAFrontEndModelSource With {.SystemType = SVSFEModels.GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION}
+        Dim rgn As New SVSFEModels.OneRegion With {.RegionID = 1, .RegionName = "Clay"}
+        rgn.CircleList.Add(New SVSFEModels.OneRegionCircle With {.point0 = New SVSFEModels.OneRegionPoint With {.X = 20, .Y = 0}, .radius = 2})
+        fe.RegionInfoList.Add(rgn)
+
+        ' The circle lies on the extension of (0,0)-(10,0) past its outside end, which must stay put.
+        Dim x0 As Double = 0, y0 As Double = 0, x1 As Double = 10, y1 As Double = 0
+        Assert.False(SYMENIA.SYMENIAUtilities.Geometry.LineWithRegionGeometryIntersection(fe, x0, y0, x1, y1, True, False))
+        Assert.Equal(10.0, x1)
+        Dim cut = SYMENIA.SYMENIAUtilities.Geometry.LineWithRegionGeometryIntersection(fe, New SVSFEModels.OneRegionPoint With {.X = 0, .Y = 0},
+                                                                                    New SVSFEModels.OneRegionPoint With {.X = 10, .Y = 0}, True, False, False)
+        Assert.Equal(10.0, cut.X)
+    End Sub
+
+    <Fact>
+    Public Sub GroundSurfaceTop_AVerticalEdgeAtXGivesItsUpperEnd()
+        Dim edges As New List(Of SVSFEModels.GeneralDEF.Edge) From {
+            New SVSFEModels.GeneralDEF.Edge With {.Point1 = New CalroTec.Geometry.SIMPLE_2D_POINT_D(0, 0), .Point2 = New CalroTec.Geometry.SIMPLE_2D_POINT_D(5, 2)},
+            New SVSFEModels.GeneralDEF.Edge With {.Point1 = New CalroTec.Geometry.SIMPLE_2D_POINT_D(5, 2), .Point2 = New CalroTec.Geometry.SIMPLE_2D_POINT_D(5, 10)}}
+        Assert.Equal(10.0, SYMENIA.SYMENIAUtilities.Geometry.TopYFromGroundSurfaceXOriginal(5, New List(Of Integer) From {1, 2}, edges))
+    End Sub
+
+    <Fact>
+    Public Sub Options_AreListedWholeEachTimeTheyAreLooped()
+        Dim options As New SVOptions(Of Integer)
+        options.Add(1, "Linear")
+        options.Add(2, "Spline")
+        For pass As Integer = 1 To 2
+            Dim keys As New List(Of Integer)
+            For Each item As SVOptionItem(Of Integer) In options
+                keys.Add(item.Key)
+            Next
+            Assert.Equal({1, 2}, keys)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub KeyValue_ChangingOnlyTheTimeUnitLeavesValuesWithoutTimeAsTheyAre()
+        Dim point As New SVKeyValue(10.0, 5.0)
+        point.ConvertUnit(SVSFEModels.GeneralDEF.UNIT_TYPE.METRIC, "day", SVSFEModels.GeneralDEF.UNIT_TYPE.METRIC, "hour", False, "temperature", False, "area")
+        Assert.Equal({10.0, 5.0}, {point.KeyValue, point.VarValue})
+    End Sub
+
+    <Fact>
+    Public Sub TimeSeriesFile_ReadsBackAllDigitsOfItsNumbers()
+        Dim file As String = TempPath("series.txt")
+        IO.File.WriteAllLines(file, {"time(sec) head(m)", "31536001 12.3456789"})
+        Dim data As New List(Of TimeSerialData)
+        Assert.True(TimeSerialDataUtils.ReadData(file, data))
+        Assert.Equal({31536001.0, 12.3456789}, {data(0).KeyValue, data(0).VarValue})
+    End Sub
+
+    <Fact>
+    Public Sub Poisson_AMeanBelowOneGivesCountsAroundIt()
+        MonteCarlo.iSeed(7)
+        Dim sum As Double = 0, last As Double
+        For k As Integer = 1 To 1000
+            Dim count As Double = MonteCarlo.RandomValue_Poisson(-1, 0.5, 0, last, False, 0)
+            Assert.True(count >= 0)
+            sum += count
+        Next
+        Assert.InRange(sum / 1000, 0.4, 0.6)
+    End Sub
+
 End Class
