@@ -314,11 +314,10 @@ Namespace SYMENIAUtilities
                     Dim ftab4 As Double = (ftab3 * (2 * kErselaar + 1)) / (6 * ftabvys)
                     Dim ftab5 As Double = (ftab3 * ftab3) / 3
                     Dim ftab6, ftab7 As Double
+                    ftab6 = -ftab3 + ftab4
                     If uVariate > 0.0# Then
-                        ftab6 = -ftab3 + ftab4
                         ftab7 = -ftab3
                     Else
-                        ftab6 = -ftab3 + ftab4
                         ftab7 = -ftab3 + ftab4 - (ftab5 / (ftabvys + kErselaar + 1))
                     End If
 
@@ -487,11 +486,10 @@ Namespace SYMENIAUtilities
                     Dim ftab4 As Double = (ftab3 * (2 * kErselaar + 1)) / (6 * ftabvys)
                     Dim ftab5 As Double = (ftab3 * ftab3) / 3
                     Dim ftab6, ftab7 As Double
+                    ftab6 = -ftab3 + ftab4
                     If uVariate > 0.0# Then
-                        ftab6 = -ftab3 + ftab4
                         ftab7 = -ftab3
                     Else
-                        ftab6 = -ftab3 + ftab4
                         ftab7 = -ftab3 + ftab4 - (ftab5 / (ftabvys + kErselaar + 1))
                     End If
 
@@ -580,11 +578,10 @@ Namespace SYMENIAUtilities
                     Dim ftab4 As Double = (ftab3 * (2 * kErselaar + 1)) / (6 * ftabvys)
                     Dim ftab5 As Double = (ftab3 * ftab3) / 3
                     Dim ftab6, ftab7 As Double
+                    ftab6 = -ftab3 + ftab4
                     If uVariate > 0.0# Then
-                        ftab6 = -ftab3 + ftab4
                         ftab7 = -ftab3
                     Else
-                        ftab6 = -ftab3 + ftab4
                         ftab7 = -ftab3 + ftab4 - (ftab5 / (ftabvys + kErselaar + 1))
                     End If
 
@@ -721,11 +718,10 @@ Namespace SYMENIAUtilities
                     Dim ftab4 As Double = (ftab3 * (2 * kErselaar + 1)) / (6 * ftabvys)
                     Dim ftab5 As Double = (ftab3 * ftab3) / 3
                     Dim ftab6, ftab7 As Double
+                    ftab6 = -ftab3 + ftab4
                     If uVariate > 0.0# Then
-                        ftab6 = -ftab3 + ftab4
                         ftab7 = -ftab3
                     Else
-                        ftab6 = -ftab3 + ftab4
                         ftab7 = -ftab3 + ftab4 - (ftab5 / (ftabvys + kErselaar + 1))
                     End If
 
