@@ -188,14 +188,13 @@ internal partial class Module1
 
     static internal void RemoveDoubleRange(ref double[] arr, int startIndex, int count)
     {
-        double[] source = arr;
-        double[] result = new double[source.Length - count];
+        double[] result = new double[arr.Length - count];
         int target = 0;
-        for (int i = 0; i < source.Length; i++)
+        for (int i = 0; i < arr.Length; i++)
         {
             if (i < startIndex || i >= startIndex + count)
             {
-                result[target] = source[i];
+                result[target] = arr[i];
                 target = target + 1;
             }
         }
@@ -207,12 +206,11 @@ internal partial class Module1
     /// </summary>
     static internal void InsertDoubleItems(ref double[] arr, int startIndex, IEnumerable<double> other)
     {
-        double[] source = arr;
-        double[] result = new double[other.Count() + source.Length];
+        double[] result = new double[other.Count() + arr.Length];
         int index = 0;
         for (int i = 0; i < startIndex; i++)
         {
-            result[index] = source[i];
+            result[index] = arr[i];
             index = index + 1;
         }
         int insertStart = index;
@@ -223,11 +221,10 @@ internal partial class Module1
         }
         if (index < result.Length)
         {
-            source = arr;
             int shift = index - insertStart;
             while (index < result.Length)
             {
-                result[index] = source[index - shift];
+                result[index] = arr[index - shift];
                 index = index + 1;
             }
         }

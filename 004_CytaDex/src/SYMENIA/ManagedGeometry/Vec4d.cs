@@ -128,8 +128,7 @@ namespace SYMENIA.ManagedGeometry
 
 		public double Length()
 		{
-			double lengthSquared = Dot(this);
-			return Math.Sqrt(lengthSquared);
+			return Math.Sqrt(Dot(this));
 		}
 
 		public double X 
