@@ -39,10 +39,7 @@ namespace CytaDex
             // bytes, and decryption leaves them in place.
             aes.Padding = PaddingMode.Zeros;
 
-            byte[] initializationVector = aes.IV;
-            byte[] keyBytes = aes.Key;
-
-            _decryptor = aes.CreateDecryptor(keyBytes, initializationVector);
+            _decryptor = aes.CreateDecryptor(aes.Key, aes.IV);
             // The native constructor takes an ANSI string. The finally block frees this buffer
             // whether or not construction throws.
             IntPtr fnPtr = Marshal.StringToHGlobalAnsi(filename);
@@ -141,10 +138,7 @@ namespace CytaDex
             // Must match the reader's padding so both sides agree on the final block.
             aes.Padding = PaddingMode.Zeros;
 
-            byte[] initializationVector = aes.IV;
-            byte[] keyBytes = aes.Key;
-
-            _encryptor = aes.CreateEncryptor(keyBytes, initializationVector);
+            _encryptor = aes.CreateEncryptor(aes.Key, aes.IV);
             _currentLine = null;
             // The ANSI copy is freed in the outer finally, even if construction throws.
             IntPtr fnPtr = Marshal.StringToHGlobalAnsi(filename);

@@ -58,8 +58,7 @@ namespace SYMENIA.GFX
             int indexOrlinearIncrementalIndex = 0; ;
             for (int triangleCounter = 0; triangleCounter < _meshRef.NumTriangles; triangleCounter++)
             {
-                var meshRef = _meshRef;
-                var mesh = meshRef.Mesh;
+                var mesh = _meshRef.Mesh;
                 var points = mesh.Points.P;
 
                 for (int vertexcount = 0; vertexcount < 3; vertexcount++, indexOrlinearIncrementalIndex++)
