@@ -18,7 +18,6 @@ namespace SYMENIA.NativeAlgorithms
             // freed.
             bool constructed = false;
             LeastSquaresNative* leastSquares;
-            int functionIndex;
             try
             {
                 if (memory != null)
@@ -43,17 +42,16 @@ namespace SYMENIA.NativeAlgorithms
             // smallest, as in (5, 1, 1), falls through to 0.
             if (bbDelta.Z < bbDelta.X && bbDelta.Z < bbDelta.Y)
             {
-                functionIndex = 2;
+                _functionIndex = 2;
             }
             else if (bbDelta.Y < bbDelta.X && bbDelta.Y < bbDelta.Z)
             {
-                functionIndex = 1;
+                _functionIndex = 1;
             }
             else
             {
-                functionIndex = 0;
+                _functionIndex = 0;
             }
-            _functionIndex = functionIndex;
             System.GC.KeepAlive(this);
         }
 
