@@ -53,13 +53,11 @@ namespace SYMENIA.ManagedGeometry
 
         void CleanupUnManagedResources()
         {
-            NativePolyData* localRef = null;
             if (_data != null)
             {
-                localRef = _data;
                 // Finalize runs before delete, and nulling the field makes repeated cleanup do
                 // nothing.
-                NativePolyData_finalize(localRef);
+                NativePolyData_finalize(_data);
                 delete(_data, 24);
                 _data = null;
             }

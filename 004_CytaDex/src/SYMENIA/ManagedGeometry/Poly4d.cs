@@ -43,13 +43,11 @@ namespace SYMENIA.ManagedGeometry
 
         void CleanupUnManagedResources()
         {
-            NativePolyData* localRef = null;
             if (_data != null)
             {
-                localRef = _data;
                 // Finalize runs before delete, and nulling the field makes repeated cleanup do
                 // nothing.
-                NativePolyData_finalize(localRef);
+                NativePolyData_finalize(_data);
                 delete(_data);
                 _data = null;
             }
