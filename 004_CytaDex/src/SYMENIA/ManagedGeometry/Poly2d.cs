@@ -19,9 +19,8 @@ namespace SYMENIA.ManagedGeometry
         /// </summary>
         public int Count
         {
-            // The first int of the native data counts components, two per point, so 10 gives 5
-            // points.
-            get { var result = *((int*)_data) / 2; KeepAlive(this); return result; }
+            // The native data counts components, two per point, so 10 gives 5 points.
+            get { var result = _data->count / 2; KeepAlive(this); return result; }
         }
 
         public void Add(Vec2d value) => Add(value.X, value.Y);
@@ -38,7 +37,7 @@ namespace SYMENIA.ManagedGeometry
         {
            // An empty polygon skips the loop and returns this default box unchanged.
            var box = new AABB2d();
-            for (int i = 0; i < *((int*)_data) / 2; i++) 
+            for (int i = 0; i < _data->count / 2; i++) 
             {
                 box.Combine(get_X(i), get_Y(i));
             }

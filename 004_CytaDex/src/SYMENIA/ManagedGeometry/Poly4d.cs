@@ -20,9 +20,8 @@ namespace SYMENIA.ManagedGeometry
         /// </summary>
         public int Count
         {
-            // The first int of the native data counts components, four per point, so 12 gives 3
-            // points.
-            get { var result = *((int*)_data) / 4; KeepAlive(this); return result; }
+            // The native data counts components, four per point, so 12 gives 3 points.
+            get { var result = _data->count / 4; KeepAlive(this); return result; }
         }
 
         public void Add(Vec4d value) => Add(value.X, value.Y, value.Z, value.W);
