@@ -15,9 +15,8 @@ namespace SYMENIA.GFX
         bool _meshOutlineOnly;
         public IntPtr PositionsNativePtr
         {
-            // Reads the first 8 bytes of the native block as a pointer. KeepAlive stops the
-            // finalizer from freeing _native before the read completes.
-            get { var result = new IntPtr(*(long*)_native); KeepAlive(this); return result; }
+            // KeepAlive stops the finalizer from freeing _native before the read completes.
+            get { var result = _native->positions; KeepAlive(this); return result; }
         }
 
         public bool WireframeEnabled;
