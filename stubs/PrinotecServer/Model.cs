@@ -63,7 +63,7 @@ namespace PrinotecServer
 
         private static readonly string[] STRUCTURES = { "FixedEndAnchor", "Geogrid", "NodeToNodeAnchor", "EmbeddedBeam" };
 
-        private State s_;
+        private State state_;
         private readonly List<string> errors_ = new List<string>();
         private readonly List<string> selection_ = new List<string>();
 
@@ -79,10 +79,10 @@ namespace PrinotecServer
         /// </summary>
         private void Reset_()
         {
-            s_ = new State();
+            state_ = new State();
             selection_.Clear();
             var global = new Obj { Guid = GLOBAL, Type = "PlxGlobal", Commands = GLOBAL_COMMANDS.ToList() };
-            s_.Objects[GLOBAL] = global;
+            state_.Objects[GLOBAL] = global;
             foreach (var list in GLOBAL_LISTS)
                 AddProp_(global, list, "List", new List<string>());
             AddProp_(global, "Project", "Object", NewObj_("Project", null, ("Title", "Text", ""), ("AssociatedProjectID", "Text", ""),
@@ -105,7 +105,7 @@ namespace PrinotecServer
         private void AddProp_(Obj owner, string name, string type, object value)
         {
             var prop = new Prop { Guid = NameGuid_(owner.Guid + "." + name), Owner = owner.Guid, Name = name, Type = type, Value = value };
-            s_.Props[prop.Guid] = prop;
+            state_.Props[prop.Guid] = prop;
             owner.Props[name] = prop.Guid;
         }
 
@@ -115,10 +115,10 @@ namespace PrinotecServer
         private Obj NewObj_(string type, string list, params (string name, string type, object value)[] props)
         {
             var obj = new Obj { Guid = Guid.NewGuid().ToString("B"), Type = type };
-            s_.Objects[obj.Guid] = obj;
+            state_.Objects[obj.Guid] = obj;
             var shortType = type.Replace("staged.", "");
-            s_.Counters[shortType] = s_.Counters.TryGetValue(shortType, out var n) ? n + 1 : 1;
-            AddProp_(obj, "Name", "Text", shortType + "_" + s_.Counters[shortType]);
+            state_.Counters[shortType] = state_.Counters.TryGetValue(shortType, out var n) ? n + 1 : 1;
+            AddProp_(obj, "Name", "Text", shortType + "_" + state_.Counters[shortType]);
             foreach (var prop in props)
                 AddProp_(obj, prop.name, prop.type, prop.value);
             if (list != null)
@@ -126,13 +126,13 @@ namespace PrinotecServer
             return obj;
         }
 
-        private List<string> List_(string globalList) => (List<string>)Prop_(s_.Objects[GLOBAL], globalList).Value;
+        private List<string> List_(string globalList) => (List<string>)Prop_(state_.Objects[GLOBAL], globalList).Value;
 
         private Prop Prop_(Obj obj, string name)
         {
             if (obj == null || !obj.Props.TryGetValue(name, out var guid))
                 throw new ScriptError("Object has no property " + name);
-            return s_.Props[guid];
+            return state_.Props[guid];
         }
 
         /// <summary>
@@ -140,10 +140,10 @@ namespace PrinotecServer
         /// </summary>
         private Obj Target_(string guid)
         {
-            if (guid != null && s_.Objects.TryGetValue(guid, out var obj))
+            if (guid != null && state_.Objects.TryGetValue(guid, out var obj))
                 return obj;
-            if (guid != null && s_.Props.TryGetValue(guid, out var prop) && prop.Type == "Object" && prop.Value != null)
-                return s_.Objects[(string)prop.Value];
+            if (guid != null && state_.Props.TryGetValue(guid, out var prop) && prop.Type == "Object" && prop.Value != null)
+                return state_.Objects[(string)prop.Value];
             return null;
         }
 
@@ -190,20 +190,20 @@ namespace PrinotecServer
             if (obj != null)
                 return new JObject
                 {
-                    ["commands"] = new JArray(s_.Props.ContainsKey(guid) ? obj.Commands.Append("set") : obj.Commands),
-                    ["properties"] = new JObject(obj.Props.Select(p => new JProperty(p.Key, PropData_(s_.Props[p.Value]))))
+                    ["commands"] = new JArray(state_.Props.ContainsKey(guid) ? obj.Commands.Append("set") : obj.Commands),
+                    ["properties"] = new JObject(obj.Props.Select(p => new JProperty(p.Key, PropData_(state_.Props[p.Value]))))
                 };
-            if (s_.Props.TryGetValue(guid, out var prop))
+            if (state_.Props.TryGetValue(guid, out var prop))
                 return new JObject { ["commands"] = new JArray(prop.Type == "List" ? new string[0] : new[] { "set" }), ["properties"] = new JObject() };
             return new JObject();
         }
 
         internal Obj FindByName(string name)
         {
-            var global = s_.Objects[GLOBAL];
+            var global = state_.Objects[GLOBAL];
             if (global.Props.TryGetValue(name, out var guid))
                 return Target_(guid);
-            return s_.Objects.Values.FirstOrDefault(o => o.Guid != GLOBAL && string.Equals(Prop_(o, "Name").Value as string, name, StringComparison.OrdinalIgnoreCase));
+            return state_.Objects.Values.FirstOrDefault(o => o.Guid != GLOBAL && string.Equals(Prop_(o, "Name").Value as string, name, StringComparison.OrdinalIgnoreCase));
         }
 
         /// <summary>
@@ -215,10 +215,10 @@ namespace PrinotecServer
             var owner = Target_(ownerGuid);
             if (owner == null || !owner.Props.TryGetValue(name, out var guid))
                 return new JObject();
-            var prop = s_.Props[guid];
+            var prop = state_.Props[guid];
             var value = !string.IsNullOrEmpty(phase) && prop.Staged.TryGetValue(phase, out var staged) ? staged : prop.Value;
             JToken data = prop.Type == "List" ? PropData_(prop)
-                : prop.Type == "Object" ? (value == null ? (JToken)NULL_GUID : ObjData(s_.Objects[(string)value]))
+                : prop.Type == "Object" ? (value == null ? (JToken)NULL_GUID : ObjData(state_.Objects[(string)value]))
                 : new JValue(value);
             if (owner.Type.StartsWith("staged.") && prop.Type != "List")
                 data = prop.Type == "Object" ? new JObject { ["type"] = "Object", ["value"] = data }
@@ -236,14 +236,14 @@ namespace PrinotecServer
             var reply = new JObject { ["success"] = true, ["methodname"] = method, ["membernames"] = names, ["extrainfo"] = "" };
             try
             {
-                if (!s_.Props.TryGetValue(query["guid"].ToString(), out var listProp) || listProp.Type != "List")
+                if (!state_.Props.TryGetValue(query["guid"].ToString(), out var listProp) || listProp.Type != "List")
                     throw new ScriptError("Object is not a list");
                 var items = (List<string>)listProp.Value;
                 int start = query["startindex"] != null ? int.Parse(query["startindex"].ToString()) : 0;
                 int stop = query["stopindex"] != null ? int.Parse(query["stopindex"].ToString()) : items.Count;
                 if (method != "count" && (start < 0 || start >= items.Count && method.EndsWith("index") || stop > items.Count || stop < start))
                     throw new ScriptError("Index out of range");
-                var range = items.Skip(start).Take(method.EndsWith("index") ? 1 : stop - start).Select(g => s_.Objects[g]).ToList();
+                var range = items.Skip(start).Take(method.EndsWith("index") ? 1 : stop - start).Select(g => state_.Objects[g]).ToList();
                 switch (method)
                 {
                     case "count": reply["outputdata"] = items.Count; break;
@@ -280,7 +280,7 @@ namespace PrinotecServer
                 case "append": selection_.AddRange(objs.Except(selection_)); break;
                 case "remove": selection_.RemoveAll(objs.Contains); break;
             }
-            return new JArray(selection_.Select(g => ObjData(s_.Objects[g])));
+            return new JArray(selection_.Select(g => ObjData(state_.Objects[g])));
         }
 
         internal void Environment(string action, string fileName)
@@ -295,10 +295,10 @@ namespace PrinotecServer
                 case "open":
                     if (!File.Exists(fileName))
                         throw new HttpError(404, "File not found");
-                    s_ = JsonConvert.DeserializeObject<State>(File.ReadAllText(fileName));
-                    foreach (var obj in s_.Objects.Values)
+                    state_ = JsonConvert.DeserializeObject<State>(File.ReadAllText(fileName));
+                    foreach (var obj in state_.Objects.Values)
                         obj.Props = new Dictionary<string, string>(obj.Props, StringComparer.OrdinalIgnoreCase);
-                    foreach (var prop in s_.Props.Values.Where(p => p.Value is JArray))
+                    foreach (var prop in state_.Props.Values.Where(p => p.Value is JArray))
                         prop.Value = ((JArray)prop.Value).ToObject<List<string>>();
                     selection_.Clear();
                     break;
@@ -358,7 +358,7 @@ namespace PrinotecServer
             if (tokens.Count > 1 && tokens[1]["type"].ToString() == "member")
             {
                 var member = tokens[1]["value"].ToString();
-                target = s_.Props.TryGetValue(method, out var prop) && (prop.Type != "Object" || member.Equals("set", StringComparison.OrdinalIgnoreCase))
+                target = state_.Props.TryGetValue(method, out var prop) && (prop.Type != "Object" || member.Equals("set", StringComparison.OrdinalIgnoreCase))
                     ? (object)prop : Arg_(method);
                 method = member;
                 pos = 2;
@@ -425,7 +425,7 @@ namespace PrinotecServer
                 return ident.Equals("true", StringComparison.OrdinalIgnoreCase);
             if (ident == NULL_GUID)
                 return null;
-            if (s_.Props.TryGetValue(ident, out var prop) && prop.Type == "Object")
+            if (state_.Props.TryGetValue(ident, out var prop) && prop.Type == "Object")
                 return Target_(ident);
             return Target_(ident) ?? FindByName(ident) ?? throw new ScriptError("Unknown object " + ident);
         }
@@ -535,7 +535,7 @@ namespace PrinotecServer
                     if (!(Count_(args, 1)[0] is string path))
                         throw new ScriptError("save takes a file name");
                     Set_(Prop_(project, "Filename"), path);
-                    File.WriteAllText(path, JsonConvert.SerializeObject(s_));
+                    File.WriteAllText(path, JsonConvert.SerializeObject(state_));
                     info = "Project saved as " + path;
                     return new List<Obj>();
                 case "echo":
@@ -574,7 +574,7 @@ namespace PrinotecServer
             if (arg is Obj obj && obj.Type == "Point")
                 return obj;
             var xy = Coordinates_(arg);
-            var existing = List_("Points").Select(g => s_.Objects[g])
+            var existing = List_("Points").Select(g => state_.Objects[g])
                 .FirstOrDefault(p => (double)Prop_(p, "x").Value == xy[0] && (double)Prop_(p, "y").Value == xy[1]);
             return existing ?? NewObj_("Point", "Points", ("x", "Number", xy[0]), ("y", "Number", xy[1]));
         }
