@@ -35,32 +35,32 @@ namespace CytaDex
             // Six doubles per segment. The order follows dictionary enumeration and matches
             // ExtractOverlappingSegmentIndices as long as _resultSegments is not changed between
             // the calls.
-            List<double> list = new List<double>(_resultSegments.Count * 2 * 3);
+            List<double> coordinates = new List<double>(_resultSegments.Count * 2 * 3);
             foreach (ulong segment in _resultSegments.Keys)
             {
                 // Points are stored as flat x, y, z triples, so index 5 reads offsets 15 to 17.
                 int start = DecodeI0(segment) * 3;
                 int end = DecodeI1(segment) * 3;
-                list.Add(_points[start]);
-                list.Add(_points[start + 1]);
-                list.Add(_points[start + 2]);
-                list.Add(_points[end]);
-                list.Add(_points[end + 1]);
-                list.Add(_points[end + 2]);
+                coordinates.Add(_points[start]);
+                coordinates.Add(_points[start + 1]);
+                coordinates.Add(_points[start + 2]);
+                coordinates.Add(_points[end]);
+                coordinates.Add(_points[end + 1]);
+                coordinates.Add(_points[end + 2]);
             }
-            return list;
+            return coordinates;
         }
 
         public List<int> ExtractOverlappingSegmentIndices()
         {
-            List<int> list = new List<int>(_resultSegments.Count * 2);
+            List<int> indices = new List<int>(_resultSegments.Count * 2);
             foreach (ulong segment in _resultSegments.Keys)
             {
                 // Maps the deduplicated point indices back to the caller's original input indices.
-                list.Add(_nonDuplicateToInput[DecodeI0(segment)]);
-                list.Add(_nonDuplicateToInput[DecodeI1(segment)]);
+                indices.Add(_nonDuplicateToInput[DecodeI0(segment)]);
+                indices.Add(_nonDuplicateToInput[DecodeI1(segment)]);
             }
-            return list;
+            return indices;
         }
 
         [global::System.Runtime.ExceptionServices.HandleProcessCorruptedStateExceptions]
