@@ -7,9 +7,7 @@ namespace CytaDex {
 	public class FaceBoundaryCalculator {
 
 		public static List<int> ExtractBoundaryFaces(List<int> indices) {
-			var outputInds = new List<int>();
-
-			return outputInds;
+			return new List<int>();
 		}
 	}
 }

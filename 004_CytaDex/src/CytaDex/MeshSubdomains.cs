@@ -25,9 +25,7 @@ namespace CytaDex
         public int[] FindFromNode(int node)
         {
             // An empty array, never null, comes back, so callers can iterate without a null check.
-            int[] subdomain = new int[0];
-
-            return subdomain;
+            return new int[0];
         }
 
 
@@ -38,10 +36,7 @@ namespace CytaDex
         public List<int[]> FindAll()
         {
             // A new list is made per call and is never null.
-            List<int[]> subdomains = new List<int[]>();
-
-
-            return subdomains;
+            return new List<int[]>();
         }
 
 

@@ -22,10 +22,7 @@ namespace CytaDex
         public List<Poly2> Calculate(double leftWidth, double rightWidth, bool extendEnds, bool roundCorners, bool asPolygon)
         {            
             // A new list is returned on every call and is never null.
-            List<Poly2> offsetPaths = new List<Poly2>();
-
-
-            return offsetPaths;
+            return new List<Poly2>();
         }
 
 

@@ -46,9 +46,7 @@ namespace CytaDex
 		/// </summary>
 		public ColoredMesh GetColoredMesh()
 		{
-			ColoredMesh mesh = new ColoredMesh();
-
-			return mesh;
+			return new ColoredMesh();
 		}
 
 		/// <summary>

@@ -52,10 +52,7 @@ namespace CytaDex
         public List<Mesh> GetMeshes()
         {
             // A new list is made per call and is never null.
-            List<Mesh> meshes = new List<Mesh>(_meshes);
-           
-            
-            return meshes;
+            return new List<Mesh>(_meshes);
         }
 
 
@@ -63,21 +60,14 @@ namespace CytaDex
         {
             // This returns null rather than an empty list, unlike GetMeshes, so callers must check
             // for null before iterating.
-            List<PolyWithHoles2> intBoundaries = null;
-            
-
-            return intBoundaries;
+            return null;
         }
 
 
         public int GetNumBadOutputTriangles()
         {
-            // The count starts at 0 and is returned unchanged.
-            int count = 0;
-            
-
-
-            return count;
+            // The only value returned is 0.
+            return 0;
         }
 
 
