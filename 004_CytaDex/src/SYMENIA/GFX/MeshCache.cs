@@ -54,7 +54,7 @@ namespace SYMENIA.GFX
             int iter = 0;
             // Advances once per corner. It indexes the index list when the mesh is indexed, and
             // the point array directly otherwise.
-            int indexOrlinearIncrementalIndex = 0; ;
+            int indexOrlinearIncrementalIndex = 0;
             for (int triangleCounter = 0; triangleCounter < _meshRef.NumTriangles; triangleCounter++)
             {
                 var mesh = _meshRef.Mesh;
