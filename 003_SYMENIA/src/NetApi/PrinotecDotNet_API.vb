@@ -1493,7 +1493,7 @@ Public Class PrinotecDotNet_API
                         End If
                     Else
                         ' With Fx = 0, Fy = -10 ends as Anglefrom -90.
-                        thisPointLoad.Orientation = CType(Constant.LOAD_ORIENTATION.Vertical, Constant.LOAD_ORIENTATION)
+                        thisPointLoad.Orientation = Constant.LOAD_ORIENTATION.Vertical
                     End If
 
                     If Fy < 0 Then
@@ -1598,7 +1598,7 @@ Public Class PrinotecDotNet_API
                             newLoad.Orientation = Constant.LOAD_ORIENTATION.Angle_from_Horizontal
                         End If
                     Else
-                        newLoad.Orientation = CType(Constant.LOAD_ORIENTATION.Vertical, Constant.LOAD_ORIENTATION)
+                        newLoad.Orientation = Constant.LOAD_ORIENTATION.Vertical
                     End If
 
                     ' Start and end angles are compared rounded to one decimal place. A mismatch

@@ -147,7 +147,7 @@ Namespace RenleLor5
         End Function
         Public Shared Function GetDistributionProjects_SV5Cloud() As String
             Return "SELECT DISTINCT p.* FROM SV5_Projects p , SV5_SoilSampleInfo s " &
-                "WHERE p.Project_GUID = s.Project_GUID AND s.Distribution = " & CInt(-1) & "  ORDER BY p.Project_Authorized DESC, p.Project_ID ;"
+                "WHERE p.Project_GUID = s.Project_GUID AND s.Distribution = " & -1 & "  ORDER BY p.Project_Authorized DESC, p.Project_ID ;"
         End Function
         Public Shared Function GetProjectAndSoilWithCondition_SV5Cloud(condition As String, OnlyCount As Boolean) As String
             Dim sqlStr As String = ""

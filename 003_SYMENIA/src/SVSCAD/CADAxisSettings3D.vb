@@ -183,7 +183,7 @@ Namespace SVSCAD
                     newCrossAt = dblCrossAt
                     ' The X title sits midway along the axis at the Y1 edge. Example: X0 = 0,
                     ' X1 = 100 gives 50.
-                    dblTitleX0 = dblX0 + CSng((dblX1 - dblX0) / 2.0F)
+                    dblTitleX0 = dblX0 + (dblX1 - dblX0) / 2.0F
                     dblTitleY0 = dblY1
                     theTitleFontFg = System.Drawing.Color.Black
                     theAxisPenFg = System.Drawing.Color.Black
@@ -197,7 +197,7 @@ Namespace SVSCAD
                     dblTitleX0 = dblX1
                     ' The Y title sits at the X1 edge, midway along Y. Example: Y0 = 0, Y1 =
                     ' 50 gives 25.
-                    dblTitleY0 = dblY0 + CSng((dblY1 - dblY0) / 2.0F)
+                    dblTitleY0 = dblY0 + (dblY1 - dblY0) / 2.0F
                     theTitleFontFg = System.Drawing.Color.Black
                     theAxisPenFg = System.Drawing.Color.Black
                     intMajorTickLen = 6
@@ -265,14 +265,14 @@ Namespace SVSCAD
                 Case CADDEF.SYMENIA_AXIS_TYPE.SYMENIA_AXIS_X
                     dblCrossAt = dblY0
                     newCrossAt = dblCrossAt
-                    dblTitleX0 = dblX0 + CSng((dblX1 - dblX0) / 2.0F)
+                    dblTitleX0 = dblX0 + (dblX1 - dblX0) / 2.0F
                     dblTitleY0 = dblY1
 
                 Case CADDEF.SYMENIA_AXIS_TYPE.SYMENIA_AXIS_Y
                     dblCrossAt = dblX0
                     newCrossAt = dblCrossAt
                     dblTitleX0 = dblX1
-                    dblTitleY0 = dblY0 + CSng((dblY1 - dblY0) / 2.0F)
+                    dblTitleY0 = dblY0 + (dblY1 - dblY0) / 2.0F
                 Case CADDEF.SYMENIA_AXIS_TYPE.SYMENIA_AXIS_Z
                     dblCrossAt = dblZ0
                     newCrossAt = dblCrossAt
@@ -725,7 +725,7 @@ Namespace SVSCAD
                     ' Recomputed from the effective bounds on every read, so a manual X0 or X1
                     ' moves the title; the stored field is overwritten each time. Example: X0
                     ' = 10, X1 = 30 gives 20.
-                    Me.dblTitleX0 = Me.X0 + CSng(((Me.X1 - Me.X0) / 2.0F))
+                    Me.dblTitleX0 = Me.X0 + ((Me.X1 - Me.X0) / 2.0F)
                     ReturnVal = Me.dblTitleX0
                 ElseIf (Me.axisType = CADDEF.SYMENIA_AXIS_TYPE.SYMENIA_AXIS_Z) Then
                     Me.dblTitleX0 = Me.X0
@@ -756,7 +756,7 @@ Namespace SVSCAD
                     If Me.axisType = CADDEF.SYMENIA_AXIS_TYPE.SYMENIA_AXIS_Y Then
                         ' Recomputed from the effective Y bounds on every read. Example: Y0 =
                         ' 10, Y1 = 50 gives 30.
-                        Me.dblTitleY0 = Me.Y0 + CSng(((Me.Y1 - Me.Y0) / 2.0F))
+                        Me.dblTitleY0 = Me.Y0 + ((Me.Y1 - Me.Y0) / 2.0F)
                         retVar = (Me.dblTitleY0)
                     Else
                         If (Me.axisType = CADDEF.SYMENIA_AXIS_TYPE.SYMENIA_AXIS_Z) Then

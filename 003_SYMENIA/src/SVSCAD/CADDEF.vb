@@ -542,7 +542,7 @@ Namespace SVSCAD
                 Case OBJECTSCALING.MODELUNITS
                     Select Case _scaling
                         Case OBJECTSCALING.PERCENTAGE
-                            Return (CType(_size / 100, Single) * wcModelWidth)
+                            Return ((_size / 100) * wcModelWidth)
                         Case OBJECTSCALING.SCREENUNITS
                             ' A zero pixel width skips the division. The size is multiplied by the
                             ' model width instead, so no divide by zero occurs.
@@ -559,13 +559,13 @@ Namespace SVSCAD
                         Case OBJECTSCALING.MODELUNITS
                             ' A zero model width skips the division, so no divide by zero occurs.
                             If wcModelWidth = 0 Then
-                                Return CType(_size * 100, Single)
+                                Return _size * 100
                             Else
                                 Return ((_size / wcModelWidth) * 100)
                             End If
                         Case OBJECTSCALING.SCREENUNITS
                             If pxModelWidth = 0 Then
-                                Return CType(_size * 100, Single)
+                                Return _size * 100
                             Else
                                 Return ((_size / pxModelWidth) * 100)
                             End If
@@ -576,13 +576,13 @@ Namespace SVSCAD
                             ' A zero model width skips the division and multiplies by the pixel
                             ' width instead.
                             If wcModelWidth = 0 Then
-                                Return CType(_size * pxModelWidth, Single)
+                                Return _size * pxModelWidth
                             Else
                                 Return CType((_size / wcModelWidth) * pxModelWidth, Single)
                             End If
                         Case OBJECTSCALING.PERCENTAGE
                             ' Dividing by the constant 100 needs no zero guard.
-                            Return CType((_size / 100) * pxModelWidth, Single)
+                            Return ((_size / 100) * pxModelWidth)
                     End Select
             End Select
             ' Reached when scale equals the current unit, or for an unlisted value: the size is

@@ -1185,11 +1185,11 @@ Friend Module Geometry
                 dload.LoadList.Add(CSng(forces.load(i)))
 
                 Dim sp As New SIMPLE_2D_POINT_D
-                sp.X = CDbl(forces.X1s.Item(i))
-                sp.Y = CDbl(forces.Y1s.Item(i))
+                sp.X = forces.X1s.Item(i)
+                sp.Y = forces.Y1s.Item(i)
                 Dim ep As New SIMPLE_2D_POINT_D
-                ep.X = CDbl(forces.X2s.Item(i))
-                ep.Y = CDbl(forces.Y2s.Item(i))
+                ep.X = forces.X2s.Item(i)
+                ep.Y = forces.Y2s.Item(i)
 
                 Dim bsp As New SIMPLE_2D_POINT_D
                 ' Each tail is set back against the load direction by the arrow length times its
