@@ -527,8 +527,7 @@ namespace Prinotec
          JValue exceptionValue = (JValue)json["exceptions"].Last;
          string exception = exceptionValue.Value<String>();
          // An empty stack means no error: that gives an empty string, not an empty report.
-         string results = string.IsNullOrEmpty(exception) ? "" : CleanMadExceptionLog_(exception);
-         return results;
+         return string.IsNullOrEmpty(exception) ? "" : CleanMadExceptionLog_(exception);
       }
 
       /// <summary>

@@ -239,8 +239,7 @@ namespace Prinotec
             // comes back as null, becomes an empty list.
             object returnedProxies = CreateProxiesFromReturnedObjects_(selection, allowOneItemList: true);
 
-            returnedProxies = returnedProxies == null ? new List<PlxProxyObject>(): returnedProxies is List<object> list_object? list_object.Cast<PlxProxyObject>().ToList(): returnedProxies;
-            return returnedProxies;
+            return returnedProxies == null ? new List<PlxProxyObject>(): returnedProxies is List<object> list_object? list_object.Cast<PlxProxyObject>().ToList(): returnedProxies;
         }
 
         internal object HandleListResponse(JToken listResponse)
