@@ -244,8 +244,7 @@ Namespace ObsaLor
 
         Public Function calculate2DAreaConstraint(ByVal minX As Double, ByVal maxX As Double, ByVal minY As Double, ByVal maxY As Double) As Double
             ' Example: a 100 x 50 extent gives 5000 / 500 = 10.
-            Dim area As Double = (maxX - minX) * (maxY - minY) / 500
-            Return area
+            Return (maxX - minX) * (maxY - minY) / 500
 
         End Function
 
@@ -254,8 +253,7 @@ Namespace ObsaLor
             ' This is the volume of a regular tetrahedron, edge³/(6√2), with the edge taken as a
             ' quarter of the smallest box extent. Example: a smallest extent of 8 gives edge 2 and
             ' 8/8.485 ≈ 0.943.
-            Dim meshVol As Double = Math.Pow(Math.Min(Math.Min(phyBB.DeltaX, phyBB.DeltaY), phyBB.DeltaZ) / 4, 3) / (6 * Math.Sqrt(2))
-            Return meshVol
+            Return Math.Pow(Math.Min(Math.Min(phyBB.DeltaX, phyBB.DeltaY), phyBB.DeltaZ) / 4, 3) / (6 * Math.Sqrt(2))
 
         End Function
 

@@ -56,10 +56,9 @@ Namespace RenleLor5
         ''' Gets the default GIS location for a soil
         ''' </summary>
         Public Shared Function getSoilGISLocation(sGuid As Guid) As String
-            Dim sqlQuery As String = "SELECT * " &
+            Return "SELECT * " &
                                      " FROM SV5_SampleLocations" &
                                      " WHERE Station_GUID = " & ConvertGUIDToSql(sGuid, False) & ";"
-            Return sqlQuery
         End Function
 
         Public Shared Function insertGISLocation(gisLocation As SVSFEModels.Materials.GISLocation) As String

@@ -97,22 +97,18 @@ Namespace RenleLor5
         End Function
 
         Public Shared Function DeleteOneProject(pGUID As System.Guid) As String
-            Dim strComd As String = "DELETE FROM SV5_Projects WHERE Project_GUID=" & Miscelllaneous.ConvertGUIDToSql(pGUID, False) & ";   "
-            Return strComd
+            Return "DELETE FROM SV5_Projects WHERE Project_GUID=" & Miscelllaneous.ConvertGUIDToSql(pGUID, False) & ";   "
         End Function
 
         Public Shared Function getProjectName(prjID As String) As String
-            Dim strComd As String = "SELECT Project_Name FROM SV5_Projects WHERE Project_ID = '" & SqlText(prjID) & "';"
-            Return strComd
+            Return "SELECT Project_Name FROM SV5_Projects WHERE Project_ID = '" & SqlText(prjID) & "';"
         End Function
         Public Shared Function getOneProject(soilGUID As System.Guid) As String
-            Dim strComd As String = "SELECT p.[Project_GUID],p.[Project_ID],p.[Project_Name],p.[Start_Date] " & _
+            Return "SELECT p.[Project_GUID],p.[Project_ID],p.[Project_Name],p.[Start_Date] " & _
                 "FROM SV5_Projects p, SV5_SoilSampleInfo s WHERE s.[Project_GUID] = p.[Project_GUID] AND s.[Soil_GUID] = " & Miscelllaneous.ConvertGUIDToSql(soilGUID, False) & ";"
-            Return strComd
         End Function
         Public Shared Function getProjectIDList() As String
-            Dim strComd As String = "SELECT Project_ID FROM SV5_Projects order by Project_ID;"
-            Return strComd
+            Return "SELECT Project_ID FROM SV5_Projects order by Project_ID;"
         End Function
         Public Shared Function getProjectNameList() As String
             Return "SELECT Project_Name, Project_Authorized FROM SV5_Projects order by Project_Name;"
@@ -308,7 +304,7 @@ Namespace RenleLor5
         End Function
 
         Public Shared Function getPrjList() As String
-            Dim sql As String = "SELECT * FROM (SELECT SV5_Projects.*,count(SV5_Projects.Project_GUID)" &
+            Return "SELECT * FROM (SELECT SV5_Projects.*,count(SV5_Projects.Project_GUID)" &
                                 " AS 'COUNT' FROM   SV5_Projects         LEFT JOIN SV5_SoilSampleInfo    " &
                                 "        ON SV5_Projects.Project_GUID = SV5_SoilSampleInfo.Project_GUID " &
                                 "WHERE SV5_SoilSampleInfo.Soil_GUID IS NOT NULL " &
@@ -317,51 +313,41 @@ Namespace RenleLor5
                                 "LEFT JOIN SV5_SoilSampleInfo            ON SV5_Projects.Project_GUID" &
                                 " = SV5_SoilSampleInfo.Project_GUID WHERE SV5_SoilSampleInfo.Soil_GUID" &
                                 " IS NULL ) ORDER BY Project_ID"
-            Return sql
         End Function
 
         Public Shared Function getPrjSoilCountList() As String
-            Dim sql As String = "select distinct Project_GUID, count(SoilID) as Count from SV5_SoilSampleInfo Group by Project_GUID ;"
-            Return sql
+            Return "select distinct Project_GUID, count(SoilID) as Count from SV5_SoilSampleInfo Group by Project_GUID ;"
         End Function
 
         Public Shared Function getPrjSoilList(pGUID As Guid) As String
-            Dim sql As String = "select Project_GUID,Soil_GUID,SoilID,SoilName,SampleDate,GISLocation from SV5_SoilSampleInfo where Project_GUID =  " & Miscelllaneous.ConvertGUIDToSql(pGUID, False) & " order by Lower(SoilID);"
-            Return sql
+            Return "select Project_GUID,Soil_GUID,SoilID,SoilName,SampleDate,GISLocation from SV5_SoilSampleInfo where Project_GUID =  " & Miscelllaneous.ConvertGUIDToSql(pGUID, False) & " order by Lower(SoilID);"
 
         End Function
 
         Public Shared Function getProjectSoilList(pGUID As Guid) As String
-            Dim sql As String = "SELECT Project_GUID,Soil_GUID,SoilID,SoilName,SampleDate,TextureStandard,Soil_Unit FROM SV5_SoilSampleInfo WHERE Project_GUID=" & Miscelllaneous.ConvertGUIDToSql(pGUID, False) & " ORDER BY SampleDate DESC;"
-            Return sql
+            Return "SELECT Project_GUID,Soil_GUID,SoilID,SoilName,SampleDate,TextureStandard,Soil_Unit FROM SV5_SoilSampleInfo WHERE Project_GUID=" & Miscelllaneous.ConvertGUIDToSql(pGUID, False) & " ORDER BY SampleDate DESC;"
         End Function
 
         Public Shared Function getSoilSampleName(sID As String) As String
-            Dim sql As String = "SELECT SoilName FROM SV5_SoilSampleInfo WHERE SoilID = '" & SqlText(sID) & "';"
-            Return sql
+            Return "SELECT SoilName FROM SV5_SoilSampleInfo WHERE SoilID = '" & SqlText(sID) & "';"
         End Function
         Public Shared Function getSoilSampleName(sGuid As Guid) As String
 
-            Dim sql As String = "SELECT SoilName FROM SV5_SoilSampleInfo WHERE Soil_GUID = " & Miscelllaneous.ConvertGUIDToSql(sGuid, False) & ";"
-            Return sql
+            Return "SELECT SoilName FROM SV5_SoilSampleInfo WHERE Soil_GUID = " & Miscelllaneous.ConvertGUIDToSql(sGuid, False) & ";"
         End Function
 
         Public Shared Function getSoilModules(sGUID As Guid, isCloud As Boolean) As String
-            Dim sql As String = "SELECT DISTINCT Modules FROM SV5_SoilSampleInfo WHERE Soil_GUID = " & Miscelllaneous.ConvertGUIDToSql(sGUID, isCloud) & ";"
-            Return sql
+            Return "SELECT DISTINCT Modules FROM SV5_SoilSampleInfo WHERE Soil_GUID = " & Miscelllaneous.ConvertGUIDToSql(sGUID, isCloud) & ";"
         End Function
         Public Shared Function SoilSampleInfo(sGUID As Guid) As String
-            Dim sql As String = "SELECT * FROM SV5_SoilSampleInfo WHERE Soil_GUID = " & Miscelllaneous.ConvertGUIDToSql(sGUID, False) & ";"
-            Return sql
+            Return "SELECT * FROM SV5_SoilSampleInfo WHERE Soil_GUID = " & Miscelllaneous.ConvertGUIDToSql(sGUID, False) & ";"
         End Function
         Public Shared Function SoilSampleByName(sName As String) As String
-            Dim sql As String = "SELECT * FROM SV5_View_SoilInfo WHERE SoilID Like '%" & SqlText(sName) & "%';"
-            Return sql
+            Return "SELECT * FROM SV5_View_SoilInfo WHERE SoilID Like '%" & SqlText(sName) & "%';"
         End Function
         Public Shared Function SoilSampleByPrj(prjName As String) As String
 
-            Dim sql As String = "SELECT * FROM SV5_View_SoilInfo WHERE  Project_ID Like '%" & SqlText(prjName) & "%';"
-            Return sql
+            Return "SELECT * FROM SV5_View_SoilInfo WHERE  Project_ID Like '%" & SqlText(prjName) & "%';"
         End Function
         Public Shared Function SoilByTexture(textureName As String, soilStd As String) As String
             Dim sql As String
@@ -377,7 +363,7 @@ Namespace RenleLor5
         Public Shared Function insertNewProject(aProject As SV5OneProject, isSVCloud As Boolean) As String
 
 
-            Dim strCommand As String = "REPLACE INTO SV5_Projects (Project_GUID,Project_ID,Project_Name,Start_Date,Description,CompanyName,Address,City,Province,Country,Project_Folder,Project_Level) VALUES ( " _
+            Return "REPLACE INTO SV5_Projects (Project_GUID,Project_ID,Project_Name,Start_Date,Description,CompanyName,Address,City,Province,Country,Project_Folder,Project_Level) VALUES ( " _
                    + Miscelllaneous.ConvertGUIDToSql(aProject.Project_GUID, isSVCloud) + "," _
                    + "'" + Miscelllaneous.ConvertEscapeSequences(isSVCloud, aProject.Project_ID) + "','" _
                    + Miscelllaneous.ConvertEscapeSequences(isSVCloud, aProject.Project_Name) + "','" _
@@ -390,7 +376,6 @@ Namespace RenleLor5
                    + Miscelllaneous.ConvertEscapeSequences(isSVCloud, aProject.Country) + "','" _
                    + Miscelllaneous.ConvertEscapeSequences(isSVCloud, aProject.Project_Folder) + "','" _
                    + Miscelllaneous.ConvertEscapeSequences(isSVCloud, aProject.Project_Level) + "');"
-            Return strCommand
 
         End Function
 

@@ -272,8 +272,7 @@ Namespace SVSCAD
         ''' CADAxisSettings.
         ''' </summary>
         Public Function Clone() As Object Implements ICloneable.Clone
-            Dim cloned = DirectCast(Miscelllaneous.CloneObject(Me), CADAxisSettings)
-            Return cloned
+            Return DirectCast(Miscelllaneous.CloneObject(Me), CADAxisSettings)
         End Function
 
         Public Property CrossAtChanged() As Boolean

@@ -379,20 +379,17 @@ Namespace SensorNet
 
         Public Async Function GetSensors() As Task(Of Sensor())
             Await SendRequest(New GetSensorsRequest())
-            Dim response = Await GetOneResponse(Of Sensor())()
-            Return response
+            Return Await GetOneResponse(Of Sensor())()
         End Function
 
         Public Async Function GetNodes() As Task(Of ThreadNode())
             Await SendRequest(New GetNodesRequest())
-            Dim response = Await GetOneResponse(Of ThreadNode())()
-            Return response
+            Return Await GetOneResponse(Of ThreadNode())()
         End Function
 
         Public Async Function GetMetrics(ByVal sensors As IEnumerable(Of String)) As Task(Of ExpandoObject)
             Await SendRequest(New GetMetricsRequest(sensors.ToArray()))
-            Dim response = Await GetOneResponse(Of ExpandoObject)()
-            Return response
+            Return Await GetOneResponse(Of ExpandoObject)()
         End Function
 
         Public Async Function GetData(ByVal sensorId As String, ByVal metric As String, ByVal unit As String, ByVal startDate As Date?, ByVal endDate As Date?) As Task(Of IEnumerable(Of SensorDataResult))

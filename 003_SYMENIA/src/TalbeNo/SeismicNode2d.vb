@@ -194,21 +194,18 @@ Namespace TalbeNo
     ''' IsOnANonReflectingBC resets to False.
     ''' </summary>
     Public Shared Operator +(ByVal p1 As SeismicNode2d, ByVal p2 As SeismicNode2d) As SeismicNode2d
-        Dim n3 As SeismicNode2d = New SeismicNode2d(p1.X + p2.X, p1.Y + p2.Y)
-        Return n3
+        Return New SeismicNode2d(p1.X + p2.X, p1.Y + p2.Y)
     End Operator
 
     Public Shared Operator -(ByVal p1 As SeismicNode2d, ByVal p2 As SeismicNode2d) As SeismicNode2d
-        Dim n3 As SeismicNode2d = New SeismicNode2d(p1.X - p2.X, p1.Y - p2.Y)
-        Return n3
+        Return New SeismicNode2d(p1.X - p2.X, p1.Y - p2.Y)
     End Operator
 
     ''' <summary>
     ''' Only the scalar-first form is defined: 2.0 * p compiles, but p * 2.0 does not.
     ''' </summary>
     Public Shared Operator *(ByVal a As Double, ByVal p As SeismicNode2d) As SeismicNode2d
-        Dim n3 As SeismicNode2d = New SeismicNode2d(p.X * a, p.Y * a)
-        Return n3
+        Return New SeismicNode2d(p.X * a, p.Y * a)
     End Operator
 
     ''' <summary>
@@ -216,8 +213,7 @@ Namespace TalbeNo
     ''' exception.
     ''' </summary>
     Public Shared Operator /(ByVal p As SeismicNode2d, ByVal a As Double) As SeismicNode2d
-        Dim n3 As SeismicNode2d = New SeismicNode2d(p.X / a, p.Y / a)
-        Return n3
+        Return New SeismicNode2d(p.X / a, p.Y / a)
     End Operator
 
 #Region "Output Methods"
@@ -226,8 +222,7 @@ Namespace TalbeNo
     ''' The column order must match StringValue. IXI and IYI label the IX0 and IY0 values.
     ''' </summary>
     Public Function StringTitle() As String
-        Dim s As String = "  NodeID,      X,      Y,     IX,     IY,      DX,      DY,     IXI,     IYI,     IHN"
-        Return s
+        Return "  NodeID,      X,      Y,     IX,     IY,      DX,      DY,     IXI,     IYI,     IHN"
     End Function
 
     Public Function StringValue() As String

@@ -273,13 +273,11 @@ Namespace TalbeNo
     ''' flag take the defaults of the three-argument constructor.
     ''' </summary>
     Public Shared Operator +(ByVal p1 As SeismicNode3d, ByVal p2 As SeismicNode3d) As SeismicNode3d
-        Dim n3 As SeismicNode3d = New SeismicNode3d(p1.X + p2.X, p1.Y + p2.Y, p1.Z + p2.Z)
-        Return n3
+        Return New SeismicNode3d(p1.X + p2.X, p1.Y + p2.Y, p1.Z + p2.Z)
     End Operator
 
     Public Shared Operator -(ByVal p1 As SeismicNode3d, ByVal p2 As SeismicNode3d) As SeismicNode3d
-        Dim n3 As SeismicNode3d = New SeismicNode3d(p1.X - p2.X, p1.Y - p2.Y, p1.Z - p2.Z)
-        Return n3
+        Return New SeismicNode3d(p1.X - p2.X, p1.Y - p2.Y, p1.Z - p2.Z)
     End Operator
 
     ''' <summary>
@@ -287,13 +285,11 @@ Namespace TalbeNo
     ''' than an exception.
     ''' </summary>
     Public Shared Operator *(ByVal a As Double, ByVal p As SeismicNode3d) As SeismicNode3d
-        Dim n3 As SeismicNode3d = New SeismicNode3d(p.X * a, p.Y * a, p.Z * a)
-        Return n3
+        Return New SeismicNode3d(p.X * a, p.Y * a, p.Z * a)
     End Operator
 
     Public Shared Operator /(ByVal p As SeismicNode3d, ByVal a As Double) As SeismicNode3d
-        Dim n3 As SeismicNode3d = New SeismicNode3d(p.X / a, p.Y / a, p.Z / a)
-        Return n3
+        Return New SeismicNode3d(p.X / a, p.Y / a, p.Z / a)
     End Operator
 
 #Region "Output Methods"
@@ -303,8 +299,7 @@ Namespace TalbeNo
     ''' and Iz0; REG is RegIndex and SURF is SurfaceIndex.
     ''' </summary>
     Public Function StringTitle() As String
-        Dim s As String = "  NodeID,      X,      Y,      Z,     IX,     IY,     IZ,      DX,      DY,      DZ,     IXI,     IYI,     IZI,     IHN,     REG,     SURF"
-        Return s
+        Return "  NodeID,      X,      Y,      Z,     IX,     IY,     IZ,      DX,      DY,      DZ,     IXI,     IYI,     IZI,     IHN,     REG,     SURF"
     End Function
 
     Public Function StringValue() As String
