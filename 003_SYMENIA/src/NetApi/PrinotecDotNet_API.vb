@@ -129,7 +129,7 @@ Public Class PrinotecDotNet_API
 
     Private C_MCC_LAMBDA As String = MATX_MCC_LAMBDA
     Private C_MCC_KAPPA As String = MATX_MCC_KAPPA
-    Private C_MCC_MC_SL As String = "M"
+    Private C_MCC_MC_SL As String = MATX_MCC_MC_SL
 
     Private C_UD_DLL_FILE As String = MATX_UD_DLL_FILE
     Private C_UD_MODEL_IN_DLL As String = MATX_UD_MODEL_IN_DLL
@@ -570,7 +570,7 @@ Public Class PrinotecDotNet_API
 
             C_MCC_LAMBDA = MATX_MCC_LAMBDA
             C_MCC_KAPPA = MATX_MCC_KAPPA
-            C_MCC_MC_SL = "M"
+            C_MCC_MC_SL = MATX_MCC_MC_SL
 
             C_UD_DLL_FILE = MATX_UD_DLL_FILE
             C_UD_MODEL_IN_DLL = MATX_UD_MODEL_IN_DLL
@@ -1230,7 +1230,7 @@ Public Class PrinotecDotNet_API
                         material.SoilSettings_General.UnitWeight = curMaterial.gammaUnsat.value
                         material.SoilSettings_General.FrictionAngle = curMaterial.phi.value
                         material.SoilSettings_General.Cohesion = curMaterial.cref.value
-                        If curMaterial.SoilModel.Value = 2 Then
+                        If curMaterial.SoilModel.Value = SOILMODEL_MOHR_COULOMB Then
                             material.MaterialStrengthIndex = Constant.MATERIAL_STRENGTH_INDEX.Mohr_Coulomb
                             MaterialStrength.InitializeMaterial(material, datasource.GlobalModelSettings.UnitType)
                             material.aSlopeSoil.MaterialStrength.MorhCoulomb.c = material.SoilSettings_General.Cohesion
