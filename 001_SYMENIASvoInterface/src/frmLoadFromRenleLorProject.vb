@@ -69,10 +69,10 @@ Public Class frmLoadFromRenleLorProject
                 ' A project is listed when hiding is off, or when it has at least one model in
                 ' ModelDic that is not a distribution model. GUIDs missing from ModelDic do not
                 ' count.
-                For Each key In _objProjectAndModel.ProjectDic
+                For Each projectEntry In _objProjectAndModel.ProjectDic
                     Dim blnAdd As Boolean = False
                     Dim intWidth As Integer
-                    For Each guid In key.Value
+                    For Each guid In projectEntry.Value
                         If (_objProjectAndModel.ModelDic.ContainsKey(guid)) AndAlso Not (_objProjectAndModel.ModelDic(guid).DistributionModel) Then
                             blnAdd = True
                             Exit For
@@ -81,11 +81,11 @@ Public Class frmLoadFromRenleLorProject
                     If Not (Me.chkHidePublicModels.Checked) OrElse blnAdd = True Then
                         ' The drop-down only widens, never shrinks. For example, text 180 px wide
                         ' plus a 17 px scroll bar gives 197.
-                        intWidth = CInt(objGraphics.MeasureString(key.Key, Me.cboProject.Font).Width) + SystemInformation.VerticalScrollBarWidth
+                        intWidth = CInt(objGraphics.MeasureString(projectEntry.Key, Me.cboProject.Font).Width) + SystemInformation.VerticalScrollBarWidth
                         If intWidth > Me.cboProject.DropDownWidth Then
                             Me.cboProject.DropDownWidth = intWidth
                         End If
-                        Me.cboProject.Items.Add(key.Key)
+                        Me.cboProject.Items.Add(projectEntry.Key)
                     End If
                 Next
             End Using
