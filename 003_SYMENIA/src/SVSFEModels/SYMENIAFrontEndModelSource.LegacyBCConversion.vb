@@ -2,40 +2,40 @@ Namespace SVSFEModels
     Partial Public Class SYMENIAFrontEndModelSource
         Inherits SYMENIADataSource
 
-        ' Delegate shapes of the conversion closures held by ra (dn passes the parent key ByRef).
-        Friend Delegate Function dh(Of T1, T2, T3, T4, TResult)(a1 As T1, a2 As T2, a3 As T3, a4 As T4) As TResult
-        Friend Delegate Function dj(Of T1, T2, TResult)(a1 As T1, a2 As T2) As TResult
-        Friend Delegate Function dn(Of T1, T2, T3, T4, T5, T6, T7, TResult)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5, ByRef a6 As T6, a7 As T7) As TResult
-        Friend Delegate Sub dm(Of T1, T2, T3, T4, T5)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5)
-        Friend Delegate Sub ea(Of T1, T2, T3, T4, T5, T6, T7, T8)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5, a6 As T6, a7 As T7, a8 As T8)
-        Friend Delegate Sub ec(Of T1, T2, T3, T4, T5, T6)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5, a6 As T6)
-        Friend Delegate Sub ee(Of T1, T2, T3, T4, T5)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5)
-        Friend Delegate Sub dw(Of T1, T2, T3, T4, T5)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5)
-        Friend Delegate Sub ed(Of T1, T2, T3, T4, T5, T6)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5, a6 As T6)
-        Friend Delegate Sub eb(Of T1, T2, T3, T4, T5, T6)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5, a6 As T6)
-        Friend Delegate Sub ef(Of T1, T2, T3, T4, T5)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5)
+        ' Delegate shapes of the conversion closures held by LegacyBCConversionClosure (ResolveContinueFunction passes the parent key ByRef).
+        Friend Delegate Function SegmentLabelFunction(Of T1, T2, T3, T4, TResult)(a1 As T1, a2 As T2, a3 As T3, a4 As T4) As TResult
+        Friend Delegate Function BoundaryLabelFunction(Of T1, T2, TResult)(a1 As T1, a2 As T2) As TResult
+        Friend Delegate Function ResolveContinueFunction(Of T1, T2, T3, T4, T5, T6, T7, TResult)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5, ByRef a6 As T6, a7 As T7) As TResult
+        Friend Delegate Sub CopyAxisSettingSub(Of T1, T2, T3, T4, T5)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5)
+        Friend Delegate Sub AddPointBCSub(Of T1, T2, T3, T4, T5, T6, T7, T8)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5, a6 As T6, a7 As T7, a8 As T8)
+        Friend Delegate Sub AddFluxSurfaceBCSub(Of T1, T2, T3, T4, T5, T6)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5, a6 As T6)
+        Friend Delegate Sub AddSurfaceBCSub(Of T1, T2, T3, T4, T5)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5)
+        Friend Delegate Sub ConvertFluxPointBCSub(Of T1, T2, T3, T4, T5)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5)
+        Friend Delegate Sub ConvertFluxSurfaceBCSub(Of T1, T2, T3, T4, T5, T6)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5, a6 As T6)
+        Friend Delegate Sub ConvertPointBCSub(Of T1, T2, T3, T4, T5, T6)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5, a6 As T6)
+        Friend Delegate Sub ConvertSurfaceBCSub(Of T1, T2, T3, T4, T5)(a1 As T1, a2 As T2, a3 As T3, a4 As T4, a5 As T5)
 
-        Partial Friend NotInheritable Class ra
-            Public cab As dm(Of GeneralDEF.BC_SOLID, GeneralDEF.BC_SOLID, Boolean, Integer, Boolean)
-            Public cac As dm(Of GeneralDEF.BC_SEISMIC, GeneralDEF.BC_SEISMIC, Boolean, Integer, Boolean)
-            Public cad As dh(Of Integer, Integer, Boolean, Boolean, String)
-            Public cag As dn(Of SYMENIA.Model.SolidBoundaryConditionSetList, Integer, Boolean, Boolean, Integer, Integer, GeneralDEF.BC_SOLID, Boolean)
-            Public cah As ea(Of GeneralDEF.BC_SOLID, Integer, Boolean, Boolean, Integer, Integer, Integer, List(Of GeneralDEF.BC_SOLID))
-            Public cai As dn(Of SYMENIA.Model.SeismicBoundaryConditionSetList, Integer, Boolean, Boolean, Integer, Integer, GeneralDEF.BC_SEISMIC, Boolean)
-            Public caj As ea(Of GeneralDEF.BC_SEISMIC, Integer, Boolean, Boolean, Integer, Integer, Integer, List(Of GeneralDEF.BC_SEISMIC))
-            Public cak As dj(Of Integer, Integer, String)
-            Public cal As ec(Of GeneralDEF.BC_FLUX_HEAT_CHEM, Integer, Integer, Integer, GlobalSettings.SYMENIA_SOFTWARE, List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))
-            Public cam As ee(Of GeneralDEF.BC_SOLID, Integer, Integer, Integer, List(Of GeneralDEF.BC_SOLID))
-            Public can As ee(Of GeneralDEF.BC_SEISMIC, Integer, Integer, Integer, List(Of GeneralDEF.BC_SEISMIC))
-            Public cao As dw(Of SYMENIA.Model.BoundaryConditionSetList, SYMENIA.Model.BoundaryConditionSet, Integer, GlobalSettings.SYMENIA_SOFTWARE, List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))
-            Public cap As ed(Of SYMENIA.Model.BoundaryConditionSet, Integer, Integer, Integer, GlobalSettings.SYMENIA_SOFTWARE, List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))
-            Public caq As eb(Of SYMENIA.Model.SolidBoundaryConditionSetList, SYMENIA.Model.SolidBoundaryConditionSet, Boolean, Boolean, Integer, List(Of GeneralDEF.BC_SOLID))
-            Public car As ef(Of SYMENIA.Model.SolidBoundaryConditionSet, Integer, Integer, Integer, List(Of GeneralDEF.BC_SOLID))
+        Partial Friend NotInheritable Class LegacyBCConversionClosure
+            Public solidAxisCopier As CopyAxisSettingSub(Of GeneralDEF.BC_SOLID, GeneralDEF.BC_SOLID, Boolean, Integer, Boolean)
+            Public seismicAxisCopier As CopyAxisSettingSub(Of GeneralDEF.BC_SEISMIC, GeneralDEF.BC_SEISMIC, Boolean, Integer, Boolean)
+            Public segmentLabeler As SegmentLabelFunction(Of Integer, Integer, Boolean, Boolean, String)
+            Public solidContinueResolver As ResolveContinueFunction(Of SYMENIA.Model.SolidBoundaryConditionSetList, Integer, Boolean, Boolean, Integer, Integer, GeneralDEF.BC_SOLID, Boolean)
+            Public solidPointAdder As AddPointBCSub(Of GeneralDEF.BC_SOLID, Integer, Boolean, Boolean, Integer, Integer, Integer, List(Of GeneralDEF.BC_SOLID))
+            Public seismicContinueResolver As ResolveContinueFunction(Of SYMENIA.Model.SeismicBoundaryConditionSetList, Integer, Boolean, Boolean, Integer, Integer, GeneralDEF.BC_SEISMIC, Boolean)
+            Public seismicPointAdder As AddPointBCSub(Of GeneralDEF.BC_SEISMIC, Integer, Boolean, Boolean, Integer, Integer, Integer, List(Of GeneralDEF.BC_SEISMIC))
+            Public boundaryLabeler As BoundaryLabelFunction(Of Integer, Integer, String)
+            Public fluxSurfaceAdder As AddFluxSurfaceBCSub(Of GeneralDEF.BC_FLUX_HEAT_CHEM, Integer, Integer, Integer, GlobalSettings.SYMENIA_SOFTWARE, List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))
+            Public solidSurfaceAdder As AddSurfaceBCSub(Of GeneralDEF.BC_SOLID, Integer, Integer, Integer, List(Of GeneralDEF.BC_SOLID))
+            Public seismicSurfaceAdder As AddSurfaceBCSub(Of GeneralDEF.BC_SEISMIC, Integer, Integer, Integer, List(Of GeneralDEF.BC_SEISMIC))
+            Public fluxPointConverter As ConvertFluxPointBCSub(Of SYMENIA.Model.BoundaryConditionSetList, SYMENIA.Model.BoundaryConditionSet, Integer, GlobalSettings.SYMENIA_SOFTWARE, List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))
+            Public fluxSurfaceConverter As ConvertFluxSurfaceBCSub(Of SYMENIA.Model.BoundaryConditionSet, Integer, Integer, Integer, GlobalSettings.SYMENIA_SOFTWARE, List(Of GeneralDEF.BC_FLUX_HEAT_CHEM))
+            Public solidPointConverter As ConvertPointBCSub(Of SYMENIA.Model.SolidBoundaryConditionSetList, SYMENIA.Model.SolidBoundaryConditionSet, Boolean, Boolean, Integer, List(Of GeneralDEF.BC_SOLID))
+            Public solidSurfaceConverter As ConvertSurfaceBCSub(Of SYMENIA.Model.SolidBoundaryConditionSet, Integer, Integer, Integer, List(Of GeneralDEF.BC_SOLID))
             ''' <summary>
             ''' Every system-type check, region and surface list, and new index ID in this class
             ''' comes from this instance, so it must be set before any method runs.
             ''' </summary>
-            Public cau As SYMENIAFrontEndModelSource
+            Public owner As SYMENIAFrontEndModelSource
 
             Friend Sub AddSolidPointBC(bc As GeneralDEF.BC_SOLID, originalPointBCKey As Integer, isSegment As Boolean, isLine As Boolean, segmentParentKey As Integer, segmentKey As Integer, surfaceIndex As Integer, modernBCs As List(Of GeneralDEF.BC_SOLID))
                 Dim matcher As New SYMENIAFrontEndModelSource.SolidSegmentClosure(Nothing)
@@ -52,7 +52,7 @@ Namespace SVSFEModels
                     ' the segment key. When they are equal, the match already covers this key and
                     ' nothing is added.
                     If segmentParentKey <> segmentKey Then
-                        If cau.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                        If owner.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                             If isSegment Then
                                 matches.ElementAtOrDefault(0).AddReferenceSegment2D(segmentKey)
                             Else
@@ -70,12 +70,12 @@ Namespace SVSFEModels
                     ' New entries take the next index ID as key, then the three direction settings
                     ' (0, 1, 2) are applied before references are added and the entry is stored.
                     Dim newBC As GeneralDEF.BC_SOLID = CType(bc.Clone(), GeneralDEF.BC_SOLID)
-                    newBC.Key = cau.GetUniqueIndexID()
-                    newBC.Title = newBC.DisplayName(cau.SystemType, isSegment, isLine) & " / " & cad.Invoke(originalPointBCKey, surfaceIndex, isSegment, isLine)
-                    cab.Invoke(bc, newBC, isSegment, 0, isLine)
-                    cab.Invoke(bc, newBC, isSegment, 1, isLine)
-                    cab.Invoke(bc, newBC, isSegment, 2, isLine)
-                    If cau.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                    newBC.Key = owner.GetUniqueIndexID()
+                    newBC.Title = newBC.DisplayName(owner.SystemType, isSegment, isLine) & " / " & segmentLabeler.Invoke(originalPointBCKey, surfaceIndex, isSegment, isLine)
+                    solidAxisCopier.Invoke(bc, newBC, isSegment, 0, isLine)
+                    solidAxisCopier.Invoke(bc, newBC, isSegment, 1, isLine)
+                    solidAxisCopier.Invoke(bc, newBC, isSegment, 2, isLine)
+                    If owner.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                         ' A 2D segment also gets the parent segment when it differs, so one entry
                         ' covers both. A 2D point only gets its own key.
                         If isSegment Then
@@ -105,24 +105,24 @@ Namespace SVSFEModels
                 ' surface index selects the per-surface entry directly, so the list needs an entry
                 ' for every surface index used.
                 Dim solidBC As GeneralDEF.BC_SOLID = pointBC.SolidBoundaryConditions(If(surfaceIndex = -1, 0, surfaceIndex))
-                ' If any of the three directions is Continue, the entry is converted only when cag
+                ' If any of the three directions is Continue, the entry is converted only when solidContinueResolver
                 ' returns True and the settings are not all defaults. Otherwise the default check
                 ' and the usage check below decide.
                 If solidBC(isSegment, 0, isLine) = SVSBCSettings.USER_BC_TYPE.Continue OrElse solidBC(isSegment, 1, isLine) = SVSBCSettings.USER_BC_TYPE.Continue OrElse solidBC(isSegment, 2, isLine) = SVSBCSettings.USER_BC_TYPE.Continue Then
-                    ' Starts at -1 and is passed to cag and then on to cah as the segment parent
+                    ' Starts at -1 and is passed to solidContinueResolver and then on to solidPointAdder as the segment parent
                     ' key.
                     Dim parentKey As Integer = -1
-                    If cag.Invoke(legacyPointBCs, pointBC.Key, isSegment, isLine, surfaceIndex, parentKey, solidBC) AndAlso Not solidBC.AreAllDefaults(cau.SystemType, isSegment, isLine) Then
-                        cah.Invoke(solidBC, pointBC.Key, isSegment, isLine, parentKey, pointBC.Key, surfaceIndex, modernBCs)
+                    If solidContinueResolver.Invoke(legacyPointBCs, pointBC.Key, isSegment, isLine, surfaceIndex, parentKey, solidBC) AndAlso Not solidBC.AreAllDefaults(owner.SystemType, isSegment, isLine) Then
+                        solidPointAdder.Invoke(solidBC, pointBC.Key, isSegment, isLine, parentKey, pointBC.Key, surfaceIndex, modernBCs)
                     End If
-                ElseIf Not solidBC.AreAllDefaults(cau.SystemType, isSegment, isLine) Then
+                ElseIf Not solidBC.AreAllDefaults(owner.SystemType, isSegment, isLine) Then
                     Dim isUsed As Boolean = False
                     ' In these system types a point condition is kept only if its key matches a
                     ' vertex of some region's first polygon. Regions with no polygon are skipped.
                     ' In all other system types the point counts as used.
-                    If cau.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H OrElse cau.SystemType = 0 Then
-                        For regionIndex As Integer = 0 To cau.RegionInfoList.Count - 1
-                            Dim regionInfo As OneRegion = CType(cau.RegionInfoList(regionIndex), OneRegion)
+                    If owner.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H OrElse owner.SystemType = 0 Then
+                        For regionIndex As Integer = 0 To owner.RegionInfoList.Count - 1
+                            Dim regionInfo As OneRegion = CType(owner.RegionInfoList(regionIndex), OneRegion)
                             If regionInfo.PolygonList.Count > 0 Then
                                 Dim polygon As OneRegionPolygon = CType(regionInfo.PolygonList(0), OneRegionPolygon)
                                 ' Only the first half of the vertex array is checked. For example,
@@ -143,7 +143,7 @@ Namespace SVSFEModels
                         isUsed = True
                     End If
                     If isUsed Then
-                        cah.Invoke(solidBC, pointBC.Key, isSegment, isLine, pointBC.Key, pointBC.Key, surfaceIndex, modernBCs)
+                        solidPointAdder.Invoke(solidBC, pointBC.Key, isSegment, isLine, pointBC.Key, pointBC.Key, surfaceIndex, modernBCs)
                     End If
                 End If
             End Sub
@@ -158,7 +158,7 @@ Namespace SVSFEModels
                 Dim matches As IEnumerable(Of GeneralDEF.BC_SEISMIC) = modernBCs.Where(AddressOf matcher.IsMatchingSegment)
                 If matches.Count() > 0 Then
                     If segmentParentKey <> segmentKey Then
-                        If cau.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                        If owner.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                             If isSegment Then
                                 matches.ElementAtOrDefault(0).AddReferenceSegment2D(segmentKey)
                             Else
@@ -174,12 +174,12 @@ Namespace SVSFEModels
                     End If
                 Else
                     Dim newBC As GeneralDEF.BC_SEISMIC = CType(bc.Clone(), GeneralDEF.BC_SEISMIC)
-                    newBC.Key = cau.GetUniqueIndexID()
-                    newBC.Title = newBC.DisplayName(cau.SystemType, isSegment, isLine) & " / " & cad.Invoke(originalPointBCKey, surfaceIndex, isSegment, isLine)
-                    cac.Invoke(bc, newBC, isSegment, 0, isLine)
-                    cac.Invoke(bc, newBC, isSegment, 1, isLine)
-                    cac.Invoke(bc, newBC, isSegment, 2, isLine)
-                    If cau.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                    newBC.Key = owner.GetUniqueIndexID()
+                    newBC.Title = newBC.DisplayName(owner.SystemType, isSegment, isLine) & " / " & segmentLabeler.Invoke(originalPointBCKey, surfaceIndex, isSegment, isLine)
+                    seismicAxisCopier.Invoke(bc, newBC, isSegment, 0, isLine)
+                    seismicAxisCopier.Invoke(bc, newBC, isSegment, 1, isLine)
+                    seismicAxisCopier.Invoke(bc, newBC, isSegment, 2, isLine)
+                    If owner.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                         If isSegment Then
                             newBC.AddReferenceSegment2D(segmentKey)
                             If segmentParentKey <> segmentKey Then
@@ -207,16 +207,16 @@ Namespace SVSFEModels
                 If seismicBC(isSegment, 0, isLine) = SVSBCSettings.USER_BC_TYPE.Continue OrElse seismicBC(isSegment, 1, isLine) = SVSBCSettings.USER_BC_TYPE.Continue OrElse seismicBC(isSegment, 2, isLine) = SVSBCSettings.USER_BC_TYPE.Continue Then
                     Dim parentKey As Integer = -1
                     ' The seismic default check takes no line flag, unlike the solid one.
-                    If cai.Invoke(legacyPointBCs, pointBC.Key, isSegment, isLine, surfaceIndex, parentKey, seismicBC) AndAlso Not seismicBC.AreAllDefaults(cau.SystemType, isSegment) Then
-                        caj.Invoke(seismicBC, pointBC.Key, isSegment, isLine, parentKey, pointBC.Key, surfaceIndex, modernBCs)
+                    If seismicContinueResolver.Invoke(legacyPointBCs, pointBC.Key, isSegment, isLine, surfaceIndex, parentKey, seismicBC) AndAlso Not seismicBC.AreAllDefaults(owner.SystemType, isSegment) Then
+                        seismicPointAdder.Invoke(seismicBC, pointBC.Key, isSegment, isLine, parentKey, pointBC.Key, surfaceIndex, modernBCs)
                     End If
-                ElseIf Not seismicBC.AreAllDefaults(cau.SystemType, isSegment) Then
+                ElseIf Not seismicBC.AreAllDefaults(owner.SystemType, isSegment) Then
                     Dim isUsed As Boolean = False
                     ' Same vertex-usage rule as for solid point conditions: in 1D-H or system type
                     ' 0 a point must be a vertex in the first half of some region's first polygon.
-                    If cau.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H OrElse cau.SystemType = 0 Then
-                        For regionIndex As Integer = 0 To cau.RegionInfoList.Count - 1
-                            Dim regionInfo As OneRegion = CType(cau.RegionInfoList(regionIndex), OneRegion)
+                    If owner.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H OrElse owner.SystemType = 0 Then
+                        For regionIndex As Integer = 0 To owner.RegionInfoList.Count - 1
+                            Dim regionInfo As OneRegion = CType(owner.RegionInfoList(regionIndex), OneRegion)
                             If regionInfo.PolygonList.Count > 0 Then
                                 Dim polygon As OneRegionPolygon = CType(regionInfo.PolygonList(0), OneRegionPolygon)
                                 For vertexIndex As Integer = 0 To polygon.nVertex \ 2 - 1
@@ -235,9 +235,9 @@ Namespace SVSFEModels
                     End If
                     If isUsed Then
                         If Not isSegment Then
-                            cau.GetUniqueIndexID()
+                            owner.GetUniqueIndexID()
                         End If
-                        caj.Invoke(seismicBC, pointBC.Key, isSegment, isLine, pointBC.Key, pointBC.Key, surfaceIndex, modernBCs)
+                        seismicPointAdder.Invoke(seismicBC, pointBC.Key, isSegment, isLine, pointBC.Key, pointBC.Key, surfaceIndex, modernBCs)
                     End If
                 End If
             End Sub
@@ -257,7 +257,7 @@ Namespace SVSFEModels
                 ' The key is the caller's keyModern, not a new one, so later calls with the same
                 ' key find this entry.
                 newBC.Key = keyModern
-                newBC.Title = newBC.DisplayName(softwareID) & " / " & cak.Invoke(boundaryKey, surfaceIndex)
+                newBC.Title = newBC.DisplayName(softwareID) & " / " & boundaryLabeler.Invoke(boundaryKey, surfaceIndex)
                 newBC.AppliedSurfaceBoundaryIDs.Add(boundaryKey)
                 newBC.AppliedSurfaceSurfaceIDs.Add(surfaceIndex)
                 modernBCs.Add(newBC)
@@ -268,8 +268,8 @@ Namespace SVSFEModels
                 ' Entries reported as having no surface condition for this software produce no
                 ' modern entry and consume no index ID.
                 If Not fluxBC.Is_SurfaceNoBC(softwareID) Then
-                    Dim keyModern As Integer = cau.GetUniqueIndexID()
-                    cal.Invoke(fluxBC, keyModern, boundaryKey, surfaceIndex, softwareID, modernBCs)
+                    Dim keyModern As Integer = owner.GetUniqueIndexID()
+                    fluxSurfaceAdder.Invoke(fluxBC, keyModern, boundaryKey, surfaceIndex, softwareID, modernBCs)
                 End If
             End Sub
 
@@ -288,10 +288,10 @@ Namespace SVSFEModels
                 newBC.Key = keyModern
                 ' The display name is always built for a 3D sidewall, whatever the model's system
                 ' type.
-                newBC.Title = newBC.DisplayName(GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION, True, False) & " / " & cak.Invoke(boundaryKey, surfaceIndex)
-                cab.Invoke(bc, newBC, True, 0, False)
-                cab.Invoke(bc, newBC, True, 1, False)
-                cab.Invoke(bc, newBC, True, 2, False)
+                newBC.Title = newBC.DisplayName(GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION, True, False) & " / " & boundaryLabeler.Invoke(boundaryKey, surfaceIndex)
+                solidAxisCopier.Invoke(bc, newBC, True, 0, False)
+                solidAxisCopier.Invoke(bc, newBC, True, 1, False)
+                solidAxisCopier.Invoke(bc, newBC, True, 2, False)
                 newBC.AppliedSurfaceBoundaryIDs.Add(boundaryKey)
                 newBC.AppliedSurfaceSurfaceIDs.Add(surfaceIndex)
                 ' The point, line and segment staging flags are overwritten with the surface flag,
@@ -305,9 +305,9 @@ Namespace SVSFEModels
             Friend Sub ConvertSolidSurfaceBC(pointBC As SYMENIA.Model.SolidBoundaryConditionSet, boundaryKey As Integer, regionIndex As Integer, surfaceIndex As Integer, modernBCs As List(Of GeneralDEF.BC_SOLID))
                 Dim solidBC As GeneralDEF.BC_SOLID = pointBC.SolidBoundaryConditions(regionIndex)
                 ' A fresh index ID is drawn only for non-default settings. Defaults add nothing.
-                If Not solidBC.AreAllDefaults(cau.SystemType, True, False) Then
-                    Dim keyModern As Integer = cau.GetUniqueIndexID()
-                    cam.Invoke(solidBC, keyModern, boundaryKey, surfaceIndex, modernBCs)
+                If Not solidBC.AreAllDefaults(owner.SystemType, True, False) Then
+                    Dim keyModern As Integer = owner.GetUniqueIndexID()
+                    solidSurfaceAdder.Invoke(solidBC, keyModern, boundaryKey, surfaceIndex, modernBCs)
                 End If
             End Sub
 
@@ -324,10 +324,10 @@ Namespace SVSFEModels
                 newBC.Key = keyModern
                 ' The display name is always built for 3D with the segment flag set, whatever the
                 ' model's system type.
-                newBC.Title = newBC.DisplayName(GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION, True, False) & " / " & cak.Invoke(boundaryKey, surfaceIndex)
-                cac.Invoke(bc, newBC, True, 0, False)
-                cac.Invoke(bc, newBC, True, 1, False)
-                cac.Invoke(bc, newBC, True, 2, False)
+                newBC.Title = newBC.DisplayName(GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION, True, False) & " / " & boundaryLabeler.Invoke(boundaryKey, surfaceIndex)
+                seismicAxisCopier.Invoke(bc, newBC, True, 0, False)
+                seismicAxisCopier.Invoke(bc, newBC, True, 1, False)
+                seismicAxisCopier.Invoke(bc, newBC, True, 2, False)
                 newBC.AppliedSurfaceBoundaryIDs.Add(boundaryKey)
                 newBC.AppliedSurfaceSurfaceIDs.Add(surfaceIndex)
                 modernBCs.Add(newBC)
@@ -336,9 +336,9 @@ Namespace SVSFEModels
             Friend Sub ConvertSeismicSurfaceBC(pointBC As SYMENIA.Model.SeismicBoundaryConditionSet, boundaryKey As Integer, regionIndex As Integer, surfaceIndex As Integer, modernBCs As List(Of GeneralDEF.BC_SEISMIC))
                 Dim seismicBC As GeneralDEF.BC_SEISMIC = pointBC.SeismicBoundaryConditions(regionIndex)
                 ' A fresh index ID is drawn only when the settings are not all defaults.
-                If Not seismicBC.AreAllDefaults(cau.SystemType, True) Then
-                    Dim keyModern As Integer = cau.GetUniqueIndexID()
-                    can.Invoke(seismicBC, keyModern, boundaryKey, surfaceIndex, modernBCs)
+                If Not seismicBC.AreAllDefaults(owner.SystemType, True) Then
+                    Dim keyModern As Integer = owner.GetUniqueIndexID()
+                    seismicSurfaceAdder.Invoke(seismicBC, keyModern, boundaryKey, surfaceIndex, modernBCs)
                 End If
             End Sub
 
@@ -346,14 +346,14 @@ Namespace SVSFEModels
                 For Each pointBC As SYMENIA.Model.BoundaryConditionSet In legacyPointBCs
                     ' Entries with an invalid key or no stored conditions are skipped entirely.
                     If pointBC.IsKeyValid() AndAlso pointBC.BoundaryConditions.Count > 0 Then
-                        If cau.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                        If owner.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                             ' Only surfaces 0 to Count - 2 are visited, so with one surface or
                             ' none no point condition is converted in 3D.
-                            For surfaceIndex As Integer = 0 To cau.SurfaceInfoList.Count - 2
-                                cao.Invoke(legacyPointBCs, pointBC, surfaceIndex, softwareID, modernBCs)
+                            For surfaceIndex As Integer = 0 To owner.SurfaceInfoList.Count - 2
+                                fluxPointConverter.Invoke(legacyPointBCs, pointBC, surfaceIndex, softwareID, modernBCs)
                             Next
                         Else
-                            cao.Invoke(legacyPointBCs, pointBC, -1, softwareID, modernBCs)
+                            fluxPointConverter.Invoke(legacyPointBCs, pointBC, -1, softwareID, modernBCs)
                         End If
                     End If
                 Next
@@ -363,8 +363,8 @@ Namespace SVSFEModels
                         ' Every region is visited, so BoundaryConditions is indexed by region
                         ' index and needs an entry per region. The Count > 0 check does not ensure
                         ' that.
-                        For regionIndex As Integer = 0 To cau.RegionInfoList.Count - 1
-                            Dim regionInfo As OneRegion = CType(cau.RegionInfoList(regionIndex), OneRegion)
+                        For regionIndex As Integer = 0 To owner.RegionInfoList.Count - 1
+                            Dim regionInfo As OneRegion = CType(owner.RegionInfoList(regionIndex), OneRegion)
                             ' The first polygon's shape index is used, otherwise the first
                             ' circle's. A region with neither passes -1.
                             Dim shapeIndex As Integer = -1
@@ -375,7 +375,7 @@ Namespace SVSFEModels
                             End If
                             ' The shape index, region index and surface key are passed in this
                             ' order.
-                            cap.Invoke(surfaceBC, shapeIndex, regionIndex, surfaceKey, softwareID, modernBCs)
+                            fluxSurfaceConverter.Invoke(surfaceBC, shapeIndex, regionIndex, surfaceKey, softwareID, modernBCs)
                         Next
                     End If
                 Next
@@ -399,23 +399,23 @@ Namespace SVSFEModels
             Friend Sub ConvertSolidBCs(legacyPointBCs As SYMENIA.Model.SolidBoundaryConditionSetList, legacySurfaceBCs As SYMENIA.Model.SolidBoundaryConditionSetList, modernBCs As List(Of GeneralDEF.BC_SOLID))
                 For Each pointBC As SYMENIA.Model.SolidBoundaryConditionSet In legacyPointBCs
                     If pointBC.IsKeyValid() AndAlso pointBC.SolidBoundaryConditions.Count > 0 Then
-                        If cau.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                        If owner.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                             ' Sidewall conversion stops one short of the last surface, while lines
                             ' and points cover every surface. For example, with 4 surfaces,
                             ' sidewalls use 0 to 2 and lines and points use 0 to 3.
-                            For surfaceIndex As Integer = 0 To cau.SurfaceInfoList.Count - 1
-                                If surfaceIndex < cau.SurfaceInfoList.Count - 1 Then
+                            For surfaceIndex As Integer = 0 To owner.SurfaceInfoList.Count - 1
+                                If surfaceIndex < owner.SurfaceInfoList.Count - 1 Then
                                     ' Per surface the order is sidewall, line, then point. List
                                     ' order decides which entry later matches and which one
                                     ' survives the merge.
-                                    caq.Invoke(legacyPointBCs, pointBC, True, False, surfaceIndex, modernBCs)
+                                    solidPointConverter.Invoke(legacyPointBCs, pointBC, True, False, surfaceIndex, modernBCs)
                                 End If
-                                caq.Invoke(legacyPointBCs, pointBC, False, True, surfaceIndex, modernBCs)
-                                caq.Invoke(legacyPointBCs, pointBC, False, False, surfaceIndex, modernBCs)
+                                solidPointConverter.Invoke(legacyPointBCs, pointBC, False, True, surfaceIndex, modernBCs)
+                                solidPointConverter.Invoke(legacyPointBCs, pointBC, False, False, surfaceIndex, modernBCs)
                             Next
                         Else
-                            caq.Invoke(legacyPointBCs, pointBC, True, False, -1, modernBCs)
-                            caq.Invoke(legacyPointBCs, pointBC, False, False, -1, modernBCs)
+                            solidPointConverter.Invoke(legacyPointBCs, pointBC, True, False, -1, modernBCs)
+                            solidPointConverter.Invoke(legacyPointBCs, pointBC, False, False, -1, modernBCs)
                         End If
                     End If
                 Next
@@ -424,8 +424,8 @@ Namespace SVSFEModels
                         Dim surfaceKey As Integer = surfaceBC.Key
                         ' Same region walk as for flux conditions. SolidBoundaryConditions is
                         ' indexed by region index.
-                        For regionIndex As Integer = 0 To cau.RegionInfoList.Count - 1
-                            Dim regionInfo As OneRegion = CType(cau.RegionInfoList(regionIndex), OneRegion)
+                        For regionIndex As Integer = 0 To owner.RegionInfoList.Count - 1
+                            Dim regionInfo As OneRegion = CType(owner.RegionInfoList(regionIndex), OneRegion)
                             Dim shapeIndex As Integer = -1
                             If regionInfo.PolygonList.Count > 0 Then
                                 shapeIndex = CType(regionInfo.PolygonList(0), OneRegionPolygon).shapeIndex
@@ -434,7 +434,7 @@ Namespace SVSFEModels
                             End If
                             ' The shape index, region index and surface key are passed in this
                             ' order.
-                            car.Invoke(surfaceBC, shapeIndex, regionIndex, surfaceKey, modernBCs)
+                            solidSurfaceConverter.Invoke(surfaceBC, shapeIndex, regionIndex, surfaceKey, modernBCs)
                         Next
                     End If
                 Next
@@ -464,29 +464,29 @@ Namespace SVSFEModels
             End Sub
 
             ''' <summary>
-            ''' cab: copies one axis (type first, then constant) from a legacy condition to a modern one.
+            ''' solidAxisCopier: copies one axis (type first, then constant) from a legacy condition to a modern one.
             ''' </summary>
             Friend Sub CopySolidAxisSetting(oldBC As GeneralDEF.BC_SOLID, newBC As GeneralDEF.BC_SOLID, isSegment As Boolean, axis As Integer, isLine As Boolean)
                 newBC(isSegment, axis, isLine) = oldBC(isSegment, axis, isLine)
-                newBC.BCConstant(cau.SystemType, isSegment, axis, isLine) = oldBC.BCConstant(cau.SystemType, isSegment, axis, isLine)
+                newBC.BCConstant(owner.SystemType, isSegment, axis, isLine) = oldBC.BCConstant(owner.SystemType, isSegment, axis, isLine)
             End Sub
 
             ''' <summary>
-            ''' cac: the seismic form of CopySolidAxisSetting.
+            ''' seismicAxisCopier: the seismic form of CopySolidAxisSetting.
             ''' </summary>
             Friend Sub CopySeismicAxisSetting(oldBC As GeneralDEF.BC_SEISMIC, newBC As GeneralDEF.BC_SEISMIC, isSegment As Boolean, axis As Integer, isLine As Boolean)
                 newBC(isSegment, axis, isLine) = oldBC(isSegment, axis, isLine)
-                newBC.BCConstant(cau.SystemType, isSegment, axis, isLine) = oldBC.BCConstant(cau.SystemType, isSegment, axis, isLine)
+                newBC.BCConstant(owner.SystemType, isSegment, axis, isLine) = oldBC.BCConstant(owner.SystemType, isSegment, axis, isLine)
             End Sub
 
             ''' <summary>
-            ''' cag: resolves each Continue axis of bc from the earlier vertices of the region polygon
+            ''' solidContinueResolver: resolves each Continue axis of bc from the earlier vertices of the region polygon
             ''' holding couplePointKey. parentKey becomes the key of the vertex the setting came from.
             ''' False when no region polygon holds the key.
             ''' </summary>
             Friend Function ResolveSolidContinue(legacyPointBCs As SYMENIA.Model.SolidBoundaryConditionSetList, couplePointKey As Integer, isFront As Boolean, isSecondary As Boolean, surfaceID As Integer, ByRef parentKey As Integer, bc As GeneralDEF.BC_SOLID) As Boolean
                 Dim settings As New SolidPointSettingsClosure(Nothing) With {.legacyPointBCs = legacyPointBCs, .couplePointKey = couplePointKey, .surfaceID = surfaceID, .isFront = isFront, .isSecondary = isSecondary, .parent = Me}
-                For Each regionInfo As OneRegion In cau.RegionInfoList
+                For Each regionInfo As OneRegion In owner.RegionInfoList
                     If regionInfo.PolygonList.Count = 0 Then Continue For
                     Dim region As New SolidRegionClosure(Nothing) With {.oneRegion = CType(regionInfo.PolygonList(0), OneRegionPolygon), .settings = settings}
                     For vertexIndex As Integer = 0 To region.oneRegion.nVertex - 1
@@ -506,11 +506,11 @@ Namespace SVSFEModels
             End Function
 
             ''' <summary>
-            ''' cai: the seismic form of ResolveSolidContinue.
+            ''' seismicContinueResolver: the seismic form of ResolveSolidContinue.
             ''' </summary>
             Friend Function ResolveSeismicContinue(legacyPointBCs As SYMENIA.Model.SeismicBoundaryConditionSetList, couplePointKey As Integer, isFront As Boolean, isSecondary As Boolean, surfaceID As Integer, ByRef parentKey As Integer, bc As GeneralDEF.BC_SEISMIC) As Boolean
                 Dim settings As New SeismicPointSettingsClosure(Nothing) With {.legacyPointBCs = legacyPointBCs, .couplePointKey = couplePointKey, .surfaceID = surfaceID, .isFront = isFront, .isSecondary = isSecondary, .parent = Me}
-                For Each regionInfo As OneRegion In cau.RegionInfoList
+                For Each regionInfo As OneRegion In owner.RegionInfoList
                     If regionInfo.PolygonList.Count = 0 Then Continue For
                     Dim region As New SeismicRegionClosure(Nothing) With {.oneRegion = CType(regionInfo.PolygonList(0), OneRegionPolygon), .settings = settings}
                     For vertexIndex As Integer = 0 To region.oneRegion.nVertex - 1
@@ -530,7 +530,7 @@ Namespace SVSFEModels
             End Function
 
             ''' <summary>
-            ''' cao: converts one legacy flux segment condition. A Continue segment takes the
+            ''' fluxPointConverter: converts one legacy flux segment condition. A Continue segment takes the
             ''' condition of the nearest earlier non-Continue segment of its region polygon, and joins
             ''' the modern entry that already holds that segment; otherwise a new entry is made.
             ''' </summary>
@@ -539,7 +539,7 @@ Namespace SVSFEModels
                 Dim fluxBC As GeneralDEF.BC_FLUX_HEAT_CHEM = pointBC.BoundaryConditions(conditionIndex)
                 Dim parentKey As Integer = pointBC.Key
                 If fluxBC.Is_ContinueBC(softwareID) Then
-                    For Each regionInfo As OneRegion In cau.RegionInfoList
+                    For Each regionInfo As OneRegion In owner.RegionInfoList
                         If regionInfo.PolygonList.Count = 0 Then Continue For
                         Dim polygon As OneRegionPolygon = CType(regionInfo.PolygonList(0), OneRegionPolygon)
                         For vertexIndex As Integer = 0 To polygon.nVertex - 1
@@ -560,8 +560,8 @@ Namespace SVSFEModels
                 Dim match As GeneralDEF.BC_FLUX_HEAT_CHEM = modernBCs.Where(AddressOf matcher.IsMatchingSegment).FirstOrDefault()
                 If match Is Nothing Then
                     match = CType(fluxBC.Clone(), GeneralDEF.BC_FLUX_HEAT_CHEM)
-                    match.Key = cau.GetUniqueIndexID()
-                    match.Title = match.DisplayName(softwareID) & " / " & cad.Invoke(parentKey, surfaceIndex, True, False)
+                    match.Key = owner.GetUniqueIndexID()
+                    match.Title = match.DisplayName(softwareID) & " / " & segmentLabeler.Invoke(parentKey, surfaceIndex, True, False)
                     If parentKey <> pointBC.Key Then AddFluxSegmentReference(match, surfaceIndex, parentKey)
                     modernBCs.Add(match)
                 ElseIf parentKey = pointBC.Key Then
@@ -571,7 +571,7 @@ Namespace SVSFEModels
             End Sub
 
             Private Sub AddFluxSegmentReference(bc As GeneralDEF.BC_FLUX_HEAT_CHEM, surfaceIndex As Integer, segmentKey As Integer)
-                If cau.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                If owner.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                     bc.AddReferenceSegment(segmentKey)
                 Else
                     bc.AddReferenceSidewall(surfaceIndex, segmentKey)

@@ -347,27 +347,27 @@ Partial Public Class SYMENIAFrontEndModelSource
         ' WriteSegmentBCs.Invoke(SVSolid_PointBCs, SVSolid_SurfaceBCs, SVSOLID_BCs)
         ' WriteSegmentBCsSeismic.Invoke(SVSeismic_PointBCs, SVSeismic_SurfaceBCs, SVSEISMIC_BCs)
 
-        ' The conversion closure ra holds the converters; its delegate fields point at its own
+        ' The conversion closure LegacyBCConversionClosure holds the converters; its delegate fields point at its own
         ' methods and at the two label functions above.
-        Dim conversion As New ra()
-        conversion.cau = Me
-        conversion.cad = New dh(Of Integer, Integer, Boolean, Boolean, String)(AddressOf GetStratBoundarySegmentLabel.Invoke)
-        conversion.cak = New dj(Of Integer, Integer, String)(AddressOf GetStratBoundaryLabel.Invoke)
-        conversion.cab = AddressOf conversion.CopySolidAxisSetting
-        conversion.cac = AddressOf conversion.CopySeismicAxisSetting
-        conversion.cag = AddressOf conversion.ResolveSolidContinue
-        conversion.cai = AddressOf conversion.ResolveSeismicContinue
-        conversion.cah = AddressOf conversion.AddSolidPointBC
-        conversion.caj = AddressOf conversion.AddSeismicPointBC
-        conversion.cal = AddressOf conversion.AddFluxSurfaceBC
-        conversion.cam = AddressOf conversion.AddSolidSurfaceBC
-        conversion.can = AddressOf conversion.AddSeismicSurfaceBC
-        conversion.cao = AddressOf conversion.ConvertFluxPointBC
-        conversion.cap = AddressOf conversion.ConvertFluxSurfaceBC
-        conversion.caq = AddressOf conversion.ConvertSolidPointBC
-        conversion.car = AddressOf conversion.ConvertSolidSurfaceBC
-        conversion.cas = AddressOf conversion.ConvertSeismicPointBC
-        conversion.cat = AddressOf conversion.ConvertSeismicSurfaceBC
+        Dim conversion As New LegacyBCConversionClosure()
+        conversion.owner = Me
+        conversion.segmentLabeler = New SegmentLabelFunction(Of Integer, Integer, Boolean, Boolean, String)(AddressOf GetStratBoundarySegmentLabel.Invoke)
+        conversion.boundaryLabeler = New BoundaryLabelFunction(Of Integer, Integer, String)(AddressOf GetStratBoundaryLabel.Invoke)
+        conversion.solidAxisCopier = AddressOf conversion.CopySolidAxisSetting
+        conversion.seismicAxisCopier = AddressOf conversion.CopySeismicAxisSetting
+        conversion.solidContinueResolver = AddressOf conversion.ResolveSolidContinue
+        conversion.seismicContinueResolver = AddressOf conversion.ResolveSeismicContinue
+        conversion.solidPointAdder = AddressOf conversion.AddSolidPointBC
+        conversion.seismicPointAdder = AddressOf conversion.AddSeismicPointBC
+        conversion.fluxSurfaceAdder = AddressOf conversion.AddFluxSurfaceBC
+        conversion.solidSurfaceAdder = AddressOf conversion.AddSolidSurfaceBC
+        conversion.seismicSurfaceAdder = AddressOf conversion.AddSeismicSurfaceBC
+        conversion.fluxPointConverter = AddressOf conversion.ConvertFluxPointBC
+        conversion.fluxSurfaceConverter = AddressOf conversion.ConvertFluxSurfaceBC
+        conversion.solidPointConverter = AddressOf conversion.ConvertSolidPointBC
+        conversion.solidSurfaceConverter = AddressOf conversion.ConvertSolidSurfaceBC
+        conversion.seismicPointConverter = AddressOf conversion.ConvertSeismicPointBC
+        conversion.seismicSurfaceConverter = AddressOf conversion.ConvertSeismicSurfaceBC
 
         conversion.ConvertFluxBCs(SVFlux_PointBCs, SVFlux_SurfaceBCs, GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, SVFLUX_BCs)
         conversion.ConvertFluxBCs(ChemFlux_PointBCs, ChemFlux_SurfaceBCs, GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, SVCHEM_BCs)

@@ -4,13 +4,13 @@ Namespace SVSFEModels
     Partial Public Class SYMENIAFrontEndModelSource
         Inherits SYMENIADataSource
 
-        Partial Friend NotInheritable Class ra
-            Public cas As Action(Of SeismicBoundaryConditionSetList, SeismicBoundaryConditionSet, Boolean, Boolean, Integer, List(Of GeneralDEF.BC_SEISMIC))
-            Public cat As Action(Of SeismicBoundaryConditionSet, Integer, Integer, Integer, List(Of GeneralDEF.BC_SEISMIC))
+        Partial Friend NotInheritable Class LegacyBCConversionClosure
+            Public seismicPointConverter As Action(Of SeismicBoundaryConditionSetList, SeismicBoundaryConditionSet, Boolean, Boolean, Integer, List(Of GeneralDEF.BC_SEISMIC))
+            Public seismicSurfaceConverter As Action(Of SeismicBoundaryConditionSet, Integer, Integer, Integer, List(Of GeneralDEF.BC_SEISMIC))
 
             ''' <summary>
             ''' Appends converted point and surface entries to modernBCs, then merges entries with
-            ''' equal settings. cas, cat and cau must be set before the call.
+            ''' equal settings. seismicPointConverter, seismicSurfaceConverter and owner must be set before the call.
             ''' </summary>
             Friend Sub ConvertLegacySeismicBCs(ByVal legacyPointBCs As SeismicBoundaryConditionSetList, ByVal legacySurfaceBCs As SeismicBoundaryConditionSetList, ByVal modernBCs As List(Of GeneralDEF.BC_SEISMIC))
                 ' add front amd back points
@@ -19,22 +19,22 @@ Namespace SVSFEModels
                     ' surfaces.
                     If oneBcSet.IsKeyValid() AndAlso oneBcSet.SeismicBoundaryConditions.Count > 0 Then
                         ' loop thorugh sedimentlayers for sidewall points
-                        If cau.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
-                            For layerID = 0 To cau.SurfaceInfoList.Count - 1
+                        If owner.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                            For layerID = 0 To owner.SurfaceInfoList.Count - 1
                                 ' The True/False call is skipped for the last layer. With 4
                                 ' surfaces it runs for layers 0 to 2, and the other two calls run
                                 ' for layers 0 to 3.
-                                If layerID < cau.SurfaceInfoList.Count - 1 Then
-                                    cas.Invoke(legacyPointBCs, oneBcSet, True, False, layerID, modernBCs)
+                                If layerID < owner.SurfaceInfoList.Count - 1 Then
+                                    seismicPointConverter.Invoke(legacyPointBCs, oneBcSet, True, False, layerID, modernBCs)
                                 End If
 
-                                cas.Invoke(legacyPointBCs, oneBcSet, False, True, layerID, modernBCs)
-                                cas.Invoke(legacyPointBCs, oneBcSet, False, False, layerID, modernBCs)
+                                seismicPointConverter.Invoke(legacyPointBCs, oneBcSet, False, True, layerID, modernBCs)
+                                seismicPointConverter.Invoke(legacyPointBCs, oneBcSet, False, False, layerID, modernBCs)
                             Next
                         Else
                             ' In 2D there is no layer loop, and -1 is passed as the layer ID.
-                            cas.Invoke(legacyPointBCs, oneBcSet, True, False, -1, modernBCs)
-                            cas.Invoke(legacyPointBCs, oneBcSet, False, False, -1, modernBCs)
+                            seismicPointConverter.Invoke(legacyPointBCs, oneBcSet, True, False, -1, modernBCs)
+                            seismicPointConverter.Invoke(legacyPointBCs, oneBcSet, False, False, -1, modernBCs)
                         End If
                     End If
                 Next
@@ -43,9 +43,9 @@ Namespace SVSFEModels
                     If oneBcSet.IsKeyValid() AndAlso oneBcSet.SeismicBoundaryConditions.Count > 0 Then
                         Dim bcKey = oneBcSet.Key
 
-                        For regionID = 0 To cau.RegionInfoList.Count - 1
+                        For regionID = 0 To owner.RegionInfoList.Count - 1
                             ' CType throws InvalidCastException if the item is not a OneRegion.
-                            Dim oneRegion = CType(cau.RegionInfoList(regionID), OneRegion)
+                            Dim oneRegion = CType(owner.RegionInfoList(regionID), OneRegion)
                             Dim prevShapeIndex = -1
 
                             ' The first polygon's shape index takes priority over the first
@@ -56,7 +56,7 @@ Namespace SVSFEModels
                                 prevShapeIndex = CType(oneRegion.CircleList(0), OneRegionCircle).shapeIndex
                             End If
 
-                            cat.Invoke(oneBcSet, prevShapeIndex, regionID, bcKey, modernBCs)
+                            seismicSurfaceConverter.Invoke(oneBcSet, prevShapeIndex, regionID, bcKey, modernBCs)
                         Next
 
                     End If
@@ -132,9 +132,9 @@ Namespace SVSFEModels
                     lastLegacyBCSet = region.settings.legacyPointBCs.ItemByKey(region.oneRegion.pVertex(curCouplePointID).Key)
                     curLegacyPointBC = lastLegacyBCSet.SolidBoundaryConditions(If(region.settings.surfaceID = -1, 0, region.settings.surfaceID))
                 End While
-                ' Only the resolved legacy setting for this axis reaches cab, together with
+                ' Only the resolved legacy setting for this axis reaches solidAxisCopier, together with
                 ' newModernBC.
-                region.settings.parent.cab.Invoke(curLegacyPointBC, newModernBC, region.settings.isFront, axis, region.settings.isSecondary)
+                region.settings.parent.solidAxisCopier.Invoke(curLegacyPointBC, newModernBC, region.settings.isFront, axis, region.settings.isSecondary)
             End Sub
         End Class
 
@@ -144,7 +144,7 @@ Namespace SVSFEModels
             Public surfaceID As Integer
             Public isFront As Boolean
             Public isSecondary As Boolean
-            Public parent As ra
+            Public parent As LegacyBCConversionClosure
 
             ''' <summary>
             ''' parent is not copied and must be assigned before it is used.
@@ -196,7 +196,7 @@ Namespace SVSFEModels
             End Sub
 
             ''' <summary>
-            ''' Same walk as the solid version, over seismic sets, ending in cac.
+            ''' Same walk as the solid version, over seismic sets, ending in seismicAxisCopier.
             ''' </summary>
             Friend Sub ApplyContinuedSetting(ByVal axis As Integer)
                 curCouplePointID = couplePointID
@@ -208,7 +208,7 @@ Namespace SVSFEModels
                     lastLegacyBCSet = region.settings.legacyPointBCs.ItemByKey(region.oneRegion.pVertex(curCouplePointID).Key)
                     curLegacyPointBC = lastLegacyBCSet.SeismicBoundaryConditions(If(region.settings.surfaceID = -1, 0, region.settings.surfaceID))
                 End While
-                region.settings.parent.cac.Invoke(curLegacyPointBC, newModernBC, region.settings.isFront, axis, region.settings.isSecondary)
+                region.settings.parent.seismicAxisCopier.Invoke(curLegacyPointBC, newModernBC, region.settings.isFront, axis, region.settings.isSecondary)
             End Sub
         End Class
 
@@ -218,7 +218,7 @@ Namespace SVSFEModels
             Public surfaceID As Integer
             Public isFront As Boolean
             Public isSecondary As Boolean
-            Public parent As ra
+            Public parent As LegacyBCConversionClosure
 
             ''' <summary>
             ''' parent is not copied and must be assigned before it is used.
@@ -252,7 +252,7 @@ Namespace SVSFEModels
             Public segmentID As Integer
             Public prevSegmentID As Integer
             Public layerID As Integer
-            Public parent As ra
+            Public parent As LegacyBCConversionClosure
 
             ''' <summary>
             ''' parent is not copied, and IsMatchingSegment reads it.
@@ -273,7 +273,7 @@ Namespace SVSFEModels
             Friend Function IsMatchingSegment(ByVal b As GeneralDEF.BC_FLUX_HEAT_CHEM) As Boolean
                 Dim result As Boolean
 
-                If parent.cau.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                If parent.owner.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                     result = b.ContainsReferenceSegment(segmentID) AndAlso (segmentID = prevSegmentID OrElse Not b.ContainsReferenceSegment(prevSegmentID))
                 Else
                     ' In 3D the same test is made on sidewall segments within layerID.
@@ -289,7 +289,7 @@ Namespace SVSFEModels
             Public segmentID As Integer
             Public prevSegmentID As Integer
             Public layerID As Integer
-            Public parent As ra
+            Public parent As LegacyBCConversionClosure
 
             ''' <summary>
             ''' parent is not copied, and IsMatchingSegment reads it.
@@ -306,7 +306,7 @@ Namespace SVSFEModels
             Friend Function IsMatchingSegment(ByVal b As GeneralDEF.BC_SOLID) As Boolean
                 Dim result As Boolean
 
-                If parent.cau.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                If parent.owner.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                     ' isApplicable is tested first, so when it is False the reference checks are
                     ' skipped.
                     result = isApplicable AndAlso (b.ContainsReferenceSegment2D(segmentID) AndAlso (segmentID = prevSegmentID OrElse Not b.ContainsReferenceSegment2D(prevSegmentID)))
@@ -323,7 +323,7 @@ Namespace SVSFEModels
             Public segmentID As Integer
             Public prevSegmentID As Integer
             Public layerID As Integer
-            Public parent As ra
+            Public parent As LegacyBCConversionClosure
 
             ''' <summary>
             ''' parent is not copied, and IsMatchingSegment reads it.
@@ -340,7 +340,7 @@ Namespace SVSFEModels
             Friend Function IsMatchingSegment(ByVal b As GeneralDEF.BC_SEISMIC) As Boolean
                 Dim result As Boolean
 
-                If parent.cau.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
+                If parent.owner.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                     ' Same rule as the solid version, applied to seismic conditions.
                     result = isApplicable AndAlso (b.ContainsReferenceSegment2D(segmentID) AndAlso (segmentID = prevSegmentID OrElse Not b.ContainsReferenceSegment2D(prevSegmentID)))
                 Else
