@@ -120,7 +120,7 @@ Namespace SVSFEModels
                     ' In these system types a point condition is kept only if its key matches a
                     ' vertex of some region's first polygon. Regions with no polygon are skipped.
                     ' In all other system types the point counts as used.
-                    If owner.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H OrElse owner.SystemType = 0 Then
+                    If owner.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H OrElse owner.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
                         For regionIndex As Integer = 0 To owner.RegionInfoList.Count - 1
                             Dim regionInfo As OneRegion = CType(owner.RegionInfoList(regionIndex), OneRegion)
                             If regionInfo.PolygonList.Count > 0 Then
@@ -212,9 +212,9 @@ Namespace SVSFEModels
                     End If
                 ElseIf Not seismicBC.AreAllDefaults(owner.SystemType, isSegment) Then
                     Dim isUsed As Boolean = False
-                    ' Same vertex-usage rule as for solid point conditions: in 1D-H or system type
-                    ' 0 a point must be a vertex in the first half of some region's first polygon.
-                    If owner.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H OrElse owner.SystemType = 0 Then
+                    ' Same vertex-usage rule as for solid point conditions: in 1D-H or 1D-V
+                    ' a point must be a vertex in the first half of some region's first polygon.
+                    If owner.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H OrElse owner.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
                         For regionIndex As Integer = 0 To owner.RegionInfoList.Count - 1
                             Dim regionInfo As OneRegion = CType(owner.RegionInfoList(regionIndex), OneRegion)
                             If regionInfo.PolygonList.Count > 0 Then
