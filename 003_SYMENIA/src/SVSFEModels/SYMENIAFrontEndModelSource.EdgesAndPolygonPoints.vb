@@ -102,7 +102,7 @@ Partial Public Class SYMENIAFrontEndModelSource
         ' surfaces
         If Not Me.SurfaceInfoList Is Nothing AndAlso Me.SurfaceInfoList.Count > 0 Then
             For iSurface = 0 To Me.SurfaceInfoList.Count - 1
-                Dim aSurface As OneSurface = CType(Me.SurfaceInfoList(iSurface), OneSurface)
+                Dim aSurface As OneSurface = Me.SurfaceInfoList(iSurface)
                 If aSurface.SurfaceOption = SURFACE_DEFINITION_OPTIONS.MESH Then
                     ' Lookup tables are addressed by SurfaceID - 1, so IDs must start at 1;
                     ' surface 1 uses table 0.
@@ -134,7 +134,7 @@ Partial Public Class SYMENIAFrontEndModelSource
         ' DIRTCH..revision needed
         If Not Me.slpSlope3D Is Nothing AndAlso Not Me.slpSlope3D.Specified_GeneralSurfaceList Is Nothing AndAlso Me.slpSlope3D.Specified_GeneralSurfaceList.Count > 0 Then
             For iSurface = 0 To Me.slpSlope3D.Specified_GeneralSurfaceList.Count - 1
-                Dim aSurface As OneSurface = CType(Me.slpSlope3D.Specified_GeneralSurfaceList(iSurface), OneSurface)
+                Dim aSurface As OneSurface = Me.slpSlope3D.Specified_GeneralSurfaceList(iSurface)
                 ' General surfaces get IDs from 301 upward, reassigned on every call.
                 aSurface.SurfaceID = 301 + iSurface
                 If aSurface.SurfaceOption = SURFACE_DEFINITION_OPTIONS.MESH Then

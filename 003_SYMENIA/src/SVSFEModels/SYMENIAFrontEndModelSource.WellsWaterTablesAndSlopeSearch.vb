@@ -222,7 +222,7 @@ Partial Public Class SYMENIAFrontEndModelSource
         Return CType(Me.WaterTable2DInfoList(index), OneFeature)
     End Function
     Public Function GetOneWaterTableSurface(ByVal index As Integer) As OneSurface
-        Return CType(Me.WaterTable3DInfoList(index), OneSurface)
+        Return Me.WaterTable3DInfoList(index)
     End Function
 
     ''' <summary>
