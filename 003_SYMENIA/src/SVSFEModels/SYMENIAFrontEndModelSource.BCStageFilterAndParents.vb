@@ -188,41 +188,41 @@ Namespace SVSFEModels
         ''' decimals, so 1.23456 shows as 1.235. 1D vertical shows Y only and 1D horizontal shows X
         ''' only. Points that are neither segment nor line get "@" before the parentheses.
         ''' </summary>
-        Private Function bcKeyToLabel(key As Integer, s As Integer, isSegment As Boolean, isLine As Boolean) As String
-            Dim im As Integer = 0
-            Dim OneRegionPoint As OneRegionPoint = Get_RegionPoint_Pointer(key, im)
-            ' A negative im leaves the region name empty.
-            Dim RegionName As String = If(im > -1, CType(RegionInfoList(im), OneRegion).RegionName, "")
-            Dim ln = If(isSegment OrElse isLine, "", "@")
+        Private Function bcKeyToLabel(key As Integer, surfaceIndex As Integer, isSegment As Boolean, isLine As Boolean) As String
+            Dim regionIndex As Integer = 0
+            Dim OneRegionPoint As OneRegionPoint = Get_RegionPoint_Pointer(key, regionIndex)
+            ' A negative regionIndex leaves the region name empty.
+            Dim RegionName As String = If(regionIndex > -1, CType(RegionInfoList(regionIndex), OneRegion).RegionName, "")
+            Dim pointMarker = If(isSegment OrElse isLine, "", "@")
             If OneRegionPoint Is Nothing Then
                 ' An unknown key gives "_key_", for example "_12_".
                 Return "_" & key.ToString & "_"
             ElseIf SystemType = SYSTEM_TYPE.ONE_DIMENSION_V Then
-                Return RegionName & " " & ln & "(" & Math.Round(OneRegionPoint.Y, 3) & ")"
+                Return RegionName & " " & pointMarker & "(" & Math.Round(OneRegionPoint.Y, 3) & ")"
             ElseIf SystemType = SYSTEM_TYPE.ONE_DIMENSION_H Then
-                Return RegionName & " " & ln & "(" & Math.Round(OneRegionPoint.X, 3) & ")"
+                Return RegionName & " " & pointMarker & "(" & Math.Round(OneRegionPoint.X, 3) & ")"
             ElseIf SystemType = SYSTEM_TYPE.THREE_DIMMENSION Then
-                ' In 3D, segments are labelled by layer number counted from 1, so s = 0 shows
-                ' "Layer 1". Other kinds use the name of surface s, so s must be a valid index
+                ' In 3D, segments are labelled by layer number counted from 1, so surfaceIndex = 0 shows
+                ' "Layer 1". Other kinds use the name of surface surfaceIndex, so it must be a valid index
                 ' into SurfaceInfoList.
-                Return RegionName & " / " & If(isSegment, "Layer " & (s + 1).ToString, SurfaceInfoList(s).CurrentSurfaceName) & " " & ln & "(" & Math.Round(OneRegionPoint.X, 3) & ", " & Math.Round(OneRegionPoint.Y, 3) & ")"
+                Return RegionName & " / " & If(isSegment, "Layer " & (surfaceIndex + 1).ToString, SurfaceInfoList(surfaceIndex).CurrentSurfaceName) & " " & pointMarker & "(" & Math.Round(OneRegionPoint.X, 3) & ", " & Math.Round(OneRegionPoint.Y, 3) & ")"
             Else
-                Return RegionName & " " & ln & "(" & Math.Round(OneRegionPoint.X, 3) & ", " & Math.Round(OneRegionPoint.Y, 3) & ")"
+                Return RegionName & " " & pointMarker & "(" & Math.Round(OneRegionPoint.X, 3) & ", " & Math.Round(OneRegionPoint.Y, 3) & ")"
             End If
         End Function
         ''' <summary>
-        ''' The region polygon vertex with this key, and in im the index of the first region that
+        ''' The region polygon vertex with this key, and in regionIndex the index of the first region that
         ''' holds it; Nothing and -1 when no region holds it.
         ''' </summary>
-        Private Function Get_RegionPoint_Pointer(ByVal key As Integer, ByRef im As Integer) As OneRegionPoint
-            For im = 0 To RegionInfoList.Count - 1
-                For Each oPolygon As OneRegionPolygon In CType(RegionInfoList(im), OneRegion).PolygonList
+        Private Function Get_RegionPoint_Pointer(ByVal key As Integer, ByRef regionIndex As Integer) As OneRegionPoint
+            For regionIndex = 0 To RegionInfoList.Count - 1
+                For Each oPolygon As OneRegionPolygon In CType(RegionInfoList(regionIndex), OneRegion).PolygonList
                     For k As Integer = 0 To oPolygon.nVertex - 1
                         If oPolygon.pVertex(k).Key = key Then Return oPolygon.pVertex(k)
                     Next
                 Next
             Next
-            im = -1
+            regionIndex = -1
             Return Nothing
         End Function
         ''' <summary>
