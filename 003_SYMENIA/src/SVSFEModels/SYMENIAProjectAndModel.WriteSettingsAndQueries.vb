@@ -453,8 +453,8 @@ removeKey:
 
         Public Function ModelMatchesOriginCriteria(aModel As OneModel) As Boolean
             Dim selectedOrigins As List(Of Integer) = GlobalSettings.SYMENIA_Config.displayModelOriginOptionsV2
-            ' An origin of 0 always passes, as does an empty selection.
-            Return selectedOrigins.Count = 0 OrElse CInt(aModel.ModelOrigin) = 0 OrElse selectedOrigins.Contains(CInt(aModel.ModelOrigin))
+            ' An origin of ALL always passes, as does an empty selection.
+            Return selectedOrigins.Count = 0 OrElse aModel.ModelOrigin = MODEL_ORIGIN.ALL OrElse selectedOrigins.Contains(CInt(aModel.ModelOrigin))
         End Function
 
         Public Function ModelMatchesCategoryCriteria(aModel As OneModel) As Boolean
