@@ -470,9 +470,9 @@ Partial Public Class SYMENIAFrontEndModelSource
                     ' therefore never counts as having a BC.
                     For i As Integer = 0 To .nVertex - 2
                         If HasSVFlux() Then
-                            ' SVFlux BCs of type 2 or 5 do not make a feature a BC feature. Any
+                            ' SVFlux BCs of type No_BC or Continue do not make a feature a BC feature. Any
                             ' other type on any checked vertex returns True at once.
-                            If GetPointBC(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, .pVertex(i).Key, ii).Where(Function(bc As GeneralDEF.BC_FLUX_HEAT_CHEM) bc.BCType <> 2 AndAlso bc.BCType <> 5).Count > 0 Then Return True
+                            If GetPointBC(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, .pVertex(i).Key, ii).Where(Function(bc As GeneralDEF.BC_FLUX_HEAT_CHEM) bc.BCType <> SVSBCSettings.BC_TYPE_SVFLUX.No_BC AndAlso bc.BCType <> SVSBCSettings.BC_TYPE_SVFLUX.Continue).Count > 0 Then Return True
                         End If
                         If HasSVHeat() Then
                             If GetPointBC(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, .pVertex(i).Key, ii).Count > 0 Then Return True
