@@ -976,22 +976,22 @@ Namespace SVSFEModels
                     ' Coordinates must match a grid value within 0.0009. If any of the four ends
                     ' has no match, the method returns Nothing, as it also does for non-DATA
                     ' surfaces.
-                    If Math.Abs(GridXs(startXIdx) - startX) < CDbl(0.0009) Then Exit While
+                    If Math.Abs(GridXs(startXIdx) - startX) < 0.0009 Then Exit While
                     startXIdx += 1
                 End While
                 Dim endXIdx = 0
                 While endXIdx < GridXs.Count
-                    If Math.Abs(GridXs(endXIdx) - endX) < CDbl(0.0009) Then Exit While
+                    If Math.Abs(GridXs(endXIdx) - endX) < 0.0009 Then Exit While
                     endXIdx += 1
                 End While
                 Dim startYIdx = 0
                 While startYIdx < GridYs.Count
-                    If Math.Abs(GridYs(startYIdx) - startY) < CDbl(0.0009) Then Exit While
+                    If Math.Abs(GridYs(startYIdx) - startY) < 0.0009 Then Exit While
                     startYIdx += 1
                 End While
                 Dim endYIdx = 0
                 While endYIdx < GridYs.Count
-                    If Math.Abs(GridYs(endYIdx) - endY) < CDbl(0.0009) Then Exit While
+                    If Math.Abs(GridYs(endYIdx) - endY) < 0.0009 Then Exit While
                     endYIdx += 1
                 End While
 

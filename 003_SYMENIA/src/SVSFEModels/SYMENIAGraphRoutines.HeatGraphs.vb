@@ -480,7 +480,7 @@ Namespace SVSFEModels
                     ' The curve starts at the lower of the mesh minimum and the first lab
                     ' temperature. The lab lists must be non-empty.
                     If TeMin < currentSoil.SoilData.USATUserTemp(0) Then
-                        x_values.Add(CDbl(TeMin))
+                        x_values.Add(TeMin)
                     Else
                         x_values.Add(CDbl(currentSoil.SoilData.USATUserTemp(0)))
                     End If
@@ -496,7 +496,7 @@ Namespace SVSFEModels
                             x_values.Add(CDbl(currentSoil.SoilData.USATUserTemp(i)))
                             y_values.Add(CDbl(currentSoil.SoilData.USATWater_Content(i) * volumetricWaterContent))
                         Else
-                            x_values.Add(CDbl(TeMax))
+                            x_values.Add(TeMax)
                             y_values.Add(CDbl(currentSoil.SoilData.USATWater_Content(currentSoil.SoilData.USATUserTemp.Count - 1) * volumetricWaterContent))
                         End If
 

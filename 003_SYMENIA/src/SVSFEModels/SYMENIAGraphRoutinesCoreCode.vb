@@ -517,7 +517,7 @@ SkipCalibrationCheck:
                                         ' Without the cap the series has four points: the two ksat
                                         ' points, the point where the slope meets kmin, and a flat
                                         ' kmin run out to the right-hand limit.
-                                        x_values.Add(CDbl(testx))
+                                        x_values.Add(testx)
                                         y_values.Add(theKmin)
                                         If inputUnits= GeneralDEF.UNIT_TYPE.METRIC Then
                                             x_values.Add(10 ^ 6)
@@ -618,7 +618,7 @@ SkipCalibrationCheck:
                     nColor = 0
                     nGallery = 0
                     sLegend = "Saturation Suction"
-                    l = CInt(2)
+                    l = 2
                 Case Materials.SVFlux.Permeability.PERM_METHOD.PeltatraAEV_Vertical
                     Dim AEV As Double
                     ' The AEV comes from whichever SWCC fit the soil uses. An invalid AEV warns
@@ -681,7 +681,7 @@ SkipCalibrationCheck:
                         nGallery = 0
                         ' The legend reuses the SWCC method title with "Fit" changed to "AEV".
                         sLegend = Materials.SVFlux.SWCC.GetSWCCMethodTitle(aSoil.SoilSettings_SVFlux.swccMethod).Replace("Fit", "AEV")
-                        l = CInt(2)
+                        l = 2
                     Else
                         Return 0
                     End If
@@ -705,7 +705,7 @@ SkipCalibrationCheck:
                         nColor = 0
                         nGallery = 0
                         sLegend = "ksat"
-                        l = CInt(2)
+                        l = 2
                     Else
                         Return 0
                     End If

@@ -443,7 +443,7 @@ Partial Public Class SYMENIAOutputSettings
             If tmpPlot.PlotType = PLOT_TYPES.Output_File Then
                 If currentPlotIndex = -1 OrElse tmpPlot.PlotIndex <> currentPlotIndex Then
                     If Not IsNothing(tmpPlot.Title) AndAlso Not tmpPlot.Title = "" Then
-                        If CType(tmpPlot.Title.ToLower, String) = CType(strTitle.ToLower, String) Then
+                        If tmpPlot.Title.ToLower = strTitle.ToLower Then
                             Return True
                         End If
                     End If
@@ -468,7 +468,7 @@ Partial Public Class SYMENIAOutputSettings
             If Not tmpPlot.PlotType = PLOT_TYPES.Output_File Then
                 If currentPlotIndex = -1 OrElse tmpPlot.PlotIndex <> currentPlotIndex Then
                     If Not IsNothing(tmpPlot.Title) AndAlso Not tmpPlot.Title = "" Then
-                        If CType(tmpPlot.Title.ToLower, String) = CType(strTitle.ToLower, String) Then
+                        If tmpPlot.Title.ToLower = strTitle.ToLower Then
                             Return True
                         End If
                     End If

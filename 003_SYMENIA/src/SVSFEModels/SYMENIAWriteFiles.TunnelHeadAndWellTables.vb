@@ -26,7 +26,7 @@ Partial Public Class SYMENIAWriteFiles
             Dim counter As Integer
             Dim ctr As Integer = 0
             Dim outstring As String = ""
-            Select Case CType(softwareid, GlobalSettings.SYMENIA_SOFTWARE)
+            Select Case softwareid
                 Case GlobalSettings.SYMENIA_SOFTWARE.SVFLUX
                     If aTunnel.SVFluxHeadCount <= 1 Then
                         MessageBox.Show(Language.Translate("WriteTunnel({param1})DataTableFailItNeedsTwoOrMorePoints", fileName), defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "Tunnel"), MessageBoxButtons.OK, MessageBoxIcon.Hand)
@@ -109,7 +109,7 @@ Partial Public Class SYMENIAWriteFiles
             filePath.WriteLine()
             ctr = 0
             Dim outstringRate As String = ""
-            Select Case CType(softwareid, GlobalSettings.SYMENIA_SOFTWARE)
+            Select Case softwareid
                 Case GlobalSettings.SYMENIA_SOFTWARE.SVFLUX
                     For counter = 0 To aTunnel.SVFluxHeadCount - 1
                         outstringRate &= aTunnel.SVFluxHeadData(counter).Rate & " "
@@ -188,7 +188,7 @@ Partial Public Class SYMENIAWriteFiles
             Dim counter As Integer
             Dim ctr As Integer = 0
             Dim outstring As String = ""
-            Select Case CType(softwareid, GlobalSettings.SYMENIA_SOFTWARE)
+            Select Case softwareid
                 Case GlobalSettings.SYMENIA_SOFTWARE.SVFLUX
                     If aWell.SVFluxRateCount <= 1 Then
                         MessageBox.Show(Language.Translate("WriteWell({param1})DataTableFailedItNeedsTwoOrMorePoints", fileName), defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "Well"), MessageBoxButtons.OK, MessageBoxIcon.Hand)
@@ -274,7 +274,7 @@ Partial Public Class SYMENIAWriteFiles
             filePath.WriteLine()
             ctr = 0
             Dim outstringRate As String = ""
-            Select Case CType(softwareid, GlobalSettings.SYMENIA_SOFTWARE)
+            Select Case softwareid
                 Case GlobalSettings.SYMENIA_SOFTWARE.SVFLUX
                     For counter = 0 To aWell.SVFluxRateCount - 1
                         outstringRate &= aWell.SVFluxRateData(counter).Rate & " "
@@ -353,7 +353,7 @@ Partial Public Class SYMENIAWriteFiles
             Dim counter As Integer
             Dim ctr As Integer = 0
             Dim outstring As String = ""
-            Select Case CType(softwareid, GlobalSettings.SYMENIA_SOFTWARE)
+            Select Case softwareid
                 Case GlobalSettings.SYMENIA_SOFTWARE.SVFLUX
                     If aWell.SVFluxHeadCount <= 1 Then
                         MessageBox.Show(Language.Translate("WriteWell({param1})DataTableFailedItNeedsTwoOrMorePoints", fileName), defaultMsgTitle & " - " & currentSection & " - " & Language.Translate("TR_Write{param1}TableFile", "Well"), MessageBoxButtons.OK, MessageBoxIcon.Hand)
@@ -439,7 +439,7 @@ Partial Public Class SYMENIAWriteFiles
             filePath.WriteLine()
             ctr = 0
             Dim outstringRate As String = ""
-            Select Case CType(softwareid, GlobalSettings.SYMENIA_SOFTWARE)
+            Select Case softwareid
                 Case GlobalSettings.SYMENIA_SOFTWARE.SVFLUX
                     For counter = 0 To aWell.SVFluxHeadCount - 1
                         outstringRate &= aWell.SVFluxHeadData(counter).Rate & " "

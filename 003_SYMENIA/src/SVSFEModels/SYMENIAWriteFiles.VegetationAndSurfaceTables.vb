@@ -54,7 +54,7 @@ Partial Public Class SYMENIAWriteFiles
                         repeatEBCLAIData = True
                     End If
                     '          Cycle through each LAI item for the climate item
-                    For lngCntr = 0 To CInt(lngMaxT)
+                    For lngCntr = 0 To lngMaxT
                         ' The reader is passed True for the repeat argument when either the
                         ' repeat-all-climate flag or the LAI-specific repeat flag is set.
                         aLAIData = aCBC.ReadVirtualEBCLAITableRecord(lngCntr, True, repeatEBCLAIData)

@@ -43,7 +43,7 @@ Public Class SearchArea
             SearchArea.Set_Default_SearchArea(svDataSource)
             Return True
         End If
-        Return ValidateSearchArea(svDataSource, ShowMessage, CDbl(searchMinx), CDbl(searchMaxx), CDbl(searchMiny), CDbl(searchMaxy), CDbl(searchMinz), CDbl(searchMaxz))
+        Return ValidateSearchArea(svDataSource, ShowMessage, searchMinx, searchMaxx, searchMiny, searchMaxy, searchMinz, searchMaxz)
     End Function
 
     ''' <summary>
