@@ -1233,7 +1233,7 @@ Namespace SVSFEModels
                         If blnDataPointsInsteadEquationForMatVer OrElse aSoil.SeepSoilF2PM.Write_Option = SVSFEModels.Materials.WRITEOPTION.DATA Then
                             nCnt = Digi_SWCCPeltatra2Point(unitType, aSoil, x_values, y_values, aSoil.SeepSoilF2PM.DataPoints, True)
                         Else
-                            If aSoil.SeepSoilF2PM.Write_Option = 0 Then
+                            If aSoil.SeepSoilF2PM.Write_Option = SVSFEModels.Materials.WRITEOPTION.EQUATION Then
                                 If Not x_values Is Nothing Then
                                     x_values.Clear()
                                 End If

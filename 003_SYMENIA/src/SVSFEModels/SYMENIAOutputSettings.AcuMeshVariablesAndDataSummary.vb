@@ -47,7 +47,7 @@ Namespace SVSFEModels
                     ElseIf svDataSource.CurrentSolver() = GlobalSettings.SOLVER.FlexPDE Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, svDataSource, "h,hp,uw,kr,kz,fluxr,fluxz,vwc,vr,vz", aryVars)
                     End If
-                ElseIf svDataSource.SystemType = 0 Then
+                ElseIf svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
                     If svDataSource.CurrentSolver() = GlobalSettings.SOLVER.FlexPDE Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVFLUX, svDataSource, "h,hp,uw,ky,fluxy,vwc,vy", aryVars)
                     ElseIf svDataSource.CurrentSolver() = GlobalSettings.SOLVER.GP Then
@@ -92,7 +92,7 @@ Namespace SVSFEModels
                     If (svDataSource.GlobalModelSettings.ChemModelSettings.Advection) Then
                         If (svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H) Then
                             Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, svDataSource, "vx", aryVars)
-                        ElseIf svDataSource.SystemType = 0 Then
+                        ElseIf svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
                             Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, svDataSource, "vy", aryVars)
                         ElseIf (svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION) Then
                             Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, svDataSource, "vx,vy,vz", aryVars)
@@ -103,7 +103,7 @@ Namespace SVSFEModels
 
                     If svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, svDataSource, "CombxFlux", aryVars)
-                    ElseIf svDataSource.SystemType = 0 Then
+                    ElseIf svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, svDataSource, "CombyFlux", aryVars)
                     ElseIf svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, svDataSource, "CombxFlux,CombyFlux,CombzFlux", aryVars)
@@ -119,7 +119,7 @@ Namespace SVSFEModels
                     If (svDataSource.GlobalModelSettings.ChemModelSettings.GasDiffusion.IsGasAdvection) Then
                         If (svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H) Then
                             Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, svDataSource, "vax", aryVars)
-                        ElseIf svDataSource.SystemType = 0 Then
+                        ElseIf svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
                             Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, svDataSource, "vay", aryVars)
                         ElseIf (svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION) Then
                             Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, svDataSource, "vax,vay,vaz", aryVars)
@@ -130,7 +130,7 @@ Namespace SVSFEModels
 
                     If svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, svDataSource, "gasCombFluxx", aryVars)
-                    ElseIf svDataSource.SystemType = 0 Then
+                    ElseIf svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, svDataSource, "gasCombFluxy", aryVars)
                     ElseIf svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX, svDataSource, "gasCombFluxx,gasCombFluxy,gasCombFluxz", aryVars)
@@ -152,7 +152,7 @@ Namespace SVSFEModels
                 Else
                     If svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, svDataSource, "Te,Tef,Tep,fluxtx,ktx", aryVars)
-                    ElseIf svDataSource.SystemType = 0 Then
+                    ElseIf svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, svDataSource, "Te,Tef,Tep,fluxty,kty", aryVars)
                     ElseIf (svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION) Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, svDataSource, "Te,Tef,Tep,fluxtx,fluxty,fluxtz,ktx,kty,ktz", aryVars)
@@ -181,7 +181,7 @@ Namespace SVSFEModels
                 aryVars.Clear()
                 If svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_H Then
                     Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW, svDataSource, "ua,uabs,pma,kax,vax", aryVars)
-                ElseIf svDataSource.SystemType = 0 Then
+                ElseIf svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
                     Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW, svDataSource, "ua,uabs,pma,kay,vay", aryVars)
                 ElseIf (svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION) Then
                     Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW, svDataSource, "ua,uabs,pma,kax,kay,kaz,vax,vay,vaz", aryVars)
@@ -218,7 +218,7 @@ Namespace SVSFEModels
                 If (svDataSource.HasTotalStressAnalysis()) Then
                     If svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVSOLID, svDataSource, "sx,sy,sz,u,v,w", aryVars)
-                    ElseIf svDataSource.SystemType = 0 Then
+                    ElseIf svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVSOLID, svDataSource, "sy,v", aryVars)
                     Else
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVSOLID, svDataSource, "sx,sy,sz,u,v", aryVars)
@@ -226,7 +226,7 @@ Namespace SVSFEModels
                 Else
                     If svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVSOLID, svDataSource, "sxeff,syeff,szeff,u,v,w", aryVars)
-                    ElseIf svDataSource.SystemType = 0 Then
+                    ElseIf svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVSOLID, svDataSource, "syeff,v", aryVars)
                     Else
                         Add_CSVVariable(GlobalSettings.SYMENIA_SOFTWARE.SVSOLID, svDataSource, "sxeff,syeff,szeff,u,v", aryVars)
@@ -322,7 +322,7 @@ Namespace SVSFEModels
                         Else
                             Return False
                         End If
-                    ElseIf (svDataSource.SystemType = 0) Then
+                    ElseIf (svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V) Then
                         If strVars.ToLower.Contains("combyflux") Then
                             Return True
                         Else
@@ -355,7 +355,7 @@ Namespace SVSFEModels
                         Else
                             Return False
                         End If
-                    ElseIf svDataSource.SystemType = 0 Then
+                    ElseIf svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
                         If strVars.ToLower.Contains("fluxy") Then
                             Return True
                         Else
@@ -388,7 +388,7 @@ Namespace SVSFEModels
                         Else
                             Return False
                         End If
-                    ElseIf svDataSource.SystemType = 0 Then
+                    ElseIf svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
                         If strVars.ToLower.Contains("fluxty") Then
                             Return True
                         Else
@@ -423,7 +423,7 @@ Namespace SVSFEModels
                         Else
                             Return False
                         End If
-                    ElseIf svDataSource.SystemType = 0 Then
+                    ElseIf svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
                         If strVars.ToLower.Contains("vay") Then
                             Return True
                         Else

@@ -296,11 +296,11 @@ Namespace SVSFEModels.SVHeat
 
         Private Shared Function ConvertDimension(SystemType As GeneralDEF.SYSTEM_TYPE, svcoreVar As String) As String
 
-            ' Only the system type whose enum value is 0 swaps the X and Y names. Every other type
+            ' Only ONE_DIMENSION_V (enum value 0) swaps the X and Y names. Every other type
             ' returns the name untouched. The test ignores case but writes the result in upper
             ' case, so "x" becomes "Y". The swap undoes itself, so the same call serves both
             ' directions of the mapping.
-            If (SystemType = 0) Then
+            If (SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V) Then
                 If (svcoreVar.ToLower = "x") Then
                     svcoreVar = "Y"
                 ElseIf (svcoreVar.ToLower = "y") Then
