@@ -123,7 +123,6 @@ Namespace SVSFEModels
 
 
         Public Shared Function GetNodesInfo(svDataSource As SYMENIAFrontEndModelSource, currentTimestep As Integer, currentStateNumber As Integer, currentRegionIndex As Integer, currentLayerName As String) As SVCommon.Geometry.Zoned
-            Dim currentZone As SVCommon.Geometry.Zoned
             Dim currentRegionName As String = ""
             If svDataSource IsNot Nothing Then
                 Dim currentState As SYMENIAEntities.AcuMeshFEAState
@@ -138,8 +137,7 @@ Namespace SVSFEModels
                     ' Without region info no zone can be matched, so Nothing is returned before
                     ' indexing.
                     If IsNothing(svDataSource.RegionInfoList) Then
-                        currentZone = Nothing
-                        Return currentZone
+                        Return Nothing
                     End If
                     ' currentRegionIndex must be a valid index into RegionInfoList.
                     currentRegionName = CType(svDataSource.RegionInfoList(currentRegionIndex), OneRegion).RegionName
@@ -152,18 +150,15 @@ Namespace SVSFEModels
                             If svDataSource.SystemType <> GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                                 ' Outside 3D the layer name is not checked, and the first region
                                 ' match is returned.
-                                currentZone = z1
-                                Return currentZone
+                                Return z1
                             ElseIf z1.RegionLayerName.Contains(currentLayerName) Then
-                                currentZone = z1
-                                Return currentZone
+                                Return z1
                             End If
                         End If
                     Next
                 End If
             End If
-            currentZone = Nothing
-            Return currentZone
+            Return Nothing
 
         End Function
 
