@@ -690,21 +690,21 @@ Public Class OneRiver
     End If
     If Positions.Count >= 2 Then
       Dim interpoint As New SVCommon.Geometry.Vector2d
-      Dim frirstPoint = Positions(0)
-      Dim secondPoint = Positions(Positions.Count - 1)
-      ' PointOnRegionBoundary returns a 1-based region index, hence q0 - 1, and -1 when the point
-      ' is on no boundary. Only the first polygon of that region is checked.
-      Dim q0 As Integer = objSYMENIAModel.svFEModelDataSource.PointOnRegionBoundary(frirstPoint.X, frirstPoint.Y, 0.001)
+      Dim firstPoint = Positions(0)
+      Dim lastPoint = Positions(Positions.Count - 1)
+      ' PointOnRegionBoundary returns a 1-based region index, hence regionNumber - 1, and -1 when
+      ' the point is on no boundary. Only the first polygon of that region is checked.
+      Dim regionNumber As Integer = objSYMENIAModel.svFEModelDataSource.PointOnRegionBoundary(firstPoint.X, firstPoint.Y, 0.001)
       Dim relativePosition As Double
-      If q0 > 0 Then
-        Dim p0 As OneRegion = objSYMENIAModel.svFEModelDataSource.RegionInfoList(q0 - 1)
-        Dim polygon0 As OneRegionPolygon = p0.PolygonList.Item(0)
+      If regionNumber > 0 Then
+        Dim boundaryRegion As OneRegion = objSYMENIAModel.svFEModelDataSource.RegionInfoList(regionNumber - 1)
+        Dim polygon0 As OneRegionPolygon = boundaryRegion.PolygonList.Item(0)
         For ii = 0 To polygon0.pVertex.Count - 1
           Dim Segmentpoint1 = polygon0.pVertex(ii)
           Dim Segmentpoint2 = polygon0.pVertex(CInt((ii + 1) Mod polygon0.pVertex.Count))
           ' Every matching segment overwrites the end, so the last match in ring order wins. Only
           ' X and Y move; Z keeps its old value.
-          If frirstPoint.ToVector2d.PointLineSegmentIntersection(Segmentpoint1, Segmentpoint2, interpoint, relativePosition) Then
+          If firstPoint.ToVector2d.PointLineSegmentIntersection(Segmentpoint1, Segmentpoint2, interpoint, relativePosition) Then
             If relativePosition < 0.000001 Then
               interpoint.Round(9)
               Positions(0).X = interpoint.X
@@ -713,14 +713,14 @@ Public Class OneRiver
           End If
         Next
       End If
-      q0 = objSYMENIAModel.svFEModelDataSource.PointOnRegionBoundary(secondPoint.X, secondPoint.Y, 0.001)
-      If q0 > 0 Then
-        Dim p0 As OneRegion = objSYMENIAModel.svFEModelDataSource.RegionInfoList(q0 - 1)
-        Dim polygon0 As OneRegionPolygon = p0.PolygonList.Item(0)
+      regionNumber = objSYMENIAModel.svFEModelDataSource.PointOnRegionBoundary(lastPoint.X, lastPoint.Y, 0.001)
+      If regionNumber > 0 Then
+        Dim boundaryRegion As OneRegion = objSYMENIAModel.svFEModelDataSource.RegionInfoList(regionNumber - 1)
+        Dim polygon0 As OneRegionPolygon = boundaryRegion.PolygonList.Item(0)
         For ii = 0 To polygon0.pVertex.Count - 1
           Dim Segmentpoint1 = polygon0.pVertex(ii)
           Dim Segmentpoint2 = polygon0.pVertex(CInt((ii + 1) Mod polygon0.pVertex.Count))
-          If secondPoint.ToVector2d.PointLineSegmentIntersection(Segmentpoint1, Segmentpoint2, interpoint, relativePosition) Then
+          If lastPoint.ToVector2d.PointLineSegmentIntersection(Segmentpoint1, Segmentpoint2, interpoint, relativePosition) Then
             If relativePosition < 0.000001 Then
               interpoint.Round(9)
               Positions(Positions.Count - 1).X = interpoint.X
