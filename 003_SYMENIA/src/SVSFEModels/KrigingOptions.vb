@@ -516,9 +516,9 @@ Namespace SVSFEModels
 		''' Arguments that are not KrigingOptions throw InvalidCastException.
 		''' </summary>
 		Public Function Compare(ByVal a As Object, ByVal b As Object) As Integer Implements IComparer.Compare
-			Dim textA As KrigingOptions = DirectCast(a, KrigingOptions)
-			Dim textB As KrigingOptions = DirectCast(b, KrigingOptions)
-			Return Compare(textA, textB)
+			Dim optionsA As KrigingOptions = DirectCast(a, KrigingOptions)
+			Dim optionsB As KrigingOptions = DirectCast(b, KrigingOptions)
+			Return Compare(optionsA, optionsB)
 		End Function
 
 		Public Function Compare(ByVal a As KrigingOptions, ByVal b As KrigingOptions) As Integer Implements IComparer(Of KrigingOptions).Compare
