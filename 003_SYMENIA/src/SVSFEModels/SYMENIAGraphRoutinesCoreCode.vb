@@ -573,7 +573,7 @@ SkipCalibrationCheck:
                                 ' Each node row supplies the suction from column intUaID and the
                                 ' property from column intK1ID. Both are -1 unless
                                 ' calledFromAcuMesh, and in that case no node is read.
-                                Dim aSuctionValue As Double = CType(theZoned.Datum(i, intUaID), Double)
+                                Dim aSuctionValue As Double = theZoned.Datum(i, intUaID)
                                 If Not boundaryNodesList.Contains(i) Then
                                     ' PositiveSuction keeps nodes whose stored value is negative
                                     ' and flips their sign. NegativeSuction keeps positive values
@@ -583,13 +583,13 @@ SkipCalibrationCheck:
                                         aSuctionValue *= -1
                                         If aSuctionValue > 0.01 Then
                                             x_values.Add(aSuctionValue)
-                                            y_values.Add(CType(theZoned.Datum(i, intK1ID), Double))
+                                            y_values.Add(theZoned.Datum(i, intK1ID))
                                             l += 1
                                         End If
                                     ElseIf thepermMethod = Materials.SVFlux.Permeability.PERM_METHOD.SolverResults_NegativeSuction AndAlso aSuctionValue > 0 Then
                                         If aSuctionValue > 0.01 Then
                                             x_values.Add(aSuctionValue)
-                                            y_values.Add(CType(theZoned.Datum(i, intK1ID), Double))
+                                            y_values.Add(theZoned.Datum(i, intK1ID))
                                             l += 1
                                         End If
                                     End If
