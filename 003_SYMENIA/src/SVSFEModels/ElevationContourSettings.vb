@@ -341,9 +341,9 @@ Namespace SVSFEModels
       Dim list As New List(Of Double)(lvlCount - 1)
       For i As Integer = 0 To lvlCount - 1
         If showThickness Then
-          list.Add(RoundSignificantDigits(CDbl(_thicknessLevelValues(surfaceID - 1, i)), 6))
+          list.Add(RoundSignificantDigits(_thicknessLevelValues(surfaceID - 1, i), 6))
         Else
-          list.Add(RoundSignificantDigits(CDbl(_contourLevelValues(surfaceID - 1, i)), 6))
+          list.Add(RoundSignificantDigits(_contourLevelValues(surfaceID - 1, i), 6))
         End If
       Next
       Return list

@@ -661,7 +661,7 @@ Label:          Dim aList As New ArrayList(aLine.Split("="c))
 
         End If
         If theFiles.Count > 0 Then
-            Return CStr(theFiles(theFiles.Count - 1).Value)
+            Return theFiles(theFiles.Count - 1).Value
         Else
             Return ""
         End If

@@ -471,7 +471,7 @@ Namespace SVSFEModels
                     ' TeMin -10, TeMax 10 and nPoints 100 give a step of 20/99, about 0.202.
                     Dim interval As Double = (TeMax - TeMin) / (nPoints - 1)
                     For j = 0 To nPoints - 1
-                        x_values.Add(CDbl(TeMin + j * interval))
+                        x_values.Add(TeMin + j * interval)
                         y_values.Add(0.0)
                     Next
                     Return True
@@ -482,10 +482,10 @@ Namespace SVSFEModels
                     If TeMin < currentSoil.SoilData.USATUserTemp(0) Then
                         x_values.Add(TeMin)
                     Else
-                        x_values.Add(CDbl(currentSoil.SoilData.USATUserTemp(0)))
+                        x_values.Add(currentSoil.SoilData.USATUserTemp(0))
                     End If
 
-                    y_values.Add(CDbl(currentSoil.SoilData.USATWater_Content(0) * volumetricWaterContent))
+                    y_values.Add(currentSoil.SoilData.USATWater_Content(0) * volumetricWaterContent)
 
                     ' Yields exactly nPoints values: the leading point, then lab points 0 to
                     ' Count-1 (so lab point 0 appears twice), then TeMax repeated. For example,
@@ -493,11 +493,11 @@ Namespace SVSFEModels
                     ' content is carried on to TeMax.
                     For i = 0 To nPoints - 2
                         If (i < currentSoil.SoilData.USATUserTemp.Count) Then
-                            x_values.Add(CDbl(currentSoil.SoilData.USATUserTemp(i)))
-                            y_values.Add(CDbl(currentSoil.SoilData.USATWater_Content(i) * volumetricWaterContent))
+                            x_values.Add(currentSoil.SoilData.USATUserTemp(i))
+                            y_values.Add(currentSoil.SoilData.USATWater_Content(i) * volumetricWaterContent)
                         Else
                             x_values.Add(TeMax)
-                            y_values.Add(CDbl(currentSoil.SoilData.USATWater_Content(currentSoil.SoilData.USATUserTemp.Count - 1) * volumetricWaterContent))
+                            y_values.Add(currentSoil.SoilData.USATWater_Content(currentSoil.SoilData.USATUserTemp.Count - 1) * volumetricWaterContent)
                         End If
 
                     Next

@@ -507,7 +507,7 @@ SkipCalibrationCheck:
                                             ' limit, at ksat * (AEV / 10^6)^slope, instead of at
                                             ' kmin. The series then has three points, matching l =
                                             ' 3.
-                                            y_values.Add(Math.Exp((Math.Log(CDbl(10 ^ 6)) - Math.Log(aSoil.SeepSoilF2PM.AEV)) * aSoil.SeepPermeabilityF2PM.slope * -1.0 + Math.Log(theksat)))
+                                            y_values.Add(Math.Exp((Math.Log(10 ^ 6) - Math.Log(aSoil.SeepSoilF2PM.AEV)) * aSoil.SeepPermeabilityF2PM.slope * -1.0 + Math.Log(theksat)))
                                         ElseIf inputUnits= GeneralDEF.UNIT_TYPE.IMPERIAL Then
                                             x_values.Add(2.088 * 10 ^ 7)
                                             y_values.Add(Math.Exp((Math.Log(2.088 * 10 ^ 7) - Math.Log(aSoil.SeepSoilF2PM.AEV)) * aSoil.SeepPermeabilityF2PM.slope * -1.0 + Math.Log(theksat)))
