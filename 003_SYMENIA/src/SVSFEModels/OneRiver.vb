@@ -701,7 +701,7 @@ Public Class OneRiver
         Dim polygon0 As OneRegionPolygon = boundaryRegion.PolygonList.Item(0)
         For ii = 0 To polygon0.pVertex.Count - 1
           Dim Segmentpoint1 = polygon0.pVertex(ii)
-          Dim Segmentpoint2 = polygon0.pVertex(CInt((ii + 1) Mod polygon0.pVertex.Count))
+          Dim Segmentpoint2 = polygon0.pVertex((ii + 1) Mod polygon0.pVertex.Count)
           ' Every matching segment overwrites the end, so the last match in ring order wins. Only
           ' X and Y move; Z keeps its old value.
           If firstPoint.ToVector2d.PointLineSegmentIntersection(Segmentpoint1, Segmentpoint2, interpoint, relativePosition) Then
@@ -719,7 +719,7 @@ Public Class OneRiver
         Dim polygon0 As OneRegionPolygon = boundaryRegion.PolygonList.Item(0)
         For ii = 0 To polygon0.pVertex.Count - 1
           Dim Segmentpoint1 = polygon0.pVertex(ii)
-          Dim Segmentpoint2 = polygon0.pVertex(CInt((ii + 1) Mod polygon0.pVertex.Count))
+          Dim Segmentpoint2 = polygon0.pVertex((ii + 1) Mod polygon0.pVertex.Count)
           If lastPoint.ToVector2d.PointLineSegmentIntersection(Segmentpoint1, Segmentpoint2, interpoint, relativePosition) Then
             If relativePosition < 0.000001 Then
               interpoint.Round(9)

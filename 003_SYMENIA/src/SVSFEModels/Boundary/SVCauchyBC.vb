@@ -391,7 +391,7 @@ Namespace SVSFEModels.Boundary
             If Not _transfCoeffConstant.HasValue Then
                 If GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.SVFLUX Then
                     ' CSng narrows BIG_WELL to Single, the type of the stored coefficient.
-                    _transfCoeffConstant = CSng(SYMENIA.SVSFEModels.SVFlux.SVFluxModelSettings.BIG_WELL)
+                    _transfCoeffConstant = SYMENIA.SVSFEModels.SVFlux.SVFluxModelSettings.BIG_WELL
                 ElseIf GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.SVHEAT Then
                     ' The FEHM branch keeps the converted value as is, so the same SVHEAT model
                     ' gets defaults a factor of 1000 apart depending on the solver chosen when the
@@ -413,7 +413,7 @@ Namespace SVSFEModels.Boundary
                     End If
 
                 ElseIf GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.SVAIRFLOW Then
-                    _transfCoeffConstant = CSng(SYMENIA.SVSFEModels.SVAirFlow.AirFlowModelSettings.BIG_WELL)
+                    _transfCoeffConstant = SYMENIA.SVSFEModels.SVAirFlow.AirFlowModelSettings.BIG_WELL
                 ElseIf GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.CHEMFLUX Then
                     _transfCoeffConstant = CSng(SYMENIA.SVSFEModels.ChemFlux.ChemModelSettings.BIG_WELL)
                 End If
