@@ -495,15 +495,14 @@ Namespace SVSFEModels.ChemFlux
 		End Function
 
 		''' <summary>
-		''' The integer cases follow the FEHM_DISP_METHOD values (xyz = 0, longitudinal_transverse =
-		''' 1), and any other value gives an empty title. Keep them in step if the enum changes.
+		''' The cases are the FEHM_DISP_METHOD values, and any other value gives an empty title.
 		''' </summary>
 		Public Shared Function GetFehmDispMethodTitle(ByVal intMethod As Integer) As String
 
 			Select Case intMethod
-				Case 0
+				Case FEHM_DISP_METHOD.xyz
 					Return "XYZ"
-				Case 1
+				Case FEHM_DISP_METHOD.longitudinal_transverse
 					Return "Longitudinal-Transverse"
 
 			End Select

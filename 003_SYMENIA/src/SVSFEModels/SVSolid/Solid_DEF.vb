@@ -53,15 +53,15 @@ Public Class Solid_DEF
   Public Shared ReadOnly Property GetSupportPropertyTitle(ByVal supportPropertyIndex As Integer) As String
     Get
       Select Case supportPropertyIndex
-        Case 0
+        Case Bolt_Type.End_Anchored
           Return "End Anchored"
-        Case 1
+        Case Bolt_Type.Fully_Bonded
           Return "Fully Bonded"
-        Case 2
+        Case Bolt_Type.Plain_Strand_Cable
           Return "Plain Strand Cable"
-        Case 3
+        Case Bolt_Type.Swellex_Split_Sets
           Return "Split Set/Swellex"
-        Case 4
+        Case Bolt_Type.Tieback
           Return "Tieback"
         Case Else
           Return ""
@@ -83,15 +83,15 @@ Public Class Solid_DEF
   Public Shared ReadOnly Property GetSupportPropertyCategory(ByVal supportPropertyIndex As Integer) As String
     Get
       Select Case supportPropertyIndex
-        Case 0
+        Case Bolt_Type.End_Anchored
           Return "Bolts"
-        Case 1
+        Case Bolt_Type.Fully_Bonded
           Return "Anchors"
-        Case 2
+        Case Bolt_Type.Plain_Strand_Cable
           Return "Bolts"
-        Case 3
+        Case Bolt_Type.Swellex_Split_Sets
           Return "Bolts"
-        Case 4
+        Case Bolt_Type.Tieback
           Return "Anchors"
         Case Else
           Return ""
@@ -105,15 +105,15 @@ Public Class Solid_DEF
   ''' </summary>
   Public Shared Function GetSupportTypeAvailable(supportPropertyIndex As Integer) As Boolean
     Select Case supportPropertyIndex
-      Case 0
+      Case Bolt_Type.End_Anchored
         Return False
-      Case 1
+      Case Bolt_Type.Fully_Bonded
         Return False
-      Case 2
+      Case Bolt_Type.Plain_Strand_Cable
         Return False
-      Case 3
+      Case Bolt_Type.Swellex_Split_Sets
         Return True
-      Case 4
+      Case Bolt_Type.Tieback
         Return False
       Case Else
         Return False
