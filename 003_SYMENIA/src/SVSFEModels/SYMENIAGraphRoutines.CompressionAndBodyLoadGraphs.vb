@@ -459,7 +459,6 @@ Namespace SVSFEModels
         Public Shared Sub Get_BodyLoad_Points(ByVal load As Double, ByVal lstart As Double, ByVal lend As Double, ByVal ltran As Double, ByVal mend As Double, _
                                               ByRef xValues As ArrayList, ByRef yValues As ArrayList)
             Dim n_numpt As Integer 'the number of points for line
-            Dim nx As Integer
             Dim Delta_x As Double
             Dim i As Integer
             Dim x As Double

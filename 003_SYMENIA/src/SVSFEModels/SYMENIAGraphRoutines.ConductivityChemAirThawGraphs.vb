@@ -122,7 +122,6 @@ Partial Public Class SYMENIAGraphRoutines
         Dim x_values As List(Of Double)
         Dim y_values As List(Of Double)
         Dim z_values As List(Of Double)
-        Dim nPoints As Integer
 
         objGraph = New SYMENIAGraphSource
         ' Only a single diffusion curve gets the second axis flag. Any other string, including one
@@ -378,7 +377,6 @@ Partial Public Class SYMENIAGraphRoutines
         Dim x_values As List(Of Double)
         Dim y_values As List(Of Double)
         Dim z_values As List(Of Double)
-        Dim nPoints As Integer
         Dim sHCUnits As String = GeneralDEF.UNITS.GetUnits(GlobalSettings.SoftwareID, svDataSource.GlobalModelSettings.UnitType,
                                                            svDataSource.GlobalModelSettings.UnitS.time, "HC")
 

@@ -31,7 +31,6 @@ Namespace SVSFEModels
             'Call subroutine to see if the values have data in which to graph
             Dim blnHasData As Boolean
             Dim NumberofSoilCurves As Integer
-            Dim HeatGraphType As HEAT_GRAPH_TYPE
             Dim i As Integer = 0
             Dim sReference As String = ""
             Dim nMarker As Integer

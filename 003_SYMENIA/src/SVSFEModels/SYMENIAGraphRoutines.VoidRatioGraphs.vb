@@ -215,8 +215,7 @@ Partial Public Class SYMENIAGraphRoutines
         Dim nGallery As Integer
         Dim sUnits As String = ""
         Dim KSatMethod As Materials.SVFlux.Permeability.SEEP_SATURATED_K_METHOD
-        Dim a_sLegend As String
-        Dim i As Integer, j As Integer, nSeries As Integer = 0
+        Dim j As Integer, nSeries As Integer = 0
 
         Dim nNumDigi_Points As Integer = GRAPH_PROPERTIES.Digitized_Points
         Try
@@ -226,7 +225,6 @@ Partial Public Class SYMENIAGraphRoutines
             ' Conductivity units depend on the model's time unit as well as the unit system.
             sUnits = GeneralDEF.UNITS.GetUnits(GlobalSettings.SoftwareID, objSYMENIAModel.svFEModelDataSource.GlobalModelSettings.UnitType, objSYMENIAModel.svFEModelDataSource.GlobalModelSettings.UnitS.time, "HC", "")
 
-            Dim nNumMethods As Integer
             nSeries = 0
 
             Dim a_sTitle As String = ""

@@ -22,7 +22,6 @@ Partial Public Class SYMENIAGraphRoutines
         'dblSmean - the current mean stress state
         '           (see van Genuchten 1980's paper)
         '----------------------------------------------------------------
-        Dim i As Integer
         Dim intNum_of_Arraycolumns As Integer
         Dim dblCurrentX As Double
         Dim dblCurrentY As Double
@@ -36,7 +35,6 @@ Partial Public Class SYMENIAGraphRoutines
         Dim theta_s As Double
         Dim theta_r As Double
         Dim theta_0sat As Double
-        Dim q As Double
 
         Dim dblv As Double
         Dim dblVc As Double
@@ -49,9 +47,6 @@ Partial Public Class SYMENIAGraphRoutines
         Dim theta_0satG As Double
 
         Dim dblEG As Double
-
-        Dim dblm As Double
-        Dim dbln As Double
 
         Dim blnSuc_Log_Scale As Boolean
         Dim param_Array_Size As Integer
@@ -174,7 +169,6 @@ Partial Public Class SYMENIAGraphRoutines
         'sngCurrentStress - the current mean stress state
         '           (see van Genuchten 1980's paper)
         '----------------------------------------------------------------
-        Dim i As Integer
         Dim intNum_of_Arraycolumns As Integer
         Dim dblCurrentX As Double
         Dim dblCurrentY As Double

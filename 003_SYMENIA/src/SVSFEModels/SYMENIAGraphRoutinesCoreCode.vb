@@ -35,7 +35,7 @@ Partial Public Class SYMENIAGraphRoutines
         ' leaves it unreturned, and the function then returns 0.
         Dim l As Int32 = 0
         Try
-            Dim intUaID, intK1ID, intK2ID As Integer
+            Dim intUaID, intK1ID As Integer
             ' Unit weight and gravitational constant are used only by the Digi_kEstimation
             ' methods.
             Dim unitweight As Double = svDataSource.GlobalModelSettings.ModelSettings.PW
@@ -392,7 +392,6 @@ SkipCalibrationCheck:
                             Dim nIndex As Double
                             Dim nIndexTest As Double
                             Dim alpha As Double
-                            Dim theta_res As Double
                             ' A failed van Genuchten parameter lookup leaves through Exit Try, and
                             ' the function returns 0.
                             If Not Find_Param(Materials.SVFlux.SWCC.SWCC_METHOD.vanGenuchten, aSoil, -1, True, nIndex, nIndexTest, alpha) Then Exit Try
@@ -451,7 +450,7 @@ SkipCalibrationCheck:
                 Case Materials.SVFlux.Permeability.PERM_METHOD.Peltatra2PointMethod
                     Dim lnK1, lnK2, lnAEV, lnResidSuction As Double
                     Dim loc_kslope As Double
-                    Dim k_AEV As Double, k_RS As Double
+                    Dim k_RS As Double
                     lnK1 = theksat 'UNCORRECTED K - BECAUSE K-MIN IS CAPPED FOR SOLVER RUN
                     lnK2 = aSoil.SeepPermeabilityF2PM.kmin
 

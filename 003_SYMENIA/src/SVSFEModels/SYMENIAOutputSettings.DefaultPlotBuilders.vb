@@ -425,7 +425,6 @@ Namespace SVSFEModels
         ''' </summary>
         Private Shared Function AddDefaultClimate(ByVal objSYMENIAModel As Model.LanroRenModel) As Boolean
             Dim intR As Integer
-            Dim intL As Integer
             Dim intP As Integer
             Dim intV As Integer
             Dim objOneSurface As OneSurface = Nothing

@@ -26,8 +26,6 @@ Partial Public Class SYMENIAWriteFiles
         Dim lngFldCntr As Integer
         Dim lngMaxT As Integer
         Dim lngCBCCntr As Integer
-        Dim lngTimeCntr As Integer
-        Dim strFLAI As String
         Dim strTimeList As String
         Dim strLAIList As String
         Dim strFileName As String
@@ -169,8 +167,6 @@ Partial Public Class SYMENIAWriteFiles
         Dim lngFldCntr As Integer
         Dim lngMaxT As Integer
         Dim lngCBCCntr As Integer
-        Dim lngTimeCntr As Integer
-        Dim strFLAI As String
         Dim strTimeList As String
         Dim strLAIList As String
         Dim strFileName As String
@@ -279,10 +275,7 @@ Partial Public Class SYMENIAWriteFiles
         Dim aPLFData As Climate.EBC_PLF_DATA
         Dim lngCntr As Integer
         Dim lngFldCntr As Integer
-        Dim lngMaxT As Integer
         Dim lngCBCCntr As Integer
-        Dim lngTimeCntr As Integer
-        Dim strFPLF As String
         Dim strTimeList As String
         Dim strPLFList As String
         Dim strFileName As String
@@ -406,7 +399,6 @@ Partial Public Class SYMENIAWriteFiles
         Dim lngFldCntr As Integer
         Dim lngMaxT As Integer
         Dim lngCBCCntr As Integer
-        Dim lngTimeCntr As Integer
         Dim strTimeList As String
         Dim strFldList As String
         Dim strFileName As String
@@ -528,8 +520,6 @@ Partial Public Class SYMENIAWriteFiles
         Dim lngFldCntr As Integer
         Dim lngMaxT As Integer
         Dim lngCBCCntr As Integer
-        Dim lngTimeCntr As Integer
-        Dim strFRT As String
         Dim strTimeList As String
         Dim strFldList As String
         Dim strFileName As String
@@ -637,7 +627,7 @@ Partial Public Class SYMENIAWriteFiles
     ''' </summary>
     Public Shared Function Print_SurfaceFiles(ByVal svDataSource As SYMENIAFrontEndModelSource, ByVal aSurface As OneSurface, ByVal strFileName As String, ByVal strMsg As String, ByVal defaultMsgTitle As String, ByVal currentSection As String, ByVal z_scale As Double) As Boolean
         Dim aStreamWriter As StreamWriter = Nothing
-        Dim xCntr, yCntr, strFldCntr As Integer
+        Dim xCntr, yCntr As Integer
         Dim lngFldCntr As Integer
         Dim lngNoX As Integer
         Dim lngNoY As Integer
@@ -758,7 +748,6 @@ Partial Public Class SYMENIAWriteFiles
         Dim aStreamWriter As StreamWriter = Nothing
         Dim aFitem As SVSolid.SkemptonFunctions.FUNCTION_A
         Dim lngCntr As Integer
-        Dim lngFldCntr As Integer
         Dim strDEV As String
         Dim strCOEFF As String
         Dim numPoints As Integer
