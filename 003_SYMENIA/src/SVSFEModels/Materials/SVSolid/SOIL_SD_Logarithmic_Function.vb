@@ -36,7 +36,7 @@ Namespace SVSFEModels.Materials.SVSolid
                 Return _Alog
             End Get
             Set(ByVal Value As Double)
-                _Alog = CDbl(Value)
+                _Alog = Value
                 If Not IsAlogValid() Then
                     _Alog = DefaultAlog
                 End If
@@ -56,7 +56,7 @@ Namespace SVSFEModels.Materials.SVSolid
                 Return _Blog
             End Get
             Set(ByVal Value As Double)
-                _Blog = CDbl(Value)
+                _Blog = Value
                 If Not IsBlogValid() Then
                     _Blog = DefaultBlog
                 End If
@@ -76,7 +76,7 @@ Namespace SVSFEModels.Materials.SVSolid
                 Return _Lim_p
             End Get
             Set(ByVal Value As Double)
-                _Lim_p = CDbl(Value)
+                _Lim_p = Value
                 If Not IsLim_pValid() Then
                     _Lim_p = DefaultLim_p
                 End If

@@ -633,7 +633,7 @@ Namespace SVSFEModels.Materials.SVSolid
             End Get
             Set(value As Double)
                 ' Invalid or non-positive values become DefaultLim_NE (0.1), not NaN.
-                _Lim_NE = CDbl(value)
+                _Lim_NE = value
                 If Not IsLim_NEValid() Then
                     _Lim_NE = DefaultLim_NE
                 End If

@@ -49,7 +49,7 @@ Namespace SVSFEModels.Materials.SVSolid
                 Return _Ap
             End Get
             Set(ByVal Value As Double)
-                _Ap = CDbl(Value)
+                _Ap = Value
                 If Not IsApValid() Then
                     _Ap = DefaultAp
                 End If
@@ -69,7 +69,7 @@ Namespace SVSFEModels.Materials.SVSolid
                 Return _Bp
             End Get
             Set(ByVal Value As Double)
-                _Bp = CDbl(Value)
+                _Bp = Value
                 If Not IsBpValid() Then
                     _Bp = DefaultBp
                 End If
@@ -89,7 +89,7 @@ Namespace SVSFEModels.Materials.SVSolid
                 Return _Lim_p
             End Get
             Set(ByVal Value As Double)
-                _Lim_p = CDbl(Value)
+                _Lim_p = Value
                 If Not IsLim_pValid() Then
                     _Lim_p = SOIL_SD_Power_Equation.DefaultLim_p
                 Else
@@ -111,7 +111,7 @@ Namespace SVSFEModels.Materials.SVSolid
                 Return _Power_Error
             End Get
             Set(ByVal Value As Double)
-                _Power_Error = CDbl(Value)
+                _Power_Error = Value
                 If Not IsPower_ErrorValid() Then
                     ' NaN or negative infinity is stored as Double.MinValue, which
                     ' IsPower_ErrorValid accepts; only the initial NaN reads as invalid.
