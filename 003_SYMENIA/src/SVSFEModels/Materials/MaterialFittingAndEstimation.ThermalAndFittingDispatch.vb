@@ -113,12 +113,12 @@ Partial Public Class MaterialFittingAndEstimation
                     ' fit and leaves Thermal_Fit unchanged.
                     curSoil.Thermal.Thermal_Fit = Curve_Fit_Thermal(Err, x_dataArr, y_dataArr, lambda_Ref, emph_factor1,
                                                                         emph_factor2, emph_factor3, hr_fit,
-                                                                        CInt(400), CDbl(epsilon),
+                                                                        400, epsilon,
                                                                         ResidualError, iter, curSoil.SoilUnit)
                 ElseIf curSoil.Thermal.Thermal_Data_Source = Global.SYMENIA.SVSFEModels.Materials.Thermal.PELTATRA_FIT_SOURCE.JOHANSEN Then
                     curSoil.Thermal.Thermal_Fit = Curve_Fit_Thermal(Err, ms, wc, lambda_Ref, emph_factor1,
                                                                         emph_factor2, emph_factor3, hr_fit,
-                                                                        CInt(400), CDbl(epsilon),
+                                                                        400, epsilon,
                                                                         ResidualError, iter, curSoil.SoilUnit)
                 End If
 
