@@ -628,7 +628,7 @@ Namespace SVSFEModels.Materials
             End Get
             Set(ByVal value As Double)
                 ' Any value IsValidDouble rejects is stored as 0, not the default of 1.
-                _c = CType(value, Double)
+                _c = value
                 ' validating the value
                 If Validator.IsValidDouble(_c) = False Then
                     _c = 0
@@ -647,7 +647,7 @@ Namespace SVSFEModels.Materials
             End Get
             Set(ByVal value As Double)
                 ' Any value IsValidDouble rejects is stored as 0.
-                _Adsorption_Temperature = CType(value, Double)
+                _Adsorption_Temperature = value
                 ' validating the value
                 If Validator.IsValidDouble(_Adsorption_Temperature) = False Then
                     _Adsorption_Temperature = 0
@@ -665,7 +665,7 @@ Namespace SVSFEModels.Materials
             End Get
             Set(ByVal value As Double)
                 ' Any value IsValidDouble rejects is stored as 0, not the default of 1.
-                _ConstSuction = CType(value, Double)
+                _ConstSuction = value
                 ' validating the value
                 If Validator.IsValidDouble(_ConstSuction) = False Then
                     _ConstSuction = 0
