@@ -135,7 +135,7 @@ Namespace SVSFEModels.Materials.SVHeat
                 If Me.ParamW.HasValue Then
                     ' uVWC = (sat − residual)·exp(−((T − Tf)/W)^2) + residual. For example, sat
                     ' 0.4, residual 0.05, Tf 0, W 1 and T −1 give 0.35·0.368 + 0.05 ≈ 0.179.
-                    uVWC = CType(((satVWC - Me.ResidualUVWC) * Math.Exp(-((temperature - tempThreshold) / Me.ParamW.Value) ^ 2) + Me.ResidualUVWC), Double)
+                    uVWC = ((satVWC - Me.ResidualUVWC) * Math.Exp(-((temperature - tempThreshold) / Me.ParamW.Value) ^ 2) + Me.ResidualUVWC)
                 Else
                     Throw New Exception(GlobalSettings.Language.Translate("MissingSfccExprForMaterial"))
                 End If

@@ -293,9 +293,9 @@ Namespace SVSFEModels.Materials.SVHeat
                     ' At exactly 0.2 the factor 3 branch is used. For example, qz = 0.5 gives
                     ' sqrt(7.7 * 2), about 3.92, and qz = 0.1 gives about 3.30.
                     If qz > 0.2 Then
-                        K = CType(7.7 ^ qz * 2 ^ (1 - qz), Double)
+                        K = 7.7 ^ qz * 2 ^ (1 - qz)
                     Else
-                        K = CType(7.7 ^ qz * 3 ^ (1 - qz), Double)
+                        K = 7.7 ^ qz * 3 ^ (1 - qz)
                     End If
                 End If
 
@@ -314,10 +314,10 @@ Namespace SVSFEModels.Materials.SVHeat
                 Dim ud As Double = porosity ''Porosity
                 ' Geometric mean weighted by porosity. With water at 0.6, K = 3 and porosity 0.4,
                 ' this gives 0.6^0.4 * 3^0.6, about 1.58.
-                saturatedK = CType((waterKf0 ^ ud) * (K ^ (1 - ud)), Double)
+                saturatedK = (waterKf0 ^ ud) * (K ^ (1 - ud))
                 ' The pore space is shared between ice, with volume porosity minus unfrozen water,
                 ' and unfrozen water, which carries the fixed factor 0.605.
-                frozenK = CType((iceKf ^ (ud - soilVWC)) * (K ^ (1 - ud)) * (0.605 ^ soilVWC), Double)
+                frozenK = (iceKf ^ (ud - soilVWC)) * (K ^ (1 - ud)) * (0.605 ^ soilVWC)
 
                 ' This local hides the class constant, which is why the constant is reached
                 ' through the type name. For porosity 0.4, dryK = 0.51 - 0.224 = 0.286 W/(m*K).
