@@ -2019,7 +2019,7 @@ Namespace SVSFEModels.Materials.SVFlux
             Public Function IsInverseksatValid() As Boolean
                 ' A value that is Nothing, NaN or below KABSMIN is invalid. The nested If gives
                 ' False for each of these.
-                Return CBool(If(_Inverse_ksat Is Nothing, False, If(Double.IsNaN(_Inverse_ksat), False, If(_Inverse_ksat >= Permeability.KABSMIN, True, False))))
+                Return If(_Inverse_ksat Is Nothing, False, If(Double.IsNaN(_Inverse_ksat), False, If(_Inverse_ksat >= Permeability.KABSMIN, True, False)))
             End Function
 
             ''' <summary>
@@ -2037,7 +2037,7 @@ Namespace SVSFEModels.Materials.SVFlux
             End Property
 
             Public Function IsAirEntryksatValid() As Boolean
-                Return CBool(If(_Air_Entry_ksat Is Nothing, False, If(Double.IsNaN(_Air_Entry_ksat), False, If(_Air_Entry_ksat >= Permeability.KABSMIN, True, False))))
+                Return If(_Air_Entry_ksat Is Nothing, False, If(Double.IsNaN(_Air_Entry_ksat), False, If(_Air_Entry_ksat >= Permeability.KABSMIN, True, False)))
             End Function
 
             'Hazens_ksat
@@ -2052,7 +2052,7 @@ Namespace SVSFEModels.Materials.SVFlux
             End Property
 
             Public Function IsHazensksatValid() As Boolean
-                Return CBool(If(_Hazens_ksat Is Nothing, False, If(Double.IsNaN(_Hazens_ksat), False, If(_Hazens_ksat >= Permeability.KABSMIN, True, False))))
+                Return If(_Hazens_ksat Is Nothing, False, If(Double.IsNaN(_Hazens_ksat), False, If(_Hazens_ksat >= Permeability.KABSMIN, True, False)))
             End Function
 
             'Kozeny_Carman_ksat
@@ -2066,7 +2066,7 @@ Namespace SVSFEModels.Materials.SVFlux
                 End Set
             End Property
             Public Function IsKozenyCarmanksatValid() As Boolean
-                Return CBool(If(_Kozeny_Carman_ksat Is Nothing, False, If(Double.IsNaN(_Kozeny_Carman_ksat), False, If(_Kozeny_Carman_ksat >= Permeability.KABSMIN, True, False))))
+                Return If(_Kozeny_Carman_ksat Is Nothing, False, If(Double.IsNaN(_Kozeny_Carman_ksat), False, If(_Kozeny_Carman_ksat >= Permeability.KABSMIN, True, False)))
             End Function
 
             'Rawls_1983_ksat
@@ -2081,7 +2081,7 @@ Namespace SVSFEModels.Materials.SVFlux
             End Property
 
             Public Function IsRawls1983ksatValid() As Boolean
-                Return CBool(If(_Rawls_1983_ksat Is Nothing, False, If(Double.IsNaN(_Rawls_1983_ksat), False, If(_Rawls_1983_ksat >= Permeability.KABSMIN, True, False))))
+                Return If(_Rawls_1983_ksat Is Nothing, False, If(Double.IsNaN(_Rawls_1983_ksat), False, If(_Rawls_1983_ksat >= Permeability.KABSMIN, True, False)))
             End Function
 
             'Rawls_1993_ksat
@@ -2096,7 +2096,7 @@ Namespace SVSFEModels.Materials.SVFlux
             End Property
 
             Public Function IsRawls1993ksatValid() As Boolean
-                Return CBool(If(_Rawls_1993_ksat Is Nothing, False, If(Double.IsNaN(_Rawls_1993_ksat), False, If(_Rawls_1993_ksat >= Permeability.KABSMIN, True, False))))
+                Return If(_Rawls_1993_ksat Is Nothing, False, If(Double.IsNaN(_Rawls_1993_ksat), False, If(_Rawls_1993_ksat >= Permeability.KABSMIN, True, False)))
             End Function
 
             'Slichter_ksat
@@ -2110,7 +2110,7 @@ Namespace SVSFEModels.Materials.SVFlux
                 End Set
             End Property
             Public Function IsSlichterksatValid() As Boolean
-                Return CBool(If(_Slichter_ksat Is Nothing, False, If(Double.IsNaN(_Slichter_ksat), False, If(_Slichter_ksat >= Permeability.KABSMIN, True, False))))
+                Return If(_Slichter_ksat Is Nothing, False, If(Double.IsNaN(_Slichter_ksat), False, If(_Slichter_ksat >= Permeability.KABSMIN, True, False)))
             End Function
 
             'Terzaghi_ksat
@@ -2124,7 +2124,7 @@ Namespace SVSFEModels.Materials.SVFlux
                 End Set
             End Property
             Public Function IsTerzaghiksatValid() As Boolean
-                Return CBool(If(_Terzaghi_ksat Is Nothing, False, If(Double.IsNaN(_Terzaghi_ksat), False, If(_Terzaghi_ksat >= Permeability.KABSMIN, True, False))))
+                Return If(_Terzaghi_ksat Is Nothing, False, If(Double.IsNaN(_Terzaghi_ksat), False, If(_Terzaghi_ksat >= Permeability.KABSMIN, True, False)))
             End Function
 
 
@@ -2139,7 +2139,7 @@ Namespace SVSFEModels.Materials.SVFlux
                 End Set
             End Property
             Public Function IsKozenyksatValid() As Boolean
-                Return CBool(If(_Kozeny_ksat Is Nothing, False, If(Double.IsNaN(_Kozeny_ksat), False, If(_Kozeny_ksat >= Permeability.KABSMIN, True, False))))
+                Return If(_Kozeny_ksat Is Nothing, False, If(Double.IsNaN(_Kozeny_ksat), False, If(_Kozeny_ksat >= Permeability.KABSMIN, True, False)))
             End Function
 
             'USBR_ksat
@@ -2153,7 +2153,7 @@ Namespace SVSFEModels.Materials.SVFlux
                 End Set
             End Property
             Public Function IsUSBRksatValid() As Boolean
-                Return CBool(If(_USBR_ksat Is Nothing, False, If(Double.IsNaN(_USBR_ksat), False, If(_USBR_ksat >= Permeability.KABSMIN, True, False))))
+                Return If(_USBR_ksat Is Nothing, False, If(Double.IsNaN(_USBR_ksat), False, If(_USBR_ksat >= Permeability.KABSMIN, True, False)))
             End Function
 
             'Beyer_ksat
@@ -2167,7 +2167,7 @@ Namespace SVSFEModels.Materials.SVFlux
                 End Set
             End Property
             Public Function IsBeyerksatValid() As Boolean
-                Return CBool(If(_Beyer_ksat Is Nothing, False, If(Double.IsNaN(_Beyer_ksat), False, If(_Beyer_ksat >= Permeability.KABSMIN, True, False))))
+                Return If(_Beyer_ksat Is Nothing, False, If(Double.IsNaN(_Beyer_ksat), False, If(_Beyer_ksat >= Permeability.KABSMIN, True, False)))
             End Function
             'Kruger_ksat
             Private _Kruger_ksat As Nullable(Of Double)
@@ -2180,7 +2180,7 @@ Namespace SVSFEModels.Materials.SVFlux
                 End Set
             End Property
             Public Function IsKrugerksatValid() As Boolean
-                Return CBool(If(_Kruger_ksat Is Nothing, False, If(Double.IsNaN(_Kruger_ksat), False, If(_Kruger_ksat >= Permeability.KABSMIN, True, False))))
+                Return If(_Kruger_ksat Is Nothing, False, If(Double.IsNaN(_Kruger_ksat), False, If(_Kruger_ksat >= Permeability.KABSMIN, True, False)))
             End Function
 
             'Zamarin_ksat
@@ -2194,7 +2194,7 @@ Namespace SVSFEModels.Materials.SVFlux
                 End Set
             End Property
             Public Function IsZamarinksatValid() As Boolean
-                Return CBool(If(_Zamarin_ksat Is Nothing, False, If(Double.IsNaN(_Zamarin_ksat), False, If(_Zamarin_ksat >= Permeability.KABSMIN, True, False))))
+                Return If(_Zamarin_ksat Is Nothing, False, If(Double.IsNaN(_Zamarin_ksat), False, If(_Zamarin_ksat >= Permeability.KABSMIN, True, False)))
             End Function
 
             'FairHatch_ksat
@@ -2209,7 +2209,7 @@ Namespace SVSFEModels.Materials.SVFlux
                 End Set
             End Property
             Public Function IsFairHatchksatValid() As Boolean
-                Return CBool(If(_FairHatch_ksat Is Nothing, False, If(Double.IsNaN(_FairHatch_ksat), False, If(_FairHatch_ksat >= Permeability.KABSMIN, True, False))))
+                Return If(_FairHatch_ksat Is Nothing, False, If(Double.IsNaN(_FairHatch_ksat), False, If(_FairHatch_ksat >= Permeability.KABSMIN, True, False)))
             End Function
 
 
@@ -2276,7 +2276,7 @@ Namespace SVSFEModels.Materials.SVFlux
                 End Set
             End Property
             Public Function IsNAVFACksatValid() As Boolean
-                Return CBool(If(_k_NAVFAC Is Nothing, False, If(Double.IsNaN(_k_NAVFAC), False, If(_k_NAVFAC >= Permeability.KABSMIN, True, False))))
+                Return If(_k_NAVFAC Is Nothing, False, If(Double.IsNaN(_k_NAVFAC), False, If(_k_NAVFAC >= Permeability.KABSMIN, True, False)))
             End Function
 
             'Chapuis ksat
@@ -2290,7 +2290,7 @@ Namespace SVSFEModels.Materials.SVFlux
                 End Set
             End Property
             Public Function IsChapuisksatValid() As Boolean
-                Return CBool(If(_k_Chapuis Is Nothing, False, If(Double.IsNaN(_k_Chapuis), False, If(_k_Chapuis >= Permeability.KABSMIN, True, False))))
+                Return If(_k_Chapuis Is Nothing, False, If(Double.IsNaN(_k_Chapuis), False, If(_k_Chapuis >= Permeability.KABSMIN, True, False)))
             End Function
 
             Private _de As Double
