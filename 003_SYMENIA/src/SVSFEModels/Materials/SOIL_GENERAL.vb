@@ -254,8 +254,7 @@ Namespace SVSFEModels.Materials
             ' Narrowing to Single keeps about seven significant digits before the result widens
             ' back to Double. The SpecificGravity setter keeps the value above zero, so the sign
             ' follows the looked-up value.
-            Dim unitWeight As Single = CType(Me.SpecificGravity * lengthUnit, Single)
-            Return unitWeight
+            Return CType(Me.SpecificGravity * lengthUnit, Single)
         End Function
 
 
