@@ -692,7 +692,7 @@ Namespace SVSFEModels.Materials.SVFlux
 
                 ' intSoilType 2 is AUBERTIN_FOR_PLASTIC_MATERIALS. For plastic soil the suction is
                 ' multiplied by 10 before it enters the equations; granular soil uses it as is.
-                If (intSoilType = 2) Then
+                If (intSoilType = SWCCEstimation.SWCC_ESTIMATION_A.AUBERTIN_METHOD_TYPE.AUBERTIN_FOR_PLASTIC_MATERIALS) Then
                     xhp = 10.0 * (suction)
                 Else
                     xhp = (suction)
