@@ -687,7 +687,7 @@ Namespace SVSFEModels.Materials.SVFlux
                 sngDryDensity = (sngDryDensity * 16.01849937438965)
             End If
             While suction <= suction_max
-                Dim yyyyy, d_param, s_param, c_param, zzz, xhp, xxxxx As Double
+                Dim capillarySaturation, d_param, s_param, c_param, totalSaturation, xhp, waterContent As Double
 
 
                 ' intSoilType 2 is AUBERTIN_FOR_PLASTIC_MATERIALS. For plastic soil the suction is
@@ -701,7 +701,7 @@ Namespace SVSFEModels.Materials.SVFlux
                 ' Capillary part: 1 - ((hco/psi)^2 + 1)^m * exp(-m (hco/psi)^2). It tends to 1 as
                 ' psi falls well below hco and to 0 as psi rises well above it. xhp must be above
                 ' 0.
-                yyyyy = 1 - (((((hco / xhp) ^ 2) + 1) ^ m) * Math.Exp((-m) * ((hco / xhp) ^ 2)))
+                capillarySaturation = 1 - (((((hco / xhp) ^ 2) + 1) ^ m) * Math.Exp((-m) * ((hco / xhp) ^ 2)))
                 ' This factor is 1 at zero suction and 0 at psi = h0. hr must be positive so that
                 ' both logarithms exist; Digi_Aubertin fixes h0 at 1e7.
                 d_param = (1 - (Math.Log(1 + (xhp / hr)) / Math.Log(1 + (h0 / hr))))
@@ -713,16 +713,16 @@ Namespace SVSFEModels.Materials.SVFlux
                 c_param = 1 - (0.5 * (1 - s_param + (Math.Abs(1 - s_param))))
                 ' Total degree of saturation: the capillary part plus the adhesive part acting on
                 ' the unfilled rest. It stays within 0 to 1 when both parts do.
-                zzz = (yyyyy + c_param * (1 - yyyyy))
+                totalSaturation = (capillarySaturation + c_param * (1 - capillarySaturation))
 
                 ' Turns degree of saturation into water per dry density, with water at 1000. For
                 ' example, porosity 0.4, saturation 1 and dry density 1600 give 0.25.
                 ' Digi_SWCC_ESTIMATION converts this value as gravimetric water content.
-                xxxxx = (sngPorosity * zzz / sngDryDensity * 1000.0)
+                waterContent = (sngPorosity * totalSaturation / sngDryDensity * 1000.0)
 
-                If (xxxxx < 0.0) Then xxxxx = 0.0
+                If (waterContent < 0.0) Then waterContent = 0.0
                 xary.Add(suction)
-                yary.Add(xxxxx)
+                yary.Add(waterContent)
                 num_values = num_values + 1
                 If suction = suction_max Then Exit While
                 If is_log Then
@@ -948,26 +948,26 @@ Namespace SVSFEModels.Materials.SVFlux
             'This function calculates the parameters used for the Mualem-van Genuchten
             'equation using Scheinost, et al (1997) 's method.
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-            Dim yccc, xccc As Double
+            Dim dClay, dSilt As Double
             Dim d0630, d63 As Double
             Dim d00022, d0022, d06322, d632 As Double
             Dim sum, sum2 As Double
-            Dim xxxxx As Double, yyyyy As Double, zzzzz As Double
+            Dim geometricMeanDiameter As Double, geometricStdDeviation As Double, logDiameterStdDeviation As Double
             Dim k_param As Double
             Dim pFine1, pFine2, pFine3 As Double
 
             'textures
-            yccc = (Math.Log(0.00004) + Math.Log(0.002)) / 2.0   'clay
+            dClay = (Math.Log(0.00004) + Math.Log(0.002)) / 2.0   'clay
             ' Each class, clay just above included, is represented by the mean of the natural logs
             ' of its bounds in mm. For clay, 0.00004 and 0.002 give (-10.127 - 6.215) / 2 =
             ' -8.171, a diameter of about 0.00028 mm.
-            xccc = (Math.Log(0.002) + Math.Log(0.063)) / 2.0   'silt
+            dSilt = (Math.Log(0.002) + Math.Log(0.063)) / 2.0   'silt
             d0630 = (Math.Log(0.063) + Math.Log(2.0)) / 2.0   '0.063-2mm
             d63 = (Math.Log(2.0) + Math.Log(63.0)) / 2.0 '0-63mm
 
             'textures
-            d00022 = yccc ^ 2   '<0.002
-            d0022 = xccc ^ 2   '0.002-0.063mm
+            d00022 = dClay ^ 2   '<0.002
+            d0022 = dSilt ^ 2   '0.002-0.063mm
             d06322 = d0630 ^ 2   '0.063-2mm
             d632 = d63 ^ 2   '0-63mm
 
@@ -979,24 +979,24 @@ Namespace SVSFEModels.Materials.SVFlux
             pFine1 = pClay
             ' Weighted mean of log diameter. The coarse share is k_param (1) minus the clay, silt
             ' and sand fractions, so the fractions are shares of 1 and must not add up past 1.
-            sum = (pFine1 * yccc) + ((pFine2 - pFine1) * xccc) + ((pFine3 - pFine2) * d0630) + ((k_param - pFine3) * d63)
+            sum = (pFine1 * dClay) + ((pFine2 - pFine1) * dSilt) + ((pFine3 - pFine2) * d0630) + ((k_param - pFine3) * d63)
             sum2 = (pFine1 * d00022) + ((pFine2 - pFine1) * d0022) + ((pFine3 - pFine2) * d06322) + ((k_param - pFine3) * d632)
             ' sum2 - sum^2 is the variance of log diameter. Rounding can push it just below 0, so
             ' it is clipped to 0 instead of being passed to Sqrt.
             If (sum2 - (sum ^ 2) > 0) Then
-                zzzzz = Math.Sqrt(sum2 - (sum ^ 2))
+                logDiameterStdDeviation = Math.Sqrt(sum2 - (sum ^ 2))
             Else
-                zzzzz = (0.0)
+                logDiameterStdDeviation = (0.0)
             End If
-            ' xxxxx is the geometric mean diameter and yyyyy the geometric standard deviation,
+            ' These give the geometric mean diameter and the geometric standard deviation,
             ' which is 1 for a single class. For all-clay soil without organic matter: Alpha is
             ' about 0.00025 + 0.0043 * 0.000283 * 10 = 0.000262, N = 0.39 + 2.2 = 2.59 and Theta_r
             ' = 0.52. m is always 1, and the function always returns True.
-            xxxxx = Math.Exp(sum)
-            yyyyy = Math.Exp(zzzzz)
+            geometricMeanDiameter = Math.Exp(sum)
+            geometricStdDeviation = Math.Exp(logDiameterStdDeviation)
             Theta_r = (0.52 * pClay + 0.0016 * pOrg)
-            Alpha = (0.00025 + 0.0043 * xxxxx * 10.0)
-            N = (0.39 + (2.2 / yyyyy))
+            Alpha = (0.00025 + 0.0043 * geometricMeanDiameter * 10.0)
+            N = (0.39 + (2.2 / geometricStdDeviation))
             m = (1.0)
             Return True
         End Function
