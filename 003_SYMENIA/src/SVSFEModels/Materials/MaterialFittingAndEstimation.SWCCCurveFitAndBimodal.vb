@@ -23,7 +23,7 @@ Partial Public Class MaterialFittingAndEstimation
             Dim snerror_Fit As Double
             Dim ap, ar, bc, bg As Double
             Dim Line_type As Integer
-            Dim temp1, temp2 As Double
+            Dim betaTolerance, errorTolerance As Double
             Dim a(3, 3) As Double
             Dim atry(3) As Double
 
@@ -44,11 +44,11 @@ Partial Public Class MaterialFittingAndEstimation
                 Dim blnHigh_Suction As Boolean = False
 
                 If theswccMethod <> SVFlux.SWCC.SWCC_METHOD.Gardner Then
-                    temp1 = 0.0001
-                    temp2 = 0.0001
+                    betaTolerance = 0.0001
+                    errorTolerance = 0.0001
                 Else
-                    temp1 = 0.003
-                    temp2 = 0.003
+                    betaTolerance = 0.003
+                    errorTolerance = 0.003
                 End If
 
                 'Begin the iterations of the Levenberg-Marquardt's Minimization Method
@@ -134,10 +134,10 @@ Partial Public Class MaterialFittingAndEstimation
                     a(2, 2) = Math.Abs(p3 / 0.00000000000000000002)
                 End If
 
-                ' The loop stops when the summed |beta| falls to temp1, when the squared error
-                ' falls to temp2, or after nMaxIterations. Gardner uses looser limits (0.003
+                ' The loop stops when the summed |beta| falls to betaTolerance, when the squared error
+                ' falls to errorTolerance, or after nMaxIterations. Gardner uses looser limits (0.003
                 ' against 0.0001).
-                Do While chisq > temp1 And errr > temp2 And nIter < nMaxIterations
+                Do While chisq > betaTolerance And errr > errorTolerance And nIter < nMaxIterations
                     nIter += 1
 
                     'DELTA IS THE WEIGHTED VALUE OF DERIVATIVE IN EACH OF THE a DIRECTIONS
@@ -769,9 +769,9 @@ Partial Public Class MaterialFittingAndEstimation
             VolListInit = New List(Of Double)
 
             'get and refine values from the experimental data
-            Dim nnn As Integer = SVFlux.SWCCEstimation.Digi_SWCC_ESTIMATION(aSoil, aSoil.SeepSoilFX.Source, SuctionListInit, VolListInit, "SATURATION")
+            Dim nPoints As Integer = SVFlux.SWCCEstimation.Digi_SWCC_ESTIMATION(aSoil, aSoil.SeepSoilFX.Source, SuctionListInit, VolListInit, "SATURATION")
             SYMENIAUtilities.Algorithms.Bubble_Sort_Descending_ForDoubleList(SuctionListInit.Count, SuctionListInit, VolListInit)
-            If nnn >= 3 AndAlso aSoil.SeepSoilL.Source = SVFlux.SWCCEstimation.SWCC_ESTIMATION.EXPERIMENTAL Then
+            If nPoints >= 3 AndAlso aSoil.SeepSoilL.Source = SVFlux.SWCCEstimation.SWCC_ESTIMATION.EXPERIMENTAL Then
                 'if issat and rmse are off then throw error
                 max_vol = SYMENIAUtilities.Miscelllaneous.GetMaxValueFromListD(aSoil.SoilData.VoledWater_Content)
                 If Not VolListInit Is Nothing AndAlso VolListInit.Count > 0 _

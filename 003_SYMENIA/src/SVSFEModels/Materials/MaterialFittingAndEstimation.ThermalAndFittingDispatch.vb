@@ -237,7 +237,7 @@ Partial Public Class MaterialFittingAndEstimation
             Dim sumerr As Double
             Dim abstol As Double
             Dim reltol As Double
-            Dim iiii As Integer
+            Dim lineSearchTrials As Integer
             Dim dp1 As Double
             Dim dp2 As Double
             Dim dp3 As Double
@@ -341,10 +341,10 @@ Partial Public Class MaterialFittingAndEstimation
                 ' nStart is divided before the first trial, so the first trial step is 2 / divlim,
                 ' which is 1 while divlim is 2. Each retry divides again by divlim.
                 nStart = 2
-                iiii = 0
+                lineSearchTrials = 0
                 'Line search
                 Do
-                    iiii = iiii + 1
+                    lineSearchTrials = lineSearchTrials + 1
                     nStart = nStart / divlim
                     a1 = p1 + nStart * diff(0)
                     n1 = p2 + nStart * diff(1)
@@ -376,7 +376,7 @@ Partial Public Class MaterialFittingAndEstimation
                     For i = 0 To K - 1
                         sumerr = sumerr + Math.Pow(ms_norm(i) - ThermalHelper.genu_1(ms(i), a1, n1, m1, p4, unitType), 2)
                     Next
-                Loop While ((sumerr >= errr) And (iiii < 20))
+                Loop While ((sumerr >= errr) And (lineSearchTrials < 20))
 
 
                 ' The last trial is accepted even after 20 trials without improvement, so errr can
@@ -440,7 +440,7 @@ Partial Public Class MaterialFittingAndEstimation
                 ' the gradient change point the same way, which keeps sumerr_1 positive and the
                 ' diagonal increments non-negative. Otherwise, or when the line search used all 20
                 ' trials, the matrix is rebuilt from the current gradient.
-                If cosangle_1 < 0.000001 Or iiii >= 20 Then
+                If cosangle_1 < 0.000001 Or lineSearchTrials >= 20 Then
                     If pa2 <> 0.0# Then
                         hess(0, 0) = Abs(p1 / (2.0# * pa2))
                     Else
