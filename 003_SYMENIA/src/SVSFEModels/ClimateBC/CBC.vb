@@ -122,8 +122,8 @@ Namespace SVSFEModels.ClimateBC
                                 ' The last record has no following gap, so the ramp uses only the
                                 ' preceding gap and ends at the midpoint flux.
                                 dblTT = (FBCd.time - FBCd0.time) * dblIStep / 2
-                                x_values.Add(CDbl(FBCd.time - dblTT))
-                                x_values.Add(CDbl(FBCd.time))
+                                x_values.Add(FBCd.time - dblTT)
+                                x_values.Add(FBCd.time)
                                 y_values.Add(FBCd0.flux)
                                 y_values.Add(CDbl(FBCd0.flux + ((FBCd.flux - FBCd0.flux) / 2)))
                             Else
@@ -142,8 +142,8 @@ Namespace SVSFEModels.ClimateBC
                                 Else
                                     dblTT = (FBCd1.time - FBCd.time) * dblIStep / 2
                                 End If
-                                x_values.Add(CDbl(FBCd.time - dblTT))
-                                x_values.Add(CDbl(FBCd.time + dblTT))
+                                x_values.Add(FBCd.time - dblTT)
+                                x_values.Add(FBCd.time + dblTT)
                                 y_values.Add(FBCd0.flux)
                                 y_values.Add(FBCd.flux)
                             End If
@@ -201,32 +201,32 @@ Namespace SVSFEModels.ClimateBC
                                             x_values.Add(dblStartTime)
                                             y_values.Add(0.0#)
                                         End If
-                                        x_values.Add(CDbl(dblStartTime + dblTT - dblTolerance))
+                                        x_values.Add(dblStartTime + dblTT - dblTolerance)
                                         y_values.Add(0.0#)
 
-                                        x_values.Add(CDbl(dblStartTime + dblTT))
-                                        y_values.Add(CDbl(dblIm))
+                                        x_values.Add(dblStartTime + dblTT)
+                                        y_values.Add(dblIm)
 
-                                        x_values.Add(CDbl(dblStartTime + dblT2 - dblTolerance))
-                                        y_values.Add(CDbl(dblIm))
+                                        x_values.Add(dblStartTime + dblT2 - dblTolerance)
+                                        y_values.Add(dblIm)
 
-                                        x_values.Add(CDbl(dblStartTime + dblT2))
+                                        x_values.Add(dblStartTime + dblT2)
                                         y_values.Add(0.0#)
                                     ElseIf x_values(x_values.Count - 1) < _modelSettings.ModelSettings.EndTime Then
                                         x_values.Add(_modelSettings.ModelSettings.EndTime)
                                         y_values.Add(0.0#)
                                     End If
                                 Else
-                                    x_values.Add(CDbl(dblStartTime + dblTT - dblTolerance))
+                                    x_values.Add(dblStartTime + dblTT - dblTolerance)
                                     y_values.Add(0.0#)
 
-                                    x_values.Add(CDbl(dblStartTime + dblTT))
-                                    y_values.Add(CDbl(dblIm))
+                                    x_values.Add(dblStartTime + dblTT)
+                                    y_values.Add(dblIm)
 
-                                    x_values.Add(CDbl(dblStartTime + dblT2 - dblTolerance))
-                                    y_values.Add(CDbl(dblIm))
+                                    x_values.Add(dblStartTime + dblT2 - dblTolerance)
+                                    y_values.Add(dblIm)
 
-                                    x_values.Add(CDbl(dblStartTime + dblT2))
+                                    x_values.Add(dblStartTime + dblT2)
                                     y_values.Add(0.0#)
                                 End If
 
@@ -243,16 +243,16 @@ Namespace SVSFEModels.ClimateBC
 
                                     ' Trapezoid at +0, +0.001, +0.998 and +0.999. Its area is
                                     ' dblIm*0.998, which equals the record's volume.
-                                    x_values.Add(CDbl(dblStartTime + dblPatchTT - dblTolerance))
+                                    x_values.Add(dblStartTime + dblPatchTT - dblTolerance)
                                     y_values.Add(0.0#)
 
-                                    x_values.Add(CDbl(dblStartTime + dblPatchTT))
-                                    y_values.Add(CDbl(dblIm))
+                                    x_values.Add(dblStartTime + dblPatchTT)
+                                    y_values.Add(dblIm)
 
-                                    x_values.Add(CDbl(dblStartTime + dblPatchT2 - dblTolerance))
-                                    y_values.Add(CDbl(dblIm))
+                                    x_values.Add(dblStartTime + dblPatchT2 - dblTolerance)
+                                    y_values.Add(dblIm)
 
-                                    x_values.Add(CDbl(dblStartTime + dblPatchT2))
+                                    x_values.Add(dblStartTime + dblPatchT2)
                                     y_values.Add(0.0#)
 
 
@@ -266,7 +266,7 @@ Namespace SVSFEModels.ClimateBC
                                                 y_values.Add(0.0#)
                                             End If
 
-                                            x_values.Add(CDbl(dblStartTime + dblTT))
+                                            x_values.Add(dblStartTime + dblTT)
                                             y_values.Add(0.0#)
 
                                             dblTCTTX = dblTDurationQuantity / i4
@@ -275,11 +275,11 @@ Namespace SVSFEModels.ClimateBC
                                             ' closing zero at dblStartTime+dblT2 ends the curve.
                                             For iio = 0 To i4 - 1
 
-                                                dblPEt = CDbl(dblStartTime + dblTT + dblTCTTX * iio)
+                                                dblPEt = dblStartTime + dblTT + dblTCTTX * iio
 
                                                 ' Skips the first sample, whose time was just added
                                                 ' with value 0, so x never holds that time twice.
-                                                If CDbl(dblStartTime + dblTT) <> dblPEt Then
+                                                If dblStartTime + dblTT <> dblPEt Then
                                                     x_values.Add(dblPEt)
 
                                                     ' Parabolic storm profile in s = dblPEt Mod 1, zero
@@ -290,12 +290,12 @@ Namespace SVSFEModels.ClimateBC
                                                     ' 0.5. Mod 1 places s within the storm window only
                                                     ' when record times are whole numbers.
                                                     dblPet1 = -6.0# / Math.Pow(dblT2 - dblTT, 3) * (Math.Pow(dblPEt Mod 1, 2) - (dblTT + dblT2) * (dblPEt Mod 1) + dblTT * dblT2) * dblIm
-                                                    y_values.Add(CDbl(dblPet1))
+                                                    y_values.Add(dblPet1)
                                                 End If
 
                                             Next
 
-                                            x_values.Add(CDbl(dblStartTime + dblT2))
+                                            x_values.Add(dblStartTime + dblT2)
                                             y_values.Add(0.0#)
                                         ElseIf x_values(x_values.Count - 1) < _modelSettings.ModelSettings.EndTime Then
                                             x_values.Add(_modelSettings.ModelSettings.EndTime)
@@ -308,7 +308,7 @@ Namespace SVSFEModels.ClimateBC
                                             y_values.Add(0.0#)
                                         End If
 
-                                        x_values.Add(CDbl(dblStartTime + dblTT))
+                                        x_values.Add(dblStartTime + dblTT)
                                         y_values.Add(0.0#)
 
                                         dblTCTTX = dblTDurationQuantity / i4
@@ -316,13 +316,13 @@ Namespace SVSFEModels.ClimateBC
                                         Dim iio As Int32
                                         For iio = 0 To i4 - 1
 
-                                            dblPEt = CDbl(dblStartTime + dblTT + dblTCTTX * iio)
+                                            dblPEt = dblStartTime + dblTT + dblTCTTX * iio
 
-                                            If CDbl(dblStartTime + dblTT) <> dblPEt Then
+                                            If dblStartTime + dblTT <> dblPEt Then
                                                 x_values.Add(dblPEt)
 
                                                 dblPet1 = -6.0# / Math.Pow(dblT2 - dblTT, 3) * (Math.Pow(dblPEt Mod 1, 2) - (dblTT + dblT2) * (dblPEt Mod 1) + dblTT * dblT2) * dblIm
-                                                y_values.Add(CDbl(dblPet1))
+                                                y_values.Add(dblPet1)
                                             End If
                                         Next
 
@@ -338,7 +338,7 @@ Namespace SVSFEModels.ClimateBC
                                             dblTDtime = dblPEt
 
                                             If FBCd2.ElementValue <> 0.0# Then
-                                                x_values.Add(CDbl(dblStartTime + dblT2))
+                                                x_values.Add(dblStartTime + dblT2)
                                                 y_values.Add(0.0#)
                                             End If
 
@@ -348,12 +348,12 @@ Namespace SVSFEModels.ClimateBC
 
                                                 If (dblTDtime < FBCd2.ElementTime) AndAlso (FBCd2.ElementValue = 0.0#) Then
 
-                                                    x_values.Add(CDbl(dblTDtime))
+                                                    x_values.Add(dblTDtime)
                                                     y_values.Add(0.0#)
                                                 End If
                                             Loop
                                         Else
-                                            x_values.Add(CDbl(dblStartTime + dblT2))
+                                            x_values.Add(dblStartTime + dblT2)
                                             y_values.Add(0.0#)
                                         End If
                                     End If
@@ -418,32 +418,32 @@ Namespace SVSFEModels.ClimateBC
                                             y_values.Add(0.0#)
                                         End If
 
-                                        x_values.Add(CDbl(dblStartTime + dblTT - dblTolerance))
+                                        x_values.Add(dblStartTime + dblTT - dblTolerance)
                                         y_values.Add(0.0#)
 
-                                        x_values.Add(CDbl(dblStartTime + dblTT))
-                                        y_values.Add(CDbl(dblIm))
+                                        x_values.Add(dblStartTime + dblTT)
+                                        y_values.Add(dblIm)
 
-                                        x_values.Add(CDbl(dblStartTime + dblT2 - dblTolerance))
-                                        y_values.Add(CDbl(dblIm))
+                                        x_values.Add(dblStartTime + dblT2 - dblTolerance)
+                                        y_values.Add(dblIm)
 
-                                        x_values.Add(CDbl(dblStartTime + dblT2))
+                                        x_values.Add(dblStartTime + dblT2)
                                         y_values.Add(0.0#)
                                     ElseIf x_values(x_values.Count - 1) < _modelSettings.ModelSettings.EndTime Then
                                         x_values.Add(_modelSettings.ModelSettings.EndTime)
                                         y_values.Add(0.0#)
                                     End If
                                 Else
-                                    x_values.Add(CDbl(dblStartTime + dblTT - dblTolerance))
+                                    x_values.Add(dblStartTime + dblTT - dblTolerance)
                                     y_values.Add(0.0#)
 
-                                    x_values.Add(CDbl(dblStartTime + dblTT))
-                                    y_values.Add(CDbl(dblIm))
+                                    x_values.Add(dblStartTime + dblTT)
+                                    y_values.Add(dblIm)
 
-                                    x_values.Add(CDbl(dblStartTime + dblT2 - dblTolerance))
-                                    y_values.Add(CDbl(dblIm))
+                                    x_values.Add(dblStartTime + dblT2 - dblTolerance)
+                                    y_values.Add(dblIm)
 
-                                    x_values.Add(CDbl(dblStartTime + dblT2))
+                                    x_values.Add(dblStartTime + dblT2)
                                     y_values.Add(0.0#)
                                 End If
 
@@ -478,13 +478,13 @@ Namespace SVSFEModels.ClimateBC
 
                                             dblTCTTX = dblTDurationQuantity / i4
                                             For iio = 0 To i4 - 1
-                                                dblPEt = CDbl(dblStartTime + dblTT + (dblTCTTX * iio))
+                                                dblPEt = dblStartTime + dblTT + (dblTCTTX * iio)
                                                 x_values.Add(dblPEt)
                                                 dblPet1 = -6.0# / Math.Pow(dblT2 - dblTT, 3) * (Math.Pow(dblPEt Mod 1, 2) - (dblTT + dblT2) * (dblPEt Mod 1) + dblTT * dblT2) * dblIm
-                                                y_values.Add(CDbl(dblPet1))
+                                                y_values.Add(dblPet1)
                                             Next
 
-                                            x_values.Add(CDbl(dblStartTime + dblT2))
+                                            x_values.Add(dblStartTime + dblT2)
                                             y_values.Add(0.0#)
                                         Else
                                             If x_values(x_values.Count - 1) < _modelSettings.ModelSettings.EndTime Then
@@ -503,13 +503,13 @@ Namespace SVSFEModels.ClimateBC
 
                                         dblTCTTX = dblTDurationQuantity / i4
                                         For iio = 0 To i4 - 1
-                                            dblPEt = CDbl(dblStartTime + dblTT + (dblTCTTX * iio))
+                                            dblPEt = dblStartTime + dblTT + (dblTCTTX * iio)
                                             x_values.Add(dblPEt)
                                             dblPet1 = -6.0# / Math.Pow(dblT2 - dblTT, 3) * (Math.Pow(dblPEt Mod 1, 2) - (dblTT + dblT2) * (dblPEt Mod 1) + dblTT * dblT2) * dblIm
-                                            y_values.Add(CDbl(dblPet1))
+                                            y_values.Add(dblPet1)
                                         Next
 
-                                        x_values.Add(CDbl(dblStartTime + dblT2))
+                                        x_values.Add(dblStartTime + dblT2)
                                         y_values.Add(0.0#)
                                     End If
 
@@ -815,8 +815,8 @@ Namespace SVSFEModels.ClimateBC
                             Else
                                 dbltemp = (((rdataB1.Time - rdataA.Time) / 10.0# / 2.0#))
                             End If
-                            x_values.Add(CDbl(rdataA.Time - dbltemp))
-                            x_values.Add(CDbl(rdataA.Time + dbltemp))
+                            x_values.Add(rdataA.Time - dbltemp)
+                            x_values.Add(rdataA.Time + dbltemp)
                             y_values.Add(rdataB0.PE)
                             y_values.Add(rdataA.PE)
                         End If
