@@ -35,7 +35,7 @@ Partial Public Class Slope_DEF
                             ' Element (j, i) is stored at j * cols + i, where cols = UBound(xPlus,
                             ' 2) + 1. The setter reads it back with the same formula, so the two
                             ' must change together.
-                            tempArray(j * (UBound(xPlus, 2) + 1) + i) = CDbl(xPlus(j, i))
+                            tempArray(j * (UBound(xPlus, 2) + 1) + i) = xPlus(j, i)
                         Next
                     Next
 
@@ -64,7 +64,7 @@ Partial Public Class Slope_DEF
 
                 For j As Integer = 0 To Index1
                     For i As Integer = 0 To Index2
-                        xPlus(j, i) = CDbl(value(j * (Index2 + 1) + i))
+                        xPlus(j, i) = value(j * (Index2 + 1) + i)
                     Next
                 Next
 
@@ -85,7 +85,7 @@ Partial Public Class Slope_DEF
 
                     For j As Integer = 0 To UBound(FsMinus, 1)
                         For i As Integer = 0 To UBound(FsMinus, 2)
-                            tempArray(j * (UBound(FsMinus, 2) + 1) + i) = CDbl(FsMinus(j, i))
+                            tempArray(j * (UBound(FsMinus, 2) + 1) + i) = FsMinus(j, i)
                         Next
                     Next
 
@@ -106,7 +106,7 @@ Partial Public Class Slope_DEF
 
                 For j As Integer = 0 To Index1
                     For i As Integer = 0 To Index2
-                        FsMinus(j, i) = CDbl(value(j * (Index2 + 1) + i))
+                        FsMinus(j, i) = value(j * (Index2 + 1) + i)
                     Next
                 Next
 
@@ -126,7 +126,7 @@ Partial Public Class Slope_DEF
 
                     For j As Integer = 0 To UBound(FsPlus, 1)
                         For i As Integer = 0 To UBound(FsPlus, 2)
-                            tempArray(j * (UBound(FsPlus, 2) + 1) + i) = CDbl(FsPlus(j, i))
+                            tempArray(j * (UBound(FsPlus, 2) + 1) + i) = FsPlus(j, i)
                         Next
                     Next
 
@@ -147,7 +147,7 @@ Partial Public Class Slope_DEF
 
                 For j As Integer = 0 To Index1
                     For i As Integer = 0 To Index2
-                        FsPlus(j, i) = CDbl(value(j * (Index2 + 1) + i))
+                        FsPlus(j, i) = value(j * (Index2 + 1) + i)
                     Next
                 Next
 
@@ -194,7 +194,7 @@ Partial Public Class Slope_DEF
 
                     For j As Integer = 0 To UBound(EFsi, 1)
                         For i As Integer = 0 To UBound(EFsi, 2)
-                            tempArray(j * (UBound(EFsi, 2) + 1) + i) = CDbl(EFsi(j, i))
+                            tempArray(j * (UBound(EFsi, 2) + 1) + i) = EFsi(j, i)
                         Next
                     Next
 
@@ -213,7 +213,7 @@ Partial Public Class Slope_DEF
                 ReDim EFsi(Index1, Index2)
                 For j As Integer = 0 To Index1
                     For i As Integer = 0 To Index2
-                        EFsi(j, i) = CDbl(value(j * (Index2 + 1) + i))
+                        EFsi(j, i) = value(j * (Index2 + 1) + i)
                     Next
                 Next
 
@@ -228,7 +228,7 @@ Partial Public Class Slope_DEF
 
                     For j As Integer = 0 To UBound(VarFsi, 1)
                         For i As Integer = 0 To UBound(VarFsi, 2)
-                            tempArray(j * (UBound(VarFsi, 2) + 1) + i) = CDbl(VarFsi(j, i))
+                            tempArray(j * (UBound(VarFsi, 2) + 1) + i) = VarFsi(j, i)
                         Next
                     Next
 
@@ -247,7 +247,7 @@ Partial Public Class Slope_DEF
                 ReDim VarFsi(Index1, Index2)
                 For j As Integer = 0 To Index1
                     For i As Integer = 0 To Index2
-                        VarFsi(j, i) = CDbl(value(j * (Index2 + 1) + i))
+                        VarFsi(j, i) = value(j * (Index2 + 1) + i)
                     Next
                 Next
 
