@@ -160,7 +160,7 @@ Namespace SVSFEModels.ClimateBC
                     If i < 0 Then Return New DATA_T
 
                     ''Convert the 'virtual' index into 'actual' index and a repeat level
-                    Dim repeatLevel As Integer = CInt(i \ actualData.Count)
+                    Dim repeatLevel As Integer = i \ actualData.Count
                     Dim actualIndex As Integer = i Mod actualData.Count
 
                     Dim dStart As DATA_T = CType(actualData(0), DATA_T)
@@ -223,8 +223,8 @@ Namespace SVSFEModels.ClimateBC
                         ' record of one cycle and the first of the next share a time. With times
                         ' 0, 10, 20, 30, 40 (Count 5, span 40), i = 5 gives repeat level 1, index
                         ' 1 and time 50; i = 8 gives level 2, index 0 and time 80.
-                        repeatLevel = CInt((i - actualData.Count + 1) \ dataT.Count) + 1
-                        actualIndex = CInt(i - actualData.Count + 1) Mod dataT.Count
+                        repeatLevel = (i - actualData.Count + 1) \ dataT.Count + 1
+                        actualIndex = (i - actualData.Count + 1) Mod dataT.Count
                         d = CType(actualData(actualIndex), DATA_T)
                         d.ElementTime += repeatLevel * fullSeriesTimeSpan
                     End If
@@ -306,7 +306,7 @@ Namespace SVSFEModels.ClimateBC
                 If i < 0 Then Return New DATA_T
 
                 ''Convert the 'virtual' index into 'actual' index and a repeat level
-                Dim repeatLevel As Integer = CInt(i \ actualData.Count)
+                Dim repeatLevel As Integer = i \ actualData.Count
                 Dim actualIndex As Integer = i Mod actualData.Count
 
                 Dim dStart As DATA_T = actualData(0)
