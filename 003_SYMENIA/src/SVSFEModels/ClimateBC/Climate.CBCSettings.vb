@@ -356,8 +356,7 @@ Partial Public Class Climate
     End Property
 
     Public Function IsPEConstantValid() As Boolean
-        Dim lvIsPEConstantValid As Boolean = (Me._PEConstant > 0 AndAlso Not Single.IsNaN(Me._PEConstant))
-        Return lvIsPEConstantValid
+        Return Me._PEConstant > 0 AndAlso Not Single.IsNaN(Me._PEConstant)
     End Function
 
     Private _smoothPEWeight As Single = 0.2
@@ -427,8 +426,7 @@ Partial Public Class Climate
     Private Function IsRootTopTypeValid() As Boolean
         ' Only constant_OR_expression, data and constant are allowed for the root top. Any other
         ' type falls back to constant.
-        Dim lvIsRootTopTypeValid As Boolean = (Me._RootTopType = DATA_SOURCE_TYPE.constant_OR_expression OrElse Me._RootTopType = DATA_SOURCE_TYPE.data OrElse Me._RootTopType = DATA_SOURCE_TYPE.constant)
-        Return lvIsRootTopTypeValid
+        Return Me._RootTopType = DATA_SOURCE_TYPE.constant_OR_expression OrElse Me._RootTopType = DATA_SOURCE_TYPE.data OrElse Me._RootTopType = DATA_SOURCE_TYPE.constant
     End Function
 
     Private _RootTopExpression As String = "0"
@@ -451,8 +449,7 @@ Partial Public Class Climate
     End Property
 
     Function IsRootTopExpressionValid() As Boolean
-        Dim lvIsRootTopExpressionValid As Boolean = (Not IsNothing(Me._RootTopExpression) AndAlso Me._RootTopExpression <> "")
-        Return lvIsRootTopExpressionValid
+        Return Not IsNothing(Me._RootTopExpression) AndAlso Me._RootTopExpression <> ""
     End Function
 
     Public RootTopConstant As Single = 0
