@@ -227,7 +227,7 @@ Namespace SVSFEModels.EvneRa.S3D
 							Dim intBedElev = dataSrc.CompositeBedrockSurface.GetInterpolatedElevation(checkPt3d)
 							' A NaN bedrock elevation means there is no bedrock under this point,
 							' so the slip is accepted.
-							If intBedElev.IsNaN OrElse CDbl(intBedElev) + 0.00000001 < pt3d.Z Then
+							If intBedElev.IsNaN OrElse intBedElev + 0.00000001 < pt3d.Z Then
 								Me.FosMapValues(cellIndex) = slip.FactorOfSafety
 								Exit For
 
@@ -457,7 +457,7 @@ Namespace SVSFEModels.EvneRa.S3D
 
 							' Check if the point is above the bedrock layer
 							Dim intBedElev = dataSrc.CompositeBedrockSurface.GetInterpolatedElevation(checkPt3d)
-							If intBedElev.IsNaN OrElse CDbl(intBedElev) + 0.00000001 < pt3d.Z Then
+							If intBedElev.IsNaN OrElse intBedElev + 0.00000001 < pt3d.Z Then
 								indicesInColumns(cellIndex).Add(index)
 							End If
 						End If
