@@ -453,14 +453,14 @@ Namespace SVSFEModels.ClimateBC
             Public Property PrecSTEPTransition As Single
                 Get
                     If Not IsPrecSTEPTransitionValid() Then
-                        _PrecSTEPTolerance = 0.1F
+                        _PrecSTEPTolerance = DefaultPrecSTEPTransition
                     End If
                     Return _PrecSTEPTolerance
                 End Get
                 Set(value As Single)
                     _PrecSTEPTolerance = value
                     If Not IsPrecSTEPTransitionValid() Then
-                        _PrecSTEPTolerance = 0.1F
+                        _PrecSTEPTolerance = DefaultPrecSTEPTransition
                     End If
                 End Set
             End Property

@@ -88,7 +88,7 @@ Partial Public Class Climate
             End Set
         End Property
 
-        Private _NFACTOR_TRANS_WIDTH As Single = 0.1
+        Private _NFACTOR_TRANS_WIDTH As Single = default_NFactor_Trans_Width
         Public Property NFACTOR_TRANS_WIDTH As Single
             Get
                 Return _NFACTOR_TRANS_WIDTH
@@ -212,14 +212,14 @@ Partial Public Class Climate
 
         End Sub
 
-        Private _CBCIndex As Integer = -1
+        Private _CBCIndex As Integer = InvalidID
 
         Public Property CBCIndex As Integer
             Get
                 ' -1 marks an index that was never set, and reading it then throws. The lazy
                 ' ConvectionBC and RadiationBC getters read this property, so they also throw
                 ' until an index is assigned.
-                If Me._CBCIndex = -1 Then
+                If Me._CBCIndex = InvalidID Then
                     Throw New Exception("Invalid climate index ID!")
                 End If
                 Return Me._CBCIndex
@@ -288,7 +288,7 @@ Partial Public Class Climate
     Public DIType As FBC_DIType = FBC_DIType.DAILY_INTENSITY_parabolic
     Public Tolerance As Single = 0.01
     Private _DailyTolerance As Single = DefaultDailyTolerance
-    Private _PrecSTEPTolerance As Single = 0.1
+    Private _PrecSTEPTolerance As Single = DefaultPrecSTEPTransition
     'Public Const DefaultDailyTolerance As Single = 0.24F
     Public RCF As Integer = 10000
     Public TransitionWidth As Double = 1.0
@@ -429,7 +429,7 @@ Partial Public Class Climate
         Return Me._RootTopType = DATA_SOURCE_TYPE.constant_OR_expression OrElse Me._RootTopType = DATA_SOURCE_TYPE.data OrElse Me._RootTopType = DATA_SOURCE_TYPE.constant
     End Function
 
-    Private _RootTopExpression As String = "0"
+    Private _RootTopExpression As String = DefaultRootTopExpression
     Public Property RootTopExpression As String
         Get
             ' Empty reads back as Nothing. The setter never stores an empty value, but SetET can.
@@ -443,7 +443,7 @@ Partial Public Class Climate
             Me._RootTopExpression = Value
             ' Nothing or an empty string falls back to "0", the field default.
             If IsRootTopExpressionValid() = False Then
-                Me._RootTopExpression = "0"
+                Me._RootTopExpression = DefaultRootTopExpression
             End If
         End Set
     End Property
