@@ -276,7 +276,7 @@ Partial Public Class Climate
                 ' Absorbed short-wave minus long-wave loss. The long-wave part uses absolute
                 ' temperature (Tzero + Tair) to the fourth power. RH/100 turns e_s into actual
                 ' vapour pressure, and pressure scales it before the square root.
-                Ea_List(NArray) = ((1 - r(NArray).value) * n_N_List(NArray)) - ((ao / Lv) * (Tzero + Tair(NArray).value) ^ 4) * (0.56 - 0.092 * (pressure * e_s_List(NArray) * (RH(NArray).value / 100)) ^ 0.5) * (FREEZINGPOINTCUTOFF_METRIC + 0.9 * n_N(NArray).value)
+                Ea_List(NArray) = ((1 - r(NArray).value) * n_N_List(NArray)) - ((ao / Lv) * (Tzero + Tair(NArray).value) ^ 4) * (0.56 - 0.092 * (pressure * e_s_List(NArray) * (RH(NArray).value / 100)) ^ 0.5) * (0.1 + 0.9 * n_N(NArray).value)
             Else
 
                 ' Ra is used directly as net radiation here; albedo and sunshine fraction play no

@@ -564,7 +564,7 @@ Namespace SVSFEModels.ClimateBC
                                     ' is reset only when it exceeds that increment, and then to a
                                     ' hundredth. With TimeLimit 0.005 this gives 0.0005 and
                                     ' 0.00005.
-                                    If oneStageSetting.timeIncr > oneStageSetting.timeMax Then oneStageSetting.timeIncr = TimeLimit * FREEZINGPOINTCUTOFF_METRIC
+                                    If oneStageSetting.timeIncr > oneStageSetting.timeMax Then oneStageSetting.timeIncr = TimeLimit * 0.1
                                     If oneStageSetting.timeMin > oneStageSetting.timeIncr Then oneStageSetting.timeMin = TimeLimit * 0.01
                                 End If
                             End If
@@ -585,7 +585,7 @@ Namespace SVSFEModels.ClimateBC
                             ' With a single global setting, as per stage, the initial increment
                             ' drops to a tenth of the limit and the minimum to a hundredth. With
                             ' TimeLimit 0.005 these become 0.0005 and 0.00005.
-                            If svDataSource.GlobalModelSettings.GPSolverSettings.InitialTimeIncrement > svDataSource.GlobalModelSettings.GPSolverSettings.MaximumTimeIncrement Then svDataSource.GlobalModelSettings.GPSolverSettings.InitialTimeIncrement = TimeLimit * FREEZINGPOINTCUTOFF_METRIC
+                            If svDataSource.GlobalModelSettings.GPSolverSettings.InitialTimeIncrement > svDataSource.GlobalModelSettings.GPSolverSettings.MaximumTimeIncrement Then svDataSource.GlobalModelSettings.GPSolverSettings.InitialTimeIncrement = TimeLimit * 0.1
                             If svDataSource.GlobalModelSettings.GPSolverSettings.MinimumTimeIncrement > svDataSource.GlobalModelSettings.GPSolverSettings.InitialTimeIncrement Then svDataSource.GlobalModelSettings.GPSolverSettings.MinimumTimeIncrement = TimeLimit * 0.01
                         End If
                     End If
