@@ -264,7 +264,7 @@ Public Class Volumesd
                 ny = (j + 1) * MetricY + boundary_MinY
 
                 'Check within boundary first
-                If boundary.PointInsidePolygon(CDbl(sx + nx) / CDbl(2), CDbl(sy + ny) / CDbl(2)) = True Then
+                If boundary.PointInsidePolygon((sx + nx) / 2, (sy + ny) / 2) = True Then
                     Dim cellArea As Double = (nx - sx) * (ny - sy)
 
                     'Calculate the volume for all these levels
@@ -281,11 +281,11 @@ Public Class Volumesd
                         ' larger estimate, while volume2 measures it down to the highest corner.
                         ' Max(0, ...) drops cells where the level is below the surface. A NaN
                         ' height or an all-NaN cell adds nothing.
-                        volume1 += (CDbl(Math.Max(0, (BottomElevationMax - TopElevation))) * CDbl(cellArea))
+                        volume1 += (Math.Max(0, (BottomElevationMax - TopElevation)) * cellArea)
                     End If
 
                     If (Double.IsNaN(TopElevationSurface) = False) AndAlso (Double.IsNaN(BottomElevation) = False) Then
-                        volume2 += (CDbl(Math.Max(0, (TopElevationSurface - BottomElevation))) * CDbl(cellArea))
+                        volume2 += (Math.Max(0, (TopElevationSurface - BottomElevation)) * cellArea)
                     End If
                 End If
             Next
@@ -2464,7 +2464,7 @@ Public Class Volumesd
                 For j As Integer = 0 To mesh.Count \ 3 - 1
                     ' Each mesh triangle's mean vertex elevation is weighted by its area. On a
                     ' planar piece this equals the elevation at the piece's plan centroid.
-                    Dim averageElevation = CDbl((mesh(j * 3).Z + mesh(j * 3 + 1).Z + mesh(j * 3 + 2).Z) / 3)
+                    Dim averageElevation = (mesh(j * 3).Z + mesh(j * 3 + 1).Z + mesh(j * 3 + 2).Z) / 3
                     Dim area = mesh(j * 3).GetAreaOfTriangle(mesh(j * 3 + 1), mesh(j * 3 + 2))
                     a0 += averageElevation * area
                     totalAreaMesh += area
@@ -2518,7 +2518,7 @@ Public Class Volumesd
                 Polygons.PolygonToMesh(clippedPolygon, mesh)
                 Dim totalAreaMesh As Double = 0
                 For j As Integer = 0 To mesh.Count \ 3 - 1
-                    Dim averageElevation = CDbl((mesh(j * 3).Z + mesh(j * 3 + 1).Z + mesh(j * 3 + 2).Z) / 3)
+                    Dim averageElevation = (mesh(j * 3).Z + mesh(j * 3 + 1).Z + mesh(j * 3 + 2).Z) / 3
                     Dim area = mesh(j * 3).GetAreaOfTriangle(mesh(j * 3 + 1), mesh(j * 3 + 2))
                     a0 += averageElevation * area
                     totalAreaMesh += area
@@ -2598,7 +2598,7 @@ Public Class Volumesd
                 Polygons.PolygonToMesh(clippedPolygon, mesh)
                 Dim totalAreaMesh As Double = 0
                 For j As Integer = 0 To mesh.Count \ 3 - 1
-                    Dim averageElevation = CDbl((mesh(j * 3).Z + mesh(j * 3 + 1).Z + mesh(j * 3 + 2).Z) / 3)
+                    Dim averageElevation = (mesh(j * 3).Z + mesh(j * 3 + 1).Z + mesh(j * 3 + 2).Z) / 3
                     Dim triangleArea = mesh(j * 3).GetAreaOfTriangle(mesh(j * 3 + 1), mesh(j * 3 + 2))
                     a0 += averageElevation * triangleArea
                     totalAreaMesh += triangleArea
@@ -2673,7 +2673,7 @@ Public Class Volumesd
                 Polygons.PolygonToMesh(clippedPolygon, mesh)
                 Dim totalAreaMesh As Double = 0
                 For j As Integer = 0 To mesh.Count \ 3 - 1
-                    Dim averageElevation = CDbl((mesh(j * 3).Z + mesh(j * 3 + 1).Z + mesh(j * 3 + 2).Z) / 3)
+                    Dim averageElevation = (mesh(j * 3).Z + mesh(j * 3 + 1).Z + mesh(j * 3 + 2).Z) / 3
                     Dim triangleArea = mesh(j * 3).GetAreaOfTriangle(mesh(j * 3 + 1), mesh(j * 3 + 2))
                     a0 += averageElevation * triangleArea
                     totalAreaMesh += triangleArea
