@@ -144,7 +144,7 @@ Namespace CalroTec.Algorithms
             ' Each load moves through its ActingPoint. A list that is Nothing is skipped.
             If theObjModel.svFEModelDataSource.GlobalModelSettings.SolidModelSettings.LineLoadList IsNot Nothing Then
                 For i As Integer = 0 To theObjModel.svFEModelDataSource.GlobalModelSettings.SolidModelSettings.LineLoadList.Count - 1
-                    lnlLoad = CType(theObjModel.svFEModelDataSource.GlobalModelSettings.SolidModelSettings.LineLoadList(i), SVSFEModels.EvneRa.Common.Slope_DEF.LineLoad)
+                    lnlLoad = theObjModel.svFEModelDataSource.GlobalModelSettings.SolidModelSettings.LineLoadList(i)
                     If shiftValues = False AndAlso lnlLoad.ActingPoint.Y >= regionMinY AndAlso
                             lnlLoad.ActingPoint.Y <= regionMaxY Then
                         delLength = (lnlLoad.ActingPoint.Y - regionMinY) * lengthFactor
@@ -156,7 +156,7 @@ Namespace CalroTec.Algorithms
             End If
             If theObjModel.svFEModelDataSource.SVSeismicSettings.LineLoadList IsNot Nothing Then
                 For i As Integer = 0 To theObjModel.svFEModelDataSource.SVSeismicSettings.LineLoadList.Count - 1
-                    lnlLoad = CType(theObjModel.svFEModelDataSource.SVSeismicSettings.LineLoadList(i), SVSFEModels.EvneRa.Common.Slope_DEF.LineLoad)
+                    lnlLoad = theObjModel.svFEModelDataSource.SVSeismicSettings.LineLoadList(i)
                     If shiftValues = False AndAlso lnlLoad.ActingPoint.Y >= regionMinY AndAlso
                             lnlLoad.ActingPoint.Y <= regionMaxY Then
                         delLength = (lnlLoad.ActingPoint.Y - regionMinY) * lengthFactor
