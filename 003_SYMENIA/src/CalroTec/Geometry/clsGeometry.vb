@@ -259,7 +259,7 @@ Public Class Vector2f
 #Region " System Function "
 
     Public Function Values() As Single()
-        Dim result As Single() = {CSng(_x), CSng(_y)}
+        Dim result As Single() = {_x, _y}
         Return result
     End Function
 
@@ -801,7 +801,7 @@ Public Class Vector2f
     End Function
 
     Private Function DistSq(p0x As Single, p0y As Single, p1x As Single, p1y As Single) As Single
-        Return CSng((p1x - p0x) * (p1x - p0x) + (p1y - p0y) * (p1y - p0y))
+        Return (p1x - p0x) * (p1x - p0x) + (p1y - p0y) * (p1y - p0y)
     End Function
 
     ' // Helper function to determine if point is in triangle
@@ -846,12 +846,12 @@ Public Class Vector2f
                                     ByVal p2x As Single, ByVal p2y As Single,
                                     ByRef u As Single, ByRef v As Single)
 
-        Dim v0x As Single = CSng((p2x - p0x))
-        Dim v0y As Single = CSng((p2y - p0y))
-        Dim v1x As Single = CSng((p1x - p0x))
-        Dim v1y As Single = CSng((p1y - p0y))
-        Dim v2x As Single = CSng((X - p0x))
-        Dim v2y As Single = CSng((Y - p0y))
+        Dim v0x As Single = p2x - p0x
+        Dim v0y As Single = p2y - p0y
+        Dim v1x As Single = p1x - p0x
+        Dim v1y As Single = p1y - p0y
+        Dim v2x As Single = X - p0x
+        Dim v2y As Single = Y - p0y
 
 
         Dim dot00 As Single = v0x * v0x + v0y * v0y
@@ -861,8 +861,8 @@ Public Class Vector2f
         Dim dot12 As Single = v1x * v2x + v1y * v2y
 
         Dim invDenom As Single = dot00 * dot11 - dot01 * dot01
-        u = (CSng(((dot11 * dot02 - dot01 * dot12) / invDenom)))
-        v = (CSng(((dot00 * dot12 - dot01 * dot02) / invDenom)))
+        u = (dot11 * dot02 - dot01 * dot12) / invDenom
+        v = (dot00 * dot12 - dot01 * dot02) / invDenom
     End Sub
 
     Private Sub IsInsideTriangleHelper(ByVal p0 As Vector2f, ByVal p1 As Vector2f, ByVal p2 As Vector2f, ByRef u As Single, ByRef v As Single)
