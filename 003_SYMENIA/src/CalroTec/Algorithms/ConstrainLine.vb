@@ -73,8 +73,7 @@ Namespace CalroTec.Algorithms
                 End If
                 newPs.Add(v)
             Next
-            Dim newLine = New Polyline2(newPs)
-            Return newLine
+            Return New Polyline2(newPs)
         End Function
 
         Private Shared Sub FlipAxis(ByVal line As Polyline2)

@@ -94,8 +94,7 @@ Namespace CalroTec.Geometry
             ' result is 10. A NaN corner makes the result NaN.
             Dim vx0 As Double = v01 + deltaX * (v11 - v01)
             Dim vx1 As Double = v00 + deltaX * (v10 - v00)
-            Dim vxy As Double = vx1 + deltaY * (vx0 - vx1)
-            Return vxy
+            Return vx1 + deltaY * (vx0 - vx1)
         End Function
         Public Function ToNonRegularGrid() As (Double(), Double(), Double())
             Dim xs(NumPointsX - 1) As Double

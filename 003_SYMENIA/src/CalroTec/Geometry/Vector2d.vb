@@ -135,8 +135,7 @@ Public Class Vector2d
     End Function
 
     Public Function Flatten() As Double()
-        Dim array As Double() = {_x, _y}
-        Return array
+        Return {_x, _y}
     End Function
 
 #End Region
@@ -332,8 +331,7 @@ Public Class Vector2d
 #Region " System Function "
 
     Public Function Values() As Double()
-        Dim result As Double() = {_x, _y}
-        Return result
+        Return {_x, _y}
     End Function
 
     Public Function Length() As Double

@@ -115,8 +115,7 @@ Public Class Vector2f
     End Function
 
     Public Function Flatten() As Single()
-        Dim array As Single() = {_x, _y}
-        Return array
+        Return {_x, _y}
     End Function
 
 #End Region
@@ -259,8 +258,7 @@ Public Class Vector2f
 #Region " System Function "
 
     Public Function Values() As Single()
-        Dim result As Single() = {_x, _y}
-        Return result
+        Return {_x, _y}
     End Function
 
     Public Function Length() As Single

@@ -21,8 +21,7 @@ Namespace CalroTec.Importers
       Public Function DefaultScaleZ() As Integer
         Dim bbDelta As Vector3d = BoundingBox().Delta
         ' Before rounding and the minimum of 1, a 1000 x 500 x 10 box gives 500 / 10 * 0.3 = 15.
-        Dim ScaleZ As Integer = Math.Max(CInt(Miscellaneous.nicenum(Math.Min(bbDelta.X, bbDelta.Y) / bbDelta.Z * 0.3!, False)), 1)
-        Return ScaleZ
+        Return Math.Max(CInt(Miscellaneous.nicenum(Math.Min(bbDelta.X, bbDelta.Y) / bbDelta.Z * 0.3!, False)), 1)
       End Function
     End Class
 

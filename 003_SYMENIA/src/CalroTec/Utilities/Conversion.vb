@@ -71,8 +71,7 @@ Namespace CalroTec.Utilities
     End Function
 
     Public Shared Function MakeFileNameValid(ByVal fileName As String) As String
-        Dim s As String = fileName.Replace("/", "_").Replace("\", "_").Replace(":", "_").Replace("*", "_").Replace("?", "_").Replace(Chr(34), "_").Replace("<", "_").Replace(">", "_").Replace("|", "_")
-        Return s
+        Return fileName.Replace("/", "_").Replace("\", "_").Replace(":", "_").Replace("*", "_").Replace("?", "_").Replace(Chr(34), "_").Replace("<", "_").Replace(">", "_").Replace("|", "_")
     End Function
 
     Public Shared Function FontToXMLFont(ByVal f As Font) As XMLFont
