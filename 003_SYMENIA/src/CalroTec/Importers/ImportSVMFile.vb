@@ -831,7 +831,7 @@ Namespace CalroTec.Importers
       ' A VB array bound is the upper index, so this array holds 1001 characters. Only the first
       ' 1000 characters of the file are read, and any tag that begins or ends after them is
       ' treated as absent.
-      Dim buffer(1000) As Char
+      Dim buffer(FORMAT_LENGTH) As Char
       Dim aLine As String = ""
       Dim reader As IO.StreamReader = Nothing
       Try
@@ -840,7 +840,7 @@ Namespace CalroTec.Importers
           reader = New IO.StreamReader(filename)
           ' Read returns the number of characters actually read. An empty file leaves aLine empty,
           ' and that ends as INVALID below.
-          For i As Integer = 0 To reader.Read(buffer, 0, 1000) - 1
+          For i As Integer = 0 To reader.Read(buffer, 0, FORMAT_LENGTH) - 1
             aLine &= buffer(i)
           Next
 
