@@ -102,8 +102,8 @@ Partial Public Module CloneExtensions
         End If
     End Sub
 
-    Private Sub CopyFields(originalObject As Object, visited As IDictionary(Of Object, Object), cloneObject As Object, typeToReflect As Type, bindingFlags__1 As BindingFlags, shallowXmlIgnore As Boolean, Optional filter As Func(Of FieldInfo, Boolean) = Nothing)
-        For Each fieldInfo As FieldInfo In typeToReflect.GetFields(bindingFlags__1)
+    Private Sub CopyFields(originalObject As Object, visited As IDictionary(Of Object, Object), cloneObject As Object, typeToReflect As Type, fieldFlags As BindingFlags, shallowXmlIgnore As Boolean, Optional filter As Func(Of FieldInfo, Boolean) = Nothing)
+        For Each fieldInfo As FieldInfo In typeToReflect.GetFields(fieldFlags)
             If filter IsNot Nothing AndAlso Not filter(fieldInfo) Then
                 Continue For
             End If
