@@ -587,8 +587,8 @@ Partial Public Class Geometry
         If (Abs(dx1) <= 0.000000001 AndAlso Abs(dy2) <= 0.000000001) Then
             'There are no unique circle exist through the three points
             'Just use the midpoint as the center
-            cx = CDbl(0.5) * (x2 + x3)
-            cy = CDbl(0.5) * (y1 + y2)
+            cx = 0.5 * (x2 + x3)
+            cy = 0.5 * (y1 + y2)
             r = CType(Math.Sqrt((cx - x1) * (cx - x1) + (cy - y1) * (cy - y1)), Single)
             CalcCircle = r
             Exit Function
@@ -695,9 +695,9 @@ Partial Public Class Geometry
                         ' A vertical edge gets the mean of its two end heights here, while the
                         ' rapid drawdown routine takes the higher end.
                         If pmt_x = pmt_xx Then
-                            h = CDbl(0.5) * (pmt_y + pmt_yy)
+                            h = 0.5 * (pmt_y + pmt_yy)
                         Else
-                            h = CDbl(pmt_y + (pmt_yy - pmt_y) * (x - pmt_x) / (pmt_xx - pmt_x))
+                            h = pmt_y + (pmt_yy - pmt_y) * (x - pmt_x) / (pmt_xx - pmt_x)
                         End If
                         If yExist Then
                             If y < h Then y = h
