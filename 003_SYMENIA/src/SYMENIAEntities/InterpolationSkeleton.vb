@@ -198,8 +198,7 @@ Public Class InterpolationSkeleton
         Dim inc = Math.Tan(dummy.Inclination.ToRadiansFromDegrees)
         ' The horizontal part has unit length before this line, so Strength scales the whole
         ' vector.
-        Dim deriv = New Geometry.Vec3(deriv2d.X, deriv2d.Y, inc) * dummy.Strength
-        Return deriv
+        Return New Geometry.Vec3(deriv2d.X, deriv2d.Y, inc) * dummy.Strength
     End Function
 
     Private Sub RecalculateSkeleton()

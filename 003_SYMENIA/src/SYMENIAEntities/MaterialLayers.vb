@@ -65,8 +65,7 @@ Public Class MaterialLayers
 
     ' Get the parents whose ordering has been resolved
     Public Function GetResolved() As String()
-        Dim rval = resolvedOrders.Keys.ToArray
-        Return rval
+        Return resolvedOrders.Keys.ToArray
     End Function
 
     ' Reset the previously resolved orderings

@@ -744,8 +744,7 @@ Namespace SYMENIAUtilities
         End Function
 
         Public Shared Function NaRandom_NoCorrelation(ByVal iSeed As Integer) As Double
-            Dim N2Current As Double = ran2(iSeed)
-            Return N2Current
+            Return ran2(iSeed)
         End Function
         Private Shared iCount As Integer
         Private Shared b As Single

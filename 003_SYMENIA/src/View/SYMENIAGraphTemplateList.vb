@@ -318,8 +318,7 @@ Namespace View
             ' Integer.MinValue marks that no name has matched yet, so the result can be baseName
             ' itself.
             Dim highestNumberUsed = Integer.MinValue
-            Dim uniqueName = GetUniqueName(baseName, tag, highestNumberUsed)
-            Return uniqueName
+            Return GetUniqueName(baseName, tag, highestNumberUsed)
         End Function
 
         ''' <summary>
