@@ -230,8 +230,8 @@ Namespace SYMENIAUtilities
         End Function
 
         ''' <summary>
-        ''' Precondition m &gt;= 1: ftabvys = Int(m) is used as a divisor and inside Math.Log, so a
-        ''' mean below 1 makes it 0. The result is ftabvys + kErselaar, an offset from the integer
+        ''' Precondition m &gt;= 1: mu = Int(m) is used as a divisor and inside Math.Log, so a
+        ''' mean below 1 makes it 0. The result is mu + x, an offset from the integer
         ''' part of the mean.
         ''' </summary>
         Public Shared Function PoissonTest2(ByVal m As Double) As Double
@@ -239,25 +239,25 @@ Namespace SYMENIAUtilities
             ' The PTRUA procedure defined here is a C-language function by W.Hoermann and G.Derflinger
             ' This is a version of the PTPE procedure described by Schmeiser and Kachitvichyanukul
 
-            Dim ftab1, ftab2, ftabdiff, ftabk, Expmueerve As Double
+            Dim ftab1, ftab2, ftabdiff, ftabk, ftabexp As Double
             Dim kExit As Boolean
-            Dim ftabvys, EerveInt, kErselaar As Long
+            Dim mu, delta, x As Long
             Dim Test, uVariate As Double
 
             ' step 0 compute table size necessary
-            ftabvys = Int(m)
+            mu = Int(m)
             ' The Long assignment rounds the square root. Example m = 50: Sqrt(2*50*Log(6400/PI))
-            ' = Sqrt(761.9), about 27.6, giving EerveInt = 28; ftab1 = Sqrt(PI*50/2) is about
+            ' = Sqrt(761.9), about 27.6, giving delta = 28; ftab1 = Sqrt(PI*50/2) is about
             ' 8.86.
-            EerveInt = Math.Sqrt(2 * ftabvys * Math.Log(128 * ftabvys / Math.PI))
+            delta = Math.Sqrt(2 * mu * Math.Log(128 * mu / Math.PI))
             ' step 1 set up the four regions used in the tail focused accept-reject step
-            ftab1 = Math.Sqrt(Math.PI * ftabvys / 2.0#)   'coeff of variation
-            ftab2 = ftab1 + Math.Sqrt(Math.PI * (ftabvys + EerveInt / 2.0#) / 2.0#) * e ^ (1 / (2 * ftabvys + EerveInt))    'coefficient of variation
-            Expmueerve = ftab2 + 1  'constant
-            ftabdiff = Expmueerve + 1.0129030479320018  'constant
-            ftabk = ftabdiff + 2 / EerveInt * (2 * ftabvys + EerveInt) * e ^ -(EerveInt / (2 * ftabvys + EerveInt) * (1.0# + EerveInt / 2.0#))    'constant
+            ftab1 = Math.Sqrt(Math.PI * mu / 2.0#)   'coeff of variation
+            ftab2 = ftab1 + Math.Sqrt(Math.PI * (mu + delta / 2.0#) / 2.0#) * e ^ (1 / (2 * mu + delta))    'coefficient of variation
+            ftabexp = ftab2 + 1  'constant
+            ftabdiff = ftabexp + 1.0129030479320018  'constant
+            ftabk = ftabdiff + 2 / delta * (2 * mu + delta) * e ^ -(delta / (2 * mu + delta) * (1.0# + delta / 2.0#))    'constant
 
-            ' ftab1, ftab2, Expmueerve, ftabdiff and ftabk are cumulative boundaries, so the If
+            ' ftab1, ftab2, ftabexp, ftabdiff and ftabk are cumulative boundaries, so the If
             ' chain must test them in ascending order. The uniform scaled by ftabk picks each
             ' region in proportion to its width.
             Do
@@ -273,14 +273,14 @@ Namespace SYMENIAUtilities
                 If uRandomValue <= ftab1 Then
                     ' region 1 normal hat
                     Dim NormY As Double = GenNormal(0.0#, 1.0#)
-                    uVariate = -Math.Abs(NormY) * Math.Sqrt(ftabvys)
+                    uVariate = -Math.Abs(NormY) * Math.Sqrt(mu)
                     ' Int floors toward negative infinity, so -2.3 gives -3.
-                    kErselaar = Int(uVariate)
-                    ' Each Test subtracts kErselaar*Log(m/ftabvys), which folds in the fractional
+                    x = Int(uVariate)
+                    ' Each Test subtracts x*Log(m/mu), which folds in the fractional
                     ' part of m. The later exact bound can then be written in terms of the integer
-                    ' ftabvys alone.
-                    Test = -(NormY ^ 2 / 2.0#) - extest - kErselaar * Math.Log(m / ftabvys)
-                    If kErselaar <= -ftabvys Then       ' reject if result < 0
+                    ' mu alone.
+                    Test = -(NormY ^ 2 / 2.0#) - extest - x * Math.Log(m / mu)
+                    If x <= -mu Then       ' reject if result < 0
                         ' This literal is the rejection marker. The check after the If chain
                         ' compares against the same literal, so both must change together.
                         Test = 1.79769313486231E+308
@@ -288,37 +288,37 @@ Namespace SYMENIAUtilities
                 ElseIf uRandomValue <= ftab2 Then
                     ' region 2 normal hat
                     Dim NormY As Double = GenNormal(0.0#, 1.0#)
-                    uVariate = 1.0# + Math.Abs(NormY) * Math.Sqrt(ftabvys + (EerveInt / 2.0#))
-                    kErselaar = Int(uVariate) + 1
-                    Test = (-uVariate ^ 2 + 2.0# * uVariate) / (2 * ftabvys + EerveInt) - extest - kErselaar * Math.Log(m / ftabvys)
-                    If kErselaar >= EerveInt Then       ' reject if result > decile number of intervals
+                    uVariate = 1.0# + Math.Abs(NormY) * Math.Sqrt(mu + (delta / 2.0#))
+                    x = Int(uVariate) + 1
+                    Test = (-uVariate ^ 2 + 2.0# * uVariate) / (2 * mu + delta) - extest - x * Math.Log(m / mu)
+                    If x >= delta Then       ' reject if result > decile number of intervals
                         Test = 1.79769313486231E+308
                     End If
-                ElseIf uRandomValue <= Expmueerve Then      ' region 3 exponential hat
-                    kErselaar = 0
+                ElseIf uRandomValue <= ftabexp Then      ' region 3 exponential hat
+                    x = 0
                     Test = -extest
                 ElseIf uRandomValue <= ftabdiff Then        ' region 4 exponential hat
-                    kErselaar = 1
-                    Test = -extest - Math.Log(m / ftabvys)
+                    x = 1
+                    Test = -extest - Math.Log(m / mu)
                 Else    ' (u > ftabdiff) region 5 exponential hat
                     Dim expoRandomValue As Double = GenExpon(1.0#)
-                    uVariate = EerveInt + expoRandomValue * (2.0# / EerveInt) * (2 * ftabvys + EerveInt)
-                    kErselaar = Int(uVariate) + 1
-                    Test = -(EerveInt / (2 * ftabvys + EerveInt) * (1.0# + uVariate / 2.0#)) - extest - kErselaar * Math.Log(m / ftabvys)
+                    uVariate = delta + expoRandomValue * (2.0# / delta) * (2 * mu + delta)
+                    x = Int(uVariate) + 1
+                    Test = -(delta / (2 * mu + delta) * (1.0# + uVariate / 2.0#)) - extest - x * Math.Log(m / mu)
                 End If
 
                 ' ftab3 to ftab5 form cheap bounds; the exact log ratio is computed only when Test
                 ' falls between them.
                 If Test < 1.79769313486231E+308 Then
-                    Dim ftab3 As Double = (kErselaar * (kErselaar + 1)) / (2 * ftabvys)
-                    Dim ftab4 As Double = (ftab3 * (2 * kErselaar + 1)) / (6 * ftabvys)
+                    Dim ftab3 As Double = (x * (x + 1)) / (2 * mu)
+                    Dim ftab4 As Double = (ftab3 * (2 * x + 1)) / (6 * mu)
                     Dim ftab5 As Double = (ftab3 * ftab3) / 3
                     Dim ftab6, ftab7 As Double
                     ftab6 = -ftab3 + ftab4
                     If uVariate > 0.0# Then
                         ftab7 = -ftab3
                     Else
-                        ftab7 = -ftab3 + ftab4 - (ftab5 / (ftabvys + kErselaar + 1))
+                        ftab7 = -ftab3 + ftab4 - (ftab5 / (mu + x + 1))
                     End If
 
                     ' Step 4: if s <= t, then result meets goal
@@ -328,7 +328,7 @@ Namespace SYMENIAUtilities
                         kExit = False
                     Else        ' Step 6: If s > t and z <= s, then result meets goal
                         ' this latter check can be performed with successive multiplications
-                        If Test <= (kErselaar * Math.Log(ftabvys) - logMuPlusXFactorialOverMuFactorial(ftabvys, kErselaar)) Then
+                        If Test <= (x * Math.Log(mu) - logMuPlusXFactorialOverMuFactorial(mu, x)) Then
                             kExit = True
                         Else        ' Step7 If s > t and z > s, then reject
                             kExit = False
@@ -336,7 +336,7 @@ Namespace SYMENIAUtilities
                     End If
                 End If
             Loop Until kExit
-            Return kErselaar + ftabvys
+            Return x + mu
         End Function
         ''' <summary>
         ''' Costs |X| logarithms. For X &lt; 0 it subtracts Log(mu) down to Log(mu + X + 1), so mu +
@@ -417,20 +417,20 @@ Namespace SYMENIAUtilities
             ' The PTRUA procedure defined here is a C-language function by W.Hoermann and G.Derflinger
             ' This is a version of the PTPE procedure described by Schmeiser and Kachitvichyanukul
 
-            Dim ftab1, ftab2, ftabdiff, ftabk, Expmueerve As Double
+            Dim ftab1, ftab2, ftabdiff, ftabk, ftabexp As Double
             Dim kExit As Boolean
-            Dim ftabvys, EerveInt, kErselaar As Long
+            Dim mu, delta, x As Long
             Dim Test, uVariate As Double
 
             ' step 0 compute table size necessary
-            ftabvys = Int(m)
-            EerveInt = Math.Sqrt(2 * ftabvys * Math.Log(128 * ftabvys / Math.PI))
+            mu = Int(m)
+            delta = Math.Sqrt(2 * mu * Math.Log(128 * mu / Math.PI))
             ' step 1 set up the four regions used in the tail focused accept-reject step
-            ftab1 = Math.Sqrt(Math.PI * ftabvys / 2.0#)   'coeff of variation
-            ftab2 = ftab1 + Math.Sqrt(Math.PI * (ftabvys + EerveInt / 2.0) / 2.0#) * e ^ (1 / (2 * ftabvys + EerveInt))    'coefficient of variation
-            Expmueerve = ftab2 + 1  'constant
-            ftabdiff = Expmueerve + 1.0129030479320018  'constant
-            ftabk = ftabdiff + 2 / EerveInt * (2 * ftabvys + EerveInt) * e ^ -(EerveInt / (2 * ftabvys + EerveInt) * (1.0# + EerveInt / 2.0#))    'constant
+            ftab1 = Math.Sqrt(Math.PI * mu / 2.0#)   'coeff of variation
+            ftab2 = ftab1 + Math.Sqrt(Math.PI * (mu + delta / 2.0) / 2.0#) * e ^ (1 / (2 * mu + delta))    'coefficient of variation
+            ftabexp = ftab2 + 1  'constant
+            ftabdiff = ftabexp + 1.0129030479320018  'constant
+            ftabk = ftabdiff + 2 / delta * (2 * mu + delta) * e ^ -(delta / (2 * mu + delta) * (1.0# + delta / 2.0#))    'constant
 
             Do
                 ' step 2 Generate a uniform random value u
@@ -453,44 +453,44 @@ Namespace SYMENIAUtilities
                 If uRandomValue <= ftab1 Then
                     ' region 1 normal hat
                     Dim NormY As Double = GenNormal(0.0#, 1.0#)
-                    uVariate = -Math.Abs(NormY) * Math.Sqrt(ftabvys)
-                    kErselaar = Int(uVariate)
-                    Test = -(NormY ^ 2 / 2.0#) - extest - kErselaar * Math.Log(m / ftabvys)
-                    If kErselaar <= -ftabvys Then       ' reject if result < 0
+                    uVariate = -Math.Abs(NormY) * Math.Sqrt(mu)
+                    x = Int(uVariate)
+                    Test = -(NormY ^ 2 / 2.0#) - extest - x * Math.Log(m / mu)
+                    If x <= -mu Then       ' reject if result < 0
                         Test = 1.79769313486231E+308
                     End If
                 ElseIf uRandomValue <= ftab2 Then
                     ' region 2 normal hat
                     Dim NormY As Double = GenNormal(0.0#, 1.0#)
-                    uVariate = 1.0# + Math.Abs(NormY) * Math.Sqrt(ftabvys + (EerveInt / 2.0#))
-                    kErselaar = Int(uVariate) + 1
-                    Test = (-uVariate ^ 2 + 2.0# * uVariate) / (2 * ftabvys + EerveInt) - extest - kErselaar * Math.Log(m / ftabvys)
-                    If kErselaar >= EerveInt Then       ' reject if result > decile number of intervals
+                    uVariate = 1.0# + Math.Abs(NormY) * Math.Sqrt(mu + (delta / 2.0#))
+                    x = Int(uVariate) + 1
+                    Test = (-uVariate ^ 2 + 2.0# * uVariate) / (2 * mu + delta) - extest - x * Math.Log(m / mu)
+                    If x >= delta Then       ' reject if result > decile number of intervals
                         Test = 1.79769313486231E+308
                     End If
-                ElseIf uRandomValue <= Expmueerve Then      ' region 3 exponential hat
-                    kErselaar = 0
+                ElseIf uRandomValue <= ftabexp Then      ' region 3 exponential hat
+                    x = 0
                     Test = -extest
                 ElseIf uRandomValue <= ftabdiff Then        ' region 4 exponential hat
-                    kErselaar = 1
-                    Test = -extest - Math.Log(m / ftabvys)
+                    x = 1
+                    Test = -extest - Math.Log(m / mu)
                 Else    ' (u > ftabdiff) region 5 exponential hat
                     Dim expoRandomValue As Double = GenExpon(1.0#)
-                    uVariate = EerveInt + expoRandomValue * (2.0# / EerveInt) * (2 * ftabvys + EerveInt)
-                    kErselaar = Int(uVariate) + 1
-                    Test = -(EerveInt / (2 * ftabvys + EerveInt) * (1.0# + uVariate / 2.0#)) - extest - kErselaar * Math.Log(m / ftabvys)
+                    uVariate = delta + expoRandomValue * (2.0# / delta) * (2 * mu + delta)
+                    x = Int(uVariate) + 1
+                    Test = -(delta / (2 * mu + delta) * (1.0# + uVariate / 2.0#)) - extest - x * Math.Log(m / mu)
                 End If
 
                 If Test < 1.79769313486231E+308 Then
-                    Dim ftab3 As Double = (kErselaar * (kErselaar + 1)) / (2 * ftabvys)
-                    Dim ftab4 As Double = (ftab3 * (2 * kErselaar + 1)) / (6 * ftabvys)
+                    Dim ftab3 As Double = (x * (x + 1)) / (2 * mu)
+                    Dim ftab4 As Double = (ftab3 * (2 * x + 1)) / (6 * mu)
                     Dim ftab5 As Double = (ftab3 * ftab3) / 3
                     Dim ftab6, ftab7 As Double
                     ftab6 = -ftab3 + ftab4
                     If uVariate > 0.0# Then
                         ftab7 = -ftab3
                     Else
-                        ftab7 = -ftab3 + ftab4 - (ftab5 / (ftabvys + kErselaar + 1))
+                        ftab7 = -ftab3 + ftab4 - (ftab5 / (mu + x + 1))
                     End If
 
                     ' Step 4: if s <= t, then result meets goal
@@ -500,7 +500,7 @@ Namespace SYMENIAUtilities
                         kExit = False
                     Else        ' Step 6: If s > t and z <= s, then result meets goal
                         ' this latter check can be performed with successive multiplications
-                        If Test <= (kErselaar * Math.Log(ftabvys) - logMuPlusXFactorialOverMuFactorial(ftabvys, kErselaar)) Then
+                        If Test <= (x * Math.Log(mu) - logMuPlusXFactorialOverMuFactorial(mu, x)) Then
                             kExit = True
                         Else        ' Step7 If s > t and z > s, then reject
                             kExit = False
@@ -508,7 +508,7 @@ Namespace SYMENIAUtilities
                     End If
                 End If
             Loop Until kExit
-            Return kErselaar + ftabvys
+            Return x + mu
         End Function
 
         Public Shared Function PoissonTest2_Correlation_orig(ByVal iSeed As Integer, ByVal m As Double, ByVal N1Pre As Double, ByRef N2Current As Double, ByVal blnCorrelation As Boolean, ByVal Correlation As Double) As Double
@@ -516,20 +516,20 @@ Namespace SYMENIAUtilities
             ' The PTRUA procedure defined here is a C-language function by W.Hoermann and G.Derflinger
             ' This is a version of the PTPE procedure described by Schmeiser and Kachitvichyanukul
 
-            Dim ftab1, ftab2, ftabdiff, ftabk, Expmueerve As Double
+            Dim ftab1, ftab2, ftabdiff, ftabk, ftabexp As Double
             Dim kExit As Boolean
-            Dim ftabvys, EerveInt, kErselaar As Long
+            Dim mu, delta, x As Long
             Dim Test, uVariate As Double
 
             ' step 0 compute table size necessary
-            ftabvys = Int(m)
-            EerveInt = Math.Sqrt(2 * ftabvys * Math.Log(128 * ftabvys / Math.PI))
+            mu = Int(m)
+            delta = Math.Sqrt(2 * mu * Math.Log(128 * mu / Math.PI))
             ' step 1 set up the four regions used in the tail focused accept-reject step
-            ftab1 = Math.Sqrt(Math.PI * ftabvys / 2.0#)   'coeff of variation
-            ftab2 = ftab1 + Math.Sqrt(Math.PI * (ftabvys + EerveInt / 2.0) / 2.0#) * e ^ (1 / (2 * ftabvys + EerveInt))    'coefficient of variation
-            Expmueerve = ftab2 + 1  'constant
-            ftabdiff = Expmueerve + 1.0129030479320018  'constant
-            ftabk = ftabdiff + 2 / EerveInt * (2 * ftabvys + EerveInt) * e ^ -(EerveInt / (2 * ftabvys + EerveInt) * (1.0# + EerveInt / 2.0#))    'constant
+            ftab1 = Math.Sqrt(Math.PI * mu / 2.0#)   'coeff of variation
+            ftab2 = ftab1 + Math.Sqrt(Math.PI * (mu + delta / 2.0) / 2.0#) * e ^ (1 / (2 * mu + delta))    'coefficient of variation
+            ftabexp = ftab2 + 1  'constant
+            ftabdiff = ftabexp + 1.0129030479320018  'constant
+            ftabk = ftabdiff + 2 / delta * (2 * mu + delta) * e ^ -(delta / (2 * mu + delta) * (1.0# + delta / 2.0#))    'constant
 
             Do
                 ' step 2 Generate a uniform random value u
@@ -545,44 +545,44 @@ Namespace SYMENIAUtilities
                 If uRandomValue <= ftab1 Then
                     ' region 1 normal hat
                     Dim NormY As Double = GenNormal(0.0#, 1.0#)
-                    uVariate = -Math.Abs(NormY) * Math.Sqrt(ftabvys)
-                    kErselaar = Int(uVariate)
-                    Test = -(NormY ^ 2 / 2.0#) - extest - kErselaar * Math.Log(m / ftabvys)
-                    If kErselaar <= -ftabvys Then       ' reject if result < 0
+                    uVariate = -Math.Abs(NormY) * Math.Sqrt(mu)
+                    x = Int(uVariate)
+                    Test = -(NormY ^ 2 / 2.0#) - extest - x * Math.Log(m / mu)
+                    If x <= -mu Then       ' reject if result < 0
                         Test = 1.79769313486231E+308
                     End If
                 ElseIf uRandomValue <= ftab2 Then
                     ' region 2 normal hat
                     Dim NormY As Double = GenNormal(0.0#, 1.0#)
-                    uVariate = 1.0# + Math.Abs(NormY) * Math.Sqrt(ftabvys + (EerveInt / 2.0#))
-                    kErselaar = Int(uVariate) + 1
-                    Test = (-uVariate ^ 2 + 2.0# * uVariate) / (2 * ftabvys + EerveInt) - extest - kErselaar * Math.Log(m / ftabvys)
-                    If kErselaar >= EerveInt Then       ' reject if result > decile number of intervals
+                    uVariate = 1.0# + Math.Abs(NormY) * Math.Sqrt(mu + (delta / 2.0#))
+                    x = Int(uVariate) + 1
+                    Test = (-uVariate ^ 2 + 2.0# * uVariate) / (2 * mu + delta) - extest - x * Math.Log(m / mu)
+                    If x >= delta Then       ' reject if result > decile number of intervals
                         Test = 1.79769313486231E+308
                     End If
-                ElseIf uRandomValue <= Expmueerve Then      ' region 3 exponential hat
-                    kErselaar = 0
+                ElseIf uRandomValue <= ftabexp Then      ' region 3 exponential hat
+                    x = 0
                     Test = -extest
                 ElseIf uRandomValue <= ftabdiff Then        ' region 4 exponential hat
-                    kErselaar = 1
-                    Test = -extest - Math.Log(m / ftabvys)
+                    x = 1
+                    Test = -extest - Math.Log(m / mu)
                 Else    ' (u > ftabdiff) region 5 exponential hat
                     Dim expoRandomValue As Double = GenExpon(1.0#)
-                    uVariate = EerveInt + expoRandomValue * (2.0# / EerveInt) * (2 * ftabvys + EerveInt)
-                    kErselaar = Int(uVariate) + 1
-                    Test = -(EerveInt / (2 * ftabvys + EerveInt) * (1.0# + uVariate / 2.0#)) - extest - kErselaar * Math.Log(m / ftabvys)
+                    uVariate = delta + expoRandomValue * (2.0# / delta) * (2 * mu + delta)
+                    x = Int(uVariate) + 1
+                    Test = -(delta / (2 * mu + delta) * (1.0# + uVariate / 2.0#)) - extest - x * Math.Log(m / mu)
                 End If
 
                 If Test < 1.79769313486231E+308 Then
-                    Dim ftab3 As Double = (kErselaar * (kErselaar + 1)) / (2 * ftabvys)
-                    Dim ftab4 As Double = (ftab3 * (2 * kErselaar + 1)) / (6 * ftabvys)
+                    Dim ftab3 As Double = (x * (x + 1)) / (2 * mu)
+                    Dim ftab4 As Double = (ftab3 * (2 * x + 1)) / (6 * mu)
                     Dim ftab5 As Double = (ftab3 * ftab3) / 3
                     Dim ftab6, ftab7 As Double
                     ftab6 = -ftab3 + ftab4
                     If uVariate > 0.0# Then
                         ftab7 = -ftab3
                     Else
-                        ftab7 = -ftab3 + ftab4 - (ftab5 / (ftabvys + kErselaar + 1))
+                        ftab7 = -ftab3 + ftab4 - (ftab5 / (mu + x + 1))
                     End If
 
                     ' Step 4: if s <= t, then result meets goal
@@ -592,7 +592,7 @@ Namespace SYMENIAUtilities
                         kExit = False
                     Else        ' Step 6: If s > t and z <= s, then result meets goal
                         ' this latter check can be performed with successive multiplications
-                        If Test <= (kErselaar * Math.Log(ftabvys) - logMuPlusXFactorialOverMuFactorial(ftabvys, kErselaar)) Then
+                        If Test <= (x * Math.Log(mu) - logMuPlusXFactorialOverMuFactorial(mu, x)) Then
                             kExit = True
                         Else        ' Step7 If s > t and z > s, then reject
                             kExit = False
@@ -600,7 +600,7 @@ Namespace SYMENIAUtilities
                     End If
                 End If
             Loop Until kExit
-            Return kErselaar + ftabvys
+            Return x + mu
         End Function
         ''' <summary>
         ''' Stores the ran2 draw in N2Current as well as returning it. A positive iSeed reseeds ran2
@@ -652,20 +652,20 @@ Namespace SYMENIAUtilities
             ' The PTRUA procedure defined here is a C-language function by W.Hoermann and G.Derflinger
             ' This is a version of the PTPE procedure described by Schmeiser and Kachitvichyanukul
 
-            Dim ftab1, ftab2, ftabdiff, ftabk, Expmueerve As Double
+            Dim ftab1, ftab2, ftabdiff, ftabk, ftabexp As Double
             Dim kExit As Boolean
-            Dim ftabvys, EerveInt, kErselaar As Long
+            Dim mu, delta, x As Long
             Dim Test, uVariate As Double
 
             ' step 0 compute table size necessary
-            ftabvys = Int(m)
-            EerveInt = Math.Sqrt(2 * ftabvys * Math.Log(128 * ftabvys / Math.PI))
+            mu = Int(m)
+            delta = Math.Sqrt(2 * mu * Math.Log(128 * mu / Math.PI))
             ' step 1 set up the four regions used in the tail focused accept-reject step
-            ftab1 = Math.Sqrt(Math.PI * ftabvys / 2.0#)   'coeff of variation
-            ftab2 = ftab1 + Math.Sqrt(Math.PI * (ftabvys + EerveInt / 2.0) / 2.0#) * e ^ (1 / (2 * ftabvys + EerveInt))    'coefficient of variation
-            Expmueerve = ftab2 + 1  'constant
-            ftabdiff = Expmueerve + 1.0129030479320018  'constant
-            ftabk = ftabdiff + 2 / EerveInt * (2 * ftabvys + EerveInt) * e ^ -(EerveInt / (2 * ftabvys + EerveInt) * (1.0# + EerveInt / 2.0#))    'constant
+            ftab1 = Math.Sqrt(Math.PI * mu / 2.0#)   'coeff of variation
+            ftab2 = ftab1 + Math.Sqrt(Math.PI * (mu + delta / 2.0) / 2.0#) * e ^ (1 / (2 * mu + delta))    'coefficient of variation
+            ftabexp = ftab2 + 1  'constant
+            ftabdiff = ftabexp + 1.0129030479320018  'constant
+            ftabk = ftabdiff + 2 / delta * (2 * mu + delta) * e ^ -(delta / (2 * mu + delta) * (1.0# + delta / 2.0#))    'constant
 
             Do
                 ' step 2 Generate a uniform random value u
@@ -685,44 +685,44 @@ Namespace SYMENIAUtilities
                 If uRandomValue <= ftab1 Then
                     ' region 1 normal hat
                     Dim NormY As Double = GenNormal(0.0#, 1.0#)
-                    uVariate = -Math.Abs(NormY) * Math.Sqrt(ftabvys)
-                    kErselaar = Int(uVariate)
-                    Test = -(NormY ^ 2 / 2.0#) - extest - kErselaar * Math.Log(m / ftabvys)
-                    If kErselaar <= -ftabvys Then       ' reject if result < 0
+                    uVariate = -Math.Abs(NormY) * Math.Sqrt(mu)
+                    x = Int(uVariate)
+                    Test = -(NormY ^ 2 / 2.0#) - extest - x * Math.Log(m / mu)
+                    If x <= -mu Then       ' reject if result < 0
                         Test = 1.79769313486231E+308
                     End If
                 ElseIf uRandomValue <= ftab2 Then
                     ' region 2 normal hat
                     Dim NormY As Double = GenNormal(0.0#, 1.0#)
-                    uVariate = 1.0# + Math.Abs(NormY) * Math.Sqrt(ftabvys + (EerveInt / 2.0#))
-                    kErselaar = Int(uVariate) + 1
-                    Test = (-uVariate ^ 2 + 2.0# * uVariate) / (2 * ftabvys + EerveInt) - extest - kErselaar * Math.Log(m / ftabvys)
-                    If kErselaar >= EerveInt Then       ' reject if result > decile number of intervals
+                    uVariate = 1.0# + Math.Abs(NormY) * Math.Sqrt(mu + (delta / 2.0#))
+                    x = Int(uVariate) + 1
+                    Test = (-uVariate ^ 2 + 2.0# * uVariate) / (2 * mu + delta) - extest - x * Math.Log(m / mu)
+                    If x >= delta Then       ' reject if result > decile number of intervals
                         Test = 1.79769313486231E+308
                     End If
-                ElseIf uRandomValue <= Expmueerve Then      ' region 3 exponential hat
-                    kErselaar = 0
+                ElseIf uRandomValue <= ftabexp Then      ' region 3 exponential hat
+                    x = 0
                     Test = -extest
                 ElseIf uRandomValue <= ftabdiff Then        ' region 4 exponential hat
-                    kErselaar = 1
-                    Test = -extest - Math.Log(m / ftabvys)
+                    x = 1
+                    Test = -extest - Math.Log(m / mu)
                 Else    ' (u > ftabdiff) region 5 exponential hat
                     Dim expoRandomValue As Double = GenExpon(1.0#)
-                    uVariate = EerveInt + expoRandomValue * (2.0# / EerveInt) * (2 * ftabvys + EerveInt)
-                    kErselaar = Int(uVariate) + 1
-                    Test = -(EerveInt / (2 * ftabvys + EerveInt) * (1.0# + uVariate / 2.0#)) - extest - kErselaar * Math.Log(m / ftabvys)
+                    uVariate = delta + expoRandomValue * (2.0# / delta) * (2 * mu + delta)
+                    x = Int(uVariate) + 1
+                    Test = -(delta / (2 * mu + delta) * (1.0# + uVariate / 2.0#)) - extest - x * Math.Log(m / mu)
                 End If
 
                 If Test < 1.79769313486231E+308 Then
-                    Dim ftab3 As Double = (kErselaar * (kErselaar + 1)) / (2 * ftabvys)
-                    Dim ftab4 As Double = (ftab3 * (2 * kErselaar + 1)) / (6 * ftabvys)
+                    Dim ftab3 As Double = (x * (x + 1)) / (2 * mu)
+                    Dim ftab4 As Double = (ftab3 * (2 * x + 1)) / (6 * mu)
                     Dim ftab5 As Double = (ftab3 * ftab3) / 3
                     Dim ftab6, ftab7 As Double
                     ftab6 = -ftab3 + ftab4
                     If uVariate > 0.0# Then
                         ftab7 = -ftab3
                     Else
-                        ftab7 = -ftab3 + ftab4 - (ftab5 / (ftabvys + kErselaar + 1))
+                        ftab7 = -ftab3 + ftab4 - (ftab5 / (mu + x + 1))
                     End If
 
                     ' Step 4: if s <= t, then result meets goal
@@ -732,7 +732,7 @@ Namespace SYMENIAUtilities
                         kExit = False
                     Else        ' Step 6: If s > t and z <= s, then result meets goal
                         ' this latter check can be performed with successive multiplications
-                        If Test <= (kErselaar * Math.Log(ftabvys) - logMuPlusXFactorialOverMuFactorial(ftabvys, kErselaar)) Then
+                        If Test <= (x * Math.Log(mu) - logMuPlusXFactorialOverMuFactorial(mu, x)) Then
                             kExit = True
                         Else        ' Step7 If s > t and z > s, then reject
                             kExit = False
@@ -740,7 +740,7 @@ Namespace SYMENIAUtilities
                     End If
                 End If
             Loop Until kExit
-            Return kErselaar + ftabvys
+            Return x + mu
         End Function
 
         Public Shared Function NaRandom_NoCorrelation(ByVal iSeed As Integer) As Double
