@@ -127,9 +127,9 @@ Namespace SYMENIAUtilities
         Public Shared Sub GetGridPositionLines(ByVal n As Integer, ByVal points(,) As Single, ByRef brx As Single, ByRef bry As Single, ByRef blx As Single, ByRef bly As Single, ByRef tlx As Single, ByRef tly As Single)
             'determine the bottom left point first:
             Dim i As Integer
-            ' syPrimary starts at 0, matching the initial pick of point 0.
-            Dim syPrimary As Integer
-            Dim syJuvenile As Integer
+            ' firstLeftIndex starts at 0, matching the initial pick of point 0.
+            Dim firstLeftIndex As Integer
+            Dim secondLeftIndex As Integer
             blx = points(0, 0)
             bly = points(1, 0)
 
@@ -141,59 +141,59 @@ Namespace SYMENIAUtilities
                     blx = points(0, i)
                     bly = points(1, i)
 
-                    syPrimary = i
+                    firstLeftIndex = i
                 ElseIf points(0, i) = blx Then
                     If points(1, i) < bly Then
                         blx = points(0, i)
                         bly = points(1, i)
 
-                        syPrimary = i
+                        firstLeftIndex = i
                     End If
                 End If
             Next
             'find the top left point:
             For i = 0 To n - 1
-                If i <> syPrimary Then
+                If i <> firstLeftIndex Then
                     tlx = points(0, i)
                     tly = points(1, i)
-                    syJuvenile = i
+                    secondLeftIndex = i
                     Exit For
                 End If
             Next
             For i = 0 To n - 1
-                If i <> syPrimary Then
+                If i <> firstLeftIndex Then
                     If points(0, i) < tlx Then
                         tlx = points(0, i)
                         tly = points(1, i)
-                        syJuvenile = i
+                        secondLeftIndex = i
                     ElseIf points(0, i) = tlx Then
                         If points(1, i) < tly Then
                             tlx = points(0, i)
                             tly = points(1, i)
-                            syJuvenile = i
+                            secondLeftIndex = i
                         End If
                     End If
                 End If
             Next
-            ' Only the coordinates swap. syPrimary and syJuvenile keep their indices, which is
+            ' Only the coordinates swap. firstLeftIndex and secondLeftIndex keep their indices, which is
             ' enough because below they only exclude both points.
             If tly < bly Then
-                blx = points(0, syJuvenile)
-                bly = points(1, syJuvenile)
+                blx = points(0, secondLeftIndex)
+                bly = points(1, secondLeftIndex)
 
-                tlx = points(0, syPrimary)
-                tly = points(1, syPrimary)
+                tlx = points(0, firstLeftIndex)
+                tly = points(1, firstLeftIndex)
             End If
             'search for the bottom right point:
             For i = 0 To n - 1
-                If i <> syPrimary AndAlso i <> syJuvenile Then
+                If i <> firstLeftIndex AndAlso i <> secondLeftIndex Then
                     brx = points(0, i)
                     bry = points(1, i)
                     Exit For
                 End If
             Next
             For i = 0 To n - 1
-                If i <> syPrimary AndAlso i <> syJuvenile Then
+                If i <> firstLeftIndex AndAlso i <> secondLeftIndex Then
                     If points(1, i) < bry Then
                         brx = points(0, i)
                         bry = points(1, i)
@@ -204,15 +204,15 @@ Namespace SYMENIAUtilities
 
         ''' <summary>
         ''' Same corner search as GetGridPositionLines, in Double. rx/ry take the highest-indexed
-        ''' point that is none of syPrimary, syJuvenile or syRadius, and keep their passed values
+        ''' point that is none of firstLeftIndex, secondLeftIndex or radiusIndex, and keep their passed values
         ''' when no such point exists.
         ''' </summary>
         Public Shared Sub GetRadiusPositionLines(ByVal n As Integer, ByVal points(,) As Double, ByRef brx As Double, ByRef bry As Double, ByRef blx As Double, ByRef bly As Double, ByRef tlx As Double, ByRef tly As Double, ByRef rx As Double, ByRef ry As Double)
             'determine the bottom left point first:
             Dim i As Integer
-            Dim syPrimary As Integer
-            Dim syJuvenile As Integer
-            Dim syRadius As Integer
+            Dim firstLeftIndex As Integer
+            Dim secondLeftIndex As Integer
+            Dim radiusIndex As Integer
 
             blx = points(0, 0)
             bly = points(1, 0)
@@ -225,67 +225,67 @@ Namespace SYMENIAUtilities
                     blx = points(0, i)
                     bly = points(1, i)
 
-                    syPrimary = i
+                    firstLeftIndex = i
                 ElseIf points(0, i) = blx Then
                     If points(1, i) < bly Then
                         blx = points(0, i)
                         bly = points(1, i)
 
-                        syPrimary = i
+                        firstLeftIndex = i
                     End If
                 End If
             Next
             'find the top left point:
             For i = 0 To n - 1
-                If i <> syPrimary Then
+                If i <> firstLeftIndex Then
                     tlx = points(0, i)
                     tly = points(1, i)
-                    syJuvenile = i
+                    secondLeftIndex = i
                     Exit For
                 End If
             Next
             For i = 0 To n - 1
-                If i <> syPrimary Then
+                If i <> firstLeftIndex Then
                     If points(0, i) < tlx Then
                         tlx = points(0, i)
                         tly = points(1, i)
-                        syJuvenile = i
+                        secondLeftIndex = i
                     ElseIf points(0, i) = tlx Then
                         If points(1, i) < tly Then
                             tlx = points(0, i)
                             tly = points(1, i)
-                            syJuvenile = i
+                            secondLeftIndex = i
                         End If
                     End If
                 End If
             Next
             If tly < bly Then
-                blx = points(0, syJuvenile)
-                bly = points(1, syJuvenile)
+                blx = points(0, secondLeftIndex)
+                bly = points(1, secondLeftIndex)
 
-                tlx = points(0, syPrimary)
-                tly = points(1, syPrimary)
+                tlx = points(0, firstLeftIndex)
+                tly = points(1, firstLeftIndex)
             End If
             'search for the bottom right point:
             For i = 0 To n - 1
-                If i <> syPrimary AndAlso i <> syJuvenile Then
+                If i <> firstLeftIndex AndAlso i <> secondLeftIndex Then
                     brx = points(0, i)
                     bry = points(1, i)
-                    syRadius = i
+                    radiusIndex = i
                     Exit For
                 End If
             Next
             For i = 0 To n - 1
-                If i <> syPrimary AndAlso i <> syJuvenile Then
+                If i <> firstLeftIndex AndAlso i <> secondLeftIndex Then
                     If points(1, i) < bry Then
                         brx = points(0, i)
                         bry = points(1, i)
-                        syRadius = i
+                        radiusIndex = i
                     End If
                 End If
             Next
             For i = 0 To n - 1
-                If i <> syPrimary AndAlso i <> syJuvenile AndAlso i <> syRadius Then
+                If i <> firstLeftIndex AndAlso i <> secondLeftIndex AndAlso i <> radiusIndex Then
                     rx = points(0, i)
                     ry = points(1, i)
                 End If
