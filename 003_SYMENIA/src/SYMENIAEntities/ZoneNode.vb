@@ -43,7 +43,7 @@ Namespace SYMENIAEntities
         <NonSerialized>
         Private _meshTetrahedronCache As TetrahedronLerpCache = Nothing
         <NonSerialized>
-        Private _meshTetrahedDeformedronCache As TetrahedronLerpCache = Nothing
+        Private _meshTetrahedronDeformedCache As TetrahedronLerpCache = Nothing
 
         Private _center1D As Double = 0
         Private _width1D As Double = 1
@@ -140,7 +140,7 @@ Namespace SYMENIAEntities
         <System.Xml.Serialization.XmlIgnore>
         Public ReadOnly Property MeshTetrahedronDeformedCache() As TetrahedronLerpCache
             Get
-                Return _meshTetrahedDeformedronCache
+                Return _meshTetrahedronDeformedCache
             End Get
         End Property
 
@@ -400,7 +400,7 @@ Namespace SYMENIAEntities
                 _meshTriangleCache = Nothing
                 _meshTriangleDeformedCache = Nothing
                 _meshTetrahedronCache = Nothing
-                _meshTetrahedDeformedronCache = Nothing
+                _meshTetrahedronDeformedCache = Nothing
 
                 If InternalBoundingBox IsNot Nothing Then
                     'Initialize the triangle caches.
@@ -454,7 +454,7 @@ Namespace SYMENIAEntities
                     ElseIf _zone.ElementType = SVCommon.Geometry.Zoned.ELEMENT_TYPE.TETRAHEDRON Then
                         _meshTetrahedronCache = New TetrahedronLerpCache(InternalBoundingBox.MinX, InternalBoundingBox.MaxX, InternalBoundingBox.MinY, InternalBoundingBox.MaxY, InternalBoundingBox.MinZ, InternalBoundingBox.MaxZ)
 
-                        If _zone.HasDeformedCoordinates Then _meshTetrahedDeformedronCache = New TetrahedronLerpCache(InternalBoundingBox.MinX, InternalBoundingBox.MaxX, InternalBoundingBox.MinY, InternalBoundingBox.MaxY, InternalBoundingBox.MinZ, InternalBoundingBox.MaxZ)
+                        If _zone.HasDeformedCoordinates Then _meshTetrahedronDeformedCache = New TetrahedronLerpCache(InternalBoundingBox.MinX, InternalBoundingBox.MaxX, InternalBoundingBox.MinY, InternalBoundingBox.MaxY, InternalBoundingBox.MinZ, InternalBoundingBox.MaxZ)
 
                         For idx1 As Integer = 0 To _zone.ElementCount - 1
 
@@ -469,7 +469,7 @@ Namespace SYMENIAEntities
                                 _meshTetrahedronCache.AddTetrahedron(_zone.CoordinateX(n1), _zone.CoordinateY(n1), _zone.CoordinateZ(n1), 0, _zone.CoordinateX(n2), _zone.CoordinateY(n2), _zone.CoordinateZ(n2), 0, _zone.CoordinateX(n3), _zone.CoordinateY(n3), _zone.CoordinateZ(n3), 0, _zone.CoordinateX(n4), _zone.CoordinateY(n4), _zone.CoordinateZ(n4), 0, idx1)
 
                                 If _zone.HasDeformedCoordinates Then
-                                    _meshTetrahedDeformedronCache.AddTetrahedron(_zone.DeformedCoordinateX(n1), _zone.DeformedCoordinateY(n1), _zone.DeformedCoordinateZ(n1), 0, _zone.DeformedCoordinateX(n2), _zone.DeformedCoordinateY(n2), _zone.DeformedCoordinateZ(n2), 0, _zone.DeformedCoordinateX(n3), _zone.DeformedCoordinateY(n3), _zone.DeformedCoordinateZ(n3), 0, _zone.DeformedCoordinateX(n4), _zone.DeformedCoordinateY(n4), _zone.DeformedCoordinateZ(n4), 0, idx1)
+                                    _meshTetrahedronDeformedCache.AddTetrahedron(_zone.DeformedCoordinateX(n1), _zone.DeformedCoordinateY(n1), _zone.DeformedCoordinateZ(n1), 0, _zone.DeformedCoordinateX(n2), _zone.DeformedCoordinateY(n2), _zone.DeformedCoordinateZ(n2), 0, _zone.DeformedCoordinateX(n3), _zone.DeformedCoordinateY(n3), _zone.DeformedCoordinateZ(n3), 0, _zone.DeformedCoordinateX(n4), _zone.DeformedCoordinateY(n4), _zone.DeformedCoordinateZ(n4), 0, idx1)
                                 End If
                             End If
                         Next
