@@ -339,8 +339,8 @@ Namespace SYMENIAEntities
     <XmlIgnore()>
     Public ReadOnly Property IsBackEnd As Boolean
       Get
-        ' A raw value of 0, the field's default when nothing sets it, also counts as back end.
-        Return Me._softwareID = 0 OrElse Me._softwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH_BACKEND
+        ' ACUMESH is 0, the field's default when nothing sets it, and also counts as back end.
+        Return Me._softwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH OrElse Me._softwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH_BACKEND
       End Get
     End Property
 

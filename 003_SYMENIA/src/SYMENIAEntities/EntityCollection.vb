@@ -493,7 +493,7 @@ Namespace SYMENIAEntities
                                     If GlobalSettings.IsFrontEnd Then
                                         showEntity = showEntity AndAlso aent.CanvasCache.SoftwareID = GlobalSettings.SoftwareID
                                     Else
-                                        showEntity = showEntity AndAlso (aent.CanvasCache.SoftwareID = 0 OrElse aent.CanvasCache.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH_BACKEND)
+                                        showEntity = showEntity AndAlso (aent.CanvasCache.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH OrElse aent.CanvasCache.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH_BACKEND)
                                     End If
                                     showEntity = showEntity AndAlso aent.CanvasCache.Visible
                                 End If

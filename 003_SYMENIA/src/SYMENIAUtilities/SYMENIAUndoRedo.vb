@@ -110,7 +110,7 @@ Public Class SYMENIAUndoRedo
         i = actionStack.Count
 
         Do
-            If GlobalSettings.SoftwareID = 0 OrElse GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH_BACKEND Then
+            If GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH OrElse GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH_BACKEND Then
                 actionRecord.fileName = Application.UserAppDataPath() & "\~$temp_BE_" & i & ".svm"
             Else
                 actionRecord.fileName = Application.UserAppDataPath() & "\~$temp_FE_" & i & ".svm"
@@ -119,7 +119,7 @@ Public Class SYMENIAUndoRedo
         Loop While File.Exists(actionRecord.fileName)
 
         If USE_MEMORY = False Then
-            If GlobalSettings.SoftwareID = 0 OrElse GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH_BACKEND Then
+            If GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH OrElse GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH_BACKEND Then
                 objSYMENIAModel.Write(actionRecord.fileName)
             Else
                 objSYMENIAModel.Write(actionRecord.fileName)
@@ -140,7 +140,7 @@ Public Class SYMENIAUndoRedo
     End Sub
 
     Public Sub SaveSnapShot(ByVal objSYMENIAModel As SYMENIA.Model.LanroRenModel, ByVal strActionName As String)
-        If GlobalSettings.SoftwareID = 0 OrElse GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH_BACKEND Then
+        If GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH OrElse GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH_BACKEND Then
             AddSnapShot(objSYMENIAModel, _CurrentSnapshot_BE, _ActionStack_BE, strActionName)
         Else
             AddSnapShot(objSYMENIAModel, _CurrentSnapshot_FE, _ActionStack_FE, strActionName)
@@ -149,7 +149,7 @@ Public Class SYMENIAUndoRedo
 
     Public Sub Undo(ByVal objSYMENIAModel As SYMENIA.Model.LanroRenModel)
         Dim objNewSYMENIAModel As SYMENIA.Model.LanroRenModel = Nothing
-        If GlobalSettings.SoftwareID = 0 OrElse GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH_BACKEND Then
+        If GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH OrElse GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH_BACKEND Then
             UndoIt(objNewSYMENIAModel, _CurrentSnapshot_BE, _ActionStack_BE)
             If objNewSYMENIAModel IsNot Nothing Then objSYMENIAModel.svBEModelDataSource = objNewSYMENIAModel.svBEModelDataSource
         Else
@@ -174,7 +174,7 @@ Public Class SYMENIAUndoRedo
 
     Public Sub Redo(ByVal objSYMENIAModel As SYMENIA.Model.LanroRenModel)
         Dim objNewSYMENIAModel As SYMENIA.Model.LanroRenModel = Nothing
-        If GlobalSettings.SoftwareID = 0 OrElse GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH_BACKEND Then
+        If GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH OrElse GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH_BACKEND Then
             RedoIt(objNewSYMENIAModel, _CurrentSnapshot_BE, _ActionStack_BE)
             If objNewSYMENIAModel IsNot Nothing Then objSYMENIAModel.svBEModelDataSource = objNewSYMENIAModel.svBEModelDataSource
         Else
@@ -184,7 +184,7 @@ Public Class SYMENIAUndoRedo
     End Sub
 
     Public Function EnableUndoMenuItem(ByRef strActionName As String) As Boolean
-        If GlobalSettings.SoftwareID = 0 OrElse GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH_BACKEND Then
+        If GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH OrElse GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH_BACKEND Then
             EnableUndoMenuItem = _CurrentSnapshot_BE > 1
             If _CurrentSnapshot_BE > 1 Then
                 Dim actionRecord As ACTION_RECORD = CType(_ActionStack_BE.Item(_CurrentSnapshot_BE), ACTION_RECORD)
@@ -200,7 +200,7 @@ Public Class SYMENIAUndoRedo
     End Function
 
     Public Function EnableRedoMenuItem(ByRef strActionName As String) As Boolean
-        If GlobalSettings.SoftwareID = 0 OrElse GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH_BACKEND Then
+        If GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH OrElse GlobalSettings.SoftwareID = GlobalSettings.SYMENIA_SOFTWARE.ACUMESH_BACKEND Then
             EnableRedoMenuItem = _CurrentSnapshot_BE < _ActionStack_BE.Count
             If _CurrentSnapshot_BE < _ActionStack_BE.Count Then
                 Dim actionRecord As ACTION_RECORD = CType(_ActionStack_BE.Item(_CurrentSnapshot_BE + 1), ACTION_RECORD)
