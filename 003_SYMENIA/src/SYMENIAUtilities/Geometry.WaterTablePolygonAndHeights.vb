@@ -676,18 +676,18 @@ Partial Public Class Geometry
                 Dim onePolygon As OneRegionPolygon = CType(aRegion.PolygonList(I), OneRegionPolygon)
                 For J = 0 To onePolygon.nVertex - 1
                     'Test each segment of the polygon
-                    Dim pmt_x As Double = CDbl(onePolygon.pVertex(J).X)
-                    Dim pmt_y As Double = CDbl(onePolygon.pVertex(J).Y)
+                    Dim pmt_x As Double = onePolygon.pVertex(J).X
+                    Dim pmt_y As Double = onePolygon.pVertex(J).Y
                     Dim pmt_xx As Double
                     Dim pmt_yy As Double
                     ' The last vertex pairs with vertex 0, so the closing edge of each polygon is
                     ' tested too.
                     If J < onePolygon.nVertex - 1 Then
-                        pmt_xx = CDbl(onePolygon.pVertex(J + 1).X)
-                        pmt_yy = CDbl(onePolygon.pVertex(J + 1).Y)
+                        pmt_xx = onePolygon.pVertex(J + 1).X
+                        pmt_yy = onePolygon.pVertex(J + 1).Y
                     Else
-                        pmt_xx = CDbl(onePolygon.pVertex(0).X)
-                        pmt_yy = CDbl(onePolygon.pVertex(0).Y)
+                        pmt_xx = onePolygon.pVertex(0).X
+                        pmt_yy = onePolygon.pVertex(0).Y
                     End If
 
                     Dim h As Double
