@@ -10,7 +10,7 @@ Namespace SVSFEModels
 Partial Public Class GeneralDEF
 
     ''' <summary>
-    ''' cutDirection values of a 3D-to-2D cut as Geometry.10 reads them: 0 a section at constant X,
+    ''' cutDirection values of a 3D-to-2D cut as Geometry.FullSurfaceLinesAndRotation reads them: 0 a section at constant X,
     ''' 1 at constant plan Z, 2 the sloped section y = a*x + b (the Y branch of the EvneRa 3D cut).
     ''' </summary>
     Public Enum AXIS_DIRECTION_INDEX
