@@ -356,17 +356,8 @@ Public Class SVSeismicUtilities
     Public Shared Sub GetSeismicFreedomPoint(ByVal SVDataSource As SYMENIAFrontEndModelSource, ByVal aNode As MeshDEF.NODE_INFO, ByRef Ix As Integer, ByRef Iy As Integer, ByRef Iz As Integer, _
                                              ByRef Dx As Integer, ByRef Dy As Integer, ByRef Dz As Integer, ByRef blnIsNRBoundary As Boolean)
         Dim iReg As OneRegion = Nothing
-        Dim iFeat As OneFeature
-        Dim iPoly As OneRegionPolygon
-        Dim iCirc As OneRegionCircle
-        Dim I As Integer
-        Dim j As Integer
-        Dim k As Integer
         Dim blnCompleteSearch As Boolean = False
 
-        Dim ON_Xmin_Surface As Boolean
-        Dim ON_Ymin_Surface As Boolean
-        Dim ON_Zmin_Surface As Boolean
 
         Dim nonref_Xmin_Surface As Boolean = False
         Dim nonref_Ymin_Surface As Boolean = False
@@ -724,7 +715,7 @@ Public Class SVSeismicUtilities
 
 
                         If SVDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.ONE_DIMENSION_V Then
-                            Dim y1, y2, x1, x2 As Double
+                            Dim y1, y2 As Double
                             For k = 0 To upperLimit - 2
                                 y1 = iPoly.pVertex(k).Y
                                 y2 = iPoly.pVertex(k + 1).Y
@@ -928,11 +919,8 @@ Public Class SVSeismicUtilities
         Dim iReg As OneRegion
         Dim iFeat As OneFeature
         Dim iPoly As OneRegionPolygon
-        Dim iCirc As OneRegionCircle
         Dim I As Integer
-        Dim j As Integer
         Dim k As Integer
-        Dim blnBCFound As Boolean
 
         Dim seismicBC As GeneralDEF.BC_SEISMIC = Nothing
         Dim aboveLayerseismicBC As GeneralDEF.BC_SEISMIC = Nothing

@@ -448,8 +448,6 @@ Public Class GeometricStructure
 
         If Not _regionData(regionIndex).ELEVATIONSFOUND Then _regionData(regionIndex).GetTriangleElevations(_surfaces)
 
-        Dim top As Double
-        Dim bot As Double
         Dim p0 As Double
         Dim p1 As Double
         Dim p2 As Double

@@ -51,7 +51,7 @@ Namespace SYMENIAUtilities
             ' Scans every polygon edge and circle of every region in RegionInfoList. blnIn0 and
             ' blnIn1 say which end is inside and decide which end is moved to a hit.
             Dim nRegion As Integer, nSubRegion As Integer, i As Integer
-            Dim px As Double, py As Double, pz As Double, ptr As Double, pts As Double
+            Dim px As Double, py As Double, ptr As Double, pts As Double
             Dim mindistance As Double = Double.MaxValue
             Dim mindistance11 As Double = Double.MaxValue
             Dim p0x As Double, p0y As Double, p1x As Double, p1y As Double
@@ -321,7 +321,7 @@ Namespace SYMENIAUtilities
         ''' </summary>
         Public Shared Function LinePolygonIntersection_EvneRa(ByVal svFEModelDataSource As SYMENIAFrontEndModelSource, ByVal p0 As SIMPLE_2D_POINT_D, ByVal p1 As SIMPLE_2D_POINT_D, ByVal blnIn0 As Boolean, ByVal blnIn1 As Boolean) As SIMPLE_2D_POINT_D
             Dim i As Integer
-            Dim pointX As Double, pointY As Double, minDist As Double = Double.MaxValue, theDist As Double
+            Dim pointX As Double, pointY As Double, minDist As Double = Double.MaxValue
             Dim theResultPoint As SIMPLE_2D_POINT_D
 
             For i = 0 To svFEModelDataSource.GroundSurfaceEdgeList.Count - 1

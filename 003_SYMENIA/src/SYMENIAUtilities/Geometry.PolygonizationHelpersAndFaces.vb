@@ -24,7 +24,6 @@ Partial Public Class Geometry
         Dim splitIndex As Integer
         Dim splitPoint As SIMPLE_3D_POINT_D
         Dim nLeftOfSplit As Integer
-        Dim nRightOfSplit As Integer
         Dim LeftOfSplit As New List(Of SIMPLE_3D_POINT_D)
         Dim RightOfSplit As New List(Of SIMPLE_3D_POINT_D)
         Dim lineSide As MyLineD
@@ -242,9 +241,8 @@ Partial Public Class Geometry
     ''' </remarks>
     Public Shared Sub Polygonization_ApplyZigZag(ByRef linePoints As List(Of SIMPLE_3D_POINT_F))
 
-        Dim sI, nP0, nP1, nP2, nP3 As Integer
-        Dim nv0, nv1, nv2, nv3 As SIMPLE_3D_POINT_F
-        Dim minValSL, maxValSL As Single
+        Dim sI, nP0, nP1, nP2 As Integer
+        Dim nv0, nv1, nv2 As SIMPLE_3D_POINT_F
 
         ' First, look for the start of the section we are interested in - check the first point
         ' first.
@@ -504,9 +502,8 @@ allOver:
     ''' </summary>
     Public Shared Sub Polygonization_ApplyZigZag(ByRef linePoints As List(Of SIMPLE_3D_POINT_D))
 
-        Dim sI, nP0, nP1, nP2, nP3 As Integer
-        Dim nv0, nv1, nv2, nv3 As SIMPLE_3D_POINT_D
-        Dim minValSL, maxValSL As Single
+        Dim sI, nP0, nP1, nP2 As Integer
+        Dim nv0, nv1, nv2 As SIMPLE_3D_POINT_D
 
         ' First, look for the start of the section we are interested in - check the first point
         ' first.
@@ -878,7 +875,7 @@ allOver:
     Public Shared Function PolygonArea3D(ByVal n As Integer, ByVal V(,) As Single, ByVal Norm() As Single) As Single
 
         Dim area As Single
-        Dim ap, bp, cp As Integer
+        Dim ap, cp As Integer
         Dim ax, ay, az As Single
 
         Dim coord As Integer
@@ -1042,8 +1039,6 @@ allOver:
         a1 = Math.Abs((x - p0x) * (y - p2y) - (y - p0y) * (x - p2x))
         a2 = Math.Abs((x - p0x) * (y - p1y) - (y - p0y) * (x - p1x))
 
-        Dim zeroArea As Double
-        Dim sum As Double
         Dim tol As Double
         ' zeroArea test here
         ' This is handy for dealing with triangles that should be degenerate to lines (or points), and

@@ -520,7 +520,7 @@ Partial Public Class Geometry
         Dim circleIndex As Integer
         Dim point1IndexOnPolygon As Integer
         Dim nCircleHits As Integer
-        Dim xi0, yi0, zi0, xi1, yi1, zi1 As Double
+        Dim xi0, yi0, xi1, yi1 As Double
         Dim distanceToPoint0, distanceToPoint1 As Double
         Dim minDistanceToPoint0, minDistanceToPoint1 As Double
 

@@ -46,7 +46,7 @@ Namespace SYMENIAUtilities
             ' a = minimum value
             ' b = most likely value
             ' c = maximum value
-            Dim randomnumber, u, p, h As Double
+            Dim randomnumber, u, p As Double
             ' Returns a for bad ordering (a > b or b > c) and for a zero-width range, so no
             ' division by c - a = 0 occurs.
             If a > b Or b > c Then GoTo 20

@@ -1310,7 +1310,7 @@ Namespace CalroTec.Geometry
             If (x < Me.X(0)) Or (x > Me.X(Me.X.Length - 1)) Or (y < Me.Y(0)) Or (y > Me.Y(Me.Y.Length - 1)) Then
                 Return Double.NaN
             Else
-                Dim xP As Double, xS As Double, yP As Double, yS As Double, zPP As Double, zPS As Double, zSP As Double, zSS As Double
+                Dim xP As Double, xS As Double, yP As Double, yS As Double, zPP As Double, zPS As Double
                 Dim iXP As Integer = 0, iXS As Integer = 0, iYP As Integer = 0, iYS As Integer = 0
                 Dim i As Integer = 0
                 For i = 0 To Me.X.Length - 1 Step 1

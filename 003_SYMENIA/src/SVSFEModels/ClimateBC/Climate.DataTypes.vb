@@ -101,7 +101,7 @@ Namespace SVSFEModels.ClimateBC
 
                 ' Equal neighbouring x values can make a half-width zero, which gives NaN y values
                 ' in that window.
-                Dim x, y, xMid, yMid, xState, xTemp, dx As Double
+                Dim x, y, xMid, xState, xTemp, dx As Double
                 For i As Integer = 0 To x_input.Count - 2
                     If i < x_input.Count - 2 Then
                         ' This window runs from the midpoint before x_input(i+1) to the midpoint

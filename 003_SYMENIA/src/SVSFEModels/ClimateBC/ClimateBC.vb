@@ -17,9 +17,8 @@ Namespace SVSFEModels.ClimateBC
         ''' <returns>Always returns true</returns>
         Public Shared Function Get_BoundaryNamesWhereCBCApplied(ByVal softwareID As GlobalSettings.SYMENIA_SOFTWARE, ByVal svDataSource As SYMENIAFrontEndModelSource, ByVal intCBCIndex As Integer, ByRef aryBN As ArrayList) As Boolean
             Dim pOneSurface As OneSurface = Nothing
-            Dim nSurface, nRegion, nPolygon, nVertex, nCircle As Integer
+            Dim nSurface As Integer
             Dim nSystemType As GeneralDEF.SYSTEM_TYPE
-            Dim aryBC As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM)
             Dim pSurface As List(Of OneSurface)
             Dim aryRegion, aryFeatureInternal As ArrayList
             Dim pOneRegion As OneRegion
@@ -153,8 +152,7 @@ Namespace SVSFEModels.ClimateBC
             Dim iCount As Integer = 0
 
             Dim pOneSurface As OneSurface = Nothing
-            Dim nSurface, nRegion, nPolygon, nVertex, nCircle As Integer
-            Dim aryBC As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM)
+            Dim nSurface As Integer
 
             Dim iMaterial As Integer
 
@@ -261,10 +259,9 @@ Namespace SVSFEModels.ClimateBC
             Dim iCount As Integer = 0
 
             Dim pOneSurface As OneSurface = Nothing
-            Dim nSurface, nRegion, nPolygon, nVertex, nCircle As Integer
+            Dim nSurface As Integer
             Dim nSystemType As GeneralDEF.SYSTEM_TYPE
             Dim pPointSettings As PointSettings
-            Dim aryBC As List(Of GeneralDEF.BC_FLUX_HEAT_CHEM)
             nSystemType = svDataSource.SystemType
 
             If svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
@@ -350,7 +347,7 @@ Namespace SVSFEModels.ClimateBC
             Dim iMaterial As Integer = 0
 
             Dim pOneSurface As OneSurface = Nothing
-            Dim nSurface, nRegion, nPolygon, nVertex, nCircle As Integer
+            Dim nSurface As Integer
             Dim pPointSettings As PointSettings
 
             If svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then

@@ -590,7 +590,7 @@ Namespace SVSFEModels.Materials
         ''' <returns>System.Int32.</returns>
         Public Function Digi_Compression(ByVal eo As Double, ByVal a As Double, ByVal N As Double, ByVal m As Double, ByVal hr As Double, ByRef xary As List(Of Double), ByRef yary As List(Of Double), ByVal unitType As GeneralDEF.UNIT_TYPE) As Integer
             Dim xval, yval, xmin, xmax, xdelta As Double
-            Dim islog, xstop As Boolean
+            Dim islog As Boolean
             Dim maxnum As Integer
 
             ' make sure the limits are set for this screen

@@ -55,10 +55,6 @@ Partial Public Class MaterialFittingAndEstimation
             Dim D20 As Double
             Dim D84 As Double
             'Size increments (Ones for class boundaries)
-            Dim Boundary4 As Double
-            Dim Boundary3 As Double
-            Dim Boundary2 As Double
-            Dim Boundary1 As Double
             Dim m As Double
             Dim b As Double
             Dim i As Integer
@@ -69,7 +65,6 @@ Partial Public Class MaterialFittingAndEstimation
             Dim fpUSDASiltBreak As Single = 0.002
             Dim fpUSCSSandSiltBreak As Single = 0.005
             Dim fpAASHTOClaySiltBreak As Single = 0.002
-            Const fpMetric As Double = 0.001         'm To Mm
 
             Dim Error_Msg As String
 
@@ -680,23 +675,11 @@ Partial Public Class MaterialFittingAndEstimation
             '------------------------------------------------------------------------------------
             '
             '
-            Const Percent_Fines_Limit As Double = 0.05
-            Const Percent_Gravel_Sand_Limit As Double = 0.5
-            Const Pass_Number_200 As Double = 0.75
-            Const Def_Auto As String = " by USCS"
 
-            Dim Percent_Fines As Double
-            Dim Percent_Less_Than_003mm As Double
-            Dim Percent_Less_Than_030mm As Double
             Dim Percent_Less_Than_075mm As Double
             Dim Percent_Less_Than_300mm As Double
 
             Dim Fines_Description As String
-            Dim Plastic_Properties As String
-            Dim Primary_Prefix As String
-            Dim Secondary_Prefix As String
-
-            Dim Material_Texture As String
 
 
             If oneSoil IsNot Nothing Then

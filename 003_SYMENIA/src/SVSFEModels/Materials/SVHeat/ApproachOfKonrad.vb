@@ -263,7 +263,6 @@ Namespace SVSFEModels.Materials.SVHeat
         ''' This function returns a nullable double array. The first element is reserved for 
         ''' the unfrozen conductivity value and the second element for the frozen conductivity.
         Public Function CalculateThermalConductivity(ByVal svDataSource As SYMENIAFrontEndModelSource, curMaterial As SOIL_SVHEAT, ByVal temperature As Double, waterContent As Double, porosity As Double) As Double?()
-            Dim proportinalFactor As Double 'the proportion of the total surface area of spherical particles (soil grains) that is in contact with water
             Dim dryThermalConduct As Double 'the dry thermal conductivity of the porous medium
             Dim unFrozenThermalConduct As Double 'the thermal conductivity of the porous medium in unfrozen state
             Dim frozenThermalConduct As Double 'the thermal conductivity of the porous medium in frozen state

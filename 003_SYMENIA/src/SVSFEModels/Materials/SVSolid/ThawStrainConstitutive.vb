@@ -286,8 +286,8 @@ Namespace SVSFEModels.Materials.SVSolid
             ' stored in _Limp and returned by FitComressionData.
             Dim Limp As Double = 1.0E-05
             Dim numstep As Integer = 100
-            Dim bulkD, thawStrain As Double
-            Dim preVRatio, postVRatio, sigma, sigmaStep As Double
+            Dim bulkD As Double
+            Dim preVRatio, postVRatio, sigma As Double
             Dim effStress0 As Double
             Dim Gs As Double
             Gs = currentSoil.SoilSettings_General.SpecificGravity
@@ -300,7 +300,7 @@ Namespace SVSFEModels.Materials.SVSolid
 
             _precompressionMethod = compressionMethod
 
-            Dim Ap, Bp, Alog, Blog, Awb, Bwb, Ewb, Lwb, Fwb As Double
+            Dim Ap, Bp, Alog, Blog, Awb, Bwb, Ewb, Fwb As Double
             Dim Aepf, Bepf, Zepf As Double
 
             Select Case compressionMethod
