@@ -526,9 +526,9 @@ Partial Public Class Geometry
                                 region_circle.point0.X = z1
                                 region_circle.point0.Y = dTemp
                             ElseIf cutDirection = 2 Then 'Slope
-                                ' For a slope cut, X is updated only in view mode 0 and SD_2D.
+                                ' For a slope cut, X is updated only in view modes YZ_2D and SD_2D.
                                 ' Other view modes keep the unrotated X.
-                                If viewMode = 0 Then
+                                If viewMode = SVSFEModels.GeneralDEF.VIEW_MODE.YZ_2D Then
                                     region_circle.point0.X = x1
                                 ElseIf viewMode = SVSFEModels.GeneralDEF.VIEW_MODE.SD_2D Then
                                     region_circle.point0.X = x1    'Get Actual X Coordinate During contouring.
@@ -567,7 +567,7 @@ Partial Public Class Geometry
                                     polygon.pVertex(k).X = z1
                                     polygon.pVertex(k).Y = dTemp
                                 ElseIf cutDirection = 2 Then 'Slope
-                                    If viewMode = 0 Then
+                                    If viewMode = SVSFEModels.GeneralDEF.VIEW_MODE.YZ_2D Then
                                         polygon.pVertex(k).X = x1
                                     ElseIf viewMode = SVSFEModels.GeneralDEF.VIEW_MODE.SD_2D Then
                                         polygon.pVertex(k).X = x1 'Get Actual X Coordinate During contouring.

@@ -45,8 +45,8 @@ Partial Public Class Geometry
 				oneWT.Polyline.pVertex(i).Y = dy
 			ElseIf cutDirection = 2 Then
 
-				' In direction 2, view modes other than 0 and SD_2D keep the old X.
-				If viewMode = 0 Then
+				' In direction 2, view modes other than YZ_2D and SD_2D keep the old X.
+				If viewMode = SVSFEModels.GeneralDEF.VIEW_MODE.YZ_2D Then
 					oneWT.Polyline.pVertex(i).X = x
 				ElseIf viewMode = SVSFEModels.GeneralDEF.VIEW_MODE.SD_2D Then
 					oneWT.Polyline.pVertex(i).X = x
