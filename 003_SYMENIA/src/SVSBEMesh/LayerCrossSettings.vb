@@ -14,9 +14,9 @@ Namespace SVSBEMesh
         <XmlArray("Cross_Setting_List")> _
         <XmlArrayItem("Cross_Setting")> _
         Public LayerInfoList As New List(Of LayerSettingStructures.CROSS)
-        Private varU As Integer = CInt(-1)
-        Private varV As Integer = CInt(-1)
-        Private varAngle As Integer = CInt(-1)
+        Private varU As Integer = -1
+        Private varV As Integer = -1
+        Private varAngle As Integer = -1
         Private theCrossName As String = "Principal Stress"
         Private lenFactor As Single = 0.1!
         Private blnAverage As Boolean = False

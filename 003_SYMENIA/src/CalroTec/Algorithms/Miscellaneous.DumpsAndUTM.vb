@@ -457,7 +457,7 @@ Namespace CalroTec.Algorithms
 
             'Precalculate alpha
             alpha = ((Miscellaneous.WGS84_ELLIPSOID_MODEL_SM_A_MAJOR_AXIS + Miscellaneous.WGS84_ELLIPSOID_MODEL_SM_B_MINOR_AXIS) / 2.0#) *
-                    (CDbl(1) + (Math.Pow(n, 2.0#) / 4.0#) + (Math.Pow(n, 4.0#) / 64.0#))
+                    (1.0# + (Math.Pow(n, 2.0#) / 4.0#) + (Math.Pow(n, 4.0#) / 64.0#))
 
             'Precalculate beta
             beta = (-3.0# * n / 2.0#) + (9.0# * Math.Pow(n, 3.0#) / 16.0#) + (-3.0# * Math.Pow(n, 5.0#) / 32.0#)

@@ -1751,7 +1751,7 @@ Namespace CalroTec.Converters
 
 #Region "Parameters"
             Private _hasTimeIndex As Boolean = False
-            Private _currentTime As Double = CDbl(0)
+            Private _currentTime As Double = 0
             Private _currentTimeIndex As Integer = -1
             Private _fosName As String = ""
             Private _elementType As Geometry.Zoned.ELEMENT_TYPE = Geometry.Zoned.ELEMENT_TYPE.TRIANGLE
