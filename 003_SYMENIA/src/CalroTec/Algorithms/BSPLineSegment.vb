@@ -34,7 +34,9 @@ Namespace CalroTec.Algorithms
       Public Function GetPlane() As Vector4d Implements IBspObject.GetPlane
          Dim normVector As Vector3d
          If (_pnt0.EquivalentTo(_pnt1, 3)) Then
-            normVector = ((_pnt1 - _pnt0).Cross(_pnt1 - (_pnt0 + New Vector3d(1, 0, 0)))).Normalize()
+            ' Coinciding ends give no direction to cross, so the plane y = pnt0.Y, which holds
+            ' the point and is parallel to z, is taken.
+            normVector = New Vector3d(0, 1, 0)
          Else
             normVector = ((_pnt1 - _pnt0).Cross(_pnt1 - (_pnt0 + New Vector3d(0, 0, 1)))).Normalize()
          End If
