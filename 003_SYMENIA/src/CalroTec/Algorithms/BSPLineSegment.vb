@@ -33,9 +33,10 @@ Namespace CalroTec.Algorithms
       ''' </summary>
       Public Function GetPlane() As Vector4d Implements IBspObject.GetPlane
          Dim normVector As Vector3d
-         If (_pnt0.EquivalentTo(_pnt1, 3)) Then
-            ' Coinciding ends give no direction to cross, so the plane y = pnt0.Y, which holds
-            ' the point and is parallel to z, is taken.
+         If (_pnt0.EquivalentXYTo(_pnt1, 3)) Then
+            ' Ends coinciding in XY (a point or a vertical segment) give no direction to cross
+            ' with z, so the plane y = pnt0.Y, which holds the segment and is parallel to z, is
+            ' taken.
             normVector = New Vector3d(0, 1, 0)
          Else
             normVector = ((_pnt1 - _pnt0).Cross(_pnt1 - (_pnt0 + New Vector3d(0, 0, 1)))).Normalize()
