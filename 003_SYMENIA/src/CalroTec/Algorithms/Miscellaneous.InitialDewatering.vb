@@ -242,6 +242,9 @@ Partial Public Class Miscellaneous
         theSoil.SoilSettings_General.VoidRatio = dblOrig_E0
         ' The new soil starts at the lowered void ratio e1.
         aNewSoil.SoilSettings_General.VoidRatio = dblOrig_E1
+        ' Lim_p is the stress at which the fitted curve e = Ap * stress ^ Bp reaches e1.
+        dblLimBase = aNewSoil.SoilSettings_SD_Power_Function.Ap
+        dblLimExponent = aNewSoil.SoilSettings_SD_Power_Function.Bp
         aNewSoil.SoilSettings_SD_Power_Function.Lim_p = (dblOrig_E1 / dblLimBase) ^ (1 / dblLimExponent)
         Return aNewSoil
     End Function
@@ -305,6 +308,12 @@ Partial Public Class Miscellaneous
         ' The passed soil stays in SoilInfoList until the swap, and the caller reads e0 from it.
         theSoil.SoilSettings_General.VoidRatio = dblOrig_E0
         aNewSoil.SoilSettings_General.VoidRatio = dblOrig_E1
+        ' Lim_wb is the stress at which the fitted curve e = Awb - Bwb * exp(-Ewb * stress ^ Fwb)
+        ' reaches e1.
+        dblLimE0 = aNewSoil.SoilSettings_SD_WB.Awb
+        dblLimDivisor = aNewSoil.SoilSettings_SD_WB.Bwb
+        dblLimFactor = aNewSoil.SoilSettings_SD_WB.Ewb
+        dblLimExponent = aNewSoil.SoilSettings_SD_WB.Fwb
         aNewSoil.SoilSettings_SD_WB.Lim_wb = (-Math.Log((dblLimE0 - dblOrig_E1) / dblLimDivisor) / dblLimFactor) ^ (1 / dblLimExponent)
         Return aNewSoil
     End Function
