@@ -62,11 +62,11 @@ Public Class TriangleInterfacer
         _mode = mode
         _meshingType = type
 
-        ' Mesh_Generate assigns no settings in this constructor.
         If type = TriangulationType.Intersection Then
             _meshSettings = New MESH_SETTINGS(bounds.MinX, bounds.MaxX, bounds.MinY, bounds.MaxY)
             _noSteinerPoints = True
         ElseIf type = TriangulationType.Mesh_Generate Then
+            _meshSettings = New MESH_SETTINGS(bounds.MinX, bounds.MaxX, bounds.MinY, bounds.MaxY)
             _noSteinerPoints = True
         ElseIf type = TriangulationType.Road_Layer_Builder Then
             _meshSettings = _defaultMeshSettings
@@ -116,6 +116,7 @@ Public Class TriangleInterfacer
             _meshSettings = New MESH_SETTINGS(bounds.MinX, bounds.MaxX, bounds.MinY, bounds.MaxY)
             _noSteinerPoints = True
         ElseIf type = TriangulationType.Mesh_Generate Then
+            _meshSettings = New MESH_SETTINGS(bounds.MinX, bounds.MaxX, bounds.MinY, bounds.MaxY)
             _noSteinerPoints = True
         ElseIf type = TriangulationType.Road_Layer_Builder Then
             _meshSettings = _defaultMeshSettings
