@@ -362,11 +362,12 @@ Namespace CalroTec.Algorithms
                                 result.TopSurfaceArea += upperVolume.TopSurfaceArea
 
                                 ' This uses the same datum. minZ is never above a bottom corner,
-                                ' so this call cannot throw.
+                                ' so this call cannot throw. Here the bottom surface is the one
+                                ' passed, so its slope area comes back as TopSurfaceArea.
                                 Dim LowerVolume As Volumesf.RESULT = Calculate(p0, p1, p2, p3, minZ, polygon)
                                 result.Volume -= LowerVolume.Volume
                                 result.BottomArea += LowerVolume.BottomArea
-                                result.BottomSurfaceArea += LowerVolume.BottomSurfaceArea
+                                result.BottomSurfaceArea += LowerVolume.TopSurfaceArea
 
                                 ' An outline segment is recorded along a cell edge whose two end
                                 ' corners coincide while the other two corners do not. Heights are
