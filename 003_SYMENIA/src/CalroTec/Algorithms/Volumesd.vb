@@ -705,11 +705,12 @@ Public Class Volumesd
                             totalResult.TopSurfaceArea += r1.TopSurfaceArea
 
                             ' Only bottom areas are taken from this call and only top areas from
-                            ' the call above, so each area total counts the cell once.
+                            ' the call above, so each area total counts the cell once. The bottom
+                            ' cell is the surface passed here, so its slope area is TopSurfaceArea.
                             Dim r0 As RESULT = Calculate(p00, p01, p10, p11, z, polygon)
                             totalResult.Volume -= r0.Volume
                             totalResult.BottomArea += r0.BottomArea
-                            totalResult.BottomSurfaceArea += r0.BottomSurfaceArea
+                            totalResult.BottomSurfaceArea += r0.TopSurfaceArea
 
                             ' The contact outline is traced from cell edges where both surfaces
                             ' have equal Z at both ends and differ at the other two corners. It is
