@@ -1848,7 +1848,7 @@ Namespace CalroTec.Importers
             'Entity (not ByLayer or ByBlock)
             'CECOLOR variable (not ByLayer)
             'CLAYER variable derived value
-            If _systemColorNumber = 256 AndAlso _layerTables.ContainsKey(storageLayer.BaseName) Then
+            If _systemColorNumber = 256 AndAlso (_entityColorNumber = -1 OrElse _entityColorNumber = 256) AndAlso _layerTables.ContainsKey(storageLayer.BaseName) Then
                 colorNumber = _layerTables.Item(storageLayer.BaseName).ColorNumber
             ElseIf _entityColorNumber <> -1 Then
                 colorNumber = _entityColorNumber
