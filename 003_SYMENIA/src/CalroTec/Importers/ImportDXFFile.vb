@@ -40,8 +40,9 @@ Namespace CalroTec.Importers
         Public Class Layer
 
             ''' <summary>
-            ''' Scatters, ScatterType, ScatterMerged and ScatterColorIndexes get one entry per
-            ''' stored entity and share indexes. ScatterIndexes gets entries only for polylines.
+            ''' Scatters, ScatterType, ScatterMerged, ScatterIndexes and ScatterColorIndexes get one
+            ''' entry per stored entity and share indexes. ScatterIndexes holds Nothing except for a
+            ''' polyface mesh.
             ''' Regions and RegionColorIndexes share indexes, but points add no region, so region
             ''' indexes do not match scatter indexes.
             ''' </summary>
@@ -738,9 +739,9 @@ Namespace CalroTec.Importers
                                 _meshData.Item(_meshData.Count - 1).AddRange(New Polygon3d(dxfLayer.Scatters.Item(index)))
                             End If
 
-                            ' ScatterIndexes only has entries for polylines, so it can be shorter
-                            ' than Scatters, and this guard stops a read past its end. The layer
-                            ' keeps the index list of the last polyface mesh found.
+                            ' ScatterIndexes shares the scatter indexes and is Nothing but for a
+                            ' polyface mesh. The layer keeps the index list of the last polyface
+                            ' mesh found.
                             If dxfLayer.ScatterIndexes.Count > index AndAlso dxfLayer.ScatterIndexes.Item(index) IsNot Nothing Then
                                 _meshIndexes.Item(_meshIndexes.Count - 1) = New System.Collections.Generic.List(Of Integer)(dxfLayer.ScatterIndexes.Item(index))
                             End If
@@ -1251,6 +1252,7 @@ Namespace CalroTec.Importers
                                 dxfLayer.Scatters.Add(_data)
                                 dxfLayer.ScatterType.Add(DXF_OBJECT_TYPE.POINT)
                                 dxfLayer.ScatterMerged.Add(False)
+                                dxfLayer.ScatterIndexes.Add(Nothing)
                                 AssignColors(dxfLayer, False)
 
                                 _fileState = FileState.ENTITIES
@@ -1265,6 +1267,7 @@ Namespace CalroTec.Importers
                                 dxfLayer.Scatters.Add(_data)
                                 dxfLayer.ScatterType.Add(DXF_OBJECT_TYPE.LINE)
                                 dxfLayer.ScatterMerged.Add(False)
+                                dxfLayer.ScatterIndexes.Add(Nothing)
 
                                 ' A line's region is the degenerate triangle start, end, start.
                                 ' For example, (0,0)-(5,0) gives (0,0),(5,0),(0,0), matching the
@@ -1347,6 +1350,7 @@ Namespace CalroTec.Importers
                                 If _inBlocksSection Then dxfLayer = _blocks.Item(_blockName)
                                 If _inEntitiesSection Then dxfLayer = _layers.Item(_layerID)
                                 dxfLayer.Scatters.Add(_data)
+                                dxfLayer.ScatterIndexes.Add(Nothing)
                                 If (_flags And 1) = 1 Then
                                     dxfLayer.ScatterType.Add(DXF_OBJECT_TYPE.LINE)
                                     dxfLayer.ScatterMerged.Add(False)
@@ -1386,6 +1390,7 @@ Namespace CalroTec.Importers
                                 dxfLayer.Scatters.Add(_data)
                                 dxfLayer.ScatterType.Add(DXF_OBJECT_TYPE.FACE)
                                 dxfLayer.ScatterMerged.Add(False)
+                                dxfLayer.ScatterIndexes.Add(Nothing)
                                 Dim reg As New Polygon2d
                                 For Each vec3d As Vector3d In _data
                                     reg.Add(New Vector2d(vec3d.X, vec3d.Y))
