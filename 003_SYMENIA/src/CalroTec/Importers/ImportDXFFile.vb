@@ -886,7 +886,7 @@ Namespace CalroTec.Importers
                         data.ScatterType.Add(objectType)
                     Next
                     For Each indexList As System.Collections.Generic.List(Of Integer) In dxfLayer.ScatterIndexes
-                        data.ScatterIndexes.Add(New System.Collections.Generic.List(Of Integer)(indexList))
+                        data.ScatterIndexes.Add(If(indexList Is Nothing, Nothing, New System.Collections.Generic.List(Of Integer)(indexList)))
                     Next
                     For Each scatterColorIndex As Integer In dxfLayer.ScatterColorIndexes
                         data.ScatterColorIndexes.Add(scatterColorIndex)
