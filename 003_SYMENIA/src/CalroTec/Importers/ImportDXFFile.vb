@@ -1017,12 +1017,12 @@ Namespace CalroTec.Importers
         End Sub
         ''' <summary>
         ''' ImportComplete is raised from Finally on every path. It reports False after an abort or
-        ''' a parse error, because parse errors set Abort before throwing, and the exception still
-        ''' propagates. Closing the reader also closes the stream given to the MemoryStream
-        ''' overload.
+        ''' any exception, and the exception still propagates. Closing the reader also closes the
+        ''' stream given to the MemoryStream overload.
         ''' </summary>
         Private Sub Read(ByVal sr As System.IO.StreamReader, ByVal fileTimestamp As Date)
             Dim originalCulture As Globalization.CultureInfo = Nothing
+            Dim succeeded As Boolean = False
             Try
                 'Clear the abort flag
                 Abort = False
@@ -1080,6 +1080,7 @@ Namespace CalroTec.Importers
                 'now we can figure out what file the objects belong to and 
                 'pull it together
                 Validate()
+                succeeded = True
             Finally
                 If sr IsNot Nothing Then
                     sr.Close()
@@ -1089,7 +1090,7 @@ Namespace CalroTec.Importers
                     Threading.Thread.CurrentThread.CurrentCulture = originalCulture
                 End If
 
-                RaiseEvent ImportComplete(Not Abort)
+                RaiseEvent ImportComplete(succeeded AndAlso Not Abort)
             End Try
         End Sub
 
