@@ -32,6 +32,7 @@ Public Class ImportGeoTIFF
     Private _fileDate As Date
     Private _scaleX, _scaleY As Double
     Private _offsetX, _offsetY As Double
+    Private _transformOrig As Transform
 
     Public Function Read(ByVal filePath As String) As Boolean
         _filePath = filePath
@@ -88,6 +89,7 @@ Public Class ImportGeoTIFF
                 Throw New ImportException("Required tags are missing from the GeoTIFF file.")
             End Try
 
+            _transformOrig = New Transform With {.ScaleX = _scaleX, .ScaleY = _scaleY, .OffsetX = _offsetX, .OffsetY = _offsetY}
             DataLikelyLatLong = Miscelllaneous.AreCoordsLikelyLatLong({New Vec2(_offsetX, _offsetY), New Vec2(_offsetX + Width * _scaleX, _offsetY + Height * _scaleY)})
 
             ReDim _rasterOrig(Height - 1)
@@ -212,6 +214,10 @@ Public Class ImportGeoTIFF
         _raster = Nothing
         Width = _widthOrig
         Height = _heightOrig
+        _scaleX = _transformOrig.ScaleX
+        _scaleY = _transformOrig.ScaleY
+        _offsetX = _transformOrig.OffsetX
+        _offsetY = _transformOrig.OffsetY
     End Sub
 
     Public Sub Clear()
