@@ -556,15 +556,15 @@ Namespace CalroTec.Importers
             _vertices.Clear()
             _vertices.AddRange(newVertices)
 
-            'reindex the triangle nodes
+            'reindex the triangle nodes, dropping the triangles IsTriangleValid rejects
+            Dim newTriangleNodes As New List(Of Integer)(_triangleNodes.Count)
             For index = 0 To _triangleNodes.Count - 1 Step 3
                 If (IsTriangleValid(_triangleNodes, map, index)) Then
-                    Dim nodes() = GetTriangleNodes(_triangleNodes, map, index)
-                    _triangleNodes(index) = nodes(0)
-                    _triangleNodes(index + 1) = nodes(1)
-                    _triangleNodes(index + 2) = nodes(2)
+                    newTriangleNodes.AddRange(GetTriangleNodes(_triangleNodes, map, index))
                 End If
             Next
+            _triangleNodes.Clear()
+            _triangleNodes.AddRange(newTriangleNodes)
         End Sub
 
         ''' <summary>
