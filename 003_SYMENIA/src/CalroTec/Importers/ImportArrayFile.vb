@@ -340,9 +340,9 @@ Namespace CalroTec.Importers
         Private Shared Function TryParseAsDotsOrCommas(ByVal s As String, ByVal hasDots As Boolean, ByRef result As Double) As Boolean
             ' hasDots describes the whole line, not just this field.
             If hasDots Then
-                Return Double.TryParse(s.Trim(""""c, " "c), result)
+                Return Double.TryParse(s.Trim(""""c, " "c), Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, Globalization.CultureInfo.InvariantCulture, result)
             Else
-                Return Double.TryParse(s.Replace(",", ".").Trim(""""c, " "c), result)
+                Return Double.TryParse(s.Replace(",", ".").Trim(""""c, " "c), Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, Globalization.CultureInfo.InvariantCulture, result)
             End If
         End Function
 
