@@ -70,12 +70,12 @@ Public Class CalroTecImportTests
         ' String file: id, Y, X, Z records; "0, 0, 0, 0" ends a string and the END record ends the file.
         IO.File.WriteAllText(Path.Combine(dir, "pts.str"), "site, 01-Jan-2020, test,|0, 0, 0, 0, 0, 0, 0|1, 0, 0, 1|1, 0, 10, 2|1, 5, 10, 3|1, 5, 0, 4|0, 0, 0, 0|0, 0, 0, 0, END|".Replace("|", vbLf))
         Dim file As String = Path.Combine(dir, "surface.dtm")
-        IO.File.WriteAllText(file, "pts.str,;algorithm=standard;fields=x,y,z|0, 0, 0, 0, END|OBJECT, 1,|TRISOLATION, 1, neighbours=no,validated=true,closed=no|1, 1, 2, 3|2, 1, 3, 4|END|".Replace("|", vbLf))
+        IO.File.WriteAllText(file, "pts.str,;algorithm=standard;fields=x,y,z|0, 0, 0, 0, END|OBJECT, 1,|TRISOLATION, 1, neighbours=no,validated=true,closed=no|1, 1, 2, 3|2, 1, 3, 4|3, 4, 4, 1|END|".Replace("|", vbLf))
 
         Dim dtm As New ImportDTMFile()
         dtm.Read(file)
 
-        ' The end-of-string point (0, 0, 0) has no triangle and is dropped.
+        ' The end-of-string point (0, 0, 0) has no triangle and is dropped, as is triangle 3, which names node 4 twice.
         Assert.Equal(4, dtm.Vertices.Count)
         Assert.True(dtm.Vertices(2).EquivalentTo(10, 5, 3, 9))
         Assert.Equal({0, 1, 2, 0, 2, 3}, dtm.TriangleNodes.ToArray())
@@ -280,6 +280,13 @@ Public Class CalroTecImportTests
         Assert.Equal(-10.0, pts(3).Y - pts(0).Y, 9)
         Assert.InRange(pts(0).X, 4990.0, 5010.0)
         Assert.InRange(pts(0).Y, 7990.0, 8010.0)
+
+        ' Reset after a subsample puts the whole raster back at its own pixel scale.
+        geo.Subsample(2)
+        geo.Reset()
+        Dim again As Polygon3d = geo.CalculateTransformedPoints()
+        Assert.Equal(pts.Select(Function(p) p.X).ToArray(), again.Select(Function(p) p.X).ToArray())
+        Assert.Equal(pts.Select(Function(p) p.Y).ToArray(), again.Select(Function(p) p.Y).ToArray())
     End Sub
 
     <Fact>
@@ -381,6 +388,15 @@ Public Class CalroTecImportTests
         Dim values = ImportArrayFile.ParseOneLine("1,5  2,5  3", count, isNumeric, separator)
         Assert.Equal(" ", separator)
         Assert.Equal({1.5, 2.5, 3.0}, values)
+        ' The same under a locale that writes decimals with a comma.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            values = ImportArrayFile.ParseOneLine("1,5  2,5  3", count, isNumeric, separator)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.Equal({1.5, 2.5, 3.0}, values)
         values = ImportArrayFile.ParseOneLine("1.5;""2,5"";x", count, isNumeric, separator)
         Assert.Equal(";", separator)
         Assert.False(isNumeric)
@@ -421,6 +437,12 @@ Public Class CalroTecImportTests
         dxf.Read(TempFile("plan.dxf", "0|SECTION|2|TABLES|0|TABLE|2|LAYER|0|LAYER|2|Walls|62|3|0|ENDTAB|0|ENDSEC|" &
                           "0|SECTION|2|ENTITIES|0|LINE|8|Walls|10|0|20|0|30|0|11|5|21|0|31|0|0|ENDSEC|0|EOF|"))
         Assert.Equal({3}, dxf.Layers.Single(Function(l) l.BaseName = "Walls").ScatterColorIndexes.ToArray())
+        ' With $CECOLOR ByLayer (256), the usual header value, an entity's own colour still wins over its layer's.
+        dxf.Read(TempFile("own.dxf", "0|SECTION|2|HEADER|9|$CECOLOR|62|256|9|$CLAYER|8|0|0|ENDSEC|" &
+                          "0|SECTION|2|TABLES|0|TABLE|2|LAYER|0|LAYER|2|Walls|62|3|0|ENDTAB|0|ENDSEC|" &
+                          "0|SECTION|2|ENTITIES|0|LINE|8|Walls|62|1|10|0|20|0|30|0|11|5|21|0|31|0|" &
+                          "0|LINE|8|Walls|10|0|20|1|30|0|11|5|21|1|31|0|0|ENDSEC|0|EOF|"))
+        Assert.Equal({1, 3}, dxf.Layers.Single(Function(l) l.BaseName = "Walls").ScatterColorIndexes.ToArray())
 
         ' IGES: POINT entities (116) come back beside the LINE.
         Dim iges As New ImportIGESFile()
@@ -472,15 +494,21 @@ Public Class CalroTecImportTests
     <Fact>
     Public Sub Dxf_PolyfaceFaceWithAnInvisibleEdgeKeepsItsVertexIndex()
         Dim vertex As String = "0|VERTEX|8|M|10|{0}|20|{1}|30|0|70|192|"
-        Dim file As String = TempFile("mesh.dxf", "0|SECTION|2|ENTITIES|0|POLYLINE|8|M|66|1|70|64|" &
-                                      String.Format(vertex, 0, 0) & String.Format(vertex, 1, 0) & String.Format(vertex, 1, 1) & String.Format(vertex, 0, 1) &
-                                      "0|VERTEX|8|M|10|0|20|0|30|0|70|128|71|1|72|2|73|-3|" &
-                                      "0|VERTEX|8|M|10|0|20|0|30|0|70|128|71|1|72|3|73|4|0|SEQEND|8|M|0|ENDSEC|0|EOF|")
+        Dim mesh As String = "0|POLYLINE|8|M|66|1|70|64|" &
+                             String.Format(vertex, 0, 0) & String.Format(vertex, 1, 0) & String.Format(vertex, 1, 1) & String.Format(vertex, 0, 1) &
+                             "0|VERTEX|8|M|10|0|20|0|30|0|70|128|71|1|72|2|73|-3|" &
+                             "0|VERTEX|8|M|10|0|20|0|30|0|70|128|71|1|72|3|73|4|0|SEQEND|8|M|"
         Dim dxf As New ImportDXFFile()
-        dxf.Read(file)
+        dxf.Read(TempFile("mesh.dxf", "0|SECTION|2|ENTITIES|" & mesh & "0|ENDSEC|0|EOF|"))
         dxf.FindObjects()
 
         ' Group 73 of -3 is vertex 3 with its edge hidden.
+        Assert.Equal({0, 1, 2, 0, 2, 3}, dxf.MeshIndexes.Single(Function(m) m IsNot Nothing).ToArray())
+
+        ' A LINE before the mesh on the same layer leaves the mesh its own face indexes.
+        dxf = New ImportDXFFile()
+        dxf.Read(TempFile("lineandmesh.dxf", "0|SECTION|2|ENTITIES|0|LINE|8|M|10|5|20|0|30|0|11|6|21|0|31|0|" & mesh & "0|ENDSEC|0|EOF|"))
+        dxf.FindObjects()
         Assert.Equal({0, 1, 2, 0, 2, 3}, dxf.MeshIndexes.Single(Function(m) m IsNot Nothing).ToArray())
     End Sub
 
@@ -528,6 +556,12 @@ Public Class CalroTecImportTests
         Dim scatters = dxf.Layers.Single().Scatters
         Assert.Equal({0.0, 0.0}, scatters(1).Select(Function(v) v.Z).ToArray())
         Assert.Equal({5.0, 5.0}, scatters(2).Select(Function(v) Math.Round(v.Z, 9)).ToArray())
+
+        ' An LWPOLYLINE without vertices stops the read, and the completion event reports failure.
+        Dim completed As Boolean? = Nothing
+        AddHandler dxf.ImportComplete, Sub(success) completed = success
+        Assert.ThrowsAny(Of Exception)(Sub() dxf.Read(TempFile("empty.dxf", "0|SECTION|2|ENTITIES|0|LWPOLYLINE|8|L|90|0|70|0|0|ENDSEC|0|EOF|")))
+        Assert.False(completed)
     End Sub
 
     <Fact>
