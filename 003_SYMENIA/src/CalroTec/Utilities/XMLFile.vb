@@ -144,11 +144,11 @@ Namespace CalroTec.Utilities
 
                 ' write the file
                 UpgradeAndWriteFile(fileName & "c")
-                MarkAsSaved()
 
                 ' Between this delete and the copy, no file exists under fileName.
                 If IO.File.Exists(fileName) Then IO.File.Delete(fileName)
                 IO.File.Copy(fileName & "c", fileName)
+                MarkAsSaved()
 
                 SYMENIAUtilities.Miscelllaneous.WaitForFile(fileName + "c")
                 ' Failures deleting the temporary file are ignored so that a leftover file does
