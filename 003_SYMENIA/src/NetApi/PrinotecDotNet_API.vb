@@ -1319,12 +1319,11 @@ Public Class PrinotecDotNet_API
                         myPoint.Y = y2
                         thePoly.AppendPoint(datasource, myPoint)
 
-                        numRegions += 1
                     Next
 
                     theRegion.PolygonList.Add(thePoly)
                     datasource.RegionInfoList.Add(theRegion)
-
+                    numRegions += 1
                 Next
 
 
