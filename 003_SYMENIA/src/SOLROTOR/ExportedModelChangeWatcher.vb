@@ -63,12 +63,12 @@ Public Class ExportedModelChangeWatcher
         If Not File.Exists(childPath) Then Return False
 
         Dim childDoc As XPathDocument = Nothing
-        ' Up to ten attempts one second apart, because the file may still be held open by whatever
-        ' is saving it. After that it is treated as not dirty.
+        ' Up to ten attempts one second apart, because the file may still be held open or be only
+        ' partly written by whatever is saving it. After that it is treated as not dirty.
         For i = 0 To 9
             Try
                 childDoc = New XPathDocument(childPath)
-            Catch ex As IOException
+            Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is System.Xml.XmlException
                 Threading.Thread.Sleep(1000) : Continue For
             End Try
             Exit For
