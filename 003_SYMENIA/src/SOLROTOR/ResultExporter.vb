@@ -54,6 +54,8 @@ Namespace SOLROTOR
                     filterMode = SolrotorFilterModes.PerSlipPlane OrElse
                     (filterMode = SolrotorFilterModes.PerSlipPoint AndAlso solrotorEnt.IsPointGroupCritical)) Then
                     Dim allSlip = solrotorEnt.ValidSortedSlips.FirstOrDefault(Function(s) s.MethodIndex = methodIndex AndAlso (s.Slip2d IsNot Nothing OrElse s.Slip3d IsNot Nothing))
+                    ' A result with no valid slip for the method has no outline and gets no entry.
+                    If allSlip Is Nothing Then Continue For
                     Using entryStream As Stream = outZip.CreateEntry($"{solrotorEnt.SliceFileName}-outline.csv").Open(),
 sw As New StreamWriter(entryStream)
                         If allSlip.Slip3d IsNot Nothing Then
