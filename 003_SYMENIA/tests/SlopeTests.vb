@@ -473,4 +473,27 @@ Public Class SlopeTests
         Assert.Equal({20.0, 15.0, 5.0, 0.0}, water.Polyline.pVertex.Take(water.Polyline.nVertex).Select(Function(p) p.X))
     End Sub
 
+    ' The server's global object as CreateRenleLorRegions reads it, late bound: its structure polygons and soil polygons.
+    Public Class PrinotecStructures
+        Public Polygons As New List(Of Object)
+        Public SoilPolygons As New List(Of Object)
+        Public Sub GotoStructures()
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub PrinotecImport_ASoilPolygonOfFourEdgesCountsAsOneRegion()
+        ' one soil polygon at (2, 0): a 10 x 5 rectangle of four lines, with point coordinates relative to the polygon
+        Dim pt = Function(x As Double, y As Double) New With {.X = New With {.Value = x}, .Y = New With {.Value = y}}
+        Dim corners = {pt(0, 0), pt(10, 0), pt(10, 5), pt(0, 5)}
+        Dim input As New PrinotecStructures
+        input.SoilPolygons.Add(New With {.Name = New With {.Value = "Clay"}, .X = New With {.Value = 2.0}, .Y = New With {.Value = 0.0},
+            .Lines = Enumerable.Range(0, 4).Select(Function(i) CObj(New With {.First = corners(i), .Second = corners((i + 1) Mod 4)})).ToList()})
+        Dim api As New SYMENIA.NetApi.PrinotecDotNet_API
+        GetType(SYMENIA.NetApi.PrinotecDotNet_API).GetField("_gInput", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(api, input)
+        Dim numRegions As Integer = 0
+        Assert.Empty(api.CreateRenleLorRegions(NewSlopeModel().svFEModelDataSource, numRegions))
+        Assert.Equal(1, numRegions)
+    End Sub
+
 End Class

@@ -272,4 +272,33 @@ Public Class SolrotorTests
         Dim result = proc.CollectResults().svBEModelDataSource.svBESlopeDataSource.FOSAnalysisMethod(Constant.METHOD_INDEX.Spencer)(0)
         Assert.Equal(1.7, result.mfos, 5)
     End Sub
+
+    <Fact>
+    Public Sub ExportCriticalOutlines_SkipsAResultWithNoValidSlipForTheMethod()
+        ' the only valid slip of the critical result is by Bishop; the outlines are asked for by Spencer
+        Dim parentSva As String = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "solrotor-" & Guid.NewGuid().ToString("N"))).FullName, "hill.SVA")
+        Dim result As New SolrotorResult With {.SliceFileName = "1-0", .IsOverallCritical = True, .InverseTransform = Matrix4d.Identity()}
+        result.ValidSortedSlips.Add(New Slope_DEF.UnifiedSlipDescriptor With {.MethodIndex = Constant.METHOD_INDEX.Bishop, .Fos = 1.4F, .ValidFos = True, .Slip2d = New Slope_DEF.OneSlipSurface})
+        Using exporter As New ResultExporter(parentSva, {result}, Constant.METHOD_INDEX.Spencer, NewHillModel().svFEModelDataSource)
+            exporter.ExportCriticalOutlines(SYMENIA.EvneRa.BackEnd.SolrotorFilterModes.PerSlipPlane)
+        End Using
+        Using zip = System.IO.Compression.ZipFile.OpenRead(Path.Combine(Path.GetDirectoryName(parentSva), "exported_results.zip"))
+            Assert.Empty(zip.Entries)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ChangeWatcher_ReadsAChildFileAgainWhileItIsOnlyPartlyWritten()
+        ' the child's model is half written when it is checked; the rest follows a moment later
+        Dim parentSvm As String = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "solrotor-" & Guid.NewGuid().ToString("N"))).FullName, "hill.svm")
+        Dim childSvm As String = Path.Combine(Directory.CreateDirectory(Path.Combine(SliceExporter.GetChildrenDir(parentSvm).FullName, "1-0")).FullName, "1-0.svm")
+        Dim xml As String = "<SVSXMLModel><SYMENIA_Front_End_Model><SolrotorChildInfo><Dirty>true</Dirty></SolrotorChildInfo></SYMENIA_Front_End_Model></SVSXMLModel>"
+        File.WriteAllText(childSvm, xml.Substring(0, 50))
+        Dim finish = Threading.Tasks.Task.Delay(300).ContinueWith(Sub(t) File.WriteAllText(childSvm, xml))
+        Using watcher As New ExportedModelChangeWatcher(parentSvm)
+            Dim isExportDirty = GetType(ExportedModelChangeWatcher).GetMethod("IsExportDirty", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Assert.True(CBool(isExportDirty.Invoke(watcher, New Object() {childSvm})))
+        End Using
+        finish.Wait()
+    End Sub
 End Class
