@@ -245,7 +245,8 @@ Namespace SVSFEModels.Boundary
             Select Case FirstTypeBCs.UserBCType
                 Case SVSBCSettings.USER_BC_TYPE.Head_Constant,
                 SVSBCSettings.USER_BC_TYPE.Concentration_Constant, SVSBCSettings.USER_BC_TYPE.Temperature_Constant,
-               SVSBCSettings.USER_BC_TYPE.Pressure_Constant, SVSBCSettings.USER_BC_TYPE.Excess_Pore_Pressure_Constant
+               SVSBCSettings.USER_BC_TYPE.Pressure_Constant, SVSBCSettings.USER_BC_TYPE.Pressure_Head_Constant,
+                SVSBCSettings.USER_BC_TYPE.Excess_Pore_Pressure_Constant
                     If Not FirstTypeBCs.Constant.HasValue Then
                         Throw _
                             New SYMENIA.SYMENIAUtilities.SVCauchyBCException(
