@@ -1426,7 +1426,7 @@ Namespace SVSFEModels.ChemFlux
 
             '======================================================================================================
             oneDEF = New OneChemFluxVariable
-            oneDEF.Variable_Index = 57
+            oneDEF.Variable_Index = 46
             oneDEF.Description = "Decay"
             oneDEF.Category = "Contaminant Transport"
             oneDEF.Variable_Viewed = "Decay"
