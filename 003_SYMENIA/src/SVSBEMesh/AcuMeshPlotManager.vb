@@ -1383,6 +1383,17 @@ Public Class AcuMeshPlotManager
             End If
 
         Next
+        'sum the periods for the percent columns
+        Dim total As New ReportBalanceSummary
+        total.Inflow = 0
+        total.Outflow = 0
+        total.Balance = 0
+        For Each periodical As ReportBalanceSummary In balanceSummaryList
+            If HasBalanceSummaryHeader("Inflow") Then total.Inflow += periodical.Inflow
+            If HasBalanceSummaryHeader("Outflow") Then total.Outflow += periodical.Outflow
+            If HasBalanceSummaryHeader("Balance") Then total.Balance += periodical.Balance
+            periodical.Total = total
+        Next
         Return balanceSummaryList
     End Function
     Private Sub GetBalanceSummaryHeader(ByVal fsReader As IO.StreamReader)

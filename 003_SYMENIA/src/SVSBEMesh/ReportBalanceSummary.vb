@@ -41,6 +41,7 @@ Public Class ReportBalanceSummary
     Private _idForInternalSort As Integer
     Private _datePeriod As Integer
     Private _time As Double
+    Private _total As ReportBalanceSummary
 
     ''' <summary>
     ''' This is shared by all instances and threads. Set OrderBy before calling Sort.
@@ -337,11 +338,23 @@ Public Class ReportBalanceSummary
             _boundary = value
         End Set
     End Property
+    ''' <summary>
+    ''' The sums over all periods that the percent columns take each period's share of.
+    ''' </summary>
+    <System.Xml.Serialization.XmlIgnore()>
+    Public Property Total() As ReportBalanceSummary
+        Get
+            Return _total
+        End Get
+        Set(ByVal value As ReportBalanceSummary)
+            _total = value
+        End Set
+    End Property
     <System.Xml.Serialization.XmlIgnore()>
     Public ReadOnly Property PercentInflow As Double
         Get
-            If Inflow > 0 AndAlso Validator.IsValidDouble(Inflow) = True Then
-                Return (Inflow / Inflow) * 100.0
+            If Inflow > 0 AndAlso Validator.IsValidDouble(Inflow) = True AndAlso Total IsNot Nothing AndAlso Total.Inflow > 0 Then
+                Return (Inflow / Total.Inflow) * 100.0
             Else
                 Return Double.MinValue
             End If
@@ -350,8 +363,8 @@ Public Class ReportBalanceSummary
     <System.Xml.Serialization.XmlIgnore()>
     Public ReadOnly Property PercentOutflow As Double
         Get
-            If Outflow > 0 AndAlso Validator.IsValidDouble(Outflow) = True Then
-                Return (Outflow / Outflow) * 100.0
+            If Outflow > 0 AndAlso Validator.IsValidDouble(Outflow) = True AndAlso Total IsNot Nothing AndAlso Total.Outflow > 0 Then
+                Return (Outflow / Total.Outflow) * 100.0
             Else
                 Return Double.MinValue
             End If
@@ -360,8 +373,8 @@ Public Class ReportBalanceSummary
     <System.Xml.Serialization.XmlIgnore()>
     Public ReadOnly Property PercentBalance As Double
         Get
-            If Balance > 0 AndAlso Validator.IsValidDouble(Balance) = True Then
-                Return (Balance / Balance) * 100.0
+            If Balance > 0 AndAlso Validator.IsValidDouble(Balance) = True AndAlso Total IsNot Nothing AndAlso Total.Balance > 0 Then
+                Return (Balance / Total.Balance) * 100.0
             Else
                 Return Double.MinValue
             End If
