@@ -432,6 +432,17 @@ Public Class EntitiesTests
     End Sub
 
     <Fact>
+    Public Sub BalanceSummary_PercentColumnsGiveEachMonthsShareOfTheTotal()
+        ' Cumulative flows at day 20 (first month) and day 50 (second month).
+        Dim csv As String = TempFile("balance_summary.csv", "<Time>,<Inflow>,<Outflow>,<Balance>", "(day),(m^3),(m^3),(m^3)", "20,10,2,8", "50,40,10,30")
+        Dim plots As New SVSBEMesh.AcuMeshPlotManager("day", "m^3", "m^3/day", csv, Nothing, New SVSFEModels.GeneralDEF.PLOT_SETTINGS)
+        Dim months = plots.GetPeriodicalBalanceSummary(Nothing)
+        Assert.Equal({25.0, 75.0}, months.Select(Function(m) Math.Round(m.PercentInflow, 6)))
+        Assert.Equal({20.0, 80.0}, months.Select(Function(m) Math.Round(m.PercentOutflow, 6)))
+        Assert.Equal({Math.Round(800 / 30.0, 6), Math.Round(2200 / 30.0, 6)}, months.Select(Function(m) Math.Round(m.PercentBalance, 6)))
+    End Sub
+
+    <Fact>
     Public Sub ProjectBoundingBox_SpansUserAndExternalEntities()
         Dim project As New SVSFEModels.SYMENIAConceptualModelSource With {.BoundingBoxIncludeInvisible = True}
         For Each e In {(project.UserEntities, 3, 0.0), (project.ExternalUserEntities1, 4, 100.0)}
