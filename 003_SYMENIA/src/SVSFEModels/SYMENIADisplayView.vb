@@ -292,8 +292,8 @@ Namespace SVSFEModels
 
         ''' <summary>
         ''' Keeps titles unique. When a match exists, the new view's values are copied into the
-        ''' stored instance and the passed object itself is not stored. Matching is by prefix, so
-        ''' adding "Top" when "Top view" exists overwrites "Top view".
+        ''' stored instance and the passed object itself is not stored. Matching is by whole title,
+        ''' ignoring case, so adding "Top" when only "Top view" exists adds a new view.
         ''' </summary>
         Public Shadows Sub Add(ByVal item As SYMENIADisplayView)
             If ExistsByTitle(item.Title) Then
@@ -330,7 +330,7 @@ Namespace SVSFEModels
         End Function
 
         ''' <summary>
-        ''' Removes only the first view whose title starts with the given text, ignoring case.
+        ''' Removes only the first view whose title equals the given text, ignoring case.
         ''' Returns False when none matches.
         ''' </summary>
         Public Function RemoveByTitle(ByVal displayViewTitle As String) As Boolean
@@ -359,7 +359,7 @@ Namespace SVSFEModels
             End Set
         End Property
         ''' <summary>
-        ''' Uses the same prefix, case-insensitive match and returns the first hit in list order.
+        ''' Uses the same whole-title, case-insensitive match and returns the first hit in list order.
         ''' Throws InvalidDataException when nothing matches.
         ''' </summary>
         Public Overloads ReadOnly Property ItemByTitle(ByVal displayViewTitle As String) As SYMENIADisplayView
@@ -421,11 +421,10 @@ Namespace SVSFEModels
         End Function
 
         ''' <summary>
-        ''' Uses StartsWith, not equality, so a lookup matches any title that begins with the search
-        ''' text.
+        ''' Matches the whole title, ignoring case.
         ''' </summary>
         Private Function FindTitle(ByVal item As SYMENIADisplayView) As Boolean
-            Return item.Title.StartsWith(_titleToFind, StringComparison.InvariantCultureIgnoreCase)
+            Return item.Title.Equals(_titleToFind, StringComparison.InvariantCultureIgnoreCase)
         End Function
 
         Public Overridable Function NeedsSaving() As Boolean
@@ -442,7 +441,7 @@ Namespace SVSFEModels
         End Sub
 
         ''' <summary>
-        ''' Copies every source view into a new instance. Add merges prefix-matching titles, so the
+        ''' Copies every source view into a new instance. Add merges matching titles, so the
         ''' copy can hold fewer views than the source. The flag becomes True once any view is added
         ''' and is unchanged for an empty source.
         ''' </summary>
@@ -465,8 +464,8 @@ Namespace SVSFEModels
             If Count <> CInt(SYMENIADataSource.DisplayView.NumDisplayViews) Then
                 Clear()
                 For i = 0 To CInt(SYMENIADataSource.DisplayView.NumDisplayViews) - 1
-                    ' Add merges prefix-matching titles, so this relies on no standard title being
-                    ' a prefix of another. Otherwise Count ends below NumDisplayViews and the indexing
+                    ' Add merges matching titles, so this relies on the standard titles being
+                    ' distinct. Otherwise Count ends below NumDisplayViews and the indexing
                     ' below can fail.
                     Add(New SYMENIADisplayView(SYMENIADataSource.DisplayViewToString(CType(i, SYMENIADataSource.DisplayView))))
                 Next
