@@ -852,7 +852,7 @@ Namespace SVSFEModels
                 ' length 10 with spacing 3 gives 3.33, so segmentCount = 3 and points fall at 0, 3.33, 6.67
                 ' and 10. LineMeshSpacing must be positive: dividing by 0 gives an infinite
                 ' quotient, and CInt then throws OverflowException.
-                Dim segmentCount As Integer = CInt(length / Me.LineMeshSpacing)
+                Dim segmentCount As Integer = Math.Max(1, CInt(length / Me.LineMeshSpacing))
                 For j = 0 To segmentCount
                     Dim avp As New Vector3d
                     avp.X = p1.X + (p2.X - p1.X) * j / segmentCount
