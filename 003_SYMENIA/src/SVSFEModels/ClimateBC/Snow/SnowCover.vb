@@ -279,6 +279,12 @@ Namespace SVSFEModels.ClimateBC.Snow
             Me.CompactionProperties.ConvertUnit(oldUnit, oldTimeUnit, newUnit, newTimeUnit)
             Me.MeltingProperties.ConvertUnit(oldUnit, oldTimeUnit, newUnit, newTimeUnit)
             If Not svDataSource Is Nothing Then ThermalConductivtyProperties.ConvertUnit(svDataSource, oldUnit, oldTimeUnit, newUnit, newTimeUnit)
+            If oldUnit <> newUnit Then
+                Dim isOldImperial As Boolean = (oldUnit = GeneralDEF.UNIT_TYPE.IMPERIAL)
+                If _minRainTemperature.HasValue Then _minRainTemperature = GeneralDEF.UNITS.ConvertUnits("temperature", isOldImperial, _minRainTemperature.Value)
+                If _maxSnowTemerature.HasValue Then _maxSnowTemerature = GeneralDEF.UNITS.ConvertUnits("temperature", isOldImperial, _maxSnowTemerature.Value)
+                If _minSnowDepth.HasValue Then _minSnowDepth = GeneralDEF.UNITS.ConvertUnits("length", isOldImperial, _minSnowDepth.Value)
+            End If
         End Sub
 
         ''' <summary>
