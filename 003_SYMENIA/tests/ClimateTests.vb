@@ -399,4 +399,13 @@ Public Class ClimateTests
         Assert.Equal(30.0F, cbc.ConvectionBC.ConvectionCoefficientConst)
     End Sub
 
+    <Fact>
+    Public Sub SwitchingToImperialConvertsTheSnowCoverTemperaturesAndMinimumDepth()
+        Dim cover As New SnowCover With {.MinRainTemperature = 2, .MaxSnowTemperature = 0, .MinSnowDepth = 0.003}
+        cover.ConvertUnit(GeneralDEF.UNIT_TYPE.METRIC, "day", GeneralDEF.UNIT_TYPE.IMPERIAL, "day")
+        Assert.Equal(35.6, cover.MinRainTemperature.Value, 4)
+        Assert.Equal(32.0, cover.MaxSnowTemperature.Value, 4)
+        Assert.Equal(0.003 * 3.28084, cover.MinSnowDepth.Value, 6)
+    End Sub
+
 End Class

@@ -539,4 +539,25 @@ Public Class EntitiesTests
         Assert.False(back.ContainsNotInHole(5, 5))
         Assert.True(back.ContainsNotInHole(2, 2))
     End Sub
+
+    <Fact>
+    Public Sub Tunnel_ShortOrRepeatedSegmentsGiveOnlyFiniteMeshPoints()
+        Dim tunnel As New SVSFEModels.OneTunnel With {.LineMeshSpacing = 1.0, .nVertex = 4, .Positions = {
+            New SVSFEModels.OneTunnel.Location With {.X = 0, .Y = 0}, New SVSFEModels.OneTunnel.Location With {.X = 0.3, .Y = 0},
+            New SVSFEModels.OneTunnel.Location With {.X = 0.3, .Y = 0}, New SVSFEModels.OneTunnel.Location With {.X = 2.3, .Y = 0}}}
+        Dim pts = tunnel.GeneratePointsForMesh(New SVSFEModels.SYMENIAFrontEndModelSource())
+        Assert.All(pts, Sub(p) Assert.False(Double.IsNaN(p.X) OrElse Double.IsNaN(p.Y)))
+        Assert.Contains(pts, Function(p) p.X = 0.3)
+    End Sub
+
+    <Fact>
+    Public Sub DisplayViewList_ATitleThatIsAPrefixOfAnotherIsADistinctView()
+        Dim views As New SVSFEModels.SYMENIADisplayViewList
+        views.Add(New SVSFEModels.SYMENIADisplayView("Top view") With {.Orthographic = True})
+        views.Add(New SVSFEModels.SYMENIADisplayView("Top"))
+        Assert.Equal(2, views.Count)
+        Assert.True(views.ItemByTitle("Top view").Orthographic)
+        Assert.True(views.RemoveByTitle("Top"))
+        Assert.Equal("Top view", views.Single().Title)
+    End Sub
 End Class
