@@ -562,7 +562,7 @@ Namespace SVSFEModels.EvneRa.S3D
                     wedgeList.Add(wedge)
                 Next ii
 
-                CutWedges(svDataSource, wedgeList, dataSource3DTo2D.WedgesCutting_LineSegment_Fixed, dataSource3DTo2D)
+                CutWedges(svDataSource, wedgeList, dataSource3DTo2D.WedgesCutting_LineSegment_Moving, dataSource3DTo2D)
 
                 ' The list is cleared so that the second pass holds only the max-corner planes.
                 wedgeList.Clear()
