@@ -473,6 +473,22 @@ Public Class SlopeTests
         Assert.Equal({20.0, 15.0, 5.0, 0.0}, water.Polyline.pVertex.Take(water.Polyline.nVertex).Select(Function(p) p.X))
     End Sub
 
+    <Fact>
+    Public Sub MovingWedgeCuts_LeaveTheFixedWedgeTracesOfTheSection()
+        Dim ds = NewSlopeModel().svFEModelDataSource
+        ds.slpSlope3D = New SYMENIA.SVSFEModels.EvneRa.S3D.Model.Slope3D With {.Moving_WedgeList = New List(Of Slope_DEF.Moving_Wedge) From {
+            New Slope_DEF.Moving_Wedge With {.Dip = 30, .DipDir = 90, .minX = 0, .minY = 0, .minZ = 5, .maxX = 20, .maxY = 10, .maxZ = 8}}}
+        Dim section As New SVDataSource3DTo2D With {.WedgesCutting_LineSegment_Fixed = New Slope_DEF.LINE_2D(1) {}}
+        section.WedgesCutting_LineSegment_Fixed(0).blnSet = True
+        section.WedgesCutting_LineSegment_Fixed(0).pe.X = 12.0
+        Dim fixedTraces = section.WedgesCutting_LineSegment_Fixed
+
+        SYMENIA.SVSFEModels.EvneRa.S3D.Geometry.CutWedges_Moving(ds, section)
+        Assert.Same(fixedTraces, section.WedgesCutting_LineSegment_Fixed)
+        Assert.True(section.WedgesCutting_LineSegment_Fixed(0).blnSet)
+        Assert.Equal(2, section.WedgesCutting_LineSegment_Moving.Length)
+    End Sub
+
     ' The server's global object as CreateRenleLorRegions reads it, late bound: its structure polygons and soil polygons.
     Public Class PrinotecStructures
         Public Polygons As New List(Of Object)
