@@ -205,10 +205,10 @@ Partial Public Class GeneralDEF
                     Else
                         dblNum = 0.0009477999992668629 : dblDen = 1.8
                     End If
-                    ' This is the inverse of convection. The time and temperature factors multiply
-                    ' and the energy and area factors divide, so converting a convection
+                    ' This is the inverse of convection. The time, temperature and area factors
+                    ' multiply and the energy factor divides, so converting a convection
                     ' coefficient and its resistance gives reciprocal results.
-                    Return (theValue * ConvertTime(strFromTime, strToTime, 1) * dblDen / dblNum / dblFromLengthDTUM ^ 2)
+                    Return (theValue * ConvertTime(strFromTime, strToTime, 1) * dblDen / dblNum * dblFromLengthDTUM ^ 2)
 
                 Case "viscosity"
 
