@@ -671,9 +671,9 @@ Namespace SVSFEModels
                             End If
                         End If
 
-                        ' ^ binds first, so the time and temperature factors multiply while the
-                        ' energy and area factors divide.
-                        Result = sngValue * (ConvertTime(strFromTime, strToTime, 1)) * convCents / convPG / lenConversion ^ 2
+                        ' ^ binds first, so the time, temperature and area factors multiply while the
+                        ' energy factor divides.
+                        Result = sngValue * (ConvertTime(strFromTime, strToTime, 1)) * convCents / convPG * lenConversion ^ 2
                     Case "viscosity"
                         'kG/m -> lb/ft
                         If intToUnits = intFromUnits Then
