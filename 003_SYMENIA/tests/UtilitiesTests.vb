@@ -205,6 +205,16 @@ Public Class UtilitiesTests
     End Sub
 
     <Fact>
+    Public Sub UnitsWithTime_ResistancePerAreaIsTheReciprocalOfConvection()
+        ' Unit systems: 1 metric, 2 imperial. Area is in the numerator of m2-C/W, so both overloads give the reciprocal of convection.
+        For Each units In {(1, 2), (2, 1)}
+            Dim h As Double = SVSFEModels.GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "convection", units.Item1, units.Item2, "s", "hr", 1.0)
+            Assert.Equal(1.0, h * SVSFEModels.GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "resistanceperarea", units.Item1, units.Item2, "s", "hr", 1.0), 4)
+            Assert.Equal(1.0, h * SVSFEModels.GeneralDEF.UNITS.ConvertUnitsWithTime(GlobalSettings.SYMENIA_SOFTWARE.SVHEAT, "resistanceperarea", units.Item1, units.Item2, "s", "hr", 1.0F), 4)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub ContourLabelAndHeaderElement_ReadAsWritten()
         ' A contour step of exactly 10 shows one decimal, as any step above it.
         Assert.Equal("12345.6", Miscelllaneous.FormatContourData(12345.6, 10.0))
