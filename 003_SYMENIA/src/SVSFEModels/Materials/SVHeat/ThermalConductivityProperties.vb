@@ -189,13 +189,15 @@ Public Class ThermalConductivityProperties
 
     ''' <summary>
     ''' Every approach here is read through its property, so each one is created if absent and
-    ''' converted whatever CondMethod is.
+    ''' converted whatever CondMethod is. An expression is converted only once one is entered.
     ''' </summary>
     Public Sub ConvertUnit(oldUnit As GeneralDEF.UNIT_TYPE, oldTimeUnit As String, newUnit As GeneralDEF.UNIT_TYPE, newTimeUnit As String)
         ConstantConduct.ConvertUnit(oldUnit, oldTimeUnit, newUnit, newTimeUnit)
         DevriesConductivity.ConvertUnit(oldUnit, oldTimeUnit, newUnit, newTimeUnit)
         JohansenConductivity.ConvertUnit(oldUnit, oldTimeUnit, newUnit, newTimeUnit)
         CoteKonradConductivity.ConvertUnit(oldUnit, oldTimeUnit, newUnit, newTimeUnit)
+        JohansonLRGConductivity.ConvertUnit(oldUnit, oldTimeUnit, newUnit, newTimeUnit)
+        If Not String.IsNullOrEmpty(ExpressionConductivity.Expression) Then ExpressionConductivity.ConvertUnit(oldUnit, oldTimeUnit, newUnit, newTimeUnit)
         DataBasedConductivity.ConvertUnit(oldUnit, oldTimeUnit, newUnit, newTimeUnit)
         FehmLinearTempConductivity.ConvertUnit(oldUnit, oldTimeUnit, newUnit, newTimeUnit)
         FehmSatDependentConductivity.ConvertUnit(oldUnit, oldTimeUnit, newUnit, newTimeUnit)
