@@ -85,4 +85,15 @@ Public Class ThawFrontTests
         Assert.Equal({(1.0, 7.5), (2.0, 5.5), (3.0, 3.5)}, curve)
     End Sub
 
+    <Fact>
+    Public Sub JohansonLRGAndExpressionConductivitiesFollowAChangeOfUnits()
+        ' W/(m·K) per second to per day is a factor of 86400, for the LRG lab values and for an entered expression alike.
+        Dim tc As New Materials.SVHeat.ThermalConductivityProperties With {.CondMethod = Materials.SVHeat.COND_METHOD.Johanson_LRG}
+        tc.JohansonLRGConductivity.DryLabConductivity = 0.5
+        tc.ExpressionConductivity.Expression = "2"
+        tc.ConvertUnit(GeneralDEF.UNIT_TYPE.METRIC, "s", GeneralDEF.UNIT_TYPE.METRIC, "day")
+        Assert.Equal(43200.0, tc.JohansonLRGConductivity.DryLabConductivity.Value, 3)
+        Assert.Equal(172800.0, Double.Parse(tc.ExpressionConductivity.Expression), 0)
+    End Sub
+
 End Class
