@@ -523,7 +523,7 @@ Namespace SVSFEModels.Materials
         ''' <summary>
         ''' Makes a copy of the object
         ''' </summary>
-        Public Sub New(s As Compression)
+        Public Sub New(s As Adsorption)
             MemberCopy(s)
         End Sub
 
