@@ -21,7 +21,7 @@ Namespace SVSFEModels.Materials
             _SoilGUID = sGUID
             _Soil_Id = sID
         End Sub
-        Public Sub New(s As Compression)
+        Public Sub New(s As Diffusion)
             Me.MemberCopy(s)
         End Sub
 
