@@ -899,7 +899,7 @@ Namespace SVSFEModels.Materials
                         aSlopeSoil.ShearTriaxial.Triaxial_Unsat_Error = DBController.convertDBDouble(dataList("ts.Triaxial_Unsat_Error"))
                         aSlopeSoil.ShearTriaxial.Triaxial_Water_Content_Before = DBController.convertDBDouble(dataList("ts.Triaxial_Water_Content_Before"))
                         aSlopeSoil.ShearTriaxial.Triaxial_Water_Content_After = DBController.convertDBDouble(dataList("ts.Triaxial_Water_Content_After"))
-                        aSlopeSoil.ShearTriaxial.Triaxial_Dry_Density = DBController.convertDBDouble(dataList("ts.Traixial_Dry_Density"))
+                        aSlopeSoil.ShearTriaxial.Triaxial_Dry_Density = DBController.convertDBDouble(dataList("ts.Triaxial_Dry_Density"))
                     End If
                 End If
 
