@@ -123,7 +123,7 @@ Namespace SVSFEModels.Materials
             Me._SoilID = sID
         End Sub
 
-        Public Sub New(ByVal s As Classification)
+        Public Sub New(ByVal s As Bitumen)
             MemberCopy(s)
         End Sub
 
