@@ -1091,4 +1091,15 @@ Public Class MaterialsTests
         SYMENIAGraphRoutines.Digi_vwcNegSuction(SWCC.SWCC_METHOD.None, soil, -100, 0.1, True, True, 100, nNeg, x, y, False)
         Assert.InRange(x.Last(), -1.0, -0.1)
     End Sub
+
+    <Fact>
+    Public Sub CopyConstructorsCopyAdsorptionDiffusionAndTailingsRecords()
+        Dim id As Guid = Guid.NewGuid()
+        Dim ads As New Adsorption(New Adsorption(id, "A-1") With {.c = 2.5, .Adsorption_Temperature = 15})
+        Assert.Equal((id, "A-1", 2.5, 15.0), (ads.SoilGUID, ads.Soil_ID, ads.c, ads.Adsorption_Temperature))
+        Dim dif As New Diffusion(New Diffusion(id, "D-1") With {.Cf = 0.3, .Ds = 0.00002})
+        Assert.Equal((id, "D-1", 0.3, 0.00002), (dif.SoilGUID, dif.Soil_ID, dif.Cf, dif.Ds))
+        Dim tail As New Bitumen(New Bitumen(id, "B-1") With {.isBitumenContent = True, .BitumenContent = 0.05})
+        Assert.Equal((id, "B-1", True, 0.05), (tail.SoilGUID, tail.SoilID, tail.isBitumenContent, tail.BitumenContent))
+    End Sub
 End Class

@@ -118,12 +118,13 @@ Public Class SoilDbTests
             Next
             row(t.Item1 & ".SoilGUID") = soil.SoilGUID.ToString()
         Next
-        row("ts.Traixial_Dry_Density") = Nothing ' the loader's spelling of Triaxial_Dry_Density
+        row("ts.Triaxial_Dry_Density") = "1650"
         For Each p In {("Clay", "0.1"), ("Silt", "0.3"), ("Sand", "0.4"), ("Coarse", "0.2")}
             row("g.AASHTO_Percent_" & p.Item1) = p.Item2
         Next
         soil.LoadOneMaterialGeneralInfoFromCloud(row)
         Assert.Equal("T-1", soil.aSlopeSoil.ShearTriaxial.Soil_ID)
+        Assert.Equal(1650.0, soil.aSlopeSoil.ShearTriaxial.Triaxial_Dry_Density)
         Assert.Equal(1.0, soil.GrainsizeDistribution.AASHTOPercentTotal, 9)
     End Sub
 
