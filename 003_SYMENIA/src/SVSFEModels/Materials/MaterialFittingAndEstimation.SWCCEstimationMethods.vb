@@ -81,6 +81,7 @@ Namespace SVSFEModels.Materials
                     param_m = oneSoil.GrainsizeDistribution.mgr
                     param_hr = oneSoil.GrainsizeDistribution.hrgr
                     smallest_particle = oneSoil.GrainsizeDistribution.Smallest_Particle_Size
+                    is_fit = True
                 ElseIf oneSoil.SeepSWCCEstimationFW.Peltatra_PTF_Source = SWCCEstimation.SWCC_ESTIMATION_FW.FW_PTF_SOURCE.Bimodal Then
                     If (oneSoil.GrainsizeDistribution Is Nothing) Then Return -1
                     If (oneSoil.GrainsizeDistribution.IsBimodalValidated = False) Then Return -1
@@ -93,6 +94,7 @@ Namespace SVSFEModels.Materials
                     bimodal_split = oneSoil.GrainsizeDistribution.Bimodal_Split
                     param_hr = oneSoil.GrainsizeDistribution.hrbi
                     smallest_particle = oneSoil.GrainsizeDistribution.Smallest_Particle_Size
+                    is_fit = True
                 End If
                 If (is_fit = True) Then
 
