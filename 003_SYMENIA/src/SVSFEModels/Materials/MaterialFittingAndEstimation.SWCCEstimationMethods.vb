@@ -75,7 +75,7 @@ Namespace SVSFEModels.Materials
                 ' stay 0 when passed to Predict_SWCC.
                 If oneSoil.SeepSWCCEstimationFW.Peltatra_PTF_Source = SWCCEstimation.SWCC_ESTIMATION_FW.FW_PTF_SOURCE.Unimodal Then
                     If (oneSoil.GrainsizeDistribution Is Nothing) Then Return -1
-                    If (oneSoil.GrainsizeDistribution.IsUnimodalValidated) Then Return -1
+                    If (oneSoil.GrainsizeDistribution.IsUnimodalValidated = False) Then Return -1
                     param_a = oneSoil.GrainsizeDistribution.agr
                     param_n = oneSoil.GrainsizeDistribution.ngr
                     param_m = oneSoil.GrainsizeDistribution.mgr
