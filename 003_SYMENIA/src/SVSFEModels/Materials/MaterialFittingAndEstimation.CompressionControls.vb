@@ -75,9 +75,9 @@ Partial Public Class MaterialFittingAndEstimation
             RO3 = m
             hrcoub = hrco
 
-            ' This is taken from wc before the loop below divides it by M1, so moving it after
-            ' that loop would change the denominator of the ratio computed at the end.
-            fCorrectedError_original = GeneralCode.CalcSStot(wc, -1)
+            ' This is taken from wc before the loop below divides it by M1, so it is divided by
+            ' M1 squared to be on the normalized scale that SSE is measured on.
+            fCorrectedError_original = GeneralCode.CalcSStot(wc, -1) / M1 ^ 2
 
             lambda = varepsilon
             Kappa = phi
