@@ -633,7 +633,7 @@ Partial Public Class MaterialFittingAndEstimation
                         ' la and lb are copies passed as xtmp and ytmp with the bimodal flag set,
                         ' so Curve_Fit hands them to Digi_SWCC instead of its own lists.
                         If la.Count > 0 AndAlso lb.Count > 0 Then
-                            SYMENIAUtilities.Algorithms.Bubble_Sort_Descending_ForDoubleList(ms1.Count, lb, la)
+                            SYMENIAUtilities.Algorithms.Bubble_Sort_Descending_ForDoubleList(la.Count, lb, la)
                         End If
 
                         Curve_Fit( _
