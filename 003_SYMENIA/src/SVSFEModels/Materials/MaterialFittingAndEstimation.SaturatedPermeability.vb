@@ -98,7 +98,7 @@ Namespace SVSFEModels.Materials
                         ' ua and atm are fixed inputs to genu_1. Both are rescaled for imperial
                         ' soils: ua by 20.885 and atm by the stress conversion.
                         Dim ua As Double = 33.3
-                        Dim thetasatV As Double = oneSoil.SoilSettings_General.VolumetricWaterContent
+                        Dim thetasatV As Double = oneSoil.SoilSettings_General.satVWC
                         Dim atm As Double = 1000.0 * 1000.0
                         If (oneSoil.SoilUnit = GeneralDEF.UNIT_TYPE.IMPERIAL) Then
                             ua = ua * 20.885F
