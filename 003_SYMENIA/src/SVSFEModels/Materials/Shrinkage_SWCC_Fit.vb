@@ -378,8 +378,6 @@ Public Class Shrinkage_SWCC_Fit
 
                 WaterContentV.Add(WaterContentG(i) * Gs / (1 + VoidRatio(i)) * 100)
 
-                DegreeOfSaturation.Add(Sr(i))
-
                 DegreeOfSaturation100.Add(100.0 * Sr(i))
                 Log10SoilSuction.Add(Math.Log10(SoilSuction(i)))
             Next
