@@ -27,6 +27,78 @@ Public Class MaterialsTests
     End Sub
 
     <Fact>
+    Public Sub PeltatraWilsonPredictionRunsOnAValidatedGrainSizeFit()
+        Dim predict = GetType(MaterialFittingAndEstimation.SWCCMethods).GetMethod("Control_Prediction", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        For Each source In {SWCCEstimation.SWCC_ESTIMATION_FW.FW_PTF_SOURCE.Bimodal, SWCCEstimation.SWCC_ESTIMATION_FW.FW_PTF_SOURCE.Unimodal}
+            Dim soil As OneSoil = SoilWithVolumeMass()
+            With soil.GrainsizeDistribution
+                .agr = 0.4 : .ngr = 4 : .mgr = 2 : .hrgr = 0.001 : .Smallest_Particle_Size = 0.000001
+                .abi = 0.4 : .nbi = 4 : .mbi = 2 : .jbi = 0.01 : .kbi = 2 : .lbi = 1 : .Bimodal_Split = 0.5 : .hrbi = 0.001
+            End With
+            soil.SeepSWCCEstimationFW.Packing_Porosity = 0.4
+            soil.SeepSWCCEstimationFW.Peltatra_PTF_Source = source
+            ' The measured points are the estimate itself at packing porosity 0.4, so its R² is 1.
+            Dim psi As New List(Of Double), vwc As New List(Of Double)
+            Dim g As GrainsizeDistribution = soil.GrainsizeDistribution, v = soil.SoilSettings_General
+            Dim bi As Boolean = source = SWCCEstimation.SWCC_ESTIMATION_FW.FW_PTF_SOURCE.Bimodal
+            SWCCEstimation.Predict_SWCC(source, 0.4, 4, 2, If(bi, g.jbi, 0), If(bi, g.kbi, 0), If(bi, g.lbi, 0), If(bi, g.Bimodal_Split, 0), 0.001, 0.000001,
+                                        v.SpecificGravity, v.DryDensity.Value, v.TotalDensity.Value, v.Saturation.Value, v.VoidRatio, v.VolumetricWaterContent.Value, 0.4, 50, psi, vwc, soil.SoilUnit)
+            Assert.True(vwc.Max() > vwc.Min())
+            soil.SoilData.VoledUserSuction = psi : soil.SoilData.VoledWater_Content = vwc
+            Dim args As Object() = {soil, 0.4, 0.0, 0.0}
+            ' a message box, if one opens, is answered
+            Using answer As New Windows.Forms.Timer With {.Interval = 200}
+                AddHandler answer.Tick, Sub() Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().ToList().ForEach(Sub(f) f.DialogResult = Windows.Forms.DialogResult.OK)
+                answer.Start()
+                Assert.Equal(1.0, CDbl(predict.Invoke(Nothing, args)), 10)
+            End Using
+            Assert.True(CDbl(args(2)) > 0)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ConsolidationFitQualityDoesNotDependOnTheInitialVoidRatio()
+        Dim fitConsol = GetType(MaterialFittingAndEstimation.Compression).GetMethod("Curve_Fit_Consol", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim stress As New List(Of Double) From {1, 10, 50, 100, 400, 1000, 4000}
+        Dim ratio As New List(Of Double) From {0.98, 0.93, 0.85, 0.72, 0.6, 0.52, 0.38}
+        Dim r2 = Function(eo As Double, e As List(Of Double)) As Double
+                     Dim args As Object() = {New List(Of Double)(stress), e, eo, 10.0, 1.0, 1.0, 1000.0, 0.0, 0, GeneralDEF.UNIT_TYPE.METRIC}
+                     Assert.True(CBool(fitConsol.Invoke(Nothing, args)))
+                     Return CDbl(args(7))
+                 End Function
+        ' The same normalized points, once with eo 1 and once scaled to eo 2, give the same fit and r².
+        Dim r2One As Double = r2(1.0, New List(Of Double)(ratio))
+        Assert.InRange(r2One, 0.9, 0.99999)
+        Assert.Equal(r2One, r2(2.0, ratio.ConvertAll(Function(e) 2 * e)), 10)
+    End Sub
+
+    <Fact>
+    Public Sub BimodalFitOfASplitCurveIsStored()
+        Dim soil As OneSoil = SoilWithVolumeMass()
+        soil.SoilSettings_SVFlux.swccMethod = SWCC.SWCC_METHOD.PeltatraBimodal
+        soil.SeepSoilFB.Source = SWCCEstimation.SWCC_ESTIMATION.EXPERIMENTAL
+        soil.SeepSWCCEstimationGeneral.WaterContent_Type = SWCCEstimation.WATER_CONTENT_TYPE.VWC
+        soil.SoilData.GravWater_Content = New List(Of Double)
+        ' Two Peltatra-Xing pore groups of equal share, with air entries at 1 and 1000 kPa.
+        Dim thetaS As Double = soil.SoilSettings_General.satVWC
+        soil.SoilData.VoledUserSuction = New List(Of Double) From {0.1, 0.3, 1, 2, 3, 5, 10, 30, 100, 300, 600, 1000, 2000, 3000, 10000, 30000, 100000}
+        soil.SoilData.VoledWater_Content = soil.SoilData.VoledUserSuction.ConvertAll(Function(p) thetaS * (0.5 * FXp(p, 1, 3, 1, 3000) + 0.5 * FXp(p, 1000, 3, 1, 3000)))
+        Assert.True(MaterialFittingAndEstimation.SWCCMethods.Calc_SWCC_Fit(soil, ModelOf()))
+        Assert.True(soil.SeepSoilFB.swcc_fit)
+        ' a split between the two groups was found
+        Assert.InRange(soil.SeepSoilFB.FBS, 0.1, 0.9)
+    End Sub
+
+    <Fact>
+    Public Sub ShrinkageSwccKeepsEachGivenSaturationOnce()
+        Dim fit As New Shrinkage_SWCC_Fit()
+        fit.SetShrinkageParameter(0.5, 0.2, 3, 2.7)
+        GetType(Shrinkage_SWCC_Fit).GetField("nFitting", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(fit, 3)
+        fit.Set_SWCC_Sr(New List(Of Double) From {1, 0.8, 0.3}, New List(Of Double) From {1, 100, 10000}, New List(Of Double) From {0.3, 0.2, 0.05})
+        Assert.Equal({1, 0.8, 0.3}, fit.GetDegreeOfSaturation())
+    End Sub
+
+    <Fact>
     Public Sub MissingSaturationOrParametersAreReported()
         Dim soil As OneSoil = SoilWithPeltatraFit()
         Dim a, thetaS As Double
@@ -105,8 +177,8 @@ Public Class MaterialsTests
         soil.SoilSettings_SVFlux.SatKMethod = Permeability.SEEP_SATURATED_K_METHOD.KOZENY_CARMAN
         soil.SeepSaturatedK.Kozeny_Constant = 0.5
         Assert.True(MaterialFittingAndEstimation.SaturatedPermeability.SaturatedKsatEstimation(soil))
-        ' k = B·θ⁴ at 33.3 kPa, θ = FX(33.3)·θ of the volume-mass data.
-        Dim theta As Double = FX(33.3) * soil.SoilSettings_General.VolumetricWaterContent.Value
+        ' k = B·θ⁴ at 33.3 kPa, θ = FX(33.3)·θs; the current θ of the volume-mass data is 0.75·θs.
+        Dim theta As Double = FX(33.3) * soil.SoilSettings_General.satVWC
         Assert.Equal(0.5 * theta ^ 4, soil.SeepSaturatedK.Kozeny_Carman_ksat.Value, 12)
     End Sub
 
