@@ -313,7 +313,7 @@ Namespace SVSFEModels
             Dim isFluxBCInStage As Func(Of BC_FLUX_HEAT_CHEM, Boolean) =
                 Function(bc)
                     ' In 2D the flux check passes isSegment to ContainRefSegment. In 3D it chooses
-                    ' sidewall or point. isLine is read only by the seismic check.
+                    ' sidewall or point. isLine is read only by the solid and seismic checks.
                     If (SystemType <> SYSTEM_TYPE.THREE_DIMMENSION) Then
                         If bc.ContainRefSegment(segmentID, isSegment, treatZeroFluxAsUnassigned) AndAlso atLeastOneStageMatch(bc.IncludeInStagesList, currentStageIncludeList, True) Then
                             Return True
@@ -347,7 +347,13 @@ Namespace SVSFEModels
                             Return True
                         End If
 
-                        If Not isSegment AndAlso 'checking point
+                        If isLine AndAlso 'checking line
+                           bc.ContainsReferenceSegment3D(surfaceID, segmentID) AndAlso
+                           atLeastOneStageMatch(bc.IncludeInStagesList, currentStageIncludeList, True) Then
+                            Return True
+                        End If
+
+                        If Not isSegment AndAlso Not isLine AndAlso 'checking point
                            bc.ContainRefPoint(surfaceID, segmentID, treatZeroFluxAsUnassigned) AndAlso
                            atLeastOneStageMatch(bc.IncludeInStagesList, currentStageIncludeList, True) Then
                             Return True
