@@ -216,7 +216,8 @@ Namespace SVSFEModels
 
                                             ' A Y distributed load on a point becomes a
                                             ' DistributedLoad entry in the solid model settings.
-                                            ' It runs from this vertex to the next, with the
+                                            ' It runs from this vertex to the next (the first
+                                            ' after the last), with the
                                             ' absolute constant at both ends, so the load is
                                             ' uniform and vertical. The point's own BC at (True,
                                             ' 1) is then set to Free, so the load is not also
@@ -224,7 +225,7 @@ Namespace SVSFEModels
                                             If solidBC.BC_Y_S = SVSBCSettings.USER_BC_TYPE.DistributedLoad Then
                                                 Dim boundaryLoad As SYMENIA.SVSFEModels.EvneRa.Common.Slope_DEF.DistributedLoad = New SYMENIA.SVSFEModels.EvneRa.Common.Slope_DEF.DistributedLoad()
                                                 boundaryLoad.ActingPoint_S = New SVCommon.Geometry.SIMPLE_2D_POINT_D(polygonX.pVertex(m).X, polygonX.pVertex(m).Y)
-                                                boundaryLoad.ActingPoint_E = New SVCommon.Geometry.SIMPLE_2D_POINT_D(polygonX.pVertex(m + 1).X, polygonX.pVertex(m + 1).Y)
+                                                boundaryLoad.ActingPoint_E = New SVCommon.Geometry.SIMPLE_2D_POINT_D(polygonX.pVertex((m + 1) Mod polygonX.nVertex).X, polygonX.pVertex((m + 1) Mod polygonX.nVertex).Y)
                                                 boundaryLoad.MagnitudeOfSP = Math.Abs(solidBC.BCConstant_Y_S)
                                                 boundaryLoad.MagnitudeOfEP = Math.Abs(solidBC.BCConstant_Y_S)
                                                 boundaryLoad.RegionID = RegionX.RegionID
