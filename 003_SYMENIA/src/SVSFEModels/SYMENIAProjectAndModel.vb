@@ -131,7 +131,7 @@ Namespace SVSFEModels
             Try
                 ModelLinkLst = New List(Of KeyValuePair(Of Guid, OneModelLink))
                 Dim ModelTables As DataTable = SYMENIAUtilities.SVManagerDBFunctions.SelectModelLinkList()
-                If ModelTables IsNot Nothing OrElse ModelTables.Rows.Count > 0 Then
+                If ModelTables IsNot Nothing AndAlso ModelTables.Rows.Count > 0 Then
                     For Each ModelLinkTable As DataRow In ModelTables.Rows
                         Dim aModelLink As OneModelLink = New OneModelLink()
                         aModelLink.aLink = New SYMENIAModelLink()
@@ -324,7 +324,7 @@ Namespace SVSFEModels
             Try
                 WatchFolders.Clear()
                 Dim resultTable As DataTable = SYMENIAUtilities.SVManagerDBFunctions.SelectWatchingFolderList()
-                If resultTable IsNot Nothing OrElse resultTable.Rows.Count > 0 Then
+                If resultTable IsNot Nothing AndAlso resultTable.Rows.Count > 0 Then
                     For Each aRow As DataRow In resultTable.Rows
                         Dim aString As String = aRow("FilePath").ToString
                         WatchFolders.Add(aString)
@@ -341,7 +341,7 @@ Namespace SVSFEModels
             Try
                 SearchFolders.Clear()
                 Dim resultTable As DataTable = SYMENIAUtilities.SVManagerDBFunctions.SelectSearchFolderList()
-                If resultTable IsNot Nothing OrElse resultTable.Rows.Count > 0 Then
+                If resultTable IsNot Nothing AndAlso resultTable.Rows.Count > 0 Then
                     For Each aRow As DataRow In resultTable.Rows
                         Dim aString As String = aRow("FilePath").ToString
                         SearchFolders.Add(aString)
@@ -366,7 +366,7 @@ Namespace SVSFEModels
                 Dim GroupTables As DataTable = SYMENIAUtilities.SVManagerDBFunctions.SelectModelGroupList(SQLite)
                 Dim currentGroup As OneModelGroup = Nothing
 
-                If GroupTables IsNot Nothing OrElse GroupTables.Rows.Count > 0 Then
+                If GroupTables IsNot Nothing AndAlso GroupTables.Rows.Count > 0 Then
                     For Each GroupTable As DataRow In GroupTables.Rows
                         currentGroup = AddOneModelGroup(GroupTable)
                         If currentGroup IsNot Nothing Then ModelGroupList.Add(currentGroup)
