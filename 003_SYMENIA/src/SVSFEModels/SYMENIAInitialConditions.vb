@@ -1956,17 +1956,27 @@ Namespace SVSFEModels
             Return False
         Else
 
-            ' gridX and gridY are references shared with the stored grid, so this padding changes
-            ' the stored grid as well as the local copy. After padding, the axis has two equal
-            ' coordinates, and only a point exactly on that coordinate falls inside it.
-            If theVG.gridX.Count = 1 Then
-                theVG.gridX.Add(theVG.gridX(0))
+            ' The padding works on new lists, so the stored grid is left as it is. After padding,
+            ' the axis has two equal coordinates, and only a point exactly on that coordinate
+            ' falls inside it. In 2D and 3D the values of the single row or column are repeated
+            ' for the added coordinate, so the value indices below stay inside the list.
+            Dim nX As Integer = theVG.gridX.Count
+            Dim nY As Integer = theVG.gridY.Count
+            If nX = 1 Then
+                theVG.gridX = New ArrayList From {theVG.gridX(0), theVG.gridX(0)}
             End If
-            If theVG.gridY.Count = 1 Then
-                theVG.gridY.Add(theVG.gridY(0))
+            If nY = 1 Then
+                theVG.gridY = New ArrayList From {theVG.gridY(0), theVG.gridY(0)}
             End If
             xCount = theVG.gridX.Count
             yCount = theVG.gridY.Count
+            If (nX = 1 OrElse nY = 1) AndAlso (svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.TWO_DIMMENSION OrElse svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION) Then
+                Dim paddedValues As New ArrayList
+                For ii = 0 To (theVG.dataValueList.Count \ (nX * nY)) * xCount * yCount - 1
+                    paddedValues.Add(theVG.dataValueList((ii \ (xCount * yCount)) * nX * nY + Math.Min((ii \ xCount) Mod yCount, nY - 1) * nX + Math.Min(ii Mod xCount, nX - 1)))
+                Next
+                theVG.dataValueList = paddedValues
+            End If
             If svDataSource.SystemType = GeneralDEF.SYSTEM_TYPE.THREE_DIMMENSION Then
                 ' In 3D, gridZ is read without a Nothing check, so a 3D grid must carry gridZ.
                 zCount = theVG.gridZ.Count
