@@ -348,26 +348,29 @@ Namespace SVSFEModels
                 End If
 
 
-                ' Boundary nodes are left out, so nValues counts interior nodes only.
-                Dim BoundaryNodeHashSet As HashSet(Of Integer) = Get_BoundaryNodeHashSet(objSYMENIAModel.svFEModelDataSource, zoneCur)
+                ' Boundary nodes are left out, so nValues counts interior nodes only. With no
+                ' matching zone there are no nodes, and nValues stays 0.
+                If zoneCur IsNot Nothing Then
+                    Dim BoundaryNodeHashSet As HashSet(Of Integer) = Get_BoundaryNodeHashSet(objSYMENIAModel.svFEModelDataSource, zoneCur)
 
-                For i As Integer = 0 To zoneCur.NodeCount - 1
-                    If Not BoundaryNodeHashSet.Contains(i) Then
+                    For i As Integer = 0 To zoneCur.NodeCount - 1
+                        If Not BoundaryNodeHashSet.Contains(i) Then
 
-                        TeList1.Add(zoneCur.Datum(i, varTeNum))
+                            TeList1.Add(zoneCur.Datum(i, varTeNum))
 
-                        If theHeatGraphType = HEAT_GRAPH_TYPE.SolverResults_ThermalConductivity Then
-                            UsatList1.Add(zoneCur.Datum(i, varKtNumAsec))
-                        ElseIf theHeatGraphType = HEAT_GRAPH_TYPE.SolverResults_VHC Then
-                            UsatList1.Add(zoneCur.Datum(i, varCNum))
-                        ElseIf theHeatGraphType = HEAT_GRAPH_TYPE.SolverResults_UnfrozenWaterContent Then
-                            UsatList1.Add(zoneCur.Datum(i, varUvwcNum))
-                        ElseIf theHeatGraphType = HEAT_GRAPH_TYPE.SolverResults_UnfrozenSaturation Then
-                            UsatList1.Add(zoneCur.Datum(i, varUsatNum))
+                            If theHeatGraphType = HEAT_GRAPH_TYPE.SolverResults_ThermalConductivity Then
+                                UsatList1.Add(zoneCur.Datum(i, varKtNumAsec))
+                            ElseIf theHeatGraphType = HEAT_GRAPH_TYPE.SolverResults_VHC Then
+                                UsatList1.Add(zoneCur.Datum(i, varCNum))
+                            ElseIf theHeatGraphType = HEAT_GRAPH_TYPE.SolverResults_UnfrozenWaterContent Then
+                                UsatList1.Add(zoneCur.Datum(i, varUvwcNum))
+                            ElseIf theHeatGraphType = HEAT_GRAPH_TYPE.SolverResults_UnfrozenSaturation Then
+                                UsatList1.Add(zoneCur.Datum(i, varUsatNum))
+                            End If
+                            nValues += 1
                         End If
-                        nValues += 1
-                    End If
-                Next
+                    Next
+                End If
 
                 zoneCur = Nothing
 
