@@ -560,4 +560,12 @@ Public Class EntitiesTests
         Assert.True(views.RemoveByTitle("Top"))
         Assert.Equal("Top view", views.Single().Title)
     End Sub
+
+    <Fact>
+    Public Sub GeometryNode_PlaneConstructorKeepsItsCoefficients()
+        Dim gn As New GeometryNode(1, "plane", 1.0, 2.0, 3.0, 4.0)
+        Assert.Equal(GeometryNode.GEOMETRY_DATA_TYPE.PLANE3D, gn.DataType)
+        Assert.Equal(3.0, gn.PlaneC)
+        Assert.Equal(4.0, gn.PlaneD)
+    End Sub
 End Class

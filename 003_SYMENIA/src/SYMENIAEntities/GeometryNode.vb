@@ -745,6 +745,7 @@ Namespace SYMENIAEntities
         End Sub
         Public Sub New(key As Integer, name As String, planeA As Double, planeB As Double, planeC As Double, planeD As Double)
             MyBase.New(key, name)
+            _dataType = GEOMETRY_DATA_TYPE.PLANE3D
             _planeData = {planeA, planeB, planeC, planeD, Double.NaN, Double.NaN, Double.NaN, Double.NaN, Double.NaN, Double.NaN}
             Validate()
         End Sub
