@@ -568,4 +568,13 @@ Public Class EntitiesTests
         Assert.Equal(3.0, gn.PlaneC)
         Assert.Equal(4.0, gn.PlaneD)
     End Sub
+
+    <Fact>
+    Public Sub LoadableEntity_LayerNameWithoutHyphenValidatesWithNoTag()
+        Dim gn As New GeometryNode(1, "n", GeometryNode.GEOMETRY_DATA_TYPE.POLYLINE, "", GeometryNode.GEOMETRY_FILE_TYPE.AUTO_DETECT, "Walls", Nothing, 0)
+        Assert.Equal("Walls", gn.LayerName)
+        Assert.Null(gn.LayerTag)
+        Dim tagged As New GeometryNode(2, "n", GeometryNode.GEOMETRY_DATA_TYPE.POLYLINE, "", GeometryNode.GEOMETRY_FILE_TYPE.AUTO_DETECT, "Walls-3", Nothing, 0)
+        Assert.Equal("3", tagged.LayerTag)
+    End Sub
 End Class

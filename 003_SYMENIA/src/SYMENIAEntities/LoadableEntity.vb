@@ -152,9 +152,8 @@ Public MustInherit Class LoadableEntity
 
     Public Overrides Sub Validate()
         ' This splits a combined "name-tag" once, e.g. "Walls-3" -> name "Walls", tag "3". It only
-        ' runs while the tag is Nothing. Without a hyphen, IndexOf gives -1 and Substring(0, -1)
-        ' throws.
-        If _layerName <> "" AndAlso _layerTag Is Nothing Then
+        ' runs while the tag is Nothing. A name without a hyphen is left as it is, with no tag.
+        If _layerName <> "" AndAlso _layerTag Is Nothing AndAlso _layerName.Contains("-") Then
             Dim index As Integer = _layerName.IndexOf("-")
             _layerTag = _layerName.Substring(index + 1)
             _layerName = _layerName.Substring(0, index)
