@@ -66,7 +66,8 @@ Public Class CustomView
         Else
             If DefaultVisibility = DefaultVisibilityOptions.Hidden Then
                 Return False
-            ElseIf DefaultVisibility = DefaultVisibilityOptions.Visible Then
+            Else
+                ' Visible, and EntityVisibility, which leaves the choice to the entity's own flag.
                 Return True
             End If
         End If
