@@ -409,4 +409,25 @@ Public Class UtilitiesTests
         Assert.InRange(sum / 1000, 0.4, 0.6)
     End Sub
 
+    <Fact>
+    Public Sub ProjectDatabase_AFailedChangeIsRolledBackAndAWaitedRetryReportsItsSuccess()
+        Dim db As New SQLiteDBFunctions(TempPath("tx.db3"), GlobalSettings.SYMENIA_SOFTWARE.LANROREN)
+        Assert.True(db.DBModify("CREATE TABLE t (id INTEGER PRIMARY KEY)"))
+        Assert.True(db.DBModify("INSERT INTO t VALUES (1)"))
+        Assert.False(db.DBModify("INSERT INTO t VALUES (1)"))
+        Dim nextChange = Threading.Tasks.Task.Run(Function() db.DBModify("INSERT INTO t VALUES (2)"))
+        Assert.True(nextChange.Wait(10000), "the change after a failed one never ends")
+        Assert.True(nextChange.Result)
+
+        ' A change sent while the caller's own transaction is open waits, then goes through once it is committed.
+        db.DBModify("BEGIN;", False)
+        Dim waiting = Threading.Tasks.Task.Run(Function() db.DBModify("INSERT INTO t VALUES (3)"))
+        Threading.Thread.Sleep(1000)
+        db.DBModify("COMMIT;", False)
+        Assert.True(waiting.Wait(10000))
+        Assert.True(waiting.Result)
+        Assert.Equal(3, db.DBSelect("SELECT id FROM t").Count)
+        db.Close()
+    End Sub
+
 End Class

@@ -294,12 +294,13 @@ Public Class SQLiteDBFunctions
         Catch ex As System.Data.SQLite.SQLiteException
 
             ' This message means a BEGIN ran while a transaction was already open on this
-            ' connection. The call waits 2000 ms and sends the same Query again with the default
-            ' commit wrapping. Thread.Sleep blocks the calling thread for the whole wait.
+            ' connection. The call waits 2000 ms, sends the same Query again with the same
+            ' commit wrapping and returns its result. Thread.Sleep blocks the calling thread for
+            ' the whole wait.
             If ex.ErrorCode = 1 Then
                 If ex.Message.Contains("cannot start a transaction within a transaction") Then
                     Threading.Thread.Sleep(2000)
-                    DBModify(Query)
+                    Return DBModify(Query, isNeedCommit)
                 Else
                     SQLcommand.Dispose()
                     ' Other errors with this code close the connection, so the next call reopens
@@ -309,6 +310,13 @@ Public Class SQLiteDBFunctions
                 End If
             Else
                 SQLcommand.Dispose()
+                ' A wrapped batch that failed after its BEGIN is rolled back, so the next call can
+                ' begin its own transaction.
+                If isNeedCommit AndAlso Not SQLconnect.AutoCommit Then
+                    Using rollback As New SQLiteCommand("ROLLBACK;", SQLconnect)
+                        rollback.ExecuteNonQuery()
+                    End Using
+                End If
             End If
 
             Return False
