@@ -72,4 +72,20 @@ Public Class SensorNetTests
         Assert.Equal(32.8084, piezo.Length, 6)
     End Sub
 
+    <Fact>
+    Public Sub ASensorNameWithAQuoteAndABackslashComesBackWhole()
+        Using service As New SensorService.SensorServiceStandIn()
+            service.Users("key-1") = "alice"
+            service.Sensors.Add(New JObject(New JProperty("id", "S1"), New JProperty("props", New JObject(New JProperty("Name", "PZ ""1"" at 2"" C:\{A}")))))
+            service.Start()
+            Using net As New SenseMetrics("key-1") With {.Host = service.Host, .Port = service.Port}
+                net.Connect().Wait()
+                Assert.Equal("alice", net.Authenticate().Result)
+                Dim sensors = net.GetSensors()
+                Assert.True(sensors.Wait(10000), "the sensor list never arrives")
+                Assert.Equal("PZ ""1"" at 2"" C:\{A}", sensors.Result.Single().props.Name)
+            End Using
+        End Using
+    End Sub
+
 End Class

@@ -28,6 +28,7 @@ Namespace SensorNet
         Private recvPacket(32768 - 1) As Byte
         Private bracketCount As Integer = 0
         Private inString As Boolean = False
+        Private escaped As Boolean = False
         Private reqId As Integer = 0
 
         <Serializable()>
@@ -575,12 +576,19 @@ Namespace SensorNet
                     While Not recvBufReader.EndOfStream
                         Dim ch As Char = Convert.ToChar(recvBufReader.Read())
                         writer.Write(ch)
+                        ' The character after a backslash in a string is escaped text, such as \", and neither
+                        ' ends the string nor counts as a bracket, even when it arrives in the next read.
+                        If escaped Then
+                            escaped = False
+                            Continue While
+                        End If
                         If ch = "\"c Then
                             Dim nextCh = recvBufReader.Peek()
                             If nextCh = AscW("{"c) OrElse nextCh = AscW("}"c) Then
                                 recvBufReader.Read()
                                 Continue While
                             End If
+                            escaped = inString
                         End If
                         If ch = """"c Then
                             inString = Not inString
