@@ -1174,4 +1174,17 @@ Public Class MaterialsTests
         Dim tail As New Bitumen(New Bitumen(id, "B-1") With {.isBitumenContent = True, .BitumenContent = 0.05})
         Assert.Equal((id, "B-1", True, 0.05), (tail.SoilGUID, tail.SoilID, tail.isBitumenContent, tail.BitumenContent))
     End Sub
+
+    <Fact>
+    Public Sub GszMaterial_TakesTheKSatEstimatedForItsOwnKFunction()
+        Dim xml As New Xml.XmlDocument
+        ' Only the second K function carries an estimated KSat; the clay uses the first.
+        xml.LoadXml("<GSIData><Functions><Material><Hydraulic><KFns>" &
+            "<KFn><ID>3</ID><Name>Clay K</Name></KFn>" &
+            "<KFn><ID>4</ID><Name>Sand K</Name><Estimate>(EstMethod=PeltatraXing,HydKSat=0.002)</Estimate></KFn>" &
+            "</KFns></Hydraulic></Material></Functions>" &
+            "<Materials><Material><ID>1</ID><Name>Clay</Name><Hydraulic KFnNum=""3""/></Material></Materials></GSIData>")
+        Dim gsi = New SVSGSIModels.Materials.GSISoilExtractor(xml).ExtractToGSISoils(New List(Of String)).Single()
+        Assert.Equal(("Clay K", 0.0), (gsi.HydKFn.Name, gsi.HdyKSat))
+    End Sub
 End Class

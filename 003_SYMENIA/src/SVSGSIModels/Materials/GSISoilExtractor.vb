@@ -50,10 +50,9 @@ Public Class GSISoilExtractor
     Private soilsColors As List(Of Color)
     Private MV As List(Of Double) = New List(Of Double)
     ''' <summary>
-    ''' Gets one entry per function whose Estimate text carries HydKSat, across every function path
-    ''' in the order ExtractSoilsFnsInfo reads them, so an index here counts only those functions.
+    ''' Gets the HydKSat of each function whose Estimate text carries one, keyed by that function.
     ''' </summary>
-    Private HydKSat As List(Of Double) = New List(Of Double)
+    Private HydKSat As Dictionary(Of GSISoilFn, Double) = New Dictionary(Of GSISoilFn, Double)
     ''' <summary>
     ''' Constructor for the XML Extractor
     ''' </summary>
@@ -129,8 +128,8 @@ Public Class GSISoilExtractor
 
                                 'This part is different for GSI, we need to extract the Ksat from the KFns, therefore we need to figure out what
                                 'the index is
-                                If HydKSat IsNot Nothing AndAlso HydKSat.Count > 0 AndAlso currentGSISoil.Hydraulic(0) > -1 Then
-                                    currentGSISoil.HdyKSat = HydKSat(currentGSISoil.Hydraulic(0))
+                                If currentGSISoil.HydKFn IsNot Nothing AndAlso HydKSat.ContainsKey(currentGSISoil.HydKFn) Then
+                                    currentGSISoil.HdyKSat = HydKSat(currentGSISoil.HydKFn)
                                 End If
 
                                 ' Empty attributes are skipped so earlier values stay. A KSat
@@ -417,8 +416,8 @@ Public Class GSISoilExtractor
                     Dim estimatorData() As String = estimator.Split(",".ToCharArray)
                     For j = 0 To estimatorData.Length - 1
                         If estimatorData(j).Contains("HydKSat") Then 'Get the HydKsat from estimator data, and add to the current Fn data
-                            ' Takes everything after the first "=", so "HydKSat=0.001" adds 0.001.
-                            HydKSat.Add(CDbl(estimatorData(j).Substring(estimatorData(j).IndexOf("=") + 1, estimatorData(j).Length - estimatorData(j).IndexOf("=") - 1)))
+                            ' Takes everything after the first "=", so "HydKSat=0.001" keeps 0.001 for this function.
+                            HydKSat(targetSoilFn) = CDbl(estimatorData(j).Substring(estimatorData(j).IndexOf("=") + 1, estimatorData(j).Length - estimatorData(j).IndexOf("=") - 1))
                         End If
                         If estimatorData(j).Contains("EstMethod") Then
                             ' Takes the text after the first "=" as it stands, spaces included.
