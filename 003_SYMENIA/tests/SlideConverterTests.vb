@@ -52,4 +52,15 @@ Public Class SlideConverterTests
         Assert.Equal("(0,5) (20,8) (40,12)", points(fe.WaterTable2DInfoList.Cast(Of OneFeature).Single().Polyline))
     End Sub
 
+    <Fact>
+    Public Sub RapidDrawdownStaysOffForASoilWhoseUndrainedSettingIsZero()
+        Dim lines As New List(Of String) From {
+            "clay = type: 0 k: 1 wtable: 1 c: 12 phi: 28 uw: 19 hutype: 0 withru: 0 rd_undrained: 0 rd_type: 0 rd_cr: 5 rd_phir: 20",
+            "silt = type: 0 k: 1 wtable: 1 c: 8 phi: 30 uw: 19 hutype: 0 withru: 0 rd_undrained: 1 rd_type: 0 rd_cr: 5 rd_phir: 20"}
+        GetType(SlideConverter.ImportSlideFile).GetMethod("GetMaterialTypes", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+            Invoke(New SlideConverter.ImportSlideFile, New Object() {lines, New SlideConverter.ModelDescription})
+        Dim rdd = SlideConverter.ImportSlideFile.convertedSoilArray.Select(Function(s) s.aSlopeSoil.MaterialStrength.MorhCoulomb.blnApplyRapidDD)
+        Assert.Equal({False, True}, rdd)
+    End Sub
+
 End Class

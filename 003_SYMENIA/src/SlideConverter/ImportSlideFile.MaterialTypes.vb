@@ -156,9 +156,9 @@ Partial Public Class ImportSlideFile
                             convertedSoil.aSlopeSoil.MaterialStrength.MorhCoulomb.blnApplyRapidDD = False
                         End If
 
-                        ' The rd_type value sets the final drawdown flag and overrides the value
-                        ' just set from rd_undrained. A non-zero type clears the flag and logs the
-                        ' soil name. A type of zero sets the flag and reads rd_cr and rd_phir.
+                        ' A non-zero rd_type clears the flag set from rd_undrained and logs the
+                        ' soil name. A type of zero keeps the flag from rd_undrained and reads
+                        ' rd_cr and rd_phir.
                         mt.rd_type.Add(readClause(sinfo, "rd_type"))
                         If mt.rd_type(i) <> "0" Then
                             convertedSoil.aSlopeSoil.MaterialStrength.MorhCoulomb.blnApplyRapidDD = False
@@ -166,7 +166,7 @@ Partial Public Class ImportSlideFile
                             mt.rd_cr.Add("")
                             mt.rd_phir.Add("")
                         Else
-                            convertedSoil.aSlopeSoil.MaterialStrength.MorhCoulomb.blnApplyRapidDD = True
+                            convertedSoil.aSlopeSoil.MaterialStrength.MorhCoulomb.blnApplyRapidDD = mt.rd_undrained(i) <> "0"
 
                             mt.rd_cr.Add(readClause(sinfo, "rd_cr"))
                             ' CSng throws if rd_cr is not numeric.
