@@ -162,4 +162,15 @@ Public Class SeismicTests
         Assert.Contains("Run failed.", File.ReadAllLines(Path.Combine(dir, "output", "quake.log")))
     End Sub
 
+    <Fact>
+    Public Sub LoadFileThatCannotBeWrittenFailsTheSaveAndKeepsTheOldFile()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "SeismicTests_" & Guid.NewGuid().ToString("N"))
+        Dim target As String = Path.Combine(dir, "loads.xml")
+        ' A folder holds the name of the save's temporary file, so that file cannot be created.
+        Directory.CreateDirectory(target & "c")
+        File.WriteAllText(target, "old loads")
+        Assert.ThrowsAny(Of Exception)(Sub() Call New SVSeismic.Model.SVSeismicLoadOutput().Write(target))
+        Assert.Equal("old loads", File.ReadAllText(target))
+    End Sub
+
 End Class

@@ -1232,8 +1232,8 @@ End Class
         distributedLoad3DList = New List(Of SYMENIA.SVSFEModels.EvneRa.Common.Slope_DEF.Distributed_Load_3D)
     End Sub
     ''' <summary>
-    ''' Any exception, including one from creating or writing the file, is caught and discarded. A
-    ''' failed write therefore gives the caller no sign.
+    ''' Any exception, including one from creating or writing the file, is passed on to the caller
+    ''' after the memory stream is closed.
     ''' </summary>
     Protected Overrides Sub UpgradeAndWriteFile(ByVal fileName As String)
         Dim xmlStream As System.IO.MemoryStream = Nothing
@@ -1251,6 +1251,7 @@ End Class
                 serial.Serialize(xmlWriter, Me)
             End Using
         Catch ex As Exception
+            Throw
         Finally
             ' Runs on both success and failure, so the memory stream is always closed.
             If (xmlStream IsNot Nothing) Then xmlStream.Close()
