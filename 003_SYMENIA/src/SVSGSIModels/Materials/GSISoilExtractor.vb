@@ -126,8 +126,8 @@ Public Class GSISoilExtractor
                                 'Check to see if there are any function that has Ksat as a property
                                 'This is similar to Seep/W KinSat storage
 
-                                'This part is different for GSI, we need to extract the Ksat from the KFns, therefore we need to figure out what
-                                'the index is
+                                'This part is different for GSI, we need to extract the Ksat from the KFns, therefore we look it up by
+                                'the material's own K function
                                 If currentGSISoil.HydKFn IsNot Nothing AndAlso HydKSat.ContainsKey(currentGSISoil.HydKFn) Then
                                     currentGSISoil.HdyKSat = HydKSat(currentGSISoil.HydKFn)
                                 End If
