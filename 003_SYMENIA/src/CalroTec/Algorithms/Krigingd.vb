@@ -457,6 +457,8 @@ Namespace CalroTec.Algorithms
         Case KRIGGING_VARIOGRAM.GAUSSIAN
           Return c0 + c1 * (1.0# - Math.Exp(-Math.Pow((h / a), 2)))
         Case KRIGGING_VARIOGRAM.WAVE
+          ' sin(h/a)/(h/a) tends to 1 as h goes to 0, so a zero distance gives the nugget c0.
+          If h = 0 Then Return c0
           Return c0 + c1 * (1.0# - (Math.Sin(h / a)) / (h / a))
         Case KRIGGING_VARIOGRAM.QUADRATIC
           Dim r As Double = Math.Pow((h / a), 2)

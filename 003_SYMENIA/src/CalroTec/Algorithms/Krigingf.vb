@@ -539,6 +539,9 @@ Namespace CalroTec.Algorithms
                 Case KRIGGING_VARIOGRAM.GAUSSIAN    'Gaussian
                     Return CSng(c0 + c1 * (1.0 - Math.Exp(-(h / a) ^ 2.0)))
                 Case KRIGGING_VARIOGRAM.WAVE        'Wave
+                    ' sin(h/a)/(h/a) tends to 1 as h goes to 0, so a zero distance gives the
+                    ' nugget c0.
+                    If h = 0 Then Return c0
                     Return CSng(c0 + c1 * (1.0 - Math.Sin(h / a) / (h / a)))
                 Case KRIGGING_VARIOGRAM.QUADRATIC   'Quadratic
                     Dim help_1 As Double = (h / a) ^ 2.0
